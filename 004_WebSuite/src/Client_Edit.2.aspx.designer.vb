@@ -1,0 +1,4 @@
+Partial Public Class Client_Edit
+    Inherits System.Web.UI.Page
+
+End Class

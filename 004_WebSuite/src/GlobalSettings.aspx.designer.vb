@@ -1,0 +1,8 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class GlobalSettings
+    Inherits Global.System.Web.UI.Page
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class GlobalSettings
+    Inherits Global.System.Web.UI.Page
+
+End Class

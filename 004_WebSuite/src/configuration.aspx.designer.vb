@@ -1,0 +1,7 @@
+Partial Public Class GlobalSettings
+    Inherits System.Web.UI.Page
+
+    Public Sub New()
+    End Sub
+
+End Class

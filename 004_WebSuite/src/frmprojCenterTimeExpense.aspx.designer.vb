@@ -1,0 +1,687 @@
+Partial Public Class ProjectCenter_frmprojCenterTimeExpense
+    Inherits System.Web.UI.Page
+
+    '''<summary>
+    '''LnkBtnMarkUnBilled control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents LnkBtnMarkUnBilled As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''LnkBtnShowMoreCols control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents LnkBtnShowMoreCols As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''pnlSelectionPanel control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents pnlSelectionPanel As Global.System.Web.UI.WebControls.Panel
+
+    '''<summary>
+    '''lblViewBy control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblViewBy As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''cmbViewBy control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents cmbViewBy As Global.System.Web.UI.WebControls.DropDownList
+
+    '''<summary>
+    '''lblFrom control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblFrom As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''txtFrom control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtFrom As Global.System.Web.UI.WebControls.TextBox
+
+    '''<summary>
+    '''cmbFrom control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents cmbFrom As Global.System.Web.UI.WebControls.DropDownList
+
+    '''<summary>
+    '''imgListFrom control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents imgListFrom As Global.System.Web.UI.WebControls.Image
+
+    '''<summary>
+    '''lblTo control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblTo As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''txtTo control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtTo As Global.System.Web.UI.WebControls.TextBox
+
+    '''<summary>
+    '''cmbTo control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents cmbTo As Global.System.Web.UI.WebControls.DropDownList
+
+    '''<summary>
+    '''imgListTo control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents imgListTo As Global.System.Web.UI.WebControls.Image
+
+    '''<summary>
+    '''pnlSelectionPanelnew control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents pnlSelectionPanelnew As Global.System.Web.UI.WebControls.Panel
+
+    '''<summary>
+    '''cmdRefresh control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents cmdRefresh As Global.System.Web.UI.WebControls.ImageButton
+
+    '''<summary>
+    '''lnkRefresh control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lnkRefresh As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''lnkShowFilters control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lnkShowFilters As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''Label3 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Label3 As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''ddFromMonth control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ddFromMonth As Global.System.Web.UI.WebControls.DropDownList
+
+    '''<summary>
+    '''ddFromDay control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ddFromDay As Global.System.Web.UI.WebControls.DropDownList
+
+    '''<summary>
+    '''ddFromYear control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ddFromYear As Global.System.Web.UI.WebControls.DropDownList
+
+    '''<summary>
+    '''lblToday control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblToday As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''ddToMonth control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ddToMonth As Global.System.Web.UI.WebControls.DropDownList
+
+    '''<summary>
+    '''ddToDay control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ddToDay As Global.System.Web.UI.WebControls.DropDownList
+
+    '''<summary>
+    '''ddToYear control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ddToYear As Global.System.Web.UI.WebControls.DropDownList
+
+    '''<summary>
+    '''PanelMoreFilters control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents PanelMoreFilters As Global.System.Web.UI.WebControls.Panel
+
+    '''<summary>
+    '''chkApprovedOnly control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkApprovedOnly As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''chkUnApprovedOnly control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkUnApprovedOnly As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''chkBilledOnly control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkBilledOnly As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''chkUnBilledOnly control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkUnBilledOnly As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''chkSubmittedOnly control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkSubmittedOnly As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''chkUnSubmittedOnly control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkUnSubmittedOnly As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''chkRejectedOnly control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkRejectedOnly As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''Chck_ShowVendorBills control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Chck_ShowVendorBills As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''Chck_ShowBillableOnly control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Chck_ShowBillableOnly As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''Chck_ShowNonBillableOnly control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Chck_ShowNonBillableOnly As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''Chck_ShowTEntryOnly control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Chck_ShowTEntryOnly As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''Chck_ShowExpenseEntryOnly control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Chck_ShowExpenseEntryOnly As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''TxtBxID_Hidden control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents TxtBxID_Hidden As Global.System.Web.UI.WebControls.TextBox
+
+    '''<summary>
+    '''LblHidden_Type control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents LblHidden_Type As Global.System.Web.UI.WebControls.TextBox
+
+    '''<summary>
+    '''HiddenFieldProjectID control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents HiddenFieldProjectID As Global.System.Web.UI.WebControls.HiddenField
+
+    '''<summary>
+    '''lnkPrintRV1 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lnkPrintRV1 As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''lnkPrintRV2 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lnkPrintRV2 As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''grdReviewer control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents grdReviewer As Global.System.Web.UI.WebControls.DataGrid
+
+    '''<summary>
+    '''pnlMemo control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents pnlMemo As Global.System.Web.UI.WebControls.Panel
+
+    '''<summary>
+    '''txtMemo control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtMemo As Global.System.Web.UI.WebControls.TextBox
+
+    '''<summary>
+    '''lnkSaveMemo control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lnkSaveMemo As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''pnlDetails control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents pnlDetails As Global.System.Web.UI.WebControls.Panel
+
+    '''<summary>
+    '''lblCurrentID control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblCurrentID As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''lblCostRate control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblCostRate As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''txtCostRate control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtCostRate As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''lblBillRate control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblBillRate As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''txtBillRate control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtBillRate As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''lblInvNum control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblInvNum As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''txtInvNum control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtInvNum As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''lblApprovedBy control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblApprovedBy As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''txtApprovedBy control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtApprovedBy As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''lblBilled control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblBilled As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''txtBilled control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtBilled As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''chkMemoOnInv control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkMemoOnInv As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''chkMemoOnJournal control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkMemoOnJournal As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''chkExtra control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkExtra As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''chkOT control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkOT As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''chkCT control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkCT As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''chkFlag1 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkFlag1 As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''chkFlag2 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkFlag2 As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''chkFlag3 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents chkFlag3 As Global.System.Web.UI.WebControls.CheckBox
+
+    '''<summary>
+    '''lblVendorBill control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblVendorBill As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''lnkVendorBill control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lnkVendorBill As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''lblCostAmount control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblCostAmount As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''txtCostAmount control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtCostAmount As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''lblMarkup control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblMarkup As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''txtMarkup control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtMarkup As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''lblOther1 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblOther1 As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''txtOther1 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtOther1 As Global.System.Web.UI.WebControls.Label
+
+    '''<summary>
+    '''lblOther2 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lblOther2 As Global.System.Web.UI.WebControls.Label
+End Class
