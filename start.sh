@@ -1,0 +1,40 @@
+#!/bin/bash
+# Starts the program here: PostgreSQL (the data stand-in's server), a local mail sink, fastcgi-mono-server4 with
+# 004_WebSuite at / and 002_WebSuiteAdmin at /Admin, and nginx in front on 127.0.0.1. `./start.sh stop` stops them.
+# Settings: WEBSUITE_PORT (web, 8080), WEBSUITE_PGPORT (PostgreSQL, 5439), WEBSUITE_PGUSER (its login role, sa).
+set -e
+top=$(cd "$(dirname "$0")" && pwd)
+run=$top/run
+export WEBSUITE_PORT=${WEBSUITE_PORT:-8080} WEBSUITE_PGPORT=${WEBSUITE_PGPORT:-5439} WEBSUITE_PGUSER=${WEBSUITE_PGUSER:-sa}
+export MONO_IOMAP=all PATH=$top/stubs:$PATH
+pgbin=$(ls -d /usr/lib/postgresql/*/bin | tail -n 1)
+stop() {
+  [ -f "$run/nginx.pid" ] && kill "$(cat "$run/nginx.pid")" 2>/dev/null || true
+  for p in fastcgi smtp; do [ -f "$run/$p.pid" ] && kill "$(cat "$run/$p.pid")" 2>/dev/null || true; rm -f "$run/$p.pid"; done
+  [ -d "$run/pgdata" ] && runuser -u postgres -- "$pgbin/pg_ctl" -D "$run/pgdata" -m fast stop >/dev/null 2>&1 || true
+}
+if [ "$1" = stop ]; then stop; echo stopped; exit 0; fi
+stop
+mkdir -p "$run"
+if [ ! -d "$run/pgdata" ]; then
+  install -d -o postgres "$run/pgdata"
+  runuser -u postgres -- "$pgbin/initdb" -D "$run/pgdata" -U "$WEBSUITE_PGUSER" --auth=trust >"$run/initdb.log"
+fi
+chmod o+x "$top" "$run"
+runuser -u postgres -- "$pgbin/pg_ctl" -D "$run/pgdata" -l "$run/pgdata/server.log" -w \
+  -o "-p $WEBSUITE_PGPORT -k /tmp -c listen_addresses=127.0.0.1" start >/dev/null
+setsid /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 >"$run/smtp.log" 2>&1 & echo $! >"$run/smtp.pid"
+fcgi=$((WEBSUITE_PORT + 1000))
+setsid fastcgi-mono-server4 /applications=/:"$top/004_WebSuite/src",/Admin:"$top/002_WebSuiteAdmin/src" \
+  /socket=tcp:127.0.0.1:$fcgi </dev/null >"$run/fastcgi.log" 2>&1 & echo $! >"$run/fastcgi.pid"
+cat >"$run/nginx.conf" <<CONF
+pid $run/nginx.pid; error_log $run/nginx.err;
+events {}
+http { access_log off; client_max_body_size 50m;
+  server { listen 127.0.0.1:$WEBSUITE_PORT; root $top/004_WebSuite/src;
+    location / { include /etc/nginx/fastcgi_params; fastcgi_param PATH_INFO ""; fastcgi_read_timeout 600;
+      fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name; fastcgi_pass 127.0.0.1:$fcgi; } } }
+CONF
+nginx -c "$run/nginx.conf"
+for i in $(seq 90); do case $(curl -s -o /dev/null -w "%{http_code}" "http://127.0.0.1:$WEBSUITE_PORT/") in 000|502) sleep 1;; *) break;; esac; done
+echo "WebSuite: http://127.0.0.1:$WEBSUITE_PORT/  (set-up: http://127.0.0.1:$WEBSUITE_PORT/Admin/frmStartupOptions.aspx)"
