@@ -733,6 +733,7 @@ Partial Public Class frmNewdatabase
         End With
 
         OleDR_ActCode = OleCMD_ActCode.ExecuteReader
+        If OleDR_ActCode Is Nothing Then Exit Sub 'seed file not opened: under Resume Next the loop below would never end
 
         With OleCMD_MainActCode
             .Connection = CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection)
