@@ -69,7 +69,7 @@ Namespace Global.BQLib
                 ElseIf li_Section >= 0 AndAlso ls_Line <> "" Then
                     If ls_Line.IndexOf("=") > 0 AndAlso _
                             String.Equals(ls_Line.Substring(0, ls_Line.IndexOf("=")).Trim, KeyName, StringComparison.OrdinalIgnoreCase) Then
-                        lst_Lines(i) = KeyName & "=" & pValue
+                        lst_Lines(i) = ls_Line.Substring(0, ls_Line.IndexOf("=")).Trim & "=" & pValue
                         File.WriteAllLines(filename, lst_Lines.ToArray)
                         Exit Sub
                     End If
