@@ -273,11 +273,11 @@ Partial Public Class Report_View
         Dim vlues As CrystalDecisions.ReportAppServer.DataDefModel.Values
         Dim valFlag As Boolean
         Dim Rgenerator As New System.Guid("59014BBC-B7AC-4320-95D1-8CE01872C196")
-        field = Activator.CreateInstance(System.Type.GetTypeFromCLSID(Rgenerator))
+        field = New CrystalDecisions.ReportAppServer.DataDefModel.ParameterField
         Rgenerator = New System.Guid("DE663703-0A3B-4A9E-85C1-785C3FD8C61A")
-        fldVal = Activator.CreateInstance(System.Type.GetTypeFromCLSID(Rgenerator))
+        fldVal = New CrystalDecisions.ReportAppServer.DataDefModel.ParameterFieldDiscreteValue
         Rgenerator = New System.Guid("BCAEDADC-7B32-4A0D-B01F-D220B34B7EA9")
-        vlues = Activator.CreateInstance(System.Type.GetTypeFromCLSID(Rgenerator))
+        vlues = New CrystalDecisions.ReportAppServer.DataDefModel.Values
 
         dtValues = New DataTable()
         Try
@@ -286,9 +286,9 @@ Partial Public Class Report_View
             For CtblCount As Integer = 0 To pDSFilters.Tables.Count - 1
 
                 Rgenerator = New System.Guid("59014BBC-B7AC-4320-95D1-8CE01872C196")
-                field = Activator.CreateInstance(System.Type.GetTypeFromCLSID(Rgenerator))
+                field = New CrystalDecisions.ReportAppServer.DataDefModel.ParameterField
                 Rgenerator = New System.Guid("BCAEDADC-7B32-4A0D-B01F-D220B34B7EA9")
-                vlues = Activator.CreateInstance(System.Type.GetTypeFromCLSID(Rgenerator))
+                vlues = New CrystalDecisions.ReportAppServer.DataDefModel.Values
 
                 Dim ParmName As String = "PARAM" & pDSFilters.Tables(CtblCount).Rows(0)(pDSFilters.Tables(CtblCount).Columns.Count - 3).ToString
                 field.AllowCustomCurrentValues = True
@@ -350,7 +350,7 @@ Partial Public Class Report_View
                     End If
                     For aindex = 0 To dtValues.Rows.Count - 1
                         Rgenerator = New System.Guid("DE663703-0A3B-4A9E-85C1-785C3FD8C61A")
-                        fldVal = Activator.CreateInstance(System.Type.GetTypeFromCLSID(Rgenerator))
+                        fldVal = New CrystalDecisions.ReportAppServer.DataDefModel.ParameterFieldDiscreteValue
                         fldVal.Value = dtValues.Rows(aindex).Item(VIndx).ToString
                         vlues.Add(fldVal)
                     Next
@@ -358,7 +358,7 @@ Partial Public Class Report_View
                 Else
                     For aindex = 0 To dtValues.Rows.Count - 1
                         Rgenerator = New System.Guid("DE663703-0A3B-4A9E-85C1-785C3FD8C61A")
-                        fldVal = Activator.CreateInstance(System.Type.GetTypeFromCLSID(Rgenerator))
+                        fldVal = New CrystalDecisions.ReportAppServer.DataDefModel.ParameterFieldDiscreteValue
                         fldVal.Value = CInt(dtValues.Rows(aindex).Item(VIndx).ToString)
                         vlues.Add(fldVal)
                     Next

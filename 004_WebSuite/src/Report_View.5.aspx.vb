@@ -448,10 +448,10 @@ Partial Public Class Report_View
                 xReportDocument = HttpContext.Current.Session("currentReport")
             End If
             Dim xformatOptions As CrystalDecisions.ReportAppServer.ReportDefModel.ExcelExportFormatOptions
-            ' This value is passed to GetTypeFromCLSID, so it is used as a COM class ID. The
-            ' object created from it is then used as ExcelExportFormatOptions.
+            ' The COM class ID of ExcelExportFormatOptions; the options object is made directly
+            ' (Mono cannot create COM objects from a class ID).
             Dim xReportObjectIdentifier As New System.Guid("D3E15E5A-9A3E-43A2-8A81-ECA7D3BB78CB")
-            xformatOptions = System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(xReportObjectIdentifier))
+            xformatOptions = New CrystalDecisions.ReportAppServer.ReportDefModel.ExcelExportFormatOptions
             clientDoc = xReportDocument.ReportClientDocument
             ' The page area is exported for each page rather than once for the whole report.
             xformatOptions.ExportPageAreaPairType = CrystalDecisions.ReportAppServer.ReportDefModel.CrExportPageAreaKindEnum.crExportPageAreaKindForEachPage 'ExportPageAreaKindForEachPage
