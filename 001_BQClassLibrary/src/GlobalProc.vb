@@ -9,9 +9,27 @@ Public Class GlobalProc
     Private WithEvents _context As System.Web.HttpApplication
     Public Shared maxNumberOfRecords As String
 
-    Public Declare Ansi Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" _
-        (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, _
-         ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+    ' Plain INI reading in place of kernel32's GetPrivateProfileStringA (not on Mono): the value of
+    ' lpKeyName in [lpApplicationName], names compared without case, else lpDefault.
+    Public Shared Function GetPrivateProfileString(ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, _
+         ByRef lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+        Dim lsSection As String = ""
+        lpReturnedString = lpDefault
+        If System.IO.File.Exists(lpFileName) Then
+            For Each lsLine As String In System.IO.File.ReadAllLines(lpFileName)
+                lsLine = lsLine.Trim
+                If lsLine.StartsWith("[") AndAlso lsLine.EndsWith("]") Then
+                    lsSection = lsLine.Substring(1, lsLine.Length - 2).Trim
+                ElseIf lsLine.Contains("=") AndAlso String.Equals(lsSection, lpApplicationName, StringComparison.OrdinalIgnoreCase) _
+                    AndAlso String.Equals(lsLine.Substring(0, lsLine.IndexOf("=")).Trim, lpKeyName, StringComparison.OrdinalIgnoreCase) Then
+                    lpReturnedString = lsLine.Substring(lsLine.IndexOf("=") + 1).Trim
+                    Exit For
+                End If
+            Next
+        End If
+        If lpReturnedString.Length >= nSize Then lpReturnedString = lpReturnedString.Substring(0, nSize - 1)
+        Return lpReturnedString.Length
+    End Function
 
     Public Sub Dispose() Implements System.Web.IHttpModule.Dispose
 

@@ -23,7 +23,7 @@ Public Class EmployeeProjectData
 
 
     Private _Connection As SqlConnection = Nothing
-    Private _DatabaseType As DataBaseType = DataBaseType.MSAccess
+    Private _DatabaseType As DataBaseType = BQTimeEntry.DataBaseType.MSAccess
 
     Private _ds_EmployeeProjectData As DataSet = Nothing
     Private _dt_EmployeeProjectData As DataTable = Nothing
