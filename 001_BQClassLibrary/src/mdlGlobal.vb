@@ -82,8 +82,17 @@ Public Module mdlGlobal
         End Try
     End Function
 
-    Public Function gf_GetDataTable(ByVal pString As String, ByVal pCN As SqlConnection) As DataTable
-        Return GlobalProc.gf_GetDataTableSQL(pString, If(pCN, cnGlobal))
+    ''' <summary>All rows of a query; Nothing on error.</summary>
+    Public Function gf_GetDataTable(ByVal pString As String, ByVal pCN As SqlConnection, ParamArray pValues() As Object) As DataTable
+        Dim oTable As New DataTable()
+        Try
+            Using oDA As New SqlDataAdapter(fp_Command(pString, pCN, pValues))
+                oDA.Fill(oTable)
+            End Using
+            Return oTable
+        Catch ex As Exception
+            Return Nothing
+        End Try
     End Function
 
     ''' <summary>One page (pCurrentPage is zero based) or, with GetAllRows, up to maxRecords rows (all when 0).</summary>

@@ -6,7 +6,7 @@ Imports System
 Imports System.IO
 Imports BQOWSWebService.BQOHostWebServices
 Imports System.Collections.Generic
-Imports BQClassLibrary2012
+Imports BQClassLibrary
 
 <ServiceContract([Namespace]:="")> _
 Public Interface IBQOService
