@@ -188,86 +188,83 @@ Public Class BQOService
 #End Region
 
 #Region "Saves"
+    ''' <summary>Runs pSave on each item; an item that throws gets its error as its status.</summary>
+    Private Shared Function fp_Each(Of T)(ByVal pList As List(Of T), ByVal pID As Func(Of T, String), ByVal pSave As Func(Of T, ReturnStatus)) As List(Of ReturnStatus)
+        Dim lo_Result As New List(Of ReturnStatus)
+        For Each lo_Item In If(pList, New List(Of T))
+            Try
+                lo_Result.Add(pSave(lo_Item))
+            Catch ex As Exception
+                lo_Result.Add(fp_Status(pID(lo_Item), False, ex.Message))
+            End Try
+        Next
+        Return lo_Result
+    End Function
+
+    ''' <summary>Status of a delete (pDone: the entry was found and deleted) or a save (pDone: saved).</summary>
+    Private Shared Function fp_Outcome(ByVal pID As String, ByVal pDone As Boolean, ByVal pDelete As Boolean, ByVal pMessage As String) As ReturnStatus
+        If pDelete Then Return fp_Status(pID, pDone AndAlso pMessage = "Data deleted successfully.", If(pDone, pMessage, "Entry not found."))
+        Return fp_Status(pID, pDone, If(pDone, "Data saved successfully.", pMessage))
+    End Function
+
     Public Function SaveTimeEntryData(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pTimeEntryList As List(Of SaveTimeEntry)) As List(Of ReturnStatus) Implements IBQOService.SaveTimeEntryData
-        Return fp_Call(pTokenID, Function(lo)
-                                     Dim lo_Result As New List(Of ReturnStatus)
-                                     For Each lo_Item In pTimeEntryList
-                                         Try
-                                             Dim lo_TE As New BQTimeEntry.TimeEntry(mdlGlobal.cnGlobal, BQTimeEntry.DataBaseType.SQL)
-                                             Dim lb_Exists As Boolean = lo_Item.TEID <> "" AndAlso lo_TE.GetTimeEntryDetails(lo_Item.TEID)
-                                             If lo_Item.ToBeDeleted Then
-                                                 If lb_Exists Then lo_TE.DeleteTimeEntry()
-                                                 lo_Result.Add(fp_Status(lo_Item.TEID, lb_Exists AndAlso lo_TE.ReturnMessage = "Data deleted successfully.", If(lb_Exists, lo_TE.ReturnMessage, "Time entry not found.")))
-                                                 Continue For
-                                             End If
-                                             Dim ld_PrevHrs As Double = If(lb_Exists, lo_TE.TEHours, 0)
-                                             lo_TE.ProjectTable = fp_Table("Project", "ProjectID", lo_Item.ProjectID)
-                                             lo_TE.ActivityTable = fp_Table("Activity", "ActivityID", lo_Item.ActivityID)
-                                             lo_TE.EmployeeTable = fp_Table("Employee", "EmployeeID", pEmployeeID)
-                                             If Not lb_Exists Then lo_TE.Billable = CInt(lo_TE.ActivityTable.Rows(0)("ActivityBillable"))
-                                             lo_TE.MinimumTimeIncrement = Val(GlobalProc.GetSettings("FRMTIMECARD_TIMEINCR", "0.25", mdlGlobal.cnGlobal))
-                                             lo_TE.ApprovedBy = lo.EmployeeID
-                                             lo_TE.TEDate = fp_Date(lo_Item.TEDate)
-                                             lo_TE.TEHours = lo_Item.TEHours
-                                             lo_TE.aHours = If(lo_Item.aHours <> 0, lo_Item.aHours, lo_Item.TEHours)
-                                             lo_TE.Description = lo_Item.TEDescription
-                                             lo_TE.Memo = lo_Item.TEMemo
-                                             Dim lb_Saved As Boolean = If(lb_Exists, lo_TE.UpdateTimeEntry(ld_PrevHrs), lo_TE.InsertTimeEntry())
-                                             lo_Result.Add(fp_Status(If(lb_Exists, lo_Item.TEID, lo_TE.InsertedGUIDArray), lb_Saved, If(lb_Saved, "Data saved successfully.", lo_TE.ReturnMessage & " " & lo_TE.ErrorMessage)))
-                                         Catch ex As Exception
-                                             lo_Result.Add(fp_Status(lo_Item.TEID, False, ex.Message))
-                                         End Try
-                                     Next
-                                     Return lo_Result
-                                 End Function)
+        Return fp_Call(pTokenID, Function(lo) fp_Each(pTimeEntryList, Function(lo_Item) lo_Item.TEID, Function(lo_Item)
+            Dim lo_TE As New BQTimeEntry.TimeEntry(mdlGlobal.cnGlobal, BQTimeEntry.DataBaseType.SQL)
+            Dim lb_Exists As Boolean = lo_Item.TEID <> "" AndAlso lo_TE.GetTimeEntryDetails(lo_Item.TEID)
+            If lo_Item.ToBeDeleted Then
+                If lb_Exists Then lo_TE.DeleteTimeEntry()
+                Return fp_Outcome(lo_Item.TEID, lb_Exists, True, lo_TE.ReturnMessage)
+            End If
+            Dim ld_PrevHrs As Double = If(lb_Exists, lo_TE.TEHours, 0)
+            lo_TE.ProjectTable = fp_Table("Project", "ProjectID", lo_Item.ProjectID)
+            lo_TE.ActivityTable = fp_Table("Activity", "ActivityID", lo_Item.ActivityID)
+            lo_TE.EmployeeTable = fp_Table("Employee", "EmployeeID", pEmployeeID)
+            If Not lb_Exists Then lo_TE.Billable = CInt(lo_TE.ActivityTable.Rows(0)("ActivityBillable"))
+            lo_TE.MinimumTimeIncrement = Val(GlobalProc.GetSettings("FRMTIMECARD_TIMEINCR", "0.25", mdlGlobal.cnGlobal))
+            lo_TE.ApprovedBy = lo.EmployeeID
+            lo_TE.TEDate = fp_Date(lo_Item.TEDate)
+            lo_TE.TEHours = lo_Item.TEHours
+            lo_TE.aHours = If(lo_Item.aHours <> 0, lo_Item.aHours, lo_Item.TEHours)
+            lo_TE.Description = lo_Item.TEDescription
+            lo_TE.Memo = lo_Item.TEMemo
+            Dim lb_Saved As Boolean = If(lb_Exists, lo_TE.UpdateTimeEntry(ld_PrevHrs), lo_TE.InsertTimeEntry())
+            Return fp_Outcome(If(lb_Exists, lo_Item.TEID, lo_TE.InsertedGUIDArray), lb_Saved, False, lo_TE.ReturnMessage & " " & lo_TE.ErrorMessage)
+        End Function))
     End Function
 
     Public Function SaveExpenseEntryData(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pExpenseEntryList As List(Of SaveExpenseEntry)) As List(Of ReturnStatus) Implements IBQOService.SaveExpenseEntryData
-        Return fp_Call(pTokenID, Function(lo)
-                                     Dim lo_Result As New List(Of ReturnStatus)
-                                     For Each lo_Item In pExpenseEntryList
-                                         Try
-                                             Dim lo_EL As New BQExpenseLog.ExpenseEntry(mdlGlobal.cnGlobal, BQExpenseLog.DataBaseType.SQL)
-                                             Dim lb_Exists As Boolean = lo_Item.ELID <> "" AndAlso lo_EL.GetExpenseEntryDetails(lo_Item.ELID)
-                                             If lo_Item.ToBeDeleted Then
-                                                 If lb_Exists Then lo_EL.DeleteExpenseEntry()
-                                                 lo_Result.Add(fp_Status(lo_Item.ELID, lb_Exists AndAlso lo_EL.ReturnMessage = "Data deleted successfully.", If(lb_Exists, lo_EL.ReturnMessage, "Expense entry not found.")))
-                                                 Continue For
-                                             End If
-                                             lo_EL.ProjectTable = fp_Table("Project", "ProjectID", lo_Item.ProjectID)
-                                             lo_EL.ExpenseTable = fp_Table("Expense", "ExpID", lo_Item.ExpID)
-                                             lo_EL.EmployeeTable = fp_Table("Employee", "EmployeeID", pEmployeeID)
-                                             If Not lb_Exists Then
-                                                 lo_EL.Billable = CInt(lo_EL.ExpenseTable.Rows(0)("ExpBillable"))
-                                                 lo_EL.Reimbursable = CInt(lo_EL.ExpenseTable.Rows(0)("Reimbursable"))
-                                             End If
-                                             lo_EL.ELDate = fp_Date(lo_Item.ELDate)
-                                             lo_EL.Units = lo_Item.ELUnits
-                                             lo_EL.ELCost = lo_Item.ELCost
-                                             lo_EL.Description = lo_Item.ELDescription
-                                             lo_EL.Memo = lo_Item.ELMemo
-                                             Dim lb_Saved As Boolean = If(lb_Exists, lo_EL.UpdateExpenseEntry(), lo_EL.InsertExpenseLog())
-                                             lo_Result.Add(fp_Status(If(lb_Exists, lo_Item.ELID, lo_EL.InsertedGUIDArray), lb_Saved, If(lb_Saved, "Data saved successfully.", lo_EL.ReturnMessage & " " & lo_EL.ErrorMessage)))
-                                         Catch ex As Exception
-                                             lo_Result.Add(fp_Status(lo_Item.ELID, False, ex.Message))
-                                         End Try
-                                     Next
-                                     Return lo_Result
-                                 End Function)
+        Return fp_Call(pTokenID, Function(lo) fp_Each(pExpenseEntryList, Function(lo_Item) lo_Item.ELID, Function(lo_Item)
+            Dim lo_EL As New BQExpenseLog.ExpenseEntry(mdlGlobal.cnGlobal, BQExpenseLog.DataBaseType.SQL)
+            Dim lb_Exists As Boolean = lo_Item.ELID <> "" AndAlso lo_EL.GetExpenseEntryDetails(lo_Item.ELID)
+            If lo_Item.ToBeDeleted Then
+                If lb_Exists Then lo_EL.DeleteExpenseEntry()
+                Return fp_Outcome(lo_Item.ELID, lb_Exists, True, lo_EL.ReturnMessage)
+            End If
+            lo_EL.ProjectTable = fp_Table("Project", "ProjectID", lo_Item.ProjectID)
+            lo_EL.ExpenseTable = fp_Table("Expense", "ExpID", lo_Item.ExpID)
+            lo_EL.EmployeeTable = fp_Table("Employee", "EmployeeID", pEmployeeID)
+            If Not lb_Exists Then
+                lo_EL.Billable = CInt(lo_EL.ExpenseTable.Rows(0)("ExpBillable"))
+                lo_EL.Reimbursable = CInt(lo_EL.ExpenseTable.Rows(0)("Reimbursable"))
+            End If
+            lo_EL.ELDate = fp_Date(lo_Item.ELDate)
+            lo_EL.Units = lo_Item.ELUnits
+            lo_EL.ELCost = lo_Item.ELCost
+            lo_EL.Description = lo_Item.ELDescription
+            lo_EL.Memo = lo_Item.ELMemo
+            Dim lb_Saved As Boolean = If(lb_Exists, lo_EL.UpdateExpenseEntry(), lo_EL.InsertExpenseLog())
+            Return fp_Outcome(If(lb_Exists, lo_Item.ELID, lo_EL.InsertedGUIDArray), lb_Saved, False, lo_EL.ReturnMessage & " " & lo_EL.ErrorMessage)
+        End Function))
     End Function
 
     Public Function SaveSubmitalInfo(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pWorkFlowList As List(Of WorkFlowData)) As List(Of ReturnStatus) Implements IBQOService.SaveSubmitalInfo
-        Return fp_Call(pTokenID, Function(lo)
-                                     Dim lo_Result As New List(Of ReturnStatus)
-                                     For Each lo_Item In pWorkFlowList
-                                         Dim lo_WF As New WorkFlow(mdlGlobal.cnGlobal) With {.LinkedRecordID = lo_Item.LinkedRecordID, .EntryType = lo_Item.EntryType,
-                                             .WorkFlowAction = CStr(lo_Item.WorkFlowAction), .SentTo = lo_Item.SentTo, .Notes = lo_Item.Notes,
-                                             .WorkFlowType = lo_Item.WorkFlowType, .EmployeeID = pEmployeeID}
-                                         Dim ls_Message As String = lo_WF.SaveWorkflow()
-                                         lo_Result.Add(fp_Status(lo_Item.LinkedRecordID, ls_Message = "Success", ls_Message))
-                                     Next
-                                     Return lo_Result
-                                 End Function)
+        Return fp_Call(pTokenID, Function(lo) fp_Each(pWorkFlowList, Function(lo_Item) lo_Item.LinkedRecordID, Function(lo_Item)
+            Dim lo_WF As New WorkFlow(mdlGlobal.cnGlobal) With {.LinkedRecordID = lo_Item.LinkedRecordID, .EntryType = lo_Item.EntryType,
+                .WorkFlowAction = CStr(lo_Item.WorkFlowAction), .SentTo = lo_Item.SentTo, .Notes = lo_Item.Notes,
+                .WorkFlowType = lo_Item.WorkFlowType, .EmployeeID = pEmployeeID}
+            Dim ls_Message As String = lo_WF.SaveWorkflow()
+            Return fp_Status(lo_Item.LinkedRecordID, ls_Message = "Success", ls_Message)
+        End Function))
     End Function
 
     Public Function GetGlobalSettings(ByVal pTokenID As String, ByVal pParamID As String, ByVal pDefaultValue As String) As List(Of ReturnStatus) Implements IBQOService.GetGlobalSettings
