@@ -40,7 +40,8 @@ Public Module mdlGlobal
         cnGlobal = New SqlConnection(pConnectString)
         cnGlobal.Open()
         gs_UserID = pUserID
-        GlobalProc.maxNumberOfRecords = CStr(CInt(Val(gf_GetSettings("MAX_RECORDS", "1000", cnGlobal))))
+        Dim ll_MaxRecords As Integer = CInt(Val(gf_GetSettings("MAX_RECORDS", "1000", cnGlobal)))
+        GlobalProc.maxNumberOfRecords = CStr(If(ll_MaxRecords > 0, ll_MaxRecords, 1000))
         gs_DefaultGENVAC = gf_GetSettings("ACTIVITY_VAC", "GEN:VAC", cnGlobal)
         gs_DefaultGENSICK = gf_GetSettings("ACTIVITY_SICK", "GEN:SICK", cnGlobal)
         gs_DefaultGENHOL = gf_GetSettings("ACTIVITY_HOL", "GEN:HOL", cnGlobal)

@@ -85,6 +85,12 @@ Public Class BQOService
         Return New ReturnStatus With {.RecordID = pRecordID & "", .Status = pStatus, .Message = pMessage & ""}
     End Function
 
+    ''' <summary>A record ID as the data file keeps it: GUIDs in braces, other keys as they are.</summary>
+    Private Shared Function fp_RecordID(ByVal pID As String) As String
+        Dim lo_Guid As Guid
+        Return If(Guid.TryParse(pID & "", lo_Guid), "{" & lo_Guid.ToString & "}", pID & "")
+    End Function
+
     Private Shared Function fp_Date(ByVal pDate As String) As Date
         Return Date.Parse(pDate, CultureInfo.InvariantCulture)
     End Function
@@ -291,7 +297,7 @@ Public Class BQOService
                                      Dim ls_ID As String = Guid.NewGuid.ToString
                                      Dim li_Rows As Integer = mdlGlobal.gf_ExecuteQuery("INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, LastUpdated, EmployeeID) " &
                                                                                         "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)", mdlGlobal.cnGlobal,
-                                                                                        "{" & ls_ID & "}", plinkedRecordID, pEntryType, ls_Path, "File: " & Path.GetFileName(ls_Path), Date.UtcNow, pEmployeeID)
+                                                                                        "{" & ls_ID & "}", fp_RecordID(plinkedRecordID), pEntryType, ls_Path, "File: " & Path.GetFileName(ls_Path), Date.UtcNow, pEmployeeID)
                                      If li_Rows <= 0 Then Return fp_Status(ls_ID, False, "The file was stored but could not be linked.")
                                      GlobalProc.UpdateTEELFromLinkedFiles(plinkedRecordID, CStr(pEntryType), mdlGlobal.cnGlobal)
                                      Return fp_Status(ls_ID, True, "File uploaded successfully = " & Path.GetFileName(ls_Path))
@@ -313,7 +319,7 @@ Public Class BQOService
     Public Function GetLinkedFiles(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal plinkedRecordID As String) As List(Of LinkedFile) Implements IBQOService.GetLinkedFiles
         Return fp_Call(pTokenID, Function(lo)
                                      Dim lo_Table As DataTable = mdlGlobal.gf_GetDataTable("SELECT LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, LastUpdated, EmployeeID FROM LinkedFiles " &
-                                                                                          "WHERE LinkedRecordID = @p0 ORDER BY LastUpdated", mdlGlobal.cnGlobal, "{" & plinkedRecordID.Trim("{"c, "}"c) & "}")
+                                                                                          "WHERE LinkedRecordID = @p0 ORDER BY LastUpdated", mdlGlobal.cnGlobal, fp_RecordID(plinkedRecordID))
                                      Dim lo_List As List(Of LinkedFile) = fp_ToList(Of LinkedFile)(lo_Table)
                                      For i As Integer = 0 To lo_List.Count - 1
                                          lo_List(i).FileName = Path.GetFileName((lo_Table.Rows(i)("FileURL") & "").Replace("\", "/"))
