@@ -25,7 +25,7 @@ runuser -u postgres -- "$pgbin/pg_ctl" -D "$run/pgdata" -l "$run/pgdata/server.l
   -o "-p $WEBSUITE_PGPORT -k /tmp -c listen_addresses=127.0.0.1" start >/dev/null
 setsid /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 >"$run/smtp.log" 2>&1 & echo $! >"$run/smtp.pid"
 fcgi=$((WEBSUITE_PORT + 1000))
-setsid fastcgi-mono-server4 /applications=/:"$top/004_WebSuite/src",/Admin:"$top/002_WebSuiteAdmin/src" \
+setsid fastcgi-mono-server4 /applications=/:"$top/004_WebSuite/src",/Admin:"$top/002_WebSuiteAdmin/src",/BQOWS:"$top/003_BQOWSWebService/src" \
   /socket=tcp:127.0.0.1:$fcgi </dev/null >"$run/fastcgi.log" 2>&1 & echo $! >"$run/fastcgi.pid"
 cat >"$run/nginx.conf" <<CONF
 pid $run/nginx.pid; error_log $run/nginx.err;
