@@ -1,0 +1,58 @@
+' Stand-in for System.Data.SqlClient (SQL Server's own driver), over PostgreSQL: the classes the
+' code calls, with their SqlClient names; the work is done in SqlServerStandIn.vb.
+Imports System.Data.Common
+Imports Npgsql
+Imports SqlServerStandIn
+
+Namespace Global.System.Data.SqlClient
+
+    Public Class SqlConnection
+        Inherits StandInConnection
+        Public Sub New()
+        End Sub
+        Public Sub New(connectionString As String)
+            Me.ConnectionString = connectionString
+        End Sub
+        Protected Overrides Function CreateDbCommand() As DbCommand
+            Return New SqlCommand("", Me)
+        End Function
+    End Class
+
+    Public Class SqlCommand
+        Inherits StandInCommand
+        Public Sub New()
+        End Sub
+        Public Sub New(cmdText As String, connection As StandInConnection)
+            CommandText = cmdText
+            Me.Connection = connection
+        End Sub
+        Protected Friend Overrides Function NewReader(r As NpgsqlDataReader, cn As StandInConnection, names As Dictionary(Of String, String), side As NpgsqlConnection) As StandInReader
+            Return New SqlDataReader(r, cn, names, side)
+        End Function
+    End Class
+
+    Public Class SqlDataReader
+        Inherits StandInReader
+        Friend Sub New(r As NpgsqlDataReader, cn As StandInConnection, names As Dictionary(Of String, String), side As NpgsqlConnection)
+            MyBase.New(r, cn, names, side)
+        End Sub
+    End Class
+
+    Public Class SqlDataAdapter
+        Inherits StandInDataAdapter
+        Public Sub New()
+            MyBase.New(Nothing)
+        End Sub
+        Public Sub New(selectCommandText As String, selectConnection As StandInConnection)
+            MyBase.New(New SqlCommand(selectCommandText, selectConnection))
+        End Sub
+    End Class
+
+    Public Class SqlCommandBuilder
+        Inherits StandInCommandBuilder
+        Public Sub New(adapter As SqlDataAdapter)
+            MyBase.New(adapter)
+        End Sub
+    End Class
+
+End Namespace

@@ -1,0 +1,638 @@
+' Stand-in for SQL Server and its drivers (OLE DB provider SQLOLEDB, SqlClient), over PostgreSQL
+' through Npgsql. The classes here do the work; OleDb.vb and SqlClient.vb give them the names the
+' code calls. SQL goes through TSqlRewriter; each database gets sqlserver-compat.sql (embedded in
+' the assembly) the first time a connection opens on it. Settings: WEBSUITE_PGPORT (default 5432),
+' WEBSUITE_PGUSER (role for Integrated Security, default sa).
+Imports System.Data.Common
+Imports Npgsql
+Imports NpgsqlTypes
+
+Namespace Global.SqlServerStandIn
+
+    Public MustInherit Class StandInConnection
+        Inherits DbConnection
+
+        Private _cs As String = "", _db As String = "", _src As String = "", _jet As Boolean
+        Friend Pg As NpgsqlConnection
+        Friend PgConnectionString As String
+        Friend ActiveReader As StandInReader
+        Friend DbNames As Dictionary(Of String, String)
+
+        ' Databases set up in this process, with the spelling of their names (lower case -> as created).
+        Private Shared ReadOnly NameMaps As New Dictionary(Of String, Dictionary(Of String, String))
+
+        Public Overrides Property ConnectionString As String
+            Get
+                Return _cs
+            End Get
+            Set(value As String)
+                _cs = If(value, "")
+                Dim b As New DbConnectionStringBuilder With {.ConnectionString = _cs}
+                _jet = Key(b, "Provider").ToLowerInvariant().Contains("jet") OrElse Key(b, "Provider").ToLowerInvariant().Contains("ace.oledb")
+                _src = Key(b, "Data Source", "Server", "Address")
+                _db = Key(b, "Initial Catalog", "Database")
+                Dim host = _src.Split("\"c, ","c)(0)
+                If host = "" OrElse host = "." OrElse host.ToLowerInvariant() = "(local)" Then host = "localhost"
+                Dim user = Key(b, "User ID", "UID", "User")
+                If user = "" OrElse Key(b, "Integrated Security", "Trusted_Connection") <> "" Then user = If(Environment.GetEnvironmentVariable("WEBSUITE_PGUSER"), "sa")
+                Dim pg As New NpgsqlConnectionStringBuilder With {
+                    .Host = host, .Port = CInt(If(Environment.GetEnvironmentVariable("WEBSUITE_PGPORT"), "5432")),
+                    .Database = If(_db = "" OrElse _db.ToLowerInvariant() = "master", "postgres", _db),
+                    .Username = user, .Password = Key(b, "Password", "PWD")}
+                PgConnectionString = pg.ConnectionString
+            End Set
+        End Property
+
+        Private Shared Function Key(b As DbConnectionStringBuilder, ParamArray keys() As String) As String
+            For Each k In keys
+                If b.ContainsKey(k) Then Return CStr(b(k)).Trim()
+            Next
+            Return ""
+        End Function
+
+        Public Overrides ReadOnly Property Database As String
+            Get
+                Return _db
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property DataSource As String
+            Get
+                Return _src
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property ServerVersion As String
+            Get
+                Return Pg.ServerVersion
+            End Get
+        End Property
+
+        Public Overrides ReadOnly Property State As ConnectionState
+            Get
+                Return If(Pg Is Nothing, ConnectionState.Closed, Pg.State)
+            End Get
+        End Property
+
+        ' The driver's own exception type for a failure.
+        Protected Friend Overridable Function Failure(ex As Exception) As Exception
+            Return ex
+        End Function
+
+        Public Overrides Sub Open()
+            If _jet Then Throw Failure(New NotSupportedException("Access data files are not supported"))
+            Pg = New NpgsqlConnection(PgConnectionString)
+            Try
+                Pg.Open()
+                SetUp()
+            Catch ex As NpgsqlException
+                Throw Failure(ex)
+            End Try
+        End Sub
+
+        ' Runs sqlserver-compat.sql once per database (it ends by creating ss_names) and loads the
+        ' spelling of the names that the schema script created.
+        Private Sub SetUp()
+            Dim key = PgConnectionString.Split(";"c).Where(Function(p) Not p.StartsWith("Password", StringComparison.OrdinalIgnoreCase)).Aggregate(Function(a, b) a & ";" & b)
+            SyncLock NameMaps
+                If Not NameMaps.TryGetValue(key, DbNames) Then
+                    Using c As New NpgsqlCommand("SELECT to_regclass('ss_names') IS NULL", Pg)
+                        If CBool(c.ExecuteScalar()) Then
+                            Using s = GetType(StandInConnection).Assembly.GetManifestResourceStream("sqlserver-compat.sql"), r As New IO.StreamReader(s)
+                                c.CommandText = r.ReadToEnd()
+                            End Using
+                            c.ExecuteNonQuery()
+                            Pg.ReloadTypes()  ' citext is new
+                        End If
+                    End Using
+                    DbNames = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+                    Using c As New NpgsqlCommand("SELECT lname, name FROM ss_names", Pg), r = c.ExecuteReader()
+                        While r.Read() : DbNames(r.GetString(0)) = r.GetString(1) : End While
+                    End Using
+                    NameMaps(key) = DbNames
+                End If
+            End SyncLock
+        End Sub
+
+        ' Keeps the spelling of names that a CREATE TABLE/VIEW made.
+        Friend Sub RecordNames(pc As NpgsqlConnection, names As List(Of String))
+            Using c As New NpgsqlCommand("INSERT INTO ss_names SELECT lower(n), n FROM unnest(@n) n ON CONFLICT (lname) DO NOTHING", pc)
+                c.Parameters.AddWithValue("n", names.ToArray())
+                c.ExecuteNonQuery()
+            End Using
+            SyncLock NameMaps
+                For Each n In names
+                    If Not DbNames.ContainsKey(n) Then DbNames(n) = n
+                Next
+            End SyncLock
+        End Sub
+
+        Friend Function MapName(n As String, sqlNames As Dictionary(Of String, String)) As String
+            Dim s As String = Nothing
+            If n = "?column?" Then Return ""
+            If sqlNames IsNot Nothing AndAlso sqlNames.TryGetValue(n, s) Then Return s
+            SyncLock NameMaps
+                If DbNames IsNot Nothing AndAlso DbNames.TryGetValue(n, s) Then Return s
+            End SyncLock
+            Return n
+        End Function
+
+        Public Overrides Sub Close()
+            If Pg IsNot Nothing Then Pg.Close()
+        End Sub
+
+        Public Overrides Sub ChangeDatabase(databaseName As String)
+            Pg.ChangeDatabase(databaseName)
+        End Sub
+
+        Protected Overrides Function BeginDbTransaction(isolationLevel As IsolationLevel) As DbTransaction
+            Return Pg.BeginTransaction(isolationLevel)
+        End Function
+
+        ' GetSchema("Tables"): column 2 is TABLE_NAME, as OLE DB gives it.
+        Public Overrides Function GetSchema(collectionName As String) As DataTable
+            Dim t = Pg.GetSchema(collectionName)
+            If t.Columns.Contains("table_name") Then
+                For Each r As DataRow In t.Rows
+                    r("table_name") = MapName(CStr(r("table_name")), Nothing)
+                Next
+            End If
+            Return t
+        End Function
+
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            If disposing AndAlso Pg IsNot Nothing Then Pg.Dispose()
+            MyBase.Dispose(disposing)
+        End Sub
+    End Class
+
+    Public Class StandInParameter
+        Inherits DbParameter
+        Public Overrides Property DbType As DbType
+        Public Overrides Property Direction As ParameterDirection = ParameterDirection.Input
+        Public Overrides Property IsNullable As Boolean
+        Public Overrides Property ParameterName As String = ""
+        Public Overrides Property Size As Integer
+        Public Overrides Property SourceColumn As String = ""
+        Public Overrides Property SourceColumnNullMapping As Boolean
+        Public Overrides Property SourceVersion As DataRowVersion = DataRowVersion.Current
+        Public Overrides Property Value As Object
+        Public Property OleDbType As OleDb.OleDbType
+
+        Public Overrides Sub ResetDbType()
+        End Sub
+
+        ' As PostgreSQL takes it: yes/no as -1/0; text untyped, so PostgreSQL reads it as a literal
+        ' of the column's type (uuid, date, citext), as SQL Server converts it.
+        Friend Function ToPg(name As String) As NpgsqlParameter
+            Dim v = If(Value, DBNull.Value)
+            If TypeOf v Is Boolean Then v = CShort(If(CBool(v), -1, 0))
+            If TypeOf v Is Char Then v = v.ToString()
+            Dim p As New NpgsqlParameter(name, v)
+            If TypeOf v Is String OrElse TypeOf v Is DBNull Then p.NpgsqlDbType = NpgsqlDbType.Unknown
+            Return p
+        End Function
+    End Class
+
+    Public Class StandInParameterCollection
+        Inherits DbParameterCollection
+        Private ReadOnly _list As New List(Of DbParameter)
+
+        Public Overloads Function Add(name As String, type As OleDb.OleDbType) As StandInParameter
+            Return Add(New StandInParameter With {.ParameterName = name, .OleDbType = type})
+        End Function
+
+        Public Overloads Function Add(p As StandInParameter) As StandInParameter
+            _list.Add(p)
+            Return p
+        End Function
+
+        Public Function AddWithValue(name As String, value As Object) As StandInParameter
+            Return Add(New StandInParameter With {.ParameterName = name, .Value = value})
+        End Function
+
+        Public Overrides ReadOnly Property Count As Integer
+            Get
+                Return _list.Count
+            End Get
+        End Property
+        Public Overrides ReadOnly Property SyncRoot As Object
+            Get
+                Return _list
+            End Get
+        End Property
+        Public Overrides ReadOnly Property IsFixedSize As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+        Public Overrides ReadOnly Property IsReadOnly As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+        Public Overrides ReadOnly Property IsSynchronized As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+        Public Overloads Overrides Function Add(value As Object) As Integer
+            _list.Add(CType(value, DbParameter))
+            Return _list.Count - 1
+        End Function
+        Public Overrides Sub AddRange(values As Array)
+            For Each v In values : Add(v) : Next
+        End Sub
+        Public Overrides Sub Clear()
+            _list.Clear()
+        End Sub
+        Public Overloads Overrides Function Contains(value As Object) As Boolean
+            Return _list.Contains(CType(value, DbParameter))
+        End Function
+        Public Overloads Overrides Function Contains(value As String) As Boolean
+            Return IndexOf(value) >= 0
+        End Function
+        Public Overrides Sub CopyTo(array As Array, index As Integer)
+            CType(_list, ICollection).CopyTo(array, index)
+        End Sub
+        Public Overrides Function GetEnumerator() As IEnumerator
+            Return _list.GetEnumerator()
+        End Function
+        Protected Overloads Overrides Function GetParameter(index As Integer) As DbParameter
+            Return _list(index)
+        End Function
+        Protected Overloads Overrides Function GetParameter(parameterName As String) As DbParameter
+            Return _list(IndexOf(parameterName))
+        End Function
+        Public Overloads Overrides Function IndexOf(value As Object) As Integer
+            Return _list.IndexOf(CType(value, DbParameter))
+        End Function
+        Public Overloads Overrides Function IndexOf(parameterName As String) As Integer
+            Return _list.FindIndex(Function(p) String.Equals(p.ParameterName, parameterName, StringComparison.OrdinalIgnoreCase))
+        End Function
+        Public Overrides Sub Insert(index As Integer, value As Object)
+            _list.Insert(index, CType(value, DbParameter))
+        End Sub
+        Public Overrides Sub Remove(value As Object)
+            _list.Remove(CType(value, DbParameter))
+        End Sub
+        Public Overloads Overrides Sub RemoveAt(index As Integer)
+            _list.RemoveAt(index)
+        End Sub
+        Public Overloads Overrides Sub RemoveAt(parameterName As String)
+            _list.RemoveAt(IndexOf(parameterName))
+        End Sub
+        Protected Overloads Overrides Sub SetParameter(index As Integer, value As DbParameter)
+            _list(index) = value
+        End Sub
+        Protected Overloads Overrides Sub SetParameter(parameterName As String, value As DbParameter)
+            _list(IndexOf(parameterName)) = value
+        End Sub
+    End Class
+
+    Public MustInherit Class StandInCommand
+        Inherits DbCommand
+
+        Private ReadOnly _params As New StandInParameterCollection
+        Public Overrides Property CommandText As String = ""
+        Public Overrides Property CommandTimeout As Integer = 30
+        Public Overrides Property CommandType As CommandType = CommandType.Text
+        Public Overrides Property DesignTimeVisible As Boolean
+        Public Overrides Property UpdatedRowSource As UpdateRowSource
+        Public Shadows Property Connection As StandInConnection
+        Protected Overrides Property DbTransaction As DbTransaction
+
+        Protected Overrides Property DbConnection As DbConnection
+            Get
+                Return Connection
+            End Get
+            Set(value As DbConnection)
+                Connection = CType(value, StandInConnection)
+            End Set
+        End Property
+
+        Public Shadows ReadOnly Property Parameters As StandInParameterCollection
+            Get
+                Return _params
+            End Get
+        End Property
+
+        Protected Overrides ReadOnly Property DbParameterCollection As DbParameterCollection
+            Get
+                Return _params
+            End Get
+        End Property
+
+        Protected Friend MustOverride Function NewReader(r As NpgsqlDataReader, cn As StandInConnection, names As Dictionary(Of String, String), side As NpgsqlConnection) As StandInReader
+
+        Public Overrides Sub Cancel()
+        End Sub
+
+        Public Overrides Sub Prepare()
+        End Sub
+
+        Protected Overrides Function CreateDbParameter() As DbParameter
+            Return New StandInParameter
+        End Function
+
+        ' The PostgreSQL command: rewritten SQL, "?" parameters in order as @p1.., named ones by name.
+        ' While a reader is open on the connection it runs on a second one, as SQLOLEDB does.
+        Private Function Build(ByRef rw As TSqlRewriter, ByRef side As NpgsqlConnection) As NpgsqlCommand
+            rw = New TSqlRewriter(CommandText)
+            Dim pc = Connection.Pg
+            If Connection.ActiveReader IsNot Nothing AndAlso Not Connection.ActiveReader.IsClosed Then
+                side = New NpgsqlConnection(Connection.PgConnectionString)
+                side.Open()
+                pc = side
+            End If
+            Dim c As New NpgsqlCommand(rw.Sql, pc) With {.CommandTimeout = CommandTimeout}
+            If side Is Nothing AndAlso DbTransaction IsNot Nothing Then c.Transaction = CType(DbTransaction, NpgsqlTransaction)
+            If CommandType = CommandType.StoredProcedure Then c.CommandType = CommandType.StoredProcedure
+            For i = 0 To _params.Count - 1
+                Dim p = CType(_params(i), StandInParameter)
+                If rw.ParamCount > 0 AndAlso i >= rw.ParamCount Then Exit For
+                c.Parameters.Add(p.ToPg(If(rw.ParamCount > 0, "p" & (i + 1), p.ParameterName.TrimStart("@"c))))
+            Next
+            Return c
+        End Function
+
+        Private Function Run(Of T)(f As Func(Of NpgsqlCommand, T)) As T
+            Dim rw As TSqlRewriter = Nothing, side As NpgsqlConnection = Nothing
+            Try
+                Using c = Build(rw, side)
+                    Dim r = f(c)
+                    If rw.DdlNames.Count > 0 Then Connection.RecordNames(c.Connection, rw.DdlNames)
+                    Return r
+                End Using
+            Catch ex As NpgsqlException
+                Throw Connection.Failure(ex)
+            Finally
+                If side IsNot Nothing Then side.Dispose()
+            End Try
+        End Function
+
+        Public Overrides Function ExecuteNonQuery() As Integer
+            Return Run(Function(c) c.ExecuteNonQuery())
+        End Function
+
+        Public Overrides Function ExecuteScalar() As Object
+            Return Run(Function(c) c.ExecuteScalar())
+        End Function
+
+        Public Shadows Function ExecuteReader() As StandInReader
+            Return ExecuteReader(CommandBehavior.Default)
+        End Function
+
+        Public Shadows Function ExecuteReader(behavior As CommandBehavior) As StandInReader
+            Return CType(ExecuteDbDataReader(behavior), StandInReader)
+        End Function
+
+        Protected Overrides Function ExecuteDbDataReader(behavior As CommandBehavior) As DbDataReader
+            Dim rw As TSqlRewriter = Nothing, side As NpgsqlConnection = Nothing
+            Try
+                Dim c = Build(rw, side)
+                Dim r = NewReader(c.ExecuteReader(behavior), Connection, rw.Names, side)
+                If side Is Nothing Then Connection.ActiveReader = r
+                Return r
+            Catch ex As NpgsqlException
+                If side IsNot Nothing Then side.Dispose()
+                Throw Connection.Failure(ex)
+            End Try
+        End Function
+    End Class
+
+    ' Hands columns back under the names the SQL (or the schema script) spells.
+    Public MustInherit Class StandInReader
+        Inherits DbDataReader
+
+        Private ReadOnly _r As NpgsqlDataReader, _cn As StandInConnection, _names As Dictionary(Of String, String), _side As NpgsqlConnection
+
+        Protected Sub New(r As NpgsqlDataReader, cn As StandInConnection, names As Dictionary(Of String, String), side As NpgsqlConnection)
+            _r = r : _cn = cn : _names = names : _side = side
+        End Sub
+
+        Public Overrides Sub Close()
+            _r.Close()
+            If _side IsNot Nothing Then _side.Dispose()
+        End Sub
+
+        Public Overrides Function GetName(ordinal As Integer) As String
+            Return _cn.MapName(_r.GetName(ordinal), _names)
+        End Function
+
+        Public Overrides Function GetSchemaTable() As DataTable
+            Dim t = _r.GetSchemaTable()
+            If t Is Nothing Then Return Nothing
+            For Each row As DataRow In t.Rows
+                row("ColumnName") = GetName(CInt(row("ColumnOrdinal")))
+                For Each col In {"BaseColumnName", "BaseTableName"}
+                    If Not IsDBNull(row(col)) Then row(col) = _cn.MapName(CStr(row(col)), _names)
+                Next
+                row("BaseCatalogName") = DBNull.Value
+                row("BaseSchemaName") = DBNull.Value
+            Next
+            Return t
+        End Function
+
+        Public Overrides Function GetValue(ordinal As Integer) As Object
+            Return _r.GetValue(ordinal)
+        End Function
+
+        Public Overrides Function GetValues(values() As Object) As Integer
+            Dim n = Math.Min(values.Length, FieldCount)
+            For i = 0 To n - 1 : values(i) = GetValue(i) : Next
+            Return n
+        End Function
+
+        Default Public Overrides ReadOnly Property Item(ordinal As Integer) As Object
+            Get
+                Return GetValue(ordinal)
+            End Get
+        End Property
+
+        Default Public Overrides ReadOnly Property Item(name As String) As Object
+            Get
+                Return GetValue(GetOrdinal(name))
+            End Get
+        End Property
+
+        Public Overrides Function GetOrdinal(name As String) As Integer
+            Return _r.GetOrdinal(name)
+        End Function
+
+        Public Overrides Function GetDecimal(ordinal As Integer) As Decimal
+            Return Convert.ToDecimal(GetValue(ordinal))
+        End Function
+
+        Public Overrides Function GetString(ordinal As Integer) As String
+            Return CStr(GetValue(ordinal))
+        End Function
+
+        Public Overrides ReadOnly Property Depth As Integer
+            Get
+                Return _r.Depth
+            End Get
+        End Property
+        Public Overrides ReadOnly Property FieldCount As Integer
+            Get
+                Return _r.FieldCount
+            End Get
+        End Property
+        Public Overrides ReadOnly Property HasRows As Boolean
+            Get
+                Return _r.HasRows
+            End Get
+        End Property
+        Public Overrides ReadOnly Property IsClosed As Boolean
+            Get
+                Return _r.IsClosed
+            End Get
+        End Property
+        Public Overrides ReadOnly Property RecordsAffected As Integer
+            Get
+                Return _r.RecordsAffected
+            End Get
+        End Property
+        Public Overrides Function Read() As Boolean
+            Return _r.Read()
+        End Function
+        Public Overrides Function NextResult() As Boolean
+            Return _r.NextResult()
+        End Function
+        Public Overrides Function IsDBNull(ordinal As Integer) As Boolean
+            Return _r.IsDBNull(ordinal)
+        End Function
+        Public Overrides Function GetFieldType(ordinal As Integer) As Type
+            Return _r.GetFieldType(ordinal)
+        End Function
+        Public Overrides Function GetDataTypeName(ordinal As Integer) As String
+            Return _r.GetDataTypeName(ordinal)
+        End Function
+        Public Overrides Function GetEnumerator() As IEnumerator
+            Return New DbEnumerator(Me)
+        End Function
+        Public Overrides Function GetBoolean(ordinal As Integer) As Boolean
+            Return Convert.ToBoolean(GetValue(ordinal))
+        End Function
+        Public Overrides Function GetByte(ordinal As Integer) As Byte
+            Return Convert.ToByte(GetValue(ordinal))
+        End Function
+        Public Overrides Function GetBytes(ordinal As Integer, dataOffset As Long, buffer() As Byte, bufferOffset As Integer, length As Integer) As Long
+            Return _r.GetBytes(ordinal, dataOffset, buffer, bufferOffset, length)
+        End Function
+        Public Overrides Function GetChar(ordinal As Integer) As Char
+            Return _r.GetChar(ordinal)
+        End Function
+        Public Overrides Function GetChars(ordinal As Integer, dataOffset As Long, buffer() As Char, bufferOffset As Integer, length As Integer) As Long
+            Return _r.GetChars(ordinal, dataOffset, buffer, bufferOffset, length)
+        End Function
+        Public Overrides Function GetDateTime(ordinal As Integer) As Date
+            Return _r.GetDateTime(ordinal)
+        End Function
+        Public Overrides Function GetDouble(ordinal As Integer) As Double
+            Return Convert.ToDouble(GetValue(ordinal))
+        End Function
+        Public Overrides Function GetFloat(ordinal As Integer) As Single
+            Return Convert.ToSingle(GetValue(ordinal))
+        End Function
+        Public Overrides Function GetGuid(ordinal As Integer) As Guid
+            Return _r.GetGuid(ordinal)
+        End Function
+        Public Overrides Function GetInt16(ordinal As Integer) As Short
+            Return Convert.ToInt16(GetValue(ordinal))
+        End Function
+        Public Overrides Function GetInt32(ordinal As Integer) As Integer
+            Return Convert.ToInt32(GetValue(ordinal))
+        End Function
+        Public Overrides Function GetInt64(ordinal As Integer) As Long
+            Return Convert.ToInt64(GetValue(ordinal))
+        End Function
+    End Class
+
+    Public MustInherit Class StandInDataAdapter
+        Inherits DbDataAdapter
+
+        Public Event RowUpdating As EventHandler(Of RowUpdatingEventArgs)
+
+        Protected Sub New(cmd As StandInCommand)
+            SelectCommand = cmd
+        End Sub
+
+        Protected Overrides Sub OnRowUpdating(value As RowUpdatingEventArgs)
+            RaiseEvent RowUpdating(Me, value)
+        End Sub
+
+        Public Shadows Property SelectCommand As StandInCommand
+            Get
+                Return CType(MyBase.SelectCommand, StandInCommand)
+            End Get
+            Set(value As StandInCommand)
+                MyBase.SelectCommand = value
+            End Set
+        End Property
+        Public Shadows Property InsertCommand As StandInCommand
+            Get
+                Return CType(MyBase.InsertCommand, StandInCommand)
+            End Get
+            Set(value As StandInCommand)
+                MyBase.InsertCommand = value
+            End Set
+        End Property
+        Public Shadows Property UpdateCommand As StandInCommand
+            Get
+                Return CType(MyBase.UpdateCommand, StandInCommand)
+            End Get
+            Set(value As StandInCommand)
+                MyBase.UpdateCommand = value
+            End Set
+        End Property
+        Public Shadows Property DeleteCommand As StandInCommand
+            Get
+                Return CType(MyBase.DeleteCommand, StandInCommand)
+            End Get
+            Set(value As StandInCommand)
+                MyBase.DeleteCommand = value
+            End Set
+        End Property
+    End Class
+
+    ' Builds INSERT/UPDATE/DELETE from "SELECT * FROM T WHERE 1 = 2" and the table's key, with "?"
+    ' parameters (the command turns them into PostgreSQL's).
+    Public MustInherit Class StandInCommandBuilder
+        Inherits DbCommandBuilder
+
+        Protected Sub New(adapter As StandInDataAdapter)
+            QuotePrefix = "["
+            QuoteSuffix = "]"
+            DataAdapter = adapter
+        End Sub
+
+        Protected Overrides Sub ApplyParameterInfo(p As DbParameter, row As Global.System.Data.DataRow, kind As Global.System.Data.StatementType, whereClause As Boolean)
+        End Sub
+
+        Protected Overloads Overrides Function GetParameterName(parameterOrdinal As Integer) As String
+            Return "@p" & parameterOrdinal
+        End Function
+
+        Protected Overloads Overrides Function GetParameterName(parameterName As String) As String
+            Return "@" & parameterName
+        End Function
+
+        Protected Overrides Function GetParameterPlaceholder(parameterOrdinal As Integer) As String
+            Return "?"
+        End Function
+
+        Protected Overrides Sub SetRowUpdatingHandler(adapter As DbDataAdapter)
+            If adapter Is DataAdapter Then
+                RemoveHandler CType(adapter, StandInDataAdapter).RowUpdating, AddressOf Updating
+            Else
+                AddHandler CType(adapter, StandInDataAdapter).RowUpdating, AddressOf Updating
+            End If
+        End Sub
+
+        Private Sub Updating(sender As Object, e As RowUpdatingEventArgs)
+            RowUpdatingHandler(e)
+        End Sub
+    End Class
+
+End Namespace

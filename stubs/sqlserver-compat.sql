@@ -1,0 +1,35 @@
+-- Stand-in for SQL Server's built-in functions and conversions, in PostgreSQL: the set-up SQL that
+-- the SQL Server stand-in (SqlServerStandIn.vb) runs once on each database, the first time a
+-- connection opens on it (it looks for the table ss_names, made last here).
+CREATE EXTENSION IF NOT EXISTS citext;
+SET datestyle = 'ISO, MDY';
+DO $$BEGIN EXECUTE format('ALTER DATABASE %I SET datestyle = %L', current_database(), 'ISO, MDY'); END$$;
+
+-- String joins with +: NULL if either side is NULL; the result compares without regard to case.
+CREATE OR REPLACE FUNCTION ss_concat(text, text) RETURNS citext IMMUTABLE STRICT LANGUAGE sql AS 'SELECT ($1 || $2)::citext';
+CREATE OPERATOR + (leftarg = text, rightarg = text, function = ss_concat);
+
+-- Dates plus/minus whole days, and a date compared with date text.
+CREATE OR REPLACE FUNCTION ss_adddays(timestamp, integer) RETURNS timestamp IMMUTABLE LANGUAGE sql AS 'SELECT $1 + $2 * interval ''1 day''';
+CREATE OR REPLACE FUNCTION ss_subdays(timestamp, integer) RETURNS timestamp IMMUTABLE LANGUAGE sql AS 'SELECT $1 - $2 * interval ''1 day''';
+CREATE OPERATOR + (leftarg = timestamp, rightarg = integer, function = ss_adddays);
+CREATE OPERATOR - (leftarg = timestamp, rightarg = integer, function = ss_subdays);
+DO $$DECLARE o text; n int := 0;
+BEGIN
+  FOREACH o IN ARRAY ARRAY['=', '<>', '<', '<=', '>', '>='] LOOP
+    n := n + 1;
+    EXECUTE format('CREATE OR REPLACE FUNCTION ss_datecmp%s(timestamp, text) RETURNS boolean STABLE LANGUAGE sql AS %L', n, 'SELECT $1 ' || o || ' $2::timestamp');
+    EXECUTE format('CREATE OPERATOR %s (leftarg = timestamp, rightarg = text, function = ss_datecmp%s)', o, n);
+  END LOOP;
+END$$;
+
+-- Functions of SQL Server that PostgreSQL lacks.
+CREATE OR REPLACE FUNCTION getdate() RETURNS timestamp STABLE LANGUAGE sql AS 'SELECT localtimestamp';
+CREATE OR REPLACE FUNCTION newid() RETURNS uuid VOLATILE LANGUAGE sql AS 'SELECT gen_random_uuid()';
+CREATE OR REPLACE FUNCTION len(text) RETURNS integer IMMUTABLE LANGUAGE sql AS 'SELECT length(rtrim($1))';
+CREATE OR REPLACE FUNCTION charindex(text, text) RETURNS integer IMMUTABLE LANGUAGE sql AS 'SELECT strpos(lower($2), lower($1))';
+CREATE OR REPLACE FUNCTION year(timestamp) RETURNS integer IMMUTABLE LANGUAGE sql AS 'SELECT extract(year FROM $1)::integer';
+CREATE OR REPLACE FUNCTION month(timestamp) RETURNS integer IMMUTABLE LANGUAGE sql AS 'SELECT extract(month FROM $1)::integer';
+
+-- Names as the schema script spells them (PostgreSQL keeps them in lower case).
+CREATE TABLE ss_names (lname text PRIMARY KEY, name text NOT NULL);
