@@ -423,10 +423,11 @@ Namespace Global.SqlServerStandIn
         Public Overrides Function GetSchemaTable() As DataTable
             Dim t = _r.GetSchemaTable()
             If t Is Nothing Then Return Nothing
-            For Each row As DataRow In t.Rows
-                row("ColumnName") = GetName(CInt(row("ColumnOrdinal")))
+            For i = 0 To t.Rows.Count - 1
+                Dim row = t.Rows(i)
+                row("ColumnName") = GetName(i)
                 For Each col In {"BaseColumnName", "BaseTableName"}
-                    If Not IsDBNull(row(col)) Then row(col) = _cn.MapName(CStr(row(col)), _names)
+                    If TypeOf row(col) Is String Then row(col) = _cn.MapName(CStr(row(col)), _names)
                 Next
                 row("BaseCatalogName") = DBNull.Value
                 row("BaseSchemaName") = DBNull.Value

@@ -26,6 +26,11 @@ Namespace Global.SqlServerStandIn
         Public ReadOnly DdlNames As New List(Of String)
         Private ReadOnly _aliases As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
+        ' Words after AS that name no column: a view's SELECT, CAST's types.
+        Private Shared ReadOnly NotAliases As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
+            "select", "char", "varchar", "nchar", "nvarchar", "text", "ntext", "datetime", "smalldatetime", "date", "bit", "int",
+            "integer", "smallint", "tinyint", "bigint", "decimal", "numeric", "float", "real", "money", "uniqueidentifier"}
+
         ' Date styles of CONVERT(type, date, style) that the code uses, as to_char formats.
         Private Shared ReadOnly Styles As New Dictionary(Of String, String) From {{"126", "YYYY-MM-DD""T""HH24:MI:SS.MS"}}
 
@@ -193,7 +198,7 @@ Namespace Global.SqlServerStandIn
                         Dim name = Bare(x)
                         x.Name = name
                         If Not Names.ContainsKey(name) Then Names(name) = name
-                        If IsWord(t, PrevSig(t, i), "as") Then _aliases(name) = name
+                        If IsWord(t, PrevSig(t, i), "as") AndAlso Not NotAliases.Contains(name) Then _aliases(name) = name
                         If x.Kind = "q"c Then x.Text = Quoted(name.ToLowerInvariant()) : x.Kind = "w"c
                     Case "s"c
                         If x.Text(0) <> "'"c Then x.Text = x.Text.Substring(1)
