@@ -34,7 +34,8 @@ Namespace Global.SqlServerStandIn
                 Dim host = _src.Split("\"c, ","c)(0)
                 If host = "" OrElse host = "." OrElse host.ToLowerInvariant() = "(local)" Then host = "localhost"
                 Dim user = Key(b, "User ID", "UID", "User")
-                If user = "" OrElse Key(b, "Integrated Security", "Trusted_Connection") <> "" Then user = If(Environment.GetEnvironmentVariable("WEBSUITE_PGUSER"), "sa")
+                Dim integrated = Array.IndexOf({"sspi", "true", "yes"}, Key(b, "Integrated Security", "Trusted_Connection").ToLowerInvariant()) >= 0
+                If user = "" OrElse integrated Then user = If(Environment.GetEnvironmentVariable("WEBSUITE_PGUSER"), "sa")
                 Dim pg As New NpgsqlConnectionStringBuilder With {
                     .Host = host, .Port = CInt(If(Environment.GetEnvironmentVariable("WEBSUITE_PGPORT"), "5432")),
                     .Database = If(_db = "" OrElse _db.ToLowerInvariant() = "master", "postgres", _db),
@@ -81,6 +82,7 @@ Namespace Global.SqlServerStandIn
 
         Public Overrides Sub Open()
             If _jet Then Throw Failure(New NotSupportedException("Access data files are not supported"))
+            If State = ConnectionState.Open Then Throw New InvalidOperationException("The connection is already open.")
             Pg = New NpgsqlConnection(PgConnectionString)
             Try
                 Pg.Open()

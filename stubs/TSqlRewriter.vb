@@ -186,7 +186,7 @@ Namespace Global.SqlServerStandIn
             If first = "create" AndAlso second = "user" Then Return "SELECT 1 WHERE false"
             If (first = "exec" OrElse first = "execute") AndAlso second = "sp_addrolemember" Then
                 Dim who = t(NextSig(t, NextSig(t, s2))).Text.TrimStart("N"c, "n"c).Trim("'"c)
-                Return "GRANT ALL ON ALL TABLES IN SCHEMA public TO " & Quoted(who)
+                Return "GRANT ALL ON ALL TABLES IN SCHEMA public TO " & Quoted(who) & "; ALTER DEFAULT PRIVILEGES IN SCHEMA public GRANT ALL ON TABLES TO " & Quoted(who)
             End If
             If first = "use" OrElse (first = "set" AndAlso IsWord(t, s2, "on", "off")) Then Return ""
 

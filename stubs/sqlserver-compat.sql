@@ -23,6 +23,12 @@ BEGIN
   END LOOP;
 END$$;
 
+-- A GUID compared with GUID text (SQL Server converts the text).
+CREATE OR REPLACE FUNCTION ss_uuideq(text, uuid) RETURNS boolean IMMUTABLE LANGUAGE sql AS 'SELECT $1::uuid = $2';
+CREATE OR REPLACE FUNCTION ss_uuideq(uuid, text) RETURNS boolean IMMUTABLE LANGUAGE sql AS 'SELECT $1 = $2::uuid';
+CREATE OPERATOR = (leftarg = text, rightarg = uuid, function = ss_uuideq, commutator = =);
+CREATE OPERATOR = (leftarg = uuid, rightarg = text, function = ss_uuideq, commutator = =);
+
 -- Functions of SQL Server that PostgreSQL lacks.
 CREATE OR REPLACE FUNCTION getdate() RETURNS timestamp STABLE LANGUAGE sql AS 'SELECT localtimestamp';
 CREATE OR REPLACE FUNCTION newid() RETURNS uuid VOLATILE LANGUAGE sql AS 'SELECT gen_random_uuid()';
