@@ -565,36 +565,13 @@ Namespace Global.SqlServerStandIn
             RaiseEvent RowUpdating(Me, value)
         End Sub
 
+        ' Typed, for SelectCommand.Parameters.AddWithValue.
         Public Shadows Property SelectCommand As StandInCommand
             Get
                 Return CType(MyBase.SelectCommand, StandInCommand)
             End Get
             Set(value As StandInCommand)
                 MyBase.SelectCommand = value
-            End Set
-        End Property
-        Public Shadows Property InsertCommand As StandInCommand
-            Get
-                Return CType(MyBase.InsertCommand, StandInCommand)
-            End Get
-            Set(value As StandInCommand)
-                MyBase.InsertCommand = value
-            End Set
-        End Property
-        Public Shadows Property UpdateCommand As StandInCommand
-            Get
-                Return CType(MyBase.UpdateCommand, StandInCommand)
-            End Get
-            Set(value As StandInCommand)
-                MyBase.UpdateCommand = value
-            End Set
-        End Property
-        Public Shadows Property DeleteCommand As StandInCommand
-            Get
-                Return CType(MyBase.DeleteCommand, StandInCommand)
-            End Get
-            Set(value As StandInCommand)
-                MyBase.DeleteCommand = value
             End Set
         End Property
     End Class
