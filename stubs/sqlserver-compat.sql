@@ -34,6 +34,9 @@ CREATE OR REPLACE FUNCTION getdate() RETURNS timestamp STABLE LANGUAGE sql AS 'S
 CREATE OR REPLACE FUNCTION newid() RETURNS uuid VOLATILE LANGUAGE sql AS 'SELECT gen_random_uuid()';
 CREATE OR REPLACE FUNCTION len(text) RETURNS integer IMMUTABLE LANGUAGE sql AS 'SELECT length(rtrim($1))';
 CREATE OR REPLACE FUNCTION charindex(text, text) RETURNS integer IMMUTABLE LANGUAGE sql AS 'SELECT strpos(lower($2), lower($1))';
+CREATE OR REPLACE FUNCTION round(float8, integer) RETURNS float8 IMMUTABLE LANGUAGE sql AS 'SELECT round($1::numeric, $2)::float8';
+CREATE OR REPLACE FUNCTION "left"(citext, integer) RETURNS citext IMMUTABLE LANGUAGE sql AS 'SELECT left($1::text, $2)::citext';
+CREATE OR REPLACE FUNCTION "right"(citext, integer) RETURNS citext IMMUTABLE LANGUAGE sql AS 'SELECT right($1::text, $2)::citext';
 CREATE OR REPLACE FUNCTION year(timestamp) RETURNS integer IMMUTABLE LANGUAGE sql AS 'SELECT extract(year FROM $1)::integer';
 CREATE OR REPLACE FUNCTION month(timestamp) RETURNS integer IMMUTABLE LANGUAGE sql AS 'SELECT extract(month FROM $1)::integer';
 
