@@ -104,7 +104,8 @@ Namespace Global.SqlServerStandIn
                                 c.CommandText = r.ReadToEnd()
                             End Using
                             c.ExecuteNonQuery()
-                            Pg.ReloadTypes()  ' citext is new
+                            Pg.ReloadTypes()  ' citext is new; pooled connections opened before it are dropped
+                            NpgsqlConnection.ClearPool(Pg)
                         End If
                     End Using
                     DbNames = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
