@@ -9,7 +9,7 @@ DO $$BEGIN EXECUTE format('ALTER DATABASE %I SET datestyle = %L', current_databa
 CREATE OR REPLACE FUNCTION ss_concat(text, text) RETURNS citext IMMUTABLE STRICT LANGUAGE sql AS 'SELECT ($1 || $2)::citext';
 CREATE OPERATOR + (leftarg = text, rightarg = text, function = ss_concat);
 
--- Dates plus/minus whole days, and a date compared with date text.
+-- Dates plus/minus whole days, a date compared with date text, a date difference with days.
 CREATE OR REPLACE FUNCTION ss_adddays(timestamp, integer) RETURNS timestamp IMMUTABLE LANGUAGE sql AS 'SELECT $1 + $2 * interval ''1 day''';
 CREATE OR REPLACE FUNCTION ss_subdays(timestamp, integer) RETURNS timestamp IMMUTABLE LANGUAGE sql AS 'SELECT $1 - $2 * interval ''1 day''';
 CREATE OPERATOR + (leftarg = timestamp, rightarg = integer, function = ss_adddays);
@@ -20,6 +20,8 @@ BEGIN
     n := n + 1;
     EXECUTE format('CREATE OR REPLACE FUNCTION ss_datecmp%s(timestamp, text) RETURNS boolean STABLE LANGUAGE sql AS %L', n, 'SELECT $1 ' || o || ' $2::timestamp');
     EXECUTE format('CREATE OPERATOR %s (leftarg = timestamp, rightarg = text, function = ss_datecmp%s)', o, n);
+    EXECUTE format('CREATE OR REPLACE FUNCTION ss_daycmp%s(interval, numeric) RETURNS boolean IMMUTABLE LANGUAGE sql AS %L', n, 'SELECT extract(epoch FROM $1) / 86400 ' || o || ' $2');
+    EXECUTE format('CREATE OPERATOR %s (leftarg = interval, rightarg = numeric, function = ss_daycmp%s)', o, n);
   END LOOP;
 END$$;
 
