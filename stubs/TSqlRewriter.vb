@@ -43,7 +43,7 @@ Namespace Global.SqlServerStandIn
             For Each kv In _aliases
                 Names(kv.Key) = kv.Value
             Next
-            Sql = String.Join(";" & vbLf, parts)
+            Sql = If(parts.Count = 0, "SELECT 1 WHERE false", String.Join(";" & vbLf, parts))
         End Sub
 
         Private Shared Function Tokenize(sql As String) As List(Of Tok)
@@ -183,12 +183,12 @@ Namespace Global.SqlServerStandIn
                 Return "DO $ss$BEGIN IF NOT EXISTS (SELECT 1 FROM pg_roles WHERE rolname = " & Str(Bare(t(s2))) &
                        ") THEN CREATE ROLE " & Quoted(Bare(t(s2))) & " LOGIN PASSWORD " & Str(pw) & "; END IF; END$ss$"
             End If
-            If first = "create" AndAlso second = "user" Then Return "SELECT 1 WHERE false"
             If (first = "exec" OrElse first = "execute") AndAlso second = "sp_addrolemember" Then
                 Dim who = t(NextSig(t, NextSig(t, s2))).Text.TrimStart("N"c, "n"c).Trim("'"c)
                 Return "GRANT ALL ON ALL TABLES IN SCHEMA public TO " & Quoted(who) & "; ALTER DEFAULT PRIVILEGES IN SCHEMA public GRANT ALL ON TABLES TO " & Quoted(who)
             End If
-            If first = "use" OrElse (first = "set" AndAlso IsWord(t, s2, "on", "off")) Then Return ""
+            ' Users come with their login; USE and SET options have no counterpart: dropped.
+            If (first = "create" AndAlso second = "user") OrElse first = "use" OrElse (first = "set" AndAlso IsWord(t, s2, "on", "off")) Then Return ""
 
             Dim ddl = (first = "create" OrElse first = "alter") AndAlso second = "table"
             For i = 0 To t.Count - 1
