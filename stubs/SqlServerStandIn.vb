@@ -28,7 +28,8 @@ Namespace Global.SqlServerStandIn
             Set(value As String)
                 _cs = If(value, "")
                 Dim b As New DbConnectionStringBuilder With {.ConnectionString = _cs}
-                _jet = Key(b, "Provider").ToLowerInvariant().Contains("jet") OrElse Key(b, "Provider").ToLowerInvariant().Contains("ace.oledb")
+                Dim provider = Key(b, "Provider").ToLowerInvariant()
+                _jet = provider.Contains("jet") OrElse provider.Contains("ace.oledb")
                 _src = Key(b, "Data Source", "Server", "Address")
                 _db = Key(b, "Initial Catalog", "Database")
                 Dim host = _src.Split("\"c, ","c)(0)
