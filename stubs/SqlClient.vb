@@ -43,6 +43,9 @@ Namespace Global.System.Data.SqlClient
         Public Sub New()
             MyBase.New(Nothing)
         End Sub
+        Public Sub New(selectCommand As SqlCommand)
+            MyBase.New(selectCommand)
+        End Sub
         Public Sub New(selectCommandText As String, selectConnection As StandInConnection)
             MyBase.New(New SqlCommand(selectCommandText, selectConnection))
         End Sub
