@@ -4,7 +4,7 @@
 # Settings: WEBSUITE_PORT (web, 8080), WEBSUITE_PGPORT (PostgreSQL, 5439), WEBSUITE_PGUSER (its login role, sa).
 set -e
 top=$(cd "$(dirname "$0")" && pwd)
-run=$top/run
+run=$top/run/${WEBSUITE_PORT:-8080}
 export WEBSUITE_PORT=${WEBSUITE_PORT:-8080} WEBSUITE_PGPORT=${WEBSUITE_PGPORT:-5439} WEBSUITE_PGUSER=${WEBSUITE_PGUSER:-sa}
 export MONO_IOMAP=all PATH=$top/stubs:$PATH
 pgbin=$(ls -d /usr/lib/postgresql/*/bin | tail -n 1)
@@ -15,7 +15,7 @@ stop() {
 }
 if [ "$1" = stop ]; then stop; echo stopped; exit 0; fi
 stop
-mkdir -p "$run"
+mkdir -p "$run"; chmod o+x "$top/run"
 if [ ! -d "$run/pgdata" ]; then
   install -d -o postgres "$run/pgdata"
   runuser -u postgres -- "$pgbin/initdb" -D "$run/pgdata" -U "$WEBSUITE_PGUSER" --auth=trust >"$run/initdb.log"

@@ -1,0 +1,60 @@
+Imports System.Net
+Imports System.Net.Http
+Imports System.Text.RegularExpressions
+
+''' <summary>Drives WebForms pages over HTTP as a person's browser would: keeps cookies, follows redirects,
+''' and posts a form back with its hidden fields and current values.</summary>
+Public Class Browser
+    Private ReadOnly client As HttpClient
+    Public Property Html As String = ""
+    Public Property Url As String = ""
+
+    Public Sub New()
+        client = New HttpClient(New HttpClientHandler() With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = True}) With {
+            .BaseAddress = New Uri(WebSuiteHost.BaseUrl), .Timeout = TimeSpan.FromMinutes(5)}
+    End Sub
+
+    Public Function [Get](path As String) As String
+        Return Take(client.GetAsync(path).Result)
+    End Function
+
+    ''' <summary>Posts the current page's form, pressing the named submit button, with name/value pairs set.</summary>
+    Public Function Post(button As String, ParamArray nameValues() As String) As String
+        Dim fields As New Dictionary(Of String, String)
+        For Each m As Match In Regex.Matches(Html, "<input([^>]*)>", RegexOptions.IgnoreCase)
+            Dim a = m.Groups(1).Value
+            Dim type = Attr(a, "type").ToLower(), name = Attr(a, "name")
+            If name = "" OrElse type = "submit" OrElse type = "image" OrElse type = "button" Then Continue For
+            If (type = "radio" OrElse type = "checkbox") AndAlso Not a.Contains("checked") Then Continue For
+            fields(name) = WebUtility.HtmlDecode(Attr(a, "value"))
+        Next
+        For Each m As Match In Regex.Matches(Html, "<select[^>]*name=""([^""]+)""[^>]*>(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            Dim opt = Regex.Match(m.Groups(2).Value, "<option[^>]*selected[^>]*value=""([^""]*)""|<option[^>]*value=""([^""]*)""[^>]*selected", RegexOptions.IgnoreCase)
+            If opt.Success Then fields(m.Groups(1).Value) = WebUtility.HtmlDecode(opt.Groups(1).Value & opt.Groups(2).Value)
+        Next
+        For Each m As Match In Regex.Matches(Html, "<textarea[^>]*name=""([^""]+)""[^>]*>(.*?)</textarea>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+            fields(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
+        Next
+        For i = 0 To nameValues.Length - 2 Step 2
+            If nameValues(i + 1) Is Nothing Then fields.Remove(nameValues(i)) Else fields(nameValues(i)) = nameValues(i + 1)
+        Next
+        If button IsNot Nothing Then fields(button) = "x" : fields(button & ".x") = "1" : fields(button & ".y") = "1"
+        Dim action = WebUtility.HtmlDecode(Regex.Match(Html, "<form[^>]*action=""([^""]*)""", RegexOptions.IgnoreCase).Groups(1).Value)
+        Return Take(client.PostAsync(New Uri(New Uri(Url), action), New FormUrlEncodedContent(fields)).Result)
+    End Function
+
+    ''' <summary>The text of the element with the given id (a label, span or link).</summary>
+    Public Function Text(id As String) As String
+        Return WebUtility.HtmlDecode(Regex.Match(Html, "id=""" & id & """[^>]*>(.*?)</", RegexOptions.Singleline).Groups(1).Value).Trim()
+    End Function
+
+    Private Function Take(r As HttpResponseMessage) As String
+        Url = r.RequestMessage.RequestUri.ToString()
+        Html = r.Content.ReadAsStringAsync().Result
+        Return Html
+    End Function
+
+    Private Shared Function Attr(tag As String, name As String) As String
+        Return Regex.Match(tag, "\b" & name & "=""([^""]*)""", RegexOptions.IgnoreCase).Groups(1).Value
+    End Function
+End Class

@@ -1,0 +1,68 @@
+Imports System.IO
+Imports Xunit
+
+''' <summary>The program as the README starts it (start.sh on its own ports), from a fresh install: no settings file.
+''' The first data file is made through the program's own set-up pages.</summary>
+Public Class WebSuiteHost
+    Implements IDisposable
+
+    Public Const Port As Integer = 8190
+    Public Shared ReadOnly Root As String = FindRoot()
+    Public ReadOnly SettingsFile As String = Path.Combine(Root, "004_WebSuite", "src", "Setting", "BQWEBIS2012.ini")
+    Public ReadOnly DataFile As String = "wstest" & DateTime.Now.ToString("MMddHHmmss")
+    Private ReadOnly savedSettings As String
+    Private dataFileMessage As String
+
+    Public Sub New()
+        If File.Exists(SettingsFile) Then savedSettings = File.ReadAllText(SettingsFile) : File.Delete(SettingsFile)
+        Run("start")
+    End Sub
+
+    Public Shared ReadOnly Property BaseUrl As String
+        Get
+            Return "http://127.0.0.1:" & Port & "/"
+        End Get
+    End Property
+
+    ''' <summary>Startup options, then "create a new data file" on the SQL provider; returns the set-up page's message.</summary>
+    Public Function EnsureDataFile() As String
+        If dataFileMessage Is Nothing Then
+            Dim b As New Browser()
+            b.Get("")
+            b.Post("cmdOK", "radCompanyFileOptions", "1", "DataProvider", "radSQL")
+            b.Post("cmdOK", "txtCompanyName", "Acme Test", "txtSQLServerName", "localhost", "txtDatabaseName", DataFile,
+                   "txtSQLUserID", "sa", "txtSQLPassword", "sa", "chkSQLDB", "on")
+            dataFileMessage = b.Url & " " & b.Text("txtMessage")
+        End If
+        Return dataFileMessage
+    End Function
+
+    Private Shared Sub Run(verb As String)
+        Dim psi As New ProcessStartInfo("bash", """" & Path.Combine(Root, "start.sh") & """ " & If(verb = "stop", "stop", "")) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True}
+        psi.EnvironmentVariables("WEBSUITE_PORT") = Port.ToString()
+        psi.EnvironmentVariables("WEBSUITE_PGPORT") = "5539"
+        Using p = Process.Start(psi)
+            p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+        End Using
+    End Sub
+
+    Private Shared Function FindRoot() As String
+        Dim d = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(d, "start.sh"))
+            d = Path.GetDirectoryName(d.TrimEnd(Path.DirectorySeparatorChar))
+        Loop
+        Return d
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Run("stop")
+        If savedSettings IsNot Nothing Then File.WriteAllText(SettingsFile, savedSettings) Else File.Delete(SettingsFile)
+    End Sub
+End Class
+
+<CollectionDefinition("WebSuite")>
+Public Class WebSuiteCollection
+    Implements ICollectionFixture(Of WebSuiteHost)
+End Class
