@@ -1,0 +1,1611 @@
+-- NewDataFile.sql: tables, views and first rows of a new (empty) data file, in T-SQL; batches end with GO.
+
+CREATE TABLE AccountList (
+    AccountID nvarchar(50) NOT NULL,
+    AccountDesc nvarchar(255),
+    AccountLevel int,
+    AccountName nvarchar(255),
+    AccountTypeID int,
+    ExcludeFromBalanceSheet smallint,
+    IsInActive smallint,
+    IsSystemType smallint,
+    LastUpdated datetime,
+    OpenBalance decimal(18,4),
+    OpenBalanceDate datetime,
+    ParentAccountID nvarchar(50),
+    PRIMARY KEY (AccountID)
+)
+GO
+
+CREATE TABLE AccountTypeList (
+    AccountTypeID int NOT NULL,
+    AccountTypeName nvarchar(255),
+    ExcludeFromBalanceSheet smallint,
+    LastUpdated datetime,
+    PRIMARY KEY (AccountTypeID)
+)
+GO
+
+CREATE TABLE Activity (
+    ActivityID nvarchar(50) NOT NULL,
+    AC_BillRate decimal(18,4),
+    AC_CostRate decimal(18,4),
+    AC_Memo ntext,
+    AC_MinHours decimal(18,4),
+    ActivityBillable smallint,
+    ActivityCode nvarchar(255),
+    ActivityDescription nvarchar(255),
+    ActivitySub nvarchar(255),
+    DefaultGroupID nvarchar(50),
+    ExpenseAccountID nvarchar(50),
+    IncomeAccountID nvarchar(50),
+    IsInActive smallint,
+    LastUpdated datetime,
+    MYOBLinkID nvarchar(50),
+    OTBR decimal(18,4),
+    Other1 nvarchar(255),
+    Other2 nvarchar(255),
+    Other3 nvarchar(255),
+    ptlinkid nvarchar(50),
+    QBLinkID nvarchar(50),
+    SBAlinkID nvarchar(50),
+    Tax1_Rate decimal(18,4),
+    Tax2_Rate decimal(18,4),
+    Tax3_Rate decimal(18,4),
+    PRIMARY KEY (ActivityID)
+)
+GO
+
+CREATE TABLE ActivityGroup (
+    AGID nvarchar(50) NOT NULL,
+    AGDesc nvarchar(255),
+    IncludesAll smallint,
+    IsInActive smallint,
+    PRIMARY KEY (AGID)
+)
+GO
+
+CREATE TABLE ActivityGroupDetail (
+    AGDetailID uniqueidentifier NOT NULL,
+    ActivityID nvarchar(50),
+    AGID nvarchar(50),
+    LastUpdated datetime,
+    PRIMARY KEY (AGDetailID)
+)
+GO
+
+CREATE TABLE APTransactionTable (
+    PayeeID nvarchar(50),
+    PayeeType int,
+    TransactionType int
+)
+GO
+
+CREATE TABLE AutoComplete (
+    EmployeeID nvarchar(50) NOT NULL,
+    ACompID nvarchar(50) NOT NULL,
+    ACompText ntext,
+    isShared smallint,
+    LastUpdated datetime,
+    PRIMARY KEY (EmployeeID, ACompID)
+)
+GO
+
+CREATE TABLE BillingScheduleDetail (
+    BSDCounter uniqueidentifier NOT NULL,
+    BSDAmount decimal(18,4),
+    BSDBillNum nvarchar(255),
+    BSDBillSchedAmtPerc decimal(18,4),
+    BSDDate datetime,
+    BSDInclExp smallint,
+    BSDInclExtra smallint,
+    BSDNotes ntext,
+    BSDPercent decimal(18,4),
+    BSDRetainerAppliedAmt decimal(18,4),
+    BSDRetainerAppliedPerc decimal(18,4),
+    BSDStatus nvarchar(50),
+    BSShowNotesonInv smallint,
+    calc_BSDNetBill decimal(18,4),
+    LastUpdated datetime,
+    ProjectID nvarchar(50),
+    TransactionID uniqueidentifier,
+    TransNumOld nvarchar(255),
+    PRIMARY KEY (BSDCounter)
+)
+GO
+
+CREATE TABLE BQLicense (
+    ProductCode nvarchar(255) NOT NULL,
+    LastUpdated datetime,
+    LicKey nvarchar(255),
+    NumofUsers int,
+    PRIMARY KEY (ProductCode)
+)
+GO
+
+CREATE TABLE BQSTable (
+    ParamName nvarchar(255) NOT NULL,
+    ParamValue ntext,
+    PRIMARY KEY (ParamName)
+)
+GO
+
+CREATE TABLE BQUsers (
+    UserID uniqueidentifier NOT NULL,
+    EmployeeID nvarchar(50),
+    LoginTime datetime,
+    Misc1 nvarchar(50),
+    Misc2 nvarchar(255),
+    PRIMARY KEY (UserID)
+)
+GO
+
+CREATE TABLE Budget (
+    BudgetID nvarchar(50) NOT NULL,
+    BudgetGroupDesc nvarchar(255),
+    BudgetMiscAmt decimal(18,4),
+    EmployeeID nvarchar(50),
+    FSExpID nvarchar(50),
+    FSID nvarchar(50),
+    IsEstimate smallint,
+    IsLocked smallint,
+    LastUpdated datetime,
+    Status nvarchar(50),
+    PRIMARY KEY (BudgetID)
+)
+GO
+
+CREATE TABLE BudgetActivity (
+    BAID uniqueidentifier NOT NULL,
+    ActivityID nvarchar(50),
+    AGID nvarchar(50),
+    BACostRate decimal(18,4),
+    BADescription nvarchar(255),
+    BAHours decimal(18,4),
+    BAMemo ntext,
+    BARate decimal(18,4),
+    BATax1_Rate decimal(18,4),
+    BATax2_Rate decimal(18,4),
+    BATax3_Rate decimal(18,4),
+    BudgetID nvarchar(50),
+    EGID nvarchar(50),
+    EmployeeID nvarchar(50),
+    LastUpdated datetime,
+    Other1 nvarchar(255),
+    Other2 nvarchar(255),
+    Other3 nvarchar(255),
+    PercentComplete decimal(18,4),
+    PRIMARY KEY (BAID)
+)
+GO
+
+CREATE TABLE BudgetExpense (
+    BEID uniqueidentifier NOT NULL,
+    BEAmt decimal(18,4),
+    BEDescription nvarchar(255),
+    BEMarkup decimal(18,4),
+    BEMemo ntext,
+    BETax1_Rate decimal(18,4),
+    BETax2_Rate decimal(18,4),
+    BETax3_Rate decimal(18,4),
+    BEUnits decimal(18,4),
+    BudgetID nvarchar(50),
+    EGID nvarchar(50),
+    EmployeeID nvarchar(50),
+    ExpID nvarchar(50),
+    LastUpdated datetime,
+    Other1 nvarchar(255),
+    Other2 nvarchar(255),
+    Other3 nvarchar(255),
+    PercentComplete decimal(18,4),
+    XGID nvarchar(50),
+    PRIMARY KEY (BEID)
+)
+GO
+
+CREATE TABLE ChangeIDHistory (
+    BQTableName nvarchar(255),
+    LastUpdated datetime,
+    LastUpdatedBy nvarchar(50),
+    NewID nvarchar(50),
+    OperationID nvarchar(50),
+    OriginalID nvarchar(50)
+)
+GO
+
+CREATE TABLE CheckDetails (
+    CheckNumber nvarchar(255),
+    PrintStatus smallint
+)
+GO
+
+CREATE TABLE Client (
+    ClientID nvarchar(50) NOT NULL,
+    ClientCity nvarchar(255),
+    ClientCompany nvarchar(255),
+    ClientCountry nvarchar(255),
+    ClientEmail nvarchar(255),
+    ClientFax nvarchar(255),
+    ClientFName nvarchar(255),
+    ClientLName nvarchar(255),
+    ClientMainExt nvarchar(255),
+    ClientMainFax nvarchar(255),
+    ClientMainPhone nvarchar(255),
+    ClientMainSalt nvarchar(255),
+    ClientMemo ntext,
+    ClientMI nvarchar(255),
+    ClientOther1 nvarchar(255),
+    ClientOther2 nvarchar(255),
+    ClientOther3 nvarchar(255),
+    ClientOther4 nvarchar(255),
+    ClientOther5 nvarchar(255),
+    ClientPhone nvarchar(255),
+    ClientSince datetime,
+    ClientState nvarchar(255),
+    ClientStreet nvarchar(255),
+    ClientStreet2 nvarchar(255),
+    ClientURL nvarchar(255),
+    ClientZip nvarchar(255),
+    ClieSortField nvarchar(255),
+    CurrencyID uniqueidentifier,
+    DefaultGroupID nvarchar(50),
+    Email_Invoice smallint,
+    EmployeeID nvarchar(50),
+    FSExpID nvarchar(50),
+    FSID nvarchar(50),
+    Joint_Invoice smallint,
+    LastUpdated datetime,
+    MainExpenseTax decimal(18,4),
+    MainServiceTax decimal(18,4),
+    MessageOnInvoice ntext,
+    METNoItemTax decimal(18,4),
+    MobileNumber nvarchar(255),
+    MSTNoItemTax decimal(18,4),
+    MYOBLinkID nvarchar(50),
+    NoTax smallint,
+    ptlinkid nvarchar(50),
+    QBLinkID nvarchar(50),
+    SBAlinkID nvarchar(50),
+    Status nvarchar(50),
+    TermID uniqueidentifier,
+    PRIMARY KEY (ClientID)
+)
+GO
+
+CREATE TABLE ClientContact (
+    CliConID nvarchar(50) NOT NULL,
+    CliConCity nvarchar(255),
+    CliConCompany nvarchar(255),
+    CliConCountry nvarchar(255),
+    CliConDept nvarchar(255),
+    CliConEmail nvarchar(255),
+    CliConExt nvarchar(255),
+    CliConFName nvarchar(255),
+    CliConHFax nvarchar(255),
+    CliConHPhone nvarchar(255),
+    CliConLName nvarchar(255),
+    CliConMain smallint,
+    CliConMI nvarchar(255),
+    CliConMobile nvarchar(255),
+    CliConPager nvarchar(255),
+    CliConSalt nvarchar(255),
+    CliConState nvarchar(255),
+    CliConStreet nvarchar(255),
+    CliConStreet2 nvarchar(255),
+    CliConTitle nvarchar(255),
+    CliConWFax nvarchar(255),
+    CliConWPhone nvarchar(255),
+    CliConZip nvarchar(255),
+    ClientID nvarchar(50),
+    Other1 nvarchar(255),
+    Other2 nvarchar(255),
+    Other3 nvarchar(255),
+    PRIMARY KEY (CliConID)
+)
+GO
+
+CREATE TABLE ClientGroup (
+    CGID nvarchar(50) NOT NULL,
+    CGName nvarchar(255),
+    IncludesAll smallint,
+    IsInActive smallint,
+    PRIMARY KEY (CGID)
+)
+GO
+
+CREATE TABLE ClientGroupDetail (
+    CGDetailID uniqueidentifier NOT NULL,
+    CGID nvarchar(50),
+    ClientID nvarchar(50),
+    LastUpdated datetime,
+    PRIMARY KEY (CGDetailID)
+)
+GO
+
+CREATE TABLE Company (
+    CoName nvarchar(255) NOT NULL,
+    ClosingDate datetime,
+    CoAddress nvarchar(255),
+    CoAddress2 nvarchar(255),
+    CoCity nvarchar(255),
+    CoCountry nvarchar(255),
+    CoEmail nvarchar(255),
+    CoEmployerID nvarchar(50),
+    CoFax nvarchar(255),
+    CoFYBeginDate datetime,
+    CoFYEndDate datetime,
+    CompanyLogo image,
+    CoPhone nvarchar(255),
+    CoState nvarchar(255),
+    CoTaxID nvarchar(50),
+    CoURL nvarchar(255),
+    CoZip nvarchar(255),
+    CurrencyID uniqueidentifier DEFAULT '{E42D0267-01F1-472B-9945-B24B9E20C437}',
+    LastUpdated datetime,
+    MainExpenseTax decimal(18,4),
+    MainServiceTax decimal(18,4),
+    MessageOnInvoice ntext,
+    Other1 nvarchar(255),
+    Other2 nvarchar(255),
+    Other3 nvarchar(255),
+    Other4 nvarchar(255),
+    Other5 nvarchar(255),
+    PRIMARY KEY (CoName)
+)
+GO
+
+CREATE TABLE CurrencyMultiplier (
+    CurrencyID uniqueidentifier NOT NULL,
+    Country nvarchar(255),
+    CountryCode nvarchar(255),
+    CurrencySymbol nvarchar(255),
+    CurrentMultiplier float,
+    DecimalChar nvarchar(255),
+    LastUpdated datetime,
+    SeparatorChar nvarchar(255),
+    PRIMARY KEY (CurrencyID)
+)
+GO
+
+CREATE TABLE CustomddList (
+    ListID uniqueidentifier NOT NULL,
+    LastUpdated datetime,
+    ListName nvarchar(255),
+    PRIMARY KEY (ListID)
+)
+GO
+
+CREATE TABLE CustomddListDetail (
+    ListDetailID uniqueidentifier NOT NULL,
+    Description nvarchar(255),
+    LastUpdated datetime,
+    ListID uniqueidentifier,
+    PRIMARY KEY (ListDetailID)
+)
+GO
+
+CREATE TABLE CustomLabel (
+    CustomLabelID uniqueidentifier NOT NULL,
+    cFieldCaption nvarchar(255),
+    cFieldMask nvarchar(255),
+    cFieldName nvarchar(255),
+    cFieldType nvarchar(255),
+    cTableName nvarchar(255),
+    FieldSize int,
+    ListID uniqueidentifier,
+    Other1 nvarchar(255),
+    Other2 nvarchar(255),
+    Other3 nvarchar(255),
+    UIType int,
+    PRIMARY KEY (CustomLabelID)
+)
+GO
+
+CREATE TABLE DepositDetails (
+    DepositorID nvarchar(50),
+    DepositorType int
+)
+GO
+
+CREATE TABLE Employee (
+    EmployeeID nvarchar(50) NOT NULL,
+    AutoApproveExpense smallint,
+    AutoApproveTime smallint,
+    AutoOTCheck smallint,
+    BQUser smallint,
+    CompTimeFreq int,
+    CompTimeHours decimal(18,4),
+    CostRatewithOHF decimal(18,4),
+    CurrencyID uniqueidentifier,
+    DefaultGroupID nvarchar(50),
+    EmpAutoDeposit smallint,
+    EmpBankAcct nvarchar(255),
+    EmpBankRtng nvarchar(255),
+    EmpBillRate decimal(18,4),
+    EmpCafeteriaAmt decimal(18,4),
+    EmpCafeteriaPerc decimal(18,4),
+    EmpCity nvarchar(255),
+    EmpCompany nvarchar(255),
+    EmpContact nvarchar(255),
+    EmpContactPhone nvarchar(255),
+    EmpContactRelation nvarchar(255),
+    EmpCostRate decimal(18,4),
+    EmpCountry nvarchar(255),
+    EmpDateHired datetime,
+    EmpDateReleased datetime,
+    EmpDefPymt decimal(18,4),
+    EmpDefPymtPerc decimal(18,4),
+    EmpDentAmt decimal(18,4),
+    EmpDentPerc decimal(18,4),
+    EmpDepartment nvarchar(255),
+    EmpEmail nvarchar(255),
+    EmpExtension nvarchar(255),
+    EmpFName nvarchar(255),
+    EmpHFax nvarchar(255),
+    EmpHol decimal(18,4),
+    EmpHPhone nvarchar(255),
+    EmpLName nvarchar(255),
+    EmpLoadReminder smallint,
+    EmpManager nvarchar(50),
+    EmpMedAmt decimal(18,4),
+    EmpMedPerc decimal(18,4),
+    EmpMemo ntext,
+    EmpMI nvarchar(255),
+    EmpNextImpDate datetime,
+    EmpNSS nvarchar(255),
+    EmpOTBillRate decimal(18,4),
+    EmpOTCostRate decimal(18,4),
+    EmpOther1 nvarchar(255),
+    EmpOther2 nvarchar(255),
+    EmpOther3 nvarchar(255),
+    EmpOther4 nvarchar(255),
+    EmpOther5 nvarchar(255),
+    EmpOtherDeduct1Amt decimal(18,4),
+    EmpOtherDeduct1Perc decimal(18,4),
+    EmpOtherDeduct2Amt decimal(18,4),
+    EmpOtherDeduct2Perc decimal(18,4),
+    EmpOtherHrs1 decimal(18,4),
+    EmpOtherHrs2 decimal(18,4),
+    EmpPensionAmt decimal(18,4),
+    EmpPensionPerc decimal(18,4),
+    EmpReminderDate datetime,
+    EmpReminderMessage ntext,
+    EmpReminderOnOff smallint,
+    EmpRole nvarchar(255),
+    EmpSalt nvarchar(255),
+    EmpSick decimal(18,4),
+    EmpSSN nvarchar(255),
+    EmpState nvarchar(255),
+    EmpStreet nvarchar(255),
+    EmpStreet2 nvarchar(255),
+    EmpTitle nvarchar(255),
+    EmpVac decimal(18,4),
+    EmpVisAmt decimal(18,4),
+    EmpVisPerc decimal(18,4),
+    EmpZip nvarchar(255),
+    EPDateLastRaise datetime,
+    EPDeferred decimal(18,4),
+    EPFedAllow nvarchar(255),
+    EPFedExtra decimal(18,4),
+    EPFedStatus nvarchar(255),
+    EPFedTax decimal(18,4),
+    EPFuta decimal(18,4),
+    EPLocalAllow nvarchar(255),
+    EPLocalStatus nvarchar(255),
+    EPLocalW2ID nvarchar(50),
+    EPMCare decimal(18,4),
+    EPPayItemsStateDI nvarchar(255),
+    EPPayItemsSUI nvarchar(255),
+    EPPayItemsWH nvarchar(255),
+    EPPayPeriod nvarchar(255),
+    EPPension decimal(18,4),
+    EPSalary decimal(18,4),
+    EPSSec decimal(18,4),
+    EPStateAllow nvarchar(255),
+    EPStateDI nvarchar(255),
+    EPStateExtra decimal(18,4),
+    EPStateMisc nvarchar(255),
+    EPStateStatus nvarchar(255),
+    EPStatesUI nvarchar(255),
+    EPStatesWH nvarchar(255),
+    EPStateW2ID nvarchar(50),
+    IsSub smallint,
+    LastUpdated datetime,
+    LoginID nvarchar(50),
+    MobileNumber nvarchar(255),
+    MYOBLinkID nvarchar(50),
+    OverheadFactor decimal(18,4),
+    ptlinkid nvarchar(50),
+    QBLinkID nvarchar(50),
+    ReminderFor nvarchar(255),
+    SBAlinkID nvarchar(50),
+    StandardDayHours decimal(18,4),
+    StandardHours decimal(18,4),
+    Status nvarchar(50),
+    SubmitTo nvarchar(50),
+    SubmitTowhome nvarchar(255),
+    PRIMARY KEY (EmployeeID)
+)
+GO
+
+CREATE TABLE EmployeeControl (
+    EmployeeControlID uniqueidentifier NOT NULL,
+    Billable smallint,
+    ControlID nvarchar(50),
+    ControlType int,
+    EmployeeID nvarchar(50),
+    LastUpdated datetime,
+    PRIMARY KEY (EmployeeControlID)
+)
+GO
+
+CREATE TABLE EmployeeGroup (
+    EGID nvarchar(50) NOT NULL,
+    EGName nvarchar(255),
+    IncludesAll smallint,
+    IsInActive smallint,
+    IsVendorGroup smallint,
+    PRIMARY KEY (EGID)
+)
+GO
+
+CREATE TABLE EmployeeGroupDetail (
+    EGDetailID uniqueidentifier NOT NULL,
+    EGID nvarchar(50),
+    EmployeeID nvarchar(50),
+    LastUpdated datetime,
+    PRIMARY KEY (EGDetailID)
+)
+GO
+
+CREATE TABLE EmployeeProjectData (
+    LineID uniqueidentifier NOT NULL,
+    EmployeeID nvarchar(50),
+    EndDate datetime,
+    ID nvarchar(50),
+    IsEmployeeGroup smallint,
+    IsExpense smallint,
+    IsItemGroup smallint,
+    LastUpdated datetime,
+    ProjectID nvarchar(50),
+    StartDate datetime,
+    Units decimal(18,4),
+    PRIMARY KEY (LineID)
+)
+GO
+
+CREATE TABLE EmpSecurityTemplate (
+    SettingName nvarchar(255) NOT NULL,
+    ModuleID int NOT NULL,
+    LastUpdated datetime,
+    Settings ntext,
+    PRIMARY KEY (SettingName, ModuleID)
+)
+GO
+
+CREATE TABLE Expense (
+    ExpID nvarchar(50) NOT NULL,
+    DefaultGroupID nvarchar(50),
+    Exp_Memo ntext,
+    ExpBillable smallint,
+    ExpCode nvarchar(255),
+    ExpCost decimal(18,4),
+    ExpDescription nvarchar(255),
+    ExpenseAccountID nvarchar(50),
+    ExpMarkup decimal(18,4),
+    ExpSub nvarchar(255),
+    ExpType nvarchar(50),
+    IncomeAccountID nvarchar(50),
+    IsInActive smallint,
+    IsProduct smallint,
+    LastUpdated datetime,
+    MYOBLinkID nvarchar(50),
+    Other1 nvarchar(255),
+    Other2 nvarchar(255),
+    Other3 nvarchar(255),
+    ptlinkid nvarchar(50),
+    PurchaseTaxRate decimal(18,4),
+    QBLinkID nvarchar(50),
+    Reimbursable smallint,
+    SBAlinkID nvarchar(50),
+    Tax1_Rate decimal(18,4),
+    Tax2_Rate decimal(18,4),
+    Tax3_Rate decimal(18,4),
+    PRIMARY KEY (ExpID)
+)
+GO
+
+CREATE TABLE ExpenseGroup (
+    XGID nvarchar(50) NOT NULL,
+    IncludesAll smallint,
+    IsInActive smallint,
+    XGName nvarchar(255),
+    PRIMARY KEY (XGID)
+)
+GO
+
+CREATE TABLE ExpenseGroupDetail (
+    XGDetailID uniqueidentifier NOT NULL,
+    ExpID nvarchar(50),
+    LastUpdated datetime,
+    XGID nvarchar(50),
+    PRIMARY KEY (XGDetailID)
+)
+GO
+
+CREATE TABLE ExpenseLog (
+    ELID uniqueidentifier NOT NULL,
+    ApprovalStatus int,
+    ApprovedBy nvarchar(50),
+    BRID uniqueidentifier,
+    Classification nvarchar(255),
+    CreatedOn datetime,
+    CurrencyID uniqueidentifier,
+    CurrencyMultiplier float,
+    DatePaid datetime,
+    ELBillable smallint,
+    ELBilled nvarchar(10),
+    ELChgAmt decimal(18,4),
+    ELCost decimal(18,4),
+    ELCostForeign decimal(18,4),
+    ELDate datetime,
+    ELDescription nvarchar(255),
+    ELFlag1 smallint,
+    ELFlag2 smallint,
+    ELFlag3 smallint,
+    ELMarkup decimal(18,4),
+    ELMemo ntext,
+    ELMemoFlag smallint,
+    ELPaid smallint,
+    ELPosted smallint,
+    ELTax1 smallint,
+    ELTax2 smallint,
+    ELTax3 smallint,
+    ELTaxFlag smallint,
+    ELUnits decimal(18,4),
+    ELXtra smallint,
+    EmployeeID nvarchar(50),
+    ExpenseAccountID nvarchar(50),
+    ExpID nvarchar(50),
+    ExpType nvarchar(50),
+    HasLinkedFiles smallint,
+    IncomeAccountID nvarchar(50),
+    IsProduct smallint,
+    IsSub smallint,
+    LastUpdated datetime,
+    LineNumber int,
+    Other1 nvarchar(255),
+    Other2 nvarchar(255),
+    Other3 nvarchar(255),
+    ProjectID nvarchar(50),
+    PurchaseTaxRate decimal(18,4),
+    Reimbursable smallint,
+    ShowMemoOnInvoice smallint,
+    ShowMemoOnJournal smallint,
+    TransactionID uniqueidentifier,
+    TransNumOld nvarchar(255),
+    VendorBillID uniqueidentifier,
+    WUD float,
+    PRIMARY KEY (ELID)
+)
+GO
+
+CREATE TABLE FeeSchedule (
+    FSID nvarchar(50) NOT NULL,
+    FSName nvarchar(255),
+    LastUpdated datetime,
+    PRIMARY KEY (FSID)
+)
+GO
+
+CREATE TABLE FeeScheduleDetail (
+    FSCounter uniqueidentifier NOT NULL,
+    ActivityID nvarchar(50),
+    AGID nvarchar(50),
+    Classification nvarchar(255),
+    EGID nvarchar(50),
+    EmployeeID nvarchar(50),
+    FSBillRate decimal(18,4),
+    FSBRMarkup decimal(18,4),
+    FSCostRate decimal(18,4),
+    FSDirectMulti decimal(18,4),
+    FSID nvarchar(50),
+    FSMemo ntext,
+    FSMinHours decimal(18,4),
+    FSOTMulti decimal(18,4),
+    LastUpdated datetime,
+    PriorityNumber int,
+    PRIMARY KEY (FSCounter)
+)
+GO
+
+CREATE TABLE FeeScheduleDetailExp (
+    FSCounter uniqueidentifier NOT NULL,
+    Amount decimal(18,4),
+    Classification nvarchar(255),
+    EGID nvarchar(50),
+    EmployeeID nvarchar(50),
+    ExpCost decimal(18,4),
+    ExpID nvarchar(50),
+    FSExpID nvarchar(50),
+    FSExpMarkup decimal(18,4),
+    LastUpdated datetime,
+    PriorityNumber int,
+    Reimbursable smallint,
+    Tax1_Rate decimal(18,4),
+    Tax2_Rate decimal(18,4),
+    Tax3_Rate decimal(18,4),
+    XGID nvarchar(50),
+    PRIMARY KEY (FSCounter)
+)
+GO
+
+CREATE TABLE FeeScheduleExp (
+    FSExpID nvarchar(50) NOT NULL,
+    FSName nvarchar(255),
+    LastUpdated datetime,
+    PRIMARY KEY (FSExpID)
+)
+GO
+
+CREATE TABLE LinkedFiles (
+    LinkedFileID uniqueidentifier NOT NULL,
+    Description nvarchar(255),
+    EmployeeID nvarchar(50),
+    EntryType int,
+    FileURL nvarchar(255),
+    LastUpdated datetime,
+    LinkedRecordID nvarchar(255),
+    PRIMARY KEY (LinkedFileID)
+)
+GO
+
+CREATE TABLE ManInvDetail (
+    ManInvDetailID uniqueidentifier NOT NULL,
+    ExpFlag smallint,
+    IsVoid smallint,
+    ItemRate decimal(18,4),
+    ItemUnits decimal(18,4),
+    LastUpdated datetime,
+    ManInvDetailAmt decimal(18,4),
+    ManInvDetailDesc nvarchar(255),
+    ManInvDetailTaxAmt decimal(18,4),
+    ManInvDetailTaxPerc decimal(18,4),
+    ManInvDetailTot decimal(18,4),
+    ManInvItemID nvarchar(50),
+    ManInvItemType int,
+    ManInvLineNum int,
+    PercentComplete decimal(18,4),
+    TransactionID uniqueidentifier,
+    PRIMARY KEY (ManInvDetailID)
+)
+GO
+
+CREATE TABLE MessageTable (
+    MessageID uniqueidentifier NOT NULL,
+    DeleteStatus smallint,
+    HasLinkedFiles smallint,
+    LastUpdated datetime,
+    Message ntext,
+    MessageAction int,
+    MessageDate datetime,
+    MessageFrom nvarchar(255),
+    MessageReaded smallint,
+    MessageTo nvarchar(255),
+    PRIMARY KEY (MessageID)
+)
+GO
+
+CREATE TABLE Miscellaneous (
+    LastInvNum nvarchar(50),
+    VersionNum nvarchar(10)
+)
+GO
+
+CREATE TABLE MyReports (
+    ReportID uniqueidentifier NOT NULL,
+    EmployeeID nvarchar(50) NOT NULL,
+    PRIMARY KEY (ReportID, EmployeeID)
+)
+GO
+
+CREATE TABLE Payment (
+    PayID uniqueidentifier NOT NULL,
+    ClientID nvarchar(50),
+    LastUpdated datetime,
+    PayAmt decimal(18,4),
+    PayDate datetime,
+    PayEnteredBy nvarchar(50),
+    PayLastModifiedOn datetime,
+    PayMemo ntext,
+    PayMethod nvarchar(50),
+    PayModifiedBy nvarchar(50),
+    PayNotes ntext,
+    PayRef nvarchar(255),
+    PayRetainer decimal(18,4),
+    PRIMARY KEY (PayID)
+)
+GO
+
+CREATE TABLE PaymentArchive (
+    PayID uniqueidentifier NOT NULL,
+    ClientID nvarchar(50),
+    LastUpdated datetime,
+    PayAmt decimal(18,4),
+    PayDate datetime,
+    PayEnteredBy nvarchar(50),
+    PayLastModifiedOn datetime,
+    PayMemo ntext,
+    PayMethod nvarchar(50),
+    PayModifiedBy nvarchar(50),
+    PayNotes ntext,
+    PayRef nvarchar(255),
+    PayRetainer decimal(18,4),
+    PRIMARY KEY (PayID)
+)
+GO
+
+CREATE TABLE Project (
+    ProjectID nvarchar(50) NOT NULL,
+    ACRateSwitch smallint,
+    AlwaysInBR smallint,
+    ApprovedBy nvarchar(50),
+    AutoApproveEL smallint,
+    AutoApproveTE smallint,
+    BillSchedID nvarchar(50),
+    BudgetID nvarchar(50),
+    calc_RetainerPaid decimal(18,4),
+    Calc_Total_AHours decimal(18,4),
+    Calc_Total_BHours decimal(18,4),
+    calc_TotalAmtBillable decimal(18,4),
+    calc_TotalAmtBilled decimal(18,4),
+    calc_TotalAmtOwed decimal(18,4),
+    calc_TotalAmtPaid decimal(18,4),
+    calc_TotalExpBillAmt decimal(18,4),
+    calc_TotalExpCostAmt decimal(18,4),
+    calc_TotalExtraLaborBillAmt decimal(18,4),
+    calc_TotalLaborBillAmt decimal(18,4),
+    calc_TotalLaborBillAmtWOExtra decimal(18,4),
+    calc_TotalLaborCostAmt decimal(18,4),
+    calc_TotLaborCostExtra decimal(18,4),
+    calc_TotLaborCostWOExtra decimal(18,4),
+    calc_TotNonReimbExpCost decimal(18,4),
+    calc_TotReimbExpCost decimal(18,4),
+    CliConID nvarchar(50),
+    ClientID nvarchar(50),
+    ContractExpAmount decimal(18,4),
+    ContractLaborAmount decimal(18,4),
+    CreatedOn datetime,
+    CurrencyID uniqueidentifier,
+    DefaultGroupID nvarchar(50),
+    DelayFSTriggerType int,
+    DelayFSTriggerValue int,
+    DueDate datetime,
+    ELMemoRequired smallint,
+    Email_Invoice smallint,
+    EmployeeID nvarchar(50),
+    EstimateID nvarchar(50),
+    ExpPartofContract smallint,
+    FixedFee decimal(18,4),
+    FixedFeePercentage decimal(18,4),
+    FSExpID nvarchar(50),
+    FSID nvarchar(50),
+    FSID2 nvarchar(50),
+    InvNum nvarchar(255),
+    InvPostFix nvarchar(255),
+    InvPrefix nvarchar(255),
+    IsPeachtreeProject smallint,
+    Joint_Invoice smallint,
+    LastUpdated datetime,
+    MainExpenseTax decimal(18,4),
+    MainServiceTax decimal(18,4),
+    MaxRetainageAmt decimal(18,4),
+    MessageOnInvoice ntext,
+    METNoItemTax decimal(18,4),
+    MinimumRetainer decimal(18,4),
+    MSTNoItemTax decimal(18,4),
+    MYOBLinkID nvarchar(50),
+    NoTax smallint,
+    ParentProjectID nvarchar(50),
+    PercentComplete decimal(18,4),
+    PhaseDescription nvarchar(255),
+    PhasePercent decimal(18,4),
+    PreventEL smallint,
+    PreventTEEL smallint,
+    ProfileCode nvarchar(255),
+    ProjectBillSchedFreq nvarchar(255),
+    ProjectBillSchedRecurrAmt decimal(18,4),
+    ProjectCity nvarchar(255),
+    ProjectCode nvarchar(255),
+    ProjectConAmt decimal(18,4),
+    ProjectConRetainer decimal(18,4),
+    ProjectConSettlementPercent decimal(18,4),
+    ProjectControlOff smallint,
+    ProjectConType nvarchar(255),
+    ProjectCost decimal(18,4),
+    ProjectCountry nvarchar(255),
+    ProjectExpAmt decimal(18,4),
+    ProjectInvoiceFile nvarchar(255),
+    ProjectInvoiceType nvarchar(255),
+    ProjectIRate decimal(18,4),
+    ProjectIRateDays int,
+    ProjectIsPhase smallint,
+    ProjectJointInvFile nvarchar(255),
+    ProjectJointInvType nvarchar(255),
+    ProjectMemo ntext,
+    ProjectMIFile nvarchar(255),
+    ProjectMIType nvarchar(255),
+    ProjectName nvarchar(255),
+    ProjectOther1 nvarchar(255),
+    ProjectOther2 nvarchar(255),
+    ProjectOther3 nvarchar(255),
+    ProjectOther4 nvarchar(255),
+    ProjectOther5 nvarchar(255),
+    ProjectOther6 nvarchar(255),
+    ProjectOther7 nvarchar(255),
+    ProjectPhase nvarchar(255),
+    ProjectPONum nvarchar(255),
+    ProjectServAmt decimal(18,4),
+    ProjectStartDate datetime,
+    ProjectState nvarchar(255),
+    ProjectStatementFile nvarchar(255),
+    ProjectStatementType nvarchar(255),
+    ProjectStatus nvarchar(50),
+    ProjectStreet nvarchar(255),
+    ProjectStreet2 nvarchar(255),
+    ProjectZip nvarchar(255),
+    ptlinkid nvarchar(50),
+    QBLinkID nvarchar(50),
+    RetainagePercent decimal(18,4),
+    SBAlinkID nvarchar(50),
+    SelectionFlag smallint,
+    SendInvToContact smallint,
+    SeparatePhaseInvoice smallint,
+    ShowACTSummary smallint,
+    ShowGST smallint,
+    SkipELEval smallint,
+    skipTEEval smallint,
+    StopatCtrlExp smallint,
+    StopatCtrlHrs smallint,
+    StopatLimit smallint,
+    TEMemoRequired smallint,
+    TermID uniqueidentifier,
+    Use_ACfromBudgetOnly smallint,
+    Use_ECfromBudgetOnly smallint,
+    Use_EmpfromBudgetOnly smallint,
+    UseBudgetComparison smallint,
+    UseCustomInvNum smallint,
+    UseProjectMemoOnInv smallint,
+    PRIMARY KEY (ProjectID)
+)
+GO
+
+CREATE TABLE ProjectControl (
+    ProjectControlID uniqueidentifier NOT NULL,
+    Billable smallint,
+    Classification nvarchar(255),
+    ControlID nvarchar(50),
+    ControlType int,
+    LastUpdated datetime,
+    ProjectID nvarchar(50),
+    PRIMARY KEY (ProjectControlID)
+)
+GO
+
+CREATE TABLE ProjectGroup (
+    PGID nvarchar(50) NOT NULL,
+    IncludesAll smallint,
+    IsInActive smallint,
+    PGName nvarchar(255),
+    PRIMARY KEY (PGID)
+)
+GO
+
+CREATE TABLE ProjectGroupDetail (
+    PGDetailID uniqueidentifier NOT NULL,
+    LastUpdated datetime,
+    PGID nvarchar(50),
+    ProjectID nvarchar(50),
+    PRIMARY KEY (PGDetailID)
+)
+GO
+
+CREATE TABLE ProjectJournal (
+    JournalID uniqueidentifier NOT NULL,
+    EmployeeID nvarchar(50),
+    JDate datetime,
+    JType nvarchar(50),
+    LastUpdated datetime,
+    LinkID nvarchar(255),
+    Notes ntext,
+    ProjectID nvarchar(50),
+    Status nvarchar(50),
+    PRIMARY KEY (JournalID)
+)
+GO
+
+CREATE TABLE ProjectJournaltype (
+    JTypeID uniqueidentifier NOT NULL,
+    Description nvarchar(255),
+    IsInActive smallint,
+    IsSystemType smallint,
+    JType nvarchar(50),
+    LastUpdated datetime,
+    PRIMARY KEY (JTypeID)
+)
+GO
+
+CREATE TABLE PTORequests (
+    PTOID uniqueidentifier NOT NULL,
+    AdminMemo ntext,
+    ApprovalStatus int,
+    ApprovedBy nvarchar(50),
+    CompTimeHours decimal(18,4),
+    DateRequested datetime,
+    EmployeeID nvarchar(50),
+    EndDate datetime,
+    LastUpdated datetime,
+    LinkedRecordID nvarchar(255),
+    PaidHours decimal(18,4),
+    RequestMemo ntext,
+    StartDate datetime,
+    TotalHours decimal(18,4),
+    UnPaidHours decimal(18,4),
+    PRIMARY KEY (PTOID)
+)
+GO
+
+CREATE TABLE PTPayroll (
+    EmployeeID nvarchar(50)
+)
+GO
+
+CREATE TABLE PurchaseOrder (
+    POID uniqueidentifier NOT NULL,
+    ApprovalStatus int,
+    ApprovedBy nvarchar(50),
+    CliConID nvarchar(50),
+    ClientID nvarchar(50),
+    CreatedBy nvarchar(50),
+    CreatedOn datetime,
+    IsInActive smallint,
+    LastUpdated datetime,
+    PODate datetime,
+    POMemo ntext,
+    PONumber nvarchar(255),
+    ProjectID nvarchar(50),
+    ShipToAddress nvarchar(255),
+    ShipToType int,
+    SubmittedBy nvarchar(50),
+    TermID uniqueidentifier,
+    VendorID nvarchar(50),
+    PRIMARY KEY (POID)
+)
+GO
+
+CREATE TABLE PurchaseOrderDetail (
+    PODetailID uniqueidentifier NOT NULL,
+    ClientID nvarchar(50),
+    CreatedOn datetime,
+    Description nvarchar(255),
+    ItemID nvarchar(50),
+    ItemType int,
+    LastUpdated datetime,
+    PODMemo ntext,
+    POID uniqueidentifier,
+    ProjectID nvarchar(50),
+    Rate decimal(18,4),
+    Units decimal(18,4),
+    PRIMARY KEY (PODetailID)
+)
+GO
+
+CREATE TABLE PurchaseOrderReceived (
+    POReceiveID uniqueidentifier NOT NULL,
+    DateReceived datetime,
+    LastUpdated datetime,
+    PODetailID uniqueidentifier,
+    PORMemo ntext,
+    UnitsReceived decimal(18,4),
+    VendorBillID uniqueidentifier,
+    PRIMARY KEY (POReceiveID)
+)
+GO
+
+CREATE TABLE QBPayroll (
+    EmployeeID nvarchar(50)
+)
+GO
+
+CREATE TABLE QBProjectAccounts (
+    ProjectID nvarchar(50)
+)
+GO
+
+CREATE TABLE Query (
+    QueryID uniqueidentifier NOT NULL,
+    CreatedOn datetime,
+    EmployeeID nvarchar(50),
+    IsLegacy smallint,
+    IsSystemFilter smallint,
+    LastUpdated datetime,
+    MemorizedGroup nvarchar(255),
+    Q1And smallint,
+    Q1DateRange nvarchar(255),
+    Q1Field nvarchar(255),
+    Q1From nvarchar(255),
+    Q1Not smallint,
+    Q1On smallint,
+    Q1To nvarchar(255),
+    Q2And smallint,
+    Q2DateRange nvarchar(255),
+    Q2Field nvarchar(255),
+    Q2From nvarchar(255),
+    Q2Not smallint,
+    Q2On smallint,
+    Q2To nvarchar(255),
+    Q3And smallint,
+    Q3Field nvarchar(255),
+    Q3From nvarchar(255),
+    Q3Not smallint,
+    Q3On smallint,
+    Q3To nvarchar(255),
+    Q4And smallint,
+    Q4Field nvarchar(255),
+    Q4From nvarchar(255),
+    Q4Not smallint,
+    Q4On smallint,
+    Q4To nvarchar(255),
+    Q5And smallint,
+    Q5Field nvarchar(255),
+    Q5From nvarchar(255),
+    Q5Not smallint,
+    Q5On smallint,
+    Q5To nvarchar(255),
+    Q6And smallint,
+    Q6Field nvarchar(255),
+    Q6From nvarchar(255),
+    Q6Not smallint,
+    Q6On smallint,
+    Q6To nvarchar(255),
+    Q7And smallint,
+    Q7Field nvarchar(255),
+    Q7From nvarchar(255),
+    Q7Not smallint,
+    Q7On smallint,
+    Q7To nvarchar(255),
+    Q8And smallint,
+    Q8Field nvarchar(255),
+    Q8From nvarchar(255),
+    Q8Not smallint,
+    Q8On smallint,
+    Q8To nvarchar(255),
+    QSand smallint,
+    QSOn smallint,
+    QueryAppend ntext,
+    QueryName nvarchar(255),
+    QueryReport nvarchar(255),
+    QueryString ntext,
+    ReportID uniqueidentifier,
+    PRIMARY KEY (QueryID)
+)
+GO
+
+CREATE TABLE RecurringSchedules (
+    RecurringID uniqueidentifier NOT NULL,
+    AlertType int,
+    CreatedBy nvarchar(50),
+    Description nvarchar(255),
+    EmployeeID nvarchar(50),
+    Frequency nvarchar(50),
+    IsInActive smallint,
+    LastUpdated datetime,
+    NextInvNo nvarchar(255),
+    ProcessAsDraft smallint,
+    ProcessCounter int,
+    ProjectID nvarchar(50),
+    RecMemo ntext,
+    RecurOption int,
+    RecurringName nvarchar(255),
+    RecurValue int,
+    StartDate datetime,
+    TransactionID uniqueidentifier,
+    TransactionOption int,
+    UseMemoOnInvoice smallint,
+    PRIMARY KEY (RecurringID)
+)
+GO
+
+CREATE TABLE ReportControl (
+    ReportControlID uniqueidentifier NOT NULL,
+    EmployeeID nvarchar(50),
+    LastUpdated datetime,
+    ReportID uniqueidentifier,
+    PRIMARY KEY (ReportControlID)
+)
+GO
+
+CREATE TABLE ReportList (
+    ReportID uniqueidentifier NOT NULL,
+    Description nvarchar(255),
+    Industry nvarchar(255),
+    isSystemReport smallint,
+    LastUpdated datetime,
+    ReportFileName nvarchar(255),
+    ReportGroup nvarchar(255),
+    ReportName nvarchar(255),
+    PRIMARY KEY (ReportID)
+)
+GO
+
+CREATE TABLE RetainerHistory (
+    ClientID nvarchar(50),
+    EmployeeID nvarchar(50),
+    InvoiceDate datetime,
+    LastUpdated datetime,
+    ProjectID nvarchar(50),
+    TransactionDate datetime,
+    TransactionID uniqueidentifier,
+    TransactionInvBillAmt decimal(18,4),
+    TransactionInvNum nvarchar(50),
+    TransactionMemo ntext
+)
+GO
+
+CREATE TABLE SecurityTable (
+    EmployeeID nvarchar(50) NOT NULL,
+    ModuleID int NOT NULL,
+    LastUpdated datetime,
+    Settings ntext,
+    PRIMARY KEY (EmployeeID, ModuleID)
+)
+GO
+
+CREATE TABLE TermsTable (
+    TermID uniqueidentifier NOT NULL,
+    GraceDays int,
+    LastUpdated datetime,
+    Name nvarchar(255),
+    PRIMARY KEY (TermID)
+)
+GO
+
+CREATE TABLE TimeEntry (
+    TEID uniqueidentifier NOT NULL,
+    ActivityID nvarchar(50),
+    aHours decimal(18,4),
+    ApprovalStatus int,
+    ApprovedBy nvarchar(50),
+    BRID uniqueidentifier,
+    Classification nvarchar(255),
+    CreatedOn datetime,
+    EmployeeID nvarchar(50),
+    ExpenseAccountID nvarchar(50),
+    HasLinkedFiles smallint,
+    IncomeAccountID nvarchar(50),
+    IsSub smallint,
+    LastUpdated datetime,
+    LineNumber int,
+    Other1 nvarchar(255),
+    Other2 nvarchar(255),
+    Other3 nvarchar(255),
+    ProjectID nvarchar(50),
+    ProjectName nvarchar(255),
+    ShowMemoOnInvoice smallint,
+    ShowMemoOnJournal smallint,
+    StartTime datetime,
+    StopTime datetime,
+    TEBill smallint,
+    TEBillRate decimal(18,4),
+    TEBillStatus nvarchar(10),
+    TECompTime smallint,
+    TECostRate decimal(18,4),
+    TEDate datetime,
+    TEDescription nvarchar(255),
+    TEFlag1 smallint,
+    TEFlag2 smallint,
+    TEFlag3 smallint,
+    TEHours decimal(18,4),
+    TEMemo ntext,
+    TEMemoExists smallint,
+    TEOT smallint,
+    TEPosted smallint,
+    tetax1 smallint,
+    tetax2 smallint,
+    tetax3 smallint,
+    TETaxFlag smallint,
+    TEXtraWork smallint,
+    TransactionID uniqueidentifier,
+    VendorBillID uniqueidentifier,
+    WUD float,
+    PRIMARY KEY (TEID)
+)
+GO
+
+CREATE TABLE ToDoTable (
+    ToDoID uniqueidentifier NOT NULL,
+    AssignedTo nvarchar(50),
+    DateCompleted datetime,
+    EndDate datetime,
+    EntryType int,
+    LinkedRecordID nvarchar(255),
+    OwnerID nvarchar(50),
+    Priority int,
+    RemindOn datetime,
+    StartDate datetime,
+    Status nvarchar(50),
+    Subject nvarchar(255),
+    PRIMARY KEY (ToDoID)
+)
+GO
+
+CREATE TABLE TransactionArchive (
+    TransactionID uniqueidentifier NOT NULL,
+    ApprovalStatus int,
+    ApprovedBy nvarchar(50),
+    calcAmtBilledtoDate decimal(18,4),
+    calcAmtPaidtoDate decimal(18,4),
+    CalcRetainageAmtToDate decimal(18,4),
+    CliConID nvarchar(50),
+    ClientID nvarchar(50),
+    CRA decimal(18,4),
+    CurrencyDataFormat nvarchar(50),
+    CurrentMultiplier float,
+    EmployeeID nvarchar(50),
+    ExpAmt decimal(18,4),
+    ExpTaxAmt decimal(18,4),
+    ExtraAmount decimal(18,4),
+    ExtraExpAmount decimal(18,4),
+    ExtraExpTaxAmount decimal(18,4),
+    ExtraTaxAmount decimal(18,4),
+    FixedFee decimal(18,4),
+    HasLinkedFiles smallint,
+    InvoiceDate datetime,
+    InvRetainerAmtApplied decimal(18,4),
+    InvSendStatementFlag smallint,
+    IsBBF smallint,
+    IsDraft smallint,
+    IsLateFeeInvoice smallint,
+    LastEmailedOn datetime,
+    LastPrintedOn datetime,
+    LastUpdated datetime,
+    LinkedTransactionID uniqueidentifier,
+    MainExpenseTaxAmt decimal(18,4),
+    MainServiceTaxAmt decimal(18,4),
+    MYOBLinkID nvarchar(50),
+    PayID uniqueidentifier,
+    PRA decimal(18,4),
+    ProjectID nvarchar(50),
+    ProjectPO nvarchar(255),
+    ptlinkid nvarchar(50),
+    QBLinkID nvarchar(50),
+    ReferenceNum nvarchar(255),
+    RetainageAmount decimal(18,4),
+    RetainagePayAmt decimal(18,4),
+    RFNumber nvarchar(255),
+    SBAlinkID nvarchar(50),
+    ServiceAmt decimal(18,4),
+    ServiceTaxAmt decimal(18,4),
+    SubmittedBy nvarchar(50),
+    TransactionDate datetime,
+    TransactionInvBillAmt decimal(18,4),
+    TransactionInvDateFrom datetime,
+    TransactionInvDateTo datetime,
+    TransactionInvDiscount decimal(18,4),
+    TransactionInvNum nvarchar(50),
+    TransactionInvSendBillFlag smallint,
+    TransactionInvStatus nvarchar(255),
+    TransactionJointInv smallint,
+    TransactionManInv smallint,
+    TransactionManInvMiscAmt decimal(18,4),
+    TransactionManInvPaidToday decimal(18,4),
+    TransactionMemo ntext,
+    TransactionMemo2 ntext,
+    TransactionPayAmtApplied decimal(18,4),
+    TransactionPayLateFeeRecd decimal(18,4),
+    UsedWUD float,
+    PRIMARY KEY (TransactionID)
+)
+GO
+
+CREATE TABLE TransactionTable (
+    TransactionID uniqueidentifier NOT NULL,
+    ApprovalStatus int,
+    ApprovedBy nvarchar(50),
+    calcAmtBilledtoDate decimal(18,4),
+    calcAmtPaidtoDate decimal(18,4),
+    CalcRetainageAmtToDate decimal(18,4),
+    CliConID nvarchar(50),
+    ClientID nvarchar(50),
+    CRA decimal(18,4),
+    CurrencyDataFormat nvarchar(50),
+    CurrentMultiplier float,
+    EmployeeID nvarchar(50),
+    ExpAmt decimal(18,4),
+    ExpTaxAmt decimal(18,4),
+    ExtraAmount decimal(18,4),
+    ExtraExpAmount decimal(18,4),
+    ExtraExpTaxAmount decimal(18,4),
+    ExtraTaxAmount decimal(18,4),
+    FixedFee decimal(18,4),
+    HasLinkedFiles smallint,
+    InvoiceDate datetime,
+    InvRetainerAmtApplied decimal(18,4),
+    InvSendStatementFlag smallint,
+    IsBBF smallint,
+    IsDraft smallint,
+    IsLateFeeInvoice smallint,
+    LastEmailedOn datetime,
+    LastPrintedOn datetime,
+    LastUpdated datetime,
+    LinkedTransactionID uniqueidentifier,
+    MainExpenseTaxAmt decimal(18,4),
+    MainServiceTaxAmt decimal(18,4),
+    MYOBLinkID nvarchar(50),
+    PayID uniqueidentifier,
+    PRA decimal(18,4),
+    ProjectID nvarchar(50),
+    ProjectPO nvarchar(255),
+    ptlinkid nvarchar(50),
+    QBLinkID nvarchar(50),
+    ReferenceNum nvarchar(255),
+    RetainageAmount decimal(18,4),
+    RetainagePayAmt decimal(18,4),
+    RFNumber nvarchar(255),
+    SBAlinkID nvarchar(50),
+    ServiceAmt decimal(18,4),
+    ServiceTaxAmt decimal(18,4),
+    SubmittedBy nvarchar(50),
+    TransactionDate datetime,
+    TransactionInvBillAmt decimal(18,4),
+    TransactionInvDateFrom datetime,
+    TransactionInvDateTo datetime,
+    TransactionInvDiscount decimal(18,4),
+    TransactionInvNum nvarchar(50),
+    TransactionInvSendBillFlag smallint,
+    TransactionInvStatus nvarchar(255),
+    TransactionJointInv smallint,
+    TransactionManInv smallint,
+    TransactionManInvMiscAmt decimal(18,4),
+    TransactionManInvPaidToday decimal(18,4),
+    TransactionMemo ntext,
+    TransactionMemo2 ntext,
+    TransactionPayAmtApplied decimal(18,4),
+    TransactionPayLateFeeRecd decimal(18,4),
+    UsedWUD float,
+    PRIMARY KEY (TransactionID)
+)
+GO
+
+CREATE TABLE UserRegistry (
+    EmployeeID nvarchar(50)
+)
+GO
+
+CREATE TABLE VendorBill (
+    VendorBillID uniqueidentifier NOT NULL,
+    ApprovalStatus int,
+    ApprovedBy nvarchar(50),
+    BillDate datetime,
+    BillDueDate datetime,
+    BillMemo ntext,
+    BillNumber nvarchar(255),
+    BillRef nvarchar(255),
+    HasLinkedFiles smallint,
+    LastUpdated datetime,
+    MYOBLinkID nvarchar(50),
+    ptlinkid nvarchar(50),
+    QBLinkID nvarchar(50),
+    SBAlinkID nvarchar(50),
+    SubmittedBy nvarchar(50),
+    VendorID nvarchar(50),
+    PRIMARY KEY (VendorBillID)
+)
+GO
+
+CREATE TABLE WebUsers (
+    EmployeeID nvarchar(50) NOT NULL,
+    ProductID nvarchar(50) NOT NULL,
+    Misc1 nvarchar(50),
+    PRIMARY KEY (EmployeeID, ProductID)
+)
+GO
+
+CREATE TABLE WorkFlow (
+    WorkFlowId uniqueidentifier NOT NULL,
+    ActionBy nvarchar(50),
+    EntryType int,
+    EventDate datetime,
+    LastUpdated datetime,
+    LinkedRecordID nvarchar(255),
+    Notes ntext,
+    SentTo nvarchar(255),
+    WorkFlowAction int,
+    WorkFlowType int,
+    PRIMARY KEY (WorkFlowId)
+)
+GO
+
+CREATE VIEW TimeExpense AS
+SELECT 'TE' AS DataTbl, TEID, TEDate, ProjectID, EmployeeID, ActivityID, TEHours, TEBillRate, TECostRate,
+    TEHours * TEBillRate AS Amount, TEBill, TEBillStatus, TEPosted, TEXtraWork, TEOT, TEFlag1, TEFlag2, TEFlag3,
+    TEMemoExists, TEMemo AS TEELMemo, ApprovalStatus, VendorBillID, TransactionID, BRID, IsSub, CreatedOn
+FROM TimeEntry
+UNION ALL
+SELECT 'EL', ELID, ELDate, ProjectID, EmployeeID, ExpID, ELUnits,
+    CASE WHEN ELUnits <> 0 THEN ELChgAmt / ELUnits ELSE 0 END, ELCost,
+    ELChgAmt, ELBillable, ELBilled, ELPosted, ELXtra, 0, ELFlag1, ELFlag2, ELFlag3,
+    ELMemoFlag, ELMemo, ApprovalStatus, VendorBillID, TransactionID, BRID, IsSub, CreatedOn
+FROM ExpenseLog
+GO
+
+CREATE VIEW BudgetComparisonByActivity AS
+SELECT Project.ProjectID, BudgetActivity.BAHours * BudgetActivity.BARate AS BudgetedAmount, 0 AS SpentAmount
+FROM Project INNER JOIN BudgetActivity ON Project.BudgetID = BudgetActivity.BudgetID
+UNION ALL
+SELECT ProjectID, 0, TEHours * TEBillRate FROM TimeEntry
+GO
+
+CREATE VIEW BudgetComparisonByExpense AS
+SELECT Project.ProjectID, BudgetExpense.BEUnits * BudgetExpense.BEAmt * (1 + BudgetExpense.BEMarkup / 100) AS BudgetedAmount, 0 AS SpentAmount
+FROM Project INNER JOIN BudgetExpense ON Project.BudgetID = BudgetExpense.BudgetID
+UNION ALL
+SELECT ProjectID, 0, ELChgAmt FROM ExpenseLog
+GO
+
+INSERT INTO Miscellaneous (VersionNum, LastInvNum) VALUES ('13.00', '1000')
+GO
+INSERT INTO CurrencyMultiplier (CurrencyID, Country, CountryCode, CurrencySymbol, CurrentMultiplier, DecimalChar, SeparatorChar, LastUpdated)
+VALUES ('{E42D0267-01F1-472B-9945-B24B9E20C437}', 'United States', 'US', '$', 1, '.', ',', GETDATE())
+GO
+INSERT INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, DefaultGroupID, LastUpdated)
+VALUES ('SUPERVISOR', 'SUPERVISOR', 'Supervisor', '', 'Active', 0, 'ALL', GETDATE())
+GO
+INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings, LastUpdated) VALUES ('SUPERVISOR', 0, '', GETDATE())
+GO
+INSERT INTO ActivityGroup (AGID, AGDesc, IncludesAll, IsInActive) VALUES ('ALL', 'All Activities', -1, 0)
+GO
+INSERT INTO ExpenseGroup (XGID, XGName, IncludesAll, IsInActive) VALUES ('ALL', 'All Expenses', -1, 0)
+GO
+INSERT INTO EmployeeGroup (EGID, EGName, IncludesAll, IsInActive, IsVendorGroup) VALUES ('ALL', 'All Employees', -1, 0, 0)
+GO
+INSERT INTO ProjectGroup (PGID, PGName, IncludesAll, IsInActive) VALUES ('ALL', 'All Projects', -1, 0)
+GO
+INSERT INTO ClientGroup (CGID, CGName, IncludesAll, IsInActive) VALUES ('ALL', 'All Clients', -1, 0)
+GO
+INSERT INTO EmployeeGroupDetail (EGDetailID, EGID, EmployeeID, LastUpdated) VALUES ('{96A57DB0-7CDC-4DD5-8B47-B5D913F1B451}', 'ALL', 'SUPERVISOR', GETDATE())
+GO
+INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, IsInActive, DefaultGroupID, LastUpdated) VALUES ('GEN:COMP', 'GEN', 'COMP', 'Comp Time', 0, 0, 'ALL', GETDATE())
+GO
+INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, IsInActive, DefaultGroupID, LastUpdated) VALUES ('GEN:HOL', 'GEN', 'HOL', 'Holiday', 0, 0, 'ALL', GETDATE())
+GO
+INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, IsInActive, DefaultGroupID, LastUpdated) VALUES ('GEN:SICK', 'GEN', 'SICK', 'Sick Leave', 0, 0, 'ALL', GETDATE())
+GO
+INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, IsInActive, DefaultGroupID, LastUpdated) VALUES ('GEN:VAC', 'GEN', 'VAC', 'Vacation', 0, 0, 'ALL', GETDATE())
+GO
+INSERT INTO ActivityGroupDetail (AGDetailID, AGID, ActivityID, LastUpdated) VALUES ('{3D561B2A-FFEC-463F-A8E6-E419B86BD865}', 'ALL', 'GEN:COMP', GETDATE())
+GO
+INSERT INTO ActivityGroupDetail (AGDetailID, AGID, ActivityID, LastUpdated) VALUES ('{01DE6B22-8C8B-4396-B2A3-3FAC8DC124DC}', 'ALL', 'GEN:HOL', GETDATE())
+GO
+INSERT INTO ActivityGroupDetail (AGDetailID, AGID, ActivityID, LastUpdated) VALUES ('{0981268C-B92F-465B-8AC1-948B4FE0D101}', 'ALL', 'GEN:SICK', GETDATE())
+GO
+INSERT INTO ActivityGroupDetail (AGDetailID, AGID, ActivityID, LastUpdated) VALUES ('{A3D308C7-82D8-4F89-A3B7-AC4EA04160AD}', 'ALL', 'GEN:VAC', GETDATE())
+GO
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, ExcludeFromBalanceSheet, LastUpdated) VALUES (0, 'Bank', 0, GETDATE())
+GO
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, ExcludeFromBalanceSheet, LastUpdated) VALUES (1, 'Accounts Receivable', 0, GETDATE())
+GO
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, ExcludeFromBalanceSheet, LastUpdated) VALUES (2, 'Accounts Payable', 0, GETDATE())
+GO
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, ExcludeFromBalanceSheet, LastUpdated) VALUES (3, 'Income', -1, GETDATE())
+GO
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, ExcludeFromBalanceSheet, LastUpdated) VALUES (4, 'Cost of Goods Sold', -1, GETDATE())
+GO
+INSERT INTO AccountTypeList (AccountTypeID, AccountTypeName, ExcludeFromBalanceSheet, LastUpdated) VALUES (5, 'Expense', -1, GETDATE())
+GO
+INSERT INTO TermsTable (TermID, Name, GraceDays, LastUpdated) VALUES ('{1B51B75E-478B-4FC3-B4DA-FA78F934366A}', 'Due on receipt', 0, GETDATE())
+GO
+INSERT INTO TermsTable (TermID, Name, GraceDays, LastUpdated) VALUES ('{B9D57614-848F-43E5-842F-A81F5668ADF7}', 'Net 15', 15, GETDATE())
+GO
+INSERT INTO TermsTable (TermID, Name, GraceDays, LastUpdated) VALUES ('{499A5654-6F2C-407E-946D-5E07E999978E}', 'Net 30', 30, GETDATE())
+GO
