@@ -1,4 +1,4 @@
--- NewDataFile.sql: tables, views and first rows of a new (empty) data file, in T-SQL; batches end with GO.
+-- NewDataFile.sql: T-SQL that creates a new data file's tables, views and first rows (run by gf_CreateSQLDatabase; batches end with GO).
 
 CREATE TABLE AccountList (
     AccountID nvarchar(50) NOT NULL,
@@ -226,6 +226,7 @@ CREATE TABLE Client (
     ClientCountry nvarchar(255),
     ClientEmail nvarchar(255),
     ClientFax nvarchar(255),
+    ClientFedID nvarchar(50),
     ClientFName nvarchar(255),
     ClientLName nvarchar(255),
     ClientMainExt nvarchar(255),
@@ -257,7 +258,7 @@ CREATE TABLE Client (
     LastUpdated datetime,
     MainExpenseTax decimal(18,4),
     MainServiceTax decimal(18,4),
-    MessageOnInvoice ntext,
+    MessageOnInvoice nvarchar(4000),
     METNoItemTax decimal(18,4),
     MobileNumber nvarchar(255),
     MSTNoItemTax decimal(18,4),
@@ -285,6 +286,7 @@ CREATE TABLE ClientContact (
     CliConHPhone nvarchar(255),
     CliConLName nvarchar(255),
     CliConMain smallint,
+    CliConMemo ntext,
     CliConMI nvarchar(255),
     CliConMobile nvarchar(255),
     CliConPager nvarchar(255),
@@ -297,6 +299,7 @@ CREATE TABLE ClientContact (
     CliConWPhone nvarchar(255),
     CliConZip nvarchar(255),
     ClientID nvarchar(50),
+    LastUpdated datetime,
     Other1 nvarchar(255),
     Other2 nvarchar(255),
     Other3 nvarchar(255),
@@ -344,7 +347,7 @@ CREATE TABLE Company (
     LastUpdated datetime,
     MainExpenseTax decimal(18,4),
     MainServiceTax decimal(18,4),
-    MessageOnInvoice ntext,
+    MessageOnInvoice nvarchar(4000),
     Other1 nvarchar(255),
     Other2 nvarchar(255),
     Other3 nvarchar(255),
@@ -694,6 +697,7 @@ CREATE TABLE FeeSchedule (
     FSID nvarchar(50) NOT NULL,
     FSName nvarchar(255),
     LastUpdated datetime,
+    Status nvarchar(50),
     PRIMARY KEY (FSID)
 )
 GO
@@ -744,6 +748,7 @@ CREATE TABLE FeeScheduleExp (
     FSExpID nvarchar(50) NOT NULL,
     FSName nvarchar(255),
     LastUpdated datetime,
+    Status nvarchar(50),
     PRIMARY KEY (FSExpID)
 )
 GO
@@ -817,12 +822,13 @@ CREATE TABLE Payment (
     PayDate datetime,
     PayEnteredBy nvarchar(50),
     PayLastModifiedOn datetime,
-    PayMemo ntext,
+    PayMemo nvarchar(255),
     PayMethod nvarchar(50),
     PayModifiedBy nvarchar(50),
     PayNotes ntext,
     PayRef nvarchar(255),
     PayRetainer decimal(18,4),
+    ProjectID nvarchar(50),
     PRIMARY KEY (PayID)
 )
 GO
@@ -835,12 +841,13 @@ CREATE TABLE PaymentArchive (
     PayDate datetime,
     PayEnteredBy nvarchar(50),
     PayLastModifiedOn datetime,
-    PayMemo ntext,
+    PayMemo nvarchar(255),
     PayMethod nvarchar(50),
     PayModifiedBy nvarchar(50),
     PayNotes ntext,
     PayRef nvarchar(255),
     PayRetainer decimal(18,4),
+    ProjectID nvarchar(50),
     PRIMARY KEY (PayID)
 )
 GO
@@ -900,7 +907,7 @@ CREATE TABLE Project (
     MainExpenseTax decimal(18,4),
     MainServiceTax decimal(18,4),
     MaxRetainageAmt decimal(18,4),
-    MessageOnInvoice ntext,
+    MessageOnInvoice nvarchar(4000),
     METNoItemTax decimal(18,4),
     MinimumRetainer decimal(18,4),
     MSTNoItemTax decimal(18,4),
