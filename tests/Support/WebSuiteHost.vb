@@ -37,6 +37,15 @@ Public Class WebSuiteHost
         Return dataFileMessage
     End Function
 
+    ''' <summary>A browser signed in through the login page (after the first data file is made).</summary>
+    Public Function SignIn(Optional user As String = "supervisor", Optional password As String = "supervisor") As Browser
+        EnsureDataFile()
+        Dim b As New Browser()
+        b.Get("Default.aspx")
+        b.Post("cmdOK", "txtID", user, "txtPW", password)
+        Return b
+    End Function
+
     Private Shared Sub Run(verb As String)
         Dim psi As New ProcessStartInfo("bash", """" & Path.Combine(Root, "start.sh") & """ " & If(verb = "stop", "stop", "")) With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
