@@ -377,7 +377,7 @@ Partial Public Class Home
                 ' Subtracting day-of-month minus 1 moves dNow to the first of the month; the 17th,
                 ' for example, goes back 16 days. EndOfWeek is then reused as the last day of the
                 ' month: the first of next month minus one day.
-                dNow = DateAdd("D", -1 * DatePart("D", dNow, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1, dNow)
+                dNow = DateAdd("D", -1 * DatePart("D", dNow, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1, dNow)
                 EndOfWeek = dNow.AddMonths(1)
                 EndOfWeek = EndOfWeek.AddDays(-1)
 
@@ -448,7 +448,7 @@ Partial Public Class Home
                 'This Months Summary
                 dNow = Now.ToShortDateString
 
-                dNow = DateAdd("D", -1 * DatePart("D", dNow, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1, dNow)
+                dNow = DateAdd("D", -1 * DatePart("D", dNow, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1, dNow)
                 EndOfWeek = dNow.AddMonths(1)
                 EndOfWeek = EndOfWeek.AddDays(-1)
 

@@ -77,7 +77,7 @@ Partial Public Module mdlGProc
         End If
 
         'get number of days passed the invoice due date
-        lNoDays = DateDiff(DateInterval.Day, lInvoiceDate, pDateAsOf, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+        lNoDays = DateDiff(DateInterval.Day, lInvoiceDate, pDateAsOf, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
         If lNoDays <= pGraceDays Then ' if within the grace days, no need to calculate Late Fee
             Return "0"
         End If
@@ -91,10 +91,10 @@ Partial Public Module mdlGProc
         End If
         lLastLateFeeDateString = gf_ExecuteQueryScalar(gs_Message, HttpContext.Current.Session("cnGlobal"))
         If lLastLateFeeDateString = "" Then
-            lNoDays = DateDiff(DateInterval.Day, lInvoiceDate, pDateAsOf, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+            lNoDays = DateDiff(DateInterval.Day, lInvoiceDate, pDateAsOf, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
             lLastLateFeeDate = lInvoiceDate
         Else ' calculate no days since last Late Fee Invoice
-            lNoDays = DateDiff(DateInterval.Day, CDate(lLastLateFeeDateString), pDateAsOf, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+            lNoDays = DateDiff(DateInterval.Day, CDate(lLastLateFeeDateString), pDateAsOf, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
             lLastLateFeeDate = CDate(lLastLateFeeDateString)
         End If
 

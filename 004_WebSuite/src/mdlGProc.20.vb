@@ -6,7 +6,7 @@ Imports System.Web.UI.WebControls
 Imports System.Text.RegularExpressions
 Imports System.Web
 
-Public Module mdlGProc
+Partial Public Module mdlGProc
 
     'Keeps only digits and the decimal character of the input string
     Function gf_ExtractNumberFromString(ByVal pInputExpr As String, ByVal pDecimalChar As String) As String

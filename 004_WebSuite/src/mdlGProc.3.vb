@@ -10,7 +10,7 @@ Imports System.Math
 
 #End Region
 
-Public Module mdlGProc
+Partial Public Module mdlGProc
 
 #Region " TIME SLOT PROCEDURES "
 

@@ -51,7 +51,7 @@ Partial Public Class wbFrmMain
                     lnkMessages.Visible = False
                 End If
 
-                If Configuration.ConfigurationManager.AppSettings.Item("CheckAutomaticUpdates") Is Nothing OrElse Configuration.ConfigurationManager.AppSettings("CheckAutomaticUpdates") = "-1" Then
+                If System.Configuration.ConfigurationManager.AppSettings.Item("CheckAutomaticUpdates") Is Nothing OrElse System.Configuration.ConfigurationManager.AppSettings("CheckAutomaticUpdates") = "-1" Then
 
                     Dim ls_ShowPatchUpdateMessage As String = ""
                     Dim ListOfUsers() As String = Nothing
