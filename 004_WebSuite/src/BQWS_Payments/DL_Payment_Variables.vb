@@ -106,11 +106,11 @@ Namespace BQWS_Payments
             End Set
         End Property
 
-        Public Property PayMethod() As WebSuite.BQENUMS.BQWS_PayMethod
+        Public Property PayMethod() As WebSuite.BQENUMS.BQWS_PayMethods
             Get
                 Return m_payMethod
             End Get
-            Set(ByVal Value As WebSuite.BQENUMS.BQWS_PayMethod)
+            Set(ByVal Value As WebSuite.BQENUMS.BQWS_PayMethods)
                 m_payMethod = Value
             End Set
         End Property
