@@ -282,7 +282,7 @@ Partial Public Class TC1_AJAX
             lo_TimeEntry.Description = txtTEDescription.Text
         End If
         lo_TimeEntry.GeneralTimeEntry = New BQWS_TimeEntry.GeneralTimeEntry(Session("cnGlobal"))
-        lo_TimeEntry.GetCorrectRates = New BQWS_TimeEntry.RatesForTimeEntry(Session("cnGlobal"))
+        lo_TimeEntry.GetCorrectRates = New DORVEDOR_TimeEntry.RatesForTimeEntry(Session("cnGlobal"))
 
         lo_TimeEntry.IsOverTime = chkOT.Checked
         lo_TimeEntry.ExtraWork = chkXtra.Checked

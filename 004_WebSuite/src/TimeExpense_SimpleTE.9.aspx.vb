@@ -268,7 +268,7 @@ Partial Public Class TimeExpense_SimpleTE
         End If
 
         lo_TimeEntry.GeneralTimeEntry = New GeneralTimeEntry(Session("cnGlobal"))
-        lo_TimeEntry.GetCorrectRates = New RatesForTimeEntry(Session("cnGlobal"))
+        lo_TimeEntry.GetCorrectRates = New DORVEDOR_TimeEntry.RatesForTimeEntry(Session("cnGlobal"))
 
         If pTEOT = 0 Then
             lo_TimeEntry.IsOverTime = False

@@ -320,7 +320,7 @@ Partial Public Class WebiTimer
             lo_TimeEntry.Description = txtTEDescription.Text
         End If
         lo_TimeEntry.GeneralTimeEntry = New WebSuite.BQWS_TimeEntry.GeneralTimeEntry(Session("cnGlobal"))
-        lo_TimeEntry.GetCorrectRates = New WebSuite.BQWS_TimeEntry.RatesForTimeEntry(Session("cnGlobal"))
+        lo_TimeEntry.GetCorrectRates = New WebSuite.DORVEDOR_TimeEntry.RatesForTimeEntry(Session("cnGlobal"))
 
         lo_TimeEntry.IsOverTime = chkOT.Checked
         lo_TimeEntry.ExtraWork = chkXtra.Checked

@@ -3,6 +3,7 @@ Imports System.Data.OleDb
 Imports System.Web.HttpContext
 Imports WebSuite.BQENUMS
 Imports WebSuite.BQWS_EmployeeProjectData
+Imports WebSuite.DORVEDOR_TimeEntry
 
 Namespace BQWS_TimeEntry
 
@@ -866,9 +867,9 @@ Namespace BQWS_TimeEntry
                 If _EvaluateApplyToBHoursOnly Then
                     row("aHours") = _aHours
                 Else
-                    row("aHours") = GeneralTimeEntry.RedoHours(_aHours, _minTimeIncr)
+                    row("aHours") = BQWS_TimeEntry.GeneralTimeEntry.RedoHours(_aHours, _minTimeIncr)
                 End If
-                row("TEHours") = GeneralTimeEntry.RedoHours(_TEHours, _minTimeIncr)
+                row("TEHours") = BQWS_TimeEntry.GeneralTimeEntry.RedoHours(_TEHours, _minTimeIncr)
                 'CHECK FOR ZERO HOUR ENTRY
                 If row("aHours") = 0 Then
                     ' The zero test uses the adjusted aHours. The entry is refused unless
@@ -1134,10 +1135,10 @@ Namespace BQWS_TimeEntry
                 If _EvaluateApplyToBHoursOnly Then
                     row("aHours") = _aHours
                 Else
-                    row("aHours") = GeneralTimeEntry.RedoHours(_aHours, _minTimeIncr)
+                    row("aHours") = BQWS_TimeEntry.GeneralTimeEntry.RedoHours(_aHours, _minTimeIncr)
                 End If
 
-                row("TEHours") = GeneralTimeEntry.RedoHours(_TEHours, _minTimeIncr)
+                row("TEHours") = BQWS_TimeEntry.GeneralTimeEntry.RedoHours(_TEHours, _minTimeIncr)
                 If _TEDescription <> "" Then
                     row("TEDescription") = _TEDescription
                 End If
@@ -1238,13 +1239,13 @@ Namespace BQWS_TimeEntry
                     ' whatever the server culture. A failed conversion leaves the stored slot
                     ' unchanged.
                     lcl_atime = _sstartTime.ToString("h:mm:ss tt", System.Globalization.DateTimeFormatInfo.InvariantInfo)
-                    _StartTime = GeneralTimeEntry.GetTimeSlotValue(lcl_atime, _minTimeIncr.ToString, _SSTimeIncr)
+                    _StartTime = BQWS_TimeEntry.GeneralTimeEntry.GetTimeSlotValue(lcl_atime, _minTimeIncr.ToString, _SSTimeIncr)
                     row("StartTime") = _StartTime
                 Catch ex As Exception
                 End Try
                 Try
                     lcl_atime = _sstopTime.ToString("h:mm:ss tt", System.Globalization.DateTimeFormatInfo.InvariantInfo)
-                    _StopTime = GeneralTimeEntry.GetTimeSlotValue(lcl_atime, _minTimeIncr.ToString, _SSTimeIncr)
+                    _StopTime = BQWS_TimeEntry.GeneralTimeEntry.GetTimeSlotValue(lcl_atime, _minTimeIncr.ToString, _SSTimeIncr)
                     row("StopTime") = _StopTime
                 Catch ex As Exception
                 End Try
@@ -1369,9 +1370,9 @@ Namespace BQWS_TimeEntry
 
             Dim lcl_atime As String = ""
             lcl_atime = _sstartTime.ToString("h:mm:ss tt", System.Globalization.DateTimeFormatInfo.InvariantInfo)
-            _StartTime = GeneralTimeEntry.GetTimeSlotValue(lcl_atime, _minTimeIncr.ToString, _SSTimeIncr)
+            _StartTime = BQWS_TimeEntry.GeneralTimeEntry.GetTimeSlotValue(lcl_atime, _minTimeIncr.ToString, _SSTimeIncr)
             lcl_atime = _sstopTime.ToString("h:mm:ss tt", System.Globalization.DateTimeFormatInfo.InvariantInfo)
-            _StopTime = GeneralTimeEntry.GetTimeSlotValue(lcl_atime, _minTimeIncr.ToString, _SSTimeIncr)
+            _StopTime = BQWS_TimeEntry.GeneralTimeEntry.GetTimeSlotValue(lcl_atime, _minTimeIncr.ToString, _SSTimeIncr)
 
             ' A tax of 0 means "not given", and the activity's Tax1_Rate is used when that is set
             ' and non-zero. The value 1234567890 marks an explicit zero, so a caller that wants no
@@ -1620,7 +1621,7 @@ Namespace BQWS_TimeEntry
                             ' The regular row ends at start + regular hours, placed on the
                             ' time-slot grid. If the conversion fails, the entered stop slot is
                             ' kept.
-                            _StopTime = GeneralTimeEntry.GetTimeSlotValue(_sstartTime.AddHours(_aHours).ToLongTimeString, _minTimeIncr.ToString, _SSTimeIncr)
+                            _StopTime = BQWS_TimeEntry.GeneralTimeEntry.GetTimeSlotValue(_sstartTime.AddHours(_aHours).ToLongTimeString, _minTimeIncr.ToString, _SSTimeIncr)
                         Catch ex As Exception
                         End Try
                         _TEHours = _TEHours - _calCompTimeOtime.ExtraHours
@@ -2131,7 +2132,7 @@ Namespace BQWS_TimeEntry
                             lv_QTY = Math.Round(lv_QTY, 2)
                             lv_ExtraHr = lv_Time - lv_QTY 'Added to take care of the extra work hr.
                             'Added to take care of consceutiveTE in HTML version of websuite
-                            lv_ExtraHr = GeneralTimeEntry.RedoHours(lv_ExtraHr, _minTimeIncr)
+                            lv_ExtraHr = BQWS_TimeEntry.GeneralTimeEntry.RedoHours(lv_ExtraHr, _minTimeIncr)
                             lv_QTY = lv_Time - lv_ExtraHr
                             lv_Time = lv_QTY
                         ElseIf lv_ContMinusAmtSpent <= 0 Then
