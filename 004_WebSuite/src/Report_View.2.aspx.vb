@@ -21,9 +21,6 @@ Imports CrystalDecisions.Shared
 Partial Public Class Report_View
     Inherits System.Web.UI.Page
 
-    Dim date1b As String
-    Dim date2a As String
-    Dim date2b As String
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         ' 10/25/2013 - Renewed a problem where we needed to go back to work days after clicking into a template and being unable to click back to work days.  We were in an infinite loop where were was trying to set the CalledFrom variable to Templates & Codes and it kept going back to work days.

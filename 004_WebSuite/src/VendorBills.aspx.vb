@@ -438,10 +438,6 @@ Partial Public Class frmVendorBills
 
     End Sub
 
-    Private Function fp_SqlText(ByVal lo_Value As Object) As String
-        Return CStr(lo_Value & "").Replace("'", "''")
-    End Function
-
 #End Region
 
 End Class

@@ -370,16 +370,5 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
 
     End Sub
 
-    ''' <summary>
-    ''' Values run from 0 to 4 in declared order. Reordering them changes the underlying numbers.
-    ''' </summary>
-    Private Enum ApprovalTypes
-        APPROVE
-        UNAPPROVE
-        REJECT
-        Billed
-        UnBilled
-    End Enum
-
 
 End Class
