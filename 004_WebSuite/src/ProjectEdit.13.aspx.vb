@@ -426,7 +426,7 @@ Partial Public Class Project_ProjectEdit
         ' The project ID is URL-encoded before it goes into the query string of the attachment
         ' page.
         sUrl = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & Server.UrlEncode(sKey)
-        sUrl = sUrl & "&Type=" & EnumAttType.Project & "'"
+        sUrl = sUrl & "&Type=" & FileAttachmentEntryType.Project & "'"
 
         ' Construct the complete url string
         If sKey <> "" Then

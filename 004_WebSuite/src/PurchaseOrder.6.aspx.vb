@@ -129,7 +129,7 @@ Partial Class PurchaseOrder_PurchaseOrder
             ' The number is kept in ViewState so the link-file count and later postbacks still
             ' have it after the form changes.
             ViewState("PONumberDeletd") = IIf(LnkBtnViewPO.Text = "Create New PO", TxtBxAjxListPON.Text, TxtPONOAjx.Text)
-            Call mdlGProc.gf_GetLinkFilesCount(FileLinkTypes.PurchaseOrder, ViewState("PONumberDeletd"), intRetVal)
+            Call mdlGProc.gf_GetLinkFilesCount(FileAttachmentEntryType.Purchase_Order, ViewState("PONumberDeletd"), intRetVal)
             If intRetVal > 0 Then
                 JS.Confirm("There are one or more files linked.\nThe links to the file(s) will be removed. ", "hid_f")
 

@@ -121,7 +121,7 @@ Partial Public Class Vendor_VendorEdit
 
 
             'Attach files 
-            fs_LinkFilesCount = gf_GetLinkFilesCount(enm_LinkFiles_TaskFor.VENDOR, txtEmpID.Text.Trim, 0)
+            fs_LinkFilesCount = gf_GetLinkFilesCount(FileAttachmentEntryType.Vendor, txtEmpID.Text.Trim, 0)
             cmdLinkFile.ToolTip = fs_LinkFilesCount
             lnkAttachFiles.ToolTip = fs_LinkFilesCount
             'Task
@@ -149,7 +149,7 @@ Partial Public Class Vendor_VendorEdit
             Dim fs_LinkFilesCount As String
             Dim fs_TaskCount As String
             'Attach files 
-            fs_LinkFilesCount = gf_GetLinkFilesCount(enm_LinkFiles_TaskFor.VENDOR, txtEmpID.Text.Trim, 0)
+            fs_LinkFilesCount = gf_GetLinkFilesCount(FileAttachmentEntryType.Vendor, txtEmpID.Text.Trim, 0)
             cmdLinkFile.ToolTip = fs_LinkFilesCount
             lnkAttachFiles.ToolTip = fs_LinkFilesCount
             'Task
