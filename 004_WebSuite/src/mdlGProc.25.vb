@@ -25,8 +25,8 @@ Partial Public Module mdlGProc
         ExpenseFeeSchedule = 12
         Budget = 13
         Estimate = 14
-        PTO = 16
+        Messaging = 16
         ProjectJournal = 17
-        Messaging = 18
+        PTO = 18
     End Enum
 End Module
