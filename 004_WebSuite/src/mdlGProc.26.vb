@@ -16,8 +16,8 @@ Partial Public Module mdlGProc
     ''' <summary>Number of custom fields of the screen being shown (each screen sets it).</summary>
     Public gi_CustomCount As Integer = 3
 
-    ''' <summary>PanelToShow value of the date panel on the vendor screen.</summary>
-    Public Const gc_StaticDate As String = "4"
+    ''' <summary>PanelToShow value of the panel with the date shortcuts (the employee screen sets the same "7").</summary>
+    Public Const gc_StaticDate As String = "7"
 
     Public ReadOnly Property gs_SecurityPermissionMessageRoot As String
         Get
