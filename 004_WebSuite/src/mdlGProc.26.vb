@@ -167,6 +167,34 @@ Partial Public Module mdlGProc
         End Try
     End Sub
 
+    Private ReadOnly gs_WebServerAccounts As String() = {"NETWORK SERVICE", Environment.MachineName & "\ASPNET", Environment.MachineName & "\IUSR", Environment.MachineName & "\IIS_IUSRS"}
+
+    ''' <summary>Gives the web server's accounts full control of an uploaded file (where the file system has Windows ACLs; elsewhere nothing to do).</summary>
+    Public Sub gp_ApplyFolderFilePermission(ByVal pstrFilePathAndName As String)
+        For Each account As String In gs_WebServerAccounts
+            Try
+                Dim fSecurity As System.Security.AccessControl.FileSecurity = File.GetAccessControl(pstrFilePathAndName)
+                fSecurity.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(account, System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.AccessControlType.Allow))
+                File.SetAccessControl(pstrFilePathAndName, fSecurity)
+            Catch ex As Exception
+            End Try
+        Next
+    End Sub
+
+    ''' <summary>The same for a folder, inherited by what it holds.</summary>
+    Public Sub gp_ApplyFolderPermission(ByVal pdInfo As DirectoryInfo)
+        For Each account As String In gs_WebServerAccounts
+            Try
+                Dim fFolder As System.Security.AccessControl.DirectorySecurity = pdInfo.GetAccessControl
+                fFolder.AddAccessRule(New System.Security.AccessControl.FileSystemAccessRule(account, System.Security.AccessControl.FileSystemRights.FullControl,
+                    System.Security.AccessControl.InheritanceFlags.ContainerInherit Or System.Security.AccessControl.InheritanceFlags.ObjectInherit,
+                    System.Security.AccessControl.PropagationFlags.None, System.Security.AccessControl.AccessControlType.Allow))
+                pdInfo.SetAccessControl(fFolder)
+            Catch ex As Exception
+            End Try
+        Next
+    End Sub
+
     ''' <summary>Plain text of RTF text (memos are stored as RTF); text that is not RTF comes back as it is.</summary>
     Public Function CRTF2Text(ByVal sRTF As String) As String
         If sRTF = "" Then
