@@ -283,9 +283,9 @@ Partial Public Class TC1_AJAX
             l_TimeEntry.ApprovalStatus = IIf(Me.chkApproved.Checked = False, 0, 2)
 
             If Me.chkApproved.Checked = True Then
-                mdlGProc.gf_WriteToWorkFlow(l_TimeEntry.TEID.ToString, BQWORKFLOWOBJECTTYPE.TimeEntry, BQAPPROVALSTATUS.Approved, Session("gs_UserID"), strEmp & "", "", "Billing and Payroll", Nothing, Nothing, "", -1)
+                mdlGProc.gf_WriteToWorkFlow(l_TimeEntry.TEID.ToString, enWorkFlowScreens.TimeEntry, enWorkFlowAction.Approved, Session("gs_UserID"), strEmp & "", "", "Billing and Payroll", Nothing, Nothing, "", -1)
             Else
-                mdlGProc.gf_WriteToWorkFlow(l_TimeEntry.TEID.ToString, BQWORKFLOWOBJECTTYPE.TimeEntry, BQAPPROVALSTATUS.Cancelled, Session("gs_UserID"), strEmp & "", "", "Billing and Payroll", Nothing, Nothing, "", -1)
+                mdlGProc.gf_WriteToWorkFlow(l_TimeEntry.TEID.ToString, enWorkFlowScreens.TimeEntry, enWorkFlowAction.Cancelled, Session("gs_UserID"), strEmp & "", "", "Billing and Payroll", Nothing, Nothing, "", -1)
             End If
 
         End If

@@ -38,7 +38,7 @@ Partial Public Class Workflow_frmWorkflow
                 ls_Sql = "SELECT WorkFlowType FROM WorkFlow WHERE "
                 ls_Sql = ls_Sql + " EntryType = " & ViewState("EntryType")
                 ls_Sql = ls_Sql + " AND LinkedRecordID = '" & ViewState("LinkedRecordID") & "'"
-                ls_Sql = ls_Sql + " AND WorkFlowAction = " & enWorkFlowActions.Approved
+                ls_Sql = ls_Sql + " AND WorkFlowAction = " & enWorkFlowAction.Approved
                 ls_Sql = ls_Sql + ";"
 
                 ldt_Temp2 = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), ls_Sql)
@@ -65,7 +65,7 @@ Partial Public Class Workflow_frmWorkflow
                 ls_Sql = ls_Sql + " EntryType = " & ViewState("EntryType")
                 ls_Sql = ls_Sql + " AND WorkFlow.LinkedRecordID = '" & ViewState("LinkedRecordID") & "'"
                 ls_Sql = ls_Sql + " AND WorkFlowType = '" & lar_SelectedEmpId(ii) & "'"
-                ls_Sql = ls_Sql + " AND (WorkFlowAction = " & enWorkFlowActions.Approved & " OR WorkFlowAction = " & enWorkFlowActions.ForwardForApproval & ")"
+                ls_Sql = ls_Sql + " AND (WorkFlowAction = " & enWorkFlowAction.Approved & " OR WorkFlowAction = " & enWorkFlowAction.ForwardForApproval & ")"
                 ls_Sql = ls_Sql + ";"
 
                 ls_Sql = gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal"))
@@ -81,7 +81,7 @@ Partial Public Class Workflow_frmWorkflow
                 ls_Sql = ls_Sql + " EntryType = " & ViewState("EntryType")
                 ls_Sql = ls_Sql + " AND WorkFlow.LinkedRecordID = '" & ViewState("LinkedRecordID") & "'"
                 ls_Sql = ls_Sql + " AND WorkFlowType = '" & lar_SelectedEmpId(ii) & "'"
-                ls_Sql = ls_Sql + " AND WorkFlowAction = " & enWorkFlowActions.Rejected
+                ls_Sql = ls_Sql + " AND WorkFlowAction = " & enWorkFlowAction.Rejected
                 ls_Sql = ls_Sql + ";"
                 ls_Sql = gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal"))
                 If ls_Sql <> "0" Then Continue For
@@ -100,7 +100,7 @@ Partial Public Class Workflow_frmWorkflow
                     ls_Sql = ls_Sql + ";"
 
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_Sql)
-                    gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.TimeEntry, enWorkFlowActions.Rejected, Session("gs_UserID"), ViewState("EmpID"), "", lar_SelectedEmpId(ii), Nothing, Nothing, "", -1)
+                    gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.TimeEntry, enWorkFlowAction.Rejected, Session("gs_UserID"), ViewState("EmpID"), "", lar_SelectedEmpId(ii), Nothing, Nothing, "", -1)
 
                 ElseIf ViewState("EntryType") = enWorkFlowScreens.ExpenseLog Then
                     'ExpenseLog
@@ -116,7 +116,7 @@ Partial Public Class Workflow_frmWorkflow
                     ls_Sql = ls_Sql + ";"
 
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_Sql)
-                    gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.ExpenseLog, enWorkFlowActions.Rejected, Session("gs_UserID"), ViewState("EmpID"), "", lar_SelectedEmpId(ii), Nothing, Nothing, "", -1)
+                    gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.ExpenseLog, enWorkFlowAction.Rejected, Session("gs_UserID"), ViewState("EmpID"), "", lar_SelectedEmpId(ii), Nothing, Nothing, "", -1)
 
                 ElseIf ViewState("EntryType") = enWorkFlowScreens.Invoices Then
                     ls_Sql = "UPDATE TransactionTable SET "
@@ -126,7 +126,7 @@ Partial Public Class Workflow_frmWorkflow
                     ls_Sql += " TransactionInvNum= '" & ViewState("LinkedRecordID") & "' AND (PayID IS NULL) "
                     ls_Sql += ";"
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_Sql)
-                    gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.Invoices, enWorkFlowActions.Rejected, Session("gs_UserID"), ViewState("EmpID"), "", lar_SelectedEmpId(ii), Nothing, Nothing, "", -1)
+                    gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.Invoices, enWorkFlowAction.Rejected, Session("gs_UserID"), ViewState("EmpID"), "", lar_SelectedEmpId(ii), Nothing, Nothing, "", -1)
 
                 ElseIf ViewState("EntryType") = enWorkFlowScreens.PTO Then
                     ls_Sql = "UPDATE PTORequests SET ApprovalStatus= 4, ApprovedBy=" & "'" & Session("gs_UserID") & "'"
@@ -140,7 +140,7 @@ Partial Public Class Workflow_frmWorkflow
                     ls_Sql += ";"
 
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_Sql)
-                    gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.PTO, enWorkFlowActions.Rejected, Session("gs_UserID"), ViewState("EmpID"), "", lar_SelectedEmpId(ii), Nothing, Nothing, "", -1)
+                    gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.PTO, enWorkFlowAction.Rejected, Session("gs_UserID"), ViewState("EmpID"), "", lar_SelectedEmpId(ii), Nothing, Nothing, "", -1)
 
                 ElseIf ViewState("EntryType") = enWorkFlowScreens.Purchase_Order Then
                     ls_Sql = "UPDATE PurchaseOrder SET ApprovalStatus= 4, ApprovedBy=" & "'" & Session("gs_UserID") & "'"
@@ -154,7 +154,7 @@ Partial Public Class Workflow_frmWorkflow
                     ls_Sql += ";"
 
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_Sql)
-                    gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.Purchase_Order, enWorkFlowActions.Rejected, Session("gs_UserID"), ViewState("EmpID"), "", lar_SelectedEmpId(ii), Nothing, Nothing, "", -1)
+                    gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.Purchase_Order, enWorkFlowAction.Rejected, Session("gs_UserID"), ViewState("EmpID"), "", lar_SelectedEmpId(ii), Nothing, Nothing, "", -1)
 
                 ElseIf ViewState("EntryType") = enWorkFlowScreens.VendorBill Then
                     'UPDATE VendorBill 
@@ -169,7 +169,7 @@ Partial Public Class Workflow_frmWorkflow
                     ls_Sql += ";"
 
                     gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_Sql)
-                    gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.VendorBill, enWorkFlowActions.Rejected, Session("gs_UserID"), ViewState("EmpID"), "", lar_SelectedEmpId(ii), Nothing, Nothing, "", -1)
+                    gf_WriteToWorkFlow(ViewState("LinkedRecordID"), enWorkFlowScreens.VendorBill, enWorkFlowAction.Rejected, Session("gs_UserID"), ViewState("EmpID"), "", lar_SelectedEmpId(ii), Nothing, Nothing, "", -1)
                 End If
             Next
 

@@ -29,4 +29,13 @@ Partial Public Module mdlGProc
         ProjectJournal = 17
         PTO = 18
     End Enum
+
+    ''' <summary>WorkFlow.WorkFlowAction: the numbers the workflow rows carry (1 submitted, 2 approved, 3 forwarded, 4 rejected, 5 approval taken back).</summary>
+    Public Enum enWorkFlowAction
+        Pending = 1
+        Approved = 2
+        ForwardForApproval = 3
+        Rejected = 4
+        Cancelled = 5
+    End Enum
 End Module
