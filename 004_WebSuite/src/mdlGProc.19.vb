@@ -337,11 +337,11 @@ Partial Public Module mdlGProc
 
     Public Sub gp_SpanDataGridFooter(ByRef pDatagrid As DataGrid)
         Dim lo_Row As TableRow
-        Dim lo_Table As Table = Nothing
+        Dim lo_Table As System.Web.UI.WebControls.Table = Nothing
 
         If Not pDatagrid Is Nothing Then
             If pDatagrid.Controls.Count > 0 Then
-                lo_Table = CType(pDatagrid.Controls.Item(0), Table)
+                lo_Table = CType(pDatagrid.Controls.Item(0), System.Web.UI.WebControls.Table)
                 lo_Row = lo_Table.Rows(lo_Table.Rows.Count - 1)        '' get the last footer row
                 lo_Row.Cells(0).Attributes.Add("colspan", lo_Table.Rows(1).Cells.Count.ToString)       ' this top row has the heading count between each " | " character. assign the count to the new footer cell(0)
                 If (Not (lo_Table) Is Nothing) Then
