@@ -1,7 +1,9 @@
 Imports System.Data.OleDb
 Imports System.Web
+Imports CrystalDecisions.CrystalReports.Engine
+Imports CrystalDecisions.Shared
 
-' Report helpers. The Crystal report printing (gp_PrintReportNET) is not here yet.
+' Report helpers: preparing a report for the viewer (ReportCenter/Report_View.aspx) or a file.
 Partial Public Module mdlReports
 
     ''' <summary>One column (e.g. cFieldCaption) of a custom label of a screen's field, or pDefault when it has none.</summary>
@@ -13,5 +15,39 @@ Partial Public Module mdlReports
             Dim value As String = cmd.ExecuteScalar & ""
             Return If(value = "", pDefault, value)
         End Using
+    End Function
+
+    ''' <summary>
+    ''' Loads a report with its record selection formula, formula field texts (pNames(i) = pValues(i))
+    ''' and, when given, its data (a DataSet or DataTable). For preview ("PV") it is kept in
+    ''' Session("crReportDocument") for the report viewer; with an output file it is exported there
+    ''' as PDF. Returns "" when done, else the reason it was not.
+    ''' </summary>
+    Public Function gp_PrintReportNET(ByVal pDestination As String, ByVal pReportPath As String, ByVal pSelectionFormula As String, ByVal pCount As Object,
+                                      ByVal pNames As Object, ByVal pValues As Object, Optional ByVal pTitle As Object = "", Optional ByVal pUseDefault As Object = False,
+                                      Optional ByVal pPrinterName As Object = "", Optional ByVal pLandscape As Object = False, Optional ByVal pData As Object = Nothing,
+                                      Optional ByVal pFooter As Object = "", Optional ByVal pSummarize As Object = False, Optional ByVal pDefault As Object = False,
+                                      Optional ByVal pOutputFilePath As Object = "", Optional ByVal pOther As Object = Nothing, Optional ByVal pParameters As Object = "",
+                                      Optional ByVal pFromPage As Object = "") As String
+        Try
+            Dim rpt As New ReportDocument
+            rpt.Load(pReportPath)
+            rpt.RecordSelectionFormula = pSelectionFormula & ""
+            If IsArray(pNames) AndAlso IsArray(pValues) Then
+                For i As Integer = 0 To Math.Min(UBound(pNames), UBound(pValues))
+                    If pNames(i) & "" <> "" Then rpt.DataDefinition.FormulaFields(pNames(i) & "").Text = pValues(i) & ""
+                Next
+            End If
+            If TypeOf pData Is DataSet OrElse TypeOf pData Is DataTable Then rpt.SetDataSource(pData)
+            If pOutputFilePath & "" <> "" Then
+                rpt.ExportToDisk(ExportFormatType.PortableDocFormat, pOutputFilePath & "")
+                Return ""
+            End If
+            If (pDestination & "").ToUpper <> "PV" Then Return "The report cannot be sent to " & pDestination & "."
+            HttpContext.Current.Session("crReportDocument") = rpt
+            Return ""
+        Catch ex As Exception
+            Return ex.Message
+        End Try
     End Function
 End Module
