@@ -454,7 +454,7 @@ Public Class ClientBatchChange
             lo_DataAdapt.Update(ldt_Clients)
 
             'Track Last Used Date
-            GarteRoRegLic.ff_WriteSettings("GENERAL", "G_DTEMPLOYEE", Now().ToUniversalTime, HttpContext.Current.Session("gs_SettingPath"))
+            TimeLockRegLic.ff_WriteSettings("GENERAL", "G_DTEMPLOYEE", Now().ToUniversalTime, HttpContext.Current.Session("gs_SettingPath"))
             ' The fixed key stops the message script from being registered twice in one response.
             Page.ClientScript.RegisterClientScriptBlock(GetType(ClientBatchChange), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Changes applied successfully','MID'); </script>")
 

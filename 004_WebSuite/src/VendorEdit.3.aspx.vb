@@ -125,7 +125,7 @@ Partial Public Class Vendor_VendorEdit
             cmdLinkFile.ToolTip = fs_LinkFilesCount
             lnkAttachFiles.ToolTip = fs_LinkFilesCount
             'Task
-            fs_TaskCount = gf_GetTodoListsCount(enm_TaskType.Employee, txtEmpID.Text.Trim, 0)
+            fs_TaskCount = gf_GetTodoListsCount(enTables.Employee, txtEmpID.Text.Trim, 0)
             cmdViewTasks.ToolTip = fs_TaskCount
             lnkViewTasks.ToolTip = fs_TaskCount
 
@@ -153,7 +153,7 @@ Partial Public Class Vendor_VendorEdit
             cmdLinkFile.ToolTip = fs_LinkFilesCount
             lnkAttachFiles.ToolTip = fs_LinkFilesCount
             'Task
-            fs_TaskCount = gf_GetTodoListsCount(enm_TaskType.Employee, txtEmpID.Text.Trim, 0)
+            fs_TaskCount = gf_GetTodoListsCount(enTables.Employee, txtEmpID.Text.Trim, 0)
             cmdViewTasks.ToolTip = fs_TaskCount
             lnkViewTasks.ToolTip = fs_TaskCount
         End If
