@@ -56,7 +56,7 @@ Public Class ExpenseEntry
     Private _LineNumber As Integer = 0
     Private _ELXtra As Integer = -1
     Private _Connection As OleDbConnection = Nothing
-    Private _databaseType As WebSuite.BQCommon.mdlGProc.DataBaseType = DataBaseType.MSAccess
+    Private _databaseType As DataBaseType = DataBaseType.MSAccess
     Private _ds_EL As DataSet = Nothing
     Private _dt_EL As DataTable = Nothing
     Private _da_EL As OleDbDataAdapter = Nothing
