@@ -121,11 +121,11 @@ Partial Public Class Vendor_VendorEdit
 
 
             'Attach files 
-            fs_LinkFilesCount = gf_GetLinkFilesCount(enm_LinkFiles_TaskFor.VENDOR, txtEmpID.Text.Trim, 0)
+            fs_LinkFilesCount = gf_GetLinkFilesCount(FileAttachmentEntryType.Vendor, txtEmpID.Text.Trim, 0)
             cmdLinkFile.ToolTip = fs_LinkFilesCount
             lnkAttachFiles.ToolTip = fs_LinkFilesCount
             'Task
-            fs_TaskCount = gf_GetTodoListsCount(enm_TaskType.Employee, txtEmpID.Text.Trim, 0)
+            fs_TaskCount = gf_GetTodoListsCount(enTables.Employee, txtEmpID.Text.Trim, 0)
             cmdViewTasks.ToolTip = fs_TaskCount
             lnkViewTasks.ToolTip = fs_TaskCount
 
@@ -149,11 +149,11 @@ Partial Public Class Vendor_VendorEdit
             Dim fs_LinkFilesCount As String
             Dim fs_TaskCount As String
             'Attach files 
-            fs_LinkFilesCount = gf_GetLinkFilesCount(enm_LinkFiles_TaskFor.VENDOR, txtEmpID.Text.Trim, 0)
+            fs_LinkFilesCount = gf_GetLinkFilesCount(FileAttachmentEntryType.Vendor, txtEmpID.Text.Trim, 0)
             cmdLinkFile.ToolTip = fs_LinkFilesCount
             lnkAttachFiles.ToolTip = fs_LinkFilesCount
             'Task
-            fs_TaskCount = gf_GetTodoListsCount(enm_TaskType.Employee, txtEmpID.Text.Trim, 0)
+            fs_TaskCount = gf_GetTodoListsCount(enTables.Employee, txtEmpID.Text.Trim, 0)
             cmdViewTasks.ToolTip = fs_TaskCount
             lnkViewTasks.ToolTip = fs_TaskCount
         End If
