@@ -1429,6 +1429,19 @@ CREATE TABLE TransactionArchive (
 )
 GO
 
+CREATE TABLE TransactionDisbursement (
+    DisbursementID uniqueidentifier NOT NULL,
+    PayID uniqueidentifier,
+    LineID uniqueidentifier,
+    LineType nvarchar(10),
+    ProjectID nvarchar(50),
+    TransactionInvNum nvarchar(50),
+    AmountApplied decimal(18,4),
+    LastUpdated datetime,
+    PRIMARY KEY (DisbursementID)
+)
+GO
+
 CREATE TABLE TransactionTable (
     TransactionID uniqueidentifier NOT NULL,
     ApprovalStatus int,

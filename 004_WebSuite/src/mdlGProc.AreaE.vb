@@ -1,0 +1,23 @@
+Imports System.Data.OleDb
+
+' Helpers of the payment and approval screens.
+Partial Public Module mdlGProc
+
+    ''' <summary>
+    ''' Prints a report as gp_PrintReportNET does; "EMAIL" sends it instead: pMessage holds the
+    ''' address, copy address, subject and text, tab-separated. Returns "" when done, else why not.
+    ''' </summary>
+    Public Function gp_PrintReport(ByVal pDestination As String, ByVal pReportPath As String, ByVal pSelectionFormula As String, ByVal pCount As Object,
+                                   ByVal pNames As Object, ByVal pValues As Object, Optional ByVal pMessage As String = "", Optional ByVal pUseDefault As Object = False,
+                                   Optional ByVal pPrinterName As Object = "", Optional ByVal pLandscape As Object = False, Optional ByVal pData As Object = Nothing,
+                                   Optional ByVal pFooter As Object = "", Optional ByVal pSummarize As Object = False, Optional ByVal pDefault As Object = "",
+                                   Optional ByVal pOther As Object = "", Optional ByVal pParameters As Object = "") As String
+        If (pDestination & "").ToUpper <> "EMAIL" Then
+            Return gp_PrintReportNET(pDestination, pReportPath, pSelectionFormula, pCount, pNames, pValues, pMessage, pUseDefault, pPrinterName, pLandscape, pData, pFooter, pSummarize, pDefault)
+        End If
+        Dim parts() As String = (pMessage & Chr(9) & Chr(9) & Chr(9)).Split(Chr(9))
+        Dim from As String = gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), "smtpOutGoingEmailAdd", "", False, "")
+        Dim status As String = gf_SendEmail(parts(0).Trim, parts(1).Trim, from, parts(2).Trim, parts(3).Trim)
+        Return If(status = "Mail Sent Successfully.", "", status)
+    End Function
+End Module
