@@ -15,7 +15,7 @@ stop() {
 }
 if [ "$1" = stop ]; then stop; echo stopped; exit 0; fi
 stop
-mkdir -p "$run"; chmod o+x "$top/run"
+mkdir -p "$run" "$top/004_WebSuite/src/Reports" "$top/004_WebSuite/src/Invoices"; chmod o+x "$top/run"
 if [ ! -d "$run/pgdata" ]; then
   install -d -o postgres "$run/pgdata"
   runuser -u postgres -- "$pgbin/initdb" -D "$run/pgdata" -U "$WEBSUITE_PGUSER" --auth=trust >"$run/initdb.log"
