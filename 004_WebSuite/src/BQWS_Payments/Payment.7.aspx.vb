@@ -150,7 +150,7 @@ Partial Public Class Payment
                 strGridColCount = CStr((rowCounter + 3))
             End If
             lintCounter = "grdApplyPayments$ctl" + strGridColCount + "$chkSelInv"
-            chkSelInv = CType(Page.FindControl(lintCounter), CheckBox)
+            chkSelInv = CType(grdApplyPayments.Items(rowCounter).FindControl("chkSelInv"), CheckBox)
             If Not chkSelInv Is Nothing Then
                 If (chkSelInv.Checked) Then
                     ' For each checked invoice, journal entries linked as the invoice number plus
@@ -248,7 +248,7 @@ Partial Public Class Payment
                 strGridColCount = CStr((rowCounter + 3))
             End If
             lintCounter = "grdApplyPayments$ctl" + strGridColCount + "$chkSelInv"
-            chkSelInv = CType(Page.FindControl(lintCounter), CheckBox)
+            chkSelInv = CType(grdApplyPayments.Items(rowCounter).FindControl("chkSelInv"), CheckBox)
             If Not chkSelInv Is Nothing Then
                 If (chkSelInv.Checked) Then
                     Obj_DL_Payment.PayAmtApplied = gf_ConvertUSNumToGlobalDecimal(CType(grdApplyPayments.Items(rowCounter).Cells(1).Controls(1), TextBox).Text)
