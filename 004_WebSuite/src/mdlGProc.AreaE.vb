@@ -3,6 +3,22 @@ Imports System.Data.OleDb
 ' Helpers of the payment and approval screens.
 Partial Public Module mdlGProc
 
+    ''' <summary>Security module numbers (SecurityTable.ModuleID) as the collection screen names them; the same numbers Invoice Review and Payments read.</summary>
+    Public Enum SecurityModuleID
+        TIME_EXPENSES = 4
+        COLL_INVOICESANDPAY = 13
+    End Enum
+
+    ''' <summary>Module whose first flag is the collection screen's read right on invoice data.</summary>
+    Public Enum FormSecurity_Invoices
+        COLLECTION_INVDATA_ALLOWREAD = 13
+    End Enum
+
+    ''' <summary>Module whose first flag is the collection screen's read right on payments.</summary>
+    Public Enum FormSecurity_Payments
+        COLLECTION_PAYMENT_ALLOWREAD = 14
+    End Enum
+
     ''' <summary>
     ''' Prints a report as gp_PrintReportNET does; "EMAIL" sends it instead: pMessage holds the
     ''' address, copy address, subject and text, tab-separated. Returns "" when done, else why not.

@@ -2,8 +2,6 @@ Imports WebSuite
 Imports CrystalDecisions.CrystalReports.Engine
 Imports CrystalDecisions.ReportSource
 Imports CrystalDecisions.Shared
-Imports RenneLin.clsRuleEngine
-Imports RenneLin.clsPayRollEmployeeList
 Imports System.Web.UI
 Imports System
 Imports System.Web.UI.WebControls
@@ -14,17 +12,13 @@ Imports System.Data.OleDb
 Imports System.Drawing.Color
 Imports System.Math
 Imports System.Data.SqlClient
-Namespace Global.RenneLin
 Partial Public Class CollectionInvoices
     Inherits System.Web.UI.Page
 
 #Region "   VARIABLE DECLARATIONS AND DEFINITIONS   "
 
-    Protected WithEvents ddPTOPeriod As Global.System.Web.UI.WebControls.DropDownList
 
-    Protected WithEvents gridIR As Global.System.Web.UI.WebControls.DataGrid
 
-    Protected WithEvents grdPaymentHistory As Global.System.Web.UI.WebControls.DataGrid
 
 #End Region
 
@@ -264,4 +258,3 @@ Partial Public Class CollectionInvoices
 #End Region
 
 End Class
-End Namespace
