@@ -354,7 +354,7 @@ Partial Public Class CollectionInvoices
 
     Protected Sub ddPTOPeriod_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ddPTOPeriod.SelectedIndexChanged
         ' Refills the date range for the chosen period, then returns focus to the period list.
-        fp_FillDatedd()
+        fp_FillDateTextBox()
         ddPTOPeriod.Focus()
     End Sub
 

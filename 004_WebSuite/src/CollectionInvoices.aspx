@@ -213,7 +213,7 @@
             </div>
             <table cellspacing="0" cellpadding="0" height="15" width="100%" border="0" class="table-responsive" style="margin: -5px 0px;">
                 <tr style="height:10px;">
-                     <td valign="middle" rowspan="1" style="width: 220px;" class="text_10pt" align="left"> Billing PtO<asp:DropDownList ID="ddPTOPeriod" runat="server" onChange="return fs_SetPTO()" class="select" style="width:110px !important"></asp:DropDownList>
+                     <td valign="middle" rowspan="1" style="width: 220px;" class="text_10pt" align="left"> Billing PtO<asp:DropDownList ID="ddPTOPeriod" runat="server" onChange="return fs_SetPTO()" class="select" style="width:110px !important"><asp:ListItem>All</asp:ListItem><asp:ListItem>This Month</asp:ListItem><asp:ListItem>Last Month</asp:ListItem><asp:ListItem>As Of Last Month</asp:ListItem><asp:ListItem>This Year To Date</asp:ListItem><asp:ListItem>This Year</asp:ListItem><asp:ListItem>This Fiscal Year To Date</asp:ListItem><asp:ListItem>This Fiscal Year</asp:ListItem><asp:ListItem>Last 2 Months</asp:ListItem><asp:ListItem>Last 3 Months</asp:ListItem><asp:ListItem>Custom</asp:ListItem><asp:ListItem>As Of</asp:ListItem></asp:DropDownList>
                         <asp:TextBox ID="txtDateTo1" runat="server" class="TextField" onchange="javascript:AttachDateValidation(this);" Style="width:146px;" ></asp:TextBox>
                         <asp:TextBox ID="txtDateFrom1" runat="server" class="TextField" onchange="javascript:AttachDateValidation(this);"></asp:TextBox>
                     </td>
@@ -284,6 +284,179 @@
         </div>
 
 
+
+<%-- Controls the code-behind declares (filters, toolbar, invoice grid, statistics) --%>
+<asp:LinkButton ID="lnkProjectManager" runat="server" Text="ProjectManager" />
+<asp:ImageButton ID="cmdSWPreview" runat="server" />
+<asp:LinkButton ID="lnkSWPreview" runat="server" Text="SWPreview" />
+<asp:ImageButton ID="cmdOther" runat="server" />
+<asp:LinkButton ID="lnkOther" runat="server" Text="Other" />
+<asp:ImageButton ID="cmdLinkFile" runat="server" />
+<asp:LinkButton ID="lnkAttachFiles" runat="server" Text="AttachFiles" />
+<asp:ImageButton ID="cmdSelectExisting" runat="server" />
+<asp:LinkButton ID="lnkSelectExisting" runat="server" Text="SelectExisting" />
+<div id="Div_viewbyid" runat="server"></div>
+<div id="Div1" runat="server"></div>
+<asp:Panel ID="pnlMain" runat="server" />
+<asp:Panel ID="Panel3" runat="server" />
+<asp:LinkButton ID="lnkCalLateFee" runat="server" Text="CalLateFee" />
+<asp:Label ID="lblLateFeeUpTo" runat="server" />
+<asp:TextBox ID="txtLateFeeDate" runat="server" />
+<asp:CheckBox ID="chkLateFee" runat="server" />
+<asp:CheckBox ID="chkUseBalance" runat="server" />
+<asp:CheckBox ID="chkProj" runat="server" />
+<asp:Label ID="Label1" runat="server" />
+<asp:TextBox ID="txtProj" runat="server" />
+<asp:CheckBox ID="chkClient" runat="server" />
+<asp:Label ID="Label2" runat="server" />
+<asp:TextBox ID="txtClient" runat="server" />
+<asp:ListBox ID="lbClient" runat="server" />
+<asp:ListBox ID="lbInvNo" runat="server" />
+<asp:Label ID="lblViewBy" runat="server" />
+<asp:CheckBox ID="chkInv" runat="server" />
+<asp:TextBox ID="txtInvNo" runat="server" />
+<asp:Image ID="lstproj" runat="server" />
+<asp:Image ID="lstclient" runat="server" />
+<asp:Label ID="lblViewBy0" runat="server" />
+<asp:Panel ID="pnlStatus" runat="server" />
+<asp:CheckBox ID="chkISO" runat="server" />
+<asp:CheckBox ID="chkISC" runat="server" />
+<asp:CheckBox ID="chkPrinted" runat="server" />
+<asp:CheckBox ID="chkUnprinted" runat="server" />
+<asp:CheckBox ID="chkDraftInv" runat="server" AutoPostBack="True" />
+<asp:CheckBox ID="chkShowLateFeeInv" runat="server" AutoPostBack="True" />
+<asp:CheckBox ID="chkShowVoidInvoices" runat="server" />
+<asp:LinkButton ID="lnkColChooser" runat="server" Text="ColChooser" />
+<asp:Panel ID="pnlSelectionPanel" runat="server" />
+<asp:Label ID="lblFrom" runat="server" />
+<asp:TextBox ID="txtFrom" runat="server" />
+<asp:DropDownList ID="cmbFrom" runat="server" />
+<asp:Image ID="imgListFrom" runat="server" />
+<asp:Label ID="lblTo" runat="server" />
+<asp:TextBox ID="txtTo" runat="server" />
+<asp:DropDownList ID="cmbTo" runat="server" />
+<asp:Image ID="imgListTo" runat="server" />
+<asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True" />
+<asp:Label ID="lblViewBy2" runat="server" />
+<asp:Label ID="lblPeriod" runat="server" />
+<asp:Panel ID="pnlMore" runat="server" />
+<asp:Label ID="Label3" runat="server" />
+<asp:TextBox ID="txtPM" runat="server" />
+<asp:ListBox ID="lbPM" runat="server" />
+<asp:CheckBox ID="chkPG" runat="server" />
+<asp:Label ID="Label4" runat="server" />
+<asp:TextBox ID="txtPG" runat="server" />
+<asp:ListBox ID="lbPG" runat="server" />
+<asp:CheckBox ID="chkCG" runat="server" />
+<asp:Label ID="Label5" runat="server" />
+<asp:TextBox ID="txtCG" runat="server" />
+<asp:ListBox ID="lbCG" runat="server" />
+<asp:Label ID="Label7" runat="server" />
+<asp:Label ID="Label6" runat="server" />
+<asp:TextBox ID="txtDateFrom" runat="server" />
+<asp:CheckBox ID="chkDated" runat="server" />
+<asp:TextBox ID="txtDateTo" runat="server" />
+<asp:CheckBox ID="chkPM" runat="server" />
+<asp:LinkButton ID="lnkPMFilters" runat="server" Text="PMFilters" />
+<asp:Image ID="lstemp" runat="server" />
+<div id="DivgridHeaderid" runat="server"></div>
+<div id="Divgrid" runat="server"></div>
+<asp:Panel ID="pnlTB" runat="server" />
+<asp:Label ID="Label8" runat="server" />
+<asp:LinkButton ID="lnkHelp" runat="server" Text="Help" />
+<asp:ImageButton ID="cmdPrint" runat="server" />
+<asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
+<asp:ImageButton ID="cmdRefresh" runat="server" />
+<asp:LinkButton ID="lnkRefresh" runat="server" Text="Refresh" />
+<asp:ImageButton ID="cmdClose" runat="server" />
+<asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
+<asp:Panel ID="Panel4" runat="server" />
+<asp:ImageButton ID="cmdSubmit" runat="server" />
+<asp:LinkButton ID="lnkSubmit" runat="server" Text="Submit" />
+<asp:ImageButton ID="cmdApprove" runat="server" />
+<asp:LinkButton ID="lnkApprove" runat="server" Text="Approve" />
+<asp:ImageButton ID="cmdReverse" runat="server" />
+<asp:LinkButton ID="lnkReverse" runat="server" Text="Reverse" />
+<asp:ImageButton ID="cmdMemorize" runat="server" />
+<asp:LinkButton ID="lnkMemorize" runat="server" Text="Memorize" />
+<asp:ImageButton ID="cmdClient" runat="server" />
+<asp:LinkButton ID="lnkClient" runat="server" Text="Client" />
+<asp:ImageButton ID="cmdClientManager" runat="server" />
+<asp:LinkButton ID="lnkClientManager" runat="server" Text="ClientManager" />
+<asp:ImageButton ID="cmdProjectManager" runat="server" />
+<asp:HiddenField ID="currentDateString" runat="server" />
+<asp:HiddenField ID="Hdn_viewbyfilter" runat="server" />
+<asp:HiddenField ID="Hdn_postback" runat="server" />
+<asp:HiddenField ID="Hdn_Morefilters" runat="server" />
+<asp:HiddenField ID="HdngridCellInvNum" runat="server" />
+<asp:Panel ID="Panel1" runat="server" />
+<asp:Label ID="lblAvrgHrlyRate" runat="server" />
+<asp:Label ID="lblFrom2" runat="server" />
+<asp:Label ID="lblAvgInvValue" runat="server" />
+<asp:Label ID="lblFrom4" runat="server" />
+<asp:Label ID="lblDaysToBill" runat="server" />
+<asp:Label ID="lblFrom6" runat="server" />
+<asp:Label ID="lblFrom7" runat="server" />
+<asp:Label ID="lblRetainerBalance" runat="server" />
+<asp:Label ID="lblFrom10" runat="server" />
+<asp:Label ID="lblFrom11" runat="server" />
+<asp:Label ID="lblDaysToPay" runat="server" />
+<asp:Label ID="lblDaysFrmWrkToPay" runat="server" />
+<asp:HiddenField ID="Hdn_CheckTemplateChange" runat="server" />
+<asp:HiddenField ID="Hdn_PreviousInvTemplate" runat="server" />
+<asp:HiddenField ID="Hdn_ConvertToPdfFlag" runat="server" />
+<asp:HiddenField ID="Hdn_AllowReadPayment" runat="server" />
+<asp:DataGrid ID="gridIR" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True" ShowFooter="True">
+<Columns>
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="chkSelect" runat="server" OnClick="chkSelect_Clicked" AlternateText="Select" /><asp:LinkButton ID="lstProjJournal" runat="server" Text="Journal" /></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkIsVoid" runat="server" Enabled="False" /></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn HeaderText="Inv#" SortExpression="Inv#"><ItemTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" ReadOnly="True" Text='<%# Eval("Inv#") %>' /><asp:HiddenField ID="hdnTransactionID" runat="server" Value='<%# Eval("TransactionID") %>' /></ItemTemplate></asp:TemplateColumn>
+<asp:BoundColumn DataField="Date" HeaderText="Date" SortExpression="Date" DataFormatString="{0:d}" />
+<asp:BoundColumn DataField="Project ID" HeaderText="Project ID" SortExpression="Project ID" />
+<asp:BoundColumn DataField="Project Name" HeaderText="Project Name" SortExpression="Project Name" />
+<asp:BoundColumn DataField="Amount" HeaderText="Amount" SortExpression="Amount" />
+<asp:BoundColumn DataField="Paid" HeaderText="Paid" SortExpression="Paid" />
+<asp:BoundColumn DataField="Balance" HeaderText="Balance" SortExpression="Balance" />
+<asp:BoundColumn DataField="TotalTaxAmt" HeaderText="TotalTaxAmt" SortExpression="TotalTaxAmt" />
+<asp:BoundColumn DataField="Client ID" HeaderText="Client ID" SortExpression="Client ID" />
+<asp:BoundColumn DataField="TotalAmount" HeaderText="TotalAmount" SortExpression="TotalAmount" />
+<asp:BoundColumn DataField="ProjectManager" HeaderText="ProjectManager" SortExpression="ProjectManager" />
+<asp:BoundColumn DataField="Emp ID" HeaderText="Emp ID" SortExpression="Emp ID" />
+<asp:BoundColumn DataField="ReferenceNum" HeaderText="ReferenceNum" SortExpression="ReferenceNum" />
+<asp:BoundColumn DataField="Due Date" HeaderText="Due Date" SortExpression="Due Date" />
+<asp:BoundColumn DataField="Days Past Due" HeaderText="Days Past Due" SortExpression="Days Past Due" />
+<asp:TemplateColumn HeaderText="Invoice Template"><ItemTemplate><asp:TextBox ID="txtInvoiceTemplate" runat="server" Text='<%# Eval("InvFile") %>' /><asp:ImageButton ID="cmdBrowseInvTemplate" runat="server" AlternateText="..." /></ItemTemplate></asp:TemplateColumn>
+<asp:BoundColumn DataField="ProjectStatus" HeaderText="ProjectStatus" SortExpression="ProjectStatus" />
+<asp:BoundColumn DataField="ProjectPO" HeaderText="ProjectPO" SortExpression="ProjectPO" />
+<asp:BoundColumn DataField="MainServiceTaxAmt" HeaderText="MainServiceTaxAmt" SortExpression="MainServiceTaxAmt" />
+<asp:BoundColumn DataField="MainExpenseTaxAmt" HeaderText="MainExpenseTaxAmt" SortExpression="MainExpenseTaxAmt" />
+<asp:BoundColumn DataField="TransactionInvDiscount" HeaderText="TransactionInvDiscount" SortExpression="TransactionInvDiscount" />
+<asp:BoundColumn DataField="ServiceAmt" HeaderText="ServiceAmt" SortExpression="ServiceAmt" />
+<asp:BoundColumn DataField="ExpAmt" HeaderText="ExpAmt" SortExpression="ExpAmt" />
+<asp:BoundColumn DataField="ApprovalStatus" HeaderText="ApprovalStatus" SortExpression="ApprovalStatus" />
+<asp:BoundColumn DataField="SubmittedBy" HeaderText="SubmittedBy" SortExpression="SubmittedBy" />
+<asp:BoundColumn DataField="ApprovedBy" HeaderText="ApprovedBy" SortExpression="ApprovedBy" />
+<asp:BoundColumn DataField="LastPrintedOn" HeaderText="LastPrintedOn" SortExpression="LastPrintedOn" />
+<asp:BoundColumn DataField="LastEmailedOn" HeaderText="LastEmailedOn" SortExpression="LastEmailedOn" />
+<asp:BoundColumn DataField="RFNumber" HeaderText="RFNumber" SortExpression="RFNumber" />
+<asp:BoundColumn DataField="StatementType" HeaderText="StatementType" SortExpression="StatementType" />
+<asp:BoundColumn DataField="TransactionJointInv" HeaderText="TransactionJointInv" SortExpression="TransactionJointInv" />
+<asp:BoundColumn DataField="ManInv" HeaderText="ManInv" SortExpression="ManInv" />
+<asp:BoundColumn DataField="EmailFlag" HeaderText="EmailFlag" SortExpression="EmailFlag" />
+<asp:BoundColumn DataField="Paid" HeaderText="Payments" SortExpression="Paid" />
+<asp:BoundColumn DataField="PayInv" HeaderText="Pay IDs" SortExpression="PayInv" />
+<asp:BoundColumn DataField="TransactionInvSendBill" HeaderText="Sta" SortExpression="TransactionInvSendBill" />
+<asp:BoundColumn DataField="TermID" HeaderText="TermID" SortExpression="TermID" />
+<asp:BoundColumn DataField="IsLateFeeInvoice" HeaderText="IsLateFeeInvoice" SortExpression="IsLateFeeInvoice" />
+<asp:BoundColumn DataField="ProjectConType" HeaderText="ProjectConType" SortExpression="ProjectConType" />
+<asp:BoundColumn DataField="InvType" HeaderText="InvType" SortExpression="InvType" />
+<asp:BoundColumn DataField="RetainageAmount" HeaderText="RetainageAmount" SortExpression="RetainageAmount" />
+<asp:BoundColumn DataField="RetainagePayAmt" HeaderText="RetainagePayAmt" SortExpression="RetainagePayAmt" />
+<asp:BoundColumn DataField="FixedFee" HeaderText="FixedFee" SortExpression="FixedFee" />
+<asp:BoundColumn DataField="InvRetainerAmtApplied" HeaderText="InvRetainerAmtApplied" SortExpression="InvRetainerAmtApplied" />
+</Columns>
+</asp:DataGrid>
+<asp:DataGrid ID="grdPaymentHistory" runat="server" />
     </form>
 </body>
 </HTML>
