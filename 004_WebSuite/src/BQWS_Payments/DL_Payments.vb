@@ -69,6 +69,17 @@ Namespace BQWS_Payments
             End Get
         End Property
 
+        ''' <summary>Runs a write; False (with ReturnMessage) when it fails.</summary>
+        Private Function Attempt(ByVal work As Action) As Boolean
+            Try
+                work()
+                Return True
+            Catch ex As Exception
+                m_ReturnMessage = ex.Message
+                Return False
+            End Try
+        End Function
+
         Private Function ProjectClient(ByVal projectID As String) As String
             Dim o As Object = NewCommand("SELECT ClientID FROM Project WHERE ProjectID = ?", New Object() {projectID}).ExecuteScalar()
             Return If(o Is Nothing OrElse IsDBNull(o), String.Empty, CStr(o))
@@ -91,21 +102,17 @@ Namespace BQWS_Payments
         ''' the retainer, the amount is taken from the project's retainer first, then the client's.
         ''' </summary>
         Public Function Save() As Boolean
-            Try
-                If m_ClientID = String.Empty Then m_ClientID = ProjectClient(m_ProjectID)
-                m_CurrentPRA = 0
-                m_CurrentCRA = 0
-                If m_payMethod = BQENUMS.BQWS_PayMethods.USE_RETAINER Then
-                    m_CurrentPRA = Math.Max(0, Math.Min(m_PayAmtApplied, ProjectRetainerAvailable(m_ProjectID)))
-                    m_CurrentCRA = m_PayAmtApplied - m_CurrentPRA
-                End If
-                Exec("INSERT INTO TransactionTable (TransactionID, PayID, ProjectID, ClientID, TransactionInvNum, TransactionPayAmtApplied, RetainagePayAmt, PRA, CRA, TransactionDate, InvoiceDate, IsLateFeeInvoice, ReferenceNum, IsDraft, EmployeeID, LastUpdated) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, 0, ?, ?)",
-                     Guid.NewGuid(), m_PayID, m_ProjectID, m_ClientID, m_InvoiceNo, m_PayAmtApplied, m_RetainagePayAmt, m_CurrentPRA, m_CurrentCRA, m_PayDate, m_payInvDate, m_IsLateFeeInvoice, m_ReferenceNum, m_PayModifiedBy, Now)
-                Return True
-            Catch ex As Exception
-                m_ReturnMessage = ex.Message
-                Return False
-            End Try
+            Return Attempt(Sub()
+                    If m_ClientID = String.Empty Then m_ClientID = ProjectClient(m_ProjectID)
+                    m_CurrentPRA = 0
+                    m_CurrentCRA = 0
+                    If m_payMethod = BQENUMS.BQWS_PayMethods.USE_RETAINER Then
+                        m_CurrentPRA = Math.Max(0, Math.Min(m_PayAmtApplied, ProjectRetainerAvailable(m_ProjectID)))
+                        m_CurrentCRA = m_PayAmtApplied - m_CurrentPRA
+                    End If
+                    Exec("INSERT INTO TransactionTable (TransactionID, PayID, ProjectID, ClientID, TransactionInvNum, TransactionPayAmtApplied, RetainagePayAmt, PRA, CRA, TransactionDate, InvoiceDate, IsLateFeeInvoice, ReferenceNum, IsDraft, EmployeeID, LastUpdated) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, 0, ?, ?)",
+                         Guid.NewGuid(), m_PayID, m_ProjectID, m_ClientID, m_InvoiceNo, m_PayAmtApplied, m_RetainagePayAmt, m_CurrentPRA, m_CurrentCRA, m_PayDate, m_payInvDate, m_IsLateFeeInvoice, m_ReferenceNum, m_PayModifiedBy, Now)
+                    End Sub)
         End Function
 
         Private Sub InsertPayment(ByVal pAmount As Double, ByVal pRetainer As Double)
@@ -115,13 +122,7 @@ Namespace BQWS_Payments
 
         ''' <summary>Writes the Payment row of PayID for the total applied (TotalPaid).</summary>
         Public Function UpdatePaymentTable() As Boolean
-            Try
-                InsertPayment(m_TotalPaid, 0)
-                Return True
-            Catch ex As Exception
-                m_ReturnMessage = ex.Message
-                Return False
-            End Try
+            Return Attempt(Sub() InsertPayment(m_TotalPaid, 0))
         End Function
 
         ''' <summary>
@@ -129,21 +130,17 @@ Namespace BQWS_Payments
         ''' pNewPayment True: a payment of its own; False: the unused part of the payment just saved.
         ''' </summary>
         Public Function SaveRetainerTransactionTable(ByVal pNewPayment As Boolean) As Boolean
-            Try
-                If m_ClientID = String.Empty Then m_ClientID = ProjectClient(m_ProjectID)
-                If pNewPayment Then
-                    m_PayID = Guid.NewGuid()
-                    InsertPayment(m_PayAmtApplied, m_PayAmtApplied)
-                Else
-                    Exec("UPDATE Payment SET PayAmt = PayAmt + ?, PayRetainer = ? WHERE PayID = ?", m_PayAmtApplied, m_PayAmtApplied, m_PayID)
-                End If
-                Exec("INSERT INTO TransactionTable (TransactionID, PayID, ProjectID, ClientID, TransactionInvNum, TransactionPayAmtApplied, TransactionDate, InvoiceDate, ReferenceNum, TransactionMemo, IsDraft, EmployeeID, LastUpdated) VALUES (?, ?, ?, ?, '0', ?, ?, ?, ?, ?, 0, ?, ?)",
-                     Guid.NewGuid(), m_PayID, If(m_ProjectID = String.Empty, "{CLIENT RETAINER}", m_ProjectID), m_ClientID, m_PayAmtApplied, m_PayDate, m_PayDate, m_PayRef, m_PayMemo, m_PayModifiedBy, Now)
-                Return True
-            Catch ex As Exception
-                m_ReturnMessage = ex.Message
-                Return False
-            End Try
+            Return Attempt(Sub()
+                    If m_ClientID = String.Empty Then m_ClientID = ProjectClient(m_ProjectID)
+                    If pNewPayment Then
+                        m_PayID = Guid.NewGuid()
+                        InsertPayment(m_PayAmtApplied, m_PayAmtApplied)
+                    Else
+                        Exec("UPDATE Payment SET PayAmt = PayAmt + ?, PayRetainer = ? WHERE PayID = ?", m_PayAmtApplied, m_PayAmtApplied, m_PayID)
+                    End If
+                    Exec("INSERT INTO TransactionTable (TransactionID, PayID, ProjectID, ClientID, TransactionInvNum, TransactionPayAmtApplied, TransactionDate, InvoiceDate, ReferenceNum, TransactionMemo, IsDraft, EmployeeID, LastUpdated) VALUES (?, ?, ?, ?, '0', ?, ?, ?, ?, ?, 0, ?, ?)",
+                         Guid.NewGuid(), m_PayID, If(m_ProjectID = String.Empty, "{CLIENT RETAINER}", m_ProjectID), m_ClientID, m_PayAmtApplied, m_PayDate, m_PayDate, m_PayRef, m_PayMemo, m_PayModifiedBy, Now)
+                    End Sub)
         End Function
 
         ''' <summary>
