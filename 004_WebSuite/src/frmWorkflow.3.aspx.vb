@@ -405,13 +405,13 @@ Partial Class Workflow_frmWorkflow
                 ' before.
                 If Weekday(ls_strdate) <> fs_FirstDay Then
                     li_days = -1 * (Weekday(ls_strdate) - fs_FirstDay)
-                    ls_strdate = DateAdd(DateInterval.Day, li_days, ls_strdate)
+                    ls_strdate = DateAdd(DateInterval.Day, li_days, CDate(ls_strdate))
                     ' A positive shift means the date fell before the first day in Weekday's
                     ' Sunday = 1 order, so the move went forward past it. Going back 7 days keeps
                     ' the chosen date inside the period: a Sunday (1) moves +1 to Monday, then
                     ' back to the previous Monday.
                     If li_days > 0 Then
-                        ls_strdate = DateAdd(DateInterval.Day, -7, ls_strdate)
+                        ls_strdate = DateAdd(DateInterval.Day, -7, CDate(ls_strdate))
                     End If
                 End If
                 dateFrom.Text = ls_strdate

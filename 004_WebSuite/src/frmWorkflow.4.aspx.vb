@@ -58,7 +58,7 @@ Partial Public Class Workflow_frmWorkflow
                     ls_ToDate = dateTo.Text
                     ' Day of month less one; for 17 Mar this is 16, giving 1 Mar, then 1 Apr less
                     ' a day is 31 Mar.
-                    li_Interval = Val(CStr(DatePart(DateInterval.Day, CDate(ls_FromDate), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))) - 1
+                    li_Interval = Val(CStr(DatePart(DateInterval.Day, CDate(ls_FromDate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))) - 1
                     ls_FromDate = DateAdd(DateInterval.Day, -1 * (li_Interval), CDate(ls_FromDate))
                     ls_ToDate = DateAdd(DateInterval.Month, 1, CDate(ls_FromDate))
                     ls_ToDate = DateAdd(DateInterval.Day, -1, CDate(ls_ToDate))
