@@ -186,6 +186,17 @@ Partial Public Class SubmitForm
     End Function
 
     ''' <summary>
+    ''' The approver list is only used with "Submit to": picking that choice turns the list on in the
+    ''' browser, and any other choice turns it off.
+    ''' </summary>
+    Private Sub addattributes()
+        For Each rb As RadioButton In New RadioButton() {rbClientmanager, rbProjManager, rbEmpManager, rbApprove, rbReject, rbUnSubmit}
+            rb.Attributes.Add("onclick", "document.getElementById('" & cmbEmp.ClientID & "').disabled=true;")
+        Next
+        rbSubmitTo.Attributes.Add("onclick", "document.getElementById('" & cmbEmp.ClientID & "').disabled=false;")
+    End Sub
+
+    ''' <summary>
     ''' Makes the submit panel read-only by disabling every role and action choice.
     ''' </summary>
     Private Sub fp_handleSumbitPanelWorkFlow()

@@ -20,6 +20,22 @@ Partial Public Module mdlGProc
     End Enum
 
     ''' <summary>
+    ''' The people an entry can be submitted to (the submit dialog's list): active employees, with
+    ''' vendors when pShowVendors, narrowed by the user's employee filter when FiltersOn; column "ID"
+    ''' in the "code |. last name |. first name" form.
+    ''' </summary>
+    Public Function ff_Build_ddTables(ByVal FiltersOn As Boolean, ByVal pUserID As String, ByVal MaxRecords As Integer, ByVal pDataProvider As String,
+                                      ByRef CN As OleDbConnection, ByVal pProjectID As String, ByVal pEmployeeID As String, ByVal pShowVendors As Boolean) As DataTable
+        Dim sql As String = "SELECT EmployeeID + ' |. ' + ISNULL(EmpLName,'') + ' |. ' + ISNULL(EmpFName,'') AS ID FROM Employee WHERE (Status = 'Active' OR Status IS NULL)"
+        If Not pShowVendors Then sql &= " AND (IsSub = 0 OR IsSub IS NULL)"
+        If FiltersOn Then
+            Dim list As String = gf_GetSettings(CN, "EMP_FILTERS", "", True, pUserID)
+            If list <> "" Then sql &= " AND EmployeeID IN (" & list & ")"
+        End If
+        Return gf_GetDataTable(CN, sql & " ORDER BY EmployeeID", 0, 0, MaxRecords, True)
+    End Function
+
+    ''' <summary>
     ''' Prints a report as gp_PrintReportNET does; "EMAIL" sends it instead: pMessage holds the
     ''' address, copy address, subject and text, tab-separated. Returns "" when done, else why not.
     ''' </summary>

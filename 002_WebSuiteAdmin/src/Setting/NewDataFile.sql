@@ -1555,7 +1555,7 @@ CREATE TABLE WorkFlow (
     Notes ntext,
     SentTo nvarchar(255),
     WorkFlowAction int,
-    WorkFlowType int,
+    WorkFlowType nvarchar(50),
     PRIMARY KEY (WorkFlowId)
 )
 GO
