@@ -35,6 +35,31 @@ Partial Public Module mdlGProc
         Return gf_GetDataTable(CN, sql & " ORDER BY EmployeeID", 0, 0, MaxRecords, True)
     End Function
 
+    ''' <summary>Message numbers (MessageTable.MessageAction) of the screens' reminders; the reviewer's is the number its project-center twin passes.</summary>
+    Public Enum MessageEnum
+        UserReminder = 9
+    End Enum
+
+    ''' <summary>
+    ''' The values of a report's discrete parameter {?PARAMn} when a view by a group is printed: the
+    ''' members (project IDs of project groups, else employee IDs of employee/vendor groups) of the
+    ''' groups from pFrom to pTo, as table "PARAMn" (column "ID") added to pData.
+    ''' </summary>
+    Public Sub gp_MakeGroupDiscreteDataTable(ByVal pViewBy As String, ByVal pMode As String, ByVal pParamNo As Integer, ByRef pData As DataSet,
+                                             ByVal pFrom As String, ByVal pTo As String, ByVal pOther As String)
+        Dim sql As String = "SELECT DISTINCT EmployeeID AS ID FROM EmployeeGroupDetail WHERE EGID BETWEEN ? AND ?"
+        If pViewBy.StartsWith(HttpContext.Current.Session("gs_Project_CusLabels_0") & "") Then
+            sql = "SELECT DISTINCT ProjectID AS ID FROM ProjectGroupDetail WHERE PGID BETWEEN ? AND ?"
+        End If
+        Dim table As New DataTable("PARAM" & pParamNo)
+        Using adp As New OleDbDataAdapter(sql, CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
+            adp.SelectCommand.Parameters.AddWithValue("@From", pFrom & "")
+            adp.SelectCommand.Parameters.AddWithValue("@To", pTo & "")
+            adp.Fill(table)
+        End Using
+        pData.Tables.Add(table)
+    End Sub
+
     ''' <summary>
     ''' Prints a report as gp_PrintReportNET does; "EMAIL" sends it instead: pMessage holds the
     ''' address, copy address, subject and text, tab-separated. Returns "" when done, else why not.
