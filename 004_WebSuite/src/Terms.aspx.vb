@@ -64,12 +64,12 @@ Public Class Terms
 
         BindGrid()
 
-        lb_Temp = CType(gridTerm.Controls(0).Controls(lint).FindControl("lblTermID"), Label)
+        lb_Temp = CType(gridTerm.Items(gridTerm.EditItemIndex).FindControl("lblTermID"), Label)
 
         Session("TermID") = lb_Temp.Text.Trim()
         Dim tb_temp As TextBox
 
-        tb_temp = CType(gridTerm.Controls(0).Controls(lint).FindControl("txtEditName"), TextBox)
+        tb_temp = CType(gridTerm.Items(gridTerm.EditItemIndex).FindControl("txtEditName"), TextBox)
 
         Session("TermName") = tb_temp.Text.Trim()
     End Sub
@@ -187,7 +187,7 @@ Public Class Terms
             Dim lstr_Select As String = String.Empty
 
             lstr_Select = "SELECT * FROM TermsTable " & sortfield
-            adapter = New OleDbDataAdapter(lstr_Select, CStr(Session("cnGlobal")))
+            adapter = New OleDbDataAdapter(lstr_Select, CType(Session("cnGlobal"), OleDbConnection))
             adapter.Fill(table)
             gridTerm.DataSource = table
             gridTerm.DataBind()
@@ -285,7 +285,7 @@ Public Class Terms
 
         Try
             Dim lstr_Select As String = "SELECT * FROM TermsTable where 1=0;"
-            Dim odataadp As OleDbDataAdapter = New OleDbDataAdapter(lstr_Select, CStr(Session("cnGlobal")))
+            Dim odataadp As OleDbDataAdapter = New OleDbDataAdapter(lstr_Select, CType(Session("cnGlobal"), OleDbConnection))
             Dim odt As DataTable = New DataTable
             Dim ocb As New OleDbCommandBuilder(odataadp)
 
