@@ -1,0 +1,21 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="ClientClone.aspx.vb" Inherits="WebSuite.ClientClone"%>
+<HTML>
+<HEAD id="Head1" runat="server">
+    <title id="title1" runat="server">ClientClone</title>
+</HEAD>
+<body>
+    <form id="Form1" method="post" runat="server">
+        <asp:Panel id="pnlMain" runat="server" />
+        <asp:Panel id="pnlBottom" runat="server" />
+        <asp:ImageButton id="cmbSave" runat="server" />
+        <asp:LinkButton id="lnkSave" runat="server" Text="Save" />
+        <asp:ImageButton id="cmbCancel" runat="server" />
+        <asp:LinkButton id="lnkCancel" runat="server" Text="Cancel" />
+        <asp:TextBox id="txtcClientID" runat="server" />
+        <asp:Label id="Label1" runat="server" />
+        <asp:Label id="Label2" runat="server" />
+        <asp:TextBox id="txtCloneID" runat="server" />
+        <asp:Image id="imgListCli" runat="server" />
+    </form>
+</body>
+</HTML>
