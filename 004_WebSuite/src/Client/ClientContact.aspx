@@ -103,15 +103,15 @@
         <asp:Label id="lblStreet" runat="server" />
         <asp:TextBox id="txtCliSt" runat="server" />
         <asp:Label id="Lbl1Other1" runat="server" />
-        <asp:TextBox id="TxtOther1" runat="server" />
+        <asp:TextBox id="TxtOther1" runat="server" style="top:10px;left:0px;width:150px;" />
         <asp:Label id="Lbl1Other2" runat="server" />
-        <asp:TextBox id="TxtOther2" runat="server" />
+        <asp:TextBox id="TxtOther2" runat="server" style="top:20px;left:0px;width:150px;" />
         <asp:Label id="Label18" runat="server" />
         <asp:TextBox id="txtStreet2" runat="server" />
         <asp:Label id="LblCity" runat="server" />
         <asp:TextBox id="txtCliCity" runat="server" />
         <asp:Label id="Lbl1Other3" runat="server" />
-        <asp:TextBox id="TxtOther3" runat="server" />
+        <asp:TextBox id="TxtOther3" runat="server" style="top:30px;left:0px;width:150px;" />
         <asp:Label id="lblClientState" runat="server" />
         <asp:TextBox id="txtCliState" runat="server" />
         <asp:Label id="lblClientZip" runat="server" />

@@ -98,9 +98,9 @@
         <asp:Label id="Label9" runat="server" />
         <asp:TextBox id="txtCliEmail" runat="server" />
         <asp:Label id="lblClientOther1" runat="server" />
-        <asp:TextBox id="txtOther1" runat="server" />
+        <asp:TextBox id="txtOther1" runat="server" style="top:10px;left:0px;width:150px;" />
         <asp:Label id="lblClientOther2" runat="server" />
-        <asp:TextBox id="txtOther2" runat="server" />
+        <asp:TextBox id="txtOther2" runat="server" style="top:20px;left:0px;width:150px;" />
         <asp:Label id="lblMemo" runat="server" />
         <img id="memoTimeStamp" runat="server" />
         <asp:TextBox id="txtCliMemo" runat="server" TextMode="MultiLine" />
@@ -113,9 +113,9 @@
         <asp:DropDownList id="ddClientCurrency" runat="server" />
         <asp:Label id="Label1" runat="server" />
         <asp:Label id="Label15" runat="server" />
-        <asp:DropDownList id="cmbsFS" runat="server" />
+        <asp:DropDownList id="cmbsFS" runat="server" DataValueField="FSID" DataTextField="myText" />
         <asp:Label id="Label47" runat="server" />
-        <asp:DropDownList id="cmbFSExp" runat="server" />
+        <asp:DropDownList id="cmbFSExp" runat="server" DataValueField="FSExpID" DataTextField="myText" />
         <asp:Label id="Label2" runat="server" />
         <asp:CheckBox id="chkEmailInvoice" runat="server" Text="EmailInvoice" />
         <asp:CheckBox id="chkJointInvoice" runat="server" Text="JointInvoice" />
@@ -223,11 +223,11 @@
         <asp:CheckBox id="ChckMetToExcludeExpnstax" runat="server" Text="ChckMetToExcludeExpnstax" />
         <asp:Label id="Label44" runat="server" />
         <asp:Label id="lblClientOther3" runat="server" />
-        <asp:TextBox id="txtOther3" runat="server" />
+        <asp:TextBox id="txtOther3" runat="server" style="top:30px;left:0px;width:150px;" />
         <asp:Label id="lblClientOther4" runat="server" />
-        <asp:TextBox id="txtOther4" runat="server" />
+        <asp:TextBox id="txtOther4" runat="server" style="top:40px;left:0px;width:150px;" />
         <asp:Label id="lblClientOther5" runat="server" />
-        <asp:TextBox id="txtOther5" runat="server" />
+        <asp:TextBox id="txtOther5" runat="server" style="top:50px;left:0px;width:150px;" />
         <asp:Panel id="ClientHistory" runat="server" />
         <iframe id="ifClientHistory" runat="server"></iframe>
         <asp:HiddenField id="txtDecPlaces" runat="server" />
