@@ -1014,7 +1014,7 @@ Partial Public Class Client_ClientContact
 
 #Region "Deleting Row"
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdDelete.Click
-        Call fp_DeleteCP()
+        Call fp_DeleteCP(Session("CliConID") & "")
     End Sub
 
     Private Sub fp_DeleteCP(Optional ByVal ClientConID As String = "")
@@ -1095,7 +1095,7 @@ Partial Public Class Client_ClientContact
     End Sub
 
     Private Sub lnkDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkDelete.Click
-        Call fp_DeleteCP()
+        Call fp_DeleteCP(Session("CliConID") & "")
     End Sub
 #End Region
 #Region "Getting Details of Client's Address"
