@@ -1,6 +1,6 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ClientBatchChange.aspx.vb" Inherits="WebSuite.ClientBatchChange"%>
 <HTML>
-<HEAD>
+<HEAD runat="server">
     <title>Client Batch Change</title>
 </HEAD>
 <body>

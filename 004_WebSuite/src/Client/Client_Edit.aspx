@@ -26,7 +26,7 @@
         <asp:LinkButton id="lnkClose" runat="server" Text="Close" />
         <asp:ImageButton id="cmdCancel" runat="server" />
         <asp:LinkButton id="lnkCancel" runat="server" Text="Cancel" />
-        <asp:CheckBox id="chk_Status" runat="server" Text="_Status" AutoPostBack="True" />
+        <asp:CheckBox id="chk_Status" runat="server" Text="Active only" AutoPostBack="True" />
         <asp:CheckBox id="chkFilters" runat="server" Text="Filters" />
         <asp:ImageButton id="cmdContact" runat="server" />
         <asp:LinkButton id="LnkContact" runat="server" Text="LnkContact" />
