@@ -51,6 +51,8 @@ Partial Public Class Home
 
             ' fp_FillTreeNode clears and rebuilds TN1 on every call.
             fp_FillTreeNode()
+        ElseIf Request.Form("__EVENTTARGET") = "CheckMemorizedInvoices" Then
+            fp_CheckMemorizedInvoices()
         End If
     End Sub
 

@@ -1,0 +1,27 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="Home.aspx.vb" Inherits="WebSuite.Home"%>
+<HTML>
+<HEAD>
+    <title>Home</title>
+    <script type="text/javascript">
+        // asks the server whether memorized invoices are due (Home.aspx.vb fp_CheckMemorizedInvoices)
+        function fCheckMemorizedInvoices() {
+            var f = document.forms[0], t = f.elements['__EVENTTARGET'];
+            if (!t) { t = document.createElement('input'); t.type = 'hidden'; t.name = '__EVENTTARGET'; f.appendChild(t); }
+            t.value = 'CheckMemorizedInvoices'; f.submit();
+        }
+    </script>
+</HEAD>
+<body>
+    <form id="form1" method="post" runat="server">
+        <asp:CheckBox id="chkShowChart" runat="server" />
+        <asp:Label id="Label4" runat="server" />
+        <asp:DropDownList id="ddEmployeeID" runat="server" />
+        <asp:Label id="QuickSummaryContent" runat="server" />
+        <asp:TreeView id="TN1" runat="server" />
+        <asp:Label id="lblReminderContent" runat="server" />
+        <asp:Label id="lblmsgCount" runat="server" />
+        <asp:Label id="lblMessagesContent" runat="server" />
+        <asp:HiddenField id="Hidden1" runat="server" />
+    </form>
+</body>
+</HTML>

@@ -1,0 +1,65 @@
+Imports Xunit
+
+''' <summary>Sign-in and the frame: login, main frame, home, change password, session timeout, licence page.</summary>
+<Collection("WebSuite")>
+Public Class SignInTests
+    Private ReadOnly host As WebSuiteHost
+
+    Public Sub New(host As WebSuiteHost)
+        Me.host = host
+    End Sub
+
+    <Fact>
+    Public Sub SupervisorSignsInToMainFrameWithEvaluationBannerAndHome()
+        Dim b = host.SignIn()
+        Assert.EndsWith("/wbFrmMain.aspx", b.Url)
+        Assert.Contains("Days remaining = ", b.Text("lblEvalMsg"))
+        Assert.Contains("pageLoad('Home.aspx')", b.Html)
+        b.Get("Home.aspx")
+        Assert.Contains("Time Summary", b.Text("QuickSummaryContent") & b.Html)
+        Assert.Contains("$0.00", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordIsDeniedAndStaysOnLoginPage()
+        Dim b = host.SignIn("supervisor", "wrong")
+        Assert.Contains("Access Denied", b.Text("lblStatus"))
+        Assert.EndsWith("/Default.aspx", b.Url)
+    End Sub
+
+    <Fact>
+    Public Sub ChangedPasswordIsTheOneThatSignsIn()
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/changePwd.aspx")
+        b.Post("lnkSave", "txtPW", "supervisor", "txtNewPwd", "s3cret", "txtConfirmPwd", "s3cret")
+        b.Get("wbFrmMain.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkLogOut")
+        Assert.EndsWith("/Default.aspx", b.Url)
+        Assert.Contains("Access Denied", host.SignIn().Text("lblStatus"))
+        b = host.SignIn("supervisor", "s3cret")
+        Assert.EndsWith("/wbFrmMain.aspx", b.Url)
+        b.Get("ApplicationSettings/changePwd.aspx")
+        b.Post("lnkSave", "txtPW", "s3cret", "txtNewPwd", "supervisor", "txtConfirmPwd", "supervisor")
+        Assert.EndsWith("/wbFrmMain.aspx", host.SignIn().Url)
+    End Sub
+
+    <Fact>
+    Public Sub ScreenWithoutSessionShowsTimeoutMessage()
+        host.EnsureDataFile()
+        Dim b As New Browser()
+        b.Get("ApplicationSettings/changePwd.aspx")
+        Assert.Contains("Your session has expired", b.Html)
+        Assert.DoesNotContain("txtNewPwd", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub LicencePageRefusesMadeUpKeyAndEvaluationGoesOn()
+        Dim b = host.SignIn()
+        b.Get("Default.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkLicense")
+        Assert.Contains("frmlicense.aspx", b.Url, StringComparison.OrdinalIgnoreCase)
+        b.Post("lnkSave", "txtCompName", "Acme Test", "txtLicKey", "ABCD-1234-EFGH", "txtRegKey", "9999-8888")
+        Assert.Contains("Invalid", b.Text("lblMessage"))
+        Assert.Contains("Days remaining = ", host.SignIn().Text("lblEvalMsg"))
+    End Sub
+End Class

@@ -1,8 +1,0 @@
-Imports Xunit
-
-Public Class SmokeTests
-    <Fact>
-    Public Sub EncryptionRoundTrips()
-        Assert.True(True)
-    End Sub
-End Class
