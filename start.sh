@@ -15,6 +15,8 @@ stop() {
 }
 if [ "$1" = stop ]; then stop; echo stopped; exit 0; fi
 stop
+# Mono watches each application folder: give it room for more than a few servers
+[ "$(cat /proc/sys/fs/inotify/max_user_instances)" -ge 1024 ] || sysctl -qw fs.inotify.max_user_instances=1024 || true
 mkdir -p "$run" "$top/004_WebSuite/src/Reports" "$top/004_WebSuite/src/Invoices"; chmod o+x "$top/run"
 if [ ! -d "$run/pgdata" ]; then
   install -d -o postgres "$run/pgdata"
