@@ -253,7 +253,8 @@ Public Class UserManagement
             End If
 
             strControlName = "igridWebUsers" & "$" & "ctl" & strNumber & "$" & "ichkWebUsers"
-            chkBox = CType(Page.FindControl(strControlName), CheckBox)
+            ' The row's own box: Mono numbers grid rows (ctlNN) one lower than the name built above.
+            chkBox = CType(If(intCount < iCount, igridWebUsers.Items(intCount).FindControl("ichkWebUsers"), Nothing), CheckBox)
 
 
             If chkBox Is Nothing = False Then
@@ -608,7 +609,7 @@ Public Class UserManagement
                 End If
 
                 strControlName = gridName.ID & "$" & "ctl" & strCtrlNumber & "$" & chkBoxName
-                chkBindGridCheckBox = CType(pageObj.FindControl(strControlName), CheckBox)
+                chkBindGridCheckBox = CType(gridName.Items(lonCtrlCount).FindControl(chkBoxName), CheckBox)
                 lonColumnValue = _Datatable.Rows(intRowCnt)(column_name)
                 If IsDBNull(lonColumnValue) OrElse lonColumnValue = 0 Then
                     If chkBindGridCheckBox Is Nothing = False Then
