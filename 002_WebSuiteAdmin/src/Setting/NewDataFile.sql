@@ -1274,10 +1274,10 @@ CREATE TABLE RetainerHistory (
 GO
 
 CREATE TABLE SecurityTable (
-    EmployeeID nvarchar(50) NOT NULL,
     ModuleID int NOT NULL,
-    LastUpdated datetime,
+    EmployeeID nvarchar(50) NOT NULL,
     Settings ntext,
+    LastUpdated datetime,
     PRIMARY KEY (EmployeeID, ModuleID)
 )
 GO

@@ -1,0 +1,23 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="CopyTo.aspx.vb" Inherits="WebSuite.CopyTo"%>
+<HTML>
+<HEAD runat="server">
+    <title>CopyTo</title>
+</HEAD>
+<body>
+    <form id="Form1" method="post" runat="server">
+        <asp:Panel id="Panel1" runat="server" />
+        <asp:Panel id="pnlBottom" runat="server" />
+        <asp:ImageButton id="cmbSave" runat="server" />
+        <asp:LinkButton id="lnkSave" runat="server" Text="Save" />
+        <asp:ImageButton id="cmbCancel" runat="server" />
+        <asp:LinkButton id="lnkCancel" runat="server" Text="Cancel" />
+        <asp:Label id="Label1" runat="server" />
+        <asp:TextBox id="txtEmpClone" runat="server" />
+        <asp:Image id="imgList1" runat="server" />
+        <asp:Label id="Label2" runat="server" />
+        <asp:TextBox id="txtCloneID" runat="server" />
+        <asp:Image id="imgLst2" runat="server" />
+        <asp:Label id="Label3" runat="server" />
+    </form>
+</body>
+</HTML>
