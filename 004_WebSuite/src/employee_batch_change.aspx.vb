@@ -380,7 +380,7 @@ Partial Class EmployeeBatchChange
                 '---------------
                 ' Employee NSS
                 '--------------
-                If chkSecurity.Checked = True And ddEmpSecurity.SelectedItem.Text.Trim <> "" Then
+                If chkSecurity.Checked = True AndAlso ddEmpSecurity.SelectedItem.Text.Trim <> "" Then
                     Try
                         fp_SecuritySave(dt.Rows(i)("EmployeeID").ToString.Trim)
                         dt.Rows(i)("EmpNSS") = ddEmpSecurity.SelectedItem.Text.Trim

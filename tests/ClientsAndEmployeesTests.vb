@@ -1,0 +1,133 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>Clients (list, editor, contacts) and employees (list, editor, security copy, web users).</summary>
+<Collection("WebSuite")>
+Public Class ClientsAndEmployeesTests
+    Private ReadOnly host As WebSuiteHost
+
+    Public Sub New(host As WebSuiteHost)
+        Me.host = host
+    End Sub
+
+    Private Shared Function Value(b As Browser, name As String) As String
+        Dim tag = Regex.Match(b.Html, "<input[^>]*name=""" & Regex.Escape(name) & """[^>]*>").Value
+        Return Regex.Match(tag, "value=""([^""]*)""").Groups(1).Value
+    End Function
+
+    ''' <summary>A new client saved through the editor (list's New).</summary>
+    Private Shared Function NewClient(b As Browser, id As String, company As String) As Browser
+        b.Get("Client/Client.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtCliID", id, "txtCliCo", company, "txtLastName", "Lee", "txtCliCity", "Austin")
+        Return b
+    End Function
+
+    Private Shared Function NewEmployee(b As Browser, id As String) As Browser
+        b.Get("Employee/Employee.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpID", id, "txtEmpFName", "Ann", "txtEmpLName", "Smith", "txtEmpBR", "85", "txtEmpCR", "40")
+        Return b
+    End Function
+
+    ''' <summary>Finds the ID on a list screen and presses its row's delete button.</summary>
+    Private Shared Sub FindAndDelete(b As Browser, list As String, grid As String, id As String)
+        b.Get(list)
+        b.Post("cmdFind", "txtFind", id)
+        b.Post(Regex.Match(b.Html, "name=""(" & grid & "\$ctl\d+\$imgDeleteButton)""").Groups(1).Value)
+    End Sub
+
+    <Fact>
+    Public Sub ClientListFindsBatchChangesAndDeletesAClient()
+        Dim b = NewClient(host.SignIn(), "T10A", "Alpha Co")
+        NewClient(b, "T10B", "Beta Co")
+        b.Get("Client/Client.aspx")
+        b.Post("cmdFind", "txtFind", "T10A")
+        Assert.Contains("ClientID=T10A", b.Html)
+        Assert.DoesNotContain("ClientID=T10B", b.Html)
+        b.Get("Client/ClientBatchChange.aspx?CIDs=_T10A_T10B")
+        b.Post("cmdSave", "chkCity", "on", "txtClientCity", "Tucson")
+        b.Get("Client/Client_Edit.aspx?ClientID=T10B")
+        Assert.Equal("Tucson", Value(b, "txtCliCity"))
+        FindAndDelete(b, "Client/Client.aspx", "gridClient", "T10B")
+        b.Post("cmdFind", "txtFind", "")
+        Assert.DoesNotContain("ClientID=T10B", b.Html)
+        Assert.Contains("ClientID=T10A", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ClientEditorUpdatesAndClonesAClient()
+        Dim b = NewClient(host.SignIn(), "T11A", "Gamma Co")
+        b.Post("cmdUpdate", "txtCliCo", "Gamma Corp")
+        b.Get("Client/ClientClone.aspx")
+        b.Post("cmbSave", "txtCloneID", "T11B")
+        b.Get("Client/Client_Edit.aspx?ClientID=T11B")
+        Assert.Equal("Gamma Corp", Value(b, "txtCliCo"))
+        Assert.Equal("Austin", Value(b, "txtCliCity"))
+        b.Get("Client/ClientHistory.aspx")
+        Assert.Contains("T11B", b.Text("lblClientID"))
+    End Sub
+
+    <Fact>
+    Public Sub ClientContactsAreAddedUpdatedClonedAndDeleted()
+        Dim b = NewClient(host.SignIn(), "T12", "Delta Co")
+        b.Get("Client/ClientContact.aspx?cliID=T12")
+        b.Post("cmdAddNew")
+        b.Post("cmdSave", "txtCliConID", "T12C1", "txtFName", "Bob", "txtLastName", "Stone")
+        Assert.Contains(">T12C1</a>", b.Html)
+        b.Post(Nothing, "__EVENTTARGET", Regex.Match(b.Html, "(gridClientContact\$ctl0[2-9]\$ctl00)").Groups(1).Value)
+        b.Post("cmdUpdate", "txtFName", "Robert")
+        b.Get("Client/ClientContactClone.aspx")
+        b.Post("cmbSave", "txtCloneID", "T12C2")
+        b.Get("Client/ClientContact.aspx?cliID=T12")
+        b.Post(Nothing) ' the clone popup refreshes its opener
+        Assert.Contains(">T12C2</a>", b.Html)
+        Assert.Contains(">Robert<", b.Html)
+        b.Post(Regex.Match(b.Html, "name=""(gridClientContact\$ctl\d+\$imgDeleteButton)""").Groups(1).Value)
+        Assert.DoesNotContain(">T12C1</a>", b.Html)
+        Assert.Contains(">T12C2</a>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub EmployeeListFindsBatchChangesAndDeletesAnEmployee()
+        Dim b = NewEmployee(host.SignIn(), "T25A")
+        NewEmployee(b, "T25B")
+        b.Get("Employee/Employee.aspx")
+        b.Post("cmdFind", "txtFind", "T25")
+        Assert.Contains("EmployeeID=T25A", b.Html)
+        Assert.DoesNotContain("EmployeeID=SUPERVISOR", b.Html)
+        b.Get("Employee/EmployeeBatchChange.aspx?EIDs=_T25A")
+        b.Post("cmdSave", "chkEmpTitle", "on", "txtEmpTitle", "Surveyor")
+        Assert.Contains("Changes applied successfully", b.Html)
+        b.Get("Employee/EmployeeView.aspx?EmployeeID=T25A")
+        Assert.Equal("Surveyor", Value(b, "txtEmpTitle"))
+        FindAndDelete(b, "Employee/Employee.aspx", "gridEmp", "T25B")
+        b.Post("cmdFind", "txtFind", "T25")
+        Assert.DoesNotContain("EmployeeID=T25B", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub EmployeeEditorSavesRatesAndClonesAnEmployee()
+        Dim b = NewEmployee(host.SignIn(), "T26A")
+        Assert.Contains("Data saved successfully", b.Html)
+        b.Post("cmdSave", "txtEmpBR", "90")
+        b.Get("Employee/EmployeeClone.aspx")
+        b.Post("cmbSave", "txtCloneID", "T26B")
+        b.Get("Employee/EmployeeView.aspx?EmployeeID=T26B")
+        Assert.Equal("$90.00", Value(b, "txtEmpBR"))
+        Assert.Equal("Smith", Value(b, "txtEmpLName"))
+    End Sub
+
+    <Fact>
+    Public Sub WebUserGetsAPasswordAndSignsIn()
+        Dim b = NewEmployee(host.SignIn(), "T28")
+        b.Get("Employee/UserManagement.aspx")
+        Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>T28<").Groups(1).Value
+        b.Post("ibtnSave", row & "$ichkWebUsers", "on")
+        Assert.Matches("name=""" & Regex.Escape(row) & "\$ichkWebUsers""[^>]*checked", b.Html)
+        b.Post(Nothing, "__EVENTTARGET", row & "$ctl00")
+        b.Post("btnSavePassword", "txtNewPwd", "pw28", "txtConfirmPwd", "pw28")
+        Assert.Contains("Password changed successfully", b.Html)
+        Assert.EndsWith("/wbFrmMain.aspx", host.SignIn("T28", "pw28").Url)
+    End Sub
+End Class
