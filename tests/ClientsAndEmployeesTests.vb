@@ -121,7 +121,7 @@ Public Class ClientsAndEmployeesTests
     <Fact>
     Public Sub WebUserGetsAPasswordAndSignsIn()
         Dim b = NewEmployee(host.SignIn(), "T28")
-        b.Get("Employee/UserManagement.aspx")
+        b.Get("UserManagement.aspx")
         Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>T28<").Groups(1).Value
         b.Post("ibtnSave", row & "$ichkWebUsers", "on")
         Assert.Matches("name=""" & Regex.Escape(row) & "\$ichkWebUsers""[^>]*checked", b.Html)

@@ -76,7 +76,7 @@
         <a id="tab_globalsetting" runat="server" href="javascript:pageLoad('ApplicationSettings/GlobalSettings.aspx')">globalsetting</a>
         <a id="tab_company" runat="server">company</a>
         <a id="tab_security" runat="server" href="javascript:pageLoad('Employee/Security.aspx')">security</a>
-        <a id="tab_managewebuser" runat="server" href="javascript:pageLoad('Employee/UserManagement.aspx')">managewebuser</a>
+        <a id="tab_managewebuser" runat="server" href="javascript:pageLoad('UserManagement.aspx')">managewebuser</a>
         <a id="tab_customlabel" runat="server" href="javascript:pageLoad('ApplicationSettings/CustomLabel.aspx')">customlabel</a>
         <a id="tab_logviewer" runat="server" href="javascript:pageLoad('ApplicationSettings/Logviewer.aspx')">logviewer</a>
         <a id="tab_password" runat="server" href="javascript:pageLoad('ApplicationSettings/changePwd.aspx')">password</a>
