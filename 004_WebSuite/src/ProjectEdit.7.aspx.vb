@@ -442,7 +442,7 @@ Partial Class Project_ProjectEdit
                     _comm3 = New OleDb.OleDbCommand(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
                     _comm3.Parameters.AddWithValue("@ProjectID", txtProjPhase.Text)
                     Dim conAmount As Double = _comm3.ExecuteScalar
-                    txtContractAmt.Text = Decimal.Round((CDbl(txtPhasePercent.Text) * conAmount) / 100, gs_DecimalPlacesForAmounts)
+                    txtContractAmt.Text = Decimal.Round(CDec((CDbl(txtPhasePercent.Text) * conAmount) / 100), gs_DecimalPlacesForAmounts)
                 End If
             Catch ex As Exception
             Finally

@@ -1,0 +1,381 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="ProjectEdit.aspx.vb" Inherits="WebSuite.Project_ProjectEdit"%>
+<HTML>
+<HEAD>
+    <title>Project</title>
+</HEAD>
+<body>
+    <form id="Form1" method="post" runat="server">
+        <asp:DropDownList ID="cmbContact2" runat="server"></asp:DropDownList>
+        <asp:ImageButton ID="imgClientContact" runat="server" AlternateText="imgClientContact" />
+        <asp:CheckBox ID="SendInvoiceToContacts" runat="server" />
+        <asp:Label ID="Label90" runat="server" />
+        <asp:CheckBox ID="chkCustInvoiceNo" runat="server" />
+        <asp:CheckBox ID="chkJoint_Invoice" runat="server" />
+        <asp:CheckBox ID="chkEmail_Invoice" runat="server" />
+        <asp:Label ID="Label91" runat="server" />
+        <asp:TextBox ID="txtLastInvNo" runat="server" />
+        <asp:Label ID="Label92" runat="server" />
+        <asp:Label ID="Label93" runat="server" />
+        <asp:TextBox ID="txtLastInvNoSuffix" runat="server" />
+        <asp:TextBox ID="txtLastInvNoPrefix" runat="server" />
+        <asp:LinkButton ID="lnkMemorize" runat="server">lnkMemorize</asp:LinkButton>
+        <asp:HiddenField ID="hiddenProjPhase" runat="server" />
+        <asp:HiddenField ID="hdnMainProjAddress" runat="server" />
+        <asp:DropDownList ID="ddHddAddLst" runat="server"></asp:DropDownList>
+        <asp:Image ID="imgMemorize" runat="server" />
+        <asp:Panel ID="pnlAccountTab" runat="server"></asp:Panel>
+        <asp:Label ID="Label47" runat="server" />
+        <asp:TextBox ID="lblTotAmtBilled" runat="server" />
+        <asp:Label ID="Label48" runat="server" />
+        <asp:TextBox ID="lblGrossBilled" runat="server" />
+        <asp:Label ID="Label49" runat="server" />
+        <asp:Label ID="Label50" runat="server" />
+        <asp:TextBox ID="lblEarnedValue" runat="server" />
+        <asp:Label ID="Label52" runat="server" />
+        <asp:TextBox ID="lblEarnedValuePercent" runat="server" />
+        <asp:TextBox ID="lblExtraServicesBilled" runat="server" />
+        <asp:TextBox ID="lblTotalUnBilled" runat="server" />
+        <asp:TextBox ID="lblTotalExpUnBilled" runat="server" />
+        <asp:TextBox ID="lblExtraExpUnBilled" runat="server" />
+        <asp:TextBox ID="lblExpUnBilled" runat="server" />
+        <asp:TextBox ID="lblTotalServicesUnBilled" runat="server" />
+        <asp:TextBox ID="lblExtraServicesUnBilled" runat="server" />
+        <asp:TextBox ID="lblServicesUnBilled" runat="server" />
+        <asp:TextBox ID="lblServiceAmtBilledToDt" runat="server" />
+        <asp:Label ID="Label53" runat="server" />
+        <asp:Label ID="Label54" runat="server" />
+        <asp:Label ID="Label55" runat="server" />
+        <asp:Label ID="Label56" runat="server" />
+        <asp:Label ID="Label57" runat="server" />
+        <asp:Label ID="Label58" runat="server" />
+        <asp:Label ID="Label59" runat="server" />
+        <asp:Label ID="Label60" runat="server" />
+        <asp:TextBox ID="lblNetLaborCost" runat="server" />
+        <asp:TextBox ID="lblExtraLaborCost" runat="server" />
+        <asp:TextBox ID="lblTotLbrCostAmt" runat="server" />
+        <asp:TextBox ID="lblNonReimbExpCost" runat="server" />
+        <asp:TextBox ID="lblReimbExpCost" runat="server" />
+        <asp:TextBox ID="lblTotExpCostAmt" runat="server" />
+        <asp:TextBox ID="lblTotalCost" runat="server" />
+        <asp:Label ID="Label61" runat="server" />
+        <asp:Label ID="Label62" runat="server" />
+        <asp:Label ID="Label63" runat="server" />
+        <asp:Label ID="Label64" runat="server" />
+        <asp:Label ID="Label65" runat="server" />
+        <asp:Label ID="Label66" runat="server" />
+        <asp:Label ID="Label123" runat="server" />
+        <asp:Label ID="Label68" runat="server" />
+        <asp:Label ID="Label69" runat="server" />
+        <asp:Label ID="Label70" runat="server" />
+        <asp:Label ID="Label71" runat="server" />
+        <asp:Label ID="Label72" runat="server" />
+        <asp:Label ID="Label73" runat="server" />
+        <asp:TextBox ID="LblTotalAHours" runat="server" />
+        <asp:TextBox ID="LblTotalBHours" runat="server" />
+        <asp:TextBox ID="lblRetUsed" runat="server" />
+        <asp:TextBox ID="lblNetLaborBillAmt" runat="server" />
+        <asp:TextBox ID="lblExtraLaborAmt" runat="server" />
+        <asp:TextBox ID="lblExpBilled" runat="server" />
+        <asp:TextBox ID="lblExtraExpBillable" runat="server" />
+        <asp:TextBox ID="lblTotalServicesBilled" runat="server" />
+        <asp:TextBox ID="lblTotLbrBillAmt" runat="server" />
+        <asp:TextBox ID="lblProjRetainerAvl" runat="server" />
+        <asp:TextBox ID="lblTotalBillable" runat="server" />
+        <asp:TextBox ID="lblTotalExpBillable" runat="server" />
+        <asp:TextBox ID="lblTotExpBillAmt" runat="server" />
+        <asp:TextBox ID="lblTotAmtBillable" runat="server" />
+        <asp:TextBox ID="lblExtraExpBIlled" runat="server" />
+        <asp:TextBox ID="lblExpenseAmtBilledToDt" runat="server" />
+        <asp:TextBox ID="lblRetainerPaid" runat="server" />
+        <asp:TextBox ID="lblTotAmtPaid" runat="server" />
+        <asp:TextBox ID="lblTotalAmtOwed" runat="server" />
+        <asp:ImageButton ID="btnPrint" runat="server" AlternateText="btnPrint" />
+        <asp:LinkButton ID="Linkbutton1" runat="server">Linkbutton1</asp:LinkButton>
+        <asp:Label ID="Label74" runat="server" />
+        <asp:TextBox ID="lblCliRetainerAvl" runat="server" />
+        <asp:CheckBox ID="chkCumulativeData" runat="server" AutoPostBack="True" />
+        <asp:TextBox ID="lblBillAmt" runat="server" />
+        <asp:Label ID="lblHeaderBilled" runat="server" />
+        <asp:Label ID="Label122" runat="server" />
+        <asp:Label ID="Label121" runat="server" />
+        <asp:Label ID="Label120" runat="server" />
+        <asp:Label ID="lblTotalSpent" runat="server" />
+        <asp:TextBox ID="txtTotalSpent" runat="server" />
+        <asp:Label ID="l2" runat="server" />
+        <asp:Label ID="l1" runat="server" />
+        <asp:Label ID="l0" runat="server" />
+        <asp:ImageButton ID="cmdRefresh" runat="server" AlternateText="cmdRefresh" />
+        <asp:LinkButton ID="lnkRefresh" runat="server">lnkRefresh</asp:LinkButton>
+        <asp:Panel ID="pnlOptionTab" runat="server"></asp:Panel>
+        <asp:Label ID="Label77" runat="server" />
+        <asp:TextBox ID="txtPhasePercent" runat="server" />
+        <asp:Label ID="Label78" runat="server" />
+        <asp:TextBox ID="txtPhaseDescription" runat="server" />
+        <asp:Label ID="Label89" runat="server" />
+        <asp:TextBox ID="txtProjPhase" runat="server" AutoPostBack="True" />
+        <asp:LinkButton ID="lstProject" runat="server">lstProject</asp:LinkButton>
+        <asp:Label ID="Label15" runat="server" />
+        <asp:CheckBox ID="chkProjectIsPhase" runat="server" />
+        <asp:TextBox ID="txtMenoOnInvoice" runat="server" />
+        <asp:Panel ID="pnlSubOptions" runat="server"></asp:Panel>
+        <asp:Label ID="lblProjMET" runat="server" />
+        <asp:TextBox ID="MainExpenseTax" runat="server" />
+        <asp:Label ID="Label76" runat="server" />
+        <asp:Label ID="lblProjMST" runat="server" />
+        <asp:TextBox ID="MainServiceTax" runat="server" />
+        <asp:Label ID="Label87" runat="server" />
+        <asp:Label ID="Label85" runat="server" />
+        <asp:TextBox ID="txtInterestMonthly" runat="server" />
+        <asp:Label ID="Label86" runat="server" />
+        <asp:Label ID="Label83" runat="server" />
+        <asp:TextBox ID="txtInterestDays" runat="server" />
+        <asp:Label ID="Label84" runat="server" />
+        <asp:Label ID="Label82" runat="server" />
+        <asp:Label ID="Label81" runat="server" />
+        <asp:Label ID="Label88" runat="server" />
+        <asp:Panel ID="PanelCustomContainer2" runat="server"></asp:Panel>
+        <asp:Label ID="lblProjOther7" runat="server" />
+        <asp:Label ID="lblProjOther6" runat="server" />
+        <asp:Label ID="lblProjOther5" runat="server" />
+        <asp:TextBox ID="txtOther5" runat="server" />
+        <asp:TextBox ID="txtOther6" runat="server" />
+        <asp:TextBox ID="txtOther7" runat="server" />
+        <asp:Panel ID="pnlGrouping" runat="server"></asp:Panel>
+        <asp:Label ID="Label125" runat="server" />
+        <asp:TextBox ID="txtDefaultGroup" runat="server" />
+        <asp:Image ID="lstGpID" runat="server" />
+        <asp:Label ID="Label126" runat="server" />
+        <asp:Label ID="Label124" runat="server" />
+        <img id="imgGroups" runat="server" />
+        <asp:Panel ID="PnlProjectGroups" runat="server"></asp:Panel>
+        <asp:TextBox ID="txtProjGrp" runat="server" AutoPostBack="True" />
+        <asp:CheckBoxList ID="lstGroups" runat="server"></asp:CheckBoxList>
+        <asp:Panel ID="pnlTemplates" runat="server"></asp:Panel>
+        <asp:CheckBox ID="ddInvType" runat="server" />
+        <asp:CheckBox ID="ddJointType" runat="server" />
+        <asp:CheckBox ID="ddStatType" runat="server" />
+        <asp:CheckBox ID="ddMIType" runat="server" />
+        <asp:Label ID="Label1" runat="server" />
+        <asp:Label ID="Label22" runat="server" />
+        <asp:Label ID="Label26" runat="server" />
+        <asp:Label ID="Label27" runat="server" />
+        <asp:Label ID="Label28" runat="server" />
+        <asp:Label ID="Label29" runat="server" />
+        <asp:Label ID="Label32" runat="server" />
+        <asp:Label ID="Label33" runat="server" />
+        <asp:Label ID="Label34" runat="server" />
+        <asp:TextBox ID="txtInvFile" runat="server" AutoPostBack="True" />
+        <asp:TextBox ID="txtJointFile" runat="server" />
+        <asp:TextBox ID="txtStatFile" runat="server" />
+        <asp:TextBox ID="txtMIFile" runat="server" />
+        <asp:Image ID="cmdBrowseInv" runat="server" />
+        <asp:Image ID="cmdBrowseJoint" runat="server" />
+        <asp:Image ID="cmdBrowseStat" runat="server" />
+        <asp:Image ID="cmdBrowseMI" runat="server" />
+        <asp:Panel ID="pnlRules" runat="server"></asp:Panel>
+        <asp:CheckBox ID="chkSkipELEval" runat="server" />
+        <asp:CheckBox ID="chkSkipTEEval" runat="server" />
+        <asp:TextBox ID="txtFixedFeePercentage" runat="server" />
+        <asp:TextBox ID="lblID" runat="server" />
+        <asp:TextBox ID="txtName" runat="server" />
+        <asp:TextBox ID="txtCountry" runat="server" />
+        <asp:TextBox ID="txtCity" runat="server" />
+        <asp:TextBox ID="txtZip" runat="server" />
+        <asp:TextBox ID="txtPONumber" runat="server" />
+        <asp:Label ID="Label20" runat="server" />
+        <asp:Label ID="lblJournal" runat="server" />
+        <asp:TextBox ID="txtMemo" runat="server" />
+        <asp:Label ID="lblProjDueDate" runat="server" />
+        <asp:DropDownList ID="cmbDDDay" runat="server"></asp:DropDownList>
+        <asp:DropDownList ID="cmbDDMonth" runat="server"></asp:DropDownList>
+        <asp:DropDownList ID="cmbDDYear" runat="server"></asp:DropDownList>
+        <asp:Label ID="Label21" runat="server" />
+        <asp:DropDownList ID="cmbStartDay" runat="server"></asp:DropDownList>
+        <asp:DropDownList ID="cmbStartMonth" runat="server"></asp:DropDownList>
+        <asp:DropDownList ID="cmbStartYear" runat="server"></asp:DropDownList>
+        <asp:Label ID="Label23" runat="server" />
+        <asp:Label ID="lblCustomHR" runat="server" />
+        <asp:Label ID="Label8" runat="server" />
+        <asp:ImageButton ID="cmdAddNewClient" runat="server" AlternateText="cmdAddNewClient" />
+        <asp:Image ID="imgList" runat="server" />
+        <asp:Label ID="Label30" runat="server" />
+        <asp:Label ID="Label31" runat="server" />
+        <asp:TextBox ID="txtExpAmt" runat="server" />
+        <asp:TextBox ID="txtLaborAmt" runat="server" />
+        <asp:Image ID="imgLstClient" runat="server" />
+        <asp:TextBox ID="txtState" runat="server" />
+        <asp:Image ID="imgJournal" runat="server" />
+        <img id="memoTimeStamp" runat="server" />
+        <asp:TextBox ID="txtStreet" runat="server" />
+        <asp:TextBox ID="txtProjPercentComplete" runat="server" />
+        <asp:TextBox ID="txtProjectSettelementAmt" runat="server" />
+        <asp:CheckBox ID="ChkSameasClient" runat="server" />
+        <asp:LinkButton ID="lnkClientFilters" runat="server">lnkClientFilters</asp:LinkButton>
+        <asp:LinkButton ID="lnkEmpProjFilters" runat="server">lnkEmpProjFilters</asp:LinkButton>
+        <asp:Button ID="btnCreatePhase" runat="server" Text="btnCreatePhase" />
+        <asp:Panel ID="PanelCustomContainer" runat="server"></asp:Panel>
+        <asp:Label ID="lblProjOther1" runat="server" />
+        <asp:Label ID="lblProjOther2" runat="server" />
+        <asp:Label ID="lblProjOther3" runat="server" />
+        <asp:Label ID="lblProjOther4" runat="server" />
+        <asp:TextBox ID="txtOther1" runat="server" />
+        <asp:TextBox ID="txtOther2" runat="server" />
+        <asp:TextBox ID="txtOther3" runat="server" />
+        <asp:TextBox ID="txtOther4" runat="server" />
+        <asp:Panel ID="pnlBillingTab" runat="server"></asp:Panel>
+        <asp:Label ID="Label35" runat="server" />
+        <asp:Label ID="Label38" runat="server" />
+        <asp:Label ID="Label39" runat="server" />
+        <asp:TextBox ID="mskRecurring" runat="server" />
+        <asp:Label ID="Label94" runat="server" />
+        <asp:Label ID="Label96" runat="server" />
+        <asp:TextBox ID="txtRetainage" runat="server" />
+        <asp:Label ID="Label95" runat="server" />
+        <asp:TextBox ID="txtRetainageMaxAmt" runat="server" />
+        <asp:Label ID="lblMinRetainer" runat="server" />
+        <asp:TextBox ID="txtMinRetainer" runat="server" />
+        <asp:DropDownList ID="cmbFreq" runat="server"></asp:DropDownList>
+        <asp:Label ID="Label36" runat="server" />
+        <asp:Label ID="Label40" runat="server" />
+        <asp:Label ID="Label41" runat="server" />
+        <asp:Label ID="Label42" runat="server" />
+        <asp:DropDownList ID="cmbBudget" runat="server"></asp:DropDownList>
+        <asp:DropDownList ID="cmbFS2" runat="server"></asp:DropDownList>
+        <asp:DropDownList ID="cmbFSExp2" runat="server"></asp:DropDownList>
+        <asp:Label ID="lbEstimate" runat="server" />
+        <asp:DropDownList ID="ddlEstimate" runat="server"></asp:DropDownList>
+        <asp:Label ID="Label9" runat="server" />
+        <asp:Label ID="Label25" runat="server" />
+        <asp:DropDownList ID="ddProjectTerm" runat="server"></asp:DropDownList>
+        <asp:Label ID="Label24" runat="server" />
+        <asp:DropDownList ID="ddProjectCurrency" runat="server"></asp:DropDownList>
+        <asp:Label ID="lblTrigType" runat="server" />
+        <asp:Label ID="Label46" runat="server" />
+        <asp:DropDownList ID="cmbDFS2" runat="server"></asp:DropDownList>
+        <asp:Label ID="lblTriggerType" runat="server" />
+        <asp:Label ID="lblTriggerValue" runat="server" />
+        <asp:DropDownList ID="ddlTriggerType" runat="server"></asp:DropDownList>
+        <asp:TextBox ID="txtTriggerValue" runat="server" />
+        <asp:Label ID="Label37" runat="server" />
+        <asp:Label ID="Label45" runat="server" />
+        <asp:TextBox ID="mskRetainerAmt" runat="server" />
+        <asp:ImageButton ID="cmdRetainerPrint" runat="server" AlternateText="cmdRetainerPrint" />
+        <asp:Label ID="Label43" runat="server" />
+        <asp:TextBox ID="txtProfileCode" runat="server" />
+        <asp:Label ID="Label44" runat="server" />
+        <asp:Panel ID="pnlBottom" runat="server"></asp:Panel>
+        <asp:ImageButton ID="cmdPrint" runat="server" AlternateText="cmdPrint" />
+        <asp:LinkButton ID="lnkPrint" runat="server">lnkPrint</asp:LinkButton>
+        <asp:ImageButton ID="cmdLinkFile" runat="server" AlternateText="cmdLinkFile" />
+        <asp:LinkButton ID="lnkAttachFiles" runat="server">lnkAttachFiles</asp:LinkButton>
+        <asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />
+        <asp:LinkButton ID="lnkSave" runat="server">lnkSave</asp:LinkButton>
+        <asp:ImageButton ID="cmdClose" runat="server" AlternateText="cmdClose" />
+        <asp:LinkButton ID="lnkClose" runat="server">lnkClose</asp:LinkButton>
+        <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
+        <asp:ImageButton ID="cmdViewTasks" runat="server" AlternateText="cmdViewTasks" />
+        <asp:LinkButton ID="lnkViewTasks" runat="server">lnkViewTasks</asp:LinkButton>
+        <asp:Panel ID="pnlTab" runat="server"></asp:Panel>
+        <asp:LinkButton ID="lnkProjHistory" runat="server">lnkProjHistory</asp:LinkButton>
+        <asp:LinkButton ID="lnkAssign" runat="server">lnkAssign</asp:LinkButton>
+        <asp:LinkButton ID="lnkProjJournal" runat="server">lnkProjJournal</asp:LinkButton>
+        <asp:ImageButton ID="cmdPrevious" runat="server" AlternateText="cmdPrevious" />
+        <asp:LinkButton ID="lnkPrevious" runat="server">lnkPrevious</asp:LinkButton>
+        <asp:ImageButton ID="cmdNext" runat="server" AlternateText="cmdNext" />
+        <asp:LinkButton ID="lnkNext" runat="server">lnkNext</asp:LinkButton>
+        <asp:Label ID="Label4" runat="server" />
+        <asp:Label ID="lblProjSettelement" runat="server" />
+        <asp:LinkButton ID="listlinkMgr" runat="server">listlinkMgr</asp:LinkButton>
+        <asp:LinkButton ID="lnklistClient" runat="server">lnklistClient</asp:LinkButton>
+        <asp:Label ID="lblStreet2" runat="server" />
+        <asp:Label ID="lblProject" runat="server" />
+        <asp:Label ID="lblProjCode" runat="server" />
+        <asp:Label ID="lblProjPhase" runat="server" />
+        <asp:Label ID="Label3" runat="server" />
+        <asp:Label ID="Label5" runat="server" />
+        <asp:Label ID="lblProjState" runat="server" />
+        <asp:Label ID="Label6" runat="server" />
+        <asp:Label ID="lblProjZip" runat="server" />
+        <asp:Label ID="Label11" runat="server" />
+        <asp:Label ID="Label12" runat="server" />
+        <asp:Label ID="Label14" runat="server" />
+        <asp:Label ID="lblEstimate" runat="server" />
+        <asp:Label ID="Label16" runat="server" />
+        <asp:Label ID="Label17" runat="server" />
+        <asp:Label ID="Label18" runat="server" />
+        <asp:TextBox ID="txtContAmtHide" runat="server" />
+        <asp:Label ID="lblFixedFee" runat="server" />
+        <asp:Label ID="lblPercent" runat="server" />
+        <asp:TextBox ID="txtFixedFee" runat="server" />
+        <asp:CheckBox ID="chkStopatLimit" runat="server" />
+        <asp:CheckBox ID="chkCtrlHrs" runat="server" />
+        <asp:CheckBox ID="chkCtrlUnits" runat="server" />
+        <asp:CheckBox ID="chkUnPostTEEL" runat="server" />
+        <asp:CheckBox ID="chkACRateSwitch" runat="server" />
+        <asp:CheckBox ID="chkUse_ACfromBudgetOnly" runat="server" />
+        <asp:CheckBox ID="chkUse_ECfromBudgetOnly" runat="server" />
+        <asp:CheckBox ID="chkUseEmpfromBudg" runat="server" />
+        <asp:CheckBox ID="chkMSTExcServiceTax" runat="server" />
+        <asp:CheckBox ID="chkUnPostEL" runat="server" />
+        <asp:CheckBox ID="chkautoappEL" runat="server" />
+        <asp:CheckBox ID="chkautoappTE" runat="server" />
+        <asp:CheckBox ID="chkShowGSTOnInvoices" runat="server" />
+        <asp:CheckBox ID="chkMETExcExpenseTax" runat="server" />
+        <asp:CheckBox ID="chkProjectMemo" runat="server" />
+        <asp:CheckBox ID="chkTEMemoRequired" runat="server" />
+        <asp:CheckBox ID="chkELMemoRequired" runat="server" />
+        <asp:CheckBox ID="chkAlwaysShowBR" runat="server" />
+        <asp:CheckBox ID="chkTaxExempted" runat="server" />
+        <asp:CheckBox ID="chkExpensePartOfContract" runat="server" />
+        <asp:CheckBox ID="ChkShowAccountSummaryOnInvoices" runat="server" />
+        <asp:CheckBox ID="ChkPCOff" runat="server" />
+        <asp:Panel ID="pnlHistory" runat="server"></asp:Panel>
+        <iframe id="ifProjectHistory" runat="server"></iframe>
+        <asp:HiddenField ID="hdnGetClientSFSnEFSConfirm" runat="server" />
+        <asp:HiddenField ID="txtDecPlaces" runat="server" />
+        <asp:HiddenField ID="hiddenProPercentComp" runat="server" />
+        <asp:HiddenField ID="txtBufferState" runat="server" />
+        <asp:TextBox ID="HiddenField1" runat="server" />
+        <asp:TextBox ID="txtTemp" runat="server" />
+        <asp:LinkButton ID="lnkRetainerInvoice1" runat="server">lnkRetainerInvoice1</asp:LinkButton>
+        <asp:LinkButton ID="lnkRetainerInvoice2" runat="server">lnkRetainerInvoice2</asp:LinkButton>
+        <asp:LinkButton ID="lnkRetainerInvoice3" runat="server">lnkRetainerInvoice3</asp:LinkButton>
+        <asp:HiddenField ID="hiddenconfirmRetainerInvoice" runat="server" />
+        <asp:TextBox ID="txtRulesPanelFlag" runat="server" />
+        <asp:HiddenField ID="hdnSetFocus" runat="server" />
+        <asp:HiddenField ID="hdnPrjPhasesStatusChange" runat="server" />
+        <asp:HiddenField ID="hdnContractAmountChanged" runat="server" />
+        <asp:HiddenField ID="hdnPrjPhasesCustomInvoicenoChange" runat="server" />
+        <asp:HiddenField ID="currentDateString" runat="server" />
+        <asp:HiddenField ID="hdnPrevContractAmtValue" runat="server" />
+        <asp:HiddenField ID="hdnContAmtChangeForPhases" runat="server" />
+        <asp:HiddenField ID="hdnContractAmountPhaseChanged" runat="server" />
+        <asp:HiddenField ID="ContractAmountValue" runat="server" />
+        <asp:ImageButton ID="cmdHelp" runat="server" AlternateText="cmdHelp" />
+        <asp:LinkButton ID="lnkHelp" runat="server">lnkHelp</asp:LinkButton>
+        <asp:ImageButton ID="cmdClone" runat="server" AlternateText="cmdClone" />
+        <asp:LinkButton ID="lnkClone" runat="server">lnkClone</asp:LinkButton>
+        <asp:ImageButton ID="cmdGroup" runat="server" AlternateText="cmdGroup" />
+        <asp:LinkButton ID="lnkGroup" runat="server">lnkGroup</asp:LinkButton>
+        <asp:ImageButton ID="cmdNew" runat="server" AlternateText="cmdNew" />
+        <asp:LinkButton ID="lnkNew" runat="server">lnkNew</asp:LinkButton>
+        <asp:ImageButton ID="cmdTasks" runat="server" AlternateText="cmdTasks" />
+        <asp:LinkButton ID="lnkTasks" runat="server">lnkTasks</asp:LinkButton>
+        <asp:Panel ID="btnGeneral" runat="server"></asp:Panel>
+        <asp:Panel ID="btnBilling" runat="server"></asp:Panel>
+        <asp:Panel ID="btnOptions" runat="server"></asp:Panel>
+        <asp:Panel ID="btnTemplates" runat="server"></asp:Panel>
+        <asp:Panel ID="btnAccount" runat="server"></asp:Panel>
+        <asp:Panel ID="pnlGeneralTab" runat="server"></asp:Panel>
+        <asp:TextBox ID="txtMangr" runat="server" AutoPostBack="True" />
+        <asp:TextBox ID="txtClientAjax" runat="server" AutoPostBack="True" />
+        <asp:TextBox ID="txtStreet2" runat="server" />
+        <asp:TextBox ID="txtCode" runat="server" />
+        <asp:TextBox ID="txtPhase" runat="server" />
+        <asp:DropDownList ID="cmbContractType" runat="server" AutoPostBack="True"></asp:DropDownList>
+        <asp:DropDownList ID="cmbStatus" runat="server" AutoPostBack="True"></asp:DropDownList>
+        <asp:TextBox ID="txtContractAmt" runat="server" />
+        <asp:TextBox ID="txtpnl" runat="server" />
+    </form>
+</body>
+</HTML>
