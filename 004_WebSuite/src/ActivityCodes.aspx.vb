@@ -197,7 +197,7 @@ Public Class ActivityCodes
             'Initialise the date formatting string
             'used in java scripts call later on .this date string will be used as a parameter, when launching another window that
             'needs the shortdatessetting info
-            currentDateString.Value = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower()
+            currentDateString.Value = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower()
             currentDateString.Value = currentDateString.Value.Replace("yyyy", "yy")
             If Not Request.QueryString("ActivityID") Is Nothing Then
                 If Request.QueryString("ActivityID") <> "" Then
@@ -1446,8 +1446,8 @@ Public Class ActivityCodes
 
     End Sub
     Private Function ff_ToUSDecimal(ByVal value As String) As Decimal
-        Dim sValue As String = Convert.ToString(gf_ConvertNumToUSDecimal(value), Globalization.CultureInfo.InvariantCulture)
-        Return Decimal.Parse(sValue.Trim, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture)
+        Dim sValue As String = Convert.ToString(gf_ConvertNumToUSDecimal(value), System.Globalization.CultureInfo.InvariantCulture)
+        Return Decimal.Parse(sValue.Trim, System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture)
     End Function
     '---------------------------------------------------
     ' Saves Record to Activity table
@@ -1968,7 +1968,7 @@ Public Class ActivityCodes
                         Case "CURRENCY"
 
                             Try
-                                txtOther(iCount).Text = Convert.ToString(Double.Parse(txtOther(iCount).Text.Trim, Globalization.NumberStyles.Currency))
+                                txtOther(iCount).Text = Convert.ToString(Double.Parse(txtOther(iCount).Text.Trim, System.Globalization.NumberStyles.Currency))
                                 txtOther(iCount).Text = Format(txtOther(iCount).Text.Trim, "Currency")
                             Catch ex As Exception
                                 Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ActivityCodes), "Alert Message", "<script language=Javascript> alert('Please enter a valid Currency Value. '); </script>")

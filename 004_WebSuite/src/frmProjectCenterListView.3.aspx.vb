@@ -166,7 +166,7 @@ Partial Class ProjectCenter_frmProjectCenterListView
         lsSQL = "update project set percentcomplete=? where projectID=?;"
         lscommand = New OleDb.OleDbCommand(lsSQL, Session("cnGlobal"))
         lscommand.Parameters.AddWithValue("@percentcomplete", percentcomplete)
-        lscommand.Parameters.AddWithValue("@projectID", Trim(Session("ProjectCenter_projID")))
+        lscommand.Parameters.AddWithValue("@projectID", Microsoft.VisualBasic.Trim(Session("ProjectCenter_projID")))
         Try
             If lscommand.ExecuteScalar <> "" Then
 
@@ -273,7 +273,7 @@ Partial Class ProjectCenter_frmProjectCenterListView
 
             Dim ptotal As Object
 
-            ptotal = gf_ExecuteQueryScalar("SELECT Count(ProjectID) FROM Project WHERE ParentProjectID = '" & fp_SqlLiteralText(Trim(e.Item.Cells(2).Text)) & "' AND ProjectIsPhase = -1;", Session("cnGlobal"))
+            ptotal = gf_ExecuteQueryScalar("SELECT Count(ProjectID) FROM Project WHERE ParentProjectID = '" & fp_SqlLiteralText(Microsoft.VisualBasic.Trim(e.Item.Cells(2).Text)) & "' AND ProjectIsPhase = -1;", Session("cnGlobal"))
 
             If CInt(ptotal) > 0 Then
                 CType(e.Item.FindControl("ImageP"), ImageButton).ImageUrl = "~/images/treeLineImages/tplus.gif"
