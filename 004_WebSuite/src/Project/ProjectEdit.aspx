@@ -137,9 +137,6 @@
         <asp:Label ID="lblProjOther7" runat="server" />
         <asp:Label ID="lblProjOther6" runat="server" />
         <asp:Label ID="lblProjOther5" runat="server" />
-        <asp:TextBox ID="txtOther5" runat="server" />
-        <asp:TextBox ID="txtOther6" runat="server" />
-        <asp:TextBox ID="txtOther7" runat="server" />
         <asp:Panel ID="pnlGrouping" runat="server"></asp:Panel>
         <asp:Label ID="Label125" runat="server" />
         <asp:TextBox ID="txtDefaultGroup" runat="server" />
@@ -218,10 +215,6 @@
         <asp:Label ID="lblProjOther2" runat="server" />
         <asp:Label ID="lblProjOther3" runat="server" />
         <asp:Label ID="lblProjOther4" runat="server" />
-        <asp:TextBox ID="txtOther1" runat="server" />
-        <asp:TextBox ID="txtOther2" runat="server" />
-        <asp:TextBox ID="txtOther3" runat="server" />
-        <asp:TextBox ID="txtOther4" runat="server" />
         <asp:Panel ID="pnlBillingTab" runat="server"></asp:Panel>
         <asp:Label ID="Label35" runat="server" />
         <asp:Label ID="Label38" runat="server" />
@@ -342,7 +335,7 @@
         <asp:LinkButton ID="lnkRetainerInvoice3" runat="server">lnkRetainerInvoice3</asp:LinkButton>
         <asp:HiddenField ID="hiddenconfirmRetainerInvoice" runat="server" />
         <asp:TextBox ID="txtRulesPanelFlag" runat="server" />
-        <asp:HiddenField ID="hdnSetFocus" runat="server" />
+        <asp:HiddenField ID="hdnSetFocus" runat="server" Value="1" />
         <asp:HiddenField ID="hdnPrjPhasesStatusChange" runat="server" />
         <asp:HiddenField ID="hdnContractAmountChanged" runat="server" />
         <asp:HiddenField ID="hdnPrjPhasesCustomInvoicenoChange" runat="server" />
@@ -376,6 +369,15 @@
         <asp:DropDownList ID="cmbStatus" runat="server" AutoPostBack="True"></asp:DropDownList>
         <asp:TextBox ID="txtContractAmt" runat="server" />
         <asp:TextBox ID="txtpnl" runat="server" />
+        <div style="position:relative; height:180px">
+            <asp:TextBox ID="txtOther1" runat="server" style="position:absolute; top:0px; left:0px; width:150px" />
+            <asp:TextBox ID="txtOther2" runat="server" style="position:absolute; top:25px; left:0px; width:150px" />
+            <asp:TextBox ID="txtOther3" runat="server" style="position:absolute; top:50px; left:0px; width:150px" />
+            <asp:TextBox ID="txtOther4" runat="server" style="position:absolute; top:75px; left:0px; width:150px" />
+            <asp:TextBox ID="txtOther5" runat="server" style="position:absolute; top:100px; left:0px; width:150px" />
+            <asp:TextBox ID="txtOther6" runat="server" style="position:absolute; top:125px; left:0px; width:150px" />
+            <asp:TextBox ID="txtOther7" runat="server" style="position:absolute; top:150px; left:0px; width:150px" />
+        </div>
     </form>
 </body>
 </HTML>
