@@ -266,7 +266,7 @@ CREATE TABLE Client (
     MobileNumber nvarchar(255),
     MSTNoItemTax decimal(18,4),
     MYOBLinkID nvarchar(50),
-    NoTax smallint,
+    NoTax smallint DEFAULT 0,
     ptlinkid nvarchar(50),
     QBLinkID nvarchar(50),
     SBAlinkID nvarchar(50),

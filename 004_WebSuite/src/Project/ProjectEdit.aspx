@@ -227,7 +227,7 @@
         <asp:TextBox ID="txtRetainageMaxAmt" runat="server" />
         <asp:Label ID="lblMinRetainer" runat="server" />
         <asp:TextBox ID="txtMinRetainer" runat="server" />
-        <asp:DropDownList ID="cmbFreq" runat="server"></asp:DropDownList>
+        <asp:DropDownList ID="cmbFreq" runat="server"><asp:ListItem Value=""></asp:ListItem><asp:ListItem Value="Monthly">Monthly</asp:ListItem><asp:ListItem Value="Bimonthly">Bimonthly</asp:ListItem><asp:ListItem Value="Quarterly">Quarterly</asp:ListItem><asp:ListItem Value="Semi-Annually">Semi-Annually</asp:ListItem><asp:ListItem Value="Annually">Annually</asp:ListItem></asp:DropDownList>
         <asp:Label ID="Label36" runat="server" />
         <asp:Label ID="Label40" runat="server" />
         <asp:Label ID="Label41" runat="server" />
@@ -247,7 +247,7 @@
         <asp:DropDownList ID="cmbDFS2" runat="server"></asp:DropDownList>
         <asp:Label ID="lblTriggerType" runat="server" />
         <asp:Label ID="lblTriggerValue" runat="server" />
-        <asp:DropDownList ID="ddlTriggerType" runat="server"></asp:DropDownList>
+        <asp:DropDownList ID="ddlTriggerType" runat="server"><asp:ListItem Value=""></asp:ListItem><asp:ListItem Value="Retainer">Retainer used up</asp:ListItem><asp:ListItem Value="Billing Amount">Billing amount greater than recurring amount</asp:ListItem><asp:ListItem Value="Billing Hours">Billing hours greater than trigger value</asp:ListItem><asp:ListItem Value="Unbilled Amount">Unbilled amount greater than trigger value</asp:ListItem></asp:DropDownList>
         <asp:TextBox ID="txtTriggerValue" runat="server" />
         <asp:Label ID="Label37" runat="server" />
         <asp:Label ID="Label45" runat="server" />
@@ -365,18 +365,18 @@
         <asp:TextBox ID="txtStreet2" runat="server" />
         <asp:TextBox ID="txtCode" runat="server" />
         <asp:TextBox ID="txtPhase" runat="server" />
-        <asp:DropDownList ID="cmbContractType" runat="server" AutoPostBack="True"></asp:DropDownList>
-        <asp:DropDownList ID="cmbStatus" runat="server" AutoPostBack="True"></asp:DropDownList>
+        <asp:DropDownList ID="cmbContractType" runat="server" AutoPostBack="True"><asp:ListItem Value="Hourly">Hourly</asp:ListItem><asp:ListItem Value="Fixed">Fixed</asp:ListItem><asp:ListItem Value="Percentage">Percentage</asp:ListItem><asp:ListItem Value="Hourly Not to Exceed">Hourly Not to Exceed</asp:ListItem><asp:ListItem Value="Recurring">Recurring</asp:ListItem><asp:ListItem Value="Recurring With Cap">Recurring With Cap</asp:ListItem><asp:ListItem Value="Recurring + Expense">Recurring + Expense</asp:ListItem><asp:ListItem Value="Cost + Fixed Fee">Cost + Fixed Fee</asp:ListItem><asp:ListItem Value="Cost + Percentage">Cost + Percentage</asp:ListItem><asp:ListItem Value="Marketing">Marketing</asp:ListItem><asp:ListItem Value="Overhead">Overhead</asp:ListItem></asp:DropDownList>
+        <asp:DropDownList ID="cmbStatus" runat="server" AutoPostBack="True"><asp:ListItem Value="Active">Active</asp:ListItem><asp:ListItem Value="Inactive">Inactive</asp:ListItem><asp:ListItem Value="Main">Main</asp:ListItem><asp:ListItem Value="Hold">Hold</asp:ListItem><asp:ListItem Value="Completed">Completed</asp:ListItem><asp:ListItem Value="Canceled">Canceled</asp:ListItem><asp:ListItem Value="Archived">Archived</asp:ListItem></asp:DropDownList>
         <asp:TextBox ID="txtContractAmt" runat="server" />
         <asp:TextBox ID="txtpnl" runat="server" />
         <div style="position:relative; height:180px">
-            <asp:TextBox ID="txtOther1" runat="server" style="position:absolute; top:0px; left:0px; width:150px" />
-            <asp:TextBox ID="txtOther2" runat="server" style="position:absolute; top:25px; left:0px; width:150px" />
-            <asp:TextBox ID="txtOther3" runat="server" style="position:absolute; top:50px; left:0px; width:150px" />
-            <asp:TextBox ID="txtOther4" runat="server" style="position:absolute; top:75px; left:0px; width:150px" />
-            <asp:TextBox ID="txtOther5" runat="server" style="position:absolute; top:100px; left:0px; width:150px" />
-            <asp:TextBox ID="txtOther6" runat="server" style="position:absolute; top:125px; left:0px; width:150px" />
-            <asp:TextBox ID="txtOther7" runat="server" style="position:absolute; top:150px; left:0px; width:150px" />
+            <asp:TextBox ID="txtOther1" runat="server" style="position:absolute; top:0px; left:0px; width:150px;" />
+            <asp:TextBox ID="txtOther2" runat="server" style="position:absolute; top:25px; left:0px; width:150px;" />
+            <asp:TextBox ID="txtOther3" runat="server" style="position:absolute; top:50px; left:0px; width:150px;" />
+            <asp:TextBox ID="txtOther4" runat="server" style="position:absolute; top:75px; left:0px; width:150px;" />
+            <asp:TextBox ID="txtOther5" runat="server" style="position:absolute; top:100px; left:0px; width:150px;" />
+            <asp:TextBox ID="txtOther6" runat="server" style="position:absolute; top:125px; left:0px; width:150px;" />
+            <asp:TextBox ID="txtOther7" runat="server" style="position:absolute; top:150px; left:0px; width:150px;" />
         </div>
     </form>
 </body>
