@@ -338,7 +338,7 @@
         <asp:HiddenField ID="hdnSetFocus" runat="server" Value="1" />
         <asp:HiddenField ID="hdnPrjPhasesStatusChange" runat="server" />
         <asp:HiddenField ID="hdnContractAmountChanged" runat="server" />
-        <asp:HiddenField ID="hdnPrjPhasesCustomInvoicenoChange" runat="server" />
+        <asp:HiddenField ID="hdnPrjPhasesCustomInvoicenoChange" runat="server" Value="False" />
         <asp:HiddenField ID="currentDateString" runat="server" />
         <asp:HiddenField ID="hdnPrevContractAmtValue" runat="server" />
         <asp:HiddenField ID="hdnContAmtChangeForPhases" runat="server" />
