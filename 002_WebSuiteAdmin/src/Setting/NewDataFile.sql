@@ -963,6 +963,8 @@ CREATE TABLE Project (
     ProjectOther7 nvarchar(255),
     ProjectPhase nvarchar(255),
     ProjectPONum nvarchar(255),
+    ProjectRecurrExpFlag smallint,
+    ProjectRetainApply decimal(18,4),
     ProjectServAmt decimal(18,4),
     ProjectStartDate datetime,
     ProjectState nvarchar(255),

@@ -31,7 +31,7 @@
         <asp:TextBox ID="txtFixedFee" runat="server" />
         <asp:TextBox ID="txtprojContractAmt" runat="server" />
         <asp:TextBox ID="txtProjPhase" runat="server" />
-        <asp:DropDownList ID="cmbContractType" runat="server" AutoPostBack="True"></asp:DropDownList>
+        <asp:DropDownList ID="cmbContractType" runat="server" AutoPostBack="True"><asp:ListItem Value="Hourly">Hourly</asp:ListItem><asp:ListItem Value="Fixed">Fixed</asp:ListItem><asp:ListItem Value="Percentage">Percentage</asp:ListItem><asp:ListItem Value="Hourly Not to Exceed">Hourly Not to Exceed</asp:ListItem><asp:ListItem Value="Recurring">Recurring</asp:ListItem><asp:ListItem Value="Recurring With Cap">Recurring With Cap</asp:ListItem><asp:ListItem Value="Recurring + Expense">Recurring + Expense</asp:ListItem><asp:ListItem Value="Cost + Fixed Fee">Cost + Fixed Fee</asp:ListItem><asp:ListItem Value="Cost + Percentage">Cost + Percentage</asp:ListItem><asp:ListItem Value="Marketing">Marketing</asp:ListItem><asp:ListItem Value="Overhead">Overhead</asp:ListItem></asp:DropDownList>
     </form>
 </body>
 </HTML>
