@@ -202,6 +202,11 @@ Namespace Global.SqlServerStandIn
                         If x.Kind = "q"c Then x.Text = Quoted(name.ToLowerInvariant()) : x.Kind = "w"c
                     Case "s"c
                         If x.Text(0) <> "'"c Then x.Text = x.Text.Substring(1)
+                        ' expr AS 'name': T-SQL takes a string as a column alias.
+                        If IsWord(t, PrevSig(t, i), "as") Then
+                            Dim colName = x.Text.Substring(1, x.Text.Length - 2).Replace("''", "'")
+                            _aliases(colName) = colName : x.Text = Quoted(colName.ToLowerInvariant()) : x.Kind = "w"c
+                        End If
                     Case "?"c
                         ParamCount += 1 : x.Text = "@p" & ParamCount
                 End Select

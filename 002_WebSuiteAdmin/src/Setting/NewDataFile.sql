@@ -1553,12 +1553,14 @@ CREATE VIEW TimeExpense AS
 SELECT 'TE' AS DataTbl, TEID, TEDate, ProjectID, EmployeeID, ActivityID, TEHours, TEBillRate, TECostRate,
     TEHours * TEBillRate AS Amount, TEBill, TEBillStatus, TEPosted, TEXtraWork, TEOT, TEFlag1, TEFlag2, TEFlag3,
     TEMemoExists, TEMemo AS TEELMemo, ApprovalStatus, VendorBillID, TransactionID, BRID, IsSub, CreatedOn
+    , aHours, WUD, 0 AS ELMarkUp
 FROM TimeEntry
 UNION ALL
 SELECT 'EL', ELID, ELDate, ProjectID, EmployeeID, ExpID, ELUnits,
     CASE WHEN ELUnits <> 0 THEN ELChgAmt / ELUnits ELSE 0 END, ELCost,
     ELChgAmt, ELBillable, ELBilled, ELPosted, ELXtra, 0, ELFlag1, ELFlag2, ELFlag3,
     ELMemoFlag, ELMemo, ApprovalStatus, VendorBillID, TransactionID, BRID, IsSub, CreatedOn
+    , ELUnits, WUD, ELMarkUp
 FROM ExpenseLog
 GO
 

@@ -40,71 +40,58 @@
             <asp:ListItem Value="Contract">Contract</asp:ListItem>
         </asp:RadioButtonList>
         <asp:DataGrid ID="gridProject" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
-            <Columns>
-                <asp:TemplateColumn>
-                    <ItemTemplate>
-                        <asp:ImageButton ID="ImageP" runat="server" CommandName="Expand" ImageUrl="~/images/treeLineImages/tplus.gif" Enabled="False" />
-                        <asp:DataGrid ID="projGridChild1" runat="server" AutoGenerateColumns="False" OnItemDataBound="HprojGridChild_ItemDataBound" OnItemCommand="HprojGridChild_ItemCommand" OnSelectedIndexChanged="HprojGridChild_SelectedIndexChanged" style="display:none">
-                            <Columns>
-                                <asp:TemplateColumn>
-                                    <ItemTemplate>
-                                        <asp:ImageButton ID="ImageP" runat="server" CommandName="Select" ImageUrl="~/images/treeLineImages/tplus.gif" Enabled="False" />
-                                        <asp:DataGrid ID="projGridChild2" runat="server" AutoGenerateColumns="False" OnItemDataBound="HprojGridChild2_ItemDataBound" OnSelectedIndexChanged="HprojGridChild_SelectedIndexChanged">
-                                            <Columns>
-                                                <asp:TemplateColumn>
-                                                    <ItemTemplate>
-                                                        <asp:ImageButton ID="ImageP" runat="server" CommandName="Select" ImageUrl="~/images/treeLineImages/tplus.gif" Enabled="False" />
-                                                        <asp:DataGrid ID="projGridChild3" runat="server" AutoGenerateColumns="False" OnItemDataBound="HprojGridChild3_ItemDataBound">
-                                                            <Columns>
-                                                                <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" ImageUrl="~/images/treeLineImages/tplus.gif" Enabled="False" /></ItemTemplate></asp:TemplateColumn>
-                                                                <asp:TemplateColumn></asp:TemplateColumn>
-                                                                <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID"></asp:BoundColumn>
-                                                                <asp:BoundColumn DataField="ProjectName" HeaderText="Name"></asp:BoundColumn>
-                                                                <asp:BoundColumn DataField="EmployeeID" HeaderText="Manager"></asp:BoundColumn>
-                                                                <asp:BoundColumn DataField="ClientID" HeaderText="Client"></asp:BoundColumn>
-                                                                <asp:BoundColumn DataField="ProjectStatus" HeaderText="Status"></asp:BoundColumn>
-                                                            </Columns>
-                                                        </asp:DataGrid>
-                                                    </ItemTemplate>
-                                                </asp:TemplateColumn>
-                                                <asp:TemplateColumn></asp:TemplateColumn>
-                                                <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID"></asp:BoundColumn>
-                                                <asp:BoundColumn DataField="ProjectName" HeaderText="Name"></asp:BoundColumn>
-                                                <asp:BoundColumn DataField="EmployeeID" HeaderText="Manager"></asp:BoundColumn>
-                                                <asp:BoundColumn DataField="ClientID" HeaderText="Client"></asp:BoundColumn>
-                                                <asp:BoundColumn DataField="ProjectStatus" HeaderText="Status"></asp:BoundColumn>
-                                            </Columns>
-                                        </asp:DataGrid>
-                                    </ItemTemplate>
-                                </asp:TemplateColumn>
-                                <asp:TemplateColumn></asp:TemplateColumn>
-                                <asp:BoundColumn DataField="ProjectID" HeaderText="Project ID"></asp:BoundColumn>
-                                <asp:BoundColumn DataField="ProjectName" HeaderText="Name"></asp:BoundColumn>
-                                <asp:BoundColumn DataField="EmployeeID" HeaderText="Manager"></asp:BoundColumn>
-                                <asp:BoundColumn DataField="ClientID" HeaderText="Client"></asp:BoundColumn>
-                                <asp:BoundColumn DataField="ProjectStatus" HeaderText="Status"></asp:BoundColumn>
-                            </Columns>
-                        </asp:DataGrid>
-                    </ItemTemplate>
-                </asp:TemplateColumn>
-                <asp:TemplateColumn>
-                    <ItemTemplate><asp:ImageButton ID="imgflagButton" runat="server" Visible="False" /></ItemTemplate>
-                </asp:TemplateColumn>
-                <asp:BoundColumn DataField="ProjectID" SortExpression="ProjectID" HeaderText="Project ID"></asp:BoundColumn>
-                <asp:BoundColumn DataField="ProjectName" SortExpression="ProjectName" HeaderText="Project Name"></asp:BoundColumn>
-                <asp:BoundColumn DataField="ClientID" SortExpression="ClientID" HeaderText="Client"></asp:BoundColumn>
-                <asp:BoundColumn DataField="EmployeeID" SortExpression="EmployeeID" HeaderText="Manager"></asp:BoundColumn>
-                <asp:BoundColumn DataField="ProjectStatus" SortExpression="ProjectStatus" HeaderText="Status"></asp:BoundColumn>
-                <asp:BoundColumn DataField="LastUpdated" SortExpression="LastUpdated" HeaderText="Last Updated"></asp:BoundColumn>
-                <asp:BoundColumn DataField="ProjectConType" SortExpression="ProjectConType" HeaderText="Contract Type"></asp:BoundColumn>
-                <asp:TemplateColumn HeaderText="% Complete">
-                    <ItemTemplate>
-                        <asp:TextBox ID="txtPercentComplete" runat="server" Text='<%# Eval("percentcomplete") %>'></asp:TextBox>
-                        <asp:LinkButton ID="lnkUpdate" runat="server" CommandName="UPDATE">Update</asp:LinkButton>
-                    </ItemTemplate>
-                </asp:TemplateColumn>
-            </Columns>
-        </asp:DataGrid>
+<Columns>
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" CommandName="Expand" ImageUrl="~/images/treeLineImages/tplus.gif" Enabled="False" /><asp:DataGrid ID="projGridChild1" runat="server" AutoGenerateColumns="False" OnItemDataBound="HprojGridChild_ItemDataBound" OnItemCommand="HprojGridChild_ItemCommand" OnSelectedIndexChanged="HprojGridChild_SelectedIndexChanged" style="display:none">
+<Columns>
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" CommandName="Select" ImageUrl="~/images/treeLineImages/tplus.gif" Enabled="False" /><asp:DataGrid ID="projGridChild2" runat="server" AutoGenerateColumns="False" OnItemDataBound="HprojGridChild2_ItemDataBound" OnItemCommand="HprojGridChild_ItemCommand" OnSelectedIndexChanged="HprojGridChild_SelectedIndexChanged">
+<Columns>
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" CommandName="Select" ImageUrl="~/images/treeLineImages/tplus.gif" Enabled="False" /><asp:DataGrid ID="projGridChild3" runat="server" AutoGenerateColumns="False" OnItemDataBound="HprojGridChild3_ItemDataBound" OnItemCommand="HprojGridChild_ItemCommand" OnSelectedIndexChanged="HprojGridChild_SelectedIndexChanged">
+<Columns>
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="ImageP" runat="server" CommandName="Select" ImageUrl="~/images/treeLineImages/tplus.gif" Enabled="False" /></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgflagButton" runat="server" Visible="False" /></ItemTemplate></asp:TemplateColumn>
+<asp:BoundColumn DataField="ProjectID" SortExpression="ProjectID" HeaderText="Project ID"></asp:BoundColumn>
+<asp:BoundColumn DataField="ProjectName" SortExpression="ProjectName" HeaderText="Project Name"></asp:BoundColumn>
+<asp:BoundColumn DataField="ClientID" SortExpression="ClientID" HeaderText="Client"></asp:BoundColumn>
+<asp:BoundColumn DataField="EmployeeID" SortExpression="EmployeeID" HeaderText="Manager"></asp:BoundColumn>
+<asp:BoundColumn DataField="ProjectStatus" SortExpression="ProjectStatus" HeaderText="Status"></asp:BoundColumn>
+<asp:BoundColumn DataField="LastUpdated" SortExpression="LastUpdated" HeaderText="Last Updated"></asp:BoundColumn>
+<asp:BoundColumn DataField="ProjectConType" SortExpression="ProjectConType" HeaderText="Contract Type"></asp:BoundColumn>
+<asp:TemplateColumn HeaderText="% Complete"><ItemTemplate><asp:TextBox ID="txtPercentComplete" runat="server" Text='<%# Eval("percentcomplete") %>'></asp:TextBox><asp:LinkButton ID="lnkUpdate" runat="server" CommandName="UPDATE">Update</asp:LinkButton></ItemTemplate></asp:TemplateColumn>
+</Columns>
+</asp:DataGrid></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgflagButton" runat="server" Visible="False" /></ItemTemplate></asp:TemplateColumn>
+<asp:BoundColumn DataField="ProjectID" SortExpression="ProjectID" HeaderText="Project ID"></asp:BoundColumn>
+<asp:BoundColumn DataField="ProjectName" SortExpression="ProjectName" HeaderText="Project Name"></asp:BoundColumn>
+<asp:BoundColumn DataField="ClientID" SortExpression="ClientID" HeaderText="Client"></asp:BoundColumn>
+<asp:BoundColumn DataField="EmployeeID" SortExpression="EmployeeID" HeaderText="Manager"></asp:BoundColumn>
+<asp:BoundColumn DataField="ProjectStatus" SortExpression="ProjectStatus" HeaderText="Status"></asp:BoundColumn>
+<asp:BoundColumn DataField="LastUpdated" SortExpression="LastUpdated" HeaderText="Last Updated"></asp:BoundColumn>
+<asp:BoundColumn DataField="ProjectConType" SortExpression="ProjectConType" HeaderText="Contract Type"></asp:BoundColumn>
+<asp:TemplateColumn HeaderText="% Complete"><ItemTemplate><asp:TextBox ID="txtPercentComplete" runat="server" Text='<%# Eval("percentcomplete") %>'></asp:TextBox><asp:LinkButton ID="lnkUpdate" runat="server" CommandName="UPDATE">Update</asp:LinkButton></ItemTemplate></asp:TemplateColumn>
+</Columns>
+</asp:DataGrid></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgflagButton" runat="server" Visible="False" /></ItemTemplate></asp:TemplateColumn>
+<asp:BoundColumn DataField="ProjectID" SortExpression="ProjectID" HeaderText="Project ID"></asp:BoundColumn>
+<asp:BoundColumn DataField="ProjectName" SortExpression="ProjectName" HeaderText="Project Name"></asp:BoundColumn>
+<asp:BoundColumn DataField="ClientID" SortExpression="ClientID" HeaderText="Client"></asp:BoundColumn>
+<asp:BoundColumn DataField="EmployeeID" SortExpression="EmployeeID" HeaderText="Manager"></asp:BoundColumn>
+<asp:BoundColumn DataField="ProjectStatus" SortExpression="ProjectStatus" HeaderText="Status"></asp:BoundColumn>
+<asp:BoundColumn DataField="LastUpdated" SortExpression="LastUpdated" HeaderText="Last Updated"></asp:BoundColumn>
+<asp:BoundColumn DataField="ProjectConType" SortExpression="ProjectConType" HeaderText="Contract Type"></asp:BoundColumn>
+<asp:TemplateColumn HeaderText="% Complete"><ItemTemplate><asp:TextBox ID="txtPercentComplete" runat="server" Text='<%# Eval("percentcomplete") %>'></asp:TextBox><asp:LinkButton ID="lnkUpdate" runat="server" CommandName="UPDATE">Update</asp:LinkButton></ItemTemplate></asp:TemplateColumn>
+</Columns>
+</asp:DataGrid></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgflagButton" runat="server" Visible="False" /></ItemTemplate></asp:TemplateColumn>
+<asp:BoundColumn DataField="ProjectID" SortExpression="ProjectID" HeaderText="Project ID"></asp:BoundColumn>
+<asp:BoundColumn DataField="ProjectName" SortExpression="ProjectName" HeaderText="Project Name"></asp:BoundColumn>
+<asp:BoundColumn DataField="ClientID" SortExpression="ClientID" HeaderText="Client"></asp:BoundColumn>
+<asp:BoundColumn DataField="EmployeeID" SortExpression="EmployeeID" HeaderText="Manager"></asp:BoundColumn>
+<asp:BoundColumn DataField="ProjectStatus" SortExpression="ProjectStatus" HeaderText="Status"></asp:BoundColumn>
+<asp:BoundColumn DataField="LastUpdated" SortExpression="LastUpdated" HeaderText="Last Updated"></asp:BoundColumn>
+<asp:BoundColumn DataField="ProjectConType" SortExpression="ProjectConType" HeaderText="Contract Type"></asp:BoundColumn>
+<asp:TemplateColumn HeaderText="% Complete"><ItemTemplate><asp:TextBox ID="txtPercentComplete" runat="server" Text='<%# Eval("percentcomplete") %>'></asp:TextBox><asp:LinkButton ID="lnkUpdate" runat="server" CommandName="UPDATE">Update</asp:LinkButton></ItemTemplate></asp:TemplateColumn>
+</Columns>
+</asp:DataGrid>
         <asp:Table ID="Table2" runat="server"></asp:Table>
         <asp:Label ID="lbl_earnedvalue" runat="server"></asp:Label>
         <asp:Chart ID="cht_EVGridProjects" runat="server"></asp:Chart>
