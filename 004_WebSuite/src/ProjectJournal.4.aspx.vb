@@ -64,7 +64,7 @@ Partial Class ProjectJournal
                 ls_tempdateto = Now.ToString
                 ' The value is the day of the month minus one, so subtracting it lands on the 1st,
                 ' e.g. 17 May gives 16 and then 1 May.
-                day_in_week = Val(DatePart(DateInterval.Day, CDate(ls_tempdatefrom), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+                day_in_week = Val(DatePart(DateInterval.Day, CDate(ls_tempdatefrom), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
                 ls_tempdatefrom = DateAdd(DateInterval.Day, -1 * day_in_week, CDate(ls_tempdatefrom))
                 ' First of next month minus one day gives the month's last day, e.g. 1 Feb 2024
                 ' leads to 29 Feb 2024.
@@ -75,7 +75,7 @@ Partial Class ProjectJournal
                 ' moves to the 1st.
                 ls_tempdatefrom = DateAdd(DateInterval.Month, -1, Now).ToString
                 ls_tempdateto = DateAdd(DateInterval.Month, -1, Now).ToString
-                day_in_week = Val(DatePart(DateInterval.Day, CDate(ls_tempdatefrom), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+                day_in_week = Val(DatePart(DateInterval.Day, CDate(ls_tempdatefrom), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
                 ls_tempdatefrom = DateAdd(DateInterval.Day, -1 * day_in_week, CDate(ls_tempdatefrom))
                 ls_tempdateto = DateAdd(DateInterval.Month, 1, CDate(ls_tempdatefrom))
                 ls_tempdateto = DateAdd(DateInterval.Day, -1, CDate(ls_tempdateto))
@@ -87,7 +87,7 @@ Partial Class ProjectJournal
                 End If
                 ls_tempdateto = DateAdd(DateInterval.Month, -1, Now).ToString
                 ' The end bound is the first day of last month, not its last day.
-                day_in_week = Val(DatePart(DateInterval.Day, CDate(ls_tempdateto), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+                day_in_week = Val(DatePart(DateInterval.Day, CDate(ls_tempdateto), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
                 ls_tempdateto = DateAdd(DateInterval.Day, -1 * day_in_week, CDate(ls_tempdateto))
             Case "All"
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
