@@ -1035,12 +1035,12 @@ CREATE TABLE ProjectJournal (
     EmployeeID nvarchar(50),
     HasLinkedFiles smallint,
     JDate datetime,
-    JType nvarchar(50),
+    JType int,
     LastUpdated datetime,
     LinkID nvarchar(255),
     Notes ntext,
     ProjectID nvarchar(50),
-    Status nvarchar(50),
+    Status smallint,
     PRIMARY KEY (JournalID)
 )
 GO
@@ -1050,7 +1050,7 @@ CREATE TABLE ProjectJournaltype (
     Description nvarchar(255),
     IsInActive smallint,
     IsSystemType smallint,
-    JType nvarchar(50),
+    JType int,
     LastUpdated datetime,
     PRIMARY KEY (JTypeID)
 )
@@ -1597,6 +1597,18 @@ GO
 INSERT INTO EmployeeGroup (EGID, EGName, IncludesAll, IsInActive, IsVendorGroup) VALUES ('ALL', 'All Employees', -1, 0, 0)
 GO
 INSERT INTO ProjectGroup (PGID, PGName, IncludesAll, IsInActive) VALUES ('ALL', 'All Projects', -1, 0)
+GO
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, IsInActive, IsSystemType, LastUpdated) VALUES
+    ('{9429883A-4A77-49C5-9466-A0F8FD781FF7}', 1, 'Billing Review', 0, -1, GETDATE()),
+    ('{68B29A80-3A84-4D67-BC43-5F0D1B041A6C}', 2, 'Invoice', 0, -1, GETDATE()),
+    ('{B626E708-83D8-4F40-8ACE-395BF619FF83}', 3, 'Payment', 0, -1, GETDATE()),
+    ('{C0240FA0-637A-4043-A1EF-6B32EC242A09}', 4, 'General', 0, -1, GETDATE()),
+    ('{B23BB2D2-871D-4F36-9CF3-197471012DDD}', 5, 'Manual Invoice', 0, -1, GETDATE()),
+    ('{F942E2A9-A94C-4617-8E85-1641BDB6D89D}', 6, 'Other', 0, -1, GETDATE()),
+    ('{B24A758E-9420-4D83-95CD-F56B97D04F40}', 7, 'Time Entry', 0, -1, GETDATE()),
+    ('{FEAA1A11-AE34-4B3D-842C-589FC18F209C}', 8, 'Expense Log', 0, -1, GETDATE()),
+    ('{673A7A14-FE0E-433D-818E-770C5A13A637}', 9, 'Vendor Bill', 0, -1, GETDATE()),
+    ('{9AD264E0-366F-409B-AE74-9D5AF6438CB7}', 10, 'Purchase Order', 0, -1, GETDATE())
 GO
 INSERT INTO ClientGroup (CGID, CGName, IncludesAll, IsInActive) VALUES ('ALL', 'All Clients', -1, 0)
 GO

@@ -1,0 +1,41 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="Project_Assign.aspx.vb" Inherits="WebSuite.Project_Assign"%>
+<HTML>
+<HEAD>
+    <title>Assign</title>
+</HEAD>
+<body>
+    <form id="Form1" method="post" runat="server">
+        <asp:Panel ID="pnlBottom" runat="server"></asp:Panel>
+        <asp:ImageButton ID="cmdHelp" runat="server" AlternateText="cmdHelp" />
+        <asp:LinkButton ID="lnkHelp" runat="server">lnkHelp</asp:LinkButton>
+        <asp:ImageButton ID="cmdSaveFS" runat="server" AlternateText="cmdSaveFS" />
+        <asp:LinkButton ID="lnkSaveFS" runat="server">lnkSaveFS</asp:LinkButton>
+        <asp:ImageButton ID="cmdUnAssigned" runat="server" AlternateText="cmdUnAssigned" />
+        <asp:LinkButton ID="lnkUnAssigned" runat="server">lnkUnAssigned</asp:LinkButton>
+        <asp:ImageButton ID="cmdAssigned" runat="server" AlternateText="cmdAssigned" />
+        <asp:LinkButton ID="lnkAssigned" runat="server">lnkAssigned</asp:LinkButton>
+        <asp:ImageButton ID="cmdClose" runat="server" AlternateText="cmdClose" />
+        <asp:LinkButton ID="lnkClose" runat="server">lnkClose</asp:LinkButton>
+        <asp:TextBox ID="txtFind" runat="server" />
+        <asp:ImageButton ID="cmdFind" runat="server" AlternateText="cmdFind" />
+        <asp:Label ID="Label2" runat="server" />
+        <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"></asp:DropDownList>
+        <asp:CheckBox ID="chkShowAssigned" runat="server" AutoPostBack="True" />
+        <asp:Panel ID="Panel2" runat="server"></asp:Panel>
+        <asp:Label ID="lblViewBy" runat="server" />
+        <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True"></asp:DropDownList>
+        <asp:Label ID="lblSFS" runat="server" />
+        <asp:TextBox ID="txtAssignFS" runat="server" AutoPostBack="True" />
+        <asp:Image ID="imgListSchdlID" runat="server" />
+        <asp:CheckBox ID="ChckActiveProject" runat="server" AutoPostBack="True" />
+        <asp:Panel ID="pnlGroupFilters" runat="server"></asp:Panel>
+        <asp:CheckBox ID="chkProjectGrp" runat="server" />
+        <asp:CheckBox ID="chkClientGrp" runat="server" />
+        <asp:TextBox ID="txtPG" runat="server" AutoPostBack="True" />
+        <asp:Image ID="imgLstPG" runat="server" />
+        <asp:TextBox ID="txtCG" runat="server" AutoPostBack="True" />
+        <asp:Image ID="imgLstCG" runat="server" />
+        <asp:DataGrid ID="gridAssignFS" runat="server"></asp:DataGrid>
+    </form>
+</body>
+</HTML>
