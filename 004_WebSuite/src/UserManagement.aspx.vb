@@ -608,7 +608,7 @@ Public Class UserManagement
                 End If
 
                 strControlName = gridName.ID & "$" & "ctl" & strCtrlNumber & "$" & chkBoxName
-                chkBindGridCheckBox = CType(pageObj.FindControl(strControlName), CheckBox)
+                chkBindGridCheckBox = CType(gridName.Items(lonCtrlCount).FindControl(chkBoxName), CheckBox)
                 lonColumnValue = _Datatable.Rows(intRowCnt)(column_name)
                 If IsDBNull(lonColumnValue) OrElse lonColumnValue = 0 Then
                     If chkBindGridCheckBox Is Nothing = False Then

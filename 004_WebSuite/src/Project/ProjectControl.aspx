@@ -39,15 +39,50 @@
         <asp:TextBox ID="txtAssignFlagFrmEmp" runat="server" />
         <asp:Panel ID="pAssign" runat="server"></asp:Panel>
         <asp:Label ID="Label1" runat="server" />
-        <asp:RadioButton ID="rbEmployee" runat="server" AutoPostBack="True" />
-        <asp:RadioButton ID="rbActivity" runat="server" AutoPostBack="True" />
-        <asp:RadioButton ID="rbExpense" runat="server" AutoPostBack="True" />
+        <asp:RadioButton ID="rbEmployee" runat="server" AutoPostBack="True" GroupName="AssignType" />
+        <asp:RadioButton ID="rbActivity" runat="server" AutoPostBack="True" GroupName="AssignType" />
+        <asp:RadioButton ID="rbExpense" runat="server" AutoPostBack="True" GroupName="AssignType" />
         <asp:CheckBox ID="chkOnlyAssigned" runat="server" AutoPostBack="True" />
         <asp:CheckBox ID="chkShowActive" runat="server" AutoPostBack="True" />
         <asp:CheckBox ID="chkShowVendors" runat="server" AutoPostBack="True" />
         <asp:CheckBox ID="chkUnAssigned" runat="server" AutoPostBack="True" />
         <asp:LinkButton ID="EmployeeReAssign" runat="server">EmployeeReAssign</asp:LinkButton>
-        <asp:DataGrid ID="GridProjectControl" runat="server"></asp:DataGrid>
+        <asp:DataGrid ID="GridProjectControl" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True">
+            <Columns>
+                <asp:BoundColumn DataField="ItemID" HeaderText="ID"></asp:BoundColumn>
+                <asp:BoundColumn DataField="Item1" HeaderText="Name"></asp:BoundColumn>
+                <asp:TemplateColumn HeaderText="Assign">
+                    <ItemTemplate>
+                        <asp:CheckBox ID="chkProjCtrl" runat="server" />
+                    </ItemTemplate>
+                </asp:TemplateColumn>
+                <asp:TemplateColumn HeaderText="Billable">
+                    <ItemTemplate>
+                        <asp:CheckBox ID="chkBillable" runat="server" Enabled="False" Checked='<%# Microsoft.VisualBasic.Conversion.Val(Eval("Billable") & "") <> 0 %>' />
+                        <asp:Image ID="imgVendor" runat="server" />
+                    </ItemTemplate>
+                </asp:TemplateColumn>
+                <asp:TemplateColumn HeaderText="Control Billable">
+                    <ItemTemplate>
+                        <asp:CheckBox ID="chkCtrlBillable" runat="server" Checked='<%# Microsoft.VisualBasic.Conversion.Val(Eval("ControlBillable") & "") <> 0 %>' />
+                    </ItemTemplate>
+                </asp:TemplateColumn>
+                <asp:TemplateColumn HeaderText="Active">
+                    <ItemTemplate><asp:CheckBox ID="chkItemActive" runat="server" Enabled="False" Checked='<%# Microsoft.VisualBasic.Conversion.Val(Eval("IsActive") & "") <> 0 %>' /></ItemTemplate>
+                </asp:TemplateColumn>
+                <asp:TemplateColumn HeaderText="Classification">
+                    <ItemTemplate>
+                        <asp:DropDownList ID="ddPCClassification" runat="server"></asp:DropDownList>
+                    </ItemTemplate>
+                </asp:TemplateColumn>
+                <asp:TemplateColumn HeaderText="Classification">
+                    <ItemTemplate>
+                        <asp:TextBox ID="txtPCClassification" runat="server" Text='<%# Eval("EClassification") %>'></asp:TextBox>
+                    </ItemTemplate>
+                </asp:TemplateColumn>
+                <asp:BoundColumn DataField="EcPcID" Visible="False"></asp:BoundColumn>
+            </Columns>
+        </asp:DataGrid>
         <asp:HiddenField ID="hdnProject" runat="server" />
     </form>
 </body>
