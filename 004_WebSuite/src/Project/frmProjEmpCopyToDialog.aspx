@@ -1,7 +1,7 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmProjEmpCopyToDialog.aspx.vb" Inherits="WebSuite.Project_frmProjEmpCopyToDialog"%>
 <HTML>
 <head id="Head1" runat="server">
-    <title id="Title" runat="server">Copy To</title>
+    <title>Copy To</title>
 </head>
 <body>
     <form id="Form1" method="post" runat="server">
