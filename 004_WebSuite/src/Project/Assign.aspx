@@ -19,7 +19,7 @@
         <asp:TextBox ID="txtFind" runat="server" />
         <asp:ImageButton ID="cmdFind" runat="server" AlternateText="cmdFind" />
         <asp:Label ID="Label2" runat="server" />
-        <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"></asp:DropDownList>
+        <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>30</asp:ListItem><asp:ListItem>40</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>60</asp:ListItem><asp:ListItem>70</asp:ListItem><asp:ListItem>80</asp:ListItem><asp:ListItem>90</asp:ListItem><asp:ListItem>100</asp:ListItem><asp:ListItem>150</asp:ListItem><asp:ListItem>200</asp:ListItem><asp:ListItem>300</asp:ListItem><asp:ListItem>400</asp:ListItem><asp:ListItem>500</asp:ListItem></asp:DropDownList>
         <asp:CheckBox ID="chkShowAssigned" runat="server" AutoPostBack="True" />
         <asp:Panel ID="Panel2" runat="server"></asp:Panel>
         <asp:Label ID="lblViewBy" runat="server" />
@@ -35,7 +35,17 @@
         <asp:Image ID="imgLstPG" runat="server" />
         <asp:TextBox ID="txtCG" runat="server" AutoPostBack="True" />
         <asp:Image ID="imgLstCG" runat="server" />
-        <asp:DataGrid ID="gridAssignFS" runat="server"></asp:DataGrid>
+        <asp:DataGrid ID="gridAssignFS" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True">
+            <Columns>
+                <asp:BoundColumn DataField="ProjectID" HeaderText="Project"></asp:BoundColumn>
+                <asp:BoundColumn DataField="ProjectName" HeaderText="Project Name"></asp:BoundColumn>
+                <asp:BoundColumn DataField="ClientID" HeaderText="Client Name"></asp:BoundColumn>
+                <asp:BoundColumn DataField="ProjectConType" HeaderText="Contract Type"></asp:BoundColumn>
+                <asp:TemplateColumn HeaderText="Assign">
+                    <ItemTemplate><asp:CheckBox ID="ChkAsn" runat="server" Checked='<%# Microsoft.VisualBasic.Conversion.Val(Eval("Assign") & "") <> 0 %>' /></ItemTemplate>
+                </asp:TemplateColumn>
+            </Columns>
+        </asp:DataGrid>
     </form>
 </body>
 </HTML>

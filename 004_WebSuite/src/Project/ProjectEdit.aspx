@@ -5,7 +5,7 @@
 </HEAD>
 <body>
     <form id="Form1" method="post" runat="server">
-        <asp:DropDownList ID="cmbContact2" runat="server"></asp:DropDownList>
+        <asp:DropDownList ID="cmbContact2" runat="server" DataValueField="CliConID" DataTextField="CliConID"></asp:DropDownList>
         <asp:ImageButton ID="imgClientContact" runat="server" AlternateText="imgClientContact" />
         <asp:CheckBox ID="SendInvoiceToContacts" runat="server" />
         <asp:Label ID="Label90" runat="server" />
@@ -232,11 +232,11 @@
         <asp:Label ID="Label40" runat="server" />
         <asp:Label ID="Label41" runat="server" />
         <asp:Label ID="Label42" runat="server" />
-        <asp:DropDownList ID="cmbBudget" runat="server"></asp:DropDownList>
-        <asp:DropDownList ID="cmbFS2" runat="server"></asp:DropDownList>
-        <asp:DropDownList ID="cmbFSExp2" runat="server"></asp:DropDownList>
+        <asp:DropDownList ID="cmbBudget" runat="server" DataValueField="BudgetID" DataTextField="myText"></asp:DropDownList>
+        <asp:DropDownList ID="cmbFS2" runat="server" DataValueField="FSID" DataTextField="myText"></asp:DropDownList>
+        <asp:DropDownList ID="cmbFSExp2" runat="server" DataValueField="FSExpID" DataTextField="myText"></asp:DropDownList>
         <asp:Label ID="lbEstimate" runat="server" />
-        <asp:DropDownList ID="ddlEstimate" runat="server"></asp:DropDownList>
+        <asp:DropDownList ID="ddlEstimate" runat="server" DataValueField="BudgetID" DataTextField="myText"></asp:DropDownList>
         <asp:Label ID="Label9" runat="server" />
         <asp:Label ID="Label25" runat="server" />
         <asp:DropDownList ID="ddProjectTerm" runat="server"></asp:DropDownList>
@@ -244,7 +244,7 @@
         <asp:DropDownList ID="ddProjectCurrency" runat="server"></asp:DropDownList>
         <asp:Label ID="lblTrigType" runat="server" />
         <asp:Label ID="Label46" runat="server" />
-        <asp:DropDownList ID="cmbDFS2" runat="server"></asp:DropDownList>
+        <asp:DropDownList ID="cmbDFS2" runat="server" DataValueField="FSID" DataTextField="myText"></asp:DropDownList>
         <asp:Label ID="lblTriggerType" runat="server" />
         <asp:Label ID="lblTriggerValue" runat="server" />
         <asp:DropDownList ID="ddlTriggerType" runat="server"><asp:ListItem Value=""></asp:ListItem><asp:ListItem Value="Retainer">Retainer used up</asp:ListItem><asp:ListItem Value="Billing Amount">Billing amount greater than recurring amount</asp:ListItem><asp:ListItem Value="Billing Hours">Billing hours greater than trigger value</asp:ListItem><asp:ListItem Value="Unbilled Amount">Unbilled amount greater than trigger value</asp:ListItem></asp:DropDownList>

@@ -46,7 +46,7 @@
         <asp:Image ID="imgListEmpID" runat="server" />
         <asp:Image ID="imgListClientID" runat="server" />
         <asp:CheckBox ID="chkContact" runat="server" />
-        <asp:DropDownList ID="cmbCliConID" runat="server"></asp:DropDownList>
+        <asp:DropDownList ID="cmbCliConID" runat="server" DataValueField="CliConID" DataTextField="CliConID"></asp:DropDownList>
         <asp:CheckBox ID="chkConType" runat="server" />
         <asp:CheckBox ID="chkProjStatus" runat="server" />
         <asp:CheckBox ID="chkProjMang" runat="server" />
@@ -80,9 +80,9 @@
         <asp:CheckBox ID="chkExstPerComp" runat="server" />
         <asp:TextBox ID="txtPerComp" runat="server" />
         <asp:DropDownList ID="cboCurrency" runat="server"></asp:DropDownList>
-        <asp:DropDownList ID="cmbBudget" runat="server"></asp:DropDownList>
-        <asp:DropDownList ID="cmbExpFeeSchd" runat="server"></asp:DropDownList>
-        <asp:DropDownList ID="cmbFeeSchd" runat="server"></asp:DropDownList>
+        <asp:DropDownList ID="cmbBudget" runat="server" DataValueField="BudgetID" DataTextField="myText"></asp:DropDownList>
+        <asp:DropDownList ID="cmbExpFeeSchd" runat="server" DataValueField="FSExpID" DataTextField="myText"></asp:DropDownList>
+        <asp:DropDownList ID="cmbFeeSchd" runat="server" DataValueField="FSID" DataTextField="myText"></asp:DropDownList>
         <asp:DropDownList ID="cmbRecrFreq" runat="server"><asp:ListItem Value=""></asp:ListItem><asp:ListItem Value="Monthly">Monthly</asp:ListItem><asp:ListItem Value="Bimonthly">Bimonthly</asp:ListItem><asp:ListItem Value="Quarterly">Quarterly</asp:ListItem><asp:ListItem Value="Semi-Annually">Semi-Annually</asp:ListItem><asp:ListItem Value="Annually">Annually</asp:ListItem></asp:DropDownList>
         <asp:DropDownList ID="cboTerms" runat="server"></asp:DropDownList>
         <asp:Label ID="Label22" runat="server" />
