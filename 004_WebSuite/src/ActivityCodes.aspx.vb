@@ -2,6 +2,7 @@ Imports System.Data.OleDb
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
+Imports Globalization = System.Globalization
 
 Public Class ActivityCodes
     Inherits System.Web.UI.Page
