@@ -99,7 +99,7 @@ Partial Public Module mdlGProc
 
     ''' <summary>Doubles single quotes for SQL text.</summary>
     Public Function gf_CleanString(ByVal sInput As String) As String
-        Return Replace(Trim(sInput & ""), "'", "''")
+        Return Replace(Trim(sInput & ""), "'", "''") & ""
     End Function
 
     ''' <summary>

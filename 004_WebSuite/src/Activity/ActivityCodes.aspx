@@ -81,10 +81,10 @@
         <asp:DropDownList ID="DDExpnseAccntID" runat="server" />
         <asp:Label ID="Lbl1Other1" runat="server" />
         <asp:Label ID="Lbl1Other2" runat="server" />
-        <asp:TextBox ID="TxtOther1" runat="server" />
-        <asp:TextBox ID="TxtOther2" runat="server" />
+        <asp:TextBox ID="TxtOther1" runat="server" style="top:0px;left:0px;width:150px;" />
+        <asp:TextBox ID="TxtOther2" runat="server" style="top:0px;left:0px;width:150px;" />
         <asp:Label ID="Lbl1Other3" runat="server" />
-        <asp:TextBox ID="TxtOther3" runat="server" />
+        <asp:TextBox ID="TxtOther3" runat="server" style="top:0px;left:0px;width:150px;" />
         <img id="memoTimeStamp" runat="server" />
         <asp:Image ID="imgCustom1" runat="server" />
         <asp:Image ID="imgCustom2" runat="server" />

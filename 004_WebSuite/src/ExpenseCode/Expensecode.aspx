@@ -85,9 +85,9 @@
         <asp:TextBox ID="txtExpSub" runat="server" />
         <asp:TextBox ID="txtExpDesc" runat="server" />
         <asp:TextBox ID="txtExpenseDefaultGroup" runat="server" />
-        <asp:TextBox ID="TxtOther1" runat="server" />
-        <asp:TextBox ID="TxtOther2" runat="server" />
-        <asp:TextBox ID="TxtOther3" runat="server" />
+        <asp:TextBox ID="TxtOther1" runat="server" style="top:0px;left:0px;width:150px;" />
+        <asp:TextBox ID="TxtOther2" runat="server" style="top:0px;left:0px;width:150px;" />
+        <asp:TextBox ID="TxtOther3" runat="server" style="top:0px;left:0px;width:150px;" />
         <asp:TextBox ID="txtExpMemo" runat="server" />
         <asp:TextBox ID="txtExpCode" runat="server" />
         <asp:TextBox ID="txtExpMark" runat="server" AutoPostBack="True" />

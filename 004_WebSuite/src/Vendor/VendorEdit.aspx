@@ -26,16 +26,16 @@
         <asp:Label ID="lblEmpEmail" runat="server" />
         <asp:TextBox ID="txtEmpEmail" runat="server" />
         <asp:Label ID="lblEmpOther1" runat="server" />
-        <asp:TextBox ID="txtEmpOther1" runat="server" />
+        <asp:TextBox ID="txtEmpOther1" runat="server" style="top:0px;left:0px;width:150px;" />
         <asp:Label ID="lblEmpSecurity" runat="server" />
-        <asp:DropDownList ID="ddEmpSecurity" runat="server" />
+        <asp:DropDownList ID="ddEmpSecurity" runat="server" AppendDataBoundItems="True"><asp:ListItem>Default</asp:ListItem></asp:DropDownList>
         <asp:Label ID="lblMemo" runat="server" />
         <img id="memoTimeStamp" runat="server" />
         <asp:TextBox ID="txtEmpMemo" runat="server" />
         <asp:CheckBox ID="chkWebUser" runat="server" />
         <asp:CheckBox ID="chkEmpBQUser" runat="server" />
         <asp:Label ID="lblEmpOther2" runat="server" />
-        <asp:TextBox ID="txtEmpOther2" runat="server" />
+        <asp:TextBox ID="txtEmpOther2" runat="server" style="top:0px;left:0px;width:150px;" />
         <asp:LinkButton ID="lnkCovertToEmp" runat="server">CovertToEmp</asp:LinkButton>
         <asp:LinkButton ID="LnkEmpProjFilters" runat="server">LnkEmpProjFilters</asp:LinkButton>
         <asp:Panel ID="VendorRate" runat="server" />
@@ -148,9 +148,9 @@
         <asp:Label ID="lblEmpDep" runat="server" />
         <asp:TextBox ID="txtCompany" runat="server" />
         <asp:Label ID="lblSubmitTo" runat="server" />
-        <asp:DropDownList ID="ddSubmitTo" runat="server" />
+        <asp:DropDownList ID="ddSubmitTo" runat="server"><asp:ListItem>Anyone</asp:ListItem><asp:ListItem>Manager</asp:ListItem></asp:DropDownList>
         <asp:Label ID="lblEmpName" runat="server" />
-        <asp:DropDownList ID="ddEmpName" runat="server" />
+        <asp:DropDownList ID="ddEmpName" runat="server"><asp:ListItem Value="" Text="" /><asp:ListItem>Mr.</asp:ListItem><asp:ListItem>Mrs.</asp:ListItem><asp:ListItem>Ms.</asp:ListItem><asp:ListItem>Dr.</asp:ListItem></asp:DropDownList>
         <asp:Label ID="lblEmpFName" runat="server" />
         <asp:TextBox ID="txtEmpFName" runat="server" />
         <asp:Label ID="lblEmpMI" runat="server" />
@@ -163,7 +163,7 @@
         <asp:Label ID="lblEmpTitle" runat="server" />
         <asp:TextBox ID="txtEmpTitle" runat="server" />
         <asp:Label ID="lblEmpStatus" runat="server" />
-        <asp:DropDownList ID="ddEmpStatus" runat="server" />
+        <asp:DropDownList ID="ddEmpStatus" runat="server"><asp:ListItem>Active</asp:ListItem><asp:ListItem>Inactive</asp:ListItem></asp:DropDownList>
         <asp:Label ID="Label94" runat="server" />
         <asp:TextBox ID="txtVendorDefaultGroup" runat="server" />
         <asp:Image ID="imgLstDefaultGroup" runat="server" />
@@ -171,11 +171,11 @@
         <asp:TextBox ID="txtLogin" runat="server" />
         <asp:Label ID="lblEmpStreet" runat="server" />
         <asp:TextBox ID="txtEmpStreet" runat="server" />
-        <asp:TextBox ID="txtEmpOther3" runat="server" />
+        <asp:TextBox ID="txtEmpOther3" runat="server" style="top:0px;left:0px;width:150px;" />
         <asp:Label ID="lblEmpOther4" runat="server" />
-        <asp:TextBox ID="txtEmpOther4" runat="server" />
+        <asp:TextBox ID="txtEmpOther4" runat="server" style="top:0px;left:0px;width:150px;" />
         <asp:Label ID="lblEmpOther5" runat="server" />
-        <asp:TextBox ID="txtEmpOther5" runat="server" />
+        <asp:TextBox ID="txtEmpOther5" runat="server" style="top:0px;left:0px;width:150px;" />
         <asp:Label ID="Label76" runat="server" />
         <asp:Label ID="Label78" runat="server" />
         <asp:TextBox ID="txtEmpPerDay" runat="server" />
@@ -184,7 +184,7 @@
         <asp:Label ID="Label95" runat="server" />
         <asp:CheckBox ID="chkEmpAutoOvertime" runat="server" />
         <asp:Panel ID="VendorAccount" runat="server" />
-        <asp:DropDownList ID="cmbDateShortCuts" runat="server" AutoPostBack="True" />
+        <asp:DropDownList ID="cmbDateShortCuts" runat="server" AutoPostBack="True"><asp:ListItem>Today</asp:ListItem><asp:ListItem>Yesterday</asp:ListItem><asp:ListItem>This Week</asp:ListItem><asp:ListItem>Last Week</asp:ListItem><asp:ListItem>This Month</asp:ListItem><asp:ListItem>Last Month</asp:ListItem><asp:ListItem>Month to Date</asp:ListItem><asp:ListItem>This Quarter</asp:ListItem><asp:ListItem>Last Quarter</asp:ListItem><asp:ListItem>This Year</asp:ListItem><asp:ListItem>Last Year</asp:ListItem><asp:ListItem>Year to Date</asp:ListItem><asp:ListItem Selected="True">All</asp:ListItem></asp:DropDownList>
         <asp:Label ID="Label92" runat="server" />
         <asp:TextBox ID="txtStartDate" runat="server" />
         <asp:Label ID="Label93" runat="server" />
