@@ -1,7 +1,7 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ActivityCodes.aspx.vb" Inherits="WebSuite.ActivityCodes"%>
 <HTML>
 <head runat="server" id="Head1">
-    <title id="Title" runat="server">Activity Codes</title>
+    <title>Activity Codes</title>
 </head>
 <body>
     <form id="Form1" method="post" runat="server">

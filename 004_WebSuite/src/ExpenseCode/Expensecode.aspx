@@ -1,7 +1,7 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ExpenseCodes.aspx.vb" Inherits="WebSuite.ExpenseCodes"%>
 <HTML>
 <head runat="server" id="Head1">
-    <title id="Title" runat="server">Expense Codes</title>
+    <title>Expense Codes</title>
 </head>
 <body>
     <form id="Form1" method="post" runat="server">
