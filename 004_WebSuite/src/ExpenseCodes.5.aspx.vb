@@ -15,6 +15,7 @@ Partial Public Class ExpenseCodes
         Session("AllowAddNew_Exp") = True
         Session("AllowPrint_Exp") = True
         Session("AllowGroupToUse_Exp") = True
+        Session("AllowAccessToCostRateMarkup_Exp") = True
         Session("giEC_SkipEmployeeControl") = True
         For ix = 0 To 12
             aSecurity(ix) = 1
@@ -36,9 +37,8 @@ Partial Public Class ExpenseCodes
             If aSecurity(2) = 0 Then Session("AllowDelete_Exp") = False
             If aSecurity(3) = 0 Then Session("AllowAddNew_Exp") = False
             If aSecurity(4) = 0 Then Session("AllowPrint_Exp") = False
-            If aSecurity(5) = 0 Then Session("AllowGroupToUse_Exp") = False
             ' add/update expenses without control setting if users are less than 5
-            If TimeLockRegLic.gvi_NumOfPaidUsers >= 5 AndAlso aSecurity(11) = 0 Then
+            If TimeLockRegLic.gvi_NumOfPaidUsers >= 5 AndAlso aSecurity(5) = 0 Then
                 Session("giEC_SkipEmployeeControl") = False
             End If
         End If
