@@ -17,6 +17,7 @@ Partial Public Module mdlGProc
         Try
             Dim pRet As Object = cmd.ExecuteScalar
             If pRet Is Nothing OrElse IsDBNull(pRet) Then Return pDefault
+            If TypeOf pRet Is Guid Then Return pRet.ToString()
             Return CStr(pRet)
         Catch ex As Exception
             Return pDefault

@@ -1,0 +1,10 @@
+' Module members that only the vendor/purchasing and activity/expense screens use.
+Partial Module mdlGProc
+
+    ''' <summary>Operation codes for ChangeIDHistory rows (gp_ChangeIDHistoryAddRecord): a removed
+    ''' purchase order is written as the deletes elsewhere are (operation 1).</summary>
+    Public Enum ChangeTables
+        History_PurchaseOrder = 1
+    End Enum
+
+End Module
