@@ -505,7 +505,7 @@ Or cmbMonth.SelectedItem.Text = "" Or cmbDay.SelectedItem.Text = "" Or cmbYear.S
             For i As Integer = 0 To dtReference.Rows.Count - 1
                 If securFlag = True Then
                     strSqlSecurBackUp = strSqlSecur
-                    strSqlSecur += " AND ControlID in('" & ff_SqlText(dtReference.Rows(i).Item(2)) & "','" & ff_SqlText(dtReference.Rows(i).Item(5)) & "')"
+                    strSqlSecur += " AND ControlID in('" & ff_SqlText(dtReference.Rows(i).Item("ItemID")) & "','" & ff_SqlText(dtReference.Rows(i).Item("ProjectID")) & "')"
                     If gf_ExecuteQueryScalar(strSqlSecur, CType(Session("cnGlobal"), OleDb.OleDbConnection)) = "2" Then
                     Else
                         strSqlSecur = strSqlSecurBackUp
@@ -516,19 +516,19 @@ Or cmbMonth.SelectedItem.Text = "" Or cmbDay.SelectedItem.Text = "" Or cmbYear.S
                 Dim drVendorCategory As DataRow = dtPOD.NewRow()
                 drVendorCategory.Item("POID") = newPID
                 drVendorCategory.Item("PODetailID") = Guid.NewGuid
-                drVendorCategory.Item("ItemID") = dtReference.Rows(i).Item(2)
-                drVendorCategory.Item("ItemType") = dtReference.Rows(i).Item(3)
-                drVendorCategory.Item("Description") = dtReference.Rows(i).Item(4)
-                If Not IsDBNull(dtReference.Rows(i).Item(5)) Then
-                    drVendorCategory.Item("ProjectID") = dtReference.Rows(i).Item(5)
-                ElseIf Not IsDBNull(dtReference.Rows(i).Item(6)) Then
-                    drVendorCategory.Item("ClientID") = dtReference.Rows(i).Item(6)
+                drVendorCategory.Item("ItemID") = dtReference.Rows(i).Item("ItemID")
+                drVendorCategory.Item("ItemType") = dtReference.Rows(i).Item("ItemType")
+                drVendorCategory.Item("Description") = dtReference.Rows(i).Item("Description")
+                If Not IsDBNull(dtReference.Rows(i).Item("ProjectID")) Then
+                    drVendorCategory.Item("ProjectID") = dtReference.Rows(i).Item("ProjectID")
+                ElseIf Not IsDBNull(dtReference.Rows(i).Item("ClientID")) Then
+                    drVendorCategory.Item("ClientID") = dtReference.Rows(i).Item("ClientID")
                 End If
-                drVendorCategory.Item("Units") = dtReference.Rows(i).Item(7)
-                drVendorCategory.Item("Rate") = dtReference.Rows(i).Item(8)
-                drVendorCategory.Item("Rate") = dtReference.Rows(i).Item(8)
+                drVendorCategory.Item("Units") = dtReference.Rows(i).Item("Units")
+                drVendorCategory.Item("Rate") = dtReference.Rows(i).Item("Rate")
+                drVendorCategory.Item("Rate") = dtReference.Rows(i).Item("Rate")
                 If Not Me.ChkSkipCopyMemo.Checked Then
-                    drVendorCategory.Item("PODMemo") = gf_CleanString(dtReference.Rows(i).Item(14) & "")
+                    drVendorCategory.Item("PODMemo") = gf_CleanString(dtReference.Rows(i).Item("PODMemo") & "")
                 End If
                 drVendorCategory.Item("CreatedOn") = TimeZone.CurrentTimeZone.ToUniversalTime(Now)
                 drVendorCategory.Item("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now)
