@@ -67,14 +67,14 @@ Partial Class TC1_AJAX
         If Not IsDBNull(lobjTimeEntry.StartTime) Then
             ' With the invariant format, 13:05 becomes "1:05 PM". The list values must use the
             ' same text, or the previous selection stays.
-            strItemToFind = lobjTimeEntry.StartTime.ToString("h:mm tt", Globalization.DateTimeFormatInfo.InvariantInfo)
+            strItemToFind = lobjTimeEntry.StartTime.ToString("h:mm tt", System.Globalization.DateTimeFormatInfo.InvariantInfo)
             iFindItem = ddStartTime.Items.FindByValue(strItemToFind)
             If Not iFindItem Is Nothing Then
                 ddStartTime.SelectedValue = iFindItem.ToString
             End If
         End If
         If Not IsDBNull(lobjTimeEntry.StopTime) Then
-            strItemToFind = lobjTimeEntry.StopTime.ToString("h:mm tt", Globalization.DateTimeFormatInfo.InvariantInfo)
+            strItemToFind = lobjTimeEntry.StopTime.ToString("h:mm tt", System.Globalization.DateTimeFormatInfo.InvariantInfo)
             iFindItem = ddStartTime.Items.FindByValue(strItemToFind)
             If Not iFindItem Is Nothing Then
                 ddStopTime.SelectedValue = iFindItem.ToString
