@@ -1576,6 +1576,8 @@ GO
 
 INSERT INTO Miscellaneous (VersionNum, LastInvNum) VALUES ('13.00', '1000')
 GO
+INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_MAX_RECORDS', '1000')
+GO
 INSERT INTO CurrencyMultiplier (CurrencyID, Country, CountryCode, CurrencySymbol, CurrentMultiplier, DecimalChar, SeparatorChar, LastUpdated)
 VALUES ('{E42D0267-01F1-472B-9945-B24B9E20C437}', 'United States', 'US', '$', 1, '.', ',', GETDATE())
 GO
