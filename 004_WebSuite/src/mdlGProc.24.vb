@@ -44,13 +44,17 @@ Partial Public Module mdlGProc
     ''' </summary>
     Public Sub gp_HandleSessionTimeout(ByVal pViewState As StateBag)
         Dim ses As SessionState.HttpSessionState = HttpContext.Current.Session
+        Dim bRestored As Boolean = False
         For Each key As String In gs_ViewStateSessionKeys
             If ses(key) & "" <> "" Then
                 pViewState("SES_" & key) = ses(key) & ""
             ElseIf pViewState("SES_" & key) & "" <> "" Then
                 ses(key) = pViewState("SES_" & key)
+                bRestored = True
             End If
         Next
+        ' The pages read "True" (values came back from ViewState: set the page up again) or "False".
+        ses("SessionExpired") = IIf(bRestored, "True", "False")
     End Sub
 #End Region
 

@@ -151,11 +151,11 @@
 <asp:Label ID="Label3" runat="server" />
 <asp:Label ID="lblOther1" runat="server" />
 <asp:Label ID="lblVB" runat="server" />
-<asp:TextBox ID="txtOther1" runat="server" style="position:absolute;top:425px;left:120px;width:150px" />
+<asp:TextBox ID="txtOther1" runat="server" style="position:absolute;top:425px;left:120px;width:150px;" />
 <asp:Label ID="lblOther2" runat="server" />
-<asp:TextBox ID="txtOther2" runat="server" style="position:absolute;top:450px;left:120px;width:150px" />
+<asp:TextBox ID="txtOther2" runat="server" style="position:absolute;top:450px;left:120px;width:150px;" />
 <asp:Label ID="lblOther3" runat="server" />
-<asp:TextBox ID="txtOther3" runat="server" style="position:absolute;top:475px;left:120px;width:150px" />
+<asp:TextBox ID="txtOther3" runat="server" style="position:absolute;top:475px;left:120px;width:150px;" />
 <asp:CheckBox ID="chkFlag1" runat="server" />
 <asp:CheckBox ID="chkFlag2" runat="server" />
 <asp:CheckBox ID="chkFlag3" runat="server" />
