@@ -142,13 +142,13 @@ Partial Public Class TC1_AJAX
                                 ' Rows with a negative value in cell 9 or 10 are skipped unless
                                 ' negative entries are allowed. The comparison converts the cell
                                 ' text, so these cells must hold numbers.
-                                If gridTE.Items(li).Cells(10).Text < 0 Or gridTE.Items(li).Cells(9).Text < 0 Then
+                                If gridTE.Items(li).Cells(8).Text < 0 Or gridTE.Items(li).Cells(7).Text < 0 Then
                                     Continue For
                                 End If
                             End If
 
                             If lb_AllowZeroHours = False Then
-                                If gridTE.Items(li).Cells(10).Text = 0 Or gridTE.Items(li).Cells(9).Text = 0 Then
+                                If gridTE.Items(li).Cells(8).Text = 0 Or gridTE.Items(li).Cells(7).Text = 0 Then
                                     Continue For
                                 End If
                             End If
@@ -452,12 +452,12 @@ Partial Public Class TC1_AJAX
                         If CType(gridTE.Items(li).FindControl("chkSelected"), System.Web.UI.WebControls.CheckBox).Checked = True And ls_ProjStatus.ToLower = "active" Then
 
                             If Not fbAllowNegativeEntry Then
-                                If gridTE.Items(li).Cells(10).Text < 0 Or gridTE.Items(li).Cells(9).Text < 0 Then
+                                If gridTE.Items(li).Cells(8).Text < 0 Or gridTE.Items(li).Cells(7).Text < 0 Then
                                     Continue For
                                 End If
                             End If
                             If lb_AllowZeroHours = False Then
-                                If gridTE.Items(li).Cells(10).Text = 0 Or gridTE.Items(li).Cells(9).Text = 0 Then
+                                If gridTE.Items(li).Cells(8).Text = 0 Or gridTE.Items(li).Cells(7).Text = 0 Then
                                     Continue For
                                 End If
                             End If

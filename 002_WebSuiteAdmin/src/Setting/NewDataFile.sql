@@ -1313,6 +1313,10 @@ CREATE TABLE TimeEntry (
     Other3 nvarchar(255),
     ProjectID nvarchar(50),
     ProjectName nvarchar(255),
+    MYOBLinkID nvarchar(50),
+    ptlinkid nvarchar(50),
+    QBLinkID nvarchar(50),
+    SBAlinkID nvarchar(50),
     ShowMemoOnInvoice smallint,
     ShowMemoOnJournal smallint,
     StartTime int,
@@ -1338,6 +1342,7 @@ CREATE TABLE TimeEntry (
     TETaxFlag smallint,
     TEXtraWork smallint,
     TransactionID uniqueidentifier,
+    TransNumOld int,
     VendorBillID uniqueidentifier,
     WUD float,
     PRIMARY KEY (TEID)

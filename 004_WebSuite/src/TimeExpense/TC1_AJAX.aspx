@@ -5,8 +5,8 @@
 <form id="Form1" method="post" runat="server">
 <asp:Panel ID="pnlTB" runat="server"></asp:Panel>
 <asp:Label ID="lblRows" runat="server" />
-<asp:ImageButton ID="cmdHelp" runat="server" />
-<asp:LinkButton ID="lnkHelp" runat="server" />
+<asp:ImageButton ID="cmdHelp" runat="server" AlternateText="Help" />
+<asp:LinkButton ID="lnkHelp" runat="server">Help</asp:LinkButton>
 <asp:HiddenField ID="txtDecPlaces" runat="server" />
 <asp:HiddenField ID="HiddenField1" runat="server" />
 <asp:Panel ID="pnlTotal" runat="server"></asp:Panel>
@@ -14,49 +14,49 @@
 <asp:Label ID="lblNonBillableHours" runat="server" />
 <asp:Label ID="lblBillablePercentage" runat="server" />
 <asp:Label ID="lblTotHrs" runat="server" />
-<asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" />
+<asp:ImageButton ID="imgCloseShowTotalPanel" runat="server" AlternateText="img Close Show Total Panel" />
 <asp:HiddenField ID="currentDateString" runat="server" />
 <asp:HiddenField ID="CallFromFrmList" runat="server" />
 <asp:HiddenField ID="hidSelectedRow" runat="server" />
 <asp:Panel ID="pnlSummary" runat="server"></asp:Panel>
 <asp:Label ID="lblSummary" runat="server" />
-<asp:LinkButton ID="lnkAttachFiles" runat="server" />
-<asp:ImageButton ID="cmdPaste" runat="server" />
-<asp:LinkButton ID="LnkPaste" runat="server" />
-<asp:ImageButton ID="cmdPasteSpecial" runat="server" />
-<asp:LinkButton ID="LnkPasteSpecial" runat="server" />
-<asp:ImageButton ID="cmdPrint" runat="server" />
-<asp:LinkButton ID="lnkPrint" runat="server" />
-<asp:ImageButton ID="cmdDelete" runat="server" />
-<asp:LinkButton ID="lnkDelete" runat="server" />
-<asp:ImageButton ID="cmdFind" runat="server" />
-<asp:LinkButton ID="lnkFind" runat="server" />
-<asp:ImageButton ID="cmdSubmit" runat="server" />
-<asp:LinkButton ID="lnkSubmit" runat="server" />
-<asp:ImageButton ID="cmdUpdate" runat="server" />
-<asp:LinkButton ID="lnkUpdate" runat="server" />
-<asp:ImageButton ID="cmdSave" runat="server" />
-<asp:LinkButton ID="lnkSave" runat="server" />
-<asp:ImageButton ID="cmdNew" runat="server" />
-<asp:LinkButton ID="lnkNew" runat="server" />
-<asp:ImageButton ID="cmdClose" runat="server" />
-<asp:LinkButton ID="lnkClose" runat="server" />
-<asp:ImageButton ID="cmdCancelAll" runat="server" />
-<asp:LinkButton ID="lnkCancelAll" runat="server" />
+<asp:LinkButton ID="lnkAttachFiles" runat="server">Attach Files</asp:LinkButton>
+<asp:ImageButton ID="cmdPaste" runat="server" AlternateText="Paste" />
+<asp:LinkButton ID="LnkPaste" runat="server">Copy</asp:LinkButton>
+<asp:ImageButton ID="cmdPasteSpecial" runat="server" AlternateText="Paste Special" />
+<asp:LinkButton ID="LnkPasteSpecial" runat="server">Paste Special</asp:LinkButton>
+<asp:ImageButton ID="cmdPrint" runat="server" AlternateText="Print" />
+<asp:LinkButton ID="lnkPrint" runat="server">Print</asp:LinkButton>
+<asp:ImageButton ID="cmdDelete" runat="server" AlternateText="Delete" />
+<asp:LinkButton ID="lnkDelete" runat="server">Delete</asp:LinkButton>
+<asp:ImageButton ID="cmdFind" runat="server" AlternateText="Find" />
+<asp:LinkButton ID="lnkFind" runat="server">Find</asp:LinkButton>
+<asp:ImageButton ID="cmdSubmit" runat="server" AlternateText="Submit" />
+<asp:LinkButton ID="lnkSubmit" runat="server">Submit</asp:LinkButton>
+<asp:ImageButton ID="cmdUpdate" runat="server" AlternateText="Update" />
+<asp:LinkButton ID="lnkUpdate" runat="server">Update</asp:LinkButton>
+<asp:ImageButton ID="cmdSave" runat="server" AlternateText="Save" />
+<asp:LinkButton ID="lnkSave" runat="server">Save</asp:LinkButton>
+<asp:ImageButton ID="cmdNew" runat="server" AlternateText="New" />
+<asp:LinkButton ID="lnkNew" runat="server">New</asp:LinkButton>
+<asp:ImageButton ID="cmdClose" runat="server" AlternateText="Close" />
+<asp:LinkButton ID="lnkClose" runat="server">Close</asp:LinkButton>
+<asp:ImageButton ID="cmdCancelAll" runat="server" AlternateText="Cancel All" />
+<asp:LinkButton ID="lnkCancelAll" runat="server">Cancel All</asp:LinkButton>
 <asp:CheckBox ID="chkFilters" runat="server" />
 <asp:CheckBox ID="chkSetStartTime" runat="server" />
 <asp:CheckBox ID="chkShowTotals" runat="server" />
 <asp:CheckBox ID="chkShowControlHours" runat="server" />
-<asp:LinkButton ID="lnkPrintSV1" runat="server" />
-<asp:LinkButton ID="lnkPrintSV2" runat="server" />
-<asp:LinkButton ID="lnkPrintSV3" runat="server" />
-<asp:LinkButton ID="lnkPrintSV4" runat="server" />
-<asp:LinkButton ID="lnkPrintSV5" runat="server" />
-<asp:LinkButton ID="lnkPrintSV6" runat="server" />
-<asp:LinkButton ID="lnkPrintSV7" runat="server" />
-<asp:LinkButton ID="lnkPrintSV8" runat="server" />
-<asp:LinkButton ID="lnkPrintSV9" runat="server" />
-<asp:LinkButton ID="lnkPrintSV10" runat="server" />
+<asp:LinkButton ID="lnkPrintSV1" runat="server">Print SV1</asp:LinkButton>
+<asp:LinkButton ID="lnkPrintSV2" runat="server">Print SV2</asp:LinkButton>
+<asp:LinkButton ID="lnkPrintSV3" runat="server">Print SV3</asp:LinkButton>
+<asp:LinkButton ID="lnkPrintSV4" runat="server">Print SV4</asp:LinkButton>
+<asp:LinkButton ID="lnkPrintSV5" runat="server">Print SV5</asp:LinkButton>
+<asp:LinkButton ID="lnkPrintSV6" runat="server">Print SV6</asp:LinkButton>
+<asp:LinkButton ID="lnkPrintSV7" runat="server">Print SV7</asp:LinkButton>
+<asp:LinkButton ID="lnkPrintSV8" runat="server">Print SV8</asp:LinkButton>
+<asp:LinkButton ID="lnkPrintSV9" runat="server">Print SV9</asp:LinkButton>
+<asp:LinkButton ID="lnkPrintSV10" runat="server">Print SV10</asp:LinkButton>
 <asp:DataGrid ID="gridTE" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True">
 <Columns>
 <asp:ButtonColumn CommandName="Select" Text="Edit" />
@@ -81,17 +81,17 @@
 </asp:DataGrid>
 <div id="txtMsg" runat="server"></div>
 <asp:Panel ID="pnlSelection" runat="server"></asp:Panel>
-<asp:LinkButton ID="lnkToday" runat="server" />
+<asp:LinkButton ID="lnkToday" runat="server">Today</asp:LinkButton>
 <asp:Label ID="lblPeriod" runat="server" />
 <asp:Label ID="lblPeriodIncl" runat="server" />
-<asp:ImageButton ID="cmdRefresh" runat="server" />
+<asp:ImageButton ID="cmdRefresh" runat="server" AlternateText="Refresh" />
 <asp:DropDownList ID="cmbPeriod" runat="server"><asp:ListItem>Day</asp:ListItem><asp:ListItem Selected="True">Week</asp:ListItem><asp:ListItem>Bi-Weekly</asp:ListItem><asp:ListItem>Semi-Monthly</asp:ListItem><asp:ListItem>Month</asp:ListItem><asp:ListItem>Year</asp:ListItem><asp:ListItem>All</asp:ListItem></asp:DropDownList>
 <asp:DropDownList ID="ddMonth" runat="server" />
 <asp:DropDownList ID="ddDay" runat="server" />
 <asp:DropDownList ID="ddYear" runat="server" />
-<asp:LinkButton ID="lnkRefresh" runat="server" />
-<asp:LinkButton ID="lnkNextDay" runat="server" />
-<asp:LinkButton ID="lnkPreviousDay" runat="server" />
+<asp:LinkButton ID="lnkRefresh" runat="server">Refresh</asp:LinkButton>
+<asp:LinkButton ID="lnkNextDay" runat="server">Next Day</asp:LinkButton>
+<asp:LinkButton ID="lnkPreviousDay" runat="server">Previous Day</asp:LinkButton>
 <asp:DropDownList ID="ddApplyFilters" runat="server"><asp:ListItem Value="All">Show All</asp:ListItem><asp:ListItem>Submitted</asp:ListItem><asp:ListItem>Un-Submitted</asp:ListItem><asp:ListItem>Approved</asp:ListItem><asp:ListItem>Un-Approved</asp:ListItem><asp:ListItem>Rejected</asp:ListItem></asp:DropDownList>
 <asp:Label ID="Label4" runat="server" />
 <asp:Panel ID="pnlEdit" runat="server"></asp:Panel>
@@ -100,15 +100,15 @@
 <asp:TextBox ID="txtEmpProj2" runat="server" />
 <asp:Label ID="Label2" runat="server" />
 <asp:DropDownList ID="ddStartTime" runat="server" />
-<asp:LinkButton ID="lnkNextDay2" runat="server" />
+<asp:LinkButton ID="lnkNextDay2" runat="server">Next Day2</asp:LinkButton>
 <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>10</asp:ListItem><asp:ListItem Selected="True">25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
-<asp:ImageButton ID="cmdWorkFlow" runat="server" />
-<asp:LinkButton ID="lnkWorkFlow" runat="server" />
-<asp:ImageButton ID="cmdAttachFiles" runat="server" />
+<asp:ImageButton ID="cmdWorkFlow" runat="server" AlternateText="Work Flow" />
+<asp:LinkButton ID="lnkWorkFlow" runat="server">Work Flow</asp:LinkButton>
+<asp:ImageButton ID="cmdAttachFiles" runat="server" AlternateText="Attach Files" />
 <asp:Image ID="ImgCover" runat="server" />
 <asp:HiddenField ID="txtBufferState" runat="server" />
 <asp:HiddenField ID="hdnIsLocked" runat="server" />
-<asp:LinkButton ID="lnkToday2" runat="server" />
+<asp:LinkButton ID="lnkToday2" runat="server">Today2</asp:LinkButton>
 <asp:CheckBox ID="chkSubmit" runat="server" />
 <asp:DropDownList ID="ddYear2" runat="server" />
 <asp:DropDownList ID="ddDay2" runat="server" />
@@ -142,12 +142,12 @@
 <asp:CheckBox ID="chkComp" runat="server" />
 <asp:CheckBox ID="chkBillStatus" runat="server" />
 <asp:TextBox ID="txtTEMemo" runat="server" />
-<asp:LinkButton ID="lnkEmpProj2Filters" runat="server" />
+<asp:LinkButton ID="lnkEmpProj2Filters" runat="server">Emp Proj2 Filters</asp:LinkButton>
 <asp:Label ID="Label1" runat="server" />
 <asp:DropDownList ID="ddStopTime" runat="server" />
-<asp:LinkButton ID="lnkPreviousDay2" runat="server" />
+<asp:LinkButton ID="lnkPreviousDay2" runat="server">Previous Day2</asp:LinkButton>
 <asp:DropDownList ID="ddMonth2" runat="server" />
-<asp:LinkButton ID="lnkActivityFilters" runat="server" />
+<asp:LinkButton ID="lnkActivityFilters" runat="server">Activity Filters</asp:LinkButton>
 <asp:Label ID="Label3" runat="server" />
 <asp:Label ID="lblOther1" runat="server" />
 <asp:Label ID="lblVB" runat="server" />
@@ -180,13 +180,13 @@
 <asp:Label ID="lblViewBy" runat="server" />
 <asp:DropDownList ID="cmbViewBy" runat="server" AutoPostBack="True"><asp:ListItem>Employee</asp:ListItem><asp:ListItem>Project</asp:ListItem><asp:ListItem>Vendor</asp:ListItem></asp:DropDownList>
 <asp:Label ID="lblEmpProj" runat="server" />
-<asp:LinkButton ID="LnkEmpProjFilters" runat="server" />
+<asp:LinkButton ID="LnkEmpProjFilters" runat="server">Emp Proj Filters</asp:LinkButton>
 <asp:TextBox ID="txtEmpProj" runat="server" />
 <asp:Image ID="lstcmbEmp1" runat="server" />
-<asp:ImageButton ID="cmdPrevious" runat="server" />
-<asp:LinkButton ID="lnkPrevious" runat="server" />
-<asp:ImageButton ID="cmdNext" runat="server" />
-<asp:LinkButton ID="lnkNext" runat="server" />
+<asp:ImageButton ID="cmdPrevious" runat="server" AlternateText="Previous" />
+<asp:LinkButton ID="lnkPrevious" runat="server">Previous</asp:LinkButton>
+<asp:ImageButton ID="cmdNext" runat="server" AlternateText="Next" />
+<asp:LinkButton ID="lnkNext" runat="server">Next</asp:LinkButton>
 <asp:Label ID="lblCompany" runat="server" />
 <asp:TextBox ID="txtTEID" runat="server" />
 </form>
