@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="TC1_AJAX.aspx.vb" Inherits="WebSuite.TC1_AJAX" %>
 <html>
-<head><title>Sheet View</title></head>
+<head><title>Sheet View</title>
+<script type="text/javascript">function RefreshOpener() { document.forms[0].submit(); }</script>
+</head>
 <body>
 <form id="Form1" method="post" runat="server">
 <asp:Panel ID="pnlTB" runat="server"></asp:Panel>
