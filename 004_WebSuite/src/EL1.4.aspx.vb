@@ -42,7 +42,7 @@ Partial Public Class EL1
         gridEL.PageSize = ddRows.SelectedValue
 
         dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("EL_sSQL"), 0, ddRows.SelectedValue, Session("MaximumRecords"), False)
-        Me.BindGrid(gridEL, dt)
+        BindGrid(gridEL, dt)
 
         fp_Refresh(0)
 

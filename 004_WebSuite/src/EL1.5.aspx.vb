@@ -242,7 +242,7 @@ Partial Public Class EL1
         ' Date validation.------------------------
         ' get system/global setings for date range
 
-        Dim _dateDiffs As Integer = DateDiff(DateInterval.Day, CType(l_sELDate, Date), Now.ToShortDateString)
+        Dim _dateDiffs As Integer = DateDiff(DateInterval.Day, CType(l_sELDate, Date), CDate(Now.ToShortDateString))
 
         ' Below condition replaces [giTEAdjustDateBeyondSystemSettings = true] condition
         If Session("giTEAdjustDateBeyondSystemSettings") = False Then
