@@ -1314,10 +1314,14 @@ CREATE TABLE TimeEntry (
     Other3 nvarchar(255),
     ProjectID nvarchar(50),
     ProjectName nvarchar(255),
+    MYOBLinkID nvarchar(50),
+    ptlinkid nvarchar(50),
+    QBLinkID nvarchar(50),
+    SBAlinkID nvarchar(50),
     ShowMemoOnInvoice smallint,
     ShowMemoOnJournal smallint,
-    StartTime datetime,
-    StopTime datetime,
+    StartTime int,
+    StopTime int,
     TEBill smallint,
     TEBillRate decimal(18,4),
     TEBillStatus nvarchar(10),
@@ -1339,6 +1343,7 @@ CREATE TABLE TimeEntry (
     TETaxFlag smallint,
     TEXtraWork smallint,
     TransactionID uniqueidentifier,
+    TransNumOld int,
     VendorBillID uniqueidentifier,
     WUD float,
     PRIMARY KEY (TEID)
@@ -1585,8 +1590,8 @@ GO
 INSERT INTO CurrencyMultiplier (CurrencyID, Country, CountryCode, CurrencySymbol, CurrentMultiplier, DecimalChar, SeparatorChar, LastUpdated)
 VALUES ('{E42D0267-01F1-472B-9945-B24B9E20C437}', 'United States', 'US', '$', 1, '.', ',', GETDATE())
 GO
-INSERT INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, DefaultGroupID, LastUpdated)
-VALUES ('SUPERVISOR', 'SUPERVISOR', 'Supervisor', '', 'Active', 0, 'ALL', GETDATE())
+INSERT INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, DefaultGroupID, EmpBillRate, EmpCostRate, LastUpdated)
+VALUES ('SUPERVISOR', 'SUPERVISOR', 'Supervisor', '', 'Active', 0, 'ALL', 0, 0, GETDATE())
 GO
 INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings, LastUpdated) VALUES ('SUPERVISOR', 0, '', GETDATE())
 GO
