@@ -1436,6 +1436,19 @@ CREATE TABLE TransactionArchive (
 )
 GO
 
+CREATE TABLE TransactionDisbursement (
+    DisbursementID uniqueidentifier NOT NULL,
+    PayID uniqueidentifier,
+    LineID uniqueidentifier,
+    LineType nvarchar(10),
+    ProjectID nvarchar(50),
+    TransactionInvNum nvarchar(50),
+    AmountApplied decimal(18,4),
+    LastUpdated datetime,
+    PRIMARY KEY (DisbursementID)
+)
+GO
+
 CREATE TABLE TransactionTable (
     TransactionID uniqueidentifier NOT NULL,
     ApprovalStatus int,
@@ -1549,7 +1562,7 @@ CREATE TABLE WorkFlow (
     Notes ntext,
     SentTo nvarchar(255),
     WorkFlowAction int,
-    WorkFlowType int,
+    WorkFlowType nvarchar(50),
     PRIMARY KEY (WorkFlowId)
 )
 GO
