@@ -222,6 +222,15 @@ Namespace Global.SqlServerStandIn
                         If n >= 0 AndAlso t(n).Kind = "w"c AndAlso t(n).Low <> "from" AndAlso IsWord(t, NextSig(t, n), "from") Then Blank(t, n, n)
                 End Select
             Next
+            ' UPDATE T SET T.col = ...: PostgreSQL takes the SET columns unqualified.
+            If first = "update" AndAlso s1 >= 0 Then
+                For i = s2 To t.Count - 1
+                    If IsWord(t, i, "where", "from") Then Exit For
+                    Dim p = PrevSig(t, i), d = NextSig(t, i), c = NextSig(t, d)
+                    If t(i).Kind = "w"c AndAlso t(i).Low = t(s1).Low AndAlso (IsWord(t, p, "set") OrElse (p >= 0 AndAlso t(p).Text = ",")) AndAlso
+                       d >= 0 AndAlso t(d).Text = "." AndAlso c >= 0 AndAlso NextSig(t, c) >= 0 AndAlso t(NextSig(t, c)).Text = "=" Then Blank(t, i, d)
+                Next
+            End If
             If ddl Then TableDdl(t, s2)
             If first = "create" AndAlso second = "view" Then
                 DdlNames.Add(ObjName(t, s2))

@@ -1,5 +1,3 @@
-Imports System.Data.OleDb
-Imports System.Text.RegularExpressions
 Imports CrystalDecisions.CrystalReports.Engine
 
 Partial Public Class Report_View
@@ -20,7 +18,7 @@ Partial Public Class Report_View
                 Dim ls_Selection As String = Session("IR_Selection_FormlaPrintMoreThanOne") & ""
                 crReportDocument.Load(Session("Report_Name") & "")
                 crReportDocument.RecordSelectionFormula = ls_Selection
-                crReportDocument.SetDataSource(ff_GetInvoiceData(ls_Selection))
+                crReportDocument.SetDataSource(gf_GetInvoiceData(ls_Selection))
                 Session("crReportDocument") = crReportDocument
             ElseIf Session("crReportDocument") Is Nothing Then
                 Return False
@@ -39,24 +37,4 @@ Partial Public Class Report_View
         End Try
     End Function
 
-    ''' <summary>The invoices named in the selection formula ({TransactionTable.TransactionInvNum} = '…') with their time entries.</summary>
-    Private Function ff_GetInvoiceData(ByVal pSelection As String) As DataSet
-        Dim ds As New DataSet
-        Dim cn As OleDbConnection = Session("cnGlobal")
-        For Each m As Match In Regex.Matches(pSelection, "\{TransactionTable\.TransactionInvNum\}\s*=\s*'((?:[^']|'')*)'")
-            Dim ls_InvNum As String = m.Groups(1).Value.Replace("''", "'")
-            ff_FillTable(ds, "TransactionTable", "SELECT * FROM TransactionTable WHERE TransactionInvNum = ? AND PayID IS NULL", ls_InvNum, cn)
-            ff_FillTable(ds, "TimeEntry", "SELECT TimeEntry.* FROM TimeEntry INNER JOIN TransactionTable ON TimeEntry.TransactionID = TransactionTable.TransactionID WHERE TransactionTable.TransactionInvNum = ? AND TransactionTable.PayID IS NULL", ls_InvNum, cn)
-        Next
-        Return ds
-    End Function
-
-    Private Sub ff_FillTable(ByVal ds As DataSet, ByVal pTable As String, ByVal pSQL As String, ByVal pValue As String, ByVal cn As OleDbConnection)
-        Using cmd As New OleDbCommand(pSQL, cn)
-            cmd.Parameters.AddWithValue("?", pValue)
-            Using da As New OleDbDataAdapter(cmd)
-                da.Fill(ds, pTable)
-            End Using
-        End Using
-    End Sub
 End Class

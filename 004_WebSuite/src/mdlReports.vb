@@ -43,6 +43,13 @@ Partial Public Module mdlReports
                 rpt.ExportToDisk(ExportFormatType.PortableDocFormat, pOutputFilePath & "")
                 Return ""
             End If
+            If (pDestination & "").ToUpper = "EMAIL" Then
+                ' pTitle holds "address<tab><tab>subject"; the report itself is the message.
+                Dim ls_Mail() As String = (pTitle & "").Split(vbTab)
+                Dim ls_Body As String = New IO.StreamReader(rpt.ExportToStream(ExportFormatType.PortableDocFormat)).ReadToEnd()
+                Dim ls_Sent As String = gf_SendEmail(ls_Mail(0).Trim, "", gf_GetSettings(HttpContext.Current.Session("cnGlobal"), "smtpOutGoingEmailAdd", "", False), ls_Mail(ls_Mail.Length - 1).Trim, ls_Body)
+                Return If(ls_Sent = "Mail Sent Successfully.", "", ls_Sent)
+            End If
             If (pDestination & "").ToUpper <> "PV" Then Return "The report cannot be sent to " & pDestination & "."
             HttpContext.Current.Session("crReportDocument") = rpt
             Return ""
