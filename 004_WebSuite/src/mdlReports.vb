@@ -47,6 +47,8 @@ Partial Public Module mdlReports
                 ' pTitle holds "address<tab><tab>subject"; the report itself is the message.
                 Dim ls_Mail() As String = (pTitle & "").Split(vbTab)
                 Dim ls_Body As String = New IO.StreamReader(rpt.ExportToStream(ExportFormatType.PortableDocFormat)).ReadToEnd()
+                ' One line per cell: mail servers refuse lines over 1000 characters.
+                ls_Body = System.Text.RegularExpressions.Regex.Replace(ls_Body, "(</t[dhr]>|</table>)", "$1" & vbCrLf)
                 Dim ls_Sent As String = gf_SendEmail(ls_Mail(0).Trim, "", gf_GetSettings(HttpContext.Current.Session("cnGlobal"), "smtpOutGoingEmailAdd", "", False), ls_Mail(ls_Mail.Length - 1).Trim, ls_Body)
                 Return If(ls_Sent = "Mail Sent Successfully.", "", ls_Sent)
             End If
