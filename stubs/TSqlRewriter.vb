@@ -231,6 +231,7 @@ Namespace Global.SqlServerStandIn
                        d >= 0 AndAlso t(d).Text = "." AndAlso c >= 0 AndAlso NextSig(t, c) >= 0 AndAlso t(NextSig(t, c)).Text = "=" Then Blank(t, i, d)
                 Next
             End If
+            UnionText(t)
             If ddl Then TableDdl(t, s2)
             If first = "create" AndAlso second = "view" Then
                 DdlNames.Add(ObjName(t, s2))
@@ -238,6 +239,33 @@ Namespace Global.SqlServerStandIn
             End If
             Return Text(t)
         End Function
+
+        ' SELECT ... CONVERT(varchar, x) ... UNION SELECT ... y ...: SQL Server turns y into text, PostgreSQL
+        ' needs a bare column in the same place cast to text too.
+        Private Sub UnionText(t As List(Of Tok))
+            If Not t.Exists(Function(x) x.Kind = "w"c AndAlso x.Low = "union") Then Return
+            Dim lists As New List(Of List(Of List(Of Integer)))
+            For i = 0 To t.Count - 1
+                If Not IsWord(t, i, "select") Then Continue For
+                Dim d = t(i).Depth, items As New List(Of List(Of Integer)), cur As New List(Of Integer), k = i
+                Do
+                    k = NextSig(t, k)
+                    If k < 0 OrElse t(k).Depth < d OrElse (t(k).Depth = d AndAlso IsWord(t, k, "from", "where", "group", "order", "having", "union")) Then items.Add(cur) : Exit Do
+                    If t(k).Depth = d AndAlso t(k).Text = "," Then items.Add(cur) : cur = New List(Of Integer) Else cur.Add(k)
+                Loop
+                lists.Add(items)
+            Next
+            For p = 0 To lists.Max(Function(l) l.Count) - 1
+                Dim col = p
+                If Not lists.Exists(Function(l) col < l.Count AndAlso l(col).Exists(Function(k) t(k).Text.Contains(" AS citext"))) Then Continue For
+                For Each l In lists
+                    If col >= l.Count OrElse l(col).Count = 0 Then Continue For
+                    Dim it = l(col), n = it.FindIndex(Function(k) IsWord(t, k, "as"))
+                    If n < 0 Then n = it.Count
+                    If (n = 1 OrElse (n = 3 AndAlso t(it(1)).Text = ".")) AndAlso t(it(n - 1)).Kind = "w"c Then t(it(n - 1)).Text &= "::citext"
+                Next
+            Next
+        End Sub
 
         ' SELECT [DISTINCT] TOP n ... and SELECT alias = expr, ...
         Private Sub SelectList(t As List(Of Tok), s As Integer)

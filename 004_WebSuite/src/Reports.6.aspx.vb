@@ -312,8 +312,8 @@ Partial Public Class MoreReports
 #Region "Init Discreet Filters"
 
     Private Sub fp_SetDiscreteFilters(ByRef pFilterString As String(), ByRef pTxtEditor As System.Web.UI.WebControls.TextBox,
-                                      ByRef pDR As String, ByVal pOpt As System.Web.UI.WebControls.RadioButton,
-                                      ByRef pIsLegacy As Boolean)
+                                      Optional ByRef pDR As String = "", Optional ByVal pOpt As System.Web.UI.WebControls.RadioButton = Nothing,
+                                      Optional ByRef pIsLegacy As Boolean = False)
         Dim lvs_SQLString As String = ""
         Dim lvs_SortSQLString As String = ""
         Dim lar_SQLArray(4) As String

@@ -43,4 +43,45 @@ Partial Public Module mdlReports
             End Using
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The report field "{Table.Field}" behind a filter label of the report center (the filter
+    ''' lists of the page being served carry label and field), with its kind in pFieldType:
+    ''' "Boolean" for yes/no columns, "Integer" for whole numbers, else "".
+    ''' </summary>
+    Public Function gf_GetReportFieldName(ByVal pLabel As String, ByRef pFieldType As String) As String
+        Dim ls_Field As String = ""
+        Dim lo_Page As System.Web.UI.Page = TryCast(HttpContext.Current.Handler, System.Web.UI.Page)
+        For li As Integer = 1 To 8
+            Dim lo_List = TryCast(If(lo_Page Is Nothing, Nothing, lo_Page.FindControl("cmbField" & li)), System.Web.UI.WebControls.DropDownList)
+            If lo_List Is Nothing Then Continue For
+            Dim lo_Item = lo_List.Items.FindByText((pLabel & "").Trim)
+            If lo_Item IsNot Nothing AndAlso lo_Item.Value.StartsWith("{") Then ls_Field = lo_Item.Value.Split("^"c)(0) : Exit For
+        Next
+        pFieldType = ""
+        Dim lo_Match As Match = Regex.Match(ls_Field, "^\{(\w+)\.(\w+)\}$")
+        If lo_Match.Success Then
+            Using cmd As New OleDbCommand("SELECT DATA_TYPE FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = ? AND COLUMN_NAME = ?", CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection))
+                cmd.Parameters.AddWithValue("?", lo_Match.Groups(1).Value.ToLower)
+                cmd.Parameters.AddWithValue("?", lo_Match.Groups(2).Value.ToLower)
+                Select Case (cmd.ExecuteScalar() & "").ToLower
+                    Case "smallint", "bit" : pFieldType = "Boolean"
+                    Case "integer", "int", "bigint" : pFieldType = "Integer"
+                End Select
+            End Using
+        End If
+        Return ls_Field
+    End Function
+
+    ''' <summary>The list (ListHandler "Reports" ReqObj) that offers values for a filter label: the table of its report field.</summary>
+    Public Function gf_GetReportFieldAjaxName(ByVal pLabel As String) As String
+        Dim ls_Field As String = gf_GetReportFieldName(pLabel, "")
+        If ls_Field = "" Then Return ""
+        Return ls_Field.Trim("{"c, "}"c).Split("."c)(0)
+    End Function
+
+    ''' <summary>ORDER BY text for account lists: by account ID, or by account name when pByName.</summary>
+    Public Function gf_SetAccountOrderBy(ByVal pByName As Boolean) As String
+        Return If(pByName, "AccountList.AccountName", "AccountList.AccountID")
+    End Function
 End Module
