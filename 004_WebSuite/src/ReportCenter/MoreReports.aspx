@@ -178,14 +178,14 @@
         <div id="Div1" runat="server"></div>
         <asp:HiddenField ID="hdnFieldPanelGridTop" runat="server" />
         <asp:HiddenField ID="hdnFieldPanelGridLeft" runat="server" />
-        <asp:HiddenField ID="postback" runat="server" />
-        <asp:HiddenField ID="morefilters" runat="server" />
-        <asp:HiddenField ID="groupfilters" runat="server" />
-        <asp:HiddenField ID="customquery" runat="server" />
-        <asp:HiddenField ID="otherFilters" runat="server" />
-        <asp:HiddenField ID="dateFilters" runat="server" />
-        <asp:HiddenField ID="SimilarReports" runat="server" />
-        <asp:HiddenField ID="FiltersState" runat="server" />
+        <asp:HiddenField ID="postback" runat="server" Value="0" />
+        <asp:HiddenField ID="morefilters" runat="server" Value="0" />
+        <asp:HiddenField ID="groupfilters" runat="server" Value="0" />
+        <asp:HiddenField ID="customquery" runat="server" Value="0" />
+        <asp:HiddenField ID="otherFilters" runat="server" Value="0" />
+        <asp:HiddenField ID="dateFilters" runat="server" Value="0" />
+        <asp:HiddenField ID="SimilarReports" runat="server" Value="0" />
+        <asp:HiddenField ID="FiltersState" runat="server" Value="0" />
         <asp:HiddenField ID="HiddenFind" runat="server" />
         <asp:HiddenField ID="hdnBQOnlineCustomReportPath" runat="server" />
         <asp:Panel ID="Panel3" runat="server"></asp:Panel>
