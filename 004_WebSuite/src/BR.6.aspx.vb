@@ -492,7 +492,7 @@ Partial Public Class br
                             fs_SQL = "UPDATE BillingScheduleDetail "                            'Purpose :Updating BillingScheduleDetail table with the TransactionID
                             fs_SQL = fs_SQL & "SET TransactionID = '{" & fs_TransID.ToString & "}', "
                             fs_SQL = fs_SQL & "BSDStatus = 'P' "
-                            fs_SQL = fs_SQL & "WHERE BSDCounter = '{" & CStr(fs_BSDCounter(fi_Line)).ToString & "}';"
+                            fs_SQL = fs_SQL & "WHERE BSDCounter = '{" & fs_BSDCounter(fi_Line).ToString & "}';"
                             bcur_PrintBill.CommandText = fs_SQL
                             bcur_PrintBill.ExecuteNonQuery()
                         End If

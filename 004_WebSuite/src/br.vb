@@ -1054,8 +1054,8 @@ Partial Public Class br
 
 
                                     Try
-                                        If Decimal.Parse(fs_ActualServiceAmt(intVCount), Globalization.NumberStyles.Currency) > 0 Then
-                                            fs_WUD(intVCount) = CDbl(Decimal.Parse(fs_ServiceAmt(intVCount), Globalization.NumberStyles.Currency) / Decimal.Parse(fs_ActualServiceAmt(intVCount), Globalization.NumberStyles.Currency)).ToString
+                                        If Decimal.Parse(fs_ActualServiceAmt(intVCount), System.Globalization.NumberStyles.Currency) > 0 Then
+                                            fs_WUD(intVCount) = CDbl(Decimal.Parse(fs_ServiceAmt(intVCount), System.Globalization.NumberStyles.Currency) / Decimal.Parse(fs_ActualServiceAmt(intVCount), System.Globalization.NumberStyles.Currency)).ToString
 
                                         Else
                                             fs_WUD(intVCount) = "1"
@@ -1167,8 +1167,8 @@ Partial Public Class br
                             End If
                             fs_ServiceAmt(intVCount) = CStr(Extra1 - CType(fs_ServiceTaxAmt(intVCount), Double))       'New Service Amount
 
-                            If Decimal.Parse(fs_ActualServiceAmt(intVCount), Globalization.NumberStyles.Currency) > 0 Then
-                                fs_WUD(intVCount) = CDbl(Decimal.Parse(fs_ServiceAmt(intVCount), Globalization.NumberStyles.Currency) / Decimal.Parse(fs_ActualServiceAmt(intVCount), Globalization.NumberStyles.Currency)).ToString
+                            If Decimal.Parse(fs_ActualServiceAmt(intVCount), System.Globalization.NumberStyles.Currency) > 0 Then
+                                fs_WUD(intVCount) = CDbl(Decimal.Parse(fs_ServiceAmt(intVCount), System.Globalization.NumberStyles.Currency) / Decimal.Parse(fs_ActualServiceAmt(intVCount), System.Globalization.NumberStyles.Currency)).ToString
                             Else
                                 fs_WUD(intVCount) = "1"
                             End If
@@ -1189,8 +1189,8 @@ Partial Public Class br
                             End If
 
 
-                            fs_MainServiceTaxAmt(intVCount) = Double.Parse(FormatCurrency(fs_MainServiceTaxAmt(intVCount), mdlGProc.gs_DecimalPlacesForAmounts), Globalization.NumberStyles.Currency)
-                            fs_MainExpenseTaxAmt(intVCount) = Double.Parse(FormatCurrency(fs_MainExpenseTaxAmt(intVCount), mdlGProc.gs_DecimalPlacesForAmounts), Globalization.NumberStyles.Currency)
+                            fs_MainServiceTaxAmt(intVCount) = Double.Parse(FormatCurrency(fs_MainServiceTaxAmt(intVCount), mdlGProc.gs_DecimalPlacesForAmounts), System.Globalization.NumberStyles.Currency)
+                            fs_MainExpenseTaxAmt(intVCount) = Double.Parse(FormatCurrency(fs_MainExpenseTaxAmt(intVCount), mdlGProc.gs_DecimalPlacesForAmounts), System.Globalization.NumberStyles.Currency)
                             fs_AmtNextDue(intVCount) = CDbl(fs_AmtNextDue(intVCount)) + CDbl(fs_MainServiceTaxAmt(intVCount)) + CDbl(fs_MainExpenseTaxAmt(intVCount))
 
 
@@ -1261,11 +1261,11 @@ Partial Public Class br
                     End If
                     If Math.Abs(CDbl(strFinalMSTValue)) < 0.01 Then strFinalMSTValue = "0"
                     If Math.Abs(CDbl(strFinalMETValue)) < 0.01 Then strFinalMETValue = "0"
-                    strFinalMSTValue = Double.Parse(FormatCurrency(strFinalMSTValue, mdlGProc.gs_DecimalPlacesForAmounts), Globalization.NumberStyles.Currency)
-                    strFinalMETValue = Double.Parse(FormatCurrency(strFinalMETValue, mdlGProc.gs_DecimalPlacesForAmounts), Globalization.NumberStyles.Currency)
+                    strFinalMSTValue = Double.Parse(FormatCurrency(strFinalMSTValue, mdlGProc.gs_DecimalPlacesForAmounts), System.Globalization.NumberStyles.Currency)
+                    strFinalMETValue = Double.Parse(FormatCurrency(strFinalMETValue, mdlGProc.gs_DecimalPlacesForAmounts), System.Globalization.NumberStyles.Currency)
                     fs_AmtNextDue(intVCount) = CDec(fs_AmtNextDue(intVCount)) + CDec(strFinalMSTValue) + CDec(strFinalMETValue)
-                    fs_MainServiceTaxAmt(intVCount) = Double.Parse(FormatCurrency(strFinalMSTValue, mdlGProc.gs_DecimalPlacesForAmounts), Globalization.NumberStyles.Currency)
-                    fs_MainExpenseTaxAmt(intVCount) = Double.Parse(FormatCurrency(strFinalMETValue, mdlGProc.gs_DecimalPlacesForAmounts), Globalization.NumberStyles.Currency)
+                    fs_MainServiceTaxAmt(intVCount) = Double.Parse(FormatCurrency(strFinalMSTValue, mdlGProc.gs_DecimalPlacesForAmounts), System.Globalization.NumberStyles.Currency)
+                    fs_MainExpenseTaxAmt(intVCount) = Double.Parse(FormatCurrency(strFinalMETValue, mdlGProc.gs_DecimalPlacesForAmounts), System.Globalization.NumberStyles.Currency)
                 Else
                     fp_CalculateFinalMST(intVCount)
                 End If
@@ -1309,7 +1309,7 @@ Partial Public Class br
                 strDBRAtothisPoint = fs_AmtNextDue(intVCount)
                 'Check if the Amount Next Due is less than minimum bill amount (gsMinimumBillAmount), if so do not bill invoice Except If Schedule Indicates Bill All at once
 
-                If Convert.ToDecimal(fs_AmtNextDue(intVCount)) < Decimal.Parse(CStr(ViewState("GSMinimumBillAmount")), Globalization.NumberStyles.Currency) And Not fs_HasRules(intVCount).Trim = "-1" And Not selectionFlagValue = -1 Then
+                If Convert.ToDecimal(fs_AmtNextDue(intVCount)) < Decimal.Parse(CStr(ViewState("GSMinimumBillAmount")), System.Globalization.NumberStyles.Currency) And Not fs_HasRules(intVCount).Trim = "-1" And Not selectionFlagValue = -1 Then
                     '---------------Delete Project from Listing
                     fs_Grp(intVCount) = ""
                     fs_ProjID(intVCount) = ""
