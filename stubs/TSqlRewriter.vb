@@ -36,6 +36,8 @@ Namespace Global.SqlServerStandIn
 
         Public Sub New(tsql As String)
             Dim parts As New List(Of String)
+            ' The provider's escape for a GUID literal, {guid {…}}: a plain text literal.
+            tsql = System.Text.RegularExpressions.Regex.Replace(tsql, "\{guid\s*\{([0-9A-Fa-f-]{36})\}\s*\}", "'$1'", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             For Each st In SplitStatements(Tokenize(tsql))
                 Dim s = Statement(st)
                 If s.Trim() <> "" Then parts.Add(s)
