@@ -1002,7 +1002,7 @@ Partial Class frmComp
                 Exit Sub
             End If
 
-            img = System.Drawing.Image.FromFile(strFilePath)
+            img = System.Drawing.Image.FromStream(New MemoryStream(File.ReadAllBytes(strFilePath))) ' read through Mono's IO (backslash paths), not GDI+
 
             actual_pictureheight = img.Height
             actual_picturewidth = img.Width
