@@ -217,6 +217,19 @@ Namespace Global.SqlServerStandIn
                     Case "select" : SelectList(t, i)
                     Case "convert" : If n >= 0 AndAlso t(n).Text = "(" Then Convert(t, i, n)
                     Case "cast" : If n >= 0 AndAlso t(n).Text = "(" Then Cast(t, n)
+                    Case "union"
+                        ' ... UNION ... ORDER BY T.col: PostgreSQL sorts a union by result column names only.
+                        For j = n To t.Count - 1
+                            If j < 0 OrElse t(j).Depth < t(i).Depth Then Exit For
+                            If t(j).Depth = t(i).Depth AndAlso IsWord(t, j, "order") Then
+                                For k = j To t.Count - 1
+                                    If t(k).Depth < t(i).Depth Then Exit For
+                                    Dim dt = NextSig(t, k)
+                                    If t(k).Kind = "w"c AndAlso dt > 0 AndAlso t(dt).Text = "." Then Blank(t, k, dt)
+                                Next
+                                Exit For
+                            End If
+                        Next
                     Case "delete"
                         ' DELETE T FROM Query T WHERE ...: PostgreSQL names the table once.
                         If n >= 0 AndAlso t(n).Kind = "w"c AndAlso t(n).Low <> "from" AndAlso IsWord(t, NextSig(t, n), "from") Then Blank(t, n, n)
