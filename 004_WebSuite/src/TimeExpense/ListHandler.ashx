@@ -1,0 +1,1 @@
+<%@ WebHandler Language="vb" Class="WebSuite.ListHandler" %>

@@ -1,0 +1,69 @@
+Imports System.Data.OleDb
+
+Partial Module mdlGProc
+
+    ''' <summary>
+    ''' The list that the frmList pick-list pop-up pages through (ListHandler): one row per record, the
+    ''' first column "ID" in the program's "code |. description" form, then the columns the list shows.
+    ''' With FiltersOn the user's own filter list (CLIENT_FILTERS, PROJ_FILTERS, EMP_FILTERS,
+    ''' ACTIVITY_FILTERS, EXPENSE_FILTERS) narrows the records. A name with no list gives an empty table.
+    ''' The SQL is kept in Session("lstsSQL") for the pop-up's next pages.
+    ''' </summary>
+    Public Function ff_Build_ddTables(ByVal pTableName As String, ByVal FiltersOn As Boolean, ByVal pUserID As String,
+                                      ByVal MaxRecords As Integer, ByVal pDataProvider As String, ByRef CN As OleDbConnection,
+                                      ByVal pProjectID As String, ByVal pEmployeeID As String) As DataTable
+        Dim sql As String = "", where As String = "", filterKey As String = "", filterField As String = ""
+        Const EmpID As String = "EmployeeID + ' |. ' + ISNULL(EmpLName,'') + ' |. ' + ISNULL(EmpFName,'')"
+        Select Case pTableName.ToUpper
+            Case "EMPLOYEE", "VENDOR", "EMPVEN", "TIMEENTRYEMPLOYEEVENDOR", "ASSIGNED EMPLOYEE"
+                sql = "SELECT " & EmpID & " AS ID, EmpLName, EmpFName FROM Employee"
+                where = "Status = 'Active'" & If(pTableName.ToUpper = "EMPLOYEE", " AND (IsSub = 0 OR IsSub IS NULL)", If(pTableName.ToUpper = "VENDOR", " AND IsSub = -1", ""))
+                filterKey = "EMP_FILTERS" : filterField = "EmployeeID"
+            Case "PROJECT", "PARENTPROJECT", "CONTROLPROJECTS", "BILLING SCHEDULE PROJECT"
+                sql = "SELECT ProjectID + ' |. ' + ISNULL(ProjectName,'') + ' |. ' + ISNULL(ClientID,'') AS ID, ProjectName, ClientID FROM Project"
+                filterKey = "PROJ_FILTERS" : filterField = "ProjectID"
+            Case "CLIENT"
+                sql = "SELECT ClientID + ' |. ' + ISNULL(ClientCompany,'') AS ID, ClientCompany FROM Client"
+                filterKey = "CLIENT_FILTERS" : filterField = "ClientID"
+            Case "CLIENT CONTACT"
+                sql = "SELECT CliConID + ' |. ' + ISNULL(CliConFName,'') + ' ' + ISNULL(CliConLName,'') AS ID, ClientID FROM ClientContact"
+            Case "ACTIVITY", "CONTROLACTIVITY", "TIMEENTRYACTIVITY"
+                sql = "SELECT ActivityID + ' |. ' + ISNULL(ActivityDescription,'') AS ID, ActivityDescription FROM Activity"
+                where = "(IsInActive = 0 OR IsInActive IS NULL)"
+                filterKey = "ACTIVITY_FILTERS" : filterField = "ActivityID"
+            Case "EXPENSE", "CONTROLEXPENSES", "POACTEXP"
+                sql = "SELECT ExpID + ' |. ' + ISNULL(ExpCode,'') AS ID, ExpCode FROM Expense"
+                where = "(IsInActive = 0 OR IsInActive IS NULL)"
+                filterKey = "EXPENSE_FILTERS" : filterField = "ExpID"
+            Case "EG", "VG", "EMPLOYEE VENDOR GROUP"
+                sql = "SELECT EGID + ' |. ' + ISNULL(EGName,'') AS ID, EGName FROM EmployeeGroup"
+                where = "isInactive <> -1" & If(pTableName.ToUpper = "EG", " AND IsVendorGroup = 0", If(pTableName.ToUpper = "VG", " AND IsVendorGroup <> 0", ""))
+            Case "AG" : sql = "SELECT AGID + ' |. ' + ISNULL(AGDesc,'') AS ID, AGDesc FROM ActivityGroup" : where = "isInactive <> -1"
+            Case "EXG" : sql = "SELECT XGID + ' |. ' + ISNULL(XGName,'') AS ID, XGName FROM ExpenseGroup" : where = "isInactive <> -1"
+            Case "PG" : sql = "SELECT PGID + ' |. ' + ISNULL(PGName,'') AS ID, PGName FROM ProjectGroup" : where = "isInactive <> -1"
+            Case "CG" : sql = "SELECT CGID + ' |. ' + ISNULL(CGName,'') AS ID, CGName FROM ClientGroup" : where = "isInactive <> -1"
+            Case "SFS" : sql = "SELECT FSID + ' |. ' + ISNULL(FSName,'') AS ID, FSName FROM FeeSchedule"
+            Case "EFS" : sql = "SELECT FSExpID + ' |. ' + ISNULL(FSName,'') AS ID, FSName FROM FeeScheduleExp"
+            Case "BUDGET" : sql = "SELECT BudgetID + ' |. ' + ISNULL(BudgetGroupDesc,'') AS ID, BudgetGroupDesc FROM Budget"
+            Case "WEBUSERS" : sql = "SELECT DISTINCT EmployeeID AS ID FROM WebUsers"
+            Case "PONUMBERS" : sql = "SELECT PONumber AS ID, ClientID FROM PurchaseOrder"
+            Case "VBNUMBERS" : sql = "SELECT BillNumber AS ID, EmployeeID FROM VendorBill"
+            Case "SECURITYPROFILES" : sql = "SELECT DISTINCT SettingName AS ID FROM EmpSecurityTemplate"
+            Case Else
+                Return New DataTable()
+        End Select
+        If FiltersOn AndAlso filterKey <> "" Then
+            Dim list As String = gf_GetSettings(CN, filterKey, "", True, pUserID)
+            If list <> "" Then where = AndWhere(where, filterField & " IN (" & list & ")")
+        End If
+        If where <> "" Then sql &= " WHERE " & where
+        ' ListHandler's later pages (PageNumber) run the same SQL again from here.
+        HttpContext.Current.Session("lstsSQL") = sql
+        Return gf_GetDataTable(CN, sql, 0, 0, MaxRecords, True)
+    End Function
+
+    Private Function AndWhere(ByVal where As String, ByVal cond As String) As String
+        Return If(where = "", cond, where & " AND " & cond)
+    End Function
+
+End Module
