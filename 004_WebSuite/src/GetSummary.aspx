@@ -1,0 +1,1 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="GetSummary.aspx.vb" Inherits="WebSuite.GetSummary"%>

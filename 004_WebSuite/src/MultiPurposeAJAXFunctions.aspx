@@ -1,0 +1,1 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="MultiPurposeAJAXFunctions.aspx.vb" Inherits="WebSuite.MultiPurposeAJAXFunctions"%>
