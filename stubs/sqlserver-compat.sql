@@ -31,6 +31,10 @@ CREATE OR REPLACE FUNCTION ss_uuideq(uuid, text) RETURNS boolean IMMUTABLE LANGU
 CREATE OPERATOR = (leftarg = text, rightarg = uuid, function = ss_uuideq, commutator = =);
 CREATE OPERATOR = (leftarg = uuid, rightarg = text, function = ss_uuideq, commutator = =);
 
+-- A number matched with LIKE (SQL Server converts it to text first).
+CREATE OR REPLACE FUNCTION ss_numlike(numeric, text) RETURNS boolean IMMUTABLE LANGUAGE sql AS 'SELECT $1::text LIKE $2';
+CREATE OPERATOR ~~ (leftarg = numeric, rightarg = text, function = ss_numlike);
+
 -- Functions of SQL Server that PostgreSQL lacks.
 CREATE OR REPLACE FUNCTION getdate() RETURNS timestamp STABLE LANGUAGE sql AS 'SELECT localtimestamp';
 CREATE OR REPLACE FUNCTION newid() RETURNS uuid VOLATILE LANGUAGE sql AS 'SELECT gen_random_uuid()';
