@@ -293,7 +293,7 @@ Partial Class FileAttach_LinkedDocuments
             Case "THIS MONTH"
                 ldDateFrom = CDate(Now.ToString)
                 ldDateTo = CDate(Now.ToString)
-                liDay = Val(CStr(DatePart(DateInterval.Day, ldDateFrom, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))) - 1
+                liDay = Val(CStr(DatePart(DateInterval.Day, ldDateFrom, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))) - 1
                 ldDateFrom = DateAdd(DateInterval.Day, -1 * liDay, ldDateFrom)
                 ldDateTo = DateAdd(DateInterval.Month, 1, ldDateFrom)
                 ldDateTo = DateAdd(DateInterval.Day, -1, ldDateTo)
@@ -301,7 +301,7 @@ Partial Class FileAttach_LinkedDocuments
             Case "LAST MONTH"
                 ldDateFrom = CDate(DateAdd(DateInterval.Month, -1, Now).ToString)
                 ldDateTo = CDate(DateAdd(DateInterval.Month, -1, Now).ToString)
-                liDay = Val(CStr(DatePart(DateInterval.Day, ldDateFrom, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))) - 1
+                liDay = Val(CStr(DatePart(DateInterval.Day, ldDateFrom, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))) - 1
                 ldDateFrom = DateAdd(DateInterval.Day, -1 * liDay, ldDateFrom)
                 ldDateTo = DateAdd(DateInterval.Month, 1, ldDateFrom)
                 ldDateTo = DateAdd(DateInterval.Day, -1, ldDateTo)
@@ -309,7 +309,7 @@ Partial Class FileAttach_LinkedDocuments
             Case "AS OF LAST MONTH"
                 ldDateFrom = CDate(gf_ConvertDateToString("1", "1", "1970"))
                 ldDateTo = CDate(DateAdd(DateInterval.Month, -1, Now).ToString)
-                liDay = Val(CStr(DatePart(DateInterval.Day, ldDateTo, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))) - 1
+                liDay = Val(CStr(DatePart(DateInterval.Day, ldDateTo, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))) - 1
                 ldDateTo = DateAdd(DateInterval.Day, -1 * liDay, ldDateTo)
                 ldDateTo = DateAdd(DateInterval.Month, 1, ldDateTo)
                 ldDateTo = DateAdd(DateInterval.Day, -1, ldDateTo)

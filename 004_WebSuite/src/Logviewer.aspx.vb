@@ -717,7 +717,7 @@ Public Class Logviewer
         Dim fs_WeekDayStart As String
         Dim weekStartMethod As Integer = 1
         Dim lsWeekDay As Date
-        fs_WeekDayStart = gf_ConvertWeekDayToNumber(gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "WEEK_WEEKBEGINDAY", CType(Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), String), False, ""))
+        fs_WeekDayStart = gf_ConvertWeekDayToNumber(gf_GetSettings(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), "WEEK_WEEKBEGINDAY", CType(System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), String), False, ""))
         lsWeekDay = gf_ConvertDateToString(Me.ddFromDay.Text, Me.ddFromMonth.Text, Me.ddFromYear.Text)
 
         Dim defaultStartDay As String

@@ -277,7 +277,7 @@ Partial Public Class ProjectCenter_frmprojcenterdocs_files
             Case "THIS MONTH"
                 ldDate1 = CDate(Now.ToString)
                 ldDate2 = CDate(Now.ToString)
-                liSubtractDays = Val(DatePart(DateInterval.Day, ldDate1, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+                liSubtractDays = Val(DatePart(DateInterval.Day, ldDate1, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
                 ldDate1 = DateAdd(DateInterval.Day, -1 * liSubtractDays, ldDate1)
                 ldDate2 = DateAdd(DateInterval.Month, 1, ldDate1)
                 ldDate2 = DateAdd(DateInterval.Day, -1, ldDate2)
@@ -285,7 +285,7 @@ Partial Public Class ProjectCenter_frmprojcenterdocs_files
             Case "LAST MONTH"
                 ldDate1 = CDate(DateAdd(DateInterval.Month, -1, Now).ToString)
                 ldDate2 = CDate(DateAdd(DateInterval.Month, -1, Now).ToString)
-                liSubtractDays = Val(DatePart(DateInterval.Day, ldDate1, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+                liSubtractDays = Val(DatePart(DateInterval.Day, ldDate1, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
                 ldDate1 = DateAdd(DateInterval.Day, -1 * liSubtractDays, ldDate1)
                 ldDate2 = DateAdd(DateInterval.Month, 1, ldDate1)
                 ldDate2 = DateAdd(DateInterval.Day, -1, ldDate2)
@@ -293,7 +293,7 @@ Partial Public Class ProjectCenter_frmprojcenterdocs_files
             Case "AS OF LAST MONTH"
                 ldDate1 = CDate(gf_ConvertDateToString("1", "1", "1970"))
                 ldDate2 = CDate(DateAdd(DateInterval.Month, -1, Now).ToString)
-                liSubtractDays = Val(DatePart(DateInterval.Day, ldDate2, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
+                liSubtractDays = Val(DatePart(DateInterval.Day, ldDate2, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
                 ldDate2 = DateAdd(DateInterval.Day, -1 * liSubtractDays, ldDate2)
                 ldDate2 = DateAdd(DateInterval.Month, 1, ldDate2)
                 ldDate2 = DateAdd(DateInterval.Day, -1, ldDate2)

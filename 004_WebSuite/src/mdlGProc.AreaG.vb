@@ -67,3 +67,17 @@ Partial Module mdlGProc
     End Function
 
 End Module
+
+''' <summary>Security module numbers (SecurityTable.ModuleID) named by the linked-document screens.</summary>
+Public Enum SecurityGrantEnum
+    LinkedDocument = 51
+End Enum
+
+Public Enum AdminModulesEnum
+    FileAttach = 51
+End Enum
+
+''' <summary>Position of a right in a module's security string (0 = read/view).</summary>
+Public Enum ACQ
+    View = 0
+End Enum

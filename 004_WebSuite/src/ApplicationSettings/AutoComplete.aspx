@@ -1,0 +1,43 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="AutoComplete.aspx.vb" Inherits="WebSuite.AutoComplete"%>
+<HTML>
+<HEAD>
+    <title>Auto Complete</title>
+</HEAD>
+<body>
+    <form id="Form1" method="post" runat="server">
+        <asp:Panel id="pnlBottom" runat="server"></asp:Panel>
+        <asp:Panel id="divSearch" runat="server"></asp:Panel>
+        <asp:TextBox id="txtFind" runat="server" />
+        <asp:ImageButton id="cmdFind" runat="server" />
+        <asp:ImageButton id="cmdHelp" runat="server" />
+        <asp:LinkButton id="lnkHelp" runat="server" />
+        <asp:ImageButton id="cmdPrint" runat="server" />
+        <asp:LinkButton id="lnkPrint" runat="server" />
+        <asp:ImageButton id="cmdSave" runat="server" />
+        <asp:LinkButton id="lnkSave" runat="server" />
+        <asp:ImageButton id="cmdNew" runat="server" />
+        <asp:LinkButton id="lnkNew" runat="server" />
+        <asp:ImageButton id="cmdCancel" runat="server" />
+        <asp:LinkButton id="lnkCancel" runat="server" />
+        <asp:ImageButton id="cmdRefresh" runat="server" />
+        <asp:LinkButton id="lnkRefresh" runat="server" />
+        <asp:ImageButton id="cmdClose" runat="server" />
+        <asp:LinkButton id="lnkClose" runat="server" />
+        <asp:Label id="lblRows" runat="server" />
+        <asp:DropDownList id="ddRows" runat="server" />
+        <asp:Panel id="pnlMainContainer" runat="server"></asp:Panel>
+        <asp:Panel id="pnlEdit" runat="server"></asp:Panel>
+        <asp:Label id="lblACompID" runat="server" />
+        <asp:TextBox id="txtAutoCompID" runat="server" />
+        <asp:Label id="lblAutoCompText" runat="server" />
+        <asp:TextBox id="txtAutoCompText" runat="server" />
+        <asp:CheckBox id="chkEditIsShared" runat="server" />
+        <asp:Panel id="pnlGrid" runat="server"></asp:Panel>
+        <asp:DataGrid id="gridAutoComp" runat="server" AutoGenerateColumns="False">
+            <Columns>
+            </Columns>
+        </asp:DataGrid>
+        <asp:HiddenField id="hdn_secruityshared" runat="server" />
+    </form>
+</body>
+</HTML>

@@ -1,0 +1,31 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="CustomLabel_CustomList.aspx.vb" Inherits="WebSuite.CustomLabel_CustomList"%>
+<HTML>
+<HEAD>
+    <title>Custom List</title>
+</HEAD>
+<body>
+    <form id="form1" method="post" runat="server">
+        <asp:Panel id="Panel2" runat="server"></asp:Panel>
+        <asp:ImageButton id="cmdHelp" runat="server" />
+        <asp:LinkButton id="lnkHelp" runat="server" />
+        <asp:ImageButton id="cmdDelete" runat="server" />
+        <asp:LinkButton id="lnkDelete" runat="server" />
+        <asp:ImageButton id="cmdSave" runat="server" />
+        <asp:LinkButton id="lnkSave" runat="server" />
+        <asp:ImageButton id="cmdNew" runat="server" />
+        <asp:LinkButton id="lnkNew" runat="server" />
+        <asp:ImageButton id="cmdCancel" runat="server" />
+        <asp:LinkButton id="lnkCancel" runat="server" />
+        <asp:ImageButton id="cmdClose" runat="server" />
+        <asp:LinkButton id="lnkClose" runat="server" />
+        <asp:Panel id="plnMain" runat="server"></asp:Panel>
+        <asp:Label id="lblListName" runat="server" />
+        <asp:DropDownList id="ddItemList" runat="server" />
+        <asp:TextBox id="txtItemName" runat="server" />
+        <asp:DataGrid id="gridList" runat="server" AutoGenerateColumns="False">
+            <Columns>
+            </Columns>
+        </asp:DataGrid>
+    </form>
+</body>
+</HTML>

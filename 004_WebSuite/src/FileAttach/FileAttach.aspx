@@ -1,0 +1,24 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="FileAttach.aspx.vb" Inherits="WebSuite.FileAttach_FileAttach"%>
+<HTML>
+<HEAD>
+    <title>Linked Files</title>
+</HEAD>
+<body>
+    <form id="form1" method="post" runat="server">
+        <asp:Panel id="pnlTB" runat="server"></asp:Panel>
+        <asp:LinkButton id="lnkHelp" runat="server" />
+        <asp:ImageButton id="cmdNew" runat="server" />
+        <asp:LinkButton id="lnkNew" runat="server" />
+        <asp:ImageButton id="cmdRefresh" runat="server" />
+        <asp:LinkButton id="lnkRefresh" runat="server" />
+        <asp:ImageButton id="cmdClose" runat="server" />
+        <asp:LinkButton id="lnkClose" runat="server" />
+        <asp:GridView id="gridFileAttach" runat="server" AutoGenerateColumns="False">
+            <Columns>
+            </Columns>
+        </asp:GridView>
+        <asp:Panel id="pnlMsg" runat="server"></asp:Panel>
+        <asp:Label id="Label1" runat="server" />
+    </form>
+</body>
+</HTML>

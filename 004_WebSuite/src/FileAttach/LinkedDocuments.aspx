@@ -1,0 +1,44 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="LinkedDocuments.aspx.vb" Inherits="WebSuite.FileAttach_LinkedDocuments"%>
+<HTML>
+<HEAD>
+    <title>Linked Documents</title>
+</HEAD>
+<body>
+    <form id="form1" method="post" runat="server">
+        <asp:Panel id="pnlCommands" runat="server"></asp:Panel>
+        <asp:LinkButton id="lnkHelp" runat="server" />
+        <asp:ImageButton id="cmdRefresh" runat="server" />
+        <asp:LinkButton id="lnkRefresh" runat="server" />
+        <asp:ImageButton id="cmdClose" runat="server" />
+        <asp:LinkButton id="lnkClose" runat="server" />
+        <asp:Panel id="pnlMain" runat="server"></asp:Panel>
+        <asp:Label id="lblViewBy" runat="server" />
+        <asp:DropDownList id="ddViewBy" runat="server" />
+        <asp:Label id="lblPeriod" runat="server" />
+        <asp:DropDownList id="ddPeriod" runat="server" />
+        <asp:Label id="Label4" runat="server" />
+        <asp:Panel id="pnlDateFrom" runat="server"></asp:Panel>
+        <asp:DropDownList id="ddMonthFrom" runat="server" />
+        <asp:DropDownList id="ddDayFrom" runat="server" />
+        <asp:DropDownList id="ddYearFrom" runat="server" />
+        <img id="ImgCalendarFrom" runat="server" />
+        <asp:Label id="lblToday" runat="server" />
+        <asp:Panel id="pnlDateTo" runat="server"></asp:Panel>
+        <asp:DropDownList id="ddMonthTo" runat="server" />
+        <asp:DropDownList id="ddDayTo" runat="server" />
+        <asp:DropDownList id="ddYearTo" runat="server" />
+        <img id="ImgCalendarTo" runat="server" />
+        <div id="divFromTo" runat="server"></div>
+        <asp:TextBox id="txtFrom" runat="server" />
+        <asp:Image id="lstFromID" runat="server" />
+        <asp:Label id="Label5" runat="server" />
+        <asp:TextBox id="txtTo" runat="server" />
+        <asp:Image id="lstToID" runat="server" />
+        <asp:Label id="lblToday0" runat="server" />
+        <asp:DataGrid id="gridLinkedDocuments" runat="server" AutoGenerateColumns="False">
+            <Columns>
+            </Columns>
+        </asp:DataGrid>
+    </form>
+</body>
+</HTML>

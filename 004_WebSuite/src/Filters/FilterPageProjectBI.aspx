@@ -1,0 +1,22 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="FilterPaeProjectBI.aspx.vb" Inherits="WebSuite.FilterPaeProjectBI"%>
+<HTML>
+<HEAD>
+    <title>Project Filter</title>
+</HEAD>
+<body>
+    <form id="Form1" method="post" runat="server">
+        <asp:Panel id="Panel4" runat="server"></asp:Panel>
+        <asp:Label id="Label1" runat="server" />
+        <asp:Label id="Label2" runat="server" />
+        <asp:Panel id="Panel1" runat="server"></asp:Panel>
+        <asp:ImageButton id="cmdReturn" runat="server" />
+        <asp:LinkButton id="LinkReturn" runat="server" />
+        <asp:LinkButton id="lnkSaveProjFilters" runat="server" />
+        <asp:ImageButton id="cmdSaveProjFilters" runat="server" />
+        <asp:DataGrid id="gridProject" runat="server" AutoGenerateColumns="False">
+            <Columns>
+            </Columns>
+        </asp:DataGrid>
+    </form>
+</body>
+</HTML>

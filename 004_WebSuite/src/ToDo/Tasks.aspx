@@ -1,0 +1,65 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="Tasks.aspx.vb" Inherits="WebSuite.ProjectCenter_frmprojectcenterTasks"%>
+<HTML>
+<HEAD>
+    <title>Tasks</title>
+</HEAD>
+<body>
+    <form id="form1" method="post" runat="server">
+        <asp:HiddenField id="currentDateString" runat="server" />
+        <asp:HiddenField id="hdnIsExistingTaskGUID" runat="server" />
+        <asp:HiddenField id="hdnCloneFromGuid" runat="server" />
+        <asp:Panel id="pnlTB" runat="server"></asp:Panel>
+        <asp:ImageButton id="cmdHelp" runat="server" />
+        <asp:LinkButton id="lnkHelp" runat="server" />
+        <asp:ImageButton id="cmdPrint" runat="server" />
+        <asp:LinkButton id="lnkPrint" runat="server" />
+        <asp:ImageButton id="cmdClone" runat="server" />
+        <asp:LinkButton id="lnkClone" runat="server" />
+        <asp:ImageButton id="cmdUpdate" runat="server" />
+        <asp:LinkButton id="lnkUpdate" runat="server" />
+        <asp:ImageButton id="cmdNew" runat="server" />
+        <asp:LinkButton id="lnkNew" runat="server" />
+        <asp:ImageButton id="cmdReturn" runat="server" />
+        <asp:LinkButton id="lnkReturn" runat="server" />
+        <asp:ImageButton id="cmdClose" runat="server" />
+        <asp:LinkButton id="lnkClose" runat="server" />
+        <asp:CheckBox id="chkActiveOnly" runat="server" />
+        <asp:LinkButton id="lnkPrintToDoEntrType" runat="server" />
+        <asp:LinkButton id="lnkPrintToDoPriority" runat="server" />
+        <asp:DataGrid id="gridToDoLists" runat="server" AutoGenerateColumns="False">
+            <Columns>
+            </Columns>
+        </asp:DataGrid>
+        <asp:Panel id="PnlNewTask" runat="server"></asp:Panel>
+        <asp:Label id="lblSubject" runat="server" />
+        <asp:TextBox id="txtSubject" runat="server" />
+        <asp:Label id="lblAssignedTo" runat="server" />
+        <asp:TextBox id="txtAssignedTo" runat="server" />
+        <asp:Image id="imgList" runat="server" />
+        <asp:Label id="lblStatus" runat="server" />
+        <asp:DropDownList id="cmbStatus" runat="server" />
+        <asp:Label id="lblPriority" runat="server" />
+        <asp:DropDownList id="cmbPriority" runat="server" />
+        <asp:Label id="lblViewTasksBy" runat="server" />
+        <asp:DropDownList id="ddViewTasksBy" runat="server" />
+        <asp:Label id="lblSelectExisting" runat="server" />
+        <asp:TextBox id="txtSelectExisting" runat="server" />
+        <asp:Label id="lblComplete" runat="server" />
+        <asp:TextBox id="txtCompletePercent" runat="server" />
+        <asp:Label id="lblEntryType" runat="server" />
+        <asp:DropDownList id="cmbEntryType" runat="server" />
+        <asp:Label id="lblDates" runat="server" />
+        <asp:Label id="lblStart" runat="server" />
+        <asp:TextBox id="dtpStartDate" runat="server" />
+        <asp:Label id="lblEnd" runat="server" />
+        <asp:TextBox id="dtpEndDate" runat="server" />
+        <asp:Label id="lblCompleted" runat="server" />
+        <asp:TextBox id="dtpDateCompleted" runat="server" />
+        <asp:Label id="lblRemindOn" runat="server" />
+        <asp:TextBox id="dtpRemindOn" runat="server" />
+        <asp:Label id="lblMemo" runat="server" />
+        <asp:TextBox id="txtMemo" runat="server" />
+        <div id="txtMsg" runat="server"></div>
+    </form>
+</body>
+</HTML>

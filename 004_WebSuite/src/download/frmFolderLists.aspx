@@ -1,0 +1,12 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmFolderLists.aspx.vb" Inherits="WebSuite.download.frmFolderLists"%>
+<HTML>
+<HEAD>
+    <title>Files</title>
+</HEAD>
+<body>
+    <form id="form1" method="post" runat="server">
+        <asp:Panel id="Panel1" runat="server"></asp:Panel>
+        <asp:DataList id="filegrid" runat="server" />
+    </form>
+</body>
+</HTML>
