@@ -402,8 +402,9 @@ CREATE TABLE CustomLabel (
     ListID uniqueidentifier,
     Other1 nvarchar(255),
     Other2 nvarchar(255),
+    LastUpdated datetime,
     Other3 nvarchar(255),
-    UIType int,
+    UIType nvarchar(255),
     PRIMARY KEY (CustomLabelID)
 )
 GO

@@ -28,7 +28,7 @@
         <asp:DropDownList id="cmbDataType" runat="server" />
         <asp:TextBox id="txtSize" runat="server" />
         <asp:Label id="Label9" runat="server" />
-        <asp:DropDownList id="cmbUIType" runat="server" />
+        <asp:DropDownList id="cmbUIType" runat="server"><asp:ListItem Value="TextBox">Text Box</asp:ListItem><asp:ListItem Value="Date">Date</asp:ListItem><asp:ListItem Value="ddListAuto">Auto List</asp:ListItem><asp:ListItem Value="ddListCustom">Custom List</asp:ListItem></asp:DropDownList>
         <asp:DropDownList id="cmbCustomList" runat="server" />
         <asp:Label id="Label11" runat="server" />
         <asp:Label id="Label10" runat="server" />

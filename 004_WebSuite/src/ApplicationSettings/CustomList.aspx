@@ -20,10 +20,17 @@
         <asp:LinkButton id="lnkClose" runat="server" />
         <asp:Panel id="plnMain" runat="server"></asp:Panel>
         <asp:Label id="lblListName" runat="server" />
-        <asp:DropDownList id="ddItemList" runat="server" />
+        <asp:DropDownList id="ddItemList" runat="server" AutoPostBack="True" />
         <asp:TextBox id="txtItemName" runat="server" />
-        <asp:DataGrid id="gridList" runat="server" AutoGenerateColumns="False">
+        <asp:DataGrid id="gridList" runat="server" AutoGenerateColumns="False" ShowFooter="True">
             <Columns>
+                <asp:TemplateColumn HeaderText="Description">
+                    <ItemTemplate><asp:Label id="lblListDetailID" runat="server" Visible="False" Text='<%# Eval("ListDetailID") %>' /><asp:Label id="lblDescription" runat="server" Text='<%# Eval("Description") %>' /></ItemTemplate>
+                    <EditItemTemplate><asp:Label id="lblListDetailID" runat="server" Visible="False" Text='<%# Eval("ListDetailID") %>' /><asp:TextBox id="txtEditDescription" runat="server" Text='<%# Eval("Description") %>' /></EditItemTemplate>
+                    <FooterTemplate><asp:TextBox id="txtNewDescription" runat="server" /><asp:LinkButton id="lnkInsert" runat="server" CommandName="Insert" Text="Add" /></FooterTemplate>
+                </asp:TemplateColumn>
+                <asp:EditCommandColumn EditText="Edit" UpdateText="Update" CancelText="Cancel" />
+                <asp:ButtonColumn CommandName="Delete" Text="Delete" />
             </Columns>
         </asp:DataGrid>
     </form>
