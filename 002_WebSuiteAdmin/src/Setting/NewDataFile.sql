@@ -62,6 +62,7 @@ CREATE TABLE ActivityGroup (
     AGDesc nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     PRIMARY KEY (AGID)
 )
 GO
@@ -316,6 +317,7 @@ CREATE TABLE ClientGroup (
     CGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     PRIMARY KEY (CGID)
 )
 GO
@@ -553,6 +555,7 @@ CREATE TABLE EmployeeGroup (
     EGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     IsVendorGroup smallint,
     PRIMARY KEY (EGID)
 )
@@ -627,9 +630,10 @@ GO
 
 CREATE TABLE ExpenseGroup (
     XGID nvarchar(50) NOT NULL,
+    XGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
-    XGName nvarchar(255),
+    LastUpdated datetime,
     PRIMARY KEY (XGID)
 )
 GO
@@ -1013,9 +1017,10 @@ GO
 
 CREATE TABLE ProjectGroup (
     PGID nvarchar(50) NOT NULL,
+    PGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
-    PGName nvarchar(255),
+    LastUpdated datetime,
     PRIMARY KEY (PGID)
 )
 GO

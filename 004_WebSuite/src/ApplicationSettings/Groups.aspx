@@ -19,7 +19,7 @@
         <asp:TextBox id="txtGrpName" runat="server" />
         <asp:CheckBox id="chkBasedOn" runat="server" />
         <asp:Label id="lblBasedOnL" runat="server" />
-        <asp:DropDownList id="ddBasedOnPrevGrps" runat="server" />
+        <asp:DropDownList id="ddBasedOnPrevGrps" runat="server" DataTextField="GNAME" DataValueField="GID" />
         <asp:Panel id="Panel1" runat="server"></asp:Panel>
         <asp:Label id="lblTitle" runat="server" />
         <asp:Label id="lblBasedOn" runat="server" />
