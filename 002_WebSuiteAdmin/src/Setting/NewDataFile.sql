@@ -2,17 +2,17 @@
 
 CREATE TABLE AccountList (
     AccountID nvarchar(50) NOT NULL,
-    AccountDesc nvarchar(255),
-    AccountLevel int,
-    AccountName nvarchar(255),
     AccountTypeID int,
+    AccountName nvarchar(255),
+    ParentAccountID nvarchar(50),
+    AccountDesc nvarchar(255),
+    OpenBalance decimal(18,4),
+    OpenBalanceDate datetime,
+    AccountLevel int,
     ExcludeFromBalanceSheet smallint,
     IsInActive smallint,
     IsSystemType smallint,
     LastUpdated datetime,
-    OpenBalance decimal(18,4),
-    OpenBalanceDate datetime,
-    ParentAccountID nvarchar(50),
     PRIMARY KEY (AccountID)
 )
 GO

@@ -23,14 +23,14 @@
         <asp:Panel id="pnlAccountEdit" runat="server"></asp:Panel>
         <asp:Label id="Label10" runat="server" />
         <asp:Label id="Label1" runat="server" />
-        <asp:DropDownList id="DDAcctype" runat="server" />
+        <asp:DropDownList id="DDAcctype" runat="server" AutoPostBack="True" DataValueField="AccountTypeID" DataTextField="AccountTypeName" />
         <asp:Label id="Label2" runat="server" />
         <asp:TextBox id="txtaccname" runat="server" />
         <asp:Label id="lblNewGroupID" runat="server" />
         <asp:TextBox id="txtaccno" runat="server" />
         <asp:Label id="Label9" runat="server" />
         <asp:Label id="Label3" runat="server" />
-        <asp:DropDownList id="DDSubAcctOf" runat="server" />
+        <asp:DropDownList id="DDSubAcctOf" runat="server" DataValueField="AccountID" DataTextField="Name" />
         <asp:Label id="Label4" runat="server" />
         <asp:TextBox id="txtaccBlnc" runat="server" />
         <asp:Label id="Label5" runat="server" />
