@@ -187,7 +187,7 @@ Public Class Terms
             Dim lstr_Select As String = String.Empty
 
             lstr_Select = "SELECT * FROM TermsTable " & sortfield
-            adapter = New OleDbDataAdapter(lstr_Select, CStr(Session("cnGlobal")))
+            adapter = New OleDbDataAdapter(lstr_Select, CType(Session("cnGlobal"), OleDbConnection))
             adapter.Fill(table)
             gridTerm.DataSource = table
             gridTerm.DataBind()
@@ -285,7 +285,7 @@ Public Class Terms
 
         Try
             Dim lstr_Select As String = "SELECT * FROM TermsTable where 1=0;"
-            Dim odataadp As OleDbDataAdapter = New OleDbDataAdapter(lstr_Select, CStr(Session("cnGlobal")))
+            Dim odataadp As OleDbDataAdapter = New OleDbDataAdapter(lstr_Select, CType(Session("cnGlobal"), OleDbConnection))
             Dim odt As DataTable = New DataTable
             Dim ocb As New OleDbCommandBuilder(odataadp)
 
