@@ -13,8 +13,19 @@
         <asp:LinkButton id="lnkRefresh" runat="server" />
         <asp:ImageButton id="cmdClose" runat="server" />
         <asp:LinkButton id="lnkClose" runat="server" />
-        <asp:GridView id="gridFileAttach" runat="server" AutoGenerateColumns="False">
+        <asp:GridView id="gridFileAttach" runat="server" AutoGenerateColumns="False" AllowSorting="True">
             <Columns>
+                <asp:TemplateField HeaderText="File"><ItemTemplate><asp:HyperLink id="FileLink" runat="server" Text='<%# Eval("FileName") %>' /></ItemTemplate></asp:TemplateField>
+                <asp:BoundField DataField="Location" HeaderText="Location" />
+                <asp:TemplateField HeaderText="Description"><ItemTemplate><asp:TextBox id="txtDescription" runat="server" Text='<%# Eval("Description") %>' /></ItemTemplate></asp:TemplateField>
+                <asp:BoundField DataField="LastUpdated" HeaderText="Last Updated" />
+                <asp:BoundField DataField="LinkedFileID" />
+                <asp:BoundField DataField="LinkedRecordID" Visible="False" />
+                <asp:BoundField DataField="EntryType" Visible="False" />
+                <asp:BoundField DataField="FileURL" Visible="False" />
+                <asp:BoundField DataField="IsDirty" Visible="False" />
+                <asp:CommandField ShowSelectButton="True" SelectText="Save" />
+                <asp:CommandField ShowDeleteButton="True" />
             </Columns>
         </asp:GridView>
         <asp:Panel id="pnlMsg" runat="server"></asp:Panel>

@@ -4,7 +4,7 @@
     <title>Upload File</title>
 </HEAD>
 <body>
-    <form id="form1" method="post" runat="server">
+    <form id="form1" method="post" runat="server" enctype="multipart/form-data">
         <asp:Panel id="pnlMain" runat="server"></asp:Panel>
         <asp:Label id="Label1" runat="server" />
         <asp:Label id="Label2" runat="server" />
