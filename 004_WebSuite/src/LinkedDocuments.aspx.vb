@@ -287,9 +287,9 @@ Partial Class FileAttach_LinkedDocuments
                 ddDayFrom.SelectedValue = 1
                 ddMonthFrom.SelectedValue = 1
                 ddYearFrom.SelectedValue = 1970
-                ddDayTo.SelectedValue = 1
-                ddMonthTo.SelectedValue = 1
-                ddYearTo.SelectedValue = 2020
+                ddDayTo.SelectedValue = 31
+                ddMonthTo.SelectedValue = 12
+                ddYearTo.SelectedValue = Math.Max(2020, Today.Year)
             Case "THIS MONTH"
                 ldDateFrom = CDate(Now.ToString)
                 ldDateTo = CDate(Now.ToString)

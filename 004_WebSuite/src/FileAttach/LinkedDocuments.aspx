@@ -13,9 +13,9 @@
         <asp:LinkButton id="lnkClose" runat="server" />
         <asp:Panel id="pnlMain" runat="server"></asp:Panel>
         <asp:Label id="lblViewBy" runat="server" />
-        <asp:DropDownList id="ddViewBy" runat="server" />
+        <asp:DropDownList id="ddViewBy" runat="server" AutoPostBack="True" />
         <asp:Label id="lblPeriod" runat="server" />
-        <asp:DropDownList id="ddPeriod" runat="server" />
+        <asp:DropDownList id="ddPeriod" runat="server" AutoPostBack="True"><asp:ListItem>All</asp:ListItem><asp:ListItem>This Month</asp:ListItem><asp:ListItem>Last Month</asp:ListItem><asp:ListItem>As of Last Month</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList>
         <asp:Label id="Label4" runat="server" />
         <asp:Panel id="pnlDateFrom" runat="server"></asp:Panel>
         <asp:DropDownList id="ddMonthFrom" runat="server" />
@@ -35,8 +35,20 @@
         <asp:TextBox id="txtTo" runat="server" />
         <asp:Image id="lstToID" runat="server" />
         <asp:Label id="lblToday0" runat="server" />
-        <asp:DataGrid id="gridLinkedDocuments" runat="server" AutoGenerateColumns="False">
+        <asp:DataGrid id="gridLinkedDocuments" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
             <Columns>
+                <asp:BoundColumn DataField="LinkedFileID" Visible="False" />
+                <asp:BoundColumn DataField="LinkedRecordID" Visible="False" />
+                <asp:BoundColumn DataField="EntryType" Visible="False" />
+                <asp:BoundColumn DataField="LastUpdated" HeaderText="Date" SortExpression="LastUpdated" />
+                <asp:BoundColumn DataField="LinkedRecordID" HeaderText="Item ID" SortExpression="LinkedRecordID" />
+                <asp:BoundColumn HeaderText="Module" />
+                <asp:TemplateColumn HeaderText="Description"><ItemTemplate><asp:TextBox id="txtDescription" runat="server" Text='<%# Eval("Description") %>' /></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn HeaderText="File"><ItemTemplate><asp:HyperLink id="FileLink" runat="server" /></ItemTemplate></asp:TemplateColumn>
+                <asp:BoundColumn DataField="EmployeeID" HeaderText="User" SortExpression="EmployeeID" />
+                <asp:BoundColumn DataField="FileURL" Visible="False" />
+                <asp:ButtonColumn CommandName="Select" Text="Save" />
+                <asp:ButtonColumn CommandName="Delete" Text="Delete" />
             </Columns>
         </asp:DataGrid>
     </form>
