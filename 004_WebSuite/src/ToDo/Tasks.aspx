@@ -26,8 +26,19 @@
         <asp:CheckBox id="chkActiveOnly" runat="server" />
         <asp:LinkButton id="lnkPrintToDoEntrType" runat="server" />
         <asp:LinkButton id="lnkPrintToDoPriority" runat="server" />
-        <asp:DataGrid id="gridToDoLists" runat="server" AutoGenerateColumns="False">
+        <asp:DataGrid id="gridToDoLists" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True">
             <Columns>
+                <asp:ButtonColumn CommandName="Select" Text="Edit" />
+                <asp:BoundColumn DataField="ToDoID" Visible="False" />
+                <asp:BoundColumn DataField="EntryType" HeaderText="Type" SortExpression="EntryType" />
+                <asp:BoundColumn DataField="LinkedRecordID" HeaderText="Record" SortExpression="LinkedRecordID" />
+                <asp:BoundColumn DataField="Subject" HeaderText="Task" SortExpression="Subject" />
+                <asp:BoundColumn DataField="AssignedTo" HeaderText="Assigned To" SortExpression="AssignedTo" />
+                <asp:BoundColumn DataField="Priority" HeaderText="Priority" SortExpression="Priority" />
+                <asp:BoundColumn DataField="Status" HeaderText="Status" SortExpression="Status" />
+                <asp:BoundColumn DataField="StartDate" HeaderText="Start" SortExpression="StartDate" DataFormatString="{0:d}" />
+                <asp:BoundColumn DataField="EndDate" HeaderText="Due" SortExpression="EndDate" DataFormatString="{0:d}" />
+                <asp:TemplateColumn><ItemTemplate><asp:ImageButton id="imgDeleteButton" runat="server" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
             </Columns>
         </asp:DataGrid>
         <asp:Panel id="PnlNewTask" runat="server"></asp:Panel>
@@ -39,7 +50,7 @@
         <asp:Label id="lblStatus" runat="server" />
         <asp:DropDownList id="cmbStatus" runat="server" />
         <asp:Label id="lblPriority" runat="server" />
-        <asp:DropDownList id="cmbPriority" runat="server" />
+        <asp:DropDownList id="cmbPriority" runat="server" DataTextField="Name" DataValueField="Value" />
         <asp:Label id="lblViewTasksBy" runat="server" />
         <asp:DropDownList id="ddViewTasksBy" runat="server" />
         <asp:Label id="lblSelectExisting" runat="server" />
@@ -47,7 +58,7 @@
         <asp:Label id="lblComplete" runat="server" />
         <asp:TextBox id="txtCompletePercent" runat="server" />
         <asp:Label id="lblEntryType" runat="server" />
-        <asp:DropDownList id="cmbEntryType" runat="server" />
+        <asp:DropDownList id="cmbEntryType" runat="server"><asp:ListItem Value="0">Employee</asp:ListItem><asp:ListItem Value="1">Vendor</asp:ListItem><asp:ListItem Value="2">Client</asp:ListItem><asp:ListItem Value="3">Project</asp:ListItem></asp:DropDownList>
         <asp:Label id="lblDates" runat="server" />
         <asp:Label id="lblStart" runat="server" />
         <asp:TextBox id="dtpStartDate" runat="server" />

@@ -26,7 +26,7 @@
         <asp:Label id="lblStatus" runat="server" />
         <asp:DropDownList id="cmbStatus" runat="server" />
         <asp:Label id="lblPriority" runat="server" />
-        <asp:DropDownList id="cmbPriority" runat="server" />
+        <asp:DropDownList id="cmbPriority" runat="server" DataTextField="Name" DataValueField="Value" />
         <div id="ExistingTasks" runat="server"></div>
         <asp:Label id="lblViewTasksBy" runat="server" />
         <asp:DropDownList id="ddViewTasksBy" runat="server" />
@@ -35,7 +35,7 @@
         <asp:Label id="lblComplete" runat="server" />
         <asp:TextBox id="txtCompletePercent" runat="server" />
         <asp:Label id="lblEntryType" runat="server" />
-        <asp:DropDownList id="cmbEntryType" runat="server" />
+        <asp:DropDownList id="cmbEntryType" runat="server"><asp:ListItem Value="0">Employee</asp:ListItem><asp:ListItem Value="1">Vendor</asp:ListItem><asp:ListItem Value="2">Client</asp:ListItem><asp:ListItem Value="3">Project</asp:ListItem></asp:DropDownList>
         <asp:Label id="lblDates" runat="server" />
         <asp:Label id="lblStart" runat="server" />
         <asp:TextBox id="dtpStartDate" runat="server" />
