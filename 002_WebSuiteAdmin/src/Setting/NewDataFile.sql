@@ -2,17 +2,17 @@
 
 CREATE TABLE AccountList (
     AccountID nvarchar(50) NOT NULL,
-    AccountDesc nvarchar(255),
-    AccountLevel int,
-    AccountName nvarchar(255),
     AccountTypeID int,
+    AccountName nvarchar(255),
+    ParentAccountID nvarchar(50),
+    AccountDesc nvarchar(255),
+    OpenBalance decimal(18,4),
+    OpenBalanceDate datetime,
+    AccountLevel int,
     ExcludeFromBalanceSheet smallint,
     IsInActive smallint,
     IsSystemType smallint,
     LastUpdated datetime,
-    OpenBalance decimal(18,4),
-    OpenBalanceDate datetime,
-    ParentAccountID nvarchar(50),
     PRIMARY KEY (AccountID)
 )
 GO
@@ -62,6 +62,7 @@ CREATE TABLE ActivityGroup (
     AGDesc nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     PRIMARY KEY (AGID)
 )
 GO
@@ -316,6 +317,7 @@ CREATE TABLE ClientGroup (
     CGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     PRIMARY KEY (CGID)
 )
 GO
@@ -402,8 +404,9 @@ CREATE TABLE CustomLabel (
     ListID uniqueidentifier,
     Other1 nvarchar(255),
     Other2 nvarchar(255),
+    LastUpdated datetime,
     Other3 nvarchar(255),
-    UIType int,
+    UIType nvarchar(255),
     PRIMARY KEY (CustomLabelID)
 )
 GO
@@ -552,6 +555,7 @@ CREATE TABLE EmployeeGroup (
     EGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     IsVendorGroup smallint,
     PRIMARY KEY (EGID)
 )
@@ -626,9 +630,10 @@ GO
 
 CREATE TABLE ExpenseGroup (
     XGID nvarchar(50) NOT NULL,
+    XGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
-    XGName nvarchar(255),
+    LastUpdated datetime,
     PRIMARY KEY (XGID)
 )
 GO
@@ -1014,9 +1019,10 @@ GO
 
 CREATE TABLE ProjectGroup (
     PGID nvarchar(50) NOT NULL,
+    PGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
-    PGName nvarchar(255),
+    LastUpdated datetime,
     PRIMARY KEY (PGID)
 )
 GO
@@ -1356,8 +1362,11 @@ CREATE TABLE ToDoTable (
     DateCompleted datetime,
     EndDate datetime,
     EntryType int,
+    LastUpdated datetime,
     LinkedRecordID nvarchar(255),
+    Notes ntext,
     OwnerID nvarchar(50),
+    PercentComplete float,
     Priority int,
     RemindOn datetime,
     StartDate datetime,
