@@ -963,6 +963,7 @@ CREATE TABLE Project (
     ProjectOther7 nvarchar(255),
     ProjectPhase nvarchar(255),
     ProjectPONum nvarchar(255),
+    ProjectRetainApply decimal(18,4),
     ProjectServAmt decimal(18,4),
     ProjectStartDate datetime,
     ProjectState nvarchar(255),
@@ -1314,8 +1315,8 @@ CREATE TABLE TimeEntry (
     ProjectName nvarchar(255),
     ShowMemoOnInvoice smallint,
     ShowMemoOnJournal smallint,
-    StartTime datetime,
-    StopTime datetime,
+    StartTime int,
+    StopTime int,
     TEBill smallint,
     TEBillRate decimal(18,4),
     TEBillStatus nvarchar(10),
@@ -1581,8 +1582,8 @@ GO
 INSERT INTO CurrencyMultiplier (CurrencyID, Country, CountryCode, CurrencySymbol, CurrentMultiplier, DecimalChar, SeparatorChar, LastUpdated)
 VALUES ('{E42D0267-01F1-472B-9945-B24B9E20C437}', 'United States', 'US', '$', 1, '.', ',', GETDATE())
 GO
-INSERT INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, DefaultGroupID, LastUpdated)
-VALUES ('SUPERVISOR', 'SUPERVISOR', 'Supervisor', '', 'Active', 0, 'ALL', GETDATE())
+INSERT INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, DefaultGroupID, LastUpdated, EmpBillRate, EmpCostRate, EmpOTBillRate, EmpOTCostRate, OverheadFactor, AutoApproveTime, AutoApproveExpense)
+VALUES ('SUPERVISOR', 'SUPERVISOR', 'Supervisor', '', 'Active', 0, 'ALL', GETDATE(), 0, 0, 0, 0, 1, 0, 0)
 GO
 INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings, LastUpdated) VALUES ('SUPERVISOR', 0, '', GETDATE())
 GO
