@@ -40,7 +40,7 @@ Namespace Global.SqlServerStandIn
                 Dim pg As New NpgsqlConnectionStringBuilder With {
                     .Host = host, .Port = CInt(If(Environment.GetEnvironmentVariable("WEBSUITE_PGPORT"), "5432")),
                     .Database = If(_db = "" OrElse _db.ToLowerInvariant() = "master", "postgres", _db),
-                    .Username = user, .Password = Key(b, "Password", "PWD")}
+                    .Username = user, .Password = Key(b, "Password", "PWD"), .Enlist = False}  ' the code runs in no TransactionScope
                 PgConnectionString = pg.ConnectionString
             End Set
         End Property
