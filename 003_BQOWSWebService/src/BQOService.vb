@@ -231,8 +231,8 @@ Public Class BQOService
             lo_TE.TEDate = fp_Date(lo_Item.TEDate)
             lo_TE.TEHours = lo_Item.TEHours
             lo_TE.aHours = If(lo_Item.aHours <> 0, lo_Item.aHours, lo_Item.TEHours)
-            lo_TE.Description = lo_Item.TEDescription
-            lo_TE.Memo = lo_Item.TEMemo
+            lo_TE.Description = lo_Item.TEDescription & ""
+            lo_TE.Memo = lo_Item.TEMemo & ""
             Dim lb_Saved As Boolean = If(lb_Exists, lo_TE.UpdateTimeEntry(ld_PrevHrs), lo_TE.InsertTimeEntry())
             Return fp_Outcome(If(lb_Exists, lo_Item.TEID, lo_TE.InsertedGUIDArray), lb_Saved, False, lo_TE.ReturnMessage & " " & lo_TE.ErrorMessage)
         End Function))
@@ -256,8 +256,8 @@ Public Class BQOService
             lo_EL.ELDate = fp_Date(lo_Item.ELDate)
             lo_EL.Units = lo_Item.ELUnits
             lo_EL.ELCost = lo_Item.ELCost
-            lo_EL.Description = lo_Item.ELDescription
-            lo_EL.Memo = lo_Item.ELMemo
+            lo_EL.Description = lo_Item.ELDescription & ""
+            lo_EL.Memo = lo_Item.ELMemo & ""
             Dim lb_Saved As Boolean = If(lb_Exists, lo_EL.UpdateExpenseEntry(), lo_EL.InsertExpenseLog())
             Return fp_Outcome(If(lb_Exists, lo_Item.ELID, lo_EL.InsertedGUIDArray), lb_Saved, False, lo_EL.ReturnMessage & " " & lo_EL.ErrorMessage)
         End Function))
