@@ -215,7 +215,7 @@ Public Class BQOService
 
     Public Function SaveTimeEntryData(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pTimeEntryList As List(Of SaveTimeEntry)) As List(Of ReturnStatus) Implements IBQOService.SaveTimeEntryData
         Return fp_Call(pTokenID, Function(lo) fp_Each(pTimeEntryList, Function(lo_Item) lo_Item.TEID, Function(lo_Item)
-            Dim lo_TE As New BQTimeEntry.TimeEntry(mdlGlobal.cnGlobal, BQTimeEntry.DataBaseType.SQL)
+            Dim lo_TE As New BQTimeEntry.TimeEntry(mdlGlobal.cnGlobal, BQTimeEntry.DataBaseType.SQL) With {.TEID = lo_Item.TEID & ""}
             Dim lb_Exists As Boolean = lo_Item.TEID <> "" AndAlso lo_TE.GetTimeEntryDetails(lo_Item.TEID)
             If lo_Item.ToBeDeleted Then
                 If lb_Exists Then lo_TE.DeleteTimeEntry()
@@ -240,7 +240,7 @@ Public Class BQOService
 
     Public Function SaveExpenseEntryData(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pExpenseEntryList As List(Of SaveExpenseEntry)) As List(Of ReturnStatus) Implements IBQOService.SaveExpenseEntryData
         Return fp_Call(pTokenID, Function(lo) fp_Each(pExpenseEntryList, Function(lo_Item) lo_Item.ELID, Function(lo_Item)
-            Dim lo_EL As New BQExpenseLog.ExpenseEntry(mdlGlobal.cnGlobal, BQExpenseLog.DataBaseType.SQL)
+            Dim lo_EL As New BQExpenseLog.ExpenseEntry(mdlGlobal.cnGlobal, BQExpenseLog.DataBaseType.SQL) With {.ELID = lo_Item.ELID & ""}
             Dim lb_Exists As Boolean = lo_Item.ELID <> "" AndAlso lo_EL.GetExpenseEntryDetails(lo_Item.ELID)
             If lo_Item.ToBeDeleted Then
                 If lb_Exists Then lo_EL.DeleteExpenseEntry()
