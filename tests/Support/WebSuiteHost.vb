@@ -46,6 +46,17 @@ Public Class WebSuiteHost
         Return b
     End Function
 
+    ''' <summary>Runs SQL on the data file through psql: test data that no screen of this branch makes yet.</summary>
+    Public Sub Sql(statements As String)
+        EnsureDataFile()
+        Dim psi As New ProcessStartInfo("psql", "-q -v ON_ERROR_STOP=1 -h 127.0.0.1 -p 5539 -U sa -d " & DataFile) With {.UseShellExecute = False, .RedirectStandardInput = True}
+        Using p = Process.Start(psi)
+            p.StandardInput.Write(statements)
+            p.StandardInput.Close()
+            p.WaitForExit()
+        End Using
+    End Sub
+
     Private Shared Sub Run(verb As String)
         Dim psi As New ProcessStartInfo("bash", """" & Path.Combine(Root, "start.sh") & """ " & If(verb = "stop", "stop", "")) With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
