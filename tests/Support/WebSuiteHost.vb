@@ -31,7 +31,8 @@ Public Class WebSuiteHost
             b.Get("")
             b.Post("cmdOK", "radCompanyFileOptions", "1", "DataProvider", "radSQL")
             b.Post("cmdOK", "txtCompanyName", "Acme Test", "txtSQLServerName", "localhost", "txtDatabaseName", DataFile,
-                   "txtSQLUserID", "sa", "txtSQLPassword", "sa", "chkSQLDB", "on")
+                   "txtSQLUserID", "sa", "txtSQLPassword", "sa", "chkSQLDB", "on",
+                   "txtFileAttachment", Path.Combine(Root, "run", Port.ToString(), "files") & "/", "txtLogPath", Path.Combine(Root, "run", Port.ToString()) & "/")
             dataFileMessage = b.Url & " " & b.Text("txtMessage")
         End If
         Return dataFileMessage
