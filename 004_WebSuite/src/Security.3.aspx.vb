@@ -394,7 +394,7 @@ Partial Public Class Security
 #End Region
 
 
-    Private Sub ddShowList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ddShowList_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddShowList.SelectedIndexChanged
 
 
         If ddShowList.SelectedValue = "Security Profiles" Then
@@ -487,7 +487,7 @@ Partial Public Class Security
         txtEmployee_TextChanged(Nothing, Nothing)
     End Sub
 
-    Protected Sub btnYes_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub btnYes_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnYes.Click
         fp_UpdateTemplate(hddChangeUserSecurity.Value)
         If Not Session("Security_UpdateValues") Is Nothing Then
             Dim ln_EmployeeHasSimilarTemplate As Integer

@@ -587,10 +587,10 @@ CREATE TABLE EmployeeProjectData (
 GO
 
 CREATE TABLE EmpSecurityTemplate (
-    SettingName nvarchar(255) NOT NULL,
     ModuleID int NOT NULL,
-    LastUpdated datetime,
+    SettingName nvarchar(255) NOT NULL,
     Settings ntext,
+    LastUpdated datetime,
     PRIMARY KEY (SettingName, ModuleID)
 )
 GO
