@@ -1,0 +1,42 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>Security: per-module permissions of an employee, security profiles, and their effect once security is on.</summary>
+<Collection("WebSuite")>
+Public Class SecurityTests
+    Private ReadOnly host As WebSuiteHost
+
+    Public Sub New(host As WebSuiteHost)
+        Me.host = host
+    End Sub
+
+    <Fact>
+    Public Sub ModuleRightSavedAsProfileIsLoadedOntoAnotherEmployeeAndFollowedWhenSecurityIsOn()
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T27A")
+        ClientsAndEmployeesTests.NewEmployee(b, "T27B")
+        b.Get("Employee/Security.aspx?EmpID=T27A")
+        b.Post("btnSave", "GrdModule$ctl06$CheckBox1", Nothing)
+        b.Get("Security/NSS.aspx")
+        b.Post("btnSave", "txtTemplate", "T27 Clerk")
+        b.Get("Employee/Security.aspx?EmpID=T27B")
+        Assert.Matches("GrdModule\$ctl06\$CheckBox1""[^>]*checked", b.Html)
+        b.Get("Security/NSS.aspx")
+        b.Post("cmbLoad", "cmdTemplate", "T27 Clerk")
+        b.Get("Employee/Security.aspx?EmpID=T27B")
+        Assert.DoesNotMatch("GrdModule\$ctl06\$CheckBox1""[^>]*checked", b.Html)
+        b.Get("UserManagement.aspx")
+        Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>T27B<").Groups(1).Value
+        b.Post("ibtnSave", row & "$ichkWebUsers", "on")
+        b.Get("Employee/Security.aspx")
+        b.Post("btnSave", "chkSecurity", "on")
+        Try
+            Dim clerk = host.SignIn("T27B", "T27B")
+            clerk.Get("Employee/Employee.aspx")
+            Assert.Contains("txtFind", clerk.Html)
+            clerk.Get("Client/Client.aspx")
+            Assert.DoesNotContain("txtFind", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
+End Class
