@@ -60,8 +60,7 @@ Partial Public Module mdlGProc
     Public Sub gf_HandleMissingComboItem(ByVal pCombo As ListControl, ByVal pValue As String)
         pValue = pValue & ""
         If pCombo.Items.FindByValue(pValue) Is Nothing Then pCombo.Items.Add(New ListItem(pValue, pValue))
-        pCombo.ClearSelection()
-        pCombo.Items.FindByValue(pValue).Selected = True
+        pCombo.SelectedValue = pValue
     End Sub
 
     ''' <summary>True when the project uses project control (Project.ProjectControlOff = 0).</summary>
