@@ -27,6 +27,7 @@ Public Class Browser
             If name = "" OrElse type = "submit" OrElse type = "image" OrElse type = "button" Then Continue For
             If (type = "radio" OrElse type = "checkbox") AndAlso Not a.Contains("checked") Then Continue For
             fields(name) = WebUtility.HtmlDecode(Attr(a, "value"))
+            If type = "checkbox" AndAlso fields(name) = "" Then fields(name) = "on"
         Next
         For Each m As Match In Regex.Matches(Html, "<select[^>]*name=""([^""]+)""[^>]*>(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
             Dim opt = Regex.Match(m.Groups(2).Value, "<option[^>]*selected[^>]*value=""([^""]*)""|<option[^>]*value=""([^""]*)""[^>]*selected", RegexOptions.IgnoreCase)

@@ -1,0 +1,146 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>Projects and Project Center (J13-J24): list, editor, clone, phases, batch change, journal, control.</summary>
+<Collection("WebSuite")>
+Public Class ProjectsTests
+    Private ReadOnly host As WebSuiteHost
+
+    Public Sub New(host As WebSuiteHost)
+        Me.host = host
+    End Sub
+
+    ''' <summary>Signs in, adds a client from the project screen's pop-up and saves a new project for it.</summary>
+    Private Function WithProject(code As String, Optional name As String = "Project") As Browser
+        Dim b = host.SignIn()
+        b.Get("Project/Project.aspx")
+        b.Get("Project/ProjectAddNewClient.aspx")
+        b.Post("cmdOk", "txtCliID", "C" & code, "txtCliCom", "Client of " & code, "txtMangr", "SUPERVISOR")
+        b.Get("Project/ProjectEdit.aspx")
+        b.Post("cmdSave", "txtCode", code, "txtPhase", "", "txtName", name, "txtClientAjax", "C" & code, "txtMangr", "SUPERVISOR",
+               "cmbContractType", "Hourly", "cmbStatus", "Active")
+        Return b
+    End Function
+
+    Private Shared Function Value(b As Browser, name As String) As String
+        Dim input = Regex.Match(b.Html, "<input[^>]*name=""" & Regex.Escape(name) & """[^>]*>").Value
+        Dim sel = Regex.Match(b.Html, "<select[^>]*name=""" & Regex.Escape(name) & """.*?<option selected=""selected"" value=""([^""]*)""", RegexOptions.Singleline)
+        Return If(input <> "", Regex.Match(input, "value=""([^""]*)""").Groups(1).Value, sel.Groups(1).Value)
+    End Function
+
+    <Fact>
+    Public Sub ProjectListFindsAndDeletesAProject()
+        Dim b = WithProject("FIND1", "Listed project")
+        b.Get("Project/Project.aspx")
+        b.Post("cmdFind", "txtFind", "FIND1")
+        Assert.Contains(">FIND1:</td>", b.Html)
+        b.Post("gridProject$ctl02$imgDeleteButton")
+        b.Get("Project/Project.aspx")
+        Assert.DoesNotContain(">FIND1:</td>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub BatchChangeSetsStatusOfCheckedProjectsOnly()
+        WithProject("BATCH2")
+        Dim b = WithProject("BATCH1")
+        b.Get("Project/frmProjectChange.aspx?PIDs=_BATCH1:")
+        b.Post("cmdSave", "chkProjStatus", "on", "cmbProjStatus", "Hold")
+        b.Get("Project/ProjectEdit.aspx?ProjectID=BATCH1:&ProjectLevel=1")
+        Assert.Equal("Hold", Value(b, "cmbStatus"))
+        b.Get("Project/ProjectEdit.aspx?ProjectID=BATCH2:&ProjectLevel=1")
+        Assert.Equal("Active", Value(b, "cmbStatus"))
+    End Sub
+
+    <Fact>
+    Public Sub EditorSavesChangesClonesAndAddsAPhase()
+        Dim b = WithProject("EDIT1", "Before")
+        Assert.Contains("ProjectEdit.aspx?ProjectID=EDIT1:", b.Url)
+        b.Post("cmdSave", "txtName", "After")
+        b.Get("Project/ProjectEdit.aspx?ProjectID=EDIT1:&ProjectLevel=1")
+        Assert.Equal("After", Value(b, "txtName"))
+        b.Get("Project/ProjectClone.aspx")
+        b.Post("cmdSave", "txtCloneCode", "EDIT2", "txtCloneDescrpt", "Copy")
+        b.Get("Project/ProjectEdit.aspx?ProjectID=EDIT2:&ProjectLevel=1")
+        Assert.Equal("Copy", Value(b, "txtName"))
+        Assert.Equal("CEDIT1", Value(b, "txtClientAjax"))
+        b.Get("Project/ProjectEdit.aspx?ProjectID=EDIT1:&ProjectLevel=1")
+        b.Get("Project/frmProjectPhase.aspx")
+        b.Post("cmdSave", "txtProjPhase", "PH1", "txtProjName", "First phase", "cmbContractType", "Hourly")
+        b.Get("Project/ProjectEdit.aspx?ProjectID=EDIT1:PH1&ProjectLevel=2")
+        Assert.Equal("First phase", Value(b, "txtName"))
+    End Sub
+
+    <Fact>
+    Public Sub DuplicateIdAndProjectWithPhasesAreRefused()
+        Dim b = WithProject("DUP1", "First")
+        b = WithProject("DUP1", "Second")
+        Assert.Contains("duplicate", b.Html)
+        b.Get("Project/ProjectEdit.aspx?ProjectID=DUP1:&ProjectLevel=1")
+        Assert.Equal("First", Value(b, "txtName"))
+        b.Get("Project/frmProjectPhase.aspx")
+        b.Post("cmdSave", "txtProjPhase", "A", "cmbContractType", "Hourly")
+        b.Get("Project/Project.aspx")
+        b.Post("cmdFind", "txtFind", "DUP1")
+        b.Post("gridProject$ctl02$imgDeleteButton")
+        Assert.Contains("first delete the phases", b.Html)
+        b.Post("cmdFind", "txtFind", "DUP1")
+        Assert.Contains(">DUP1:</td>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ProjectCenterListsProjectsAndUpdatesPercentComplete()
+        Dim b = WithProject("AAA1", "Centre project")
+        b.Get("ProjectCenter/frmProjectCenterListView.aspx")
+        Assert.Contains(">AAA1:</td>", b.Html)
+        b.Post(Nothing, "__EVENTTARGET", "gridProject$ctl02$lnkUpdate", "gridProject$ctl02$txtPercentComplete", "40")
+        b.Get("ProjectCenter/frmProjectCenterListView.aspx")
+        Assert.StartsWith("40", Value(b, "gridProject$ctl02$txtPercentComplete"))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectCenterDetailsShowOneProject()
+        Dim b = WithProject("CTR1", "Details project")
+        b.Get("ProjectCenter/frmProjectCenterDetailsView.aspx?ProjectID=CTR1:")
+        Assert.Contains("Details project", b.Html)
+        Assert.Contains("Contract Comparison", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub JournalAddsListsAndDeletesNotes()
+        Dim b = WithProject("JRN1")
+        b.Get("Project/ProjectJournal.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdNewJournalSave", "txtProjID", "JRN1:", "txtNewJournalNote", "Called the client", "ddJournalType", "4")
+        b.Post(Nothing, "__EVENTTARGET", "ddViewBy", "ddViewBy", "Project")
+        b.Post("cmdRefresh", "txtProjectID", "JRN1:", "ddPeriod", "All")
+        Assert.Contains(">Called the client</td>", b.Html)
+        b.Post(Nothing, "__EVENTTARGET", "grdProjectJournal$ctl02$ctl00")
+        b.Post("cmdDelete")
+        b.Post("cmdRefresh", "txtProjectID", "JRN1:", "ddPeriod", "All")
+        Assert.DoesNotContain(">Called the client</td>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub JournalCategoryIsAdded()
+        Dim b = host.SignIn()
+        b.Get("Project/ProjectJournalCategory.aspx")
+        b.Post("cmdNew")
+        Dim row = Regex.Match(b.Html, "name=""(gridJournalCategory\$ctl\d+)\$txtNewDescription""").Groups(1).Value
+        b.Post(Nothing, "__EVENTTARGET", row & "$lnkInsert", row & "$txtNewDescription", "Site visit")
+        b.Get("Project/ProjectJournalCategory.aspx")
+        Assert.Contains(">Site visit</span>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ProjectControlAssignsAnEmployee()
+        Dim b = WithProject("CTRL1")
+        b.Get("Project/ProjectControl.aspx?pSViewBY=pPC&pReturnFrom=pProject")
+        b.Post(Nothing, "__EVENTTARGET", "rbEmployee", "AssignType", "rbEmployee")
+        Dim box = Regex.Match(b.Html, "name=""(GridProjectControl\$ctl\d+\$chkProjCtrl)""").Groups(1).Value
+        Assert.DoesNotMatch("name=""" & Regex.Escape(box) & """[^>]*checked", b.Html)
+        b.Post("btnSave", box, "on")
+        b.Get("Project/ProjectControl.aspx?pSViewBY=pPC&pReturnFrom=pProject")
+        b.Post(Nothing, "__EVENTTARGET", "rbEmployee", "AssignType", "rbEmployee")
+        Assert.Matches("name=""" & Regex.Escape(box) & """[^>]*checked", b.Html)
+    End Sub
+End Class
