@@ -713,7 +713,11 @@ Partial Class Project_ProjectEdit
 
             ' Redirect ends the request, so the saved project is reloaded from the query
             ' string with ProjectLevel=1.
-            Response.Redirect("ProjectEdit.aspx?ProjectID=" & Session("ProjectID") & "&ProjectLevel=1 ")
+            ' Without ending the thread: under Mono an abort caught by the Catch below leaves the
+            ' worker in a broken state (the next request on it fails).
+            Response.Redirect("ProjectEdit.aspx?ProjectID=" & Session("ProjectID") & "&ProjectLevel=1 ", False)
+            Context.ApplicationInstance.CompleteRequest()
+            Exit Sub
             fp_ClickNew()
             Chk_Auto_Inc()
         Catch ex As Exception
