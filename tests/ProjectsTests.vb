@@ -28,6 +28,12 @@ Public Class ProjectsTests
         Return If(input <> "", Regex.Match(input, "value=""([^""]*)""").Groups(1).Value, sel.Groups(1).Value)
     End Function
 
+    ''' <summary>Opens the project in the editor and reads one of its fields.</summary>
+    Private Shared Function Field(b As Browser, id As String, name As String, Optional level As Integer = 1) As String
+        b.Get("Project/ProjectEdit.aspx?ProjectID=" & id & "&ProjectLevel=" & level)
+        Return Value(b, name)
+    End Function
+
     <Fact>
     Public Sub ProjectListFindsAndDeletesAProject()
         Dim b = WithProject("FIND1", "Listed project")
@@ -45,10 +51,8 @@ Public Class ProjectsTests
         Dim b = WithProject("BATCH1")
         b.Get("Project/frmProjectChange.aspx?PIDs=_BATCH1:")
         b.Post("cmdSave", "chkProjStatus", "on", "cmbProjStatus", "Hold")
-        b.Get("Project/ProjectEdit.aspx?ProjectID=BATCH1:&ProjectLevel=1")
-        Assert.Equal("Hold", Value(b, "cmbStatus"))
-        b.Get("Project/ProjectEdit.aspx?ProjectID=BATCH2:&ProjectLevel=1")
-        Assert.Equal("Active", Value(b, "cmbStatus"))
+        Assert.Equal("Hold", Field(b, "BATCH1:", "cmbStatus"))
+        Assert.Equal("Active", Field(b, "BATCH2:", "cmbStatus"))
     End Sub
 
     <Fact>
@@ -56,18 +60,15 @@ Public Class ProjectsTests
         Dim b = WithProject("EDIT1", "Before")
         Assert.Contains("ProjectEdit.aspx?ProjectID=EDIT1:", b.Url)
         b.Post("cmdSave", "txtName", "After")
-        b.Get("Project/ProjectEdit.aspx?ProjectID=EDIT1:&ProjectLevel=1")
-        Assert.Equal("After", Value(b, "txtName"))
+        Assert.Equal("After", Field(b, "EDIT1:", "txtName"))
         b.Get("Project/ProjectClone.aspx")
         b.Post("cmdSave", "txtCloneCode", "EDIT2", "txtCloneDescrpt", "Copy")
-        b.Get("Project/ProjectEdit.aspx?ProjectID=EDIT2:&ProjectLevel=1")
-        Assert.Equal("Copy", Value(b, "txtName"))
+        Assert.Equal("Copy", Field(b, "EDIT2:", "txtName"))
         Assert.Equal("CEDIT1", Value(b, "txtClientAjax"))
         b.Get("Project/ProjectEdit.aspx?ProjectID=EDIT1:&ProjectLevel=1")
         b.Get("Project/frmProjectPhase.aspx")
         b.Post("cmdSave", "txtProjPhase", "PH1", "txtProjName", "First phase", "cmbContractType", "Hourly")
-        b.Get("Project/ProjectEdit.aspx?ProjectID=EDIT1:PH1&ProjectLevel=2")
-        Assert.Equal("First phase", Value(b, "txtName"))
+        Assert.Equal("First phase", Field(b, "EDIT1:PH1", "txtName", 2))
     End Sub
 
     <Fact>
@@ -75,8 +76,7 @@ Public Class ProjectsTests
         Dim b = WithProject("DUP1", "First")
         b = WithProject("DUP1", "Second")
         Assert.Contains("duplicate", b.Html)
-        b.Get("Project/ProjectEdit.aspx?ProjectID=DUP1:&ProjectLevel=1")
-        Assert.Equal("First", Value(b, "txtName"))
+        Assert.Equal("First", Field(b, "DUP1:", "txtName"))
         b.Get("Project/frmProjectPhase.aspx")
         b.Post("cmdSave", "txtProjPhase", "A", "cmbContractType", "Hourly")
         b.Get("Project/Project.aspx")
@@ -142,5 +142,20 @@ Public Class ProjectsTests
         b.Get("Project/ProjectControl.aspx?pSViewBY=pPC&pReturnFrom=pProject")
         b.Post(Nothing, "__EVENTTARGET", "rbEmployee", "AssignType", "rbEmployee")
         Assert.Matches("name=""" & Regex.Escape(box) & """[^>]*checked", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub AllocationIsAddedChangedAndRemoved()
+        Dim b = WithProject("ALLOC1")
+        b.Get("Project/AllocateHrsUnits.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "txtProject", "txtProject", "ALLOC1:")
+        b.Post("btnSave", "txtEmployee", "SUPERVISOR", "txtActivity", "GEN:VAC", "txtControlHours", "10")
+        Assert.Contains(">10.0000</td>", b.Html)
+        b.Post(Nothing, "__EVENTTARGET", "gridEmpControlData$ctl01$ctl00")
+        b.Post("cmdUpdate", "txtControlHours", "12")
+        Assert.Contains(">12.0000</td>", b.Html)
+        b.Post(Nothing, "__EVENTTARGET", "gridEmpControlData$ctl01$ctl00")
+        b.Post("cmddelete")
+        Assert.DoesNotContain(">GEN:VAC</td>", b.Html)
     End Sub
 End Class

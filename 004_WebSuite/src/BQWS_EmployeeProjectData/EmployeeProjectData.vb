@@ -83,10 +83,7 @@ Namespace BQWS_EmployeeProjectData
 
         ''' <summary>Adds a row for the activity and one for the expense, whichever are set.</summary>
         Public Function InsertRecord() As Boolean
-            If ProjectID = "" Or EmployeeID = "" Then
-                _RtnMessage = "Please enter all the required fields."
-                Return False
-            End If
+            If Not HasKeys() Then Return False
             If ActivityID = "" And ExpenseID = "" Then
                 _RtnMessage = "Incomplete entry."
                 Return False
@@ -109,10 +106,7 @@ Namespace BQWS_EmployeeProjectData
 
         ''' <summary>Rewrites the row LineID with the expense when one is set, else with the activity.</summary>
         Public Function UpdateRecord() As Boolean
-            If ProjectID = "" Or EmployeeID = "" Then
-                _RtnMessage = "Please enter all the required fields."
-                Return False
-            End If
+            If Not HasKeys() Then Return False
             Try
                 If ExpenseID <> "" Then
                     SaveRow(LineID, ExpenseID, True)
@@ -139,6 +133,12 @@ Namespace BQWS_EmployeeProjectData
                 _RtnMessage = "An error occurred while deleting an entry."
                 Return False
             End Try
+        End Function
+
+        Private Function HasKeys() As Boolean
+            If ProjectID <> "" And EmployeeID <> "" Then Return True
+            _RtnMessage = "Please enter all the required fields."
+            Return False
         End Function
 
         ''' <summary>Inserts (pLineID Nothing) or updates one row; False when another row already holds
