@@ -215,7 +215,7 @@ Public Class BQOService
 
     Public Function SaveTimeEntryData(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pTimeEntryList As List(Of SaveTimeEntry)) As List(Of ReturnStatus) Implements IBQOService.SaveTimeEntryData
         Return fp_Call(pTokenID, Function(lo) fp_Each(pTimeEntryList, Function(lo_Item) lo_Item.TEID, Function(lo_Item)
-            Dim lo_TE As New BQTimeEntry.TimeEntry(mdlGlobal.cnGlobal, BQTimeEntry.DataBaseType.SQL)
+            Dim lo_TE As New BQTimeEntry.TimeEntry(mdlGlobal.cnGlobal, BQTimeEntry.DataBaseType.SQL) With {.TEID = lo_Item.TEID & ""}
             Dim lb_Exists As Boolean = lo_Item.TEID <> "" AndAlso lo_TE.GetTimeEntryDetails(lo_Item.TEID)
             If lo_Item.ToBeDeleted Then
                 If lb_Exists Then lo_TE.DeleteTimeEntry()
@@ -231,8 +231,8 @@ Public Class BQOService
             lo_TE.TEDate = fp_Date(lo_Item.TEDate)
             lo_TE.TEHours = lo_Item.TEHours
             lo_TE.aHours = If(lo_Item.aHours <> 0, lo_Item.aHours, lo_Item.TEHours)
-            lo_TE.Description = lo_Item.TEDescription
-            lo_TE.Memo = lo_Item.TEMemo
+            lo_TE.Description = lo_Item.TEDescription & ""
+            lo_TE.Memo = lo_Item.TEMemo & ""
             Dim lb_Saved As Boolean = If(lb_Exists, lo_TE.UpdateTimeEntry(ld_PrevHrs), lo_TE.InsertTimeEntry())
             Return fp_Outcome(If(lb_Exists, lo_Item.TEID, lo_TE.InsertedGUIDArray), lb_Saved, False, lo_TE.ReturnMessage & " " & lo_TE.ErrorMessage)
         End Function))
@@ -240,7 +240,7 @@ Public Class BQOService
 
     Public Function SaveExpenseEntryData(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pExpenseEntryList As List(Of SaveExpenseEntry)) As List(Of ReturnStatus) Implements IBQOService.SaveExpenseEntryData
         Return fp_Call(pTokenID, Function(lo) fp_Each(pExpenseEntryList, Function(lo_Item) lo_Item.ELID, Function(lo_Item)
-            Dim lo_EL As New BQExpenseLog.ExpenseEntry(mdlGlobal.cnGlobal, BQExpenseLog.DataBaseType.SQL)
+            Dim lo_EL As New BQExpenseLog.ExpenseEntry(mdlGlobal.cnGlobal, BQExpenseLog.DataBaseType.SQL) With {.ELID = lo_Item.ELID & ""}
             Dim lb_Exists As Boolean = lo_Item.ELID <> "" AndAlso lo_EL.GetExpenseEntryDetails(lo_Item.ELID)
             If lo_Item.ToBeDeleted Then
                 If lb_Exists Then lo_EL.DeleteExpenseEntry()
@@ -256,8 +256,8 @@ Public Class BQOService
             lo_EL.ELDate = fp_Date(lo_Item.ELDate)
             lo_EL.Units = lo_Item.ELUnits
             lo_EL.ELCost = lo_Item.ELCost
-            lo_EL.Description = lo_Item.ELDescription
-            lo_EL.Memo = lo_Item.ELMemo
+            lo_EL.Description = lo_Item.ELDescription & ""
+            lo_EL.Memo = lo_Item.ELMemo & ""
             Dim lb_Saved As Boolean = If(lb_Exists, lo_EL.UpdateExpenseEntry(), lo_EL.InsertExpenseLog())
             Return fp_Outcome(If(lb_Exists, lo_Item.ELID, lo_EL.InsertedGUIDArray), lb_Saved, False, lo_EL.ReturnMessage & " " & lo_EL.ErrorMessage)
         End Function))

@@ -253,7 +253,8 @@ Public Class UserManagement
             End If
 
             strControlName = "igridWebUsers" & "$" & "ctl" & strNumber & "$" & "ichkWebUsers"
-            chkBox = CType(Page.FindControl(strControlName), CheckBox)
+            ' The row's own box: Mono numbers grid rows (ctlNN) one lower than the name built above.
+            chkBox = CType(If(intCount < iCount, igridWebUsers.Items(intCount).FindControl("ichkWebUsers"), Nothing), CheckBox)
 
 
             If chkBox Is Nothing = False Then

@@ -2,17 +2,17 @@
 
 CREATE TABLE AccountList (
     AccountID nvarchar(50) NOT NULL,
-    AccountDesc nvarchar(255),
-    AccountLevel int,
-    AccountName nvarchar(255),
     AccountTypeID int,
+    AccountName nvarchar(255),
+    ParentAccountID nvarchar(50),
+    AccountDesc nvarchar(255),
+    OpenBalance decimal(18,4),
+    OpenBalanceDate datetime,
+    AccountLevel int,
     ExcludeFromBalanceSheet smallint,
     IsInActive smallint,
     IsSystemType smallint,
     LastUpdated datetime,
-    OpenBalance decimal(18,4),
-    OpenBalanceDate datetime,
-    ParentAccountID nvarchar(50),
     PRIMARY KEY (AccountID)
 )
 GO
@@ -62,6 +62,7 @@ CREATE TABLE ActivityGroup (
     AGDesc nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     PRIMARY KEY (AGID)
 )
 GO
@@ -316,6 +317,7 @@ CREATE TABLE ClientGroup (
     CGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     PRIMARY KEY (CGID)
 )
 GO
@@ -402,8 +404,9 @@ CREATE TABLE CustomLabel (
     ListID uniqueidentifier,
     Other1 nvarchar(255),
     Other2 nvarchar(255),
+    LastUpdated datetime,
     Other3 nvarchar(255),
-    UIType int,
+    UIType nvarchar(255),
     PRIMARY KEY (CustomLabelID)
 )
 GO
@@ -552,6 +555,7 @@ CREATE TABLE EmployeeGroup (
     EGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     IsVendorGroup smallint,
     PRIMARY KEY (EGID)
 )
@@ -626,9 +630,10 @@ GO
 
 CREATE TABLE ExpenseGroup (
     XGID nvarchar(50) NOT NULL,
+    XGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
-    XGName nvarchar(255),
+    LastUpdated datetime,
     PRIMARY KEY (XGID)
 )
 GO
@@ -1014,9 +1019,10 @@ GO
 
 CREATE TABLE ProjectGroup (
     PGID nvarchar(50) NOT NULL,
+    PGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
-    PGName nvarchar(255),
+    LastUpdated datetime,
     PRIMARY KEY (PGID)
 )
 GO
@@ -1276,10 +1282,10 @@ CREATE TABLE RetainerHistory (
 GO
 
 CREATE TABLE SecurityTable (
-    EmployeeID nvarchar(50) NOT NULL,
     ModuleID int NOT NULL,
-    LastUpdated datetime,
+    EmployeeID nvarchar(50) NOT NULL,
     Settings ntext,
+    LastUpdated datetime,
     PRIMARY KEY (EmployeeID, ModuleID)
 )
 GO
@@ -1314,10 +1320,14 @@ CREATE TABLE TimeEntry (
     Other3 nvarchar(255),
     ProjectID nvarchar(50),
     ProjectName nvarchar(255),
+    MYOBLinkID nvarchar(50),
+    ptlinkid nvarchar(50),
+    QBLinkID nvarchar(50),
+    SBAlinkID nvarchar(50),
     ShowMemoOnInvoice smallint,
     ShowMemoOnJournal smallint,
-    StartTime datetime,
-    StopTime datetime,
+    StartTime int,
+    StopTime int,
     TEBill smallint,
     TEBillRate decimal(18,4),
     TEBillStatus nvarchar(10),
@@ -1339,6 +1349,7 @@ CREATE TABLE TimeEntry (
     TETaxFlag smallint,
     TEXtraWork smallint,
     TransactionID uniqueidentifier,
+    TransNumOld int,
     VendorBillID uniqueidentifier,
     WUD float,
     PRIMARY KEY (TEID)
@@ -1351,8 +1362,11 @@ CREATE TABLE ToDoTable (
     DateCompleted datetime,
     EndDate datetime,
     EntryType int,
+    LastUpdated datetime,
     LinkedRecordID nvarchar(255),
+    Notes ntext,
     OwnerID nvarchar(50),
+    PercentComplete float,
     Priority int,
     RemindOn datetime,
     StartDate datetime,
@@ -1385,12 +1399,13 @@ CREATE TABLE TransactionArchive (
     HasLinkedFiles smallint,
     InvoiceDate datetime,
     InvRetainerAmtApplied decimal(18,4),
-    InvSendStatementFlag smallint,
+    InvSendStatementFlag nvarchar(1),
     IsBBF smallint,
     IsDraft smallint,
     IsLateFeeInvoice smallint,
     LastEmailedOn datetime,
     LastPrintedOn datetime,
+    LateFeeAmt decimal(18,4),
     LastUpdated datetime,
     LinkedTransactionID uniqueidentifier,
     MainExpenseTaxAmt decimal(18,4),
@@ -1416,7 +1431,7 @@ CREATE TABLE TransactionArchive (
     TransactionInvDateTo datetime,
     TransactionInvDiscount decimal(18,4),
     TransactionInvNum nvarchar(50),
-    TransactionInvSendBillFlag smallint,
+    TransactionInvSendBillFlag nvarchar(1),
     TransactionInvStatus nvarchar(255),
     TransactionJointInv smallint,
     TransactionManInv smallint,
@@ -1428,6 +1443,19 @@ CREATE TABLE TransactionArchive (
     TransactionPayLateFeeRecd decimal(18,4),
     UsedWUD float,
     PRIMARY KEY (TransactionID)
+)
+GO
+
+CREATE TABLE TransactionDisbursement (
+    DisbursementID uniqueidentifier NOT NULL,
+    PayID uniqueidentifier,
+    LineID uniqueidentifier,
+    LineType nvarchar(10),
+    ProjectID nvarchar(50),
+    TransactionInvNum nvarchar(50),
+    AmountApplied decimal(18,4),
+    LastUpdated datetime,
+    PRIMARY KEY (DisbursementID)
 )
 GO
 
@@ -1454,12 +1482,13 @@ CREATE TABLE TransactionTable (
     HasLinkedFiles smallint,
     InvoiceDate datetime,
     InvRetainerAmtApplied decimal(18,4),
-    InvSendStatementFlag smallint,
+    InvSendStatementFlag nvarchar(1),
     IsBBF smallint,
     IsDraft smallint,
     IsLateFeeInvoice smallint,
     LastEmailedOn datetime,
     LastPrintedOn datetime,
+    LateFeeAmt decimal(18,4),
     LastUpdated datetime,
     LinkedTransactionID uniqueidentifier,
     MainExpenseTaxAmt decimal(18,4),
@@ -1485,7 +1514,7 @@ CREATE TABLE TransactionTable (
     TransactionInvDateTo datetime,
     TransactionInvDiscount decimal(18,4),
     TransactionInvNum nvarchar(50),
-    TransactionInvSendBillFlag smallint,
+    TransactionInvSendBillFlag nvarchar(1),
     TransactionInvStatus nvarchar(255),
     TransactionJointInv smallint,
     TransactionManInv smallint,
@@ -1544,7 +1573,7 @@ CREATE TABLE WorkFlow (
     Notes ntext,
     SentTo nvarchar(255),
     WorkFlowAction int,
-    WorkFlowType int,
+    WorkFlowType nvarchar(50),
     PRIMARY KEY (WorkFlowId)
 )
 GO
@@ -1585,8 +1614,8 @@ GO
 INSERT INTO CurrencyMultiplier (CurrencyID, Country, CountryCode, CurrencySymbol, CurrentMultiplier, DecimalChar, SeparatorChar, LastUpdated)
 VALUES ('{E42D0267-01F1-472B-9945-B24B9E20C437}', 'United States', 'US', '$', 1, '.', ',', GETDATE())
 GO
-INSERT INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, DefaultGroupID, LastUpdated)
-VALUES ('SUPERVISOR', 'SUPERVISOR', 'Supervisor', '', 'Active', 0, 'ALL', GETDATE())
+INSERT INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, DefaultGroupID, LastUpdated, EmpBillRate, EmpCostRate, EmpOTBillRate, EmpOTCostRate, OverheadFactor, AutoApproveTime, AutoApproveExpense)
+VALUES ('SUPERVISOR', 'SUPERVISOR', 'Supervisor', '', 'Active', 0, 'ALL', GETDATE(), 0, 0, 0, 0, 1, 0, 0)
 GO
 INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings, LastUpdated) VALUES ('SUPERVISOR', 0, '', GETDATE())
 GO

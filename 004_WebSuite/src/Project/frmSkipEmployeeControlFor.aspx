@@ -1,55 +1,57 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmSkipEmployeeControlFor.aspx.vb" Inherits="WebSuite.Project_frmSkipEmployeeControlFor"%>
 <HTML>
-<HEAD>
-    <title>Skip Control</title>
+<HEAD runat="server">
+    <title>Skip Employee Control</title>
 </HEAD>
 <body>
     <form id="Form1" method="post" runat="server">
-        <asp:Panel ID="pnlMiddle" runat="server">
-            <asp:CheckBox ID="chkActivityScreen" runat="server" SkinID="1,11" Text="ActivityScreen" />
-            <asp:CheckBox ID="chkBillingSchedule" runat="server" SkinID="2,5" Text="BillingSchedule" />
-            <asp:CheckBox ID="chkBillingFunctions" runat="server" SkinID="4,12" Text="BillingFunctions" />
-            <asp:CheckBox ID="chkBudgetScreen" runat="server" SkinID="5,8" Text="BudgetScreen" />
-            <asp:CheckBox ID="chkClientScreen" runat="server" SkinID="6,15" Text="ClientScreen" />
-            <asp:CheckBox ID="chkTimeEntryScreen" runat="server" SkinID="8,22" Text="TimeEntryScreen" />
-            <asp:CheckBox ID="chkExpenseLogScreen" runat="server" SkinID="10,22" Text="ExpenseLogScreen" />
-            <asp:CheckBox ID="chkServiceFeeSchedule" runat="server" SkinID="11,6" Text="ServiceFeeSchedule" />
-            <asp:CheckBox ID="chkExpenseFeeSchedule" runat="server" SkinID="12,6" Text="ExpenseFeeSchedule" />
-            <asp:CheckBox ID="chkInvoiceReview" runat="server" SkinID="13,11" Text="InvoiceReview" />
-            <asp:CheckBox ID="chkPaymentScreen" runat="server" SkinID="14,10" Text="PaymentScreen" />
-            <asp:CheckBox ID="chkProjectScreen" runat="server" SkinID="16,14" Text="ProjectScreen" />
-            <asp:CheckBox ID="chkStandardReports" runat="server" SkinID="17,12" Text="StandardReports" />
-            <asp:CheckBox ID="chkCustomReports" runat="server" SkinID="18,4" Text="CustomReports" />
-            <asp:CheckBox ID="chkAllReports" runat="server" SkinID="19,4" Text="AllReports" />
-            <asp:CheckBox ID="chkExpenseScreen" runat="server" SkinID="21,11" Text="ExpenseScreen" />
-            <asp:CheckBox ID="chkTimer" runat="server" SkinID="23,8" Text="Timer" />
-            <asp:CheckBox ID="chkCreditMemo" runat="server" SkinID="41,5" Text="CreditMemo" />
-            <asp:CheckBox ID="chkPurchaseOrder" runat="server" SkinID="44,6" Text="PurchaseOrder" />
-            <asp:CheckBox ID="chkVendorBill" runat="server" SkinID="46,5" Text="VendorBill" />
+        <asp:Panel id="Panel1" runat="server">
+            <asp:Label id="lblTitle" runat="server">Skip employee control for:</asp:Label>
+            <asp:Label id="lblTitle0" runat="server" />
+            <asp:Label id="lblTitle1" runat="server" />
+            <asp:Label id="lblTitle2" runat="server" />
+            <asp:Label id="lblTitle3" runat="server" />
+            <asp:Label id="lblTitle4" runat="server" />
+            <asp:Label id="lblTitle5" runat="server" />
+            <asp:Label id="lblTitle6" runat="server" />
+            <asp:Label id="lblTitle7" runat="server" />
         </asp:Panel>
-        <asp:CheckBox ID="chkImport" runat="server" />
-        <asp:CheckBox ID="chkExport" runat="server" />
-        <asp:CheckBox ID="chkRetainerHistory" runat="server" />
-        <asp:CheckBox ID="chkAllocateScreen" runat="server" />
-        <asp:CheckBox ID="chkEstimate" runat="server" />
-        <asp:CheckBox ID="chkDocumentManagement" runat="server" />
-        <asp:Label ID="lblTitle1" runat="server" />
-        <asp:Label ID="lblTitle0" runat="server" />
-        <asp:Label ID="lblTitle6" runat="server" />
-        <asp:Label ID="lblTitle5" runat="server" />
-        <asp:Label ID="lblTitle2" runat="server" />
-        <asp:Label ID="lblTitle7" runat="server" />
-        <asp:Label ID="lblTitle4" runat="server" />
-        <asp:Label ID="lblTitle3" runat="server" />
-        <asp:Panel ID="Panel1" runat="server"></asp:Panel>
-        <asp:Label ID="lblTitle" runat="server" />
-        <asp:Panel ID="pnlBottom" runat="server"></asp:Panel>
-        <asp:ImageButton ID="cmdClose" runat="server" AlternateText="cmdClose" />
-        <asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />
-        <asp:LinkButton ID="lnkClose" runat="server">lnkClose</asp:LinkButton>
-        <asp:LinkButton ID="lnkSave" runat="server">lnkSave</asp:LinkButton>
-        <asp:LinkButton ID="lnkHelp" runat="server">lnkHelp</asp:LinkButton>
-        <asp:ImageButton ID="cmdHelp" runat="server" AlternateText="cmdHelp" />
+        <asp:Panel id="pnlMiddle" runat="server">
+            <asp:CheckBox id="chkActivityScreen" runat="server" SkinID="1,11" Text="Activity" /><br />
+            <asp:CheckBox id="chkBillingSchedule" runat="server" SkinID="2,5" Text="Billing Schedule" /><br />
+            <asp:CheckBox id="chkBillingFunctions" runat="server" SkinID="4,12" Text="Billing Functions" /><br />
+            <asp:CheckBox id="chkBudgetScreen" runat="server" SkinID="5,8" Text="Budget" /><br />
+            <asp:CheckBox id="chkClientScreen" runat="server" SkinID="6,15" Text="Client" /><br />
+            <asp:CheckBox id="chkTimeEntryScreen" runat="server" SkinID="8,22" Text="Time Entry" /><br />
+            <asp:CheckBox id="chkExpenseLogScreen" runat="server" SkinID="10,22" Text="Expense Log" /><br />
+            <asp:CheckBox id="chkServiceFeeSchedule" runat="server" SkinID="11,6" Text="Service Fee Schedule" /><br />
+            <asp:CheckBox id="chkExpenseFeeSchedule" runat="server" SkinID="12,6" Text="Expense Fee Schedule" /><br />
+            <asp:CheckBox id="chkInvoiceReview" runat="server" SkinID="13,11" Text="Invoice Review" /><br />
+            <asp:CheckBox id="chkPaymentScreen" runat="server" SkinID="14,10" Text="Payment" /><br />
+            <asp:CheckBox id="chkProjectScreen" runat="server" SkinID="16,14" Text="Project" /><br />
+            <asp:CheckBox id="chkExpenseScreen" runat="server" SkinID="21,11" Text="Expense" /><br />
+            <asp:CheckBox id="chkTimer" runat="server" SkinID="23,8" Text="Timer" /><br />
+            <asp:CheckBox id="chkImport" runat="server" SkinID="24,1" Text="Import" /><br />
+            <asp:CheckBox id="chkExport" runat="server" SkinID="25,1" Text="Export" /><br />
+            <asp:CheckBox id="chkEstimate" runat="server" SkinID="33,8" Text="Estimate" /><br />
+            <asp:CheckBox id="chkDocumentManagement" runat="server" SkinID="34,4" Text="Document Management" /><br />
+            <asp:CheckBox id="chkRetainerHistory" runat="server" SkinID="39,1" Text="Retainer History" /><br />
+            <asp:CheckBox id="chkCreditMemo" runat="server" SkinID="41,5" Text="Credit Memo" /><br />
+            <asp:CheckBox id="chkPurchaseOrder" runat="server" SkinID="44,6" Text="Purchase Order" /><br />
+            <asp:CheckBox id="chkVendorBill" runat="server" SkinID="46,5" Text="Vendor Bill" /><br />
+            <asp:CheckBox id="chkStandardReports" runat="server" SkinID="17,12" Text="Standard Reports" /><br />
+            <asp:CheckBox id="chkAllReports" runat="server" SkinID="18,4" Text="All Reports" /><br />
+            <asp:CheckBox id="chkCustomReports" runat="server" SkinID="19,4" Text="Custom Reports" /><br />
+            <asp:CheckBox id="chkAllocateScreen" runat="server" SkinID="54,6" Text="Allocate Hours and Units" /><br />
+        </asp:Panel>
+        <asp:Panel id="pnlBottom" runat="server">
+            <asp:ImageButton id="cmdSave" runat="server" AlternateText="Save" />
+            <asp:LinkButton id="lnkSave" runat="server">Save</asp:LinkButton>
+            <asp:ImageButton id="cmdHelp" runat="server" AlternateText="Help" />
+            <asp:LinkButton id="lnkHelp" runat="server">Help</asp:LinkButton>
+            <asp:ImageButton id="cmdClose" runat="server" AlternateText="Close" />
+            <asp:LinkButton id="lnkClose" runat="server">Close</asp:LinkButton>
+        </asp:Panel>
     </form>
 </body>
 </HTML>
