@@ -183,7 +183,7 @@ Partial Public Module mdlGProc
         pDayDD.DataBind()
         ddItem = Nothing
 
-        For iYY = 1970 To 2020
+        For iYY = 1970 To Math.Max(2020, Today.Year + 1)
             ddItem = New ListItem
             ddItem.Text = iYY
             ddItem.Value = iYY
