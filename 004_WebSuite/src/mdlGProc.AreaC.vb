@@ -8,3 +8,11 @@ Partial Module mdlGProc
     End Enum
 
 End Module
+
+''' <summary>Security module numbers (SecurityTable.ModuleID) by name: the service fee schedule
+''' rights sit next to the expense fee schedule's (module 12, read by ExpenseFeeSchedule).</summary>
+Partial Public Class SecurityModule
+    Public Enum SecurityModuleType
+        sft_imv_SFS = 11
+    End Enum
+End Class
