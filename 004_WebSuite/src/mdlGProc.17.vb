@@ -85,6 +85,7 @@ Partial Public Module mdlGProc
         ' Stored first, so the client address and session ID are set even when login fails.
         HttpContext.Current.Session("gs_ClientIPAddress") = HttpContext.Current.Request.UserHostName
         HttpContext.Current.Session("ID") = HttpContext.Current.Session.SessionID
+        HttpContext.Current.Session("SessionExpired") = "False"
 
         Call gp_cnGlobal(True)
 
