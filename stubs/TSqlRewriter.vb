@@ -36,6 +36,8 @@ Namespace Global.SqlServerStandIn
 
         Public Sub New(tsql As String)
             Dim parts As New List(Of String)
+            ' The provider's escape for a GUID literal, {guid {…}}: a plain text literal.
+            tsql = System.Text.RegularExpressions.Regex.Replace(tsql, "\{guid\s*\{([0-9A-Fa-f-]{36})\}\s*\}", "'$1'", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             For Each st In SplitStatements(Tokenize(tsql))
                 Dim s = Statement(st)
                 If s.Trim() <> "" Then parts.Add(s)
@@ -202,6 +204,11 @@ Namespace Global.SqlServerStandIn
                         If x.Kind = "q"c Then x.Text = Quoted(name.ToLowerInvariant()) : x.Kind = "w"c
                     Case "s"c
                         If x.Text(0) <> "'"c Then x.Text = x.Text.Substring(1)
+                        ' expr AS 'name': T-SQL takes a string as a column alias.
+                        If IsWord(t, PrevSig(t, i), "as") Then
+                            Dim colName = x.Text.Substring(1, x.Text.Length - 2).Replace("''", "'")
+                            _aliases(colName) = colName : x.Text = Quoted(colName.ToLowerInvariant()) : x.Kind = "w"c
+                        End If
                     Case "?"c
                         ParamCount += 1 : x.Text = "@p" & ParamCount
                 End Select
@@ -217,11 +224,34 @@ Namespace Global.SqlServerStandIn
                     Case "select" : SelectList(t, i)
                     Case "convert" : If n >= 0 AndAlso t(n).Text = "(" Then Convert(t, i, n)
                     Case "cast" : If n >= 0 AndAlso t(n).Text = "(" Then Cast(t, n)
+                    Case "union"
+                        ' ... UNION ... ORDER BY T.col: PostgreSQL sorts a union by result column names only.
+                        For j = n To t.Count - 1
+                            If j < 0 OrElse t(j).Depth < t(i).Depth Then Exit For
+                            If t(j).Depth = t(i).Depth AndAlso IsWord(t, j, "order") Then
+                                For k = j To t.Count - 1
+                                    If t(k).Depth < t(i).Depth Then Exit For
+                                    Dim dt = NextSig(t, k)
+                                    If t(k).Kind = "w"c AndAlso dt > 0 AndAlso t(dt).Text = "." Then Blank(t, k, dt)
+                                Next
+                                Exit For
+                            End If
+                        Next
                     Case "delete"
                         ' DELETE T FROM Query T WHERE ...: PostgreSQL names the table once.
                         If n >= 0 AndAlso t(n).Kind = "w"c AndAlso t(n).Low <> "from" AndAlso IsWord(t, NextSig(t, n), "from") Then Blank(t, n, n)
                 End Select
             Next
+            ' UPDATE T SET T.col = ...: PostgreSQL takes the SET columns unqualified.
+            If first = "update" AndAlso s1 >= 0 Then
+                For i = s2 To t.Count - 1
+                    If IsWord(t, i, "where", "from") Then Exit For
+                    Dim p = PrevSig(t, i), d = NextSig(t, i), c = NextSig(t, d)
+                    If t(i).Kind = "w"c AndAlso t(i).Low = t(s1).Low AndAlso (IsWord(t, p, "set") OrElse (p >= 0 AndAlso t(p).Text = ",")) AndAlso
+                       d >= 0 AndAlso t(d).Text = "." AndAlso c >= 0 AndAlso NextSig(t, c) >= 0 AndAlso t(NextSig(t, c)).Text = "=" Then Blank(t, i, d)
+                Next
+            End If
+            UnionText(t)
             If ddl Then TableDdl(t, s2)
             If first = "create" AndAlso second = "view" Then
                 DdlNames.Add(ObjName(t, s2))
@@ -229,6 +259,33 @@ Namespace Global.SqlServerStandIn
             End If
             Return Text(t)
         End Function
+
+        ' SELECT ... CONVERT(varchar, x) ... UNION SELECT ... y ...: SQL Server turns y into text, PostgreSQL
+        ' needs a bare column in the same place cast to text too.
+        Private Sub UnionText(t As List(Of Tok))
+            If Not t.Exists(Function(x) x.Kind = "w"c AndAlso x.Low = "union") Then Return
+            Dim lists As New List(Of List(Of List(Of Integer)))
+            For i = 0 To t.Count - 1
+                If Not IsWord(t, i, "select") Then Continue For
+                Dim d = t(i).Depth, items As New List(Of List(Of Integer)), cur As New List(Of Integer), k = i
+                Do
+                    k = NextSig(t, k)
+                    If k < 0 OrElse t(k).Depth < d OrElse (t(k).Depth = d AndAlso IsWord(t, k, "from", "where", "group", "order", "having", "union")) Then items.Add(cur) : Exit Do
+                    If t(k).Depth = d AndAlso t(k).Text = "," Then items.Add(cur) : cur = New List(Of Integer) Else cur.Add(k)
+                Loop
+                lists.Add(items)
+            Next
+            For p = 0 To lists.Max(Function(l) l.Count) - 1
+                Dim col = p
+                If Not lists.Exists(Function(l) col < l.Count AndAlso l(col).Exists(Function(k) t(k).Text.Contains(" AS citext"))) Then Continue For
+                For Each l In lists
+                    If col >= l.Count OrElse l(col).Count = 0 Then Continue For
+                    Dim it = l(col), n = it.FindIndex(Function(k) IsWord(t, k, "as"))
+                    If n < 0 Then n = it.Count
+                    If (n = 1 OrElse (n = 3 AndAlso t(it(1)).Text = ".")) AndAlso t(it(n - 1)).Kind = "w"c Then t(it(n - 1)).Text &= "::citext"
+                Next
+            Next
+        End Sub
 
         ' SELECT [DISTINCT] TOP n ... and SELECT alias = expr, ...
         Private Sub SelectList(t As List(Of Tok), s As Integer)
