@@ -349,7 +349,7 @@ Partial Public Class TimeExpense_SimpleTE
                     ' The entry is deleted first, then removed from workflow, and the ID-history
                     ' record is written last.
                     lo_TimeEntry.DeleteTimeEntry(pTEID)
-                    gf_DeleteFromWorkFlow(pTEID, True, Nothing, BQWorkFlowRecordType.Time_Expense)
+                    gf_DeleteFromWorkFlow(pTEID, True, Nothing, enWorkFlowScreens.TimeEntry)
                     gp_ChangeIDHistoryAddRecord(1, "TimeEntry", pTEID, pTEID, CType(Session("gs_UserID"), String))
                     ls_msg = pTEID & ",This entry was deleted sucessfully."
                     If fs_deletedGUIDArray = "" Then

@@ -17,12 +17,12 @@ Partial Public Class TimeExpense_SimpleTE
                     ' FirstDayOfWeek must be on that scale. Example: a Wednesday (4) with a Monday
                     ' start (2) gives -2, landing on Monday.
                     iWeekday = -1 * (Weekday(vDateFrom, vbSunday) - CInt(Session("FirstDayOfWeek")))
-                    vDateFrom = DateAdd(DateInterval.Day, iWeekday, vDateFrom)
+                    vDateFrom = DateAdd(DateInterval.Day, iWeekday, CDate(vDateFrom))
                     ' A positive offset would move forward past pDate, for example a Sunday (1)
                     ' with a Monday start gives +1. Going back 7 more keeps the period start on or
                     ' before pDate.
                     If iWeekday > 0 Then
-                        vDateFrom = DateAdd(DateInterval.Day, -7, vDateFrom)
+                        vDateFrom = DateAdd(DateInterval.Day, -7, CDate(vDateFrom))
                     End If
                 End If
                 ' The end date is inclusive because BETWEEN includes both ends, so a week covers
@@ -34,9 +34,9 @@ Partial Public Class TimeExpense_SimpleTE
                 vDateFrom = pDate
                 If Weekday(vDateFrom, vbSunday) <> CInt(Session("FirstDayOfWeek")) Then
                     iWeekday2 = -1 * (Weekday(vDateFrom, vbSunday) - CInt(Session("FirstDayOfWeek")))
-                    vDateFrom = DateAdd(DateInterval.Day, iWeekday2, vDateFrom)
+                    vDateFrom = DateAdd(DateInterval.Day, iWeekday2, CDate(vDateFrom))
                     If iWeekday2 > 0 Then
-                        vDateFrom = DateAdd(DateInterval.Day, -7, vDateFrom)
+                        vDateFrom = DateAdd(DateInterval.Day, -7, CDate(vDateFrom))
                     End If
                 End If
                 ' The two-week period covers the start plus 13 days, inclusive.
@@ -48,9 +48,9 @@ Partial Public Class TimeExpense_SimpleTE
                 vDateFrom = pDate
                 If Weekday(vDateFrom, vbSunday) <> CInt(Session("FirstDayOfWeek")) Then
                     iWeekday3 = -1 * (Weekday(vDateFrom, vbSunday) - CInt(Session("FirstDayOfWeek")))
-                    vDateFrom = DateAdd(DateInterval.Day, iWeekday3, vDateFrom)
+                    vDateFrom = DateAdd(DateInterval.Day, iWeekday3, CDate(vDateFrom))
                     If iWeekday3 > 0 Then
-                        vDateFrom = DateAdd(DateInterval.Day, -7, vDateFrom)
+                        vDateFrom = DateAdd(DateInterval.Day, -7, CDate(vDateFrom))
                     End If
                 End If
                 vDateTo = DateAdd("d", 7 - 1, CDate(vDateFrom))

@@ -49,7 +49,7 @@ Partial Public Class TimeExpense_SimpleTE
         Dim ls_ExceedTEGREATER As String
         ' Days from today to the entry date, so past dates are negative. Example: an entry 5 days
         ' ago gives -5, and with DATE_ENT_OLDER = 3 the check below sees 5 > 3 and rejects it.
-        li_AbsDate = DateDiff(DateInterval.Day, Now, CDate(pdate), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
+        li_AbsDate = DateDiff(DateInterval.Day, Now, CDate(pdate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
         Try
             If CBool(Session("giTEAdjustDateBeyondSystemSettings")) = True Then
 
