@@ -350,10 +350,10 @@ Partial Public Class TimeExpense_SimpleEL
 
         ' Weekday with Sunday first gives 1 to 7, so Session("FirstDayOfWeek") must use the same
         ' scale. Here 1 is Sunday and 2 is Monday.
-        If Weekday(CDate(lsFromDate), FirstDayOfWeek.Sunday) <> CType(Session("FirstDayOfWeek"), Integer) Then
+        If Weekday(CDate(lsFromDate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) <> CType(Session("FirstDayOfWeek"), Integer) Then
             ' The offset is first day minus weekday. With Monday as first day (2), a Wednesday (4)
             ' gives -2, so it steps back to Monday.
-            liWeekDay = CType(-1 * (Weekday(CDate(lsFromDate), FirstDayOfWeek.Sunday) - CType(Session("FirstDayOfWeek"), Integer)), Short)
+            liWeekDay = CType(-1 * (Weekday(CDate(lsFromDate), Microsoft.VisualBasic.FirstDayOfWeek.Sunday) - CType(Session("FirstDayOfWeek"), Integer)), Short)
             lsFromDate = DateAdd(DateInterval.Day, CType(liWeekDay, Double), CDate(lsFromDate))
             ' A positive offset means the date lies before the first day in Sunday-based order.
             ' The step forward is undone by going back 7 days. A Sunday (1) with Monday first (2)
