@@ -52,4 +52,18 @@ Partial Public Module mdlGProc
         End Select
         gf_WriteToWorkFlow(sRecordID, iEntryType, enWorkFlowAction.Pending, HttpContext.Current.Session("gs_UserID") & "", pSubmitTo & "", "", "Billing and Payroll", pEmailTo)
     End Sub
+
+    ''' <summary>
+    ''' Previews a report with a selection formula in the report viewer window (as the time card
+    ''' prints), or shows the reason it could not be made.
+    ''' </summary>
+    Public Sub fp_PrintReportWithFilters(ByVal pReportPath As String, ByVal pSelectionFormula As String)
+        Dim pg As System.Web.UI.Page = CType(HttpContext.Current.CurrentHandler, System.Web.UI.Page)
+        Dim sMsg As String = mdlReports.gp_PrintReportNET("PV", pReportPath, pSelectionFormula, 1, Nothing, Nothing)
+        If sMsg <> "" Then
+            Alert.Show(sMsg)
+        Else
+            pg.ClientScript.RegisterClientScriptBlock(GetType(mdlGProc), "MyWin", "<script language=Javascript>var RptWnd=window.open('../ReportCenter/Report_View.aspx','Report','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1,width=900');RptWnd.focus();</script>")
+        End If
+    End Sub
 End Module
