@@ -150,8 +150,8 @@ CREATE TABLE Budget (
     FSExpID nvarchar(50),
     FSID nvarchar(50),
     HasLinkedFiles smallint,
-    IsEstimate smallint,
-    IsLocked smallint,
+    IsEstimate smallint DEFAULT 0,
+    IsLocked smallint DEFAULT 0,
     LastUpdated datetime,
     Status nvarchar(50),
     PRIMARY KEY (BudgetID)
