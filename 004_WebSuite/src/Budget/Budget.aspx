@@ -136,7 +136,7 @@
 <asp:BoundColumn DataField="BARate" HeaderText="Rate" />
 <asp:BoundColumn DataField="BACostRate" HeaderText="Cost Rate" />
 <asp:BoundColumn DataField="PercentComplete" HeaderText="% Complete" />
-<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgDeleteButtonSrvc" runat="server" CommandName="Delete" CommandArgument="DeleteRow" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgDeleteButtonSrvc" runat="server" CommandName="Select" CommandArgument="DeleteRow" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
 </Columns>
 </asp:DataGrid>
 <asp:DataGrid ID="GridExpense" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True">
@@ -152,7 +152,7 @@
 <asp:BoundColumn DataField="BEAmt" HeaderText="Amount" />
 <asp:BoundColumn DataField="BEMarkup" HeaderText="Markup" />
 <asp:BoundColumn DataField="PercentComplete" HeaderText="% Complete" />
-<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgDeleteButtonExpense" runat="server" CommandName="Delete" CommandArgument="DeleteRow" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgDeleteButtonExpense" runat="server" CommandName="Select" CommandArgument="DeleteRow" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
 </Columns>
 </asp:DataGrid>
 <asp:Panel ID="pnlToolBarNewEdit" runat="server"></asp:Panel>
