@@ -21,6 +21,15 @@ Public Class BillingReportsTests
                VALUES ('21111111-2222-3333-4444-555555555555', 'SUPERVISOR', 'P100', now(), 10, '11111111-2222-3333-4444-555555555555', 'P') ON CONFLICT DO NOTHING;")
     End Sub
 
+    ' Invoice review signed in, with the seeded invoice listed.
+    Private Function OpenInvoiceReview() As Browser
+        SeedInvoice()
+        Dim b = host.SignIn()
+        b.Get("Billing/InvReview.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+        Return b
+    End Function
+
     Private Function Sql(command As String) As String
         host.EnsureDataFile()
         Dim psi As New ProcessStartInfo("psql", "-h 127.0.0.1 -p 5539 -U sa -At -d " & host.DataFile & " -c """ & command.Replace("""", "\""") & """") With {
@@ -35,10 +44,7 @@ Public Class BillingReportsTests
 
     <Fact>
     Public Sub InvoiceReviewListsAnInvoiceAndPrintsItFromItsOwnData()
-        SeedInvoice()
-        Dim b = host.SignIn()
-        b.Get("Billing/InvReview.aspx")
-        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+        Dim b = OpenInvoiceReview()
         Assert.Contains("Bridge design", b.Html)
         b.Post(Nothing, "__EVENTTARGET", "gridIR$ctl02$lnkSelect")
         b.Post(Nothing, "__EVENTTARGET", "lnkPrint", "gridIR$ctl02$chkSelected", "on")
@@ -52,10 +58,7 @@ Public Class BillingReportsTests
 
     <Fact>
     Public Sub PrintingWithNoInvoiceTickedPrintsNothing()
-        SeedInvoice()
-        Dim b = host.SignIn()
-        b.Get("Billing/InvReview.aspx")
-        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+        Dim b = OpenInvoiceReview()
         b.Post(Nothing, "__EVENTTARGET", "lnkPrint")
         Assert.Contains("Please select atleast one Invoice", b.Html)
         Assert.DoesNotContain("Report_View.aspx", b.Html)
