@@ -65,7 +65,7 @@ Public Class BillingReportsTests
     End Sub
 
     <Fact>
-    Public Sub ReportCatalogueEntryIsAddedAndRenamed()
+    Public Sub ReportCatalogueEntryIsAddedRenamedAndDeniedToAnEmployee()
         Dim b = host.SignIn()
         b.Get("ReportCenter/ReportList.aspx")
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtReportName", "Project Profit", "txtGroupName", "Projects", "txtReportFile", "Project Profit.rpt")
@@ -73,6 +73,11 @@ Public Class BillingReportsTests
         b.Post(Nothing, "__EVENTTARGET", "gridReportList$ctl02$ctl00")
         b.Post(Nothing, "__EVENTTARGET", "lnkUpdate", "txtReportName", "Project Profitability")
         Assert.Equal("Project Profitability|Projects", Sql("SELECT ReportName || '|' || ReportGroup FROM ReportList WHERE ReportFileName = 'Project Profit.rpt'"))
+        Sql("INSERT INTO Employee (EmployeeID) VALUES ('JSMITH') ON CONFLICT DO NOTHING")
+        b.Get("ReportCenter/ReportList_ReportSecurity.aspx?VWBY=JSMITH")
+        Dim box = Text.RegularExpressions.Regex.Match(b.Html, "Project Profit\.rpt</td><td>\s*<input id=""[^""]*"" type=""checkbox"" name=""([^""]*ChkAsn)""").Groups(1).Value
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", box, Nothing)
+        Assert.Equal("JSMITH", Sql("SELECT ReportControl.EmployeeID FROM ReportControl INNER JOIN ReportList ON ReportControl.ReportID = ReportList.ReportID WHERE ReportFileName = 'Project Profit.rpt'"))
     End Sub
 
     <Fact>
