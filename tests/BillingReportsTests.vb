@@ -103,4 +103,16 @@ Public Class BillingReportsTests
             Directory.Delete(folder, True)
         End Try
     End Sub
+    <Fact>
+    Public Sub EmployeeChartShowsThisMonthsBilledAndUnbilledHours()
+        Sql("INSERT INTO Employee (EmployeeID) VALUES ('CHARTEMP') ON CONFLICT DO NOTHING;
+             INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours, TEBill, TEBillStatus) VALUES
+               ('61111111-2222-3333-4444-555555555555', 'CHARTEMP', 'P100', date_trunc('month', now()) + interval '2 days', 6, 6, -1, 'N'),
+               ('71111111-2222-3333-4444-555555555555', 'CHARTEMP', 'P100', date_trunc('month', now()) + interval '3 days', 2, 2, -1, 'P') ON CONFLICT DO NOTHING;")
+        Dim b = host.SignIn()
+        b.Get("Chart.aspx?ID=CHARTEMP")
+        Dim rows = Text.RegularExpressions.Regex.Replace(b.Html, "<[^>]+>", "|")
+        Assert.Matches("Unbilled Hours\|+[^|]+\|+6\|", rows)
+        Assert.Matches("Billed Hours\|+[^|]+\|+2\|", rows)
+    End Sub
 End Class

@@ -36,7 +36,7 @@ Public Class Chart
 
         strEDate = strDate
 
-        strStartDate = DateAdd("D", -1 * (DatePart("D", strEDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) - 1), strEDate)
+        strStartDate = DateAdd("D", -1 * (DatePart("D", strEDate, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) - 1), strEDate)
 
         dEndDate = strStartDate.AddMonths(1)
         dEndDate = dEndDate.AddDays(-1)

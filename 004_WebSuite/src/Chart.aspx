@@ -1,0 +1,12 @@
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="Chart.aspx.vb" Inherits="WebSuite.Chart"%>
+<%@ Register TagPrefix="asp" Namespace="System.Web.UI.DataVisualization.Charting" Assembly="WebSuite" %>
+<HTML>
+<HEAD>
+    <title>Chart</title>
+</HEAD>
+<body>
+    <form id="form1" method="post" runat="server">
+        <asp:Chart ID="Chart2" runat="server" />
+    </form>
+</body>
+</HTML>
