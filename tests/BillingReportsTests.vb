@@ -115,4 +115,14 @@ Public Class BillingReportsTests
         Assert.Matches("Unbilled Hours\|+[^|]+\|+6\|", rows)
         Assert.Matches("Billed Hours\|+[^|]+\|+2\|", rows)
     End Sub
+    <Fact>
+    Public Sub InvoiceChangeWritesTheMemoOfTheTickedInvoice()
+        Dim b = OpenInvoiceReview()
+        Dim review = b.Html, reviewUrl = b.Url
+        b.Get("Billing/InvoiceChange.aspx")
+        b.Post("cmdOk", "chkChangMemo", "on", "txtChangeMemoTo", "Thanks for your business")
+        b.Html = review : b.Url = reviewUrl
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "gridIR$ctl02$chkSelected", "on")
+        Assert.Equal("Thanks for your business", Sql("SELECT TransactionMemo FROM TransactionTable WHERE TransactionInvNum = '1001'"))
+    End Sub
 End Class
