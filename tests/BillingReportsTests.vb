@@ -125,4 +125,15 @@ Public Class BillingReportsTests
         b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "gridIR$ctl02$chkSelected", "on")
         Assert.Equal("Thanks for your business", Sql("SELECT TransactionMemo FROM TransactionTable WHERE TransactionInvNum = '1001'"))
     End Sub
+    <Fact>
+    Public Sub BillingScheduleKeepsADatedAmountForAProject()
+        SeedInvoice()
+        Dim b = host.SignIn()
+        b.Get("Billing/BillingSchedule.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "txtProj", "txtProj", "P100")
+        b.Post("cmdNew")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtBill", "1", "ddMonth", "3", "ddDay", "15", "ddYear", "2019", "txtAmtEdtble", "2500", "txtPerCntAmtEdtble", "25", "txtBSNotesEdtble", "First phase")
+        Assert.Contains("First phase", b.Html)
+        Assert.Equal("1|2500.0000|2019-03-15", Sql("SELECT BSDBillNum || '|' || BSDAmount || '|' || to_char(BSDDate, 'YYYY-MM-DD') FROM BillingScheduleDetail WHERE ProjectID = 'P100'"))
+    End Sub
 End Class
