@@ -2,17 +2,17 @@
 
 CREATE TABLE AccountList (
     AccountID nvarchar(50) NOT NULL,
-    AccountDesc nvarchar(255),
-    AccountLevel int,
-    AccountName nvarchar(255),
     AccountTypeID int,
+    AccountName nvarchar(255),
+    ParentAccountID nvarchar(50),
+    AccountDesc nvarchar(255),
+    OpenBalance decimal(18,4),
+    OpenBalanceDate datetime,
+    AccountLevel int,
     ExcludeFromBalanceSheet smallint,
     IsInActive smallint,
     IsSystemType smallint,
     LastUpdated datetime,
-    OpenBalance decimal(18,4),
-    OpenBalanceDate datetime,
-    ParentAccountID nvarchar(50),
     PRIMARY KEY (AccountID)
 )
 GO
@@ -62,6 +62,7 @@ CREATE TABLE ActivityGroup (
     AGDesc nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     PRIMARY KEY (AGID)
 )
 GO
@@ -266,7 +267,7 @@ CREATE TABLE Client (
     MobileNumber nvarchar(255),
     MSTNoItemTax decimal(18,4),
     MYOBLinkID nvarchar(50),
-    NoTax smallint,
+    NoTax smallint DEFAULT 0,
     ptlinkid nvarchar(50),
     QBLinkID nvarchar(50),
     SBAlinkID nvarchar(50),
@@ -316,6 +317,7 @@ CREATE TABLE ClientGroup (
     CGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     PRIMARY KEY (CGID)
 )
 GO
@@ -402,8 +404,9 @@ CREATE TABLE CustomLabel (
     ListID uniqueidentifier,
     Other1 nvarchar(255),
     Other2 nvarchar(255),
+    LastUpdated datetime,
     Other3 nvarchar(255),
-    UIType int,
+    UIType nvarchar(255),
     PRIMARY KEY (CustomLabelID)
 )
 GO
@@ -552,6 +555,7 @@ CREATE TABLE EmployeeGroup (
     EGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     IsVendorGroup smallint,
     PRIMARY KEY (EGID)
 )
@@ -626,9 +630,10 @@ GO
 
 CREATE TABLE ExpenseGroup (
     XGID nvarchar(50) NOT NULL,
+    XGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
-    XGName nvarchar(255),
+    LastUpdated datetime,
     PRIMARY KEY (XGID)
 )
 GO
@@ -963,6 +968,8 @@ CREATE TABLE Project (
     ProjectOther7 nvarchar(255),
     ProjectPhase nvarchar(255),
     ProjectPONum nvarchar(255),
+    ProjectRecurrExpFlag smallint,
+    ProjectRetainApply decimal(18,4),
     ProjectServAmt decimal(18,4),
     ProjectStartDate datetime,
     ProjectState nvarchar(255),
@@ -1012,9 +1019,10 @@ GO
 
 CREATE TABLE ProjectGroup (
     PGID nvarchar(50) NOT NULL,
+    PGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
-    PGName nvarchar(255),
+    LastUpdated datetime,
     PRIMARY KEY (PGID)
 )
 GO
@@ -1033,12 +1041,12 @@ CREATE TABLE ProjectJournal (
     EmployeeID nvarchar(50),
     HasLinkedFiles smallint,
     JDate datetime,
-    JType nvarchar(50),
+    JType int,
     LastUpdated datetime,
     LinkID nvarchar(255),
     Notes ntext,
     ProjectID nvarchar(50),
-    Status nvarchar(50),
+    Status smallint,
     PRIMARY KEY (JournalID)
 )
 GO
@@ -1048,7 +1056,7 @@ CREATE TABLE ProjectJournaltype (
     Description nvarchar(255),
     IsInActive smallint,
     IsSystemType smallint,
-    JType nvarchar(50),
+    JType int,
     LastUpdated datetime,
     PRIMARY KEY (JTypeID)
 )
@@ -1274,10 +1282,10 @@ CREATE TABLE RetainerHistory (
 GO
 
 CREATE TABLE SecurityTable (
-    EmployeeID nvarchar(50) NOT NULL,
     ModuleID int NOT NULL,
-    LastUpdated datetime,
+    EmployeeID nvarchar(50) NOT NULL,
     Settings ntext,
+    LastUpdated datetime,
     PRIMARY KEY (EmployeeID, ModuleID)
 )
 GO
@@ -1312,10 +1320,14 @@ CREATE TABLE TimeEntry (
     Other3 nvarchar(255),
     ProjectID nvarchar(50),
     ProjectName nvarchar(255),
+    MYOBLinkID nvarchar(50),
+    ptlinkid nvarchar(50),
+    QBLinkID nvarchar(50),
+    SBAlinkID nvarchar(50),
     ShowMemoOnInvoice smallint,
     ShowMemoOnJournal smallint,
-    StartTime datetime,
-    StopTime datetime,
+    StartTime int,
+    StopTime int,
     TEBill smallint,
     TEBillRate decimal(18,4),
     TEBillStatus nvarchar(10),
@@ -1337,6 +1349,7 @@ CREATE TABLE TimeEntry (
     TETaxFlag smallint,
     TEXtraWork smallint,
     TransactionID uniqueidentifier,
+    TransNumOld int,
     VendorBillID uniqueidentifier,
     WUD float,
     PRIMARY KEY (TEID)
@@ -1349,8 +1362,11 @@ CREATE TABLE ToDoTable (
     DateCompleted datetime,
     EndDate datetime,
     EntryType int,
+    LastUpdated datetime,
     LinkedRecordID nvarchar(255),
+    Notes ntext,
     OwnerID nvarchar(50),
+    PercentComplete float,
     Priority int,
     RemindOn datetime,
     StartDate datetime,
@@ -1427,6 +1443,19 @@ CREATE TABLE TransactionArchive (
     TransactionPayLateFeeRecd decimal(18,4),
     UsedWUD float,
     PRIMARY KEY (TransactionID)
+)
+GO
+
+CREATE TABLE TransactionDisbursement (
+    DisbursementID uniqueidentifier NOT NULL,
+    PayID uniqueidentifier,
+    LineID uniqueidentifier,
+    LineType nvarchar(10),
+    ProjectID nvarchar(50),
+    TransactionInvNum nvarchar(50),
+    AmountApplied decimal(18,4),
+    LastUpdated datetime,
+    PRIMARY KEY (DisbursementID)
 )
 GO
 
@@ -1544,7 +1573,7 @@ CREATE TABLE WorkFlow (
     Notes ntext,
     SentTo nvarchar(255),
     WorkFlowAction int,
-    WorkFlowType int,
+    WorkFlowType nvarchar(50),
     PRIMARY KEY (WorkFlowId)
 )
 GO
@@ -1553,12 +1582,14 @@ CREATE VIEW TimeExpense AS
 SELECT 'TE' AS DataTbl, TEID, TEDate, ProjectID, EmployeeID, ActivityID, TEHours, TEBillRate, TECostRate,
     TEHours * TEBillRate AS Amount, TEBill, TEBillStatus, TEPosted, TEXtraWork, TEOT, TEFlag1, TEFlag2, TEFlag3,
     TEMemoExists, TEMemo AS TEELMemo, ApprovalStatus, VendorBillID, TransactionID, BRID, IsSub, CreatedOn
+    , aHours, WUD, 0 AS ELMarkUp
 FROM TimeEntry
 UNION ALL
 SELECT 'EL', ELID, ELDate, ProjectID, EmployeeID, ExpID, ELUnits,
     CASE WHEN ELUnits <> 0 THEN ELChgAmt / ELUnits ELSE 0 END, ELCost,
     ELChgAmt, ELBillable, ELBilled, ELPosted, ELXtra, 0, ELFlag1, ELFlag2, ELFlag3,
     ELMemoFlag, ELMemo, ApprovalStatus, VendorBillID, TransactionID, BRID, IsSub, CreatedOn
+    , ELUnits, WUD, ELMarkUp
 FROM ExpenseLog
 GO
 
@@ -1583,8 +1614,8 @@ GO
 INSERT INTO CurrencyMultiplier (CurrencyID, Country, CountryCode, CurrencySymbol, CurrentMultiplier, DecimalChar, SeparatorChar, LastUpdated)
 VALUES ('{E42D0267-01F1-472B-9945-B24B9E20C437}', 'United States', 'US', '$', 1, '.', ',', GETDATE())
 GO
-INSERT INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, DefaultGroupID, LastUpdated)
-VALUES ('SUPERVISOR', 'SUPERVISOR', 'Supervisor', '', 'Active', 0, 'ALL', GETDATE())
+INSERT INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, DefaultGroupID, LastUpdated, EmpBillRate, EmpCostRate, EmpOTBillRate, EmpOTCostRate, OverheadFactor, AutoApproveTime, AutoApproveExpense)
+VALUES ('SUPERVISOR', 'SUPERVISOR', 'Supervisor', '', 'Active', 0, 'ALL', GETDATE(), 0, 0, 0, 0, 1, 0, 0)
 GO
 INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings, LastUpdated) VALUES ('SUPERVISOR', 0, '', GETDATE())
 GO
@@ -1595,6 +1626,18 @@ GO
 INSERT INTO EmployeeGroup (EGID, EGName, IncludesAll, IsInActive, IsVendorGroup) VALUES ('ALL', 'All Employees', -1, 0, 0)
 GO
 INSERT INTO ProjectGroup (PGID, PGName, IncludesAll, IsInActive) VALUES ('ALL', 'All Projects', -1, 0)
+GO
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, IsInActive, IsSystemType, LastUpdated) VALUES
+    ('{9429883A-4A77-49C5-9466-A0F8FD781FF7}', 1, 'Billing Review', 0, -1, GETDATE()),
+    ('{68B29A80-3A84-4D67-BC43-5F0D1B041A6C}', 2, 'Invoice', 0, -1, GETDATE()),
+    ('{B626E708-83D8-4F40-8ACE-395BF619FF83}', 3, 'Payment', 0, -1, GETDATE()),
+    ('{C0240FA0-637A-4043-A1EF-6B32EC242A09}', 4, 'General', 0, -1, GETDATE()),
+    ('{B23BB2D2-871D-4F36-9CF3-197471012DDD}', 5, 'Manual Invoice', 0, -1, GETDATE()),
+    ('{F942E2A9-A94C-4617-8E85-1641BDB6D89D}', 6, 'Other', 0, -1, GETDATE()),
+    ('{B24A758E-9420-4D83-95CD-F56B97D04F40}', 7, 'Time Entry', 0, -1, GETDATE()),
+    ('{FEAA1A11-AE34-4B3D-842C-589FC18F209C}', 8, 'Expense Log', 0, -1, GETDATE()),
+    ('{673A7A14-FE0E-433D-818E-770C5A13A637}', 9, 'Vendor Bill', 0, -1, GETDATE()),
+    ('{9AD264E0-366F-409B-AE74-9D5AF6438CB7}', 10, 'Purchase Order', 0, -1, GETDATE())
 GO
 INSERT INTO ClientGroup (CGID, CGName, IncludesAll, IsInActive) VALUES ('ALL', 'All Clients', -1, 0)
 GO
