@@ -18,8 +18,18 @@ Public Class BillingReportsTests
                  TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
                VALUES ('11111111-2222-3333-4444-555555555555', 'P100', 'ACME', '1001', now(), now(), 1500, 1500, 0, 'Y', 'Y', 0, 0, 0, 0, 'SUPERVISOR') ON CONFLICT DO NOTHING;
              INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, TransactionID, TEBillStatus)
-               VALUES ('21111111-2222-3333-4444-555555555555', 'SUPERVISOR', 'P100', now(), 10, '11111111-2222-3333-4444-555555555555', 'P') ON CONFLICT DO NOTHING;")
+               VALUES ('21111111-2222-3333-4444-555555555555', 'SUPERVISOR', 'P100', now(), 10, '11111111-2222-3333-4444-555555555555', 'P')
+               ON CONFLICT (TEID) DO UPDATE SET TransactionID = EXCLUDED.TransactionID, TEBillStatus = 'P';")
     End Sub
+
+    ' Invoice review signed in, with the seeded invoice listed.
+    Private Function OpenInvoiceReview() As Browser
+        SeedInvoice()
+        Dim b = host.SignIn()
+        b.Get("Billing/InvReview.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+        Return b
+    End Function
 
     Private Function Sql(command As String) As String
         host.EnsureDataFile()
@@ -35,10 +45,7 @@ Public Class BillingReportsTests
 
     <Fact>
     Public Sub InvoiceReviewListsAnInvoiceAndPrintsItFromItsOwnData()
-        SeedInvoice()
-        Dim b = host.SignIn()
-        b.Get("Billing/InvReview.aspx")
-        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+        Dim b = OpenInvoiceReview()
         Assert.Contains("Bridge design", b.Html)
         b.Post(Nothing, "__EVENTTARGET", "gridIR$ctl02$lnkSelect")
         b.Post(Nothing, "__EVENTTARGET", "lnkPrint", "gridIR$ctl02$chkSelected", "on")
@@ -52,17 +59,14 @@ Public Class BillingReportsTests
 
     <Fact>
     Public Sub PrintingWithNoInvoiceTickedPrintsNothing()
-        SeedInvoice()
-        Dim b = host.SignIn()
-        b.Get("Billing/InvReview.aspx")
-        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+        Dim b = OpenInvoiceReview()
         b.Post(Nothing, "__EVENTTARGET", "lnkPrint")
         Assert.Contains("Please select atleast one Invoice", b.Html)
         Assert.DoesNotContain("Report_View.aspx", b.Html)
     End Sub
 
     <Fact>
-    Public Sub ReportCatalogueEntryIsAddedAndRenamed()
+    Public Sub ReportCatalogueEntryIsAddedRenamedAndDeniedToAnEmployee()
         Dim b = host.SignIn()
         b.Get("ReportCenter/ReportList.aspx")
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtReportName", "Project Profit", "txtGroupName", "Projects", "txtReportFile", "Project Profit.rpt")
@@ -70,6 +74,11 @@ Public Class BillingReportsTests
         b.Post(Nothing, "__EVENTTARGET", "gridReportList$ctl02$ctl00")
         b.Post(Nothing, "__EVENTTARGET", "lnkUpdate", "txtReportName", "Project Profitability")
         Assert.Equal("Project Profitability|Projects", Sql("SELECT ReportName || '|' || ReportGroup FROM ReportList WHERE ReportFileName = 'Project Profit.rpt'"))
+        Sql("INSERT INTO Employee (EmployeeID) VALUES ('JSMITH') ON CONFLICT DO NOTHING")
+        b.Get("ReportCenter/ReportList_ReportSecurity.aspx?VWBY=JSMITH")
+        Dim box = Text.RegularExpressions.Regex.Match(b.Html, "Project Profit\.rpt</td><td>\s*<input id=""[^""]*"" type=""checkbox"" name=""([^""]*ChkAsn)""").Groups(1).Value
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", box, Nothing)
+        Assert.Equal("JSMITH", Sql("SELECT ReportControl.EmployeeID FROM ReportControl INNER JOIN ReportList ON ReportControl.ReportID = ReportList.ReportID WHERE ReportFileName = 'Project Profit.rpt'"))
     End Sub
 
     <Fact>
@@ -94,5 +103,46 @@ Public Class BillingReportsTests
         Finally
             Directory.Delete(folder, True)
         End Try
+    End Sub
+    <Fact>
+    Public Sub EmployeeChartShowsThisMonthsBilledAndUnbilledHours()
+        Sql("INSERT INTO Employee (EmployeeID) VALUES ('CHARTEMP') ON CONFLICT DO NOTHING;
+             INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours, TEBill, TEBillStatus) VALUES
+               ('61111111-2222-3333-4444-555555555555', 'CHARTEMP', 'P100', date_trunc('month', now()) + interval '2 days', 6, 6, -1, 'N'),
+               ('71111111-2222-3333-4444-555555555555', 'CHARTEMP', 'P100', date_trunc('month', now()) + interval '3 days', 2, 2, -1, 'P') ON CONFLICT DO NOTHING;")
+        Dim b = host.SignIn()
+        b.Get("Chart.aspx?ID=CHARTEMP")
+        Dim rows = Text.RegularExpressions.Regex.Replace(b.Html, "<[^>]+>", "|")
+        Assert.Matches("Unbilled Hours\|+[^|]+\|+6\|", rows)
+        Assert.Matches("Billed Hours\|+[^|]+\|+2\|", rows)
+    End Sub
+    <Fact>
+    Public Sub InvoiceChangeWritesTheMemoOfTheTickedInvoice()
+        Dim b = OpenInvoiceReview()
+        Dim review = b.Html, reviewUrl = b.Url
+        b.Get("Billing/InvoiceChange.aspx")
+        b.Post("cmdOk", "chkChangMemo", "on", "txtChangeMemoTo", "Thanks for your business")
+        b.Html = review : b.Url = reviewUrl
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "gridIR$ctl02$chkSelected", "on")
+        Assert.Equal("Thanks for your business", Sql("SELECT TransactionMemo FROM TransactionTable WHERE TransactionInvNum = '1001'"))
+    End Sub
+    <Fact>
+    Public Sub BillingScheduleKeepsADatedAmountForAProject()
+        SeedInvoice()
+        Dim b = host.SignIn()
+        b.Get("Billing/BillingSchedule.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "txtProj", "txtProj", "P100")
+        b.Post("cmdNew")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtBill", "1", "ddMonth", "3", "ddDay", "15", "ddYear", "2019", "txtAmtEdtble", "2500", "txtPerCntAmtEdtble", "25", "txtBSNotesEdtble", "First phase")
+        Assert.Contains("First phase", b.Html)
+        Assert.Equal("1|2500.0000|2019-03-15", Sql("SELECT BSDBillNum || '|' || BSDAmount || '|' || to_char(BSDDate, 'YYYY-MM-DD') FROM BillingScheduleDetail WHERE ProjectID = 'P100'"))
+    End Sub
+    <Fact>
+    Public Sub ReversedInvoiceIsGoneAndItsTimeIsUnbilledAgain()
+        Dim b = OpenInvoiceReview()
+        b.Post(Nothing, "__EVENTTARGET", "gridIR$ctl02$lnkSelect")
+        b.Post(Nothing, "__EVENTTARGET", "lnkReverse", "gridIR$ctl02$chkSelected", "on")
+        Assert.Equal("0", Sql("SELECT COUNT(*) FROM TransactionTable WHERE TransactionInvNum = '1001'"))
+        Assert.Equal("N|", Sql("SELECT TEBillStatus || '|' || COALESCE(TransactionID::text, '') FROM TimeEntry WHERE TEID = '21111111-2222-3333-4444-555555555555'"))
     End Sub
 End Class
