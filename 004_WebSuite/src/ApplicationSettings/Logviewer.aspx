@@ -14,14 +14,14 @@
         <asp:ImageButton id="cmdClose" runat="server" />
         <asp:LinkButton id="lnkClose" runat="server" />
         <asp:Label id="lblRows" runat="server" />
-        <asp:DropDownList id="ddRows" runat="server" />
+        <asp:DropDownList id="ddRows" runat="server" AutoPostBack="True" />
         <asp:Panel id="Panel2" runat="server"></asp:Panel>
         <asp:Label id="lblViewBy" runat="server" />
-        <asp:DropDownList id="cmbViewBy" runat="server" />
+        <asp:DropDownList id="cmbViewBy" runat="server" AutoPostBack="True"><asp:ListItem Value="0">All</asp:ListItem><asp:ListItem Value="1">User</asp:ListItem><asp:ListItem Value="2">Module</asp:ListItem><asp:ListItem Value="3">Action</asp:ListItem></asp:DropDownList>
         <asp:Label id="lblAction" runat="server" />
-        <asp:DropDownList id="cmbAction" runat="server" />
+        <asp:DropDownList id="cmbAction" runat="server" AutoPostBack="True" />
         <asp:Label id="Label1" runat="server" />
-        <asp:DropDownList id="cmbPeriod" runat="server" />
+        <asp:DropDownList id="cmbPeriod" runat="server" AutoPostBack="True"><asp:ListItem>Month</asp:ListItem><asp:ListItem>Year</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList>
         <asp:Panel id="pnlTo" runat="server"></asp:Panel>
         <asp:Label id="Label6" runat="server" />
         <asp:DropDownList id="ddToYear" runat="server" />
@@ -32,8 +32,16 @@
         <asp:DropDownList id="ddFromYear" runat="server" />
         <asp:DropDownList id="ddFromDay" runat="server" />
         <asp:DropDownList id="ddFromMonth" runat="server" />
-        <asp:DataGrid id="gridLogviewer" runat="server" AutoGenerateColumns="False">
+        <asp:DataGrid id="gridLogviewer" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True">
             <Columns>
+                <asp:TemplateColumn><ItemTemplate><asp:Image id="Status" runat="server" /></ItemTemplate></asp:TemplateColumn>
+                <asp:BoundColumn DataField="DateTime" HeaderText="Date" SortExpression="DateTime" />
+                <asp:BoundColumn DataField="User" HeaderText="User" SortExpression="User" />
+                <asp:BoundColumn DataField="ModuleType" HeaderText="Module" SortExpression="ModuleType" />
+                <asp:BoundColumn DataField="Action" HeaderText="Action" SortExpression="Action" />
+                <asp:BoundColumn DataField="EntryID" HeaderText="Entry" SortExpression="EntryID" />
+                <asp:BoundColumn DataField="Status" Visible="False" />
+                <asp:TemplateColumn><ItemTemplate><asp:LinkButton id="lnkDeleteRow" runat="server" CommandName="Select" CommandArgument="DeleteRow" Text="Delete" /></ItemTemplate></asp:TemplateColumn>
             </Columns>
         </asp:DataGrid>
         <asp:Label id="lblStatus" runat="server" />
