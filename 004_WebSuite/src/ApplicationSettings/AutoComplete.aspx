@@ -24,7 +24,7 @@
         <asp:ImageButton id="cmdClose" runat="server" />
         <asp:LinkButton id="lnkClose" runat="server" />
         <asp:Label id="lblRows" runat="server" />
-        <asp:DropDownList id="ddRows" runat="server" />
+        <asp:DropDownList id="ddRows" runat="server" AutoPostBack="True" />
         <asp:Panel id="pnlMainContainer" runat="server"></asp:Panel>
         <asp:Panel id="pnlEdit" runat="server"></asp:Panel>
         <asp:Label id="lblACompID" runat="server" />
@@ -33,8 +33,16 @@
         <asp:TextBox id="txtAutoCompText" runat="server" />
         <asp:CheckBox id="chkEditIsShared" runat="server" />
         <asp:Panel id="pnlGrid" runat="server"></asp:Panel>
-        <asp:DataGrid id="gridAutoComp" runat="server" AutoGenerateColumns="False">
+        <asp:DataGrid id="gridAutoComp" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True">
             <Columns>
+                <asp:TemplateColumn><HeaderTemplate><asp:CheckBox id="chkSelectHeader" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox id="chkSelected" runat="server" /></ItemTemplate></asp:TemplateColumn>
+                <asp:BoundColumn DataField="ACompID" HeaderText="ID" SortExpression="ACompID" />
+                <asp:ButtonColumn CommandName="Select" Text="Edit" />
+                <asp:BoundColumn DataField="ACompText" HeaderText="Text" SortExpression="ACompText" />
+                <asp:TemplateColumn HeaderText="Shared"><ItemTemplate><asp:CheckBox id="chkIsShared" runat="server" Enabled="False" Checked='<%# Convert.ToString(Eval("IsShared")) <> "" AndAlso Convert.ToString(Eval("IsShared")) <> "0" %>' /></ItemTemplate></asp:TemplateColumn>
+                <asp:BoundColumn DataField="LastUpdated" HeaderText="Last Updated" SortExpression="LastUpdated" />
+                <asp:TemplateColumn><ItemTemplate><asp:ImageButton id="imgDeleteButton" runat="server" CommandName="Delete" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
+                <asp:BoundColumn DataField="EmployeeID" HeaderText="Owner" SortExpression="EmployeeID" />
             </Columns>
         </asp:DataGrid>
         <asp:HiddenField id="hdn_secruityshared" runat="server" />
