@@ -2,6 +2,13 @@
 <HTML>
 <HEAD>
     <title>Folders</title>
+    <script type="text/javascript">
+        // The picked folder or file goes back into the calling screen's box.
+        function updateWin(value, box) {
+            var t = window.opener && window.opener.document.getElementById(box);
+            if (t) t.value = value;
+        }
+    </script>
 </HEAD>
 <body>
     <form id="form1" method="post" runat="server">

@@ -20,7 +20,7 @@ Public Class FolderList
         If Session("pIsAbsolutePath") = True Then
             Dim lsWebAppName As String
             lsWebAppName = Server.MapPath(".")
-            lsWebAppName = lsWebAppName.Substring(0, lsWebAppName.IndexOf("\"))
+            lsWebAppName = lsWebAppName.Substring(0, lsWebAppName.IndexOfAny({"\"c, "/"c})) ' the drive, or nothing before a leading "/"
             Session("pRootFolder") = lsWebAppName & "\" & Session("pRootFolder")
         Else
             If Session("pRootFolder").ToString.ToUpper = "REPORTS" Then

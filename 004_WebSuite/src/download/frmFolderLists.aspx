@@ -6,7 +6,7 @@
 <body>
     <form id="form1" method="post" runat="server">
         <asp:Panel id="Panel1" runat="server"></asp:Panel>
-        <asp:DataList id="filegrid" runat="server" />
+        <asp:DataList id="filegrid" runat="server"><ItemTemplate><a href='<%# Eval("Name") %>'><%# Eval("Name") %></a> <%# Eval("Length") %></ItemTemplate></asp:DataList>
     </form>
 </body>
 </HTML>
