@@ -13,8 +13,11 @@
         <asp:LinkButton id="LinkReturn" runat="server" />
         <asp:LinkButton id="lnkSaveProjFilters" runat="server" />
         <asp:ImageButton id="cmdSaveProjFilters" runat="server" />
-        <asp:DataGrid id="gridProject" runat="server" AutoGenerateColumns="False">
+        <asp:DataGrid id="gridProject" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True">
             <Columns>
+                <asp:TemplateColumn><HeaderTemplate><asp:CheckBox id="chkHeader" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox id="chkProj" runat="server" /></ItemTemplate></asp:TemplateColumn>
+                <asp:BoundColumn DataField="ProjectID" HeaderText="ID" SortExpression="ProjectID" />
+                <asp:BoundColumn DataField="ProjectName" HeaderText="Name" SortExpression="ProjectName" />
             </Columns>
         </asp:DataGrid>
     </form>
