@@ -15,7 +15,9 @@ stop() {
 }
 if [ "$1" = stop ]; then stop; echo stopped; exit 0; fi
 stop
-mkdir -p "$run"; chmod o+x "$top/run"
+# Mono watches each application folder: give it room for more than a few servers
+[ "$(cat /proc/sys/fs/inotify/max_user_instances)" -ge 1024 ] || sysctl -qw fs.inotify.max_user_instances=1024 || true
+mkdir -p "$run" "$top/004_WebSuite/src/Reports" "$top/004_WebSuite/src/Invoices"; chmod o+x "$top/run"
 if [ ! -d "$run/pgdata" ]; then
   install -d -o postgres "$run/pgdata"
   runuser -u postgres -- "$pgbin/initdb" -D "$run/pgdata" -U "$WEBSUITE_PGUSER" --auth=trust >"$run/initdb.log"
