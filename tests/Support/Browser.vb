@@ -20,6 +20,24 @@ Public Class Browser
 
     ''' <summary>Posts the current page's form, pressing the named submit button, with name/value pairs set.</summary>
     Public Function Post(button As String, ParamArray nameValues() As String) As String
+        Return Take(client.PostAsync(FormAction(), New FormUrlEncodedContent(FormFields(button, nameValues))).Result)
+    End Function
+
+    ''' <summary>Posts the current page's form as multipart/form-data with a file in the upload box fileField.</summary>
+    Public Function PostFile(button As String, fileField As String, fileName As String, content As Byte(), ParamArray nameValues() As String) As String
+        Dim body As New MultipartFormDataContent()
+        For Each f In FormFields(button, nameValues)
+            body.Add(New StringContent(f.Value), f.Key)
+        Next
+        body.Add(New ByteArrayContent(content), fileField, fileName)
+        Return Take(client.PostAsync(FormAction(), body).Result)
+    End Function
+
+    Private Function FormAction() As Uri
+        Return New Uri(New Uri(Url), WebUtility.HtmlDecode(Regex.Match(Html, "<form[^>]*action=""([^""]*)""", RegexOptions.IgnoreCase).Groups(1).Value))
+    End Function
+
+    Private Function FormFields(button As String, nameValues() As String) As Dictionary(Of String, String)
         Dim fields As New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(Html, "<input([^>]*)>", RegexOptions.IgnoreCase)
             Dim a = m.Groups(1).Value
@@ -41,8 +59,7 @@ Public Class Browser
             If nameValues(i + 1) Is Nothing Then fields.Remove(nameValues(i)) Else fields(nameValues(i)) = nameValues(i + 1)
         Next
         If button IsNot Nothing Then fields(button) = "x" : fields(button & ".x") = "1" : fields(button & ".y") = "1"
-        Dim action = WebUtility.HtmlDecode(Regex.Match(Html, "<form[^>]*action=""([^""]*)""", RegexOptions.IgnoreCase).Groups(1).Value)
-        Return Take(client.PostAsync(New Uri(New Uri(Url), action), New FormUrlEncodedContent(fields)).Result)
+        Return fields
     End Function
 
     ''' <summary>The text of the element with the given id (a label, span or link).</summary>

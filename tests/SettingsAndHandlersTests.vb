@@ -1,0 +1,195 @@
+Imports System.Text
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>Settings and utility screens (global settings, labels, company, groups, accounts, currencies, terms,
+''' messages, tasks, linked files, find, auto-complete, folders, filters) and the AJAX/JSON handlers.</summary>
+<Collection("WebSuite")>
+Public Class SettingsAndHandlersTests
+    Private ReadOnly host As WebSuiteHost
+
+    Public Sub New(host As WebSuiteHost)
+        Me.host = host
+    End Sub
+
+    Private Shared Function Find(b As Browser, pattern As String) As String
+        Return Regex.Match(b.Html, pattern).Groups(1).Value
+    End Function
+
+    Private Shared Function NewEmployee(b As Browser, id As String, last As String) As Browser
+        b.Get("Employee/Employee.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpID", id, "txtEmpFName", "Ann", "txtEmpLName", last, "txtEmpBR", "85", "txtEmpCR", "40")
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub GlobalSettingsKeepTheEntryRules()
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/GlobalSettings.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "ichkAllowNegTE", "on", "itxtDateEntOlder", "30")
+        b.Get("ApplicationSettings/GlobalSettings.aspx")
+        Assert.Matches("name=""ichkAllowNegTE""[^>]*checked", b.Html)
+        Assert.Contains("value=""30""", Regex.Match(b.Html, "<input[^>]*name=""itxtDateEntOlder""[^>]*>").Value)
+    End Sub
+
+    <Fact>
+    Public Sub CustomLabelCaptionAndCustomListAreKept()
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/CustomList.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkNew")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtItemName", "Regions")
+        Dim box = Find(b, "name=""(gridList\$ctl\d+\$txtNewDescription)""")
+        b.Post(Nothing, "__EVENTTARGET", box.Replace("txtNewDescription", "lnkInsert"), box, "North")
+        Assert.Contains(">North<", b.Html)
+        b.Get("ApplicationSettings/CustomLabel.aspx")
+        Assert.Contains(">Regions</option>", b.Html)
+        b.Post("cmdUpdate", "lblTableName", "Project", "lblFieldName", "Custom1", "txtcaption", "Region", "hidoprstatus", "0", "cmbUIType", "TextBox")
+        b.Get("ApplicationSettings/CustomLabel.aspx")
+        Assert.Contains("Region", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub CompanyDetailsAndLogoAreSaved()
+        Dim b = host.SignIn()
+        b.Get("Company/frmComp.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtCity", "Springfield", "txtMsgOnInvoice", "Thanks")
+        b.Get("Company/frmComp.aspx")
+        Assert.Contains("value=""Springfield""", b.Html)
+        Dim bmp(54 + 200 * 100 * 3 - 1) As Byte
+        Encoding.ASCII.GetBytes("BM").CopyTo(bmp, 0)
+        Dim header = {2, bmp.Length, 10, 54, 14, 40, 18, 200, 22, 100, 26, 1 + 24 * 65536, 38, 3780, 42, 3780} ' offset, value: a 200x100 24-bit bitmap
+        For i = 0 To header.Length - 1 Step 2
+            BitConverter.GetBytes(header(i + 1)).CopyTo(bmp, header(i))
+        Next
+        b.PostFile("cmdAddLogo", "myFile", "logo.bmp", bmp)
+        b.Get("Company/frmCompanyLogo.aspx")
+        Assert.StartsWith("BM", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub GroupIsCreatedFromTheClientScreen()
+        Dim b = host.SignIn()
+        b.Get("Client/Client.aspx")
+        b.Get("Client/Client_Edit.aspx?ClientID=NONE") ' the client editor keeps the group list the new group joins
+        b.Get("ApplicationSettings/Groups.aspx?VWBY=Client")
+        b.Post("cmdOk", "txtGrpID", "CG1", "txtGrpName", "Key clients")
+        b.Get("ApplicationSettings/Groups.aspx?VWBY=Client")
+        Assert.Contains(">CG1 |. Key clients</option>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ChartOfAccountsKeepsSubAccountsInTheTree()
+        Dim b = host.SignIn()
+        b.Get("ChartofAccounts/ChartofAccounts.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtaccno", "1000", "txtaccname", "Operating Cash", "DDAcctype", "0")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtaccno", "1010", "txtaccname", "Petty Cash", "DDAcctype", "0", "DDSubAcctOf", "1000")
+        b.Get("ChartofAccounts/ChartofAccounts.aspx")
+        Assert.Contains(">1000 ( Operating Cash ) <", b.Html)
+        Assert.Contains(">1010 |. Petty Cash</option>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub CurrenciesAndTermsAreAddedAndEdited()
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/CurrencyMultiplier.aspx")
+        Dim row = Find(b, "name=""(gridCM\$ctl\d+)\$txtNewCountry""")
+        b.Post(Nothing, "__EVENTTARGET", row & "$lnkInsert", row & "$txtNewCountry", "Canada", row & "$txtNewCurrentMultiplier", "1.35")
+        Assert.Contains(">Canada<", b.Html)
+        b.Get("ApplicationSettings/Terms.aspx")
+        row = Find(b, "name=""(gridTerm\$ctl\d+)\$txtNewName""")
+        b.Post(Nothing, "__EVENTTARGET", row & "$lnkInsert", row & "$txtNewName", "Net 45", row & "$txtNewDays", "45")
+        b.Post(Nothing, "__EVENTTARGET", Find(b, ">Net 45<[\s\S]*?__doPostBack\(&#39;(gridTerm\$ctl\d+\$ctl\d+)&#39;"))
+        Assert.Contains("Net 45", b.Html)
+        Dim edit = Find(b, "name=""(gridTerm\$ctl\d+)\$txtEditName""")
+        b.Post(Nothing, "__EVENTTARGET", Find(b, "(gridTerm\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Update"), edit & "$txtEditName", "Net 60")
+        Assert.Contains(">Net 60<", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub MessageIsSentListedReadAndRepliedTo()
+        Dim b = host.SignIn()
+        b.Get("Message/MessageCompose.aspx")
+        b.Post("cmdSend", Find(b, "name=""(gridEmployee\$ctl\d+\$chkSelect)"""), "on", "txtMessage", "Budget meeting at 3")
+        b.Get("MultiPurposeAJAXFunctions.aspx?operation=GETMESSAGEDATA")
+        Dim id = Find(b, "MessageID=([0-9a-f-]{36})")
+        Assert.Contains("Budget meeting at 3", b.Html)
+        b.Get("Message/MessageView.aspx?MessageID=" & id)
+        Assert.Contains("Budget meeting at 3", b.Html)
+        b.Html = Regex.Replace(b.Html, "(<form[^>]*action="")[^""]*", "$1MessageCompose.aspx?ComposeType=Reply")
+        b.Post("cmdReply")
+        Assert.Contains("Re:", b.Html)
+        Assert.Contains("1 Selected", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub TaskIsAddedAndListedForItsRecord()
+        Dim b = NewEmployee(host.SignIn(), "T30E", "Tasker")
+        b.Get("ToDo/TasksNew.aspx?EntryType=0&pLinkedrecordID=T30E")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtSubject", "Review timesheet", "txtAssignedTo", "T30E")
+        b.Get("ToDo/Tasks.aspx?EmployeeID=T30E&pParticularLinkedRecordID=T30E&EntryType=0")
+        Assert.Contains("Review timesheet", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub LinkedFileIsUploadedListedDownloadedAndDeleted()
+        Dim b = host.SignIn()
+        b.Get("FileAttach/UploadFile.aspx?ID=T31&Type=4")
+        b.PostFile("cmdAttach", "myFile", "t31note.txt", Encoding.ASCII.GetBytes("contract text"))
+        b.Get("FileAttach/FileAttach.aspx?ID=T31&Type=4")
+        Dim fid = Find(b, "FileAttach.aspx\?FID=([0-9a-f-]{36})")
+        Assert.Equal("contract text", b.Get("FileAttach/FileAttach.aspx?FID=" & fid))
+        b.Get("FileAttach/LinkedDocuments.aspx")
+        Assert.Contains(">t31note.txt<", b.Html)
+        b.Get("FileAttach/FileAttach.aspx?ID=T31&Type=4")
+        b.Post(Nothing, "__EVENTTARGET", "gridFileAttach", "__EVENTARGUMENT", "Delete$0")
+        b.Get("FileAttach/LinkedDocuments.aspx")
+        Assert.DoesNotContain(">t31note.txt<", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub FindListsMatchingEmployees()
+        Dim b = NewEmployee(host.SignIn(), "T32E", "Findme")
+        b.Get("Wbfrm_Find.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lb_DataTables", "lb_DataTables", "Employee")
+        b.Post("cmdFind", "ckb_1", "on", "txt_keyword1", "Findm", "cmbMatch1", "Start of Field")
+        Assert.EndsWith("Wbfrm_result.aspx", b.Url)
+        Assert.Contains(">T32E<", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub AutoCompleteEntryIsSaved()
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/AutoComplete.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtAutoCompID", "ty", "txtAutoCompText", "Thank you for your business")
+        b.Get("ApplicationSettings/AutoComplete.aspx")
+        Assert.Contains(">Thank you for your business<", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub FolderListReturnsThePickedFolder()
+        Dim b = host.SignIn()
+        b.Get("FolderList.aspx?frm=GlobalSettings&txtBox=txtLogPath&RootFolder=&FileType=mdb&SelMode=Folder&IsAbsolutePath=True")
+        b.Post(Nothing, "__EVENTTARGET", "tv", "__EVENTARGUMENT", "sel|0_0")
+        Assert.Matches("updateWin\('[^']+','txtLogPath'\)", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub PickListsAndTypeAheadServeEmployees()
+        Dim b = NewEmployee(host.SignIn(), "T33E", "Picker")
+        Dim json = b.Get("TimeExpense/ListHandler.ashx?txtBx=1&ReqObj=0&flts=False")
+        Assert.Contains("""ID"":""T33E |. Picker |. Ann""", json)
+        Assert.Contains("T33E", b.Get("TimeExpense/ListHandler.ashx?PageNumber=1"))
+        b.Get("TimeExpense/BRINOMEXAjax.ashx?operation=REFRESHACTIVITYCODELIST&senderid=SHEETVIEW&employeeid=SUPERVISOR&projectid=&activityid=&expenseid=&filteron=False")
+        Assert.StartsWith("TCSV |. ", b.Html)
+        Assert.Equal("[{""ID"":""T33E |. Ann Picker |. EMP""}]", b.Get("ServerEngines/ActEngine.aspx?ids=T33&SnName=TcSVEmpVenTableAJAX"))
+    End Sub
+
+    <Fact>
+    Public Sub HomeSummaryShowsTimeAndExpense()
+        Dim html = host.SignIn().Get("GetSummary.aspx?path=SUPERVISOR")
+        Assert.Contains("<u>Time Summary</u>", html)
+        Assert.Contains("<td>Month</td>", html)
+    End Sub
+End Class
