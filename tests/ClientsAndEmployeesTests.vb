@@ -23,7 +23,7 @@ Public Class ClientsAndEmployeesTests
         Return b
     End Function
 
-    Private Shared Function NewEmployee(b As Browser, id As String) As Browser
+    Friend Shared Function NewEmployee(b As Browser, id As String) As Browser
         b.Get("Employee/Employee.aspx")
         b.Post("cmdNew")
         b.Post("cmdSave", "txtEmpID", id, "txtEmpFName", "Ann", "txtEmpLName", "Smith", "txtEmpBR", "85", "txtEmpCR", "40")

@@ -16,13 +16,6 @@ Public Class SettingsAndHandlersTests
         Return Regex.Match(b.Html, pattern).Groups(1).Value
     End Function
 
-    Private Shared Function NewEmployee(b As Browser, id As String, last As String) As Browser
-        b.Get("Employee/Employee.aspx")
-        b.Post("cmdNew")
-        b.Post("cmdSave", "txtEmpID", id, "txtEmpFName", "Ann", "txtEmpLName", last, "txtEmpBR", "85", "txtEmpCR", "40")
-        Return b
-    End Function
-
     <Fact>
     Public Sub GlobalSettingsKeepTheEntryRules()
         Dim b = host.SignIn()
@@ -124,7 +117,7 @@ Public Class SettingsAndHandlersTests
 
     <Fact>
     Public Sub TaskIsAddedAndListedForItsRecord()
-        Dim b = NewEmployee(host.SignIn(), "T30E", "Tasker")
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T30E")
         b.Get("ToDo/TasksNew.aspx?EntryType=0&pLinkedrecordID=T30E")
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtSubject", "Review timesheet", "txtAssignedTo", "T30E")
         b.Get("ToDo/Tasks.aspx?EmployeeID=T30E&pParticularLinkedRecordID=T30E&EntryType=0")
@@ -134,25 +127,26 @@ Public Class SettingsAndHandlersTests
     <Fact>
     Public Sub LinkedFileIsUploadedListedDownloadedAndDeleted()
         Dim b = host.SignIn()
+        Dim name = "t31note" & host.DataFile & ".txt" ' the attachment folder outlives a run
         b.Get("FileAttach/UploadFile.aspx?ID=T31&Type=4")
-        b.PostFile("cmdAttach", "myFile", "t31note.txt", Encoding.ASCII.GetBytes("contract text"))
+        b.PostFile("cmdAttach", "myFile", name, Encoding.ASCII.GetBytes("contract text"))
         b.Get("FileAttach/FileAttach.aspx?ID=T31&Type=4")
         Dim fid = Find(b, "FileAttach.aspx\?FID=([0-9a-f-]{36})")
         Assert.Equal("contract text", b.Get("FileAttach/FileAttach.aspx?FID=" & fid))
         b.Get("FileAttach/LinkedDocuments.aspx")
-        Assert.Contains(">t31note.txt<", b.Html)
+        Assert.Contains(">" & name & "<", b.Html)
         b.Get("FileAttach/FileAttach.aspx?ID=T31&Type=4")
         b.Post(Nothing, "__EVENTTARGET", "gridFileAttach", "__EVENTARGUMENT", "Delete$0")
         b.Get("FileAttach/LinkedDocuments.aspx")
-        Assert.DoesNotContain(">t31note.txt<", b.Html)
+        Assert.DoesNotContain(">" & name & "<", b.Html)
     End Sub
 
     <Fact>
     Public Sub FindListsMatchingEmployees()
-        Dim b = NewEmployee(host.SignIn(), "T32E", "Findme")
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T32E")
         b.Get("Wbfrm_Find.aspx")
         b.Post(Nothing, "__EVENTTARGET", "lb_DataTables", "lb_DataTables", "Employee")
-        b.Post("cmdFind", "ckb_1", "on", "txt_keyword1", "Findm", "cmbMatch1", "Start of Field")
+        b.Post("cmdFind", "ckb_1", "on", "txt_keyword1", "T32", "cmbMatch1", "Start of Field")
         Assert.EndsWith("Wbfrm_result.aspx", b.Url)
         Assert.Contains(">T32E<", b.Html)
     End Sub
@@ -177,13 +171,13 @@ Public Class SettingsAndHandlersTests
 
     <Fact>
     Public Sub PickListsAndTypeAheadServeEmployees()
-        Dim b = NewEmployee(host.SignIn(), "T33E", "Picker")
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T33E")
         Dim json = b.Get("TimeExpense/ListHandler.ashx?txtBx=1&ReqObj=0&flts=False")
-        Assert.Contains("""ID"":""T33E |. Picker |. Ann""", json)
+        Assert.Contains("""ID"":""T33E |. Smith |. Ann""", json)
         Assert.Contains("T33E", b.Get("TimeExpense/ListHandler.ashx?PageNumber=1"))
         b.Get("TimeExpense/BRINOMEXAjax.ashx?operation=REFRESHACTIVITYCODELIST&senderid=SHEETVIEW&employeeid=SUPERVISOR&projectid=&activityid=&expenseid=&filteron=False")
         Assert.StartsWith("TCSV |. ", b.Html)
-        Assert.Equal("[{""ID"":""T33E |. Ann Picker |. EMP""}]", b.Get("ServerEngines/ActEngine.aspx?ids=T33&SnName=TcSVEmpVenTableAJAX"))
+        Assert.Equal("[{""ID"":""T33E |. Ann Smith |. EMP""}]", b.Get("ServerEngines/ActEngine.aspx?ids=T33&SnName=TcSVEmpVenTableAJAX"))
     End Sub
 
     <Fact>
