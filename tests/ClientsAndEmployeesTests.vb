@@ -16,7 +16,7 @@ Public Class ClientsAndEmployeesTests
     End Function
 
     ''' <summary>A new client saved through the editor (list's New).</summary>
-    Private Shared Function NewClient(b As Browser, id As String, company As String) As Browser
+    Friend Shared Function NewClient(b As Browser, id As String, company As String) As Browser
         b.Get("Client/Client.aspx")
         b.Post("cmdNew")
         b.Post("cmdSave", "txtCliID", id, "txtCliCo", company, "txtLastName", "Lee", "txtCliCity", "Austin")

@@ -100,6 +100,16 @@ Public Class SettingsAndHandlersTests
     End Sub
 
     <Fact>
+    Public Sub ChangeIDRenamesAClientEverywhere()
+        Dim b = ClientsAndEmployeesTests.NewClient(host.SignIn(), "T34", "Epsilon Co")
+        b.Get("ApplicationSettings/ChangeID.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtOldID", "T34", "txtNewID", "T34R")
+        Assert.Contains("ID has been changed successfully", b.Html)
+        b.Get("Client/Client_Edit.aspx?ClientID=T34R")
+        Assert.Contains("value=""Epsilon Co""", b.Html)
+    End Sub
+
+    <Fact>
     Public Sub MessageIsSentListedReadAndRepliedTo()
         Dim b = host.SignIn()
         b.Get("Message/MessageCompose.aspx")

@@ -266,13 +266,13 @@ Partial Public Class ChangeID
                 ls_SQL = "UPDATE LinkedFiles "
                 ls_SQL = ls_SQL & "SET LinkedRecordID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
                 ls_SQL = ls_SQL & "WHERE (LinkedRecordID = '" & gf_CleanString(Trim(txtOldID.Text)) & "') "
-                ls_SQL = ls_SQL & "AND (EntryType = " & EnumLinkTable.Project & ");"
+                ls_SQL = ls_SQL & "AND (EntryType = " & FileAttachmentEntryType.Project & ");"
                 gf_ExecuteQuery(CType(Context.Current.Session("cnGlobal"), OleDbConnection), ls_SQL)
 
                 ls_SQL = "UPDATE ToDoTable "
                 ls_SQL = ls_SQL & "SET LinkedRecordID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
                 ls_SQL = ls_SQL & "WHERE LinkedRecordID = '" & gf_CleanString(Trim(txtOldID.Text)) & "' "
-                ls_SQL = ls_SQL & " AND EntryType = " & EnumLinkTable.Project & ";"
+                ls_SQL = ls_SQL & " AND EntryType = " & FileAttachmentEntryType.Project & ";"
                 gf_ExecuteQuery(CType(Context.Current.Session("cnGlobal"), OleDbConnection), ls_SQL)
             Else
                 ls_SQL = "UPDATE ProjectGroup "
