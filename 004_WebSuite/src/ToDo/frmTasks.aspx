@@ -24,7 +24,7 @@
         <asp:ImageButton id="cmdClose" runat="server" />
         <asp:LinkButton id="lnkClose" runat="server" />
         <asp:Label id="lblViewBy" runat="server" />
-        <asp:DropDownList id="ddViewBy" runat="server" />
+        <asp:DropDownList id="ddViewBy" runat="server" AutoPostBack="True"><asp:ListItem Value="-1">All</asp:ListItem><asp:ListItem Value="0">Employee</asp:ListItem><asp:ListItem Value="1">Vendor</asp:ListItem><asp:ListItem Value="2">Client</asp:ListItem><asp:ListItem Value="3">Project</asp:ListItem></asp:DropDownList>
         <asp:CheckBox id="chkActiveOnly" runat="server" />
         <asp:LinkButton id="lnkPrintToDoEntrType" runat="server" />
         <asp:LinkButton id="lnkPrintToDoPriority" runat="server" />
