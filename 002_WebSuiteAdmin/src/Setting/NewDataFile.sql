@@ -2,17 +2,17 @@
 
 CREATE TABLE AccountList (
     AccountID nvarchar(50) NOT NULL,
-    AccountDesc nvarchar(255),
-    AccountLevel int,
-    AccountName nvarchar(255),
     AccountTypeID int,
+    AccountName nvarchar(255),
+    ParentAccountID nvarchar(50),
+    AccountDesc nvarchar(255),
+    OpenBalance decimal(18,4),
+    OpenBalanceDate datetime,
+    AccountLevel int,
     ExcludeFromBalanceSheet smallint,
     IsInActive smallint,
     IsSystemType smallint,
     LastUpdated datetime,
-    OpenBalance decimal(18,4),
-    OpenBalanceDate datetime,
-    ParentAccountID nvarchar(50),
     PRIMARY KEY (AccountID)
 )
 GO
@@ -62,6 +62,7 @@ CREATE TABLE ActivityGroup (
     AGDesc nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     PRIMARY KEY (AGID)
 )
 GO
@@ -149,8 +150,8 @@ CREATE TABLE Budget (
     FSExpID nvarchar(50),
     FSID nvarchar(50),
     HasLinkedFiles smallint,
-    IsEstimate smallint,
-    IsLocked smallint,
+    IsEstimate smallint DEFAULT 0,
+    IsLocked smallint DEFAULT 0,
     LastUpdated datetime,
     Status nvarchar(50),
     PRIMARY KEY (BudgetID)
@@ -266,7 +267,7 @@ CREATE TABLE Client (
     MobileNumber nvarchar(255),
     MSTNoItemTax decimal(18,4),
     MYOBLinkID nvarchar(50),
-    NoTax smallint,
+    NoTax smallint DEFAULT 0,
     ptlinkid nvarchar(50),
     QBLinkID nvarchar(50),
     SBAlinkID nvarchar(50),
@@ -316,6 +317,7 @@ CREATE TABLE ClientGroup (
     CGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     PRIMARY KEY (CGID)
 )
 GO
@@ -402,8 +404,9 @@ CREATE TABLE CustomLabel (
     ListID uniqueidentifier,
     Other1 nvarchar(255),
     Other2 nvarchar(255),
+    LastUpdated datetime,
     Other3 nvarchar(255),
-    UIType int,
+    UIType nvarchar(255),
     PRIMARY KEY (CustomLabelID)
 )
 GO
@@ -552,6 +555,7 @@ CREATE TABLE EmployeeGroup (
     EGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
+    LastUpdated datetime,
     IsVendorGroup smallint,
     PRIMARY KEY (EGID)
 )
@@ -583,10 +587,10 @@ CREATE TABLE EmployeeProjectData (
 GO
 
 CREATE TABLE EmpSecurityTemplate (
-    SettingName nvarchar(255) NOT NULL,
     ModuleID int NOT NULL,
-    LastUpdated datetime,
+    SettingName nvarchar(255) NOT NULL,
     Settings ntext,
+    LastUpdated datetime,
     PRIMARY KEY (SettingName, ModuleID)
 )
 GO
@@ -626,9 +630,10 @@ GO
 
 CREATE TABLE ExpenseGroup (
     XGID nvarchar(50) NOT NULL,
+    XGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
-    XGName nvarchar(255),
+    LastUpdated datetime,
     PRIMARY KEY (XGID)
 )
 GO
@@ -644,6 +649,17 @@ GO
 
 CREATE TABLE ExpenseLog (
     ELID uniqueidentifier NOT NULL,
+    EmployeeID nvarchar(50),
+    ProjectID nvarchar(50),
+    ExpID nvarchar(50),
+    ELDescription nvarchar(255),
+    ELCost decimal(18,4),
+    ELUnits decimal(18,4),
+    ELMarkup float,
+    ELTax1 decimal(18,4),
+    ELTax2 decimal(18,4),
+    ELTax3 decimal(18,4),
+    ELDate datetime,
     ApprovalStatus int,
     ApprovedBy nvarchar(50),
     BRID uniqueidentifier,
@@ -651,34 +667,24 @@ CREATE TABLE ExpenseLog (
     CreatedOn datetime,
     CurrencyID uniqueidentifier,
     CurrencyMultiplier float,
-    DatePaid datetime,
     ELBillable smallint,
     ELBilled nvarchar(10),
     ELChgAmt decimal(18,4),
-    ELCost decimal(18,4),
     ELCostForeign decimal(18,4),
-    ELDate datetime,
-    ELDescription nvarchar(255),
     ELFlag1 smallint,
     ELFlag2 smallint,
     ELFlag3 smallint,
-    ELMarkup decimal(18,4),
     ELMemo ntext,
     ELMemoFlag smallint,
     ELPaid smallint,
     ELPosted smallint,
-    ELTax1 smallint,
-    ELTax2 smallint,
-    ELTax3 smallint,
     ELTaxFlag smallint,
-    ELUnits decimal(18,4),
     ELXtra smallint,
-    EmployeeID nvarchar(50),
     ExpenseAccountID nvarchar(50),
-    ExpID nvarchar(50),
     ExpType nvarchar(50),
     HasLinkedFiles smallint,
     IncomeAccountID nvarchar(50),
+    DatePaid datetime,
     IsProduct smallint,
     IsSub smallint,
     LastUpdated datetime,
@@ -686,8 +692,7 @@ CREATE TABLE ExpenseLog (
     Other1 nvarchar(255),
     Other2 nvarchar(255),
     Other3 nvarchar(255),
-    ProjectID nvarchar(50),
-    PurchaseTaxRate decimal(18,4),
+    PurchaseTaxRate float,
     Reimbursable smallint,
     ShowMemoOnInvoice smallint,
     ShowMemoOnJournal smallint,
@@ -963,6 +968,8 @@ CREATE TABLE Project (
     ProjectOther7 nvarchar(255),
     ProjectPhase nvarchar(255),
     ProjectPONum nvarchar(255),
+    ProjectRecurrExpFlag smallint,
+    ProjectRetainApply decimal(18,4),
     ProjectServAmt decimal(18,4),
     ProjectStartDate datetime,
     ProjectState nvarchar(255),
@@ -1012,9 +1019,10 @@ GO
 
 CREATE TABLE ProjectGroup (
     PGID nvarchar(50) NOT NULL,
+    PGName nvarchar(255),
     IncludesAll smallint,
     IsInActive smallint,
-    PGName nvarchar(255),
+    LastUpdated datetime,
     PRIMARY KEY (PGID)
 )
 GO
@@ -1033,12 +1041,12 @@ CREATE TABLE ProjectJournal (
     EmployeeID nvarchar(50),
     HasLinkedFiles smallint,
     JDate datetime,
-    JType nvarchar(50),
+    JType int,
     LastUpdated datetime,
     LinkID nvarchar(255),
     Notes ntext,
     ProjectID nvarchar(50),
-    Status nvarchar(50),
+    Status smallint,
     PRIMARY KEY (JournalID)
 )
 GO
@@ -1048,7 +1056,7 @@ CREATE TABLE ProjectJournaltype (
     Description nvarchar(255),
     IsInActive smallint,
     IsSystemType smallint,
-    JType nvarchar(50),
+    JType int,
     LastUpdated datetime,
     PRIMARY KEY (JTypeID)
 )
@@ -1274,10 +1282,10 @@ CREATE TABLE RetainerHistory (
 GO
 
 CREATE TABLE SecurityTable (
-    EmployeeID nvarchar(50) NOT NULL,
     ModuleID int NOT NULL,
-    LastUpdated datetime,
+    EmployeeID nvarchar(50) NOT NULL,
     Settings ntext,
+    LastUpdated datetime,
     PRIMARY KEY (EmployeeID, ModuleID)
 )
 GO
@@ -1312,10 +1320,14 @@ CREATE TABLE TimeEntry (
     Other3 nvarchar(255),
     ProjectID nvarchar(50),
     ProjectName nvarchar(255),
+    MYOBLinkID nvarchar(50),
+    ptlinkid nvarchar(50),
+    QBLinkID nvarchar(50),
+    SBAlinkID nvarchar(50),
     ShowMemoOnInvoice smallint,
     ShowMemoOnJournal smallint,
-    StartTime datetime,
-    StopTime datetime,
+    StartTime int,
+    StopTime int,
     TEBill smallint,
     TEBillRate decimal(18,4),
     TEBillStatus nvarchar(10),
@@ -1331,12 +1343,13 @@ CREATE TABLE TimeEntry (
     TEMemoExists smallint,
     TEOT smallint,
     TEPosted smallint,
-    tetax1 smallint,
-    tetax2 smallint,
-    tetax3 smallint,
+    tetax1 decimal(18,4),
+    tetax2 decimal(18,4),
+    tetax3 decimal(18,4),
     TETaxFlag smallint,
     TEXtraWork smallint,
     TransactionID uniqueidentifier,
+    TransNumOld int,
     VendorBillID uniqueidentifier,
     WUD float,
     PRIMARY KEY (TEID)
@@ -1349,8 +1362,11 @@ CREATE TABLE ToDoTable (
     DateCompleted datetime,
     EndDate datetime,
     EntryType int,
+    LastUpdated datetime,
     LinkedRecordID nvarchar(255),
+    Notes ntext,
     OwnerID nvarchar(50),
+    PercentComplete float,
     Priority int,
     RemindOn datetime,
     StartDate datetime,
@@ -1383,12 +1399,13 @@ CREATE TABLE TransactionArchive (
     HasLinkedFiles smallint,
     InvoiceDate datetime,
     InvRetainerAmtApplied decimal(18,4),
-    InvSendStatementFlag smallint,
+    InvSendStatementFlag nvarchar(1),
     IsBBF smallint,
     IsDraft smallint,
     IsLateFeeInvoice smallint,
     LastEmailedOn datetime,
     LastPrintedOn datetime,
+    LateFeeAmt decimal(18,4),
     LastUpdated datetime,
     LinkedTransactionID uniqueidentifier,
     MainExpenseTaxAmt decimal(18,4),
@@ -1414,7 +1431,7 @@ CREATE TABLE TransactionArchive (
     TransactionInvDateTo datetime,
     TransactionInvDiscount decimal(18,4),
     TransactionInvNum nvarchar(50),
-    TransactionInvSendBillFlag smallint,
+    TransactionInvSendBillFlag nvarchar(1),
     TransactionInvStatus nvarchar(255),
     TransactionJointInv smallint,
     TransactionManInv smallint,
@@ -1465,12 +1482,13 @@ CREATE TABLE TransactionTable (
     HasLinkedFiles smallint,
     InvoiceDate datetime,
     InvRetainerAmtApplied decimal(18,4),
-    InvSendStatementFlag smallint,
+    InvSendStatementFlag nvarchar(1),
     IsBBF smallint,
     IsDraft smallint,
     IsLateFeeInvoice smallint,
     LastEmailedOn datetime,
     LastPrintedOn datetime,
+    LateFeeAmt decimal(18,4),
     LastUpdated datetime,
     LinkedTransactionID uniqueidentifier,
     MainExpenseTaxAmt decimal(18,4),
@@ -1496,7 +1514,7 @@ CREATE TABLE TransactionTable (
     TransactionInvDateTo datetime,
     TransactionInvDiscount decimal(18,4),
     TransactionInvNum nvarchar(50),
-    TransactionInvSendBillFlag smallint,
+    TransactionInvSendBillFlag nvarchar(1),
     TransactionInvStatus nvarchar(255),
     TransactionJointInv smallint,
     TransactionManInv smallint,
@@ -1564,12 +1582,14 @@ CREATE VIEW TimeExpense AS
 SELECT 'TE' AS DataTbl, TEID, TEDate, ProjectID, EmployeeID, ActivityID, TEHours, TEBillRate, TECostRate,
     TEHours * TEBillRate AS Amount, TEBill, TEBillStatus, TEPosted, TEXtraWork, TEOT, TEFlag1, TEFlag2, TEFlag3,
     TEMemoExists, TEMemo AS TEELMemo, ApprovalStatus, VendorBillID, TransactionID, BRID, IsSub, CreatedOn
+    , aHours, WUD, 0 AS ELMarkUp
 FROM TimeEntry
 UNION ALL
 SELECT 'EL', ELID, ELDate, ProjectID, EmployeeID, ExpID, ELUnits,
     CASE WHEN ELUnits <> 0 THEN ELChgAmt / ELUnits ELSE 0 END, ELCost,
     ELChgAmt, ELBillable, ELBilled, ELPosted, ELXtra, 0, ELFlag1, ELFlag2, ELFlag3,
     ELMemoFlag, ELMemo, ApprovalStatus, VendorBillID, TransactionID, BRID, IsSub, CreatedOn
+    , ELUnits, WUD, ELMarkUp
 FROM ExpenseLog
 GO
 
@@ -1589,11 +1609,13 @@ GO
 
 INSERT INTO Miscellaneous (VersionNum, LastInvNum) VALUES ('13.00', '1000')
 GO
+INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_MAX_RECORDS', '1000')
+GO
 INSERT INTO CurrencyMultiplier (CurrencyID, Country, CountryCode, CurrencySymbol, CurrentMultiplier, DecimalChar, SeparatorChar, LastUpdated)
 VALUES ('{E42D0267-01F1-472B-9945-B24B9E20C437}', 'United States', 'US', '$', 1, '.', ',', GETDATE())
 GO
-INSERT INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, DefaultGroupID, LastUpdated)
-VALUES ('SUPERVISOR', 'SUPERVISOR', 'Supervisor', '', 'Active', 0, 'ALL', GETDATE())
+INSERT INTO Employee (EmployeeID, LoginID, EmpFName, EmpLName, Status, IsSub, DefaultGroupID, LastUpdated, EmpBillRate, EmpCostRate, EmpOTBillRate, EmpOTCostRate, OverheadFactor, AutoApproveTime, AutoApproveExpense)
+VALUES ('SUPERVISOR', 'SUPERVISOR', 'Supervisor', '', 'Active', 0, 'ALL', GETDATE(), 0, 0, 0, 0, 1, 0, 0)
 GO
 INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings, LastUpdated) VALUES ('SUPERVISOR', 0, '', GETDATE())
 GO
@@ -1604,6 +1626,18 @@ GO
 INSERT INTO EmployeeGroup (EGID, EGName, IncludesAll, IsInActive, IsVendorGroup) VALUES ('ALL', 'All Employees', -1, 0, 0)
 GO
 INSERT INTO ProjectGroup (PGID, PGName, IncludesAll, IsInActive) VALUES ('ALL', 'All Projects', -1, 0)
+GO
+INSERT INTO ProjectJournaltype (JTypeID, JType, Description, IsInActive, IsSystemType, LastUpdated) VALUES
+    ('{9429883A-4A77-49C5-9466-A0F8FD781FF7}', 1, 'Billing Review', 0, -1, GETDATE()),
+    ('{68B29A80-3A84-4D67-BC43-5F0D1B041A6C}', 2, 'Invoice', 0, -1, GETDATE()),
+    ('{B626E708-83D8-4F40-8ACE-395BF619FF83}', 3, 'Payment', 0, -1, GETDATE()),
+    ('{C0240FA0-637A-4043-A1EF-6B32EC242A09}', 4, 'General', 0, -1, GETDATE()),
+    ('{B23BB2D2-871D-4F36-9CF3-197471012DDD}', 5, 'Manual Invoice', 0, -1, GETDATE()),
+    ('{F942E2A9-A94C-4617-8E85-1641BDB6D89D}', 6, 'Other', 0, -1, GETDATE()),
+    ('{B24A758E-9420-4D83-95CD-F56B97D04F40}', 7, 'Time Entry', 0, -1, GETDATE()),
+    ('{FEAA1A11-AE34-4B3D-842C-589FC18F209C}', 8, 'Expense Log', 0, -1, GETDATE()),
+    ('{673A7A14-FE0E-433D-818E-770C5A13A637}', 9, 'Vendor Bill', 0, -1, GETDATE()),
+    ('{9AD264E0-366F-409B-AE74-9D5AF6438CB7}', 10, 'Purchase Order', 0, -1, GETDATE())
 GO
 INSERT INTO ClientGroup (CGID, CGName, IncludesAll, IsInActive) VALUES ('ALL', 'All Clients', -1, 0)
 GO

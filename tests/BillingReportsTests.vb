@@ -1,0 +1,148 @@
+Imports System.IO
+Imports Xunit
+
+''' <summary>Invoices and reports: invoice review (list, print), report viewer, report center, report catalogue.</summary>
+<Collection("WebSuite")>
+Public Class BillingReportsTests
+    Private ReadOnly host As WebSuiteHost
+
+    Public Sub New(host As WebSuiteHost)
+        Me.host = host
+    End Sub
+
+    ' A client, a project and its invoice 1001 with one time entry, as billing leaves them.
+    Private Sub SeedInvoice()
+        Sql("INSERT INTO Client (ClientID, ClientCompany, ClientEmail) VALUES ('ACME', 'Acme Corp', 'ap@acme.example') ON CONFLICT DO NOTHING;
+             INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectStatus, Email_Invoice) VALUES ('P100', 'Bridge design', 'ACME', 'Hourly', 'Active', 0) ON CONFLICT DO NOTHING;
+             INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt,
+                 TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
+               VALUES ('11111111-2222-3333-4444-555555555555', 'P100', 'ACME', '1001', now(), now(), 1500, 1500, 0, 'Y', 'Y', 0, 0, 0, 0, 'SUPERVISOR') ON CONFLICT DO NOTHING;
+             INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, TransactionID, TEBillStatus)
+               VALUES ('21111111-2222-3333-4444-555555555555', 'SUPERVISOR', 'P100', now(), 10, '11111111-2222-3333-4444-555555555555', 'P')
+               ON CONFLICT (TEID) DO UPDATE SET TransactionID = EXCLUDED.TransactionID, TEBillStatus = 'P';")
+    End Sub
+
+    ' Invoice review signed in, with the seeded invoice listed.
+    Private Function OpenInvoiceReview() As Browser
+        SeedInvoice()
+        Dim b = host.SignIn()
+        b.Get("Billing/InvReview.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+        Return b
+    End Function
+
+    Private Function Sql(command As String) As String
+        host.EnsureDataFile()
+        Dim psi As New ProcessStartInfo("psql", "-h 127.0.0.1 -p 5539 -U sa -At -d " & host.DataFile & " -c """ & command.Replace("""", "\""") & """") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True}
+        psi.EnvironmentVariables("PGPASSWORD") = "sa"
+        Using p = Process.Start(psi)
+            Dim output = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return output.Trim()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub InvoiceReviewListsAnInvoiceAndPrintsItFromItsOwnData()
+        Dim b = OpenInvoiceReview()
+        Assert.Contains("Bridge design", b.Html)
+        b.Post(Nothing, "__EVENTTARGET", "gridIR$ctl02$lnkSelect")
+        b.Post(Nothing, "__EVENTTARGET", "lnkPrint", "gridIR$ctl02$chkSelected", "on")
+        Assert.Contains("ReportCenter/Report_View.aspx", b.Html)
+        Assert.NotEqual("", Sql("SELECT LastPrintedOn FROM TransactionTable WHERE TransactionInvNum = '1001'"))
+        b.Get("ReportCenter/Report_View.aspx")
+        Assert.Contains("{TransactionTable.TransactionInvNum} = &#39;1001&#39;", b.Html)
+        Assert.Contains("<td>1500.0000</td>", b.Html)
+        Assert.Contains("<td>21111111-2222-3333-4444-555555555555</td>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub PrintingWithNoInvoiceTickedPrintsNothing()
+        Dim b = OpenInvoiceReview()
+        b.Post(Nothing, "__EVENTTARGET", "lnkPrint")
+        Assert.Contains("Please select atleast one Invoice", b.Html)
+        Assert.DoesNotContain("Report_View.aspx", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ReportCatalogueEntryIsAddedRenamedAndDeniedToAnEmployee()
+        Dim b = host.SignIn()
+        b.Get("ReportCenter/ReportList.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtReportName", "Project Profit", "txtGroupName", "Projects", "txtReportFile", "Project Profit.rpt")
+        Assert.Contains("Project Profit.rpt", b.Html)
+        b.Post(Nothing, "__EVENTTARGET", "gridReportList$ctl02$ctl00")
+        b.Post(Nothing, "__EVENTTARGET", "lnkUpdate", "txtReportName", "Project Profitability")
+        Assert.Equal("Project Profitability|Projects", Sql("SELECT ReportName || '|' || ReportGroup FROM ReportList WHERE ReportFileName = 'Project Profit.rpt'"))
+        Sql("INSERT INTO Employee (EmployeeID) VALUES ('JSMITH') ON CONFLICT DO NOTHING")
+        b.Get("ReportCenter/ReportList_ReportSecurity.aspx?VWBY=JSMITH")
+        Dim box = Text.RegularExpressions.Regex.Match(b.Html, "Project Profit\.rpt</td><td>\s*<input id=""[^""]*"" type=""checkbox"" name=""([^""]*ChkAsn)""").Groups(1).Value
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", box, Nothing)
+        Assert.Equal("JSMITH", Sql("SELECT ReportControl.EmployeeID FROM ReportControl INNER JOIN ReportList ON ReportControl.ReportID = ReportList.ReportID WHERE ReportFileName = 'Project Profit.rpt'"))
+    End Sub
+
+    <Fact>
+    Public Sub ReportCenterOpensACatalogueReportInTheViewer()
+        Sql("INSERT INTO ReportList (ReportID, ReportName, ReportFileName, ReportGroup, isSystemReport) VALUES ('31111111-2222-3333-4444-555555555555', 'Invoice Register', 'Invoice Register.rpt', 'Billing', -1) ON CONFLICT DO NOTHING")
+        Dim folder = Path.Combine(WebSuiteHost.Root, "004_WebSuite", "src", "Reports", "Billing")
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, "Invoice Register.rpt"), "layout")
+        Try
+            Dim b = host.SignIn()
+            b.Get("ReportCenter/MoreReports.aspx")
+            Dim group = Text.RegularExpressions.Regex.Match(b.Html, "&#39;tv&#39;,&#39;(0_\d+)&#39;,&#39;Billing&#39;").Groups(1).Value
+            b.Post(Nothing, "__EVENTTARGET", "tv", "__EVENTARGUMENT", "ec|" & group)
+            Dim node = Text.RegularExpressions.Regex.Match(b.Html, "sel\|(" & group & "_\d+)&#39;\)""[^>]*>Invoice Register<").Groups(1).Value
+            Assert.NotEqual("", node)
+            b.Post(Nothing, "__EVENTTARGET", "tv", "__EVENTARGUMENT", "sel|" & node)
+            Assert.Contains("Invoice Register.rpt", b.Text("lblReportName"))
+            b.Post(Nothing, "__EVENTTARGET", "lnkViewReport")
+            Assert.Contains("window.open('Report_View.aspx'", b.Html)
+            b.Get("ReportCenter/Report_View.aspx")
+            Assert.Contains("<h2>Invoice Register.rpt</h2>", b.Html)
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+    <Fact>
+    Public Sub EmployeeChartShowsThisMonthsBilledAndUnbilledHours()
+        Sql("INSERT INTO Employee (EmployeeID) VALUES ('CHARTEMP') ON CONFLICT DO NOTHING;
+             INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours, TEBill, TEBillStatus) VALUES
+               ('61111111-2222-3333-4444-555555555555', 'CHARTEMP', 'P100', date_trunc('month', now()) + interval '2 days', 6, 6, -1, 'N'),
+               ('71111111-2222-3333-4444-555555555555', 'CHARTEMP', 'P100', date_trunc('month', now()) + interval '3 days', 2, 2, -1, 'P') ON CONFLICT DO NOTHING;")
+        Dim b = host.SignIn()
+        b.Get("Chart.aspx?ID=CHARTEMP")
+        Dim rows = Text.RegularExpressions.Regex.Replace(b.Html, "<[^>]+>", "|")
+        Assert.Matches("Unbilled Hours\|+[^|]+\|+6\|", rows)
+        Assert.Matches("Billed Hours\|+[^|]+\|+2\|", rows)
+    End Sub
+    <Fact>
+    Public Sub InvoiceChangeWritesTheMemoOfTheTickedInvoice()
+        Dim b = OpenInvoiceReview()
+        Dim review = b.Html, reviewUrl = b.Url
+        b.Get("Billing/InvoiceChange.aspx")
+        b.Post("cmdOk", "chkChangMemo", "on", "txtChangeMemoTo", "Thanks for your business")
+        b.Html = review : b.Url = reviewUrl
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "gridIR$ctl02$chkSelected", "on")
+        Assert.Equal("Thanks for your business", Sql("SELECT TransactionMemo FROM TransactionTable WHERE TransactionInvNum = '1001'"))
+    End Sub
+    <Fact>
+    Public Sub BillingScheduleKeepsADatedAmountForAProject()
+        SeedInvoice()
+        Dim b = host.SignIn()
+        b.Get("Billing/BillingSchedule.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "txtProj", "txtProj", "P100")
+        b.Post("cmdNew")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtBill", "1", "ddMonth", "3", "ddDay", "15", "ddYear", "2019", "txtAmtEdtble", "2500", "txtPerCntAmtEdtble", "25", "txtBSNotesEdtble", "First phase")
+        Assert.Contains("First phase", b.Html)
+        Assert.Equal("1|2500.0000|2019-03-15", Sql("SELECT BSDBillNum || '|' || BSDAmount || '|' || to_char(BSDDate, 'YYYY-MM-DD') FROM BillingScheduleDetail WHERE ProjectID = 'P100'"))
+    End Sub
+    <Fact>
+    Public Sub ReversedInvoiceIsGoneAndItsTimeIsUnbilledAgain()
+        Dim b = OpenInvoiceReview()
+        b.Post(Nothing, "__EVENTTARGET", "gridIR$ctl02$lnkSelect")
+        b.Post(Nothing, "__EVENTTARGET", "lnkReverse", "gridIR$ctl02$chkSelected", "on")
+        Assert.Equal("0", Sql("SELECT COUNT(*) FROM TransactionTable WHERE TransactionInvNum = '1001'"))
+        Assert.Equal("N|", Sql("SELECT TEBillStatus || '|' || COALESCE(TransactionID::text, '') FROM TimeEntry WHERE TEID = '21111111-2222-3333-4444-555555555555'"))
+    End Sub
+End Class
