@@ -148,4 +148,31 @@ Public Class ApprovalAndPaymentsTests
         b.Post("cmdReject", "gridPTOReview$ctl02$chkSelect", "on")
         Assert.Equal("4", Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
     End Sub
+
+    <Fact>
+    Public Sub CreditMemoIsAppliedToAnOpenInvoice()
+        SeedInvoice(6)
+        Dim b = host.SignIn()
+        b.Get("Payments/CreditMemo.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "txtClientID", "txtClientID", "PAYCO6")
+        b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "PAY6")
+        b.Post(Nothing, "__EVENTTARGET", "chkAutoApply", "chkAutoApply", "on", "txtAmount", "100")
+        b.Post("btnSave", "txtReference", "CM-6")
+        Assert.Equal("100.0000|3", Sql("SELECT PayAmt || '|' || PayMethod FROM Payment WHERE PayRef = 'CM-6'"))
+        Assert.Equal("100.0000", Sql("SELECT TransactionPayAmtApplied FROM TransactionTable WHERE TransactionInvNum = '2006' AND PayID IS NOT NULL"))
+    End Sub
+
+    <Fact>
+    Public Sub SubmitDialogForwardsAWorkflowItemToAnotherApprover()
+        SeedSubmittedTime("31000000-0000-0000-0000-000000000003", "FDOE")
+        Dim b = host.SignIn()
+        b.Get("Workflow/frmWorkflow.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+        b.Post(Nothing, "__EVENTTARGET", Text.RegularExpressions.Regex.Match(b.Html, "(gridWorkFlow\$ctl\d+\$ctl00)(?:(?!</tr>).)*FDOE", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value)
+        b.Post(Nothing, "__EVENTTARGET", "lnkForward")
+        Assert.Contains("TimeExpense/SubmitForm.aspx", b.Url)
+        b.Post(Nothing, "__EVENTTARGET", "lnkOK", "grpSubmit", "rbSubmitTo", "cmbEmp", "FDOE |. Doe |. ", "txtMemo", "please check")
+        Assert.Equal("3|FDOE", Sql("SELECT ApprovalStatus || '|' || ApprovedBy FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000003'"))
+        Assert.Equal("please check", Sql("SELECT Notes FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000003' AND WorkFlowAction = 3"))
+    End Sub
 End Class
