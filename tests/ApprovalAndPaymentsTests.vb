@@ -100,14 +100,19 @@ Public Class ApprovalAndPaymentsTests
                VALUES (gen_random_uuid(), '" & emp & "', 'SUPERVISOR', 8, now(), now(), '" & teid & "', 1, 'Billing and Payroll');")
     End Sub
 
-    <Fact>
-    Public Sub WorkflowInboxApprovesASubmittedTimeEntry()
-        SeedSubmittedTime("31000000-0000-0000-0000-000000000001", "WDOE")
+    ' The workflow inbox with emp's submitted time entry selected.
+    Private Function SelectWorkflowItem(teid As String, emp As String) As Browser
+        SeedSubmittedTime(teid, emp)
         Dim b = host.SignIn()
         b.Get("Workflow/frmWorkflow.aspx")
         b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
-        Dim row = Text.RegularExpressions.Regex.Match(b.Html, "(gridWorkFlow\$ctl\d+\$ctl00)(?:(?!</tr>).)*WDOE", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value
-        b.Post(Nothing, "__EVENTTARGET", row)
+        b.Post(Nothing, "__EVENTTARGET", Text.RegularExpressions.Regex.Match(b.Html, "(gridWorkFlow\$ctl\d+\$ctl00)(?:(?!</tr>).)*" & emp, Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value)
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub WorkflowInboxApprovesASubmittedTimeEntry()
+        Dim b = SelectWorkflowItem("31000000-0000-0000-0000-000000000001", "WDOE")
         b.Post(Nothing, "__EVENTTARGET", "lnkApprove")
         Assert.Equal("2|-1|SUPERVISOR", Sql("SELECT ApprovalStatus || '|' || TEPosted || '|' || ApprovedBy FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000001'"))
         Assert.Equal("1", Sql("SELECT COUNT(*) FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000001' AND WorkFlowAction = 2"))
@@ -164,11 +169,7 @@ Public Class ApprovalAndPaymentsTests
 
     <Fact>
     Public Sub SubmitDialogForwardsAWorkflowItemToAnotherApprover()
-        SeedSubmittedTime("31000000-0000-0000-0000-000000000003", "FDOE")
-        Dim b = host.SignIn()
-        b.Get("Workflow/frmWorkflow.aspx")
-        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
-        b.Post(Nothing, "__EVENTTARGET", Text.RegularExpressions.Regex.Match(b.Html, "(gridWorkFlow\$ctl\d+\$ctl00)(?:(?!</tr>).)*FDOE", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value)
+        Dim b = SelectWorkflowItem("31000000-0000-0000-0000-000000000003", "FDOE")
         b.Post(Nothing, "__EVENTTARGET", "lnkForward")
         Assert.Contains("TimeExpense/SubmitForm.aspx", b.Url)
         b.Post(Nothing, "__EVENTTARGET", "lnkOK", "grpSubmit", "rbSubmitTo", "cmbEmp", "FDOE |. Doe |. ", "txtMemo", "please check")
