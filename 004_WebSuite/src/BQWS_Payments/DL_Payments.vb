@@ -192,9 +192,9 @@ Namespace BQWS_Payments
 
 #Region "Time and expense lines (disbursements)"
         Private Const LinesSql As String =
-            "SELECT TimeEntry.TEID AS ID, TimeEntry.TEDate AS LineDate, TimeEntry.ProjectID, TimeEntry.EmployeeID, TimeEntry.ActivityID AS ActExpID, TimeEntry.TEDescription AS Description, TimeEntry.TEHours * TimeEntry.TEBillRate AS Amount, 'TE' AS LineType, TransactionTable.TransactionInvNum " &
+            "SELECT TimeEntry.TEID AS ID, TimeEntry.TEDate AS LineDate, TimeEntry.ProjectID, TimeEntry.EmployeeID, TimeEntry.ActivityID AS ActExpID, TimeEntry.TEDescription AS Description, TimeEntry.TEHours * TimeEntry.TEBillRate AS Amount, '1' AS LineType, TransactionTable.TransactionInvNum " &
             "FROM TimeEntry INNER JOIN TransactionTable ON TimeEntry.TransactionID = TransactionTable.TransactionID WHERE TransactionTable.TransactionInvNum = ? AND TransactionTable.ProjectID = ? " &
-            "UNION ALL SELECT ExpenseLog.ELID, ExpenseLog.ELDate, ExpenseLog.ProjectID, ExpenseLog.EmployeeID, ExpenseLog.ExpID, ExpenseLog.ELDescription, ExpenseLog.ELChgAmt, 'EL', TransactionTable.TransactionInvNum " &
+            "UNION ALL SELECT ExpenseLog.ELID, ExpenseLog.ELDate, ExpenseLog.ProjectID, ExpenseLog.EmployeeID, ExpenseLog.ExpID, ExpenseLog.ELDescription, ExpenseLog.ELChgAmt, '0', TransactionTable.TransactionInvNum " &
             "FROM ExpenseLog INNER JOIN TransactionTable ON ExpenseLog.TransactionID = TransactionTable.TransactionID WHERE TransactionTable.TransactionInvNum = ? AND TransactionTable.ProjectID = ?"
 
         ''' <summary>Replaces pDetails' lines of invoice pInvNum (project pProjectID) with the invoice's time and expense lines and what was paid on each.</summary>
@@ -213,7 +213,7 @@ Namespace BQWS_Payments
                                          ByVal pBalance As Double, ByVal pAmountApplied As Double, ByVal pInvNum As String, ByVal pProjectID As String) As DataTable
             Dim service As Double = 0, expense As Double = 0
             For Each r As DataRow In pDetails.Select("[Inv #] = '" & pInvNum.Replace("'", "''") & "' AND ProjectID = '" & pProjectID.Replace("'", "''") & "'")
-                If CStr(r("Type")) = "TE" Then service += CDbl(r("Balance")) Else expense += CDbl(r("Balance"))
+                If CStr(r("Type")) = "1" Then service += CDbl(r("Balance")) Else expense += CDbl(r("Balance"))
             Next
             HttpContext.Current.Session("ServiceBalance") = service
             HttpContext.Current.Session("ExpenseBalance") = expense
@@ -242,10 +242,9 @@ Namespace BQWS_Payments
             Exec("DELETE FROM TransactionDisbursement WHERE PayID = ?", New Guid(pPayID.Trim("'"c, "{"c, "}"c, " "c)))
         End Sub
 
-        ''' <summary>The lines of invoice pInvNum with what the selected payment (PreviousPayId) applied to each.</summary>
+        ''' <summary>The lines of invoice pInvNum (in the payment screen's details layout) with what the selected payment (PreviousPayId) applied to each.</summary>
         Public Function GetTEandELDetailsOFPaidInvoice(ByVal pInvNum As String, ByVal pProjectID As String, ByVal pPaid As Double, ByVal pAmount As Double) As DataTable
-            Dim dt As DataTable = Table(LinesSql, pInvNum, pProjectID, pInvNum, pProjectID)
-            dt.Columns.Add("AmountApplied", GetType(Double))
+            Dim dt As DataTable = GetTEandELDetails(Payment.fdt_PayDetails.Clone(), pInvNum, pProjectID)
             For Each r As DataRow In dt.Rows
                 r("AmountApplied") = Scalar("SELECT SUM(AmountApplied) FROM TransactionDisbursement WHERE LineID = ? AND PayID = ?", r("ID"), PrevPayGuid)
             Next
