@@ -176,4 +176,17 @@ Public Class ApprovalAndPaymentsTests
         Assert.Equal("3|FDOE", Sql("SELECT ApprovalStatus || '|' || ApprovedBy FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000003'"))
         Assert.Equal("please check", Sql("SELECT Notes FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000003' AND WorkFlowAction = 3"))
     End Sub
+
+    <Fact>
+    Public Sub ClientStatementPrintsWithTheAsOfDateSelection()
+        SeedInvoice(7)
+        Dim b = host.SignIn()
+        b.Get("Billing/Statements.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "InvoiceDateFilters$1", "InvoiceDateFilters", "Invoices as of", "cmbStatDate", "12/31/2026")
+        b.Post("cmdPrint", "cmbStatDate", "12/31/2026")
+        Assert.Contains("ReportCenter/Report_View.aspx", b.Html)
+        b.Get("ReportCenter/Report_View.aspx")
+        Assert.Contains("Statement(by Client).rpt", b.Html)
+        Assert.Contains("{TransactionTable.InvoiceDate} &lt;=(Date(2026,12,31) )", b.Html)
+    End Sub
 End Class
