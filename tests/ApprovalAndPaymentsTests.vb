@@ -55,7 +55,7 @@ Public Class ApprovalAndPaymentsTests
 
     <Fact>
     Public Sub RetainerPaysOnlyWhatIsAvailableAndAVoidedPaymentLeavesTheBooks()
-        Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_FRMINVREV_VOIDINVOICES', '-1') ON CONFLICT DO NOTHING")
+        Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_FRMINVREV_VOIDINVOICES', '-1') ON CONFLICT (ParamName) DO UPDATE SET ParamValue = '-1'")
         Dim b = OpenPayments(2)
         b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "PAY2")
         b.Post("btnSave", "chkApplyRet", "on", "txtAmount", "50", "txtrem", "0", "grdApplyPayments$ctl02$chkSelInv", Nothing)
