@@ -145,4 +145,17 @@ Public Class BillingReportsTests
         Assert.Equal("0", Sql("SELECT COUNT(*) FROM TransactionTable WHERE TransactionInvNum = '1001'"))
         Assert.Equal("N|", Sql("SELECT TEBillStatus || '|' || COALESCE(TransactionID::text, '') FROM TimeEntry WHERE TEID = '21111111-2222-3333-4444-555555555555'"))
     End Sub
+    <Fact>
+    Public Sub RetainerInvoiceIsCreatedListedAndDeleted()
+        SeedInvoice()
+        Dim b = host.SignIn()
+        b.Get("Billing/RetainerInvoice.aspx?pProjectID=P100")
+        ' The project picker's script puts the project's client in HiddenFieldClientID.
+        b.Post(Nothing, "__EVENTTARGET", "lnkProcess", "txtRetainerAmount", "500", "txtDescription", "Retainer for design", "HiddenFieldClientID", "ACME")
+        Assert.Contains("Retainer for design", b.Html)
+        Assert.Equal("P100|ACME|500.0000", Sql("SELECT ProjectID || '|' || ClientID || '|' || TransactionInvBillAmt FROM RetainerHistory WHERE TransactionMemo = 'Retainer for design'"))
+        Dim delete = Text.RegularExpressions.Regex.Match(b.Html, "name=""(gridRI\$ctl\d+\$imgDeleteButton)""").Groups(1).Value
+        b.Post(delete)
+        Assert.Equal("0", Sql("SELECT COUNT(*) FROM RetainerHistory WHERE TransactionMemo = 'Retainer for design'"))
+    End Sub
 End Class
