@@ -82,7 +82,7 @@ Public Class BillingReportsTests
     End Sub
 
     <Fact>
-    Public Sub ReportCenterOpensACatalogueReportInTheViewer()
+    Public Sub ReportCenterOpensACatalogueReportInTheViewerAndMemorizesIt()
         Sql("INSERT INTO ReportList (ReportID, ReportName, ReportFileName, ReportGroup, isSystemReport) VALUES ('31111111-2222-3333-4444-555555555555', 'Invoice Register', 'Invoice Register.rpt', 'Billing', -1) ON CONFLICT DO NOTHING")
         Dim folder = Path.Combine(WebSuiteHost.Root, "004_WebSuite", "src", "Reports", "Billing")
         Directory.CreateDirectory(folder)
@@ -98,6 +98,9 @@ Public Class BillingReportsTests
             Assert.Contains("Invoice Register.rpt", b.Text("lblReportName"))
             b.Post(Nothing, "__EVENTTARGET", "lnkViewReport")
             Assert.Contains("window.open('Report_View.aspx'", b.Html)
+            b.Post(Nothing, "__EVENTTARGET", "lnkMemorize")
+            b.Post(Nothing, "__EVENTTARGET", "lnkMemorizeOk", "txtMemorizeReportName", "My register")
+            Assert.Equal("Invoice Register.rpt", Sql("SELECT QueryReport FROM Query WHERE QueryName = 'My register'"))
             b.Get("ReportCenter/Report_View.aspx")
             Assert.Contains("<h2>Invoice Register.rpt</h2>", b.Html)
         Finally
