@@ -124,7 +124,7 @@
                 </asp:TemplateColumn>
                 <asp:TemplateColumn>
                     <HeaderTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /></HeaderTemplate>
-                    <ItemTemplate><asp:CheckBox ID="chkSelected" runat="server" /></ItemTemplate>
+                    <ItemTemplate><asp:CheckBox ID="chkSelected" runat="server" AutoPostBack="True" OnCheckedChanged="chkSelect_Clicked" /></ItemTemplate>
                 </asp:TemplateColumn>
                 <asp:TemplateColumn HeaderText="Inv#" SortExpression="Inv#">
                     <ItemTemplate><asp:TextBox ID="txtInvoiceNo" runat="server" Text='<%# Eval("Inv#") %>' /></ItemTemplate>
