@@ -161,4 +161,18 @@ Public Class BillingReportsTests
         b.Post(delete)
         Assert.Equal("0", Sql("SELECT COUNT(*) FROM RetainerHistory WHERE TransactionMemo = 'Retainer for design'"))
     End Sub
+    <Fact>
+    Public Sub MemorizedInvoiceIsScheduledListedAndDeleted()
+        SeedInvoice()
+        Dim b = host.SignIn()
+        b.Get("Billing/MemorizedInvoicesMain.aspx?TransactionID=11111111-2222-3333-4444-555555555555&TransactionInvNum=1001&TransactionInvBillAmt=1500&CalledFrom=IR")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtName", "Monthly design fee", "ddFrequency", "Monthly", "grpExpire", "optNeverExpires",
+               "grpProcess", "optProcessedBy", "txtProcessedByEmp", "SUPERVISOR", "grpInvNo", "optNextInvoiceNo")
+        Assert.Equal("Monthly|11111111-2222-3333-4444-555555555555", Sql("SELECT Frequency || '|' || TransactionID FROM RecurringSchedules WHERE RecurringName = 'Monthly design fee'"))
+        b.Get("Billing/MemorizedInvoicesMain.aspx")
+        Assert.Contains("Monthly design fee", b.Html)
+        Dim delete = Text.RegularExpressions.Regex.Match(b.Html, "name=""(gridMI\$ctl\d+\$imgDeleteButton)""").Groups(1).Value
+        b.Post(delete)
+        Assert.Equal("0", Sql("SELECT COUNT(*) FROM RecurringSchedules WHERE RecurringName = 'Monthly design fee'"))
+    End Sub
 End Class

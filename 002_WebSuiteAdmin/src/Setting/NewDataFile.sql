@@ -1223,6 +1223,7 @@ GO
 CREATE TABLE RecurringSchedules (
     RecurringID uniqueidentifier NOT NULL,
     AlertType int,
+    BQTableID int,
     CreatedBy nvarchar(50),
     Description nvarchar(255),
     EmployeeID nvarchar(50),
