@@ -22,14 +22,25 @@ Public Class BillingReportsTests
                ON CONFLICT (TEID) DO UPDATE SET TransactionID = EXCLUDED.TransactionID, TEBillStatus = 'P';")
     End Sub
 
-    ' Invoice review signed in, with the seeded invoice listed.
-    Private Function OpenInvoiceReview() As Browser
+    ' A screen opened signed in, with the seeded invoice in place.
+    Private Function SignedInAt(path As String) As Browser
         SeedInvoice()
         Dim b = host.SignIn()
-        b.Get("Billing/InvReview.aspx")
+        b.Get(path)
+        Return b
+    End Function
+
+    ' Invoice review signed in, with the seeded invoice listed.
+    Private Function OpenInvoiceReview() As Browser
+        Dim b = SignedInAt("Billing/InvReview.aspx")
         b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
         Return b
     End Function
+
+    ' Presses an image button of the first row of a grid.
+    Private Shared Sub PressFirstRowButton(b As Browser, grid As String, button As String)
+        b.Post(Text.RegularExpressions.Regex.Match(b.Html, "name=""(" & grid & "\$ctl\d+\$" & button & ")""").Groups(1).Value)
+    End Sub
 
     Private Function Sql(command As String) As String
         host.EnsureDataFile()
@@ -131,9 +142,7 @@ Public Class BillingReportsTests
     End Sub
     <Fact>
     Public Sub BillingScheduleKeepsADatedAmountForAProject()
-        SeedInvoice()
-        Dim b = host.SignIn()
-        b.Get("Billing/BillingSchedule.aspx")
+        Dim b = SignedInAt("Billing/BillingSchedule.aspx")
         b.Post(Nothing, "__EVENTTARGET", "txtProj", "txtProj", "P100")
         b.Post("cmdNew")
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtBill", "1", "ddMonth", "3", "ddDay", "15", "ddYear", "2019", "txtAmtEdtble", "2500", "txtPerCntAmtEdtble", "25", "txtBSNotesEdtble", "First phase")
@@ -150,29 +159,23 @@ Public Class BillingReportsTests
     End Sub
     <Fact>
     Public Sub RetainerInvoiceIsCreatedListedAndDeleted()
-        SeedInvoice()
-        Dim b = host.SignIn()
-        b.Get("Billing/RetainerInvoice.aspx?pProjectID=P100")
+        Dim b = SignedInAt("Billing/RetainerInvoice.aspx?pProjectID=P100")
         ' The project picker's script puts the project's client in HiddenFieldClientID.
         b.Post(Nothing, "__EVENTTARGET", "lnkProcess", "txtRetainerAmount", "500", "txtDescription", "Retainer for design", "HiddenFieldClientID", "ACME")
         Assert.Contains("Retainer for design", b.Html)
         Assert.Equal("P100|ACME|500.0000", Sql("SELECT ProjectID || '|' || ClientID || '|' || TransactionInvBillAmt FROM RetainerHistory WHERE TransactionMemo = 'Retainer for design'"))
-        Dim delete = Text.RegularExpressions.Regex.Match(b.Html, "name=""(gridRI\$ctl\d+\$imgDeleteButton)""").Groups(1).Value
-        b.Post(delete)
+        PressFirstRowButton(b, "gridRI", "imgDeleteButton")
         Assert.Equal("0", Sql("SELECT COUNT(*) FROM RetainerHistory WHERE TransactionMemo = 'Retainer for design'"))
     End Sub
     <Fact>
     Public Sub MemorizedInvoiceIsScheduledListedAndDeleted()
-        SeedInvoice()
-        Dim b = host.SignIn()
-        b.Get("Billing/MemorizedInvoicesMain.aspx?TransactionID=11111111-2222-3333-4444-555555555555&TransactionInvNum=1001&TransactionInvBillAmt=1500&CalledFrom=IR")
+        Dim b = SignedInAt("Billing/MemorizedInvoicesMain.aspx?TransactionID=11111111-2222-3333-4444-555555555555&TransactionInvNum=1001&TransactionInvBillAmt=1500&CalledFrom=IR")
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtName", "Monthly design fee", "ddFrequency", "Monthly", "grpExpire", "optNeverExpires",
                "grpProcess", "optProcessedBy", "txtProcessedByEmp", "SUPERVISOR", "grpInvNo", "optNextInvoiceNo")
         Assert.Equal("Monthly|11111111-2222-3333-4444-555555555555", Sql("SELECT Frequency || '|' || TransactionID FROM RecurringSchedules WHERE RecurringName = 'Monthly design fee'"))
         b.Get("Billing/MemorizedInvoicesMain.aspx")
         Assert.Contains("Monthly design fee", b.Html)
-        Dim delete = Text.RegularExpressions.Regex.Match(b.Html, "name=""(gridMI\$ctl\d+\$imgDeleteButton)""").Groups(1).Value
-        b.Post(delete)
+        PressFirstRowButton(b, "gridMI", "imgDeleteButton")
         Assert.Equal("0", Sql("SELECT COUNT(*) FROM RecurringSchedules WHERE RecurringName = 'Monthly design fee'"))
     End Sub
 End Class
