@@ -43,7 +43,7 @@
         <a id="tab_projectcenter" runat="server" href="javascript:pageLoad('ProjectCenter/frmProjectCenterListView.aspx')">projectcenter</a>
         <a id="tab_activity" runat="server">activity</a>
         <a id="tab_expense" runat="server">expense</a>
-        <a id="tab_term" runat="server" href="javascript:pageLoad('Terms/Terms.aspx')">term</a>
+        <a id="tab_term" runat="server" href="javascript:pageLoad('ApplicationSettings/Terms.aspx')">term</a>
         <a id="tab_linkedDocuments" runat="server" href="javascript:pageLoad('FileAttach/LinkedDocuments.aspx')">linkedDocuments</a>
         <a id="tab_Workflow" runat="server" href="javascript:pageLoad('Workflow/frmWorkflow.aspx')">Workflow</a>
         <a id="tab_todo" runat="server" href="javascript:pageLoad('ToDo/frmTasks.aspx')">todo</a>
@@ -66,7 +66,7 @@
         <a id="tab_projectjournal" runat="server">projectjournal</a>
         <a id="tab_allocate" runat="server" href="javascript:pageLoad('Project/AllocateHrsUnits.aspx')">allocate</a>
         <a id="tab_assign" runat="server" href="javascript:pageLoad('Project/Assign.aspx')">assign</a>
-        <a id="tab_currencymanager" runat="server" href="javascript:pageLoad('Currency/CurrencyMultiplier.aspx')">currencymanager</a>
+        <a id="tab_currencymanager" runat="server" href="javascript:pageLoad('ApplicationSettings/CurrencyMultiplier.aspx')">currencymanager</a>
         <a id="tab_chartofaccount" runat="server" href="javascript:pageLoad('ChartofAccounts/ChartofAccounts.aspx')">chartofaccount</a>
         <a id="tab_vendorbill" runat="server">vendorbill</a>
         <a id="tab_purchaseorder" runat="server">purchaseorder</a>
