@@ -10,7 +10,13 @@ export MONO_IOMAP=all PATH=$top/stubs:$PATH
 pgbin=$(ls -d /usr/lib/postgresql/*/bin | tail -n 1)
 stop() {
   [ -f "$run/nginx.pid" ] && kill "$(cat "$run/nginx.pid")" 2>/dev/null || true
-  for p in fastcgi smtp; do [ -f "$run/$p.pid" ] && kill "$(cat "$run/$p.pid")" 2>/dev/null || true; rm -f "$run/$p.pid"; done
+  for p in fastcgi smtp; do
+    if [ -f "$run/$p.pid" ]; then
+      pid=$(cat "$run/$p.pid"); kill "$pid" 2>/dev/null || true
+      for i in $(seq 50); do kill -0 "$pid" 2>/dev/null || break; sleep 0.2; done
+      rm -f "$run/$p.pid"
+    fi
+  done
   [ -d "$run/pgdata" ] && runuser -u postgres -- "$pgbin/pg_ctl" -D "$run/pgdata" -m fast stop >/dev/null 2>&1 || true
 }
 if [ "$1" = stop ]; then stop; echo stopped; exit 0; fi
