@@ -158,4 +158,30 @@ Public Class ProjectsTests
         b.Post("cmddelete")
         Assert.DoesNotContain(">GEN:VAC</td>", b.Html)
     End Sub
+
+    <Fact>
+    Public Sub ReAssignMovesControlRowsToAnotherEmployee()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub) VALUES ('RA1', 'Ann', 'One', 'Active', 0), ('RA2', 'Bob', 'Two', 'Active', 0);" &
+                 "INSERT INTO ProjectControl (ProjectControlID, ProjectID, ControlType, ControlID) VALUES ('{6f1d2c3e-0000-4000-8000-000000000001}', 'REAS1:', 1, 'RA1');")
+        Dim b = WithProject("REAS1")
+        b.Get("Project/Re-AssignEmployee.aspx")
+        b.Post("cmbSave", "cmbEmpToReassign", "RA1", "cmbReassignWith", "RA2")
+        b.Get("Project/ProjectEdit.aspx?ProjectID=REAS1:&ProjectLevel=1")
+        b.Get("Project/ProjectControl.aspx?pSViewBY=pPC&pReturnFrom=pProject")
+        b.Post(Nothing, "__EVENTTARGET", "rbEmployee", "AssignType", "rbEmployee")
+        Assert.Matches(">RA2</td><td>[^<]*</td><td>\s*<input[^>]*checked", b.Html)
+        Assert.DoesNotMatch(">RA1</td><td>[^<]*</td><td>\s*<input[^>]*checked", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub AssignGivesCheckedProjectsTheFeeSchedule()
+        host.Sql("INSERT INTO FeeSchedule (FSID, FSName) VALUES ('FS9', 'Standard rates');")
+        Dim b = WithProject("ASGN1")
+        b.Get("Project/Assign.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "500")
+        b.Post(Nothing, "__EVENTTARGET", "txtAssignFS", "txtAssignFS", "FS9")
+        Dim box = Regex.Match(b.Html, ">ASGN1:</td>(?:<td>[^<]*</td>){3}<td>\s*<input[^>]*name=""([^""]+)""").Groups(1).Value
+        b.Post("cmdSaveFS", box, "on")
+        Assert.Equal("FS9", Field(b, "ASGN1:", "cmbFS2"))
+    End Sub
 End Class
