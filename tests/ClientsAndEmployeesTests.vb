@@ -16,14 +16,14 @@ Public Class ClientsAndEmployeesTests
     End Function
 
     ''' <summary>A new client saved through the editor (list's New).</summary>
-    Private Shared Function NewClient(b As Browser, id As String, company As String) As Browser
+    Friend Shared Function NewClient(b As Browser, id As String, company As String) As Browser
         b.Get("Client/Client.aspx")
         b.Post("cmdNew")
         b.Post("cmdSave", "txtCliID", id, "txtCliCo", company, "txtLastName", "Lee", "txtCliCity", "Austin")
         Return b
     End Function
 
-    Private Shared Function NewEmployee(b As Browser, id As String) As Browser
+    Friend Shared Function NewEmployee(b As Browser, id As String) As Browser
         b.Get("Employee/Employee.aspx")
         b.Post("cmdNew")
         b.Post("cmdSave", "txtEmpID", id, "txtEmpFName", "Ann", "txtEmpLName", "Smith", "txtEmpBR", "85", "txtEmpCR", "40")
