@@ -12,6 +12,8 @@ Public Class Browser
     Public Sub New()
         client = New HttpClient(New HttpClientHandler() With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = True}) With {
             .BaseAddress = New Uri(WebSuiteHost.BaseUrl), .Timeout = TimeSpan.FromMinutes(5)}
+        ' Pages read the user agent as every browser sends one.
+        client.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0")
     End Sub
 
     Public Function [Get](path As String) As String
@@ -42,7 +44,11 @@ Public Class Browser
         Next
         If button IsNot Nothing Then fields(button) = "x" : fields(button & ".x") = "1" : fields(button & ".y") = "1"
         Dim action = WebUtility.HtmlDecode(Regex.Match(Html, "<form[^>]*action=""([^""]*)""", RegexOptions.IgnoreCase).Groups(1).Value)
-        Return Take(client.PostAsync(New Uri(New Uri(Url), action), New FormUrlEncodedContent(fields)).Result)
+        ' Pages read the referring page on a post back (UrlReferrer), as a browser sends it.
+        client.DefaultRequestHeaders.Referrer = New Uri(Url)
+        ' Encoded here rather than by FormUrlEncodedContent, whose escaping refuses a large view state under Mono.
+        Dim body = String.Join("&", fields.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value)))
+        Return Take(client.PostAsync(New Uri(New Uri(Url), action), New StringContent(body, System.Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
     End Function
 
     ''' <summary>The text of the element with the given id (a label, span or link).</summary>

@@ -1,0 +1,147 @@
+Imports System.Net
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>Time and expense entry (sheet view, expense log, simple time card and expense log, timer) and budgets.</summary>
+<Collection("WebSuite")>
+Public Class TimeExpenseTests
+    Private ReadOnly host As WebSuiteHost
+    Private Shared seeded As Boolean
+
+    Public Sub New(host As WebSuiteHost)
+        Me.host = host
+        If seeded Then Return
+        seeded = True
+        ' A project, an activity and an expense code (numbers as the editors store them: 0, not empty).
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('TEC1');" &
+                 "INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectConType) VALUES ('TEP1', 'TEC1', 'Site', 'Active', 'Hourly');" &
+                 "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, DefaultGroupID) VALUES ('TE:DES', 'TE', 'DES', 'Design', -1, 'ALL');" &
+                 "INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, DefaultGroupID) VALUES ('TE:MIL', 'TE', 'MIL', 'Mileage', -1, 0.5, 'ALL');" &
+                 "DO $$ DECLARE t text; c text; BEGIN FOR t, c IN SELECT table_name, column_name FROM information_schema.columns " &
+                 "WHERE table_name IN ('client', 'project', 'activity', 'expense') AND data_type IN ('smallint', 'integer', 'numeric', 'double precision') LOOP " &
+                 "EXECUTE format('UPDATE %I SET %I = 0 WHERE %I IS NULL', t, c, c); END LOOP; END $$;")
+    End Sub
+
+    Private Shared Function Value(b As Browser, name As String) As String
+        Dim tag = Regex.Match(b.Html, "<input[^>]*name=""" & Regex.Escape(name) & """[^>]*>").Value
+        Return WebUtility.HtmlDecode(Regex.Match(tag, "value=""([^""]*)""").Groups(1).Value)
+    End Function
+
+    ''' <summary>The grid row (postback name prefix) whose text holds the given description.</summary>
+    Private Shared Function Row(b As Browser, grid As String, text As String) As String
+        For Each m As Match In Regex.Matches(b.Html, "(?s)<tr[^>]*>.*?</tr>")
+            If m.Value.Contains(text) Then Return Regex.Match(m.Value, grid & "\$ctl\d+").Value
+        Next
+        Return ""
+    End Function
+
+    ''' <summary>The grid row (name prefix) of the input box holding the given value, or of the first empty box when value is "".</summary>
+    Private Shared Function InputRow(b As Browser, grid As String, box As String, value As String) As String
+        For Each m As Match In Regex.Matches(b.Html, "<input[^>]*name=""(" & grid & "\$ctl\d+)\$" & box & """[^>]*>")
+            If If(value = "", Not m.Value.Contains("value="), m.Value.Contains("value=""" & value & """")) Then Return m.Groups(1).Value
+        Next
+        Return ""
+    End Function
+
+    Private Shared Function RowCount(b As Browser, text As String) As Integer
+        Return Regex.Matches(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*" & Regex.Escape(text)).Count
+    End Function
+
+    <Fact>
+    Public Sub SheetViewSavesUpdatesCopiesAndDeletesTimeEntries()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "TEP1", "txtActivity", "TE:DES", "txtaHours", "3", "txtTEDescription", "Sheet layout")
+        b.Post("cmdRefresh")
+        Dim r = Row(b, "gridTE", "Sheet layout")
+        Assert.NotEqual("", r)
+        b.Post(Nothing, "__EVENTTARGET", r & "$ctl00")
+        Assert.Equal("3", Value(b, "txtaHours"))
+        b.Post("cmdUpdate", "txtaHours", "5", "txtTEDescription", "Sheet rework")
+        b.Post("cmdRefresh")
+        Assert.Contains("5.0000", b.Html)
+        r = Row(b, "gridTE", "Sheet rework")
+        b.Post(Nothing, "__EVENTTARGET", "LnkPaste", r & "$chkSelected", "on")
+        b.Post(Nothing, "__EVENTTARGET", "LnkPaste", r & "$chkSelected", "on")
+        Assert.Equal(2, RowCount(b, "Sheet rework"))
+        b.Post(Nothing, "__EVENTTARGET", Row(b, "gridTE", "Sheet rework") & "$ctl00")
+        b.Post("cmdDelete")
+        b.Post("cmdRefresh")
+        Assert.Equal(1, RowCount(b, "Sheet rework"))
+    End Sub
+
+    <Fact>
+    Public Sub ExpenseLogSavesEditsAndDeletesExpenses()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/EL1.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "TEP1", "txtExpense", "TE:MIL", "txtUnits", "10", "txtCost", "0.5", "txtForeignCost", "0.5", "txtELDescription", "Site trip")
+        b.Post("cmdReturn")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR")
+        Dim r = Row(b, "gridEL", "Site trip")
+        Assert.Contains("$5.0000", Regex.Match(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*Site trip.*?</tr>").Value)
+        b.Post(Nothing, "__EVENTTARGET", r & "$ctl00")
+        b.Post("cmdSave", "txtUnits", "12")
+        b.Post("cmdReturn")
+        b.Post("cmdRefresh")
+        Assert.Contains("$6.0000", b.Html)
+        b.Post(Nothing, "__EVENTTARGET", Row(b, "gridEL", "Site trip") & "$ctl00")
+        b.Post("cmdDelete")
+        Assert.Equal(0, RowCount(b, "Site trip"))
+    End Sub
+
+    <Fact>
+    Public Sub SimpleTimeCardSavesAWeekRow()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/SimpleTE.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR")
+        Dim r = InputRow(b, "gridTESimple", "txtProjectID", "")
+        b.Post("cmdSave", r & "$txtProjectID", "TEP1", r & "$txtActivityID", "TE:DES", r & "$H1", "4", r & "$H2", "2.5", r & "$txtTEDescription", "Week design")
+        b.Get("TimeExpense/SimpleTE.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR")
+        r = InputRow(b, "gridTESimple", "txtTEDescription", "Week design")
+        Assert.Equal("4.0000", Value(b, r & "$H1"))
+        Assert.Equal("2.5000", Value(b, r & "$H2"))
+    End Sub
+
+    <Fact>
+    Public Sub SimpleExpenseLogSavesAWeekRow()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/SimpleEL.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR")
+        Dim r = InputRow(b, "gridELSimple", "txtProjectID", "")
+        b.Post("cmdSave", r & "$txtProjectID", "TEP1", r & "$txtExpID", "TE:MIL", r & "$H3", "7", r & "$txtELDescription", "Weekly miles")
+        b.Get("TimeExpense/EL1.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR", "cmbPeriod", "Month")
+        Assert.Contains("$3.5000", Regex.Match(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*Weekly miles.*?</tr>").Value)
+    End Sub
+
+    <Fact>
+    Public Sub TimerLogsTheElapsedTimeAsATimeEntry()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/WbfrmTimer.aspx")
+        b.Post("btnLog", "txtTime", "1.5", "time", "01:30", "txtStartTime", "9:00 AM", "txtempProj", "TEP1", "txtempproj2", "SUPERVISOR", "txtActivity", "TE:DES", "txtTEDescription", "Timed call")
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR")
+        Assert.Contains("1.5000", Regex.Match(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*Timed call.*?</tr>").Value)
+    End Sub
+
+    <Fact>
+    Public Sub BudgetGetsAServiceLineAndLosesIt()
+        Dim b = host.SignIn()
+        b.Get("Budget/NewBudget.aspx?CreatedBy=SUPERVISOR&SfsID=&EfsID=")
+        b.Post("cmdNewOk", "txtNewID", "TB-1", "txtNewDesc", "Site budget")
+        b.Get("Budget/Budget.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddBudgetId", "ddBudgetId", "TB-1")
+        b.Post(Nothing, "__EVENTTARGET", "lnkAddNewAct")
+        b.Post(Nothing, "__EVENTTARGET", "txtact", "txtEmp", "SUPERVISOR", "txtact", "TE:DES")
+        b.Post("cmdSave", "txtHrs", "40", "txtRate", "100", "txtDesc", "Design hours")
+        Assert.Equal(1, RowCount(b, "Design hours"))
+        b.Get("Budget/Budget.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddBudgetId", "ddBudgetId", "TB-1")
+        Dim r = Row(b, "gridService", "Design hours")
+        b.Post(r & "$imgDeleteButtonSrvc")
+        Assert.Equal(0, RowCount(b, "Design hours"))
+    End Sub
+End Class
