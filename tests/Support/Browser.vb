@@ -22,6 +22,28 @@ Public Class Browser
 
     ''' <summary>Posts the current page's form, pressing the named submit button, with name/value pairs set.</summary>
     Public Function Post(button As String, ParamArray nameValues() As String) As String
+        ' Encoded here rather than by FormUrlEncodedContent, whose escaping refuses a large view state under Mono.
+        Dim body = String.Join("&", FormFields(button, nameValues).Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value)))
+        Return Take(client.PostAsync(FormAction(), New StringContent(body, System.Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
+    End Function
+
+    ''' <summary>Posts the current page's form as multipart/form-data with a file in the upload box fileField.</summary>
+    Public Function PostFile(button As String, fileField As String, fileName As String, content As Byte(), ParamArray nameValues() As String) As String
+        Dim body As New MultipartFormDataContent()
+        For Each f In FormFields(button, nameValues)
+            body.Add(New StringContent(f.Value), f.Key)
+        Next
+        body.Add(New ByteArrayContent(content), fileField, fileName)
+        Return Take(client.PostAsync(FormAction(), body).Result)
+    End Function
+
+    Private Function FormAction() As Uri
+        ' Pages read the referring page on a post back (UrlReferrer), as a browser sends it.
+        client.DefaultRequestHeaders.Referrer = New Uri(Url)
+        Return New Uri(New Uri(Url), WebUtility.HtmlDecode(Regex.Match(Html, "<form[^>]*action=""([^""]*)""", RegexOptions.IgnoreCase).Groups(1).Value))
+    End Function
+
+    Private Function FormFields(button As String, nameValues() As String) As Dictionary(Of String, String)
         Dim fields As New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(Html, "<input([^>]*)>", RegexOptions.IgnoreCase)
             Dim a = m.Groups(1).Value
@@ -43,12 +65,7 @@ Public Class Browser
             If nameValues(i + 1) Is Nothing Then fields.Remove(nameValues(i)) Else fields(nameValues(i)) = nameValues(i + 1)
         Next
         If button IsNot Nothing Then fields(button) = "x" : fields(button & ".x") = "1" : fields(button & ".y") = "1"
-        Dim action = WebUtility.HtmlDecode(Regex.Match(Html, "<form[^>]*action=""([^""]*)""", RegexOptions.IgnoreCase).Groups(1).Value)
-        ' Pages read the referring page on a post back (UrlReferrer), as a browser sends it.
-        client.DefaultRequestHeaders.Referrer = New Uri(Url)
-        ' Encoded here rather than by FormUrlEncodedContent, whose escaping refuses a large view state under Mono.
-        Dim body = String.Join("&", fields.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value)))
-        Return Take(client.PostAsync(New Uri(New Uri(Url), action), New StringContent(body, System.Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
+        Return fields
     End Function
 
     ''' <summary>The text of the element with the given id (a label, span or link).</summary>

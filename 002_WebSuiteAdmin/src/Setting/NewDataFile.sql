@@ -587,10 +587,10 @@ CREATE TABLE EmployeeProjectData (
 GO
 
 CREATE TABLE EmpSecurityTemplate (
-    SettingName nvarchar(255) NOT NULL,
     ModuleID int NOT NULL,
-    LastUpdated datetime,
+    SettingName nvarchar(255) NOT NULL,
     Settings ntext,
+    LastUpdated datetime,
     PRIMARY KEY (SettingName, ModuleID)
 )
 GO
@@ -656,9 +656,9 @@ CREATE TABLE ExpenseLog (
     ELCost decimal(18,4),
     ELUnits decimal(18,4),
     ELMarkup float,
-    ELTax1 smallint,
-    ELTax2 smallint,
-    ELTax3 smallint,
+    ELTax1 decimal(18,4),
+    ELTax2 decimal(18,4),
+    ELTax3 decimal(18,4),
     ELDate datetime,
     ApprovalStatus int,
     ApprovedBy nvarchar(50),
@@ -1343,9 +1343,9 @@ CREATE TABLE TimeEntry (
     TEMemoExists smallint,
     TEOT smallint,
     TEPosted smallint,
-    tetax1 smallint,
-    tetax2 smallint,
-    tetax3 smallint,
+    tetax1 decimal(18,4),
+    tetax2 decimal(18,4),
+    tetax3 decimal(18,4),
     TETaxFlag smallint,
     TEXtraWork smallint,
     TransactionID uniqueidentifier,
