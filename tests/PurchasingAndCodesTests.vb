@@ -1,0 +1,165 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>Vendors, purchase orders, receipts, vendor bills; activity and expense codes; fee schedules.</summary>
+<Collection("WebSuite")>
+Public Class PurchasingAndCodesTests
+    Private ReadOnly host As WebSuiteHost
+
+    Public Sub New(host As WebSuiteHost)
+        Me.host = host
+        host.Sql("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('PC1', 'Purchase Client', 'Active') ON CONFLICT DO NOTHING;" &
+                 "INSERT INTO Project (ProjectID, ClientID, ProjectName, AutoApproveTE, AutoApproveEL) VALUES ('PP1', 'PC1', 'Purchase Project', 0, 0) ON CONFLICT DO NOTHING;" &
+                 "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, IsInActive) VALUES ('PA:SRV', 'PA', 'SRV', 'Service', 0) ON CONFLICT DO NOTHING;" &
+                 "INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, IsInActive) VALUES ('PX:MAT', 'PX', 'MAT', 'Material', 0) ON CONFLICT DO NOTHING;")
+    End Sub
+
+    ''' <summary>The name of the first grid row control with the given id.</summary>
+    Private Shared Function RowControl(b As Browser, grid As String, id As String) As String
+        Return Regex.Match(b.Html, "(" & grid & "\$ctl\d+\$" & id & ")").Groups(1).Value
+    End Function
+
+    Private Shared Function Click(b As Browser, target As String, ParamArray nameValues() As String) As String
+        Return b.Post(Nothing, {"__EVENTTARGET", target}.Concat(nameValues).ToArray())
+    End Function
+
+    Private Shared Function NewVendor(b As Browser, id As String) As Browser
+        b.Get("Vendor/Vendor.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpID", id, "txtEmpFName", "Val", "txtEmpLName", "Vend", "txtCompany", id & " Supply")
+        Return b
+    End Function
+
+    Private Shared Function NewPO(b As Browser, number As String, vendor As String) As Browser
+        b.Get("PurchaseOrder/PurchaseOrder.aspx")
+        Click(b, "LnkNewRecord")
+        b.Post("cmdSave", "TxtPONOAjx", number, "TxtAjxVendor", vendor, "cmbShipTo", "3", "txtShipAddress", "1 Main St",
+               "txtProjectIDajxForPoDet", "PP1", "txtItemIDajxForPoDet", "PX:MAT", "txtUnits", "10", "txtrate", "5", "TxtDescription", "Bolts")
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub VendorListAddsFindsAndDeletesAVendor()
+        Dim b = NewVendor(host.SignIn(), "TV1")
+        b.Get("Vendor/Vendor.aspx")
+        b.Post("cmdFind", "txtFind", "TV1")
+        Assert.Contains("EmployeeID=TV1", b.Html)
+        b.Post(RowControl(b, "gridEmp", "imgDeleteButton"))
+        b.Post("cmdFind", "txtFind", "")
+        Assert.DoesNotContain("EmployeeID=TV1", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub VendorEditorSavesChangesAndShowsHistory()
+        Dim b = NewPO(NewVendor(host.SignIn(), "TV2"), "TPO2", "TV2")
+        b.Get("Vendor/VendorEdit.aspx?EmployeeID=TV2")
+        b.Post("cmdSave", "txtEmpTitle", "Supplier")
+        b.Get("Vendor/VendorEdit.aspx?EmployeeID=TV2")
+        Assert.Contains("value=""Supplier""", b.Html)
+        b.Get("Vendor/frmVendorHistory.aspx")
+        Assert.Contains("TPO2", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub PurchaseOrderIsSavedClonedAndShowsItsHistory()
+        Dim b = NewPO(NewVendor(host.SignIn(), "TV3"), "TPO3", "TV3")
+        b.Get("PurchaseOrder/POClone.aspx?PONumberToBeCloned=TPO3")
+        b.Post("cmbSave", "TxtPONO", "TPO3C", "cmbShipTo", "3")
+        b.Get("PurchaseOrder/POTransHistory.aspx?ParamPONumber=TPO3C&ParamchkShowAll=True")
+        Assert.Contains("Item Ordered", b.Html)
+        Assert.Contains("PX:MAT", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ReceivingItemsRecordsTheReceiptAndCreatesTheBillAndExpense()
+        Dim b = NewPO(NewVendor(host.SignIn(), "TV4"), "TPO4", "TV4")
+        b.Get("PurchaseOrder/RecieveItemsCreateVendorBill.aspx?ParamPONumber=TPO4&ParamchkShowAll=True")
+        Click(b, "CheckBox1", "CheckBox1", "on")
+        Dim row = RowControl(b, "GridPODetail", "ChckApply").Replace("$ChckApply", "")
+        b.Post("cmdSave", "CheckBox1", "on", "ChkBxCreateVndrBill", "on", row & "$ChckApply", "on", row & "$TxtBxunitsRcvd", "4")
+        b.Get("PurchaseOrder/POTransHistory.aspx?ParamPONumber=TPO4&ParamchkShowAll=True")
+        Assert.Contains("Item Received", b.Html)
+        b.Get("VendorBills/frmVendorBills.aspx")
+        Assert.Contains("<td>TV4</td>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub VendorBillIsEnteredWithAnExpenseLine()
+        Dim b = NewVendor(host.SignIn(), "TV5")
+        b.Get("VendorBills/frmVendorBills.aspx")
+        Click(b, "txtVendorID", "txtVendorID", "TV5")
+        Click(b, "txtProj", "txtProj", "PP1")
+        Click(b, "txtActivity", "txtActivity", "PX:MAT")
+        b.Post("cmdSave", "txtBillNo", "TVB5", "txtUnits", "3", "txtrate", "2", "TxtDescription", "Nails")
+        b.Get("VendorBills/frmVendorBills.aspx")
+        Assert.Contains("TVB5", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ActivityCodesAreAddedEditedBatchChangedAndDeleted()
+        Dim b = host.SignIn()
+        b.Get("Activity/ActivityCodes.aspx")
+        b.Post("cmdAddNew")
+        b.Post("cmdSave", "txtactcode", "TA", "txtactsub", "ONE", "txtactdesc", "Design", "txtactbillrate", "120")
+        b.Post("cmdFind", "txtFind", "TA:ONE")
+        Click(b, RowControl(b, "gridActivity", "lnkSelect"))
+        b.Post("cmdUpdate", "txtactdesc", "Drafting")
+        b.Get("Activity/ActivityCodesBatchChange.aspx?AIDs=_TA:ONE")
+        b.Post("cmbSave", "chkBillrate", "on", "txtBillRate", "150")
+        b.Get("Activity/ActivityCodes.aspx")
+        b.Post("cmdFind", "txtFind", "TA:ONE")
+        Assert.Contains("Drafting", b.Html)
+        Assert.Matches("150\.00", b.Html)
+        b.Post(RowControl(b, "gridActivity", "imgDeleteButton"))
+        b.Post("cmdPnlOk")
+        b.Post("cmdFind", "txtFind", "TA:ONE")
+        Assert.DoesNotContain("Drafting", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ExpenseCodesAreAddedBatchChangedAndDeleted()
+        Dim b = host.SignIn()
+        b.Get("ExpenseCode/Expensecode.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtExpCode", "TX", "txtExpSub", "ONE", "txtExpDesc", "Mileage", "txtExpCost", "0.5")
+        b.Get("ExpenseCode/ExpenseCodesBatchChange.aspx?EIDs=_TX:ONE")
+        b.Post("cmbSave", "chkCost", "on", "txtCost", "0.75")
+        b.Get("ExpenseCode/Expensecode.aspx")
+        b.Post("cmdFind", "txtFind", "TX:ONE")
+        Assert.Contains("0.75", b.Html)
+        b.Post(RowControl(b, "gridExp", "imgDeleteButton"))
+        b.Post("cmdPnlOk")
+        b.Post("cmdFind", "txtFind", "TX:ONE")
+        Assert.DoesNotContain("Mileage", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ServiceFeeScheduleKeepsARatePerEmployeeAndActivity()
+        Dim b = NewVendor(host.SignIn(), "TV8")
+        b.Get("FeeSchedule/AddNewSFS.aspx")
+        b.Post("ImgAddFeeSch", "txtSFSID", "TSFS", "txtSFSDesc", "Test service rates")
+        b.Get("FeeSchedule/ServiceFeeSchedule.aspx")
+        Click(b, "FSID", "FSID", "TSFS")
+        b.Post("cmdNew")
+        Click(b, "txtEmp", "txtEmp", "TV8")
+        Click(b, "txtActivity", "txtActivity", "PA:SRV")
+        b.Post("cmdSave", "txtNewBillRate", "99", "txtNewCostRate", "45")
+        b.Get("FeeSchedule/ServiceFeeSchedule.aspx")
+        Click(b, "FSID", "FSID", "TSFS")
+        Assert.Matches("(?s)<td>TV8</td>.*?<td>PA:SRV</td>.*?99\.00", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ExpenseFeeScheduleKeepsACostPerEmployeeAndExpense()
+        Dim b = NewVendor(host.SignIn(), "TV9")
+        b.Get("FeeSchedule/AddNewEFS.aspx")
+        b.Post("img_Nsave", "txtNewScheduleID", "TEFS", "txtNewScheduleDesc", "Test expense rates")
+        b.Get("FeeSchedule/ExpenseFeeSchedule.aspx")
+        Click(b, "ddScheduleID", "ddScheduleID", "TEFS")
+        b.Post("cmdNew")
+        Click(b, "txtEmp", "txtEmp", "TV9")
+        b.Post("cmdSave", "txtExp", "PX:MAT", "txtcost", "0.65", "txtMarkup", "0", "txttax1", "0", "txttax2", "0", "txttax3", "0")
+        b.Get("FeeSchedule/ExpenseFeeSchedule.aspx?FSExpID=TEFS")
+        Assert.Matches("(?s)<td>TV9</td>.*?<td>PX:MAT</td>.*?0\.65", b.Html)
+    End Sub
+End Class
