@@ -103,17 +103,17 @@ Public Class PurchasingAndCodesTests
         b.Post("cmdSave", "txtactcode", "TA", "txtactsub", "ONE", "txtactdesc", "Design", "txtactbillrate", "120")
         b.Post("cmdFind", "txtFind", "TA:ONE")
         Click(b, RowControl(b, "gridActivity", "lnkSelect"))
-        b.Post("cmdUpdate", "txtactdesc", "Drafting")
+        b.Post("cmdUpdate", "txtactdesc", "TA Drafting")
         b.Get("Activity/ActivityCodesBatchChange.aspx?AIDs=_TA:ONE")
         b.Post("cmbSave", "chkBillrate", "on", "txtBillRate", "150")
         b.Get("Activity/ActivityCodes.aspx")
         b.Post("cmdFind", "txtFind", "TA:ONE")
-        Assert.Contains("Drafting", b.Html)
+        Assert.Contains("TA Drafting", b.Html)
         Assert.Matches("150\.00", b.Html)
         b.Post(RowControl(b, "gridActivity", "imgDeleteButton"))
         b.Post("cmdPnlOk")
         b.Post("cmdFind", "txtFind", "TA:ONE")
-        Assert.DoesNotContain("Drafting", b.Html)
+        Assert.DoesNotContain("TA Drafting", b.Html)
     End Sub
 
     <Fact>
@@ -121,7 +121,7 @@ Public Class PurchasingAndCodesTests
         Dim b = host.SignIn()
         b.Get("ExpenseCode/Expensecode.aspx")
         b.Post("cmdNew")
-        b.Post("cmdSave", "txtExpCode", "TX", "txtExpSub", "ONE", "txtExpDesc", "Mileage", "txtExpCost", "0.5")
+        b.Post("cmdSave", "txtExpCode", "TX", "txtExpSub", "ONE", "txtExpDesc", "Toll fees TX", "txtExpCost", "0.5")
         b.Get("ExpenseCode/ExpenseCodesBatchChange.aspx?EIDs=_TX:ONE")
         b.Post("cmbSave", "chkCost", "on", "txtCost", "0.75")
         b.Get("ExpenseCode/Expensecode.aspx")
@@ -130,7 +130,7 @@ Public Class PurchasingAndCodesTests
         b.Post(RowControl(b, "gridExp", "imgDeleteButton"))
         b.Post("cmdPnlOk")
         b.Post("cmdFind", "txtFind", "TX:ONE")
-        Assert.DoesNotContain("Mileage", b.Html)
+        Assert.DoesNotContain("Toll fees TX", b.Html)
     End Sub
 
     <Fact>
