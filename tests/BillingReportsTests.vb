@@ -18,7 +18,28 @@ Public Class BillingReportsTests
                  TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
                VALUES ('11111111-2222-3333-4444-555555555555', 'P100', 'ACME', '1001', now(), now(), 1500, 1500, 0, 'Y', 'Y', 0, 0, 0, 0, 'SUPERVISOR') ON CONFLICT DO NOTHING;
              INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, TransactionID, TEBillStatus)
-               VALUES ('21111111-2222-3333-4444-555555555555', 'SUPERVISOR', 'P100', now(), 10, '11111111-2222-3333-4444-555555555555', 'P') ON CONFLICT DO NOTHING;")
+               VALUES ('21111111-2222-3333-4444-555555555555', 'SUPERVISOR', 'P100', now(), 10, '11111111-2222-3333-4444-555555555555', 'P')
+               ON CONFLICT (TEID) DO UPDATE SET TransactionID = EXCLUDED.TransactionID, TEBillStatus = 'P';")
+    End Sub
+
+    ' A screen opened signed in, with the seeded invoice in place.
+    Private Function SignedInAt(path As String) As Browser
+        SeedInvoice()
+        Dim b = host.SignIn()
+        b.Get(path)
+        Return b
+    End Function
+
+    ' Invoice review signed in, with the seeded invoice listed.
+    Private Function OpenInvoiceReview() As Browser
+        Dim b = SignedInAt("Billing/InvReview.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+        Return b
+    End Function
+
+    ' Presses an image button of the first row of a grid.
+    Private Shared Sub PressFirstRowButton(b As Browser, grid As String, button As String)
+        b.Post(Text.RegularExpressions.Regex.Match(b.Html, "name=""(" & grid & "\$ctl\d+\$" & button & ")""").Groups(1).Value)
     End Sub
 
     Private Function Sql(command As String) As String
@@ -35,10 +56,7 @@ Public Class BillingReportsTests
 
     <Fact>
     Public Sub InvoiceReviewListsAnInvoiceAndPrintsItFromItsOwnData()
-        SeedInvoice()
-        Dim b = host.SignIn()
-        b.Get("Billing/InvReview.aspx")
-        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+        Dim b = OpenInvoiceReview()
         Assert.Contains("Bridge design", b.Html)
         b.Post(Nothing, "__EVENTTARGET", "gridIR$ctl02$lnkSelect")
         b.Post(Nothing, "__EVENTTARGET", "lnkPrint", "gridIR$ctl02$chkSelected", "on")
@@ -52,17 +70,14 @@ Public Class BillingReportsTests
 
     <Fact>
     Public Sub PrintingWithNoInvoiceTickedPrintsNothing()
-        SeedInvoice()
-        Dim b = host.SignIn()
-        b.Get("Billing/InvReview.aspx")
-        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+        Dim b = OpenInvoiceReview()
         b.Post(Nothing, "__EVENTTARGET", "lnkPrint")
         Assert.Contains("Please select atleast one Invoice", b.Html)
         Assert.DoesNotContain("Report_View.aspx", b.Html)
     End Sub
 
     <Fact>
-    Public Sub ReportCatalogueEntryIsAddedAndRenamed()
+    Public Sub ReportCatalogueEntryIsAddedRenamedAndDeniedToAnEmployee()
         Dim b = host.SignIn()
         b.Get("ReportCenter/ReportList.aspx")
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtReportName", "Project Profit", "txtGroupName", "Projects", "txtReportFile", "Project Profit.rpt")
@@ -70,10 +85,15 @@ Public Class BillingReportsTests
         b.Post(Nothing, "__EVENTTARGET", "gridReportList$ctl02$ctl00")
         b.Post(Nothing, "__EVENTTARGET", "lnkUpdate", "txtReportName", "Project Profitability")
         Assert.Equal("Project Profitability|Projects", Sql("SELECT ReportName || '|' || ReportGroup FROM ReportList WHERE ReportFileName = 'Project Profit.rpt'"))
+        Sql("INSERT INTO Employee (EmployeeID) VALUES ('JSMITH') ON CONFLICT DO NOTHING")
+        b.Get("ReportCenter/ReportList_ReportSecurity.aspx?VWBY=JSMITH")
+        Dim box = Text.RegularExpressions.Regex.Match(b.Html, "Project Profit\.rpt</td><td>\s*<input id=""[^""]*"" type=""checkbox"" name=""([^""]*ChkAsn)""").Groups(1).Value
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", box, Nothing)
+        Assert.Equal("JSMITH", Sql("SELECT ReportControl.EmployeeID FROM ReportControl INNER JOIN ReportList ON ReportControl.ReportID = ReportList.ReportID WHERE ReportFileName = 'Project Profit.rpt'"))
     End Sub
 
     <Fact>
-    Public Sub ReportCenterOpensACatalogueReportInTheViewer()
+    Public Sub ReportCenterOpensACatalogueReportInTheViewerAndMemorizesIt()
         Sql("INSERT INTO ReportList (ReportID, ReportName, ReportFileName, ReportGroup, isSystemReport) VALUES ('31111111-2222-3333-4444-555555555555', 'Invoice Register', 'Invoice Register.rpt', 'Billing', -1) ON CONFLICT DO NOTHING")
         Dim folder = Path.Combine(WebSuiteHost.Root, "004_WebSuite", "src", "Reports", "Billing")
         Directory.CreateDirectory(folder)
@@ -89,10 +109,73 @@ Public Class BillingReportsTests
             Assert.Contains("Invoice Register.rpt", b.Text("lblReportName"))
             b.Post(Nothing, "__EVENTTARGET", "lnkViewReport")
             Assert.Contains("window.open('Report_View.aspx'", b.Html)
+            b.Post(Nothing, "__EVENTTARGET", "lnkMemorize")
+            b.Post(Nothing, "__EVENTTARGET", "lnkMemorizeOk", "txtMemorizeReportName", "My register")
+            Assert.Equal("Invoice Register.rpt", Sql("SELECT QueryReport FROM Query WHERE QueryName = 'My register'"))
             b.Get("ReportCenter/Report_View.aspx")
             Assert.Contains("<h2>Invoice Register.rpt</h2>", b.Html)
         Finally
             Directory.Delete(folder, True)
         End Try
+    End Sub
+    <Fact>
+    Public Sub EmployeeChartShowsThisMonthsBilledAndUnbilledHours()
+        Sql("INSERT INTO Employee (EmployeeID) VALUES ('CHARTEMP') ON CONFLICT DO NOTHING;
+             INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours, TEBill, TEBillStatus) VALUES
+               ('61111111-2222-3333-4444-555555555555', 'CHARTEMP', 'P100', date_trunc('month', now()) + interval '2 days', 6, 6, -1, 'N'),
+               ('71111111-2222-3333-4444-555555555555', 'CHARTEMP', 'P100', date_trunc('month', now()) + interval '3 days', 2, 2, -1, 'P') ON CONFLICT DO NOTHING;")
+        Dim b = host.SignIn()
+        b.Get("Chart.aspx?ID=CHARTEMP")
+        Dim rows = Text.RegularExpressions.Regex.Replace(b.Html, "<[^>]+>", "|")
+        Assert.Matches("Unbilled Hours\|+[^|]+\|+6\|", rows)
+        Assert.Matches("Billed Hours\|+[^|]+\|+2\|", rows)
+    End Sub
+    <Fact>
+    Public Sub InvoiceChangeWritesTheMemoOfTheTickedInvoice()
+        Dim b = OpenInvoiceReview()
+        Dim review = b.Html, reviewUrl = b.Url
+        b.Get("Billing/InvoiceChange.aspx")
+        b.Post("cmdOk", "chkChangMemo", "on", "txtChangeMemoTo", "Thanks for your business")
+        b.Html = review : b.Url = reviewUrl
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "gridIR$ctl02$chkSelected", "on")
+        Assert.Equal("Thanks for your business", Sql("SELECT TransactionMemo FROM TransactionTable WHERE TransactionInvNum = '1001'"))
+    End Sub
+    <Fact>
+    Public Sub BillingScheduleKeepsADatedAmountForAProject()
+        Dim b = SignedInAt("Billing/BillingSchedule.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "txtProj", "txtProj", "P100")
+        b.Post("cmdNew")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtBill", "1", "ddMonth", "3", "ddDay", "15", "ddYear", "2019", "txtAmtEdtble", "2500", "txtPerCntAmtEdtble", "25", "txtBSNotesEdtble", "First phase")
+        Assert.Contains("First phase", b.Html)
+        Assert.Equal("1|2500.0000|2019-03-15", Sql("SELECT BSDBillNum || '|' || BSDAmount || '|' || to_char(BSDDate, 'YYYY-MM-DD') FROM BillingScheduleDetail WHERE ProjectID = 'P100'"))
+    End Sub
+    <Fact>
+    Public Sub ReversedInvoiceIsGoneAndItsTimeIsUnbilledAgain()
+        Dim b = OpenInvoiceReview()
+        b.Post(Nothing, "__EVENTTARGET", "gridIR$ctl02$lnkSelect")
+        b.Post(Nothing, "__EVENTTARGET", "lnkReverse", "gridIR$ctl02$chkSelected", "on")
+        Assert.Equal("0", Sql("SELECT COUNT(*) FROM TransactionTable WHERE TransactionInvNum = '1001'"))
+        Assert.Equal("N|", Sql("SELECT TEBillStatus || '|' || COALESCE(TransactionID::text, '') FROM TimeEntry WHERE TEID = '21111111-2222-3333-4444-555555555555'"))
+    End Sub
+    <Fact>
+    Public Sub RetainerInvoiceIsCreatedListedAndDeleted()
+        Dim b = SignedInAt("Billing/RetainerInvoice.aspx?pProjectID=P100")
+        ' The project picker's script puts the project's client in HiddenFieldClientID.
+        b.Post(Nothing, "__EVENTTARGET", "lnkProcess", "txtRetainerAmount", "500", "txtDescription", "Retainer for design", "HiddenFieldClientID", "ACME")
+        Assert.Contains("Retainer for design", b.Html)
+        Assert.Equal("P100|ACME|500.0000", Sql("SELECT ProjectID || '|' || ClientID || '|' || TransactionInvBillAmt FROM RetainerHistory WHERE TransactionMemo = 'Retainer for design'"))
+        PressFirstRowButton(b, "gridRI", "imgDeleteButton")
+        Assert.Equal("0", Sql("SELECT COUNT(*) FROM RetainerHistory WHERE TransactionMemo = 'Retainer for design'"))
+    End Sub
+    <Fact>
+    Public Sub MemorizedInvoiceIsScheduledListedAndDeleted()
+        Dim b = SignedInAt("Billing/MemorizedInvoicesMain.aspx?TransactionID=11111111-2222-3333-4444-555555555555&TransactionInvNum=1001&TransactionInvBillAmt=1500&CalledFrom=IR")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtName", "Monthly design fee", "ddFrequency", "Monthly", "grpExpire", "optNeverExpires",
+               "grpProcess", "optProcessedBy", "txtProcessedByEmp", "SUPERVISOR", "grpInvNo", "optNextInvoiceNo")
+        Assert.Equal("Monthly|11111111-2222-3333-4444-555555555555", Sql("SELECT Frequency || '|' || TransactionID FROM RecurringSchedules WHERE RecurringName = 'Monthly design fee'"))
+        b.Get("Billing/MemorizedInvoicesMain.aspx")
+        Assert.Contains("Monthly design fee", b.Html)
+        PressFirstRowButton(b, "gridMI", "imgDeleteButton")
+        Assert.Equal("0", Sql("SELECT COUNT(*) FROM RecurringSchedules WHERE RecurringName = 'Monthly design fee'"))
     End Sub
 End Class

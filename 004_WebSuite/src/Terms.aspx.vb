@@ -64,12 +64,12 @@ Public Class Terms
 
         BindGrid()
 
-        lb_Temp = CType(gridTerm.Controls(0).Controls(lint).FindControl("lblTermID"), Label)
+        lb_Temp = CType(gridTerm.Items(gridTerm.EditItemIndex).FindControl("lblTermID"), Label)
 
         Session("TermID") = lb_Temp.Text.Trim()
         Dim tb_temp As TextBox
 
-        tb_temp = CType(gridTerm.Controls(0).Controls(lint).FindControl("txtEditName"), TextBox)
+        tb_temp = CType(gridTerm.Items(gridTerm.EditItemIndex).FindControl("txtEditName"), TextBox)
 
         Session("TermName") = tb_temp.Text.Trim()
     End Sub
