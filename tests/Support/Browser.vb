@@ -12,6 +12,8 @@ Public Class Browser
     Public Sub New()
         client = New HttpClient(New HttpClientHandler() With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = True}) With {
             .BaseAddress = New Uri(WebSuiteHost.BaseUrl), .Timeout = TimeSpan.FromMinutes(5)}
+        ' Pages read the user agent as every browser sends one.
+        client.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0")
     End Sub
 
     Public Function [Get](path As String) As String
@@ -20,7 +22,9 @@ Public Class Browser
 
     ''' <summary>Posts the current page's form, pressing the named submit button, with name/value pairs set.</summary>
     Public Function Post(button As String, ParamArray nameValues() As String) As String
-        Return Take(client.PostAsync(FormAction(), New FormUrlEncodedContent(FormFields(button, nameValues))).Result)
+        ' Encoded here rather than by FormUrlEncodedContent, whose escaping refuses a large view state under Mono.
+        Dim body = String.Join("&", FormFields(button, nameValues).Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value)))
+        Return Take(client.PostAsync(FormAction(), New StringContent(body, System.Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
     End Function
 
     ''' <summary>Posts the current page's form as multipart/form-data with a file in the upload box fileField.</summary>
@@ -34,6 +38,8 @@ Public Class Browser
     End Function
 
     Private Function FormAction() As Uri
+        ' Pages read the referring page on a post back (UrlReferrer), as a browser sends it.
+        client.DefaultRequestHeaders.Referrer = New Uri(Url)
         Return New Uri(New Uri(Url), WebUtility.HtmlDecode(Regex.Match(Html, "<form[^>]*action=""([^""]*)""", RegexOptions.IgnoreCase).Groups(1).Value))
     End Function
 
