@@ -1,6 +1,7 @@
 #!/bin/bash
 # Starts the program here: PostgreSQL (the data stand-in's server), a local mail sink, fastcgi-mono-server4 with
 # 004_WebSuite at / and 002_WebSuiteAdmin at /Admin, and nginx in front on 127.0.0.1. `./start.sh stop` stops them.
+# Each session holds its own connection, as with SQL Server: PostgreSQL gets room for many.
 # Settings: WEBSUITE_PORT (web, 8080), WEBSUITE_PGPORT (PostgreSQL, 5439), WEBSUITE_PGUSER (its login role, sa).
 set -e
 top=$(cd "$(dirname "$0")" && pwd)
@@ -30,7 +31,7 @@ if [ ! -d "$run/pgdata" ]; then
 fi
 chmod o+x "$top" "$run"
 runuser -u postgres -- "$pgbin/pg_ctl" -D "$run/pgdata" -l "$run/pgdata/server.log" -w \
-  -o "-p $WEBSUITE_PGPORT -k /tmp -c listen_addresses=127.0.0.1" start >/dev/null
+  -o "-p $WEBSUITE_PGPORT -k /tmp -c listen_addresses=127.0.0.1 -c max_connections=1000" start >/dev/null
 setsid /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 >"$run/smtp.log" 2>&1 & echo $! >"$run/smtp.pid"
 fcgi=$((WEBSUITE_PORT + 1000))
 setsid fastcgi-mono-server4 /applications=/:"$top/004_WebSuite/src",/Admin:"$top/002_WebSuiteAdmin/src",/BQOWS:"$top/003_BQOWSWebService/src" \
