@@ -25,6 +25,43 @@ Partial Public Class br
 #End Region
 
 #Region "Form Initialization"
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+        gp_HandleSessionTimeout(ViewState)
+        If Session("ID") <> Session.SessionID Then
+            MyBase.MaintainScrollPositionOnPostBack = False
+            gp_DisplaySessionTimeOutMessage()
+            Response.Write(gs_SessionExpireMessage)
+            Response.End()
+        End If
+        gp_AddGlobalClientVar(Page)
+        ' One tag per session marks the time and expense entries this review holds ('L').
+        If Session("BR_SessionGUID") Is Nothing Then Session("BR_SessionGUID") = Guid.NewGuid()
+        If Not IsPostBack Then
+            ' The order is the one the view-by indexes and labels read (fp_FillFromToAjaxText, fp_GenerateBills).
+            For Each ls_Item As String In New String() {Session("Client_CustomLabel"), Session("gs_Project_CusLabels_0"), Session("gs_Project_CusLabels_0") & " Manager", Session("Client_CustomLabel") & " Group",
+                Session("gs_Project_CusLabels_0") & " Group", Session("gs_Project_CusLabels_0") & " Manager Group", Session("Client_CustomLabel") & " Manager", "Contract Type"}
+                cmbViewBy.Items.Add(ls_Item)
+            Next
+            fp_GetBRSecurity(Session("gs_UserID"))
+            subInitiliazeForm()
+            fp_GetLastUserInfo()
+            ViewState("GSMinimumBillAmount") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMBILLREV_MINAMT", "0", False, "")
+            txtminBillAmt.Text = ViewState("GSMinimumBillAmount")
+            If Request.QueryString("ID") <> "" Then
+                ' Called for one project's scheduled billing.
+                cmbViewBy.SelectedIndex = 1
+                txtIDFrom.Text = Request.QueryString("ID")
+                txtIDTo.Text = Request.QueryString("ID")
+                cmbPeriod.Text = "Custom"
+                fp_SetDateForAutoBilling()
+            Else
+                fp_FillDateTextBox()
+            End If
+            fp_FillFromToAjaxText()
+            fp_IsBRLocked()
+        End If
+        fp_SetDateTextBoxVisibility()
+    End Sub
 
 #End Region
 
@@ -250,6 +287,53 @@ Partial Public Class br
 #End Region
 
 #Region "Dataset Handler - "
+    Private Sub fp_InitializeDataAdapter()
+        Dim lcb As OleDbCommandBuilder
+        f_cmdTranSel = New OleDbCommand("SELECT * FROM TransactionTable WHERE 1 = 2;", CType(Session("cnGlobal"), OleDbConnection))
+        f_daTransaction = New OleDbDataAdapter(f_cmdTranSel)
+        lcb = New OleDbCommandBuilder(f_daTransaction)
+        f_cmdTranIns = lcb.GetInsertCommand()
+        f_cmdTranUpd = lcb.GetUpdateCommand()
+        f_cmdTranDel = lcb.GetDeleteCommand()
+        f_daTransaction.InsertCommand = f_cmdTranIns
+        f_daTransaction.UpdateCommand = f_cmdTranUpd
+        f_daTransaction.DeleteCommand = f_cmdTranDel
+        f_daTransaction.Fill(f_dsTransaction, "Transaction")
+    End Sub
+
+    ''' <summary>
+    ''' The per-row arrays live for one request only. They are rebuilt by the retrieval that
+    ''' filled the grid (same filter, same locked entries, so the same row order), then the
+    ''' reviewer's entries and the recalculated cells are taken from the grid rows.
+    ''' </summary>
+    Private Sub fp_ReFillArrays()
+        Dim ls_Filter As String = ViewState("BR_Filter") & ""
+        fp_RetrieveBills(ls_Filter)
+        fp_AddRecurringProjects(ls_Filter)
+        fp_ReFillPercentCompleteArray()
+        For li_Row As Integer = 0 To gridBR.Rows.Count - 1
+            Dim lr As GridViewRow = gridBR.Rows(li_Row)
+            ' Amounts show formatted (currency, grouping); the arrays hold plain numbers.
+            Dim lf_Num = Function(ls_Text As String) If(ls_Text.Trim = "", "0", CStr(Decimal.Parse(ls_Text, System.Globalization.NumberStyles.Currency)))
+            Dim lf_Cell = Function(ls_Name As String) lf_Num(gp_GetCellText(lr, ls_Name))
+            Dim lf_Box = Function(ls_Name As String) lf_Num(CType(lr.FindControl(ls_Name), TextBox).Text)
+            fs_Bill(li_Row) = IIf(CType(lr.FindControl("chkBill"), CheckBox).Checked, "-1", "0")
+            fs_AmtNextDue(li_Row) = lf_Box("txtAmtNextDue")
+            fs_Retainer(li_Row) = lf_Box("txtRetainer")
+            fs_Discount(li_Row) = lf_Box("txtDiscount")
+            fs_PercentComplete(li_Row) = fs_PercentCompleteValueWithoutRounding(li_Row)
+            fs_InvDate(li_Row) = CType(lr.FindControl("txtInvDate"), TextBox).Text
+            fs_Hrs(li_Row) = lf_Cell("Hrs")
+            fs_AmtBillable(li_Row) = lf_Cell("AmtBillable")
+            fs_ServiceAmt(li_Row) = lf_Cell("ServiceAmt")
+            fs_ServiceTaxAmt(li_Row) = lf_Cell("ServiceTaxAmt")
+            fs_ExpAmt(li_Row) = lf_Cell("ExpAmt")
+            fs_MainServiceTaxAmt(li_Row) = lf_Cell("MainServiceTaxAmt")
+            fs_MainExpenseTaxAmt(li_Row) = lf_Cell("MainExpenseTaxAmt")
+            fs_RetainageAmt(li_Row) = lf_Cell("RetainageAmt")
+        Next
+        fi_Rows = gridBR.Rows.Count
+    End Sub
 
  
 #End Region

@@ -409,6 +409,8 @@ Partial Public Class br
             ' grid binds empty.
             If lb_Success = False Then Exit Sub
 
+            ' Kept for fp_ReFillArrays, which retrieves the same bills again on the process post-back.
+            ViewState("BR_Filter") = ls_Projects
             'Get the settings for the bill based on our ProjectID condition settings for view by    
             fp_GetProjSettings(ls_Projects)
 
