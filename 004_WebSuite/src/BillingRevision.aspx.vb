@@ -35,7 +35,7 @@ Partial Public Class br
         End If
         gp_AddGlobalClientVar(Page)
         ' One tag per session marks the time and expense entries this review holds ('L').
-        If Session("BR_SessionGUID") Is Nothing Then Session("BR_SessionGUID") = Guid.NewGuid()
+        If Session("BR_SessionGUID") Is Nothing Then Session("BR_SessionGUID") = Guid.NewGuid().ToString()
         If Not IsPostBack Then
             ' The order is the one the view-by indexes and labels read (fp_FillFromToAjaxText, fp_GenerateBills).
             For Each ls_Item As String In New String() {Session("Client_CustomLabel"), Session("gs_Project_CusLabels_0"), Session("gs_Project_CusLabels_0") & " Manager", Session("Client_CustomLabel") & " Group",
