@@ -783,7 +783,8 @@ Public Class EditWUD
             cellValue = CStr((rowID + 3))
         End If
 
-        CheckBox1 = CType(Me.FindControl("grdWUD$ctl" & cellValue & "$" & controlName), CheckBox)
+        ' The row's own item: the numbering of the posted IDs (ctl03 for the first row) depends on the runtime.
+        CheckBox1 = CType(grdWUD.Items(rowID).FindControl(controlName), CheckBox)
         If Not CheckBox1 Is Nothing Then
             Return CheckBox1.Checked
         End If
