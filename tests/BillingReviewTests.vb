@@ -30,5 +30,7 @@ Public Class BillingReviewTests
         b.Get("Billing/InvReview.aspx")
         b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
         Assert.Contains("Review project", b.Html)
+        ' Other tests press the first invoice of invoice review.
+        host.Sql("DELETE FROM TransactionTable WHERE ProjectID = 'BR100';")
     End Sub
 End Class
