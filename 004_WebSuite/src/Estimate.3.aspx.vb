@@ -342,12 +342,12 @@ Partial Public Class Estimate
 
     End Sub
 
-    Private Sub cmdDeletEstimate_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs)
+    Private Sub cmdDeletEstimate_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdDeletEstimate.Click
         fp_DeleteEstimate()
         gridService.SelectedIndex = -1
     End Sub
 
-    Private Sub lnkDeleteEstimate_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lnkDeleteEstimate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkDeleteEstimate.Click
         fp_DeleteEstimate()
         gridService.SelectedIndex = -1
     End Sub

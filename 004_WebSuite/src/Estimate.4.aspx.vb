@@ -251,7 +251,7 @@ Partial Public Class Estimate
     ''' PreRender runs after all postback event handlers, so button and panel state set by them is
     ''' final here. All visibility is derived from that state.
     ''' </summary>
-    Protected Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
 
         lnkbtnshowbudget.Attributes.Add("href", "javascript:OpenPageFrmEstimate('../Budget/Budget.aspx?BgtCalledFrm=Estimate','Budget')")
         ' The chosen code is written into txtact by the list popup. Setting Hidden2 to 1 makes the

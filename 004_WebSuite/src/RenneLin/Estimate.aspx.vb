@@ -1,44 +1,10 @@
 Imports WebSuite
 Imports System.Data.OleDb
 Imports Microsoft.VisualBasic
-Namespace Global.RenneLin
 Partial Public Class Estimate
     Inherits System.Web.UI.Page
-    Dim sSql As String
-    Dim cmd As OleDbCommand
-    Dim totalExp, totalLab As Double
+    Dim totalExp As Double
 
-    Protected WithEvents ddEstimateId As Global.System.Web.UI.WebControls.DropDownList
-    Protected WithEvents txEstimateDesc As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtcreatedby As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents ddStatus As Global.System.Web.UI.WebControls.DropDownList
-    Protected WithEvents chkApprove As Global.System.Web.UI.WebControls.CheckBox
-    Protected WithEvents txtMiscAmt As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtTotal As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents gridService As Global.System.Web.UI.WebControls.DataGrid
-    Protected WithEvents GridExpense As Global.System.Web.UI.WebControls.DataGrid
-    Protected WithEvents cmdCancel As Global.System.Web.UI.WebControls.ImageButton
-    Protected WithEvents lnkCancel As Global.System.Web.UI.WebControls.LinkButton
-    Protected WithEvents cmdSave As Global.System.Web.UI.WebControls.ImageButton
-    Protected WithEvents lnkSave As Global.System.Web.UI.WebControls.LinkButton
-    Protected WithEvents txtact As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtExp As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtUnit As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtHrs As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtTax1 As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtDesc As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtRate As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtCost As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtTax2 As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtDone As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtTax3 As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtMU As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents TxtOther1 As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents TxtOther2 As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents TxtOther3 As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtEstimateItemMemo As Global.System.Web.UI.WebControls.TextBox
-    Protected WithEvents Panel3 As Global.System.Web.UI.WebControls.Panel
-    Protected WithEvents Panel4 As Global.System.Web.UI.WebControls.Panel
 
 #Region "EstimateUpdate"
     ''' <summary>
@@ -241,7 +207,7 @@ Partial Public Class Estimate
 #End Region
 
 #Region "ADD Activity"
-    Private Sub lnkAddNewAct_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lnkAddNewAct_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkAddNewAct.Click
         ' Cancel runs first, so the mode check in fp_AddActivity sees whatever mode the cancel
         ' leaves behind.
         fp_CancelEst()
@@ -288,7 +254,7 @@ Partial Public Class Estimate
 
 #Region "ADD Expense"
 
-    Private Sub lnkAddNewExp_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lnkAddNewExp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkAddNewExp.Click
         fp_CancelEst()
         fp_AddExpense()
         Panel4.BackImageUrl = ("../Images/skins/tabSelected.gif")
@@ -345,4 +311,3 @@ Partial Public Class Estimate
 #End Region
 
 End Class
-End Namespace
