@@ -215,7 +215,7 @@ Partial Public Class Estimate
                 Dim rows() As DataRow = tb.Select(key & "='" & item.Cells(0).Text & "'")
                 Dim box As TextBox = item.FindControl(IIf(gridtype = "Services", "txtAmt", "txtAmountExp"))
                 If rows.Length > 0 AndAlso box IsNot Nothing Then
-                    box.Text = FormatNumber(IIf(gridtype = "Services", fp_ServiceLineAmount(rows(0)), fp_ExpenseLineAmount(rows(0))), mdlGProc.gs_DecimalPlacesForAmounts)
+                    box.Text = FormatNumber(If(gridtype = "Services", fp_ServiceLineAmount(rows(0)), fp_ExpenseLineAmount(rows(0))), mdlGProc.gs_DecimalPlacesForAmounts)
                 End If
             Next
         Catch ex As Exception

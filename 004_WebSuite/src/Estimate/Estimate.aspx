@@ -129,10 +129,10 @@
         <asp:Panel id="PanelCustomFields22" runat="server" />
         <asp:Label id="Lbl1Other1" runat="server" />
         <asp:Label id="Lbl1Other2" runat="server" />
-        <asp:TextBox id="TxtOther1" runat="server" />
-        <asp:TextBox id="TxtOther2" runat="server" />
+        <asp:TextBox id="TxtOther1" runat="server" style="top:0px;left:0px;width:150px;" />
+        <asp:TextBox id="TxtOther2" runat="server" style="top:0px;left:0px;width:150px;" />
         <asp:Label id="Lbl1Other3" runat="server" />
-        <asp:TextBox id="TxtOther3" runat="server" />
+        <asp:TextBox id="TxtOther3" runat="server" style="top:0px;left:0px;width:150px;" />
         <asp:Image id="imgCustom1" runat="server" />
         <asp:Image id="imgCustom2" runat="server" />
         <asp:Image id="imgCustom3" runat="server" />

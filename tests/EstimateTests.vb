@@ -1,0 +1,39 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>Estimates: budgets with IsEstimate = -1, on their own screen.</summary>
+<Collection("WebSuite")>
+Public Class EstimateTests
+    Private ReadOnly host As WebSuiteHost
+
+    Public Sub New(host As WebSuiteHost)
+        Me.host = host
+    End Sub
+
+    <Fact>
+    Public Sub EstimateGetsAServiceLineIsEditedBecomesABudgetAndIsDeleted()
+        host.Sql("INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, DefaultGroupID, IsInActive) VALUES ('ES:DES', 'ES', 'DES', 'Design', -1, 'ALL', 0);")
+        Dim b = host.SignIn()
+        b.Get("Estimate/NewEstimate.aspx?CreatedBy=SUPERVISOR")
+        b.Post("cmdNewOk", "txtID", "ES-1", "txtDesc", "Site estimate")
+        b.Get("Estimate/Estimate.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddEstimateId", "ddEstimateId", "ES-1")
+        b.Post(Nothing, "__EVENTTARGET", "lnkAddNewAct")
+        b.Post("cmdSave", "txtact", "ES:DES", "txtHrs", "40", "txtRate", "100", "txtDesc", "Estimated design")
+        Dim row = Regex.Match(b.Html, "(gridService\$ctl\d+)\$lnkSelectSrvc").Groups(1).Value
+        b.Post(Nothing, "__EVENTTARGET", row & "$lnkSelectSrvc")
+        b.Post("cmdUpdate", "txtHrs", "50")
+        Assert.Contains("value=""$5,000.00"" name=""txtTotal""", b.Html)
+
+        b.Get("Estimate/ConvertEstimateToBudget.aspx?Estimateid=ES-1")
+        b.Post("cmdNewOk", "txtBudgetID", "EB-1", "txtBudgetDesc", "From estimate")
+        b.Get("Budget/Budget.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddBudgetId", "ddBudgetId", "EB-1")
+        Assert.Contains("Estimated design", b.Html)
+
+        b.Get("Estimate/Estimate.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddEstimateId", "ddEstimateId", "ES-1")
+        b.Post(Nothing, "__EVENTTARGET", "lnkDeleteEstimate")
+        Assert.DoesNotContain("value=""ES-1""", b.Html)
+    End Sub
+End Class
