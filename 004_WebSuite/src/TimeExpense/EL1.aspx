@@ -155,6 +155,7 @@
 <asp:BoundColumn DataField="TransactionInvNum" HeaderText="Invoice" Visible="False" />
 <asp:BoundColumn DataField="ForeignAmount" HeaderText="Amount" />
 <asp:BoundColumn DataField="CurrencySymbol" HeaderText="Currency" />
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgDeleteButton" runat="server" CommandName="Delete" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
 </Columns>
 </asp:DataGrid>
 <asp:Panel ID="pnlChkApproved" runat="server"></asp:Panel>

@@ -62,7 +62,7 @@
 <asp:DataGrid ID="gridTE" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True">
 <Columns>
 <asp:ButtonColumn CommandName="Select" Text="Edit" />
-<asp:TemplateColumn><ItemTemplate> <asp:CheckBox ID="chkSelected" runat="server" /></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn><HeaderTemplate><asp:CheckBox ID="chkSelectHeader" runat="server" /></HeaderTemplate><ItemTemplate> <asp:CheckBox ID="chkSelected" runat="server" /></ItemTemplate></asp:TemplateColumn>
 <asp:BoundColumn DataField="TEID" HeaderText="TEID" />
 <asp:BoundColumn DataField="TEDate" HeaderText="Date" SortExpression="TEDate" DataFormatString="{0:d}" />
 <asp:BoundColumn DataField="EmployeeID" HeaderText="Employee" SortExpression="EmployeeID" />
@@ -79,6 +79,7 @@
 <asp:TemplateColumn><ItemTemplate><asp:Image ID="imgVendorBill" runat="server" /></ItemTemplate></asp:TemplateColumn>
 <asp:BoundColumn DataField="CreatedOn" HeaderText="Created" />
 <asp:BoundColumn DataField="TransactionInvNum" HeaderText="Invoice" Visible="False" />
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgDeleteButton" runat="server" CommandName="Delete" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
 </Columns>
 </asp:DataGrid>
 <div id="txtMsg" runat="server"></div>
