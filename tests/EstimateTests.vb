@@ -19,7 +19,8 @@ Public Class EstimateTests
         b.Get("Estimate/Estimate.aspx")
         b.Post(Nothing, "__EVENTTARGET", "ddEstimateId", "ddEstimateId", "ES-1")
         b.Post(Nothing, "__EVENTTARGET", "lnkAddNewAct")
-        b.Post("cmdSave", "txtact", "ES:DES", "txtHrs", "40", "txtRate", "100", "txtDesc", "Estimated design")
+        b.Post(Nothing, "__EVENTTARGET", "txtact", "txtact", "ES:DES")
+        b.Post("cmdSave", "txtHrs", "40", "txtRate", "100", "txtDesc", "Estimated design")
         Dim row = Regex.Match(b.Html, "(gridService\$ctl\d+)\$lnkSelectSrvc").Groups(1).Value
         b.Post(Nothing, "__EVENTTARGET", row & "$lnkSelectSrvc")
         b.Post("cmdUpdate", "txtHrs", "50")
