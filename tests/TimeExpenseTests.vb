@@ -80,12 +80,12 @@ Public Class TimeExpenseTests
         b.Post("cmdReturn")
         b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR")
         Dim r = Row(b, "gridEL", "Site trip")
-        Assert.Contains("$5.0000", Regex.Match(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*Site trip.*?</tr>").Value)
+        Assert.Contains("$5.00", Regex.Match(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*Site trip.*?</tr>").Value)
         b.Post(Nothing, "__EVENTTARGET", r & "$ctl00")
         b.Post("cmdSave", "txtUnits", "12")
         b.Post("cmdReturn")
         b.Post("cmdRefresh")
-        Assert.Contains("$6.0000", b.Html)
+        Assert.Contains("$6.00", b.Html)
         b.Post(Nothing, "__EVENTTARGET", Row(b, "gridEL", "Site trip") & "$ctl00")
         b.Post("cmdDelete")
         Assert.Equal(0, RowCount(b, "Site trip"))
@@ -114,7 +114,7 @@ Public Class TimeExpenseTests
         b.Post("cmdSave", r & "$txtProjectID", "TEP1", r & "$txtExpID", "TE:MIL", r & "$H3", "7", r & "$txtELDescription", "Weekly miles")
         b.Get("TimeExpense/EL1.aspx")
         b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR", "cmbPeriod", "Month")
-        Assert.Contains("$3.5000", Regex.Match(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*Weekly miles.*?</tr>").Value)
+        Assert.Contains("$3.50", Regex.Match(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*Weekly miles.*?</tr>").Value)
     End Sub
 
     <Fact>
