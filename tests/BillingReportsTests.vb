@@ -159,7 +159,7 @@ Public Class BillingReportsTests
     End Sub
     <Fact>
     Public Sub RetainerInvoiceIsCreatedListedAndDeleted()
-        Dim b = SignedInAt("Billing/RetainerInvoice.aspx?pProjectID=P100")
+        Dim b = SignedInAt("Billing/RetainerHistory.aspx?pProjectID=P100")
         ' The project picker's script puts the project's client in HiddenFieldClientID.
         b.Post(Nothing, "__EVENTTARGET", "lnkProcess", "txtRetainerAmount", "500", "txtDescription", "Retainer for design", "HiddenFieldClientID", "ACME")
         Assert.Contains("Retainer for design", b.Html)

@@ -117,6 +117,8 @@ Public Class SettingsAndHandlersTests
         b.Get("MultiPurposeAJAXFunctions.aspx?operation=GETMESSAGEDATA")
         Dim id = Find(b, "MessageID=([0-9a-f-]{36})")
         Assert.Contains("Budget meeting at 3", b.Html)
+        b.Get("Message/MessageList.aspx")
+        Assert.Contains("MessageView.aspx?MessageID=" & id, b.Html)
         b.Get("Message/MessageView.aspx?MessageID=" & id)
         Assert.Contains("Budget meeting at 3", b.Html)
         b.Html = Regex.Replace(b.Html, "(<form[^>]*action="")[^""]*", "$1MessageCompose.aspx?ComposeType=Reply")
