@@ -10,13 +10,20 @@ Partial Public Class Report_View
     ''' <summary>
     ''' Puts the report to show in the viewer. From invoice review the template chosen by
     ''' ff_SetReportFile (Session("Report_Name")) is loaded with the selected invoices' selection
-    ''' formula and their data; any other caller has left its report in Session("crReportDocument").
+    ''' formula and their data, likewise the manual invoice screen's invoice; any other caller has
+    ''' left its report in Session("crReportDocument").
     ''' </summary>
     Private Function InitCrystalViewer() As Boolean
         Try
-            If Session("CalledFrom") & "" = "Billing\InvReview.aspx" Then
+            If Session("CalledFrom") & "" = "Billing\InvReview.aspx" OrElse Session("Report_Name") & "" = "Manual Invoice" Then
                 Dim ls_Selection As String = Session("IR_Selection_FormlaPrintMoreThanOne") & ""
-                crReportDocument.Load(Session("Report_Name") & "")
+                Dim ls_File As String = Session("Report_Name") & ""
+                ' The manual invoice screen leaves its template and invoice number (MI_*).
+                If ls_File = "Manual Invoice" Then
+                    ls_Selection = "{TransactionTable.TransactionInvNum} = '" & Replace(Session("MI_InvNum") & "", "'", "''") & "'"
+                    ls_File = Session("InvoicesPath") & "\Manual Invoices\" & Session("MI_ProjectInvoiceFile")
+                End If
+                crReportDocument.Load(ls_File)
                 crReportDocument.RecordSelectionFormula = ls_Selection
                 crReportDocument.SetDataSource(gf_GetInvoiceData(ls_Selection))
                 Session("crReportDocument") = crReportDocument
