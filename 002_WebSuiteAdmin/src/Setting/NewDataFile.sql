@@ -833,6 +833,7 @@ CREATE TABLE Payment (
     PayID uniqueidentifier NOT NULL,
     ClientID nvarchar(50),
     HasLinkedFiles smallint,
+    IsBBF smallint,
     LastUpdated datetime,
     PayAmt decimal(18,4),
     PayDate datetime,
