@@ -20,7 +20,9 @@ Public Class Browser
 
     ''' <summary>Posts the current page's form, pressing the named submit button, with name/value pairs set.</summary>
     Public Function Post(button As String, ParamArray nameValues() As String) As String
-        Return Take(client.PostAsync(FormAction(), New FormUrlEncodedContent(FormFields(button, nameValues))).Result)
+        ' Encoded by hand: FormUrlEncodedContent refuses values past 64K characters (a large view state).
+        Dim body = String.Join("&", FormFields(button, nameValues).Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value)))
+        Return Take(client.PostAsync(FormAction(), New StringContent(body, System.Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
     End Function
 
     ''' <summary>Posts the current page's form as multipart/form-data with a file in the upload box fileField.</summary>
