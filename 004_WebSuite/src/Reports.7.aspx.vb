@@ -118,6 +118,15 @@ Partial Public Class Reports
     ''' ViewState, Session or a control.
     ''' </summary>
     Dim ArrayElement As Integer = 0
+    Dim ReportActualNameArray(,) As String
+
+    ''' <summary>
+    ''' Sizes the name table for this request: the longest area list (20 reports) twice, since a
+    ''' postback can fill one area in Page_Load and another in a link's click.
+    ''' </summary>
+    Private Sub Page_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
+        ReDim ReportActualNameArray(39, 2)
+    End Sub
     Private designerPlaceholderDeclaration As System.Object
     ''' <summary>
     ''' This connection belongs to one page instance and is never shared between requests. It has to
