@@ -121,11 +121,13 @@ Partial Public Class Reports
     Dim ReportActualNameArray(,) As String
 
     ''' <summary>
-    ''' Sizes the name table for this request: the longest area list (20 reports) twice, since a
-    ''' postback can fill one area in Page_Load and another in a link's click.
+    ''' The name table a list choice is looked up in on the next postback, so it is kept in Session
+    ''' (see ArrayElement). Rows: the longest area list (20 reports) twice, since a postback can fill
+    ''' one area in Page_Load and another in a link's click.
     ''' </summary>
     Private Sub Page_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
-        ReDim ReportActualNameArray(39, 2)
+        If Session("ReportActualNameArray") Is Nothing Then Session("ReportActualNameArray") = New String(39, 2) {}
+        ReportActualNameArray = Session("ReportActualNameArray")
     End Sub
     Private designerPlaceholderDeclaration As System.Object
     ''' <summary>

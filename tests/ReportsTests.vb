@@ -1,0 +1,26 @@
+Imports Xunit
+
+''' <summary>The older report chooser (ReportCenter/Reports.aspx): built-in report lists by area.</summary>
+<Collection("WebSuite")>
+Public Class ReportsTests
+    Private ReadOnly host As WebSuiteHost
+
+    Public Sub New(host As WebSuiteHost)
+        Me.host = host
+    End Sub
+
+    ' Under a custom label the list shows the label, and the report opened is the one of the default name.
+    <Fact>
+    Public Sub AReportPickedUnderACustomLabelOpensTheDefaultNamedReport()
+        host.Sql("INSERT INTO CustomLabel (CustomLabelID, cTableName, cFieldName, cFieldCaption) VALUES ('a2111111-2222-3333-4444-555555555555', 'Activity Code', 'CAPTION', 'Task') ON CONFLICT DO NOTHING")
+        Try
+            Dim b = host.SignIn()
+            b.Get("ReportCenter/Reports.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "lstreports", "lstreports", "Task Codes Master File(Billable)")
+            b.Post("cmdViewReports")
+            Assert.Contains("window.open('../ReportCenter/Report_View.aspx','ActivityCodesMasterFileBillable", b.Html)
+        Finally
+            host.Sql("DELETE FROM CustomLabel WHERE CustomLabelID = 'a2111111-2222-3333-4444-555555555555'")
+        End Try
+    End Sub
+End Class
