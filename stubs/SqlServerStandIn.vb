@@ -40,7 +40,10 @@ Namespace Global.SqlServerStandIn
                 Dim pg As New NpgsqlConnectionStringBuilder With {
                     .Host = host, .Port = CInt(If(Environment.GetEnvironmentVariable("WEBSUITE_PGPORT"), "5432")),
                     .Database = If(_db = "" OrElse _db.ToLowerInvariant() = "master", "postgres", _db),
-                    .Username = user, .Password = Key(b, "Password", "PWD"), .Enlist = False}  ' the code runs in no TransactionScope
+                    .Username = user, .Password = Key(b, "Password", "PWD"), .Enlist = False,  ' the code runs in no TransactionScope
+                    .MaxPoolSize = If(TypeOf Me Is OleDb.OleDbConnection, 1000, 100)}
+                ' SQLOLEDB's pooling sets no limit on open connections (each signed-in session holds one, cnGlobal);
+                ' SqlClient's is 100, as is Npgsql's, past which Open waits 15 s and fails. PostgreSQL takes 1000 (start.sh).
                 PgConnectionString = pg.ConnectionString
             End Set
         End Property
