@@ -128,7 +128,8 @@ Public Class ApprovalAndPaymentsTests
         SeedSubmittedTime("31000000-0000-0000-0000-000000000002", "RDOE")
         Dim b = host.SignIn()
         b.Get("TimeExpense/Reviewer.aspx")
-        b.Post("cmdRefresh", "ddFromDay", "1")
+        ' The month's entries on one page: other tests' entries of this month can push RDOE's past the first 15 rows.
+        b.Post("cmdRefresh", "ddFromDay", "1", "ddRows", "500")
         b.Post("cmdApprove", ReviewerRow(b) & "$chkApproved", "on")
         b.Post(Nothing, "__EVENTTARGET", "LnkBtnMarkBilled", ReviewerRow(b) & "$chkSelected", "on")
         Assert.Equal("2|P", Sql("SELECT ApprovalStatus || '|' || TEBillStatus FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000002'"))
