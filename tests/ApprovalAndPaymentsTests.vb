@@ -11,7 +11,7 @@ Public Class ApprovalAndPaymentsTests
 
     ' Client PAYCOn and project PAYn with open invoice 200n (1000.00); the row limit the Global Settings screen keeps.
     Private Sub SeedInvoice(n As Integer)
-        Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_MAX_RECORDS', '1000') ON CONFLICT DO NOTHING;
+        host.Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_MAX_RECORDS', '1000') ON CONFLICT DO NOTHING;
              INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('PAYCO" & n & "', 'Pay Co', 'Active') ON CONFLICT DO NOTHING;
              INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectStatus) VALUES ('PAY" & n & "', 'Payments', 'PAYCO" & n & "', 'Active') ON CONFLICT DO NOTHING;
              INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionInvBillAmt, CurrentMultiplier, IsDraft, IsLateFeeInvoice, TransactionJointInv, RetainageAmount)
@@ -33,29 +33,19 @@ Public Class ApprovalAndPaymentsTests
         Return b.Html
     End Function
 
-    Private Function Sql(command As String) As String
-        host.EnsureDataFile()
-        Dim psi As New ProcessStartInfo("psql", "-h 127.0.0.1 -p 5539 -U sa -At -d " & host.DataFile & " -c """ & command.Replace("""", "\""") & """") With {
-            .UseShellExecute = False, .RedirectStandardOutput = True}
-        Using p = Process.Start(psi)
-            Dim output = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return output.Trim()
-        End Using
-    End Function
 
     <Fact>
     Public Sub PaymentIsAppliedToTheInvoiceAndItsUnusedPartKeptAsClientRetainer()
         Dim b = OpenPayments(1)
         Assert.Contains("Payment recorded successfully.", PayInvoice(b, "Check", "700", "400"))
-        Assert.Equal("700.0000|300.0000", Sql("SELECT PayAmt || '|' || PayRetainer FROM Payment WHERE ClientID = 'PAYCO1'"))
-        Assert.Equal("400.0000", Sql("SELECT SUM(TransactionPayAmtApplied) FROM TransactionTable WHERE TransactionInvNum = '2001'"))
-        Assert.Equal("300.0000", Sql("SELECT TransactionPayAmtApplied FROM TransactionTable WHERE TransactionInvNum = '0' AND ProjectID = '{CLIENT RETAINER}' AND ClientID = 'PAYCO1'"))
+        Assert.Equal("700.0000|300.0000", host.Sql("SELECT PayAmt || '|' || PayRetainer FROM Payment WHERE ClientID = 'PAYCO1'"))
+        Assert.Equal("400.0000", host.Sql("SELECT SUM(TransactionPayAmtApplied) FROM TransactionTable WHERE TransactionInvNum = '2001'"))
+        Assert.Equal("300.0000", host.Sql("SELECT TransactionPayAmtApplied FROM TransactionTable WHERE TransactionInvNum = '0' AND ProjectID = '{CLIENT RETAINER}' AND ClientID = 'PAYCO1'"))
     End Sub
 
     <Fact>
     Public Sub RetainerPaysOnlyWhatIsAvailableAndAVoidedPaymentLeavesTheBooks()
-        Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_FRMINVREV_VOIDINVOICES', '-1') ON CONFLICT (ParamName) DO UPDATE SET ParamValue = '-1'")
+        host.Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_FRMINVREV_VOIDINVOICES', '-1') ON CONFLICT (ParamName) DO UPDATE SET ParamValue = '-1'")
         Dim b = OpenPayments(2)
         b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "PAY2")
         b.Post("btnSave", "chkApplyRet", "on", "txtAmount", "50", "txtrem", "0", "grdApplyPayments$ctl02$chkSelInv", Nothing)
@@ -63,21 +53,21 @@ Public Class ApprovalAndPaymentsTests
         Assert.Contains("The retainer Amount available", PayInvoice(b, "Use Retainer", "80", "80"))
         b.Post("btnNew")
         PayInvoice(b, "Use Retainer", "30", "30")
-        Assert.Equal("30.0000", Sql("SELECT SUM(PRA) FROM TransactionTable WHERE ProjectID = 'PAY2'"))
+        Assert.Equal("30.0000", host.Sql("SELECT SUM(PRA) FROM TransactionTable WHERE ProjectID = 'PAY2'"))
 
-        Dim retainer = Sql("SELECT PayID FROM Payment WHERE ProjectID = 'PAY2' AND PayRetainer = 50")
+        Dim retainer = host.Sql("SELECT PayID FROM Payment WHERE ProjectID = 'PAY2' AND PayRetainer = 50")
         Dim row = Text.RegularExpressions.Regex.Match(b.Html, "(gridPreviousPayments\$ctl\d+\$ctl00)[^<]*</a></td><td>0</td>").Groups(1).Value
         b.Post(Nothing, "__EVENTTARGET", row)
         b.Post("btnDelete")
-        Assert.Equal("", Sql("SELECT PayID FROM Payment WHERE PayID = '" & retainer & "'"))
-        Assert.Equal("50.0000", Sql("SELECT PayAmt FROM PaymentArchive WHERE PayID = '" & retainer & "'"))
+        Assert.Equal("", host.Sql("SELECT PayID FROM Payment WHERE PayID = '" & retainer & "'"))
+        Assert.Equal("50.0000", host.Sql("SELECT PayAmt FROM PaymentArchive WHERE PayID = '" & retainer & "'"))
         Assert.Contains("The retainer of PAY2 is now -30.00", b.Html)
     End Sub
 
     <Fact>
     Public Sub CollectionsListDraftInvoicesOnlyWhenAsked()
         SeedInvoice(3)
-        Sql("INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionInvBillAmt, IsDraft, IsLateFeeInvoice, TransactionJointInv)
+        host.Sql("INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionInvBillAmt, IsDraft, IsLateFeeInvoice, TransactionJointInv)
                VALUES ('21000000-0000-0000-0000-000000000009', 'PAY3', 'PAYCO3', '2009', now(), 75, -1, 0, 0) ON CONFLICT DO NOTHING")
         Dim b = host.SignIn()
         b.Get("CollectionInvoices.aspx")
@@ -93,7 +83,7 @@ Public Class ApprovalAndPaymentsTests
     ' A time entry of 2 hours on project PAY4 submitted by employee emp, and its pending workflow item.
     Private Sub SeedSubmittedTime(teid As String, emp As String)
         SeedInvoice(4)
-        Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('" & emp & "', 'Doe', 'Active', 0) ON CONFLICT DO NOTHING;
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('" & emp & "', 'Doe', 'Active', 0) ON CONFLICT DO NOTHING;
              INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, ApprovalStatus, TEPosted)
                VALUES ('" & teid & "', '" & emp & "', 'PAY4', current_date, 2, 2, 100, 50, 1, 0, 0, 0, -1, 1, 0);
              INSERT INTO WorkFlow (WorkFlowId, ActionBy, SentTo, EntryType, EventDate, LastUpdated, LinkedRecordID, WorkFlowAction, WorkFlowType)
@@ -114,8 +104,8 @@ Public Class ApprovalAndPaymentsTests
     Public Sub WorkflowInboxApprovesASubmittedTimeEntry()
         Dim b = SelectWorkflowItem("31000000-0000-0000-0000-000000000001", "WDOE")
         b.Post(Nothing, "__EVENTTARGET", "lnkApprove")
-        Assert.Equal("2|-1|SUPERVISOR", Sql("SELECT ApprovalStatus || '|' || TEPosted || '|' || ApprovedBy FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000001'"))
-        Assert.Equal("1", Sql("SELECT COUNT(*) FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000001' AND WorkFlowAction = 2"))
+        Assert.Equal("2|-1|SUPERVISOR", host.Sql("SELECT ApprovalStatus || '|' || TEPosted || '|' || ApprovedBy FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000001'"))
+        Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000001' AND WorkFlowAction = 2"))
     End Sub
 
     ' The reviewer grid's row of RDOE's entry (rows of one date come in no fixed order).
@@ -132,27 +122,27 @@ Public Class ApprovalAndPaymentsTests
         b.Post("cmdRefresh", "ddFromDay", "1", "ddRows", "500")
         b.Post("cmdApprove", ReviewerRow(b) & "$chkApproved", "on")
         b.Post(Nothing, "__EVENTTARGET", "LnkBtnMarkBilled", ReviewerRow(b) & "$chkSelected", "on")
-        Assert.Equal("2|P", Sql("SELECT ApprovalStatus || '|' || TEBillStatus FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000002'"))
+        Assert.Equal("2|P", host.Sql("SELECT ApprovalStatus || '|' || TEBillStatus FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000002'"))
     End Sub
 
     <Fact>
     Public Sub PtoRequestIsSentThenApprovedAndRejectedFromReview()
         SeedInvoice(5)
-        Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('JDOE', 'Doe', 'Active', 0) ON CONFLICT DO NOTHING")
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('JDOE', 'Doe', 'Active', 0) ON CONFLICT DO NOTHING")
         Dim b = host.SignIn()
         b.Get("PTO/PTORequest.aspx")
         b.Post("cmdSend", "txtEmpFrom", "JDOE", "txtEmpTo", "SUPERVISOR", "txtTOPHours", "8", "txtAreaPTORequest", "holiday")
-        Assert.Equal("SUPERVISOR|1", Sql("SELECT ApprovedBy || '|' || ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
+        Assert.Equal("SUPERVISOR|1", host.Sql("SELECT ApprovedBy || '|' || ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
         b.Get("PTO/PTOReview.aspx")
         b.Post(Nothing, "__EVENTTARGET", "ddPTOPeriod", "ddPTOPeriod", "This Month")
         b.Post("cmdRefresh")
         b.Post("cmdApprove", "gridPTOReview$ctl02$chkSelect", "on")
-        Assert.Equal("2", Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
+        Assert.Equal("2", host.Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
         b.Post("cmdReject", "gridPTOReview$ctl02$chkSelect", "on")
-        Assert.Equal("2", Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
+        Assert.Equal("2", host.Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
         b.Post("cmdUnapprove", "gridPTOReview$ctl02$chkSelect", "on")
         b.Post("cmdReject", "gridPTOReview$ctl02$chkSelect", "on")
-        Assert.Equal("4", Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
+        Assert.Equal("4", host.Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
     End Sub
 
     <Fact>
@@ -164,8 +154,8 @@ Public Class ApprovalAndPaymentsTests
         b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "PAY6")
         b.Post(Nothing, "__EVENTTARGET", "chkAutoApply", "chkAutoApply", "on", "txtAmount", "100")
         b.Post("btnSave", "txtReference", "CM-6")
-        Assert.Equal("100.0000|3", Sql("SELECT PayAmt || '|' || PayMethod FROM Payment WHERE PayRef = 'CM-6'"))
-        Assert.Equal("100.0000", Sql("SELECT TransactionPayAmtApplied FROM TransactionTable WHERE TransactionInvNum = '2006' AND PayID IS NOT NULL"))
+        Assert.Equal("100.0000|3", host.Sql("SELECT PayAmt || '|' || PayMethod FROM Payment WHERE PayRef = 'CM-6'"))
+        Assert.Equal("100.0000", host.Sql("SELECT TransactionPayAmtApplied FROM TransactionTable WHERE TransactionInvNum = '2006' AND PayID IS NOT NULL"))
     End Sub
 
     <Fact>
@@ -174,8 +164,8 @@ Public Class ApprovalAndPaymentsTests
         b.Post(Nothing, "__EVENTTARGET", "lnkForward")
         Assert.Contains("TimeExpense/SubmitForm.aspx", b.Url)
         b.Post(Nothing, "__EVENTTARGET", "lnkOK", "grpSubmit", "rbSubmitTo", "cmbEmp", "FDOE |. Doe |. ", "txtMemo", "please check")
-        Assert.Equal("3|FDOE", Sql("SELECT ApprovalStatus || '|' || ApprovedBy FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000003'"))
-        Assert.Equal("please check", Sql("SELECT Notes FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000003' AND WorkFlowAction = 3"))
+        Assert.Equal("3|FDOE", host.Sql("SELECT ApprovalStatus || '|' || ApprovedBy FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000003'"))
+        Assert.Equal("please check", host.Sql("SELECT Notes FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000003' AND WorkFlowAction = 3"))
     End Sub
 
     <Fact>

@@ -12,7 +12,7 @@ Public Class BillingReportsTests
 
     ' A client, a project and its invoice 1001 with one time entry, as billing leaves them.
     Private Sub SeedInvoice()
-        Sql("INSERT INTO Client (ClientID, ClientCompany, ClientEmail) VALUES ('ACME', 'Acme Corp', 'ap@acme.example') ON CONFLICT DO NOTHING;
+        host.Sql("INSERT INTO Client (ClientID, ClientCompany, ClientEmail) VALUES ('ACME', 'Acme Corp', 'ap@acme.example') ON CONFLICT DO NOTHING;
              INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectStatus, Email_Invoice) VALUES ('P100', 'Bridge design', 'ACME', 'Hourly', 'Active', 0) ON CONFLICT DO NOTHING;
              INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt,
                  TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
@@ -42,17 +42,6 @@ Public Class BillingReportsTests
         b.Post(Text.RegularExpressions.Regex.Match(b.Html, "name=""(" & grid & "\$ctl\d+\$" & button & ")""").Groups(1).Value)
     End Sub
 
-    Private Function Sql(command As String) As String
-        host.EnsureDataFile()
-        Dim psi As New ProcessStartInfo("psql", "-h 127.0.0.1 -p 5539 -U sa -At -d " & host.DataFile & " -c """ & command.Replace("""", "\""") & """") With {
-            .UseShellExecute = False, .RedirectStandardOutput = True}
-        psi.EnvironmentVariables("PGPASSWORD") = "sa"
-        Using p = Process.Start(psi)
-            Dim output = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return output.Trim()
-        End Using
-    End Function
 
     <Fact>
     Public Sub InvoiceReviewListsAnInvoiceAndPrintsItFromItsOwnData()
@@ -61,7 +50,7 @@ Public Class BillingReportsTests
         b.Post(Nothing, "__EVENTTARGET", "gridIR$ctl02$lnkSelect")
         b.Post(Nothing, "__EVENTTARGET", "lnkPrint", "gridIR$ctl02$chkSelected", "on")
         Assert.Contains("ReportCenter/Report_View.aspx", b.Html)
-        Assert.NotEqual("", Sql("SELECT LastPrintedOn FROM TransactionTable WHERE TransactionInvNum = '1001'"))
+        Assert.NotEqual("", host.Sql("SELECT LastPrintedOn FROM TransactionTable WHERE TransactionInvNum = '1001'"))
         b.Get("ReportCenter/Report_View.aspx")
         Assert.Contains("{TransactionTable.TransactionInvNum} = &#39;1001&#39;", b.Html)
         Assert.Contains("<td>1500.0000</td>", b.Html)
@@ -84,17 +73,17 @@ Public Class BillingReportsTests
         Assert.Contains("Project Profit.rpt", b.Html)
         b.Post(Nothing, "__EVENTTARGET", "gridReportList$ctl02$ctl00")
         b.Post(Nothing, "__EVENTTARGET", "lnkUpdate", "txtReportName", "Project Profitability")
-        Assert.Equal("Project Profitability|Projects", Sql("SELECT ReportName || '|' || ReportGroup FROM ReportList WHERE ReportFileName = 'Project Profit.rpt'"))
-        Sql("INSERT INTO Employee (EmployeeID) VALUES ('JSMITH') ON CONFLICT DO NOTHING")
+        Assert.Equal("Project Profitability|Projects", host.Sql("SELECT ReportName || '|' || ReportGroup FROM ReportList WHERE ReportFileName = 'Project Profit.rpt'"))
+        host.Sql("INSERT INTO Employee (EmployeeID) VALUES ('JSMITH') ON CONFLICT DO NOTHING")
         b.Get("ReportCenter/ReportList_ReportSecurity.aspx?VWBY=JSMITH")
         Dim box = Text.RegularExpressions.Regex.Match(b.Html, "Project Profit\.rpt</td><td>\s*<input id=""[^""]*"" type=""checkbox"" name=""([^""]*ChkAsn)""").Groups(1).Value
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", box, Nothing)
-        Assert.Equal("JSMITH", Sql("SELECT ReportControl.EmployeeID FROM ReportControl INNER JOIN ReportList ON ReportControl.ReportID = ReportList.ReportID WHERE ReportFileName = 'Project Profit.rpt'"))
+        Assert.Equal("JSMITH", host.Sql("SELECT ReportControl.EmployeeID FROM ReportControl INNER JOIN ReportList ON ReportControl.ReportID = ReportList.ReportID WHERE ReportFileName = 'Project Profit.rpt'"))
     End Sub
 
     <Fact>
     Public Sub ReportCenterOpensACatalogueReportInTheViewerAndMemorizesIt()
-        Sql("INSERT INTO ReportList (ReportID, ReportName, ReportFileName, ReportGroup, isSystemReport) VALUES ('31111111-2222-3333-4444-555555555555', 'Invoice Register', 'Invoice Register.rpt', 'Billing', -1) ON CONFLICT DO NOTHING")
+        host.Sql("INSERT INTO ReportList (ReportID, ReportName, ReportFileName, ReportGroup, isSystemReport) VALUES ('31111111-2222-3333-4444-555555555555', 'Invoice Register', 'Invoice Register.rpt', 'Billing', -1) ON CONFLICT DO NOTHING")
         Dim folder = Path.Combine(WebSuiteHost.Root, "004_WebSuite", "src", "Reports", "Billing")
         Directory.CreateDirectory(folder)
         File.WriteAllText(Path.Combine(folder, "Invoice Register.rpt"), "layout")
@@ -111,7 +100,7 @@ Public Class BillingReportsTests
             Assert.Contains("window.open('Report_View.aspx'", b.Html)
             b.Post(Nothing, "__EVENTTARGET", "lnkMemorize")
             b.Post(Nothing, "__EVENTTARGET", "lnkMemorizeOk", "txtMemorizeReportName", "My register")
-            Assert.Equal("Invoice Register.rpt", Sql("SELECT QueryReport FROM Query WHERE QueryName = 'My register'"))
+            Assert.Equal("Invoice Register.rpt", host.Sql("SELECT QueryReport FROM Query WHERE QueryName = 'My register'"))
             b.Get("ReportCenter/Report_View.aspx")
             Assert.Contains("<h2>Invoice Register.rpt</h2>", b.Html)
         Finally
@@ -120,7 +109,7 @@ Public Class BillingReportsTests
     End Sub
     <Fact>
     Public Sub EmployeeChartShowsThisMonthsBilledAndUnbilledHours()
-        Sql("INSERT INTO Employee (EmployeeID) VALUES ('CHARTEMP') ON CONFLICT DO NOTHING;
+        host.Sql("INSERT INTO Employee (EmployeeID) VALUES ('CHARTEMP') ON CONFLICT DO NOTHING;
              INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours, TEBill, TEBillStatus) VALUES
                ('61111111-2222-3333-4444-555555555555', 'CHARTEMP', 'P100', date_trunc('month', now()) + interval '2 days', 6, 6, -1, 'N'),
                ('71111111-2222-3333-4444-555555555555', 'CHARTEMP', 'P100', date_trunc('month', now()) + interval '3 days', 2, 2, -1, 'P') ON CONFLICT DO NOTHING;")
@@ -138,7 +127,7 @@ Public Class BillingReportsTests
         b.Post("cmdOk", "chkChangMemo", "on", "txtChangeMemoTo", "Thanks for your business")
         b.Html = review : b.Url = reviewUrl
         b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "gridIR$ctl02$chkSelected", "on")
-        Assert.Equal("Thanks for your business", Sql("SELECT TransactionMemo FROM TransactionTable WHERE TransactionInvNum = '1001'"))
+        Assert.Equal("Thanks for your business", host.Sql("SELECT TransactionMemo FROM TransactionTable WHERE TransactionInvNum = '1001'"))
     End Sub
     <Fact>
     Public Sub BillingScheduleKeepsADatedAmountForAProject()
@@ -147,15 +136,15 @@ Public Class BillingReportsTests
         b.Post("cmdNew")
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtBill", "1", "ddMonth", "3", "ddDay", "15", "ddYear", "2019", "txtAmtEdtble", "2500", "txtPerCntAmtEdtble", "25", "txtBSNotesEdtble", "First phase")
         Assert.Contains("First phase", b.Html)
-        Assert.Equal("1|2500.0000|2019-03-15", Sql("SELECT BSDBillNum || '|' || BSDAmount || '|' || to_char(BSDDate, 'YYYY-MM-DD') FROM BillingScheduleDetail WHERE ProjectID = 'P100'"))
+        Assert.Equal("1|2500.0000|2019-03-15", host.Sql("SELECT BSDBillNum || '|' || BSDAmount || '|' || to_char(BSDDate, 'YYYY-MM-DD') FROM BillingScheduleDetail WHERE ProjectID = 'P100'"))
     End Sub
     <Fact>
     Public Sub ReversedInvoiceIsGoneAndItsTimeIsUnbilledAgain()
         Dim b = OpenInvoiceReview()
         b.Post(Nothing, "__EVENTTARGET", "gridIR$ctl02$lnkSelect")
         b.Post(Nothing, "__EVENTTARGET", "lnkReverse", "gridIR$ctl02$chkSelected", "on")
-        Assert.Equal("0", Sql("SELECT COUNT(*) FROM TransactionTable WHERE TransactionInvNum = '1001'"))
-        Assert.Equal("N|", Sql("SELECT TEBillStatus || '|' || COALESCE(TransactionID::text, '') FROM TimeEntry WHERE TEID = '21111111-2222-3333-4444-555555555555'"))
+        Assert.Equal("0", host.Sql("SELECT COUNT(*) FROM TransactionTable WHERE TransactionInvNum = '1001'"))
+        Assert.Equal("N|", host.Sql("SELECT TEBillStatus || '|' || COALESCE(TransactionID::text, '') FROM TimeEntry WHERE TEID = '21111111-2222-3333-4444-555555555555'"))
     End Sub
     <Fact>
     Public Sub RetainerInvoiceIsCreatedListedAndDeleted()
@@ -163,19 +152,19 @@ Public Class BillingReportsTests
         ' The project picker's script puts the project's client in HiddenFieldClientID.
         b.Post(Nothing, "__EVENTTARGET", "lnkProcess", "txtRetainerAmount", "500", "txtDescription", "Retainer for design", "HiddenFieldClientID", "ACME")
         Assert.Contains("Retainer for design", b.Html)
-        Assert.Equal("P100|ACME|500.0000", Sql("SELECT ProjectID || '|' || ClientID || '|' || TransactionInvBillAmt FROM RetainerHistory WHERE TransactionMemo = 'Retainer for design'"))
+        Assert.Equal("P100|ACME|500.0000", host.Sql("SELECT ProjectID || '|' || ClientID || '|' || TransactionInvBillAmt FROM RetainerHistory WHERE TransactionMemo = 'Retainer for design'"))
         PressFirstRowButton(b, "gridRI", "imgDeleteButton")
-        Assert.Equal("0", Sql("SELECT COUNT(*) FROM RetainerHistory WHERE TransactionMemo = 'Retainer for design'"))
+        Assert.Equal("0", host.Sql("SELECT COUNT(*) FROM RetainerHistory WHERE TransactionMemo = 'Retainer for design'"))
     End Sub
     <Fact>
     Public Sub MemorizedInvoiceIsScheduledListedAndDeleted()
         Dim b = SignedInAt("Billing/MemorizedInvoicesMain.aspx?TransactionID=11111111-2222-3333-4444-555555555555&TransactionInvNum=1001&TransactionInvBillAmt=1500&CalledFrom=IR")
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtName", "Monthly design fee", "ddFrequency", "Monthly", "grpExpire", "optNeverExpires",
                "grpProcess", "optProcessedBy", "txtProcessedByEmp", "SUPERVISOR", "grpInvNo", "optNextInvoiceNo")
-        Assert.Equal("Monthly|11111111-2222-3333-4444-555555555555", Sql("SELECT Frequency || '|' || TransactionID FROM RecurringSchedules WHERE RecurringName = 'Monthly design fee'"))
+        Assert.Equal("Monthly|11111111-2222-3333-4444-555555555555", host.Sql("SELECT Frequency || '|' || TransactionID FROM RecurringSchedules WHERE RecurringName = 'Monthly design fee'"))
         b.Get("Billing/MemorizedInvoicesMain.aspx")
         Assert.Contains("Monthly design fee", b.Html)
         PressFirstRowButton(b, "gridMI", "imgDeleteButton")
-        Assert.Equal("0", Sql("SELECT COUNT(*) FROM RecurringSchedules WHERE RecurringName = 'Monthly design fee'"))
+        Assert.Equal("0", host.Sql("SELECT COUNT(*) FROM RecurringSchedules WHERE RecurringName = 'Monthly design fee'"))
     End Sub
 End Class

@@ -50,7 +50,7 @@ Public Class ClientsAndEmployeesTests
         b.Get("Client/Client_Edit.aspx?ClientID=T10B")
         Assert.Equal("Tucson", Value(b, "txtCliCity"))
         FindAndDelete(b, "Client/Client.aspx", "gridClient", "T10B")
-        b.Post("cmdFind", "txtFind", "")
+        b.Post("cmdFind", "txtFind", "T10")
         Assert.DoesNotContain("ClientID=T10B", b.Html)
         Assert.Contains("ClientID=T10A", b.Html)
     End Sub

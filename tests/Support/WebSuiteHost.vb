@@ -47,16 +47,19 @@ Public Class WebSuiteHost
         Return b
     End Function
 
-    ''' <summary>Runs SQL on the data file through psql: test data that no screen of this branch makes yet.</summary>
-    Public Sub Sql(statements As String)
+    ''' <summary>Runs SQL on the data file through psql (test data no screen makes; checks of what a screen wrote) and returns what it printed.</summary>
+    Public Function Sql(statements As String) As String
         EnsureDataFile()
-        Dim psi As New ProcessStartInfo("psql", "-q -v ON_ERROR_STOP=1 -h 127.0.0.1 -p 5539 -U sa -d " & DataFile) With {.UseShellExecute = False, .RedirectStandardInput = True}
+        Dim psi As New ProcessStartInfo("psql", "-q -At -v ON_ERROR_STOP=1 -h 127.0.0.1 -p 5539 -U sa -d " & DataFile) With {
+            .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
         Using p = Process.Start(psi)
             p.StandardInput.Write(statements)
             p.StandardInput.Close()
+            Dim output = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
+            Return output.Trim()
         End Using
-    End Sub
+    End Function
 
     Private Shared Sub Run(verb As String)
         Dim psi As New ProcessStartInfo("bash", """" & Path.Combine(Root, "start.sh") & """ " & If(verb = "stop", "stop", "")) With {
