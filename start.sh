@@ -9,6 +9,8 @@ run=$top/run/${WEBSUITE_PORT:-8080}
 export WEBSUITE_PORT=${WEBSUITE_PORT:-8080} WEBSUITE_PGPORT=${WEBSUITE_PGPORT:-5439} WEBSUITE_PGUSER=${WEBSUITE_PGUSER:-sa}
 export MONO_IOMAP=all PATH=$top/stubs:$PATH
 pgbin=$(ls -d /usr/lib/postgresql/*/bin | tail -n 1)
+# the PostgreSQL cluster lives in the postgres user's home, which it can reach wherever the checkout is
+pgdata=/var/lib/postgresql/websuite-$WEBSUITE_PORT
 stop() {
   [ -f "$run/nginx.pid" ] && kill "$(cat "$run/nginx.pid")" 2>/dev/null || true
   for p in fastcgi smtp; do
@@ -18,19 +20,18 @@ stop() {
       rm -f "$run/$p.pid"
     fi
   done
-  [ -d "$run/pgdata" ] && runuser -u postgres -- "$pgbin/pg_ctl" -D "$run/pgdata" -m fast stop >/dev/null 2>&1 || true
+  [ -d "$pgdata" ] && runuser -u postgres -- "$pgbin/pg_ctl" -D "$pgdata" -m fast stop >/dev/null 2>&1 || true
 }
 if [ "$1" = stop ]; then stop; echo stopped; exit 0; fi
 stop
 # Mono watches each application folder: give it room for more than a few servers
 [ "$(cat /proc/sys/fs/inotify/max_user_instances)" -ge 1024 ] || sysctl -qw fs.inotify.max_user_instances=1024 || true
-mkdir -p "$run" "$top/004_WebSuite/src/Reports" "$top/004_WebSuite/src/Invoices"; chmod o+x "$top/run"
-if [ ! -d "$run/pgdata" ]; then
-  install -d -o postgres "$run/pgdata"
-  runuser -u postgres -- "$pgbin/initdb" -D "$run/pgdata" -U "$WEBSUITE_PGUSER" --auth=trust >"$run/initdb.log"
+mkdir -p "$run" "$top/004_WebSuite/src/Reports" "$top/004_WebSuite/src/Invoices"
+if [ ! -d "$pgdata" ]; then
+  install -d -o postgres "$pgdata"
+  runuser -u postgres -- "$pgbin/initdb" -D "$pgdata" -U "$WEBSUITE_PGUSER" --auth=trust >"$run/initdb.log"
 fi
-chmod o+x "$top" "$run"
-runuser -u postgres -- "$pgbin/pg_ctl" -D "$run/pgdata" -l "$run/pgdata/server.log" -w \
+runuser -u postgres -- "$pgbin/pg_ctl" -D "$pgdata" -l "$pgdata/server.log" -w \
   -o "-p $WEBSUITE_PGPORT -k /tmp -c listen_addresses=127.0.0.1 -c max_connections=1000" start >/dev/null
 setsid /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 >"$run/smtp.log" 2>&1 & echo $! >"$run/smtp.pid"
 fcgi=$((WEBSUITE_PORT + 1000))
