@@ -1,0 +1,34 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>The submit dialog as reached from the time screens.</summary>
+<Collection("WebSuite")>
+Public Class SubmitTests
+    Private ReadOnly host As WebSuiteHost
+
+    Public Sub New(host As WebSuiteHost)
+        Me.host = host
+    End Sub
+
+    <Fact>
+    Public Sub SheetViewSubmitsATimeEntryToTheProjectManager()
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('SBC1');" &
+                 "INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectConType, EmployeeID) VALUES ('SBP1', 'SBC1', 'Submit', 'Active', 'Hourly', 'SUPERVISOR');" &
+                 "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, DefaultGroupID) VALUES ('SB:DES', 'SB', 'DES', 'Design', -1, 'ALL');" &
+                 "DO $$ DECLARE t text; c text; BEGIN FOR t, c IN SELECT table_name, column_name FROM information_schema.columns " &
+                 "WHERE table_name IN ('client', 'project', 'activity') AND data_type IN ('smallint', 'integer', 'numeric', 'double precision') LOOP " &
+                 "EXECUTE format('UPDATE %I SET %I = 0 WHERE %I IS NULL', t, c, c); END LOOP; END $$;")
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "SBP1", "txtActivity", "SB:DES", "txtaHours", "2", "txtTEDescription", "Submit me")
+        b.Post("cmdRefresh")
+        Dim r = Regex.Match(Regex.Match(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*Submit me").Value, "gridTE\$ctl\d+").Value
+        b.Post(Nothing, "__EVENTTARGET", "lnkSubmit", r & "$chkSelected", "on")
+        Assert.Contains("TimeExpense/SubmitForm.aspx", b.Url)
+        b.Post(Nothing, "__EVENTTARGET", "lnkOK", "grpSubmit", "rbProjManager", "txtMemo", "week done")
+        Dim teid = host.Sql("SELECT TEID FROM TimeEntry WHERE TEDescription = 'Submit me'")
+        Assert.Equal("1|SUPERVISOR", host.Sql("SELECT ApprovalStatus || '|' || ApprovedBy FROM TimeEntry WHERE TEID = '" & teid & "'"))
+        Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM WorkFlow WHERE LinkedRecordID = '" & teid & "'"))
+    End Sub
+End Class
