@@ -13,7 +13,7 @@ Public Class SubmitTests
     <Fact>
     Public Sub SheetViewSubmitsATimeEntryToTheProjectManager()
         host.Sql("INSERT INTO Client (ClientID) VALUES ('SBC1');" &
-                 "INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectConType, EmployeeID) VALUES ('SBP1', 'SBC1', 'Submit', 'Active', 'Hourly', 'SUPERVISOR');" &
+                 "INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectConType, EmployeeID) VALUES ('SBP1', 'SBC1', 'Submit', 'Active', 'Hourly', 'SBMGR');" &
                  "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, DefaultGroupID) VALUES ('SB:DES', 'SB', 'DES', 'Design', -1, 'ALL');" &
                  "DO $$ DECLARE t text; c text; BEGIN FOR t, c IN SELECT table_name, column_name FROM information_schema.columns " &
                  "WHERE table_name IN ('client', 'project', 'activity') AND data_type IN ('smallint', 'integer', 'numeric', 'double precision') LOOP " &
@@ -26,9 +26,12 @@ Public Class SubmitTests
         Dim r = Regex.Match(Regex.Match(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*Submit me").Value, "gridTE\$ctl\d+").Value
         b.Post(Nothing, "__EVENTTARGET", "lnkSubmit", r & "$chkSelected", "on")
         Assert.Contains("TimeExpense/SubmitForm.aspx", b.Url)
-        b.Post(Nothing, "__EVENTTARGET", "lnkOK", "grpSubmit", "rbProjManager", "txtMemo", "week done")
+        b.Post(Nothing, "__EVENTTARGET", "lnkOK", "grpSubmit", "rbProjManager")
         Dim teid = host.Sql("SELECT TEID FROM TimeEntry WHERE TEDescription = 'Submit me'")
-        Assert.Equal("1|SUPERVISOR", host.Sql("SELECT ApprovalStatus || '|' || ApprovedBy FROM TimeEntry WHERE TEID = '" & teid & "'"))
+        Assert.Equal("1|SBMGR", host.Sql("SELECT ApprovalStatus || '|' || ApprovedBy FROM TimeEntry WHERE TEID = '" & teid & "'"))
         Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM WorkFlow WHERE LinkedRecordID = '" & teid & "'"))
+        b.Get("Workflow/frmWorkflow.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+        Assert.Matches("(?s)gridWorkFlow\$ctl\d+\$ctl00(?:(?!</tr>).)*Time Entry", b.Html)
     End Sub
 End Class
