@@ -106,6 +106,29 @@ Public Class TimeExpenseTests
     End Sub
 
     <Fact>
+    Public Sub SimpleTimeCardChangesASavedCellAndPastesLastWeek()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/SimpleTE.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR")
+        b.Post("cmdPrevious")
+        Dim r = InputRow(b, "gridTESimple", "txtProjectID", "")
+        b.Post("cmdSave", r & "$txtProjectID", "TEP1", r & "$txtActivityID", "TE:DES", r & "$H1", "4", r & "$txtTEDescription", "Week rework")
+        ' The card skips a second save within 3 seconds of the last (double-click guard).
+        Threading.Thread.Sleep(3100)
+        b.Post("cmdRefresh")
+        r = InputRow(b, "gridTESimple", "txtTEDescription", "Week rework")
+        b.Post("cmdSave", r & "$H1", "6")
+        b.Post("cmdRefresh")
+        Assert.Equal("6.0000", Value(b, InputRow(b, "gridTESimple", "txtTEDescription", "Week rework") & "$H1"))
+        b.Post("cmdNext")
+        b.Post(Nothing, "__EVENTTARGET", "lnkPasteWeekTimeEntries")
+        Threading.Thread.Sleep(3100)
+        b.Post("cmdSave")
+        b.Post("cmdRefresh")
+        Assert.Equal("6.0000", Value(b, InputRow(b, "gridTESimple", "txtTEDescription", "Week rework") & "$H1"))
+    End Sub
+
+    <Fact>
     Public Sub SimpleExpenseLogSavesAWeekRow()
         Dim b = host.SignIn()
         b.Get("TimeExpense/SimpleEL.aspx")
