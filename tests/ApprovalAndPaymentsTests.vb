@@ -168,6 +168,21 @@ Public Class ApprovalAndPaymentsTests
         Assert.Equal("please check", host.Sql("SELECT Notes FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000003' AND WorkFlowAction = 3"))
     End Sub
 
+    ' Each print link opens its own report with the inbox's filters of this print only.
+    <Fact>
+    Public Sub WorkflowPrintLinksOpenTheirReportWithTheChosenFilters()
+        Dim b = host.SignIn()
+        b.Get("Workflow/frmWorkflow.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkPrintWF1", "cmbModuleId", "8", "cmbActionType", "1")
+        Assert.Contains("WorkFlow.rpt", b.Get("ReportCenter/Report_View.aspx"))
+        b.Get("Workflow/frmWorkflow.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkPrintWF2", "cmbModuleId", "0", "cmbActionType", "2")
+        Dim html = b.Get("ReportCenter/Report_View.aspx")
+        Assert.Contains("WorkFlow History.rpt", html)
+        Assert.Contains("{WorkFlow.WorkFlowAction} = 2", html)
+        Assert.DoesNotContain("EntryType", html)
+    End Sub
+
     <Fact>
     Public Sub ClientStatementPrintsWithTheAsOfDateSelection()
         SeedInvoice(7)

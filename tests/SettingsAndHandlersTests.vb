@@ -192,6 +192,26 @@ Public Class SettingsAndHandlersTests
         Assert.Equal("[{""ID"":""T33E |. Ann Smith |. EMP""}]", b.Get("ServerEngines/ActEngine.aspx?ids=T33&SnName=TcSVEmpVenTableAJAX"))
     End Sub
 
+    ' The report chooser keeps its project list in the session; the report filters' type-ahead reads it.
+    <Fact>
+    Public Sub ReportFilterTypeAheadListsTheProjectsStartingWithTheTypedText()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('RF1', 'Filter one', 'Active'), ('RF2', 'Filter two', 'Active') ON CONFLICT DO NOTHING")
+        Dim b = host.SignIn()
+        b.Get("ReportCenter/Reports.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "LinkButtonEmp")
+        Assert.Equal("[{""ProjectID"":""RF2 |. Filter two""}]", b.Get("ServerEnginesRpt/getProjects.aspx?ids=RF2&SnName=Rpt_ProjectTable"))
+    End Sub
+
+    ' Billing review's locks (BRID) on time entries are released; a processed ('P') entry keeps its status.
+    <Fact>
+    Public Sub ProgressPageReleasesTheBillingReviewLocks()
+        host.Sql("INSERT INTO TimeEntry (TEID, EmployeeID, TEDate, TEBillStatus, BRID) VALUES
+                  ('42000000-0000-0000-0000-000000000001', 'SUPERVISOR', current_date, 'B', '42000000-0000-0000-0000-0000000000ff'),
+                  ('42000000-0000-0000-0000-000000000002', 'SUPERVISOR', current_date, 'P', '42000000-0000-0000-0000-0000000000ff')")
+        host.SignIn().Get("Billing/Progress.aspx?ResetBrID=1")
+        Assert.Equal("N||P|", host.Sql("SELECT string_agg(TEBillStatus || '|' || coalesce(BRID::text, ''), '|' ORDER BY TEID) FROM TimeEntry WHERE TEID::text LIKE '42000000%'"))
+    End Sub
+
     <Fact>
     Public Sub HomeSummaryShowsTimeAndExpense()
         Dim html = host.SignIn().Get("GetSummary.aspx?path=SUPERVISOR")

@@ -11,7 +11,7 @@ Public Class SubmitTests
     End Sub
 
     <Fact>
-    Public Sub SheetViewSubmitsATimeEntryToTheProjectManager()
+    Public Sub SheetViewSubmitsATimeEntryToTheProjectManagerAndWithdrawsIt()
         host.Sql("INSERT INTO Client (ClientID) VALUES ('SBC1');" &
                  "INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectConType, EmployeeID) VALUES ('SBP1', 'SBC1', 'Submit', 'Active', 'Hourly', 'SBMGR');" &
                  "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, DefaultGroupID) VALUES ('SB:DES', 'SB', 'DES', 'Design', -1, 'ALL');" &
@@ -33,5 +33,13 @@ Public Class SubmitTests
         b.Get("Workflow/frmWorkflow.aspx")
         b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
         Assert.Matches("(?s)gridWorkFlow\$ctl\d+\$ctl00(?:(?!</tr>).)*Time Entry", b.Html)
+        ' Withdrawn through the dialog: the workflow logs the withdrawal (action 0) with the dialog's memo.
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        b.Post("cmdRefresh")
+        r = Regex.Match(Regex.Match(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*Submit me").Value, "gridTE\$ctl\d+").Value
+        b.Post(Nothing, "__EVENTTARGET", "lnkSubmit", r & "$chkSelected", "on")
+        b.Post(Nothing, "__EVENTTARGET", "lnkOK", "grpSubmit", "rbUnSubmit", "txtMemo", "not yet")
+        Assert.Equal("0", host.Sql("SELECT ApprovalStatus FROM TimeEntry WHERE TEID = '" & teid & "'"))
+        Assert.Equal("not yet", host.Sql("SELECT Notes FROM WorkFlow WHERE LinkedRecordID = '" & teid & "' AND WorkFlowAction = 0"))
     End Sub
 End Class

@@ -70,7 +70,7 @@ Public Class ServerEnginesRpt_getProjects
         End If
 
         m_DV = New DataView(m_dt)
-        m_DV.RowFilter = "ProjectID Like '" & m_InputDataString.Replace("'", "''") & "%'"
+        m_DV.RowFilter = "ID Like '" & m_InputDataString.Replace("'", "''") & "%'"
         m_DV1 = m_DV
 
         Dim writer As New JsonTextWriter(Response.Output)
@@ -83,8 +83,8 @@ Public Class ServerEnginesRpt_getProjects
 
             writer.WriteMember("ProjectID")
 
-            If IsDBNull(m_DV(i)("ProjectID")) = False Then
-                value = m_DV(i)("ProjectID") & " |. " & m_DV(i)("ProjectName")
+            If IsDBNull(m_DV(i)("ID")) = False Then
+                value = m_DV(i)("ID")
             Else
                 value = String.Empty
             End If

@@ -205,6 +205,14 @@ Partial Public Class Workflow_frmWorkflow
         Response.Redirect("../TimeExpense/SubmitForm.aspx?pLinkedRecordID=" & ViewState("LinkedRecordID") & "&pEntryType=" & ViewState("EntryType") & "&pWorkFlowType=" & ViewState("WorkFlowType") & "&pEmpID=" & ViewState("EmpID") & "")
     End Sub
 
+    Protected Sub lnkPrintWF1_Click(sender As Object, e As System.EventArgs) Handles lnkPrintWF1.Click
+        fp_PrintWorkFlowReport("WorkFlow\WorkFlow.rpt")
+    End Sub
+
+    Protected Sub lnkPrintWF2_Click(sender As Object, e As System.EventArgs) Handles lnkPrintWF2.Click
+        fp_PrintWorkFlowReport("WorkFlow\WorkFlow History.rpt")
+    End Sub
+
     Private Sub fp_PrintWorkFlowReport(str_RptName As String)
         Dim intI As Short
         Dim ls_GroupName As String
@@ -219,6 +227,7 @@ Partial Public Class Workflow_frmWorkflow
 
         Try
             ls_Condition = ""
+            Session("ls_SelFormula") = ""
 
             If cmbModuleId.Text <> "0" Then
 

@@ -238,6 +238,12 @@ Partial Public Module mdlGProc
 
     End Sub
 
+    ''' <summary>The progress page's own work: it shows the processing panel while the task that opened it runs.</summary>
+    Public Sub gp_ProcessPage()
+        HttpContext.Current.Response.Write("<div id='divProcessing'><b>Processing, please wait...</b></div>")
+        HttpContext.Current.Response.Flush()
+    End Sub
+
     Public Function gf_GetCurrentFiscalYearStartDate(ByVal pStoredStartDate As String) As String
         Dim lsStartDate As String
         lsStartDate = gf_ConvertDateToString("01", "01", Today.Year.ToString)

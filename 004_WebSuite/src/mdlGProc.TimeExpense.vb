@@ -25,10 +25,11 @@ Partial Public Module mdlGProc
     End Sub
 
     ''' <summary>
-    ''' Logs a submitted entry in the workflow as pending (action 1) for its approver. pRecord is
-    ''' the entry's row (TimeEntry, ExpenseLog, InvReview) or, for purchase orders and vendor bills,
-    ''' the value array SubmitForm builds with the record ID first. pEmailTo receives the addresses
-    ''' to notify.
+    ''' Logs a submitted entry in the workflow as pending (action 1) for its approver; from the
+    ''' submit dialog (pPage) its choice is the action (withdraw 0, approve 2, reject 4) and its memo
+    ''' the notes. pRecord is the entry's row (TimeEntry, ExpenseLog, InvReview) or, for purchase
+    ''' orders and vendor bills, the value array SubmitForm builds with the record ID first.
+    ''' pEmailTo receives the addresses to notify.
     ''' </summary>
     Public Sub gp_ProcessWorkFlow(ByVal pPage As System.Web.UI.Page, ByVal pRecord As Object, ByVal pObjectType As String, Optional ByVal pSubmitTo As String = Nothing, Optional ByRef pEmailTo() As String = Nothing)
         Dim sRecordID As String
@@ -50,7 +51,15 @@ Partial Public Module mdlGProc
                 iEntryType = enWorkFlowScreens.VendorBill
                 sRecordID = CType(pRecord, Object())(0) & ""
         End Select
-        gf_WriteToWorkFlow(sRecordID, iEntryType, enWorkFlowAction.Pending, HttpContext.Current.Session("gs_UserID") & "", pSubmitTo & "", "", "Billing and Payroll", pEmailTo)
+        Dim iAction As Integer = enWorkFlowAction.Pending
+        Dim sNotes As String = ""
+        If pPage IsNot Nothing Then
+            If CType(pPage.FindControl("rbUnSubmit"), RadioButton).Checked Then iAction = 0
+            If CType(pPage.FindControl("rbApprove"), RadioButton).Checked Then iAction = enWorkFlowAction.Approved
+            If CType(pPage.FindControl("rbReject"), RadioButton).Checked Then iAction = enWorkFlowAction.Rejected
+            sNotes = CType(pPage.FindControl("txtMemo"), TextBox).Text
+        End If
+        gf_WriteToWorkFlow(sRecordID, iEntryType, iAction, HttpContext.Current.Session("gs_UserID") & "", pSubmitTo & "", sNotes, "Billing and Payroll", pEmailTo)
     End Sub
 
     ''' <summary>
