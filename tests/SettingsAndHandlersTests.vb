@@ -208,8 +208,12 @@ Public Class SettingsAndHandlersTests
         host.Sql("INSERT INTO TimeEntry (TEID, EmployeeID, TEDate, TEBillStatus, BRID) VALUES
                   ('42000000-0000-0000-0000-000000000001', 'SUPERVISOR', current_date, 'B', '42000000-0000-0000-0000-0000000000ff'),
                   ('42000000-0000-0000-0000-000000000002', 'SUPERVISOR', current_date, 'P', '42000000-0000-0000-0000-0000000000ff')")
-        host.SignIn().Get("Billing/Progress.aspx?ResetBrID=1")
-        Assert.Equal("N||P|", host.Sql("SELECT string_agg(TEBillStatus || '|' || coalesce(BRID::text, ''), '|' ORDER BY TEID) FROM TimeEntry WHERE TEID::text LIKE '42000000%'"))
+        Try
+            host.SignIn().Get("Billing/Progress.aspx?ResetBrID=1")
+            Assert.Equal("N||P|", host.Sql("SELECT string_agg(TEBillStatus || '|' || coalesce(BRID::text, ''), '|' ORDER BY TEID) FROM TimeEntry WHERE TEID::text LIKE '42000000%'"))
+        Finally
+            host.Sql("DELETE FROM TimeEntry WHERE TEID::text LIKE '42000000%'")
+        End Try
     End Sub
 
     <Fact>
