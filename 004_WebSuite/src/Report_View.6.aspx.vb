@@ -10,8 +10,9 @@ Partial Public Class Report_View
     ''' <summary>
     ''' Puts the report to show in the viewer. From invoice review the template chosen by
     ''' ff_SetReportFile (Session("Report_Name")) is loaded with the selected invoices' selection
-    ''' formula and their data, likewise the manual invoice screen's invoice; any other caller has
-    ''' left its report in Session("crReportDocument").
+    ''' formula and their data, likewise the manual invoice screen's invoice; a report opened by its
+    ''' name is loaded from the report list; any other caller has left its report in
+    ''' Session("crReportDocument").
     ''' </summary>
     Private Function InitCrystalViewer() As Boolean
         Try
@@ -26,6 +27,23 @@ Partial Public Class Report_View
                 crReportDocument.Load(ls_File)
                 crReportDocument.RecordSelectionFormula = ls_Selection
                 crReportDocument.SetDataSource(gf_GetInvoiceData(ls_Selection))
+                Session("crReportDocument") = crReportDocument
+            ElseIf Session("crReportDocument") Is Nothing AndAlso Session("CalledFrom") & "" <> "Billing\BR.aspx" Then
+                ' A report opened by its name (gp_OpenReport): the report list gives its file, under
+                ' ReportsPath\<group> as the report center builds it, and the project, client and
+                ' employee ranges chosen are its selection. The date ranges are left out: which date
+                ' field of the report they apply to is not known here.
+                Using lo_Command As New OleDb.OleDbCommand("SELECT ReportGroup, ReportFileName FROM ReportList WHERE ReportName = ?", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                    lo_Command.Parameters.AddWithValue("@ReportName", Session("Report_Name") & "")
+                    Using lo_Reader As OleDb.OleDbDataReader = lo_Command.ExecuteReader()
+                        If Not lo_Reader.Read() Then Throw New Exception("The report " & Session("Report_Name") & " is not in the report list.")
+                        crReportDocument.Load(Session("ReportsPath") & "\" & lo_Reader("ReportGroup") & "\" & lo_Reader("ReportFileName"))
+                    End Using
+                End Using
+                filterProjectID("Project.ProjectID")
+                filterClientID("Client.ClientID")
+                filterEmployeeID("Employee.EmployeeID")
+                crReportDocument.RecordSelectionFormula = Selection_Formula
                 Session("crReportDocument") = crReportDocument
             ElseIf Session("crReportDocument") Is Nothing Then
                 Return False

@@ -321,6 +321,8 @@ Partial Public Module mdlGProc
             Session("TempCalledFrom") = Nothing
         End If
         System.Web.HttpContext.Current.Session("currentReport") = Nothing
+        ' The viewer loads a report opened by name itself, not one an earlier screen left.
+        Session("crReportDocument") = Nothing
         ' The session keeps the name as given; only the window name gets the GUID.
         Session("Report_Name") = ReportName
         ' Generate unique report name, so that it's IE7 compatible
