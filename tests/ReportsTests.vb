@@ -23,4 +23,18 @@ Public Class ReportsTests
             host.Sql("DELETE FROM CustomLabel WHERE CustomLabelID = 'a2111111-2222-3333-4444-555555555555'")
         End Try
     End Sub
+
+    ' A report opened by its name shows in the viewer: its file from the report list, the project range chosen as its selection.
+    <Fact>
+    Public Sub AReportOpenedByNameShowsItsCatalogueFileWithTheChosenProjectRange()
+        host.Sql("INSERT INTO ReportList (ReportID, ReportName, ReportFileName, ReportGroup, isSystemReport) VALUES ('a3111111-2222-3333-4444-555555555555', 'Project Master File (List)', 'Project List.rpt', 'Projects', -1) ON CONFLICT DO NOTHING")
+        Dim b = host.SignIn()
+        b.Get("ReportCenter/Reports.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "LinkButtonProject")
+        b.Post(Nothing, "__EVENTTARGET", "lstreports", "lstreports", "Project Master File (List)")
+        b.Post("cmdViewReports", "optOther1a", Nothing, "optother1b", "optother1b", "txt1a", "P100", "txt1b", "P200")
+        b.Get("ReportCenter/Report_View.aspx")
+        Assert.Contains("<h2>Project List.rpt</h2>", b.Html)
+        Assert.Contains("{Project.ProjectID} in &#39;P100&#39; to &#39;P200&#39;", b.Html)
+    End Sub
 End Class
