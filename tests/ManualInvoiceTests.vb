@@ -57,8 +57,14 @@ Public Class ManualInvoiceTests
         b.Post(Nothing, "__EVENTTARGET", "lnkProcess", "txtservicebilled", "500", "txtpaid", "200")
         Assert.Contains("Invoice Number: ZMI2-1", b.Html)
         b.Get("Project/ProjectHistory.aspx")
+        ' Once entered, the opening balance is edited, not entered again: the popup shows its amounts.
+        Assert.Contains("value=""Edit Opening Balance""", b.Html)
+        Assert.Contains("CreateManualInvoice.aspx?fBBFInvNum=ZMI2-1", b.Html)
+        Dim history = b.Html
+        b.Get("Billing/CreateManualInvoice.aspx?fBBFInvNum=ZMI2-1")
         RemoveInvoices("ZMI2")
-        Assert.Contains("Total: $300.00", b.Html)
+        Assert.Contains("Total: $300.00", history)
+        Assert.Contains("value=""$500.00"" name=""txtservicebilled""", b.Html)
     End Sub
 
     <Fact>

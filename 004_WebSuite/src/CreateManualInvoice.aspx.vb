@@ -312,7 +312,7 @@ Public Class CreateManualInvoice
                 ' filters. Only the first match of each is used.
                 fdr_TransactionInvoice = CType(ViewState("f_DataSet"), DataSet).Tables("TransactionTable").Select("ISNULL(PayID,'') = ''")
                 s_InvTransactionID = If(fdr_TransactionInvoice.Length > 0, fdr_TransactionInvoice(0).Item("TransactionID").ToString(), "")
-                fdr_TransactionPayment = CType(ViewState("f_DataSet"), DataSet).Tables("TransactionTable").Select("PAYID <> '' AND TransactionInvNum <> 0")
+                fdr_TransactionPayment = CType(ViewState("f_DataSet"), DataSet).Tables("TransactionTable").Select("PAYID <> '' AND TransactionInvNum <> '0'")
                 s_PayID = If(fdr_TransactionPayment.Length > 0, fdr_TransactionPayment(0).Item("PayID").ToString(), "")
                 fdr_TransactionRetainer = CType(ViewState("f_DataSet"), DataSet).Tables("TransactionTable").Select("TransactionInvNum = '0'")
                 s_RetainerPayID = If(fdr_TransactionRetainer.Length > 0, fdr_TransactionRetainer(0).Item("PayID").ToString(), "")
@@ -412,7 +412,7 @@ Public Class CreateManualInvoice
 
                 fdr_TransactionInvoice = f_DataSet.Tables("TransactionTable").Select("ISNULL(PayID,'') = ''")
                 s_InvTransactionID = If(fdr_TransactionInvoice.Length > 0, fdr_TransactionInvoice(0).Item("TransactionID").ToString(), "")
-                fdr_TransactionPayment = f_DataSet.Tables("TransactionTable").Select("PAYID <> '' AND TransactionInvNum <> 0")
+                fdr_TransactionPayment = f_DataSet.Tables("TransactionTable").Select("PAYID <> '' AND TransactionInvNum <> '0'")
                 s_PayID = If(fdr_TransactionPayment.Length > 0, fdr_TransactionPayment(0).Item("PayID").ToString(), "")
                 ' An invoice row flagged "B" counts as posted; fp_CreateInvoice sets "B" whenever
                 ' a payment is entered.
@@ -921,7 +921,7 @@ Public Class CreateManualInvoice
             Else
                 fdr_RowForTransactionTable("RFNumber") = r_RFNumber
             End If
-            fdr_RowForTransactionTable("IsBBF") = True
+            fdr_RowForTransactionTable("IsBBF") = -1
             fdr_RowForTransactionTable("IsLateFeeInvoice") = 0
             ' The project's message is copied only when it is non-empty; otherwise an updated row
             ' keeps its existing value.
@@ -990,7 +990,7 @@ Public Class CreateManualInvoice
                 Else
                     fdr_RowForTransactionTable("RFNumber") = r_RFNumber
                 End If
-                fdr_RowForTransactionTable("IsBBF") = True
+                fdr_RowForTransactionTable("IsBBF") = -1
                 fdr_RowForTransactionTable("IsLateFeeInvoice") = 0
                 If pIsUpdate = True AndAlso fb_HasOldInvoicePayment = True Then
                     fdr_RowForTransactionTable.EndEdit()
@@ -1031,7 +1031,7 @@ Public Class CreateManualInvoice
                 fdr_RowForTransactionTable("IsDraft") = 0
                 fdr_RowForTransactionTable("CurrentMultiplier") = s_CurrentMultiplier
                 fdr_RowForTransactionTable("CurrencyDataFormat") = s_CurrencyDataFormat
-                fdr_RowForTransactionTable("IsBBF") = True
+                fdr_RowForTransactionTable("IsBBF") = -1
                 fdr_RowForTransactionTable("IsLateFeeInvoice") = 0
                 If pIsUpdate = True AndAlso fb_HasOldRetainerPayment = True Then
                     fdr_RowForTransactionTable.EndEdit()
@@ -1064,7 +1064,7 @@ Public Class CreateManualInvoice
                 fdr_RowForTransactionTable("PayRetainer") = 0
                 'this is a cash payment for an invoice
                 fdr_RowForTransactionTable("ClientID") = CType(fdr_CurrentProjectRow(0), DataRow).Item("ClientID") & ""
-                fdr_RowForTransactionTable("IsBBF") = True
+                fdr_RowForTransactionTable("IsBBF") = -1
                 If pIsUpdate = True AndAlso fb_HasOldInvoicePayment = True Then
                     fdr_RowForTransactionTable.EndEdit()
                 Else
@@ -1095,7 +1095,7 @@ Public Class CreateManualInvoice
                 fdr_RowForTransactionTable("PayRetainer") = CInt(True)
                 'this is a cash payment for an invoice
                 fdr_RowForTransactionTable("ClientID") = CType(fdr_CurrentProjectRow(0), DataRow).Item("ClientID") & ""
-                fdr_RowForTransactionTable("IsBBF") = True
+                fdr_RowForTransactionTable("IsBBF") = -1
                 If pIsUpdate = True AndAlso fb_HasOldRetainerPayment = True Then
                     fdr_RowForTransactionTable.EndEdit()
                 Else

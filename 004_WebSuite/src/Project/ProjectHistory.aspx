@@ -10,7 +10,7 @@
         <asp:RadioButtonList ID="rblProjectHistory" runat="server" AutoPostBack="True"><asp:ListItem>Invoices</asp:ListItem><asp:ListItem>Purchase Order</asp:ListItem><asp:ListItem>Vendor Bill</asp:ListItem></asp:RadioButtonList>
         <asp:Label ID="Label4" runat="server" />
         <asp:DropDownList ID="ddRows" runat="server" AutoPostBack="True"><asp:ListItem>15</asp:ListItem><asp:ListItem>20</asp:ListItem><asp:ListItem>30</asp:ListItem><asp:ListItem>40</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>60</asp:ListItem><asp:ListItem>70</asp:ListItem><asp:ListItem>80</asp:ListItem><asp:ListItem>90</asp:ListItem><asp:ListItem>100</asp:ListItem><asp:ListItem>150</asp:ListItem><asp:ListItem>200</asp:ListItem><asp:ListItem>300</asp:ListItem><asp:ListItem>400</asp:ListItem><asp:ListItem>500</asp:ListItem></asp:DropDownList>
-        <asp:Button ID="btnOpeningBalance" runat="server" Text="btnOpeningBalance" />
+        <asp:Button ID="btnOpeningBalance" runat="server" Text="Enter Opening Balance" />
         <asp:Panel ID="pnlBottom" runat="server"></asp:Panel>
         <asp:Label ID="lblProjID" runat="server" />
         <asp:Label ID="lblProjName" runat="server" />
