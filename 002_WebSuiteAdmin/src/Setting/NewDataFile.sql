@@ -850,25 +850,11 @@ CREATE TABLE Payment (
 )
 GO
 
-CREATE TABLE PaymentArchive (
-    PayID uniqueidentifier NOT NULL,
-    ClientID nvarchar(50),
-    HasLinkedFiles smallint,
-    IsBBF smallint,
-    LastUpdated datetime,
-    PayAmt decimal(18,4),
-    PayDate datetime,
-    PayEnteredBy nvarchar(50),
-    PayLastModifiedOn datetime,
-    PayMemo nvarchar(255),
-    PayMethod nvarchar(50),
-    PayModifiedBy nvarchar(50),
-    PayNotes ntext,
-    PayRef nvarchar(255),
-    PayRetainer decimal(18,4),
-    ProjectID nvarchar(50),
-    PRIMARY KEY (PayID)
-)
+-- PaymentArchive keeps Payment's removed rows, column for column.
+SELECT * INTO PaymentArchive FROM Payment WHERE 1 = 0
+GO
+
+ALTER TABLE PaymentArchive ADD PRIMARY KEY (PayID)
 GO
 
 CREATE TABLE Project (
@@ -1381,105 +1367,6 @@ CREATE TABLE ToDoTable (
 )
 GO
 
-CREATE TABLE TransactionArchive (
-    TransactionID uniqueidentifier NOT NULL,
-    ApprovalStatus int,
-    ApprovedBy nvarchar(50),
-    calcAmtBilledtoDate decimal(18,4),
-    calcAmtPaidtoDate decimal(18,4),
-    CalcRetainageAmtToDate decimal(18,4),
-    CliConID nvarchar(50),
-    ClientID nvarchar(50),
-    CRA decimal(18,4),
-    CurrencyDataFormat nvarchar(50),
-    CurrentMultiplier float,
-    EmployeeID nvarchar(50),
-    ExpAmt decimal(18,4),
-    ExpTaxAmt decimal(18,4),
-    ExtraAmount decimal(18,4),
-    ExtraExpAmount decimal(18,4),
-    ExtraExpTaxAmount decimal(18,4),
-    ExtraTaxAmount decimal(18,4),
-    FixedFee decimal(18,4),
-    HasLinkedFiles smallint,
-    InvoiceDate datetime,
-    InvRetainerAmtApplied decimal(18,4),
-    InvSendStatementFlag nvarchar(1),
-    IsBBF smallint,
-    IsDraft smallint,
-    IsLateFeeInvoice smallint,
-    LastEmailedOn datetime,
-    LastPrintedOn datetime,
-    LateFeeAmt decimal(18,4),
-    LastUpdated datetime,
-    LinkedTransactionID uniqueidentifier,
-    MainExpenseTaxAmt decimal(18,4),
-    MainServiceTaxAmt decimal(18,4),
-    MYOBLinkID nvarchar(50),
-    PayID uniqueidentifier,
-    PRA decimal(18,4),
-    ProjectID nvarchar(50),
-    ProjectPO nvarchar(255),
-    ptlinkid nvarchar(50),
-    QBLinkID nvarchar(50),
-    ReferenceNum nvarchar(255),
-    RetainageAmount decimal(18,4),
-    RetainagePayAmt decimal(18,4),
-    RFNumber nvarchar(255),
-    SBAlinkID nvarchar(50),
-    ServiceAmt decimal(18,4),
-    ServiceTaxAmt decimal(18,4),
-    SubmittedBy nvarchar(50),
-    TransactionDate datetime,
-    TransactionInvBillAmt decimal(18,4),
-    TransactionInvDateFrom datetime,
-    TransactionInvDateTo datetime,
-    TransactionInvDiscount decimal(18,4),
-    TransactionInvNum nvarchar(50),
-    TransactionInvSendBillFlag nvarchar(1),
-    TransactionInvStatus nvarchar(255),
-    TransactionJointInv smallint,
-    TransactionManInv smallint,
-    TransactionManInvMiscAmt decimal(18,4),
-    TransactionManInvPaidToday decimal(18,4),
-    TransactionMemo ntext,
-    TransactionMemo2 ntext,
-    TransactionPayAmtApplied decimal(18,4),
-    TransactionPayLateFeeRecd decimal(18,4),
-    UsedWUD float,
-    calcAmtBillabletoDate decimal(18,4),
-    calcAmtCreditedtoDate decimal(18,4),
-    calcAmtOwedToDate decimal(18,4),
-    calcAmtWriteOfftoDate decimal(18,4),
-    calcExpAmtBilledtoDate decimal(18,4),
-    calcExpTaxAmtBilledToDate decimal(18,4),
-    calcExtraAmountBilledtoDate decimal(18,4),
-    calcExtraExpAmountBilledToDate decimal(18,4),
-    calcExtraExpTaxAmtBilledToDate decimal(18,4),
-    calcExtraTaxAmtBilledToDate decimal(18,4),
-    calcLastBillAmt decimal(18,4),
-    calcLastBillPayAmt decimal(18,4),
-    calcMETBilledtoDate decimal(18,4),
-    calcMSTBilledtoDate decimal(18,4),
-    calcServiceAmtBilledtoDate decimal(18,4),
-    calcServiceTaxAmtBilledtoDate decimal(18,4),
-    calcTotRetAmtApplied decimal(18,4),
-    CalcRetainagePayAmtToDate decimal(18,4),
-    VendorExpenseAmt decimal(18,4),
-    VendorExpenseTaxAmt decimal(18,4),
-    VendorServiceAmt decimal(18,4),
-    VendorServiceTaxAmt decimal(18,4),
-    calcHoursWorked float,
-    calcLastBillDate datetime,
-    calcLastBillInvNum nvarchar(50),
-    MessageOnInvoice ntext,
-    PercentComplete float,
-    TermID uniqueidentifier,
-    TransactionInvPPNum smallint,
-    PRIMARY KEY (TransactionID)
-)
-GO
-
 CREATE TABLE TransactionDisbursement (
     DisbursementID uniqueidentifier NOT NULL,
     PayID uniqueidentifier,
@@ -1590,6 +1477,13 @@ CREATE TABLE TransactionTable (
     TransactionInvPPNum smallint,
     PRIMARY KEY (TransactionID)
 )
+GO
+
+-- TransactionArchive keeps TransactionTable's removed rows, column for column.
+SELECT * INTO TransactionArchive FROM TransactionTable WHERE 1 = 0
+GO
+
+ALTER TABLE TransactionArchive ADD PRIMARY KEY (TransactionID)
 GO
 
 CREATE TABLE UserRegistry (
