@@ -2,11 +2,12 @@
 # Starts the program here: PostgreSQL (the data stand-in's server), a local mail sink, fastcgi-mono-server4 with
 # 004_WebSuite at / and 002_WebSuiteAdmin at /Admin, and nginx in front on 127.0.0.1. `./start.sh stop` stops them.
 # Each session holds its own connection, as with SQL Server: PostgreSQL gets room for many.
-# Settings: WEBSUITE_PORT (web, 8080), WEBSUITE_PGPORT (PostgreSQL, 5439), WEBSUITE_PGUSER (its login role, sa).
+# Settings: WEBSUITE_PORT (web, 8080), WEBSUITE_PGPORT (PostgreSQL, 5439), WEBSUITE_PGUSER (its login role, sa),
+# WEBSUITE_SMTPPORT (the mail sink, 2525).
 set -e
 top=$(cd "$(dirname "$0")" && pwd)
 run=$top/run/${WEBSUITE_PORT:-8080}
-export WEBSUITE_PORT=${WEBSUITE_PORT:-8080} WEBSUITE_PGPORT=${WEBSUITE_PGPORT:-5439} WEBSUITE_PGUSER=${WEBSUITE_PGUSER:-sa}
+export WEBSUITE_PORT=${WEBSUITE_PORT:-8080} WEBSUITE_PGPORT=${WEBSUITE_PGPORT:-5439} WEBSUITE_PGUSER=${WEBSUITE_PGUSER:-sa} WEBSUITE_SMTPPORT=${WEBSUITE_SMTPPORT:-2525}
 export MONO_IOMAP=all PATH=$top/stubs:$PATH
 pgbin=$(ls -d /usr/lib/postgresql/*/bin | tail -n 1)
 # the PostgreSQL cluster lives in the postgres user's home, which it can reach wherever the checkout is
@@ -33,7 +34,7 @@ if [ ! -d "$pgdata" ]; then
 fi
 runuser -u postgres -- "$pgbin/pg_ctl" -D "$pgdata" -l "$pgdata/server.log" -w \
   -o "-p $WEBSUITE_PGPORT -k /tmp -c listen_addresses=127.0.0.1 -c max_connections=1000" start >/dev/null
-setsid /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 >"$run/smtp.log" 2>&1 & echo $! >"$run/smtp.pid"
+setsid /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:$WEBSUITE_SMTPPORT >"$run/smtp.log" 2>&1 & echo $! >"$run/smtp.pid"
 fcgi=$((WEBSUITE_PORT + 1000))
 setsid fastcgi-mono-server4 /applications=/:"$top/004_WebSuite/src",/Admin:"$top/002_WebSuiteAdmin/src",/BQOWS:"$top/003_BQOWSWebService/src" \
   /socket=tcp:127.0.0.1:$fcgi </dev/null >"$run/fastcgi.log" 2>&1 & echo $! >"$run/fastcgi.pid"

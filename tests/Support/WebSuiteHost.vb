@@ -6,7 +6,8 @@ Imports Xunit
 Public Class WebSuiteHost
     Implements IDisposable
 
-    Public Const Port As Integer = 8190
+    ''' <summary>8190, or WEBSUITE_TEST_PORT (so that several checkouts can test at once); PostgreSQL on Port - 2651, the mail sink on Port - 5665.</summary>
+    Public Shared ReadOnly Port As Integer = CInt(If(Environment.GetEnvironmentVariable("WEBSUITE_TEST_PORT"), "8190"))
     Public Shared ReadOnly Root As String = FindRoot()
     Public ReadOnly SettingsFile As String = Path.Combine(Root, "004_WebSuite", "src", "Setting", "BQWEBIS2012.ini")
     Public ReadOnly DataFile As String = "wstest" & DateTime.Now.ToString("MMddHHmmss")
@@ -50,7 +51,7 @@ Public Class WebSuiteHost
     ''' <summary>Runs SQL on the data file through psql (test data no screen makes; checks of what a screen wrote) and returns what it printed.</summary>
     Public Function Sql(statements As String) As String
         EnsureDataFile()
-        Dim psi As New ProcessStartInfo("psql", "-q -At -v ON_ERROR_STOP=1 -h 127.0.0.1 -p 5539 -U sa -d " & DataFile) With {
+        Dim psi As New ProcessStartInfo("psql", "-q -At -v ON_ERROR_STOP=1 -h 127.0.0.1 -p " & (Port - 2651) & " -U sa -d " & DataFile) With {
             .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
         Using p = Process.Start(psi)
             p.StandardInput.Write(statements)
@@ -65,7 +66,8 @@ Public Class WebSuiteHost
         Dim psi As New ProcessStartInfo("bash", """" & Path.Combine(Root, "start.sh") & """ " & If(verb = "stop", "stop", "")) With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
         psi.EnvironmentVariables("WEBSUITE_PORT") = Port.ToString()
-        psi.EnvironmentVariables("WEBSUITE_PGPORT") = "5539"
+        psi.EnvironmentVariables("WEBSUITE_PGPORT") = (Port - 2651).ToString()
+        psi.EnvironmentVariables("WEBSUITE_SMTPPORT") = (Port - 5665).ToString()
         Using p = Process.Start(psi)
             p.StandardOutput.ReadToEnd()
             p.WaitForExit()
