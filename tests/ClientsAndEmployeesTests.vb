@@ -89,6 +89,18 @@ Public Class ClientsAndEmployeesTests
     End Sub
 
     <Fact>
+    Public Sub ContactClonedAfterAddNewKeepsItsClient()
+        Dim b = NewClient(host.SignIn(), "T13", "Echo Co")
+        b.Get("Client/ClientContact.aspx?cliID=T13")
+        b.Post("cmdAddNew")
+        b.Post("cmdSave", "txtCliConID", "T13C1", "txtFName", "Eve", "txtLastName", "Hill")
+        b.Post("cmdAddNew")
+        b.Get("Client/ClientContactClone.aspx")
+        b.Post("cmbSave", "txtcClientConID", "T13C1", "txtCloneID", "T13C2")
+        Assert.Equal("T13", host.Sql("SELECT ClientID FROM ClientContact WHERE CliConID = 'T13C2'"))
+    End Sub
+
+    <Fact>
     Public Sub EmployeeListFindsBatchChangesAndDeletesAnEmployee()
         Dim b = NewEmployee(host.SignIn(), "T25A")
         NewEmployee(b, "T25B")

@@ -184,4 +184,42 @@ Public Class ProjectsTests
         b.Post("cmdSaveFS", box, "on")
         Assert.Equal("FS9", Field(b, "ASGN1:", "cmbFS2"))
     End Sub
+
+    <Fact>
+    Public Sub FindAfterExpandListsProjectsNotPhases()
+        Dim b = WithProject("EXPA", "Expanded project")
+        b.Get("Project/frmProjectPhase.aspx")
+        b.Post("cmdSave", "txtProjPhase", "PH1", "txtProjName", "Its phase", "cmbContractType", "Hourly")
+        b.Get("Project/Project.aspx")
+        b.Post("cmdFind", "txtFind", "EXPA")
+        b.Post("gridProject$ctl02$ImageP")
+        Assert.Contains(">EXPA:PH1</td>", b.Html)
+        b.Post("cmdFind", "txtFind", "EXPA")
+        Assert.Contains(">EXPA:</td>", b.Html)
+        Assert.DoesNotContain(">EXPA:PH1</td>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub CopyToFromTheEditorsControlScreenCopiesThatProject()
+        WithProject("CPYB")
+        Dim b = WithProject("CPYA")
+        b.Get("Project/ProjectControl.aspx?pSViewBY=pPC&pReturnFrom=pProject")
+        b.Post(Nothing, "__EVENTTARGET", "rbEmployee", "AssignType", "rbEmployee")
+        b.Post("btnSave", Regex.Match(b.Html, "name=""(GridProjectControl\$ctl\d+\$chkProjCtrl)""").Groups(1).Value, "on")
+        b.Get("Project/frmProjEmpCopyToDialog.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "chkGroup", "chkGroup", Nothing)
+        b.Post("cmdOk", "ddProjectGroup", "CPYB:")
+        Assert.DoesNotContain("Please select ID", b.Html)
+        Assert.Equal(host.Sql("SELECT count(*) FROM ProjectControl WHERE ProjectID = 'CPYA:'"), host.Sql("SELECT count(*) FROM ProjectControl WHERE ProjectID = 'CPYB:'"))
+        Assert.NotEqual("0", host.Sql("SELECT count(*) FROM ProjectControl WHERE ProjectID = 'CPYB:'"))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectCenterNewOpensTheProjectEditor()
+        Dim b = host.SignIn()
+        b.Get("ProjectCenter/frmProjectCenterListView.aspx")
+        b.Post("cmdNew")
+        Assert.Contains("/Project/ProjectEdit.aspx", b.Url)
+        Assert.Contains("name=""txtCode""", b.Html)
+    End Sub
 End Class

@@ -112,7 +112,6 @@ Public Class ClientContactClone
 
                 dtmNewRow = dt.NewRow()
                 dtmNewRow.ItemArray = dt.Rows(0).ItemArray
-                dtmNewRow("ClientID") = Session("mClientID")
                 dtmNewRow("CliConID") = Me.txtCloneID.Text
                 dtmNewRow("CliConMain") = 0
                 dtmNewRow("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now())

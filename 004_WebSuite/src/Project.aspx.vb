@@ -1334,8 +1334,6 @@ Partial Public Class Project
             End If
 
         End If
-        Session("pfs_Select") = FSChildSQl
-
         'Set the Sort Order
         If Session("pfs_OrderBy") <> "" Then
             OrderClause = CStr(Session("pfs_OrderBy"))

@@ -248,7 +248,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
     ' ''' This would be called for Assigning new Projects.
     ' ''' </summary>
     Private Sub cmdNew_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdNew.Click
-        Response.Redirect("ProjectEdit.aspx")
+        Response.Redirect("../Project/ProjectEdit.aspx")
     End Sub
     ''' <summary>
     ''' Clears the current project context before leaving. lnkClose_Click does the same.
@@ -338,7 +338,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
         lo_ExistCMD.Dispose()
     End Sub
     Private Sub lnkNew_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkNew.Click
-        Response.Redirect("ProjectEdit.aspx")
+        Response.Redirect("../Project/ProjectEdit.aspx")
     End Sub
 
 End Class

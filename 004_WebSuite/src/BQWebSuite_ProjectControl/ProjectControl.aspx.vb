@@ -709,6 +709,8 @@ Partial Public Class ProjectControl
         fp_Bind_Security()
         ApplyToolTips()
         If ddViewBy.Text = Session("gs_Project_CusLabels_0") Then
+            ' The Copy To dialog copies from ProjIdSelecte: the project shown, however it was filled in.
+            Session("ProjIdSelecte") = txtProject.Text.Trim
             imgSkipECFor.Attributes.Remove("onclick")
             lnkSkipECFor.Attributes.Remove("onclick")
             If rbEmployee.Checked Then

@@ -7,7 +7,7 @@
     <form id="Form1" method="post" runat="server">
         <asp:Panel ID="pnlCtrls" runat="server"></asp:Panel>
         <asp:Label ID="lblGroupName" runat="server" />
-        <asp:CheckBox ID="chkGroup" runat="server" AutoPostBack="True" />
+        <asp:CheckBox ID="chkGroup" runat="server" AutoPostBack="True" Checked="True" />
         <asp:CheckBox ID="chkBasedOn" runat="server" />
         <asp:DropDownList ID="ddProjectGroup" runat="server"></asp:DropDownList>
         <asp:Panel ID="Panel1" runat="server"></asp:Panel>
