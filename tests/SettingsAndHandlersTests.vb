@@ -65,10 +65,53 @@ Public Class SettingsAndHandlersTests
         Dim b = host.SignIn()
         b.Get("Client/Client.aspx")
         b.Get("Client/Client_Edit.aspx?ClientID=NONE") ' the client editor keeps the group list the new group joins
-        b.Get("ApplicationSettings/Groups.aspx?VWBY=Client")
+        b.Get("Groups/GroupingMain.aspx?VWBY=Client")
         b.Post("cmdOk", "txtGrpID", "CG1", "txtGrpName", "Key clients")
-        b.Get("ApplicationSettings/Groups.aspx?VWBY=Client")
+        b.Get("Groups/GroupingMain.aspx?VWBY=Client")
         Assert.Contains(">CG1 |. Key clients</option>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub EditorsGroupButtonOpensTheGroupScreen()
+        Dim b = host.SignIn()
+        b.Get("Project/ProjectEdit.aspx")
+        Dim url = Regex.Match(System.Net.WebUtility.HtmlDecode(b.Html), "window.open\('\.\./(Groups/[^']+)'").Groups(1).Value
+        Assert.Equal("Groups/GroupingMain.aspx?VWBY=Project", url)
+        b.Get(url)
+        Assert.Contains("name=""txtGrpID""", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub CustomLabelPickedFromTheTreeIsSaved()
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/CustomLabel.aspx")
+        Assert.Contains("Client||Other1", b.Html)
+        b.Post("cmdUpdate", "lblTableName", "Client", "lblFieldName", "Other1", "txtcaption", "Region", "hidoprstatus", "0")
+        Assert.Equal("Region", host.Sql("SELECT cFieldCaption FROM CustomLabel WHERE cTableName = 'Client' AND cFieldName = 'Other1'"))
+        b.Get("ApplicationSettings/CustomLabel.aspx")
+        Assert.Contains("fillCustomLabels('Region||", System.Net.WebUtility.HtmlDecode(b.Html))
+    End Sub
+
+    <Fact>
+    Public Sub FolderBrowserListsASubfolderAndReturnsItsPath()
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/GlobalSettings.aspx")
+        b.Get(Regex.Match(System.Net.WebUtility.HtmlDecode(b.Html), "window.open\('\.\./(folderlist\.aspx\?frm=GlobalSettings&txtBox=txtLogPath[^']*)'").Groups(1).Value)
+        Dim root = IO.Path.Combine(WebSuiteHost.Root, "run", WebSuiteHost.Port.ToString())
+        Assert.Contains(">" & root & "<", b.Html)
+        Dim pick = Regex.Match(System.Net.WebUtility.HtmlDecode(b.Html), "__doPostBack\('tv','([^']+)'\)""[^>]*>files<").Groups(1).Value
+        b.Post(Nothing, "__EVENTTARGET", "tv", "__EVENTARGUMENT", pick)
+        Assert.Contains("updateWin('" & root & "/files',", System.Net.WebUtility.HtmlDecode(b.Html))
+    End Sub
+
+    <Fact>
+    Public Sub ChangeIdGroupPickerListsGroups()
+        host.Sql("INSERT INTO ClientGroup (CGID, CGName, isInactive) VALUES ('CHG1', 'Change group', 0) ON CONFLICT DO NOTHING;")
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/ChangeID.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "SelectIDtoChange$1", "SelectIDtoChange", "Activity")
+        b.Post(Nothing, "__EVENTTARGET", "SelectIDtoChange$0", "SelectIDtoChange", "Client")
+        Assert.Contains("CHG1 |. Change group", b.Get("TimeExpense/ListHandler.ashx?txtBx=29&ReqObj=1&flts=False"))
     End Sub
 
     <Fact>

@@ -295,9 +295,11 @@ Public Class BQOService
                                          imageStream.CopyTo(lo_File)
                                      End Using
                                      Dim ls_ID As String = Guid.NewGuid.ToString
+                                     ' Stored as the web's upload stores it: the attachment path as set, "\", the file's name.
+                                     Dim ls_URL As String = lo.FileAttachmentPath & If(lo.FileAttachmentPath.EndsWith("\"), "", "\") & Path.GetFileName(ls_Path)
                                      Dim li_Rows As Integer = mdlGlobal.gf_ExecuteQuery("INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, LastUpdated, EmployeeID) " &
                                                                                         "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)", mdlGlobal.cnGlobal,
-                                                                                        "{" & ls_ID & "}", fp_RecordID(plinkedRecordID), pEntryType, ls_Path, "File: " & Path.GetFileName(ls_Path), Date.UtcNow, pEmployeeID)
+                                                                                        "{" & ls_ID & "}", fp_RecordID(plinkedRecordID), pEntryType, ls_URL, "File: " & Path.GetFileName(ls_Path), Date.UtcNow, pEmployeeID)
                                      If li_Rows <= 0 Then Return fp_Status(ls_ID, False, "The file was stored but could not be linked.")
                                      GlobalProc.UpdateTEELFromLinkedFiles(plinkedRecordID, CStr(pEntryType), mdlGlobal.cnGlobal)
                                      Return fp_Status(ls_ID, True, "File uploaded successfully = " & Path.GetFileName(ls_Path))

@@ -21,7 +21,7 @@ Public Class FolderList
             Dim lsWebAppName As String
             lsWebAppName = Server.MapPath(".")
             lsWebAppName = lsWebAppName.Substring(0, lsWebAppName.IndexOfAny({"\"c, "/"c})) ' the drive, or nothing before a leading "/"
-            Session("pRootFolder") = lsWebAppName & "\" & Session("pRootFolder")
+            If Not IO.Path.IsPathRooted(Session("pRootFolder")) Then Session("pRootFolder") = lsWebAppName & "\" & Session("pRootFolder")
         Else
             If Session("pRootFolder").ToString.ToUpper = "REPORTS" Then
                 Session("pRootFolder") = Session("ReportsPath")
@@ -82,8 +82,8 @@ Public Class FolderList
             For Each strName In sDirs
                 tnReportsTypesItem = New TreeNode
                 tnReportsTypesItem.SelectAction = TreeNodeSelectAction.SelectExpand
-                tnReportsTypesItem.Text = strName.Substring(strName.LastIndexOf("\") + 1, strName.Length - (strName.LastIndexOf("\") + 1))
-                tnReportsTypesItem.Value = strName.Substring(strName.LastIndexOf("\") + 1, strName.Length - (strName.LastIndexOf("\") + 1))
+                tnReportsTypesItem.Text = strName.Substring(strName.LastIndexOfAny({"\"c, "/"c}) + 1)
+                tnReportsTypesItem.Value = tnReportsTypesItem.Text
                 tnReportsTypesItem.Expanded = False
                 tnReportsTypesItem.PopulateOnDemand = True
 
@@ -116,7 +116,7 @@ Public Class FolderList
 
         If Session("pIsAbsolutePath") = True Then
             strValue = tnSelFile.ValuePath
-            strValue = strValue.Replace("/", "\")
+            strValue = strValue.Replace("/", IO.Path.DirectorySeparatorChar)
             strValue = strValue.Replace("\\", "\")
             strValue = System.Web.HttpUtility.JavaScriptStringEncode(strValue)
             Page.ClientScript.RegisterClientScriptBlock(GetType(FolderList), "Close Window", "<script language=Javascript> updateWin('" & strValue & "','" & System.Web.HttpUtility.JavaScriptStringEncode(Session("srcTextBox") & "") & "');window.close(); </script>")
@@ -147,7 +147,7 @@ Public Class FolderList
                     strFull = Session("pRootFolder") & "\" & e.Node.Value
                 Else
                     strFull = e.Node.ValuePath
-                    strFull = strFull.Replace("/", "\")
+                    strFull = strFull.Replace("/", IO.Path.DirectorySeparatorChar)
                     strFull = strFull.Replace("\\", "\")
                 End If
                 If System.IO.Directory.Exists(strFull) Then
@@ -172,7 +172,7 @@ Public Class FolderList
             ElseIf Session("pSelMode") = "Folder" Then
 
                 strFull = e.Node.ValuePath
-                strFull = strFull.Replace("/", "\")
+                strFull = strFull.Replace("/", IO.Path.DirectorySeparatorChar)
                 strFull = strFull.Replace("\\", "\")
                 If System.IO.Directory.Exists(strFull) Then
                     For Each strDirs In System.IO.Directory.GetDirectories(strFull)

@@ -287,15 +287,15 @@ Partial Class Project_ProjectEdit
             dataRow("DelayFSTriggerValue") = gf_ValidateConstraints(txtTriggerValue.Text, "String")
             ' Negating a Boolean gives 1 for a checked box and 0 for an unchecked one, because
             ' VB True is -1. Every flag column below is stored this way.
-            dataRow("MSTNoItemTax") = -(chkMSTExcServiceTax.Checked)
-            dataRow("METNoItemTax") = -(chkMETExcExpenseTax.Checked)
-            dataRow("ExpPartofContract") = -(chkExpensePartOfContract.Checked)
-            dataRow("UseCustomInvNum") = -(chkCustInvoiceNo.Checked)
-            dataRow("ProjectControlOff") = -(ChkPCOff.Checked)
-            dataRow("TEMemoRequired") = -(chkTEMemoRequired.Checked)
-            dataRow("ELMemoRequired") = -(chkELMemoRequired.Checked)
-            dataRow("ShowGST") = -(chkShowGSTOnInvoices.Checked) 'TFS 2355
-            dataRow("ShowACTSummary") = -(ChkShowAccountSummaryOnInvoices.Checked)
+            dataRow("MSTNoItemTax") = CInt(chkMSTExcServiceTax.Checked)
+            dataRow("METNoItemTax") = CInt(chkMETExcExpenseTax.Checked)
+            dataRow("ExpPartofContract") = CInt(chkExpensePartOfContract.Checked)
+            dataRow("UseCustomInvNum") = CInt(chkCustInvoiceNo.Checked)
+            dataRow("ProjectControlOff") = CInt(ChkPCOff.Checked)
+            dataRow("TEMemoRequired") = CInt(chkTEMemoRequired.Checked)
+            dataRow("ELMemoRequired") = CInt(chkELMemoRequired.Checked)
+            dataRow("ShowGST") = CInt(chkShowGSTOnInvoices.Checked) 'TFS 2355
+            dataRow("ShowACTSummary") = CInt(ChkShowAccountSummaryOnInvoices.Checked)
             dataRow("InvNum") = gf_ValidateConstraints(txtLastInvNo.Text, "String")
             dataRow("InvPrefix") = gf_ValidateConstraints(txtLastInvNoPrefix.Text, "String")
             dataRow("InvPostFix") = gf_ValidateConstraints(txtLastInvNoSuffix.Text, "String")
@@ -497,24 +497,24 @@ Partial Class Project_ProjectEdit
             dataRow("ProjectBillSchedRecurrAmt") = gf_ValidateConstraints(FormatNumber(CDec(mskRecurring.Text), gs_DecimalPlacesForAmounts), "String")
             dataRow("MainExpenseTax") = CDbl(gf_ConvertUSNumToGlobalDecimal(CStr(gf_ValidateConstraints(MainExpenseTax.Text, "String"))))
             dataRow("MainServiceTax") = CDbl(gf_ConvertUSNumToGlobalDecimal(CStr(gf_ValidateConstraints(MainServiceTax.Text, "String"))))
-            dataRow("Joint_Invoice") = -(chkJoint_Invoice.Checked)
-            dataRow("Email_Invoice") = -(chkEmail_Invoice.Checked)
-            dataRow("ACRateSwitch") = -(chkACRateSwitch.Checked)
-            dataRow("Use_ACfromBudgetOnly") = -(chkUse_ACfromBudgetOnly.Checked)
-            dataRow("Use_EmpfromBudgetOnly") = -(chkUseEmpfromBudg.Checked)
-            dataRow("Use_ECfromBudgetOnly") = -(chkUse_ECfromBudgetOnly.Checked)
+            dataRow("Joint_Invoice") = CInt(chkJoint_Invoice.Checked)
+            dataRow("Email_Invoice") = CInt(chkEmail_Invoice.Checked)
+            dataRow("ACRateSwitch") = CInt(chkACRateSwitch.Checked)
+            dataRow("Use_ACfromBudgetOnly") = CInt(chkUse_ACfromBudgetOnly.Checked)
+            dataRow("Use_EmpfromBudgetOnly") = CInt(chkUseEmpfromBudg.Checked)
+            dataRow("Use_ECfromBudgetOnly") = CInt(chkUse_ECfromBudgetOnly.Checked)
             dataRow("ProjectOther5") = gf_ValidateConstraints(txtOther5.Text, "String")
             dataRow("ProjectOther6") = gf_ValidateConstraints(txtOther6.Text, "String")
             dataRow("ProjectOther7") = gf_ValidateConstraints(txtOther7.Text, "String")
-            dataRow("SendInvToContact") = -(SendInvoiceToContacts.Checked)
-            dataRow("SkipTEEval") = -(chkSkipTEEval.Checked)
-            dataRow("SkipELEval") = -(chkSkipELEval.Checked)
-            dataRow("AutoApproveTE") = -(chkautoappTE.Checked)
-            dataRow("AutoApproveEL") = -(chkautoappEL.Checked)
-            dataRow("StopatLimit") = -(chkStopatLimit.Checked)
-            dataRow("UseProjectMemoOnInv") = -(chkProjectMemo.Checked)
-            dataRow("AlwaysInBR") = -(chkAlwaysShowBR.Checked)
-            dataRow("NoTax") = -(chkTaxExempted.Checked)    'rev 1.3 bugfix ID 3762
+            dataRow("SendInvToContact") = CInt(SendInvoiceToContacts.Checked)
+            dataRow("SkipTEEval") = CInt(chkSkipTEEval.Checked)
+            dataRow("SkipELEval") = CInt(chkSkipELEval.Checked)
+            dataRow("AutoApproveTE") = CInt(chkautoappTE.Checked)
+            dataRow("AutoApproveEL") = CInt(chkautoappEL.Checked)
+            dataRow("StopatLimit") = CInt(chkStopatLimit.Checked)
+            dataRow("UseProjectMemoOnInv") = CInt(chkProjectMemo.Checked)
+            dataRow("AlwaysInBR") = CInt(chkAlwaysShowBR.Checked)
+            dataRow("NoTax") = CInt(chkTaxExempted.Checked)    'rev 1.3 bugfix ID 3762
 
 
             ' A project cannot be its own parent. If the parent ID equals the new ID, the
@@ -526,10 +526,10 @@ Partial Class Project_ProjectEdit
             End If
 
             dataRow("ParentProjectID") = gf_ValidateConstraints(txtProjPhase.Text, "String")
-            dataRow("ProjectIsPhase") = -(chkProjectIsPhase.Checked)
+            dataRow("ProjectIsPhase") = CInt(chkProjectIsPhase.Checked)
             dataRow("PhasePercent") = gf_ValidateConstraints(txtPhasePercent.Text, "String")
-            dataRow("PreventTEEL") = -(chkUnPostTEEL.Checked)
-            dataRow("PreventEL") = -(chkUnPostEL.Checked)
+            dataRow("PreventTEEL") = CInt(chkUnPostTEEL.Checked)
+            dataRow("PreventEL") = CInt(chkUnPostEL.Checked)
             dataRow("PhaseDescription") = gf_ValidateConstraints(txtPhaseDescription.Text, "String")
             dataRow("SeparatePhaseInvoice") = CInt(Session("SeparatePhaseInvoice")) 'For Separate Phase Invoice to be GLOBAL copy
             'Added for comparing the difference of the rolled working hours
@@ -607,8 +607,8 @@ Partial Class Project_ProjectEdit
 
             dataRow("ProjectIRate") = gf_ValidateConstraints(txtInterestMonthly.Text, "String")
             dataRow("ProjectIRateDays") = gf_ValidateConstraints(txtInterestDays.Text, "String")
-            dataRow("StopatCtrlHrs") = -(chkCtrlHrs.Checked)
-            dataRow("StopatCtrlExp") = -(chkCtrlUnits.Checked)
+            dataRow("StopatCtrlHrs") = CInt(chkCtrlHrs.Checked)
+            dataRow("StopatCtrlExp") = CInt(chkCtrlUnits.Checked)
 
             'Reports Tab fields
             'Change the fields according to the contract type

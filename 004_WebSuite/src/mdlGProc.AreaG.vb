@@ -49,6 +49,18 @@ Partial Module mdlGProc
             Case "PONUMBERS" : sql = "SELECT PONumber AS ID, ClientID FROM PurchaseOrder"
             Case "VBNUMBERS" : sql = "SELECT BillNumber AS ID, EmployeeID FROM VendorBill"
             Case "SECURITYPROFILES" : sql = "SELECT DISTINCT SettingName AS ID FROM EmpSecurityTemplate"
+            Case "EMPLOYEE AND GROUPS", "CLIENT AND GROUPS", "VENDOR AND GROUPS", "PROJECT AND GROUPS", "ACTIVITY AND GROUPS", "EXPENSE AND GROUPS"
+                ' Change ID builds the records and groups of the kind it shows into Session("SelectedID").
+                Return If(TryCast(HttpContext.Current.Session("SelectedID"), DataTable), New DataTable())
+            Case "INVNUM" : sql = "SELECT DISTINCT TransactionInvNum AS ID, ClientID FROM TransactionTable" : where = "TransactionInvNum <> ''"
+            Case "REFNUM"
+                ' The payment screen names the reference column it searches (pReferenceField).
+                Dim refField As String = If(HttpContext.Current.Request("pReferenceField") = "RFNumber", "RFNumber", "ReferenceNum")
+                sql = "SELECT DISTINCT " & refField & " AS ID, ClientID FROM TransactionTable" : where = refField & " <> ''"
+            Case "CLASSIFICATIONS"
+                sql = "SELECT DISTINCT EmpTitle AS ID FROM Employee WHERE EmpTitle <> '' UNION SELECT DISTINCT Classification AS ID FROM ProjectControl WHERE Classification <> ''"
+            Case "ESTIMATE" : sql = "SELECT BudgetID + ' |. ' + ISNULL(BudgetGroupDesc,'') AS ID, BudgetGroupDesc FROM Budget" : where = "IsEstimate = -1"
+            Case "TEELINCOMEEXPENSEACCOUNTID" : sql = "SELECT AccountID + ' |. ' + ISNULL(AccountName,'') AS ID, AccountName FROM AccountList"
             Case Else
                 Return New DataTable()
         End Select

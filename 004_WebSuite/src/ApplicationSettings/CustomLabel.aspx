@@ -34,7 +34,25 @@
         <asp:Label id="Label10" runat="server" />
         <asp:LinkButton id="lnkAddNewList" runat="server" />
         <asp:Panel id="pnlTreeview" runat="server"></asp:Panel>
-        <asp:TreeView id="trvCustomLabel" runat="server" />
+        <asp:TreeView id="trvCustomLabel" runat="server">
+            <%-- Record types (cTableName) and their fields (cFieldName; "(Label)" is the type's own caption) that the program reads. --%>
+            <Nodes><asp:TreeNode Text="Custom Label">
+                <asp:TreeNode Text="Company"><asp:TreeNode Text="(Label)" Value="Caption" /><asp:TreeNode Text="Main Expense Tax (MET)" /><asp:TreeNode Text="Main Service Tax (MST)" /><asp:TreeNode Text="Net Bill" /><asp:TreeNode Text="Hours" /><asp:TreeNode Text="Invoice" /><asp:TreeNode Text="Late Fee" /><asp:TreeNode Text="Check" /><asp:TreeNode Text="State Label" /><asp:TreeNode Text="Zip Label" /><asp:TreeNode Text="Fax" /><asp:TreeNode Text="CoTaxID" /></asp:TreeNode>
+                <asp:TreeNode Text="Employee"><asp:TreeNode Text="(Label)" Value="Caption" /><asp:TreeNode Text="Other1" /><asp:TreeNode Text="Other2" /><asp:TreeNode Text="Other3" /><asp:TreeNode Text="Other4" /><asp:TreeNode Text="Other5" /><asp:TreeNode Text="Phone" /><asp:TreeNode Text="Mobile" /><asp:TreeNode Text="Fax" /><asp:TreeNode Text="State" /><asp:TreeNode Text="Zip" /><asp:TreeNode Text="State Label" /><asp:TreeNode Text="Zip Label" /><asp:TreeNode Text="SSN Label" /></asp:TreeNode>
+                <asp:TreeNode Text="Vendor"><asp:TreeNode Text="(Label)" Value="Caption" /><asp:TreeNode Text="Other1" /><asp:TreeNode Text="Other2" /><asp:TreeNode Text="Other3" /><asp:TreeNode Text="Other4" /><asp:TreeNode Text="Other5" /><asp:TreeNode Text="Deduct1Amt" /><asp:TreeNode Text="Deduct2Amt" /><asp:TreeNode Text="Phone" /><asp:TreeNode Text="Fax" /><asp:TreeNode Text="State" /><asp:TreeNode Text="Zip" /><asp:TreeNode Text="State Label" /><asp:TreeNode Text="Zip Label" /></asp:TreeNode>
+                <asp:TreeNode Text="Client"><asp:TreeNode Text="(Label)" Value="Caption" /><asp:TreeNode Text="Other1" /><asp:TreeNode Text="Other2" /><asp:TreeNode Text="Other3" /><asp:TreeNode Text="Other4" /><asp:TreeNode Text="Other5" /><asp:TreeNode Text="Phone" /><asp:TreeNode Text="Fax" /><asp:TreeNode Text="State" /><asp:TreeNode Text="Zip" /><asp:TreeNode Text="State Label" /><asp:TreeNode Text="Zip Label" /><asp:TreeNode Text="FedID Label" /><asp:TreeNode Text="Main Service Tax (MST)" /><asp:TreeNode Text="Main Expense Tax (MET)" /></asp:TreeNode>
+                <asp:TreeNode Text="Client Contact"><asp:TreeNode Text="(Label)" Value="Caption" /><asp:TreeNode Text="Other1" /><asp:TreeNode Text="Other2" /><asp:TreeNode Text="Other3" /><asp:TreeNode Text="State" /><asp:TreeNode Text="Zip" /><asp:TreeNode Text="State Label" /><asp:TreeNode Text="Zip Label" /></asp:TreeNode>
+                <asp:TreeNode Text="Project"><asp:TreeNode Text="(Label)" Value="Caption" /><asp:TreeNode Text="Other1" /><asp:TreeNode Text="Other2" /><asp:TreeNode Text="Other3" /><asp:TreeNode Text="Other4" /><asp:TreeNode Text="Other5" /><asp:TreeNode Text="Other6" /><asp:TreeNode Text="Other7" /><asp:TreeNode Text="State" /><asp:TreeNode Text="Zip" /><asp:TreeNode Text="State Label" /><asp:TreeNode Text="Zip Label" /></asp:TreeNode>
+                <asp:TreeNode Text="Activity Code"><asp:TreeNode Text="(Label)" Value="Caption" /><asp:TreeNode Text="Other1" /><asp:TreeNode Text="Other2" /><asp:TreeNode Text="Other3" /></asp:TreeNode>
+                <asp:TreeNode Text="Expense Code"><asp:TreeNode Text="(Label)" Value="Caption" /><asp:TreeNode Text="Other1" /><asp:TreeNode Text="Other2" /><asp:TreeNode Text="Other3" /></asp:TreeNode>
+                <asp:TreeNode Text="Time Entry"><asp:TreeNode Text="(Label)" Value="Caption" /><asp:TreeNode Text="Other1" /><asp:TreeNode Text="Other2" /><asp:TreeNode Text="Other3" /><asp:TreeNode Text="Flag1" /><asp:TreeNode Text="Flag2" /><asp:TreeNode Text="Flag3" /><asp:TreeNode Text="B-Hrs" /></asp:TreeNode>
+                <asp:TreeNode Text="Expense Log"><asp:TreeNode Text="(Label)" Value="Caption" /><asp:TreeNode Text="Other1" /><asp:TreeNode Text="Other2" /><asp:TreeNode Text="Other3" /><asp:TreeNode Text="Flag1" /><asp:TreeNode Text="Flag2" /><asp:TreeNode Text="Flag3" /></asp:TreeNode>
+                <asp:TreeNode Text="Budget"><asp:TreeNode Text="(Label)" Value="Caption" /><asp:TreeNode Text="Other1" /><asp:TreeNode Text="Other2" /><asp:TreeNode Text="Other3" /></asp:TreeNode>
+                <asp:TreeNode Text="Estimate"><asp:TreeNode Text="(Label)" Value="Caption" /></asp:TreeNode>
+                <asp:TreeNode Text="Purchase Order"><asp:TreeNode Text="(Label)" Value="Caption" /></asp:TreeNode>
+                <asp:TreeNode Text="Vendor Bill"><asp:TreeNode Text="(Label)" Value="Caption" /></asp:TreeNode>
+            </asp:TreeNode></Nodes>
+        </asp:TreeView>
         <asp:Label id="Label3" runat="server" />
         <asp:Label id="Label4" runat="server" />
         <asp:TextBox id="lblTableName" runat="server" />
