@@ -636,17 +636,15 @@ Partial Public Class frmNewdatabase
 
 
         Try
-            'Refresh 
-            'Remove any existing System reports to refresh the reportlist
-            ls_SQL = "DELETE FROM ReportList WHERE isSystemReport = -1;"
-            gf_ExecuteQuery(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), ls_SQL)
-
             ds_Activity = New DataSet
             ls_Path = Server.MapPath(".") & "\Setting\Activity.cdb"
             ls_SQLConnStr = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & ls_Path & ""
 
             oleCNActivity = New OleDbConnection(ls_SQLConnStr)
             oleCNActivity.Open()
+            'Refresh: remove any existing System reports to refresh the reportlist, once the seed file is open
+            ls_SQL = "DELETE FROM ReportList WHERE isSystemReport = -1;"
+            gf_ExecuteQuery(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), ls_SQL)
             oleCMD_ActCode = New OleDbCommand("SELECT ReportList.* FROM ReportList;", oleCNActivity)
             oleDR_ActCode = oleCMD_ActCode.ExecuteReader()
             oleDA_ActivityCodes = New OleDbDataAdapter("SELECT ReportList.* FROM ReportList;", CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection))
