@@ -1600,13 +1600,13 @@ INSERT INTO ClientGroup (CGID, CGName, IncludesAll, IsInActive) VALUES ('ALL', '
 GO
 INSERT INTO EmployeeGroupDetail (EGDetailID, EGID, EmployeeID, LastUpdated) VALUES ('{96A57DB0-7CDC-4DD5-8B47-B5D913F1B451}', 'ALL', 'SUPERVISOR', GETDATE())
 GO
-INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, IsInActive, DefaultGroupID, LastUpdated) VALUES ('GEN:COMP', 'GEN', 'COMP', 'Comp Time', 0, 0, 'ALL', GETDATE())
+INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, IsInActive, DefaultGroupID, AC_BillRate, AC_CostRate, AC_MinHours, Tax1_Rate, Tax2_Rate, Tax3_Rate, LastUpdated) VALUES ('GEN:COMP', 'GEN', 'COMP', 'Comp Time', 0, 0, 'ALL', 0, 0, 0, 0, 0, 0, GETDATE())
 GO
-INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, IsInActive, DefaultGroupID, LastUpdated) VALUES ('GEN:HOL', 'GEN', 'HOL', 'Holiday', 0, 0, 'ALL', GETDATE())
+INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, IsInActive, DefaultGroupID, AC_BillRate, AC_CostRate, AC_MinHours, Tax1_Rate, Tax2_Rate, Tax3_Rate, LastUpdated) VALUES ('GEN:HOL', 'GEN', 'HOL', 'Holiday', 0, 0, 'ALL', 0, 0, 0, 0, 0, 0, GETDATE())
 GO
-INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, IsInActive, DefaultGroupID, LastUpdated) VALUES ('GEN:SICK', 'GEN', 'SICK', 'Sick Leave', 0, 0, 'ALL', GETDATE())
+INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, IsInActive, DefaultGroupID, AC_BillRate, AC_CostRate, AC_MinHours, Tax1_Rate, Tax2_Rate, Tax3_Rate, LastUpdated) VALUES ('GEN:SICK', 'GEN', 'SICK', 'Sick Leave', 0, 0, 'ALL', 0, 0, 0, 0, 0, 0, GETDATE())
 GO
-INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, IsInActive, DefaultGroupID, LastUpdated) VALUES ('GEN:VAC', 'GEN', 'VAC', 'Vacation', 0, 0, 'ALL', GETDATE())
+INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, IsInActive, DefaultGroupID, AC_BillRate, AC_CostRate, AC_MinHours, Tax1_Rate, Tax2_Rate, Tax3_Rate, LastUpdated) VALUES ('GEN:VAC', 'GEN', 'VAC', 'Vacation', 0, 0, 'ALL', 0, 0, 0, 0, 0, 0, GETDATE())
 GO
 INSERT INTO ActivityGroupDetail (AGDetailID, AGID, ActivityID, LastUpdated) VALUES ('{3D561B2A-FFEC-463F-A8E6-E419B86BD865}', 'ALL', 'GEN:COMP', GETDATE())
 GO
