@@ -666,7 +666,7 @@ CREATE TABLE ExpenseLog (
     Classification nvarchar(255),
     CreatedOn datetime,
     CurrencyID uniqueidentifier,
-    CurrencyMultiplier float,
+    CurrencyMultiplier float DEFAULT 1,
     ELBillable smallint,
     ELBilled nvarchar(10),
     ELChgAmt decimal(18,4),
@@ -699,7 +699,7 @@ CREATE TABLE ExpenseLog (
     TransactionID uniqueidentifier,
     TransNumOld nvarchar(255),
     VendorBillID uniqueidentifier,
-    WUD float,
+    WUD float DEFAULT 1,
     PRIMARY KEY (ELID)
 )
 GO
@@ -1221,7 +1221,7 @@ CREATE TABLE RecurringSchedules (
     IsInActive smallint,
     LastUpdated datetime,
     NextInvNo nvarchar(255),
-    ProcessAsDraft smallint,
+    ProcessAsDraft smallint DEFAULT 0,
     ProcessCounter int,
     ProjectID nvarchar(50),
     RecMemo ntext,
@@ -1342,7 +1342,7 @@ CREATE TABLE TimeEntry (
     TransactionID uniqueidentifier,
     TransNumOld int,
     VendorBillID uniqueidentifier,
-    WUD float,
+    WUD float DEFAULT 1,
     PRIMARY KEY (TEID)
 )
 GO
