@@ -76,6 +76,8 @@ Public Class BillingReportsTests
         Assert.Equal("Project Profitability|Projects", host.Sql("SELECT ReportName || '|' || ReportGroup FROM ReportList WHERE ReportFileName = 'Project Profit.rpt'"))
         host.Sql("INSERT INTO Employee (EmployeeID) VALUES ('JSMITH') ON CONFLICT DO NOTHING")
         b.Get("ReportCenter/ReportList_ReportSecurity.aspx?VWBY=JSMITH")
+        ' The catalogue a new data file starts with fills more than the first page of 15 rows.
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "200")
         Dim box = Text.RegularExpressions.Regex.Match(b.Html, "Project Profit\.rpt</td><td>\s*<input id=""[^""]*"" type=""checkbox"" name=""([^""]*ChkAsn)""").Groups(1).Value
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", box, Nothing)
         Assert.Equal("JSMITH", host.Sql("SELECT ReportControl.EmployeeID FROM ReportControl INNER JOIN ReportList ON ReportControl.ReportID = ReportList.ReportID WHERE ReportFileName = 'Project Profit.rpt'"))
@@ -83,29 +85,34 @@ Public Class BillingReportsTests
 
     <Fact>
     Public Sub ReportCenterOpensACatalogueReportInTheViewerAndMemorizesIt()
-        host.Sql("INSERT INTO ReportList (ReportID, ReportName, ReportFileName, ReportGroup, isSystemReport) VALUES ('31111111-2222-3333-4444-555555555555', 'Invoice Register', 'Invoice Register.rpt', 'Billing', -1) ON CONFLICT DO NOTHING")
-        Dim folder = Path.Combine(WebSuiteHost.Root, "004_WebSuite", "src", "Reports", "Billing")
-        Directory.CreateDirectory(folder)
-        File.WriteAllText(Path.Combine(folder, "Invoice Register.rpt"), "layout")
-        Try
-            Dim b = host.SignIn()
-            b.Get("ReportCenter/MoreReports.aspx")
-            Dim group = Text.RegularExpressions.Regex.Match(b.Html, "&#39;tv&#39;,&#39;(0_\d+)&#39;,&#39;Billing&#39;").Groups(1).Value
-            b.Post(Nothing, "__EVENTTARGET", "tv", "__EVENTARGUMENT", "ec|" & group)
-            Dim node = Text.RegularExpressions.Regex.Match(b.Html, "sel\|(" & group & "_\d+)&#39;\)""[^>]*>Invoice Register<").Groups(1).Value
-            Assert.NotEqual("", node)
-            b.Post(Nothing, "__EVENTTARGET", "tv", "__EVENTARGUMENT", "sel|" & node)
-            Assert.Contains("Invoice Register.rpt", b.Text("lblReportName"))
-            b.Post(Nothing, "__EVENTTARGET", "lnkViewReport")
-            Assert.Contains("window.open('Report_View.aspx'", b.Html)
-            b.Post(Nothing, "__EVENTTARGET", "lnkMemorize")
-            b.Post(Nothing, "__EVENTTARGET", "lnkMemorizeOk", "txtMemorizeReportName", "My register")
-            Assert.Equal("Invoice Register.rpt", host.Sql("SELECT QueryReport FROM Query WHERE QueryName = 'My register'"))
-            b.Get("ReportCenter/Report_View.aspx")
-            Assert.Contains("<h2>Invoice Register.rpt</h2>", b.Html)
-        Finally
-            Directory.Delete(folder, True)
-        End Try
+        ' A new data file's catalogue: the report's placeholder file ships under the reports folder.
+        Dim b = host.SignIn()
+        b.Get("ReportCenter/MoreReports.aspx")
+        Dim group = Text.RegularExpressions.Regex.Match(b.Html, "&#39;tv&#39;,&#39;(0_\d+)&#39;,&#39;Billing&#39;").Groups(1).Value
+        b.Post(Nothing, "__EVENTTARGET", "tv", "__EVENTARGUMENT", "ec|" & group)
+        Dim node = Text.RegularExpressions.Regex.Match(b.Html, "sel\|(" & group & "_\d+)&#39;\)""[^>]*>Account Transaction<").Groups(1).Value
+        Assert.NotEqual("", node)
+        b.Post(Nothing, "__EVENTTARGET", "tv", "__EVENTARGUMENT", "sel|" & node)
+        Assert.Contains("Billing\Account Transaction.rpt", b.Text("lblReportName"))
+        Assert.True(File.Exists(Path.Combine(WebSuiteHost.Root, "004_WebSuite", "src", "Reports", "Billing", "Account Transaction.rpt")))
+        b.Post(Nothing, "__EVENTTARGET", "lnkViewReport")
+        Assert.Contains("window.open('Report_View.aspx'", b.Html)
+        b.Post(Nothing, "__EVENTTARGET", "lnkMemorize")
+        b.Post(Nothing, "__EVENTTARGET", "lnkMemorizeOk", "txtMemorizeReportName", "My account report")
+        Assert.Equal("Account Transaction.rpt", host.Sql("SELECT QueryReport FROM Query WHERE QueryName = 'My account report'"))
+        b.Get("ReportCenter/Report_View.aspx")
+        Assert.Contains("<h2>Account Transaction.rpt</h2>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ExpenseLogPrintLinkOpensTheViewerWithItsReportFile()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/EL1.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkPrintEL1", "txtEmpProj", "SUPERVISOR")
+        Assert.Contains("Report_View.aspx','EmployeeExpenses'", b.Html)
+        b.Get("ReportCenter/Report_View.aspx")
+        Assert.Contains("<h2>Employee Expenses.rpt</h2>", b.Html)
+        Assert.Contains("{ExpenseLog.EmployeeID} = &#39;SUPERVISOR&#39;", b.Html)
     End Sub
     <Fact>
     Public Sub EmployeeChartShowsThisMonthsBilledAndUnbilledHours()
@@ -164,6 +171,10 @@ Public Class BillingReportsTests
         Assert.Equal("Monthly|11111111-2222-3333-4444-555555555555", host.Sql("SELECT Frequency || '|' || TransactionID FROM RecurringSchedules WHERE RecurringName = 'Monthly design fee'"))
         b.Get("Billing/MemorizedInvoicesMain.aspx")
         Assert.Contains("Monthly design fee", b.Html)
+        ' Saved from invoice review, the schedule has no ProcessAsDraft of its own: Edit reads the new data file's default.
+        PressFirstRowButton(b, "gridMI", "imgEdit")
+        Assert.Contains("value=""Monthly design fee""", b.Html)
+        b.Get("Billing/MemorizedInvoicesMain.aspx")
         PressFirstRowButton(b, "gridMI", "imgDeleteButton")
         Assert.Equal("0", host.Sql("SELECT COUNT(*) FROM RecurringSchedules WHERE RecurringName = 'Monthly design fee'"))
     End Sub

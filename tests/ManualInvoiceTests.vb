@@ -46,6 +46,27 @@ Public Class ManualInvoiceTests
         Assert.Contains("Quay survey", b.Html)
     End Sub
 
+    ' The expense log writes no write-up/down: the invoice takes the new data file's default of 1.
+    <Fact>
+    Public Sub ManualInvoiceLoadsAnApprovedExpenseWithItsAmount()
+        SeedProject("ZMI3")
+        ' Numbers as the editors store them (0, not empty); the project approves its expenses itself.
+        host.Sql("INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, DefaultGroupID) VALUES ('ZMI:MIL', 'ZMI', 'MIL', 'Mileage', -1, 0.5, 'ALL') ON CONFLICT DO NOTHING;
+            DO $$ DECLARE t text; c text; BEGIN FOR t, c IN SELECT table_name, column_name FROM information_schema.columns
+              WHERE table_name IN ('project', 'expense') AND data_type IN ('smallint', 'integer', 'numeric', 'double precision') LOOP
+              EXECUTE format('UPDATE %I SET %I = 0 WHERE %I IS NULL', t, c, c); END LOOP; END $$;
+            UPDATE Project SET AutoApproveEL = -1 WHERE ProjectID = 'ZMI3';")
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/EL1.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "ZMI3", "txtExpense", "ZMI:MIL", "txtUnits", "10", "txtCost", "0.5", "txtForeignCost", "0.5", "txtELDescription", "Quay trip")
+        Assert.Equal("-1", host.Sql("SELECT ELPosted FROM ExpenseLog WHERE ELDescription = 'Quay trip'"))
+        b.Get("Billing/ManualInvoice.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMI3")
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefreshTE")
+        Assert.Contains("value=""$5.00"" name=""lblTotal""", b.Html)
+    End Sub
+
     <Fact>
     Public Sub BalanceForwardEnteredFromProjectHistoryCountsInItsTotal()
         SeedProject("ZMI2")

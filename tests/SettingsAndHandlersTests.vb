@@ -192,6 +192,15 @@ Public Class SettingsAndHandlersTests
         Assert.Equal("[{""ID"":""T33E |. Ann Smith |. EMP""}]", b.Get("ServerEngines/ActEngine.aspx?ids=T33&SnName=TcSVEmpVenTableAJAX"))
     End Sub
 
+    ' The simple time card lists every activity: a new data file's GEN activities among them.
+    <Fact>
+    Public Sub TimeCardTypeAheadListsTheGeneralActivities()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/SimpleTE.aspx")
+        b.Get("TimeExpense/BRINOMEXAjax.ashx?operation=REFRESHACTIVITYCODELIST&senderid=SHEETVIEW&employeeid=SUPERVISOR&projectid=&activityid=&expenseid=&filteron=False")
+        Assert.Contains("""ID"":""GEN:VAC |. Vacation |. NB |. 0.0000""", b.Get("ServerEngines/ActEngine.aspx?ids=GEN:&SnName=TcSVActivityTableAJAX"))
+    End Sub
+
     ' The report chooser keeps its project list in the session; the report filters' type-ahead reads it.
     <Fact>
     Public Sub ReportFilterTypeAheadListsTheProjectsStartingWithTheTypedText()
