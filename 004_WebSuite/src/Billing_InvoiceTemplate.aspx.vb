@@ -76,8 +76,8 @@ Partial Class Billing_InvoiceTemplate
             For Each DirectoryName In arrDir
                 Dim tnChild As New TreeNode
                 tnChild.SelectAction = TreeNodeSelectAction.SelectExpand
-                tnChild.Text = DirectoryName.Substring(DirectoryName.LastIndexOf("\") + 1, DirectoryName.Length - (DirectoryName.LastIndexOf("\") + 1))
-                tnChild.Value = DirectoryName.Substring(DirectoryName.LastIndexOf("\") + 1, DirectoryName.Length - (DirectoryName.LastIndexOf("\") + 1))
+                tnChild.Text = Path.GetFileName(DirectoryName)
+                tnChild.Value = Path.GetFileName(DirectoryName)
                 tnChild.Expanded = False
                 tnChild.PopulateOnDemand = True
                 tn.ChildNodes.Add(tnChild)
@@ -86,7 +86,7 @@ Partial Class Billing_InvoiceTemplate
                 ' Selected must be set before fp_CustomTreeNodePopulate, which reads
                 ' tv.SelectedNode. Turning off PopulateOnDemand afterwards stops TreeNodePopulate
                 ' from adding the same files a second time.
-                If ViewState("FolderName") = DirectoryName.Substring(DirectoryName.LastIndexOf("\") + 1, DirectoryName.Length - (DirectoryName.LastIndexOf("\") + 1)) Then
+                If ViewState("FolderName") = Path.GetFileName(DirectoryName) Then
                     tnChild.Selected = True
                     fp_CustomTreeNodePopulate()
                     tnChild.Expanded = True
