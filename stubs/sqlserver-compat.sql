@@ -9,6 +9,19 @@ DO $$BEGIN EXECUTE format('ALTER DATABASE %I SET datestyle = %L', current_databa
 CREATE OR REPLACE FUNCTION ss_concat(text, text) RETURNS citext IMMUTABLE STRICT LANGUAGE sql AS 'SELECT ($1 || $2)::citext';
 CREATE OPERATOR + (leftarg = text, rightarg = text, function = ss_concat);
 
+-- Text compares as SQL Server's does, without regard to trailing blanks ('A ' = 'a'): citext's own
+-- comparison functions are replaced in place, so =, <>, IN, joins, keys, sorting and hashing keep one rule.
+DO $$DECLARE o text[];
+BEGIN
+  FOREACH o SLICE 1 IN ARRAY ARRAY[['eq', '='], ['ne', '<>'], ['lt', '<'], ['le', '<='], ['gt', '>'], ['ge', '>=']] LOOP
+    EXECUTE format('CREATE OR REPLACE FUNCTION citext_%s(citext, citext) RETURNS boolean IMMUTABLE STRICT PARALLEL SAFE LANGUAGE plpgsql AS %L',
+      o[1], 'BEGIN RETURN lower(rtrim($1::text)) ' || o[2] || ' lower(rtrim($2::text)); END');
+  END LOOP;
+END$$;
+CREATE OR REPLACE FUNCTION citext_cmp(citext, citext) RETURNS integer IMMUTABLE STRICT PARALLEL SAFE LANGUAGE plpgsql AS 'BEGIN RETURN bttextcmp(lower(rtrim($1::text)), lower(rtrim($2::text))); END';
+CREATE OR REPLACE FUNCTION citext_hash(citext) RETURNS integer IMMUTABLE STRICT PARALLEL SAFE LANGUAGE plpgsql AS 'BEGIN RETURN hashtext(lower(rtrim($1::text))); END';
+CREATE OR REPLACE FUNCTION citext_hash_extended(citext, bigint) RETURNS bigint IMMUTABLE STRICT PARALLEL SAFE LANGUAGE plpgsql AS 'BEGIN RETURN hashtextextended(lower(rtrim($1::text)), $2); END';
+
 -- Dates plus/minus whole days, a date compared with date text, a date difference with days.
 CREATE OR REPLACE FUNCTION ss_adddays(timestamp, integer) RETURNS timestamp IMMUTABLE LANGUAGE sql AS 'SELECT $1 + $2 * interval ''1 day''';
 CREATE OR REPLACE FUNCTION ss_subdays(timestamp, integer) RETURNS timestamp IMMUTABLE LANGUAGE sql AS 'SELECT $1 - $2 * interval ''1 day''';

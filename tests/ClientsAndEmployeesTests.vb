@@ -69,6 +69,18 @@ Public Class ClientsAndEmployeesTests
     End Sub
 
     <Fact>
+    Public Sub ClientOpensFromItsListRowAndSaves()
+        ' The row's link hands the ID on with a blank after it ("ClientID=T13 &CurrentPageNo=0").
+        Dim b = NewClient(host.SignIn(), "T13", "Epsilon Co")
+        b.Get("Client/Client.aspx")
+        b.Post("cmdFind", "txtFind", "T13")
+        b.Get("Client/" & Regex.Match(System.Net.WebUtility.HtmlDecode(b.Html), "Client_Edit\.aspx\?ClientID=T13 [^']*").Value)
+        Assert.Equal("Epsilon Co", Value(b, "txtCliCo"))
+        b.Post("cmdUpdate", "txtCliCo", "Epsilon Corp")
+        Assert.Equal("Epsilon Corp", host.Sql("SELECT ClientCompany FROM Client WHERE ClientID = 'T13'"))
+    End Sub
+
+    <Fact>
     Public Sub ClientContactsAreAddedUpdatedClonedAndDeleted()
         Dim b = NewClient(host.SignIn(), "T12", "Delta Co")
         b.Get("Client/ClientContact.aspx?cliID=T12")
