@@ -21,6 +21,13 @@ Namespace Global.SqlServerStandIn
         ' Databases set up in this process, with the spelling of their names (lower case -> as created).
         Private Shared ReadOnly NameMaps As New Dictionary(Of String, Dictionary(Of String, String))
 
+        ' numeric is read by StandInNumericHandler.
+        Shared Sub New()
+            NpgsqlConnection.GlobalTypeMapper.AddMapping(New TypeMapping.NpgsqlTypeMappingBuilder With {
+                .PgTypeName = "numeric", .NpgsqlDbType = NpgsqlDbType.Numeric, .DbTypes = {DbType.Decimal, DbType.VarNumeric},
+                .ClrTypes = {GetType(Decimal)}, .InferredDbType = DbType.Decimal, .TypeHandlerFactory = New StandInNumericFactory}.Build())
+        End Sub
+
         Public Overrides Property ConnectionString As String
             Get
                 Return _cs
@@ -171,6 +178,46 @@ Namespace Global.SqlServerStandIn
             If disposing AndAlso Pg IsNot Nothing Then Pg.Dispose()
             MyBase.Dispose(disposing)
         End Sub
+    End Class
+
+    ' numeric as SQL Server hands it back: PostgreSQL keeps every digit of a product or quotient
+    ' (TEBillRate*(1+TETax1/100)*TEHours has a scale of 28), where SQL Server's decimal(38, s) cuts the
+    ' scale to 6; a value past System.Decimal's 28-29 digits is read rounded to 6 places, not refused.
+    Friend Class StandInNumericHandler
+        Inherits TypeHandlers.NumericHandlers.NumericHandler
+
+        Public Sub New(t As PostgresTypes.PostgresType)
+            MyBase.New(t)
+        End Sub
+
+        ' Binary numeric: digit count, weight of the first digit, sign, scale, then base-10000 digits.
+        Public Overrides Function Read(buf As NpgsqlReadBuffer, len As Integer, Optional fd As BackendMessages.FieldDescription = Nothing) As Decimal
+            Dim n = buf.ReadInt16(), weight = buf.ReadInt16(), sign = buf.ReadUInt16(), scale = buf.ReadInt16()
+            ' Errors as NpgsqlSafeReadException: the value was read whole, the connection stays usable.
+            If sign = &HC000US Then Throw New TypeHandling.NpgsqlSafeReadException(New InvalidCastException("Numeric NaN not supported by System.Decimal"))
+            Dim digits As New System.Text.StringBuilder
+            For i = 1 To n : digits.Append(buf.ReadInt16().ToString("0000")) : Next
+            Dim point = 4 * (weight + 1)
+            If point <= 0 Then digits.Insert(0, "0", 1 - point) : point = 1
+            If digits.Length < point + scale Then digits.Append("0"c, point + scale - digits.Length)
+            Dim d As Decimal
+            Try
+                d = Decimal.Parse(If(sign = &H4000US, "-", "") & digits.ToString(0, point) & If(scale > 0, "." & digits.ToString(point, scale), ""),
+                                  Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture)
+            Catch ex As OverflowException
+                Throw New TypeHandling.NpgsqlSafeReadException(ex)
+            End Try
+            If (Decimal.GetBits(d)(3) >> 16 And 255) < scale Then d = Math.Round(d, 6, MidpointRounding.AwayFromZero)
+            Return d
+        End Function
+    End Class
+
+    Friend Class StandInNumericFactory
+        Inherits TypeHandling.NpgsqlTypeHandlerFactory(Of Decimal)
+
+        Public Overrides Function Create(t As PostgresTypes.PostgresType, c As NpgsqlConnection) As TypeHandling.NpgsqlTypeHandler(Of Decimal)
+            Return New StandInNumericHandler(t)
+        End Function
     End Class
 
     Public Class StandInParameter

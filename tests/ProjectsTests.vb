@@ -106,6 +106,19 @@ Public Class ProjectsTests
     End Sub
 
     <Fact>
+    Public Sub ProjectCenterDetailsTotalAProjectsTimeEntries()
+        ' The billed labour, TEBillRate*(1+((TETax1+TETax2+TETax3)/100))*TEHours, comes back with a scale of 28.
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('CTD1');
+                  INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus) VALUES ('CTD1', 'CTD1', 'Totals', 'Active');
+                  INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, TEXtraWork, TEPosted)
+                    VALUES ('35000000-0000-0000-0000-000000000001', 'SUPERVISOR', 'CTD1', current_date, 2, 2, 100, 50, 1, 0, 0, 0, -1, 0, 0);")
+        Dim b = host.SignIn()
+        b.Get("ProjectCenter/frmProjectCenterDetailsView.aspx?ProjectID=CTD1")
+        Assert.Equal("$200.00", Value(b, "lblNetLaborBillAmt"))
+        Assert.Equal("$0.00", Value(b, "lblTotalAmtOwed"))
+    End Sub
+
+    <Fact>
     Public Sub JournalAddsListsAndDeletesNotes()
         Dim b = WithProject("JRN1")
         b.Get("Project/ProjectJournal.aspx")
