@@ -224,6 +224,13 @@ Namespace Global.SqlServerStandIn
                     Case "select" : SelectList(t, i)
                     Case "convert" : If n >= 0 AndAlso t(n).Text = "(" Then Convert(t, i, n)
                     Case "cast" : If n >= 0 AndAlso t(n).Text = "(" Then Cast(t, n)
+                    Case "collate"
+                        ' x COLLATE <SQL Server collation> in a query: _CS_ (and binary) compares case-sensitively,
+                        ' as bpchar does (trailing blanks still left out); others without regard to case.
+                        If Not ddl AndAlso n >= 0 Then
+                            t(i).Text = If(t(n).Low.Contains("_cs") OrElse t(n).Low.Contains("_bin"), "::bpchar", "::citext")
+                            Blank(t, i + 1, n)
+                        End If
                     Case "union"
                         ' ... UNION ... ORDER BY T.col: PostgreSQL sorts a union by result column names only.
                         For j = n To t.Count - 1

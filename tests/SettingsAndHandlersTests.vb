@@ -174,6 +174,20 @@ Public Class SettingsAndHandlersTests
     End Sub
 
     <Fact>
+    Public Sub AutoCompleteEditIsStoredUnderItsIDAsSpelt()
+        ' The update finds the ID through COLLATE SQL_Latin1_General_CP1_CS_AS: another user's "TW" is left alone.
+        host.Sql("INSERT INTO AutoComplete (EmployeeID, ACompID, ACompText, isShared) VALUES ('T31E', 'TW', 'Other user', 0)")
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/AutoComplete.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtAutoCompID", "tw", "txtAutoCompText", "Thanks")
+        b.Post(Nothing, "__EVENTTARGET", Find(b, "<td>tw</td><td><a href=""javascript:__doPostBack\(&#39;([^&]+)&#39;"))
+        b.Post("cmdSave", "txtAutoCompText", "Thanks a lot")
+        Assert.Equal("Thanks a lot", host.Sql("SELECT ACompText FROM AutoComplete WHERE EmployeeID = 'SUPERVISOR' AND ACompID = 'tw'"))
+        Assert.Equal("Other user", host.Sql("SELECT ACompText FROM AutoComplete WHERE EmployeeID = 'T31E'"))
+    End Sub
+
+    <Fact>
     Public Sub FolderListReturnsThePickedFolder()
         Dim b = host.SignIn()
         b.Get("FolderList.aspx?frm=GlobalSettings&txtBox=txtLogPath&RootFolder=&FileType=mdb&SelMode=Folder&IsAbsolutePath=True")
