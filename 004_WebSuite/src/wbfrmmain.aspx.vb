@@ -42,6 +42,7 @@ Partial Public Class wbFrmMain
             End If
 
             fp_ControlAttributes()
+            fp_SetDropDownToolbarSecutity()
 
             If System.Web.HttpContext.Current.Session.Item("Mode").ToString().ToUpper() <> "HOST" Then
 
@@ -169,6 +170,8 @@ Partial Public Class wbFrmMain
         If result = "" Then result = "0"
 
         If CDec(result) > 0 Then
+            lnkMessages.Text = "Messages (" & result & ")"
+            lnkMessages.OnClientClick = "pageLoad('Message/MessageList.aspx');return false;"
         End If
 
     End Sub
