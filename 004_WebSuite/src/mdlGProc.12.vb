@@ -19,7 +19,8 @@ Imports QueryExtension
 
 Partial Public Module mdlGProc
 
-    Public gs_SecurityPermissionMessage As String
+    ' Written out by refused screens in the folders below the root (as gs_SecurityPermissionMessageRoot at the root).
+    Public gs_SecurityPermissionMessage As String = "<script type='text/javascript'>alert('You do not have permission to use this screen.');window.location.href='../Home.aspx';</script>"
 
     ''' <summary>
     ''' Records once that the current user has worked with an activity, expense or project.
