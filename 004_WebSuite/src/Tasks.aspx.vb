@@ -248,6 +248,9 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks
             End If
         End If
 
+        ' A task added from a record's list belongs to that record (the list shows its tasks by LinkedRecordID).
+        If Request.QueryString("pParticularLinkedRecordID") <> "" Then obj.LinkedRecordID = Request.QueryString("pParticularLinkedRecordID")
+
         obj.Subject = txtSubject.Text
 
         If dtpStartDate.Text = "" Then
