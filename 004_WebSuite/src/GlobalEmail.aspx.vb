@@ -208,15 +208,17 @@ Partial Public Class GlobalEmail
         Dim FromEmailAddress As String = ""
         Dim ServerAddress As String = ""
         Dim ServerPortNumber As String = ""
-        Dim Attachment As Net.Mail.Attachment = New Net.Mail.Attachment(mfilename)
+        Dim Attachment As Net.Mail.Attachment = Nothing
 
         Try
+            ' A report that failed to export leaves no file: the Catch below shows the message.
+            Attachment = New Net.Mail.Attachment(mfilename)
             Message.To.Add(lst(0))
             If lst(1) <> "" Then
                 Message.CC.Add(lst(1))
             End If
             If lst(2) <> "" Then Message.Subject = lst(2)
-            If lst(3) <> "" Then Message.Body = lst(3)
+            Message.Body = lst(3)
 
             Message.Attachments.Add(Attachment)
 
@@ -358,7 +360,7 @@ Partial Public Class GlobalEmail
             Page.ClientScript.RegisterClientScriptBlock(GetType(GlobalEmail), "Info!", "<script language=Javascript> alert('Unable to send email, Please ensure your internet connection is up and credentials are correct'); </script>")
         Finally
             Try
-                Attachment.Dispose()
+                If Attachment IsNot Nothing Then Attachment.Dispose()
                 Kill(mfilename)
 
                 Session.Item("DynamicControls") = Nothing

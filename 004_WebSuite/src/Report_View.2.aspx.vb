@@ -236,6 +236,10 @@ Partial Public Class Report_View
             ElseIf Session("currentReport") IsNot Nothing Then
                 strRptName = CType(HttpContext.Current.Session.Item("currentReport"), ReportDocument).FileName.Substring(CType(HttpContext.Current.Session.Item("currentReport"), ReportDocument).FileName.LastIndexOf("\") + 1)
                 Session("RptInEmail") = CType(HttpContext.Current.Session.Item("currentReport"), ReportDocument)
+            ElseIf Session("crReportDocument") IsNot Nothing Then
+                ' A report opened from a list screen (gp_PrintReportNET) is shown from crReportDocument.
+                strRptName = CType(Session("crReportDocument"), ReportDocument).FileName.Substring(CType(Session("crReportDocument"), ReportDocument).FileName.LastIndexOf("\") + 1)
+                Session("RptInEmail") = Session("crReportDocument")
             End If
 
 
