@@ -108,6 +108,14 @@ Public Class ApprovalAndPaymentsTests
         Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000001' AND WorkFlowAction = 2"))
     End Sub
 
+    <Fact>
+    Public Sub WorkflowInboxRejectsAPendingTimeEntry()
+        Dim b = SelectWorkflowItem("31000000-0000-0000-0000-000000000004", "XDOE")
+        b.Post(Nothing, "__EVENTTARGET", "lnkReject")
+        Assert.Equal("4", host.Sql("SELECT ApprovalStatus FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000004'"))
+        Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000004' AND WorkFlowAction = 4"))
+    End Sub
+
     ' The reviewer grid's row of RDOE's entry (rows of one date come in no fixed order).
     Private Shared Function ReviewerRow(b As Browser) As String
         Return Text.RegularExpressions.Regex.Match(b.Html, "RDOE(?:(?!</tr>).)*name=""(grdReviewer\$ctl\d+)\$chkApproved""", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value

@@ -65,7 +65,7 @@ Partial Public Class Workflow_frmWorkflow
                 ls_Sql = ls_Sql + " EntryType = " & ViewState("EntryType")
                 ls_Sql = ls_Sql + " AND WorkFlow.LinkedRecordID = '" & ViewState("LinkedRecordID") & "'"
                 ls_Sql = ls_Sql + " AND WorkFlowType = '" & lar_SelectedEmpId(ii) & "'"
-                ls_Sql = ls_Sql + " AND (WorkFlowAction = " & enWorkFlowAction.Approved & " OR WorkFlowAction = " & enWorkFlowAction.ForwardForApproval & ")"
+                ls_Sql = ls_Sql + " AND (WorkFlowAction = " & enWorkFlowAction.Pending & " OR WorkFlowAction = " & enWorkFlowAction.ForwardForApproval & ")"
                 ls_Sql = ls_Sql + ";"
 
                 ls_Sql = gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal"))
