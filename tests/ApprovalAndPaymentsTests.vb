@@ -124,6 +124,7 @@ Public Class ApprovalAndPaymentsTests
     <Fact>
     Public Sub ReviewerApprovesAndMarksBilledTheTickedEntry()
         SeedSubmittedTime("31000000-0000-0000-0000-000000000002", "RDOE")
+        SeedSubmittedTime("31000000-0000-0000-0000-000000000005", "RDOF")
         Dim b = host.SignIn()
         b.Get("TimeExpense/Reviewer.aspx")
         ' The month's entries on one page: other tests' entries of this month can push RDOE's past the first 15 rows.
@@ -131,6 +132,8 @@ Public Class ApprovalAndPaymentsTests
         b.Post("cmdApprove", ReviewerRow(b) & "$chkApproved", "on")
         b.Post(Nothing, "__EVENTTARGET", "LnkBtnMarkBilled", ReviewerRow(b) & "$chkSelected", "on")
         Assert.Equal("2|P", host.Sql("SELECT ApprovalStatus || '|' || TEBillStatus FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000002'"))
+        ' The unticked pending entry is left alone: no "cancelled" workflow row (action 5).
+        Assert.Equal("1|0", host.Sql("SELECT MAX(ApprovalStatus) || '|' || (SELECT COUNT(*) FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000005' AND WorkFlowAction = 5) FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000005'"))
     End Sub
 
     <Fact>

@@ -40,6 +40,8 @@ Partial Class Reviewer
                         ApprovalType = ApprovalTypes.Approve
                     Else
                         ApprovalType = ApprovalTypes.Unapprove
+                        ' Only a row that was approved when the grid was shown is unapproved.
+                        If CType(grdReviewer.Items(iIndx).FindControl("HdnApprovalSatusValue"), HiddenField).Value <> "2" Then Continue For
                     End If
                 Else
                     Exit For
