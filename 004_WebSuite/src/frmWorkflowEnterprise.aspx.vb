@@ -275,7 +275,7 @@ Partial Public Class Workflow_frmWorkflow
                 ' When the string starts with a pipe, this strips both the first and the last
                 ' character, which assumes a trailing pipe as well. Example: "|1|0|1|" becomes
                 ' "1|0|1".
-                If Left(l_sSqlStr, 1) = "|" Then l_sSqlStr = Mid$(l_sSqlStr, 2, l_sSqlStr.Length - 2)
+                If Left(l_sSqlStr, 1) = "|" Then l_sSqlStr = Mid$(l_sSqlStr, 2, Math.Max(l_sSqlStr.Length - 2, 0))
 
                 ' Step 2 reads only the characters between pipes, so each field must be exactly
                 ' one character. Only the first three flags fit tmpArray. Writes past index 2

@@ -53,8 +53,8 @@ Partial Public Module mdlGProc
             ls_TempStr = ls_TempStr.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
 
             ' Drops both the leading and the trailing pipe. For example, "|1||0|" becomes
-            ' "|1|1|0|" above and then "1|1|0" here.
-            If Left(ls_TempStr, 1) = "|" Then ls_TempStr = Mid(ls_TempStr, 2, ls_TempStr.Length - 2)
+            ' "|1|1|0|" above and then "1|1|0" here; an empty module's "|" becomes "".
+            If Left(ls_TempStr, 1) = "|" Then ls_TempStr = Mid(ls_TempStr, 2, Math.Max(ls_TempStr.Length - 2, 0))
 
             ' Step 2 reads every other character. This assumes each flag is one character with one
             ' pipe between flags, so "1|1|0" gives the bits 1, 1, 0.
