@@ -18,7 +18,12 @@ Public Class SubmitTests
                  "DO $$ DECLARE t text; c text; BEGIN FOR t, c IN SELECT table_name, column_name FROM information_schema.columns " &
                  "WHERE table_name IN ('client', 'project', 'activity') AND data_type IN ('smallint', 'integer', 'numeric', 'double precision') LOOP " &
                  "EXECUTE format('UPDATE %I SET %I = 0 WHERE %I IS NULL', t, c, c); END LOOP; END $$;")
-        Dim b = host.SignIn()
+        ' The project manager: a web user who may not read other employees' time (time card right 4).
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "SBMGR")
+        b.Get("UserManagement.aspx")
+        b.Post("ibtnSave", Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>SBMGR<").Groups(1).Value & "$ichkWebUsers", "on")
+        host.Sql("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (8, 'SBMGR', '1|1|1|1|0|1|1|1|1|1|1|1|1|0|1|1|1|1|1|1|1|0|') " &
+                 "ON CONFLICT (EmployeeID, ModuleID) DO UPDATE SET Settings = EXCLUDED.Settings")
         b.Get("TimeExpense/TC1_AJAX.aspx")
         b.Post("cmdNew")
         b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "SBP1", "txtActivity", "SB:DES", "txtaHours", "2", "txtTEDescription", "Submit me")
@@ -33,6 +38,19 @@ Public Class SubmitTests
         b.Get("Workflow/frmWorkflow.aspx")
         b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
         Assert.Matches("(?s)gridWorkFlow\$ctl\d+\$ctl00(?:(?!</tr>).)*Time Entry", b.Html)
+        ' The workflow row is sent to the chosen approver, whose inbox lists it once security is on.
+        Assert.Equal("SBMGR", host.Sql("SELECT SentTo FROM WorkFlow WHERE LinkedRecordID = '" & teid & "'"))
+        Dim admin = host.SignIn()
+        admin.Get("Employee/Security.aspx")
+        admin.Post("btnSave", "chkSecurity", "on")
+        Try
+            Dim manager = host.SignIn("SBMGR", "SBMGR")
+            manager.Get("Workflow/frmWorkflow.aspx")
+            manager.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+            Assert.Matches("(?s)gridWorkFlow\$ctl\d+\$ctl00(?:(?!</tr>).)*Time Entry", manager.Html)
+        Finally
+            admin.Post("btnSave", "chkSecurity", Nothing)
+        End Try
         ' Withdrawn through the dialog: the workflow logs the withdrawal (action 0) with the dialog's memo.
         b.Get("TimeExpense/TC1_AJAX.aspx")
         b.Post("cmdRefresh")

@@ -51,12 +51,6 @@ Partial Public Class SubmitForm
             End If
 
             If lo_Rows IsNot Nothing AndAlso lo_Rows.Length > 0 Then
-                ' The workflow runs for each entry that was found, before this method changes the
-                ' entry's status, and it is handed ls_EmailList.
-                mdlGProc.gp_ProcessWorkFlow(Me.Page, lo_Rows(0), "ExpenseLog", Nothing, ls_EmailList)
-            End If
-
-            If lo_Rows IsNot Nothing AndAlso lo_Rows.Length > 0 Then
                 ' Only unposted entries change. The rest fall through to the skipped message.
                 If lo_Rows(0)("ELPosted") = 0 Then
                     If rbUnSubmit.Checked Then
@@ -83,6 +77,7 @@ Partial Public Class SubmitForm
                                 lo_Rows(0)("ELPosted") = -1
                             End If
                             ls_PrevApprover = lo_Rows(0)("ApprovedBy") & ""
+                            lo_Rows(0)("ApprovedBy") = Session("gs_UserID")
                             ls_EmpEntryBelongTo = lo_Rows(0)("EmployeeID") & ""
                             ls_NotifyEmpID = ls_EmpEntryBelongTo
                             lo_Rows(0).EndEdit()
@@ -100,6 +95,7 @@ Partial Public Class SubmitForm
                                 lo_Rows(0)("ELPosted") = -1
                             End If
                             ls_PrevApprover = lo_Rows(0)("ApprovedBy") & ""
+                            lo_Rows(0)("ApprovedBy") = Session("gs_UserID")
                             ls_EmpEntryBelongTo = lo_Rows(0)("EmployeeID") & ""
                             ls_NotifyEmpID = ls_EmpEntryBelongTo
                             lo_Rows(0).EndEdit()
@@ -215,6 +211,9 @@ Partial Public Class SubmitForm
                 Else
                     ls_Message = "Some of the Entries were skipped because they were already Approved"
                 End If
+                ' The workflow runs for each entry that was found, sent to the approver chosen
+                ' above (none for withdraw, approve and reject), and it is handed ls_EmailList.
+                mdlGProc.gp_ProcessWorkFlow(Me.Page, lo_Rows(0), "ExpenseLog", If(rbSubmitTo.Checked, ls_SpecifiedID, ls_SubmitTo), ls_EmailList)
             End If
         Next
 
@@ -290,10 +289,6 @@ Partial Public Class SubmitForm
                 End If
 
                 If lo_Rows IsNot Nothing AndAlso lo_Rows.Length > 0 Then
-                    mdlGProc.gp_ProcessWorkFlow(Me.Page, lo_Rows(0), "TimeEntry", Nothing, ls_EmailList)
-                End If
-
-                If lo_Rows IsNot Nothing AndAlso lo_Rows.Length > 0 Then
                     If lo_Rows(0)("TEPosted") = 0 Then
                         If rbUnSubmit.Checked Then
                             If IsDBNull(lo_Rows(0)("ApprovalStatus")) Or lo_Rows(0)("ApprovalStatus") = 1 Then
@@ -312,6 +307,7 @@ Partial Public Class SubmitForm
                                     lo_Rows(0)("TEPosted") = -1
                                 End If
                                 ls_PrevApprover = lo_Rows(0)("ApprovedBy") & ""
+                                lo_Rows(0)("ApprovedBy") = Session("gs_UserID")
                                 ls_EmpEntryBelongTo = lo_Rows(0)("EmployeeID") & ""
                                 ls_NotifyEmpID = ls_EmpEntryBelongTo
                                 lo_Rows(0).EndEdit()
@@ -329,6 +325,7 @@ Partial Public Class SubmitForm
                                     lo_Rows(0)("TEPosted") = -1
                                 End If
                                 ls_PrevApprover = lo_Rows(0)("ApprovedBy") & ""
+                                lo_Rows(0)("ApprovedBy") = Session("gs_UserID")
                                 ls_EmpEntryBelongTo = lo_Rows(0)("EmployeeID") & ""
                                 ls_NotifyEmpID = ls_EmpEntryBelongTo
                                 lo_Rows(0).EndEdit()
@@ -437,6 +434,7 @@ Partial Public Class SubmitForm
                     Else
                         ls_Message = "Some of the Time Entries were skipped because they were already Approved"
                     End If
+                    mdlGProc.gp_ProcessWorkFlow(Me.Page, lo_Rows(0), "TimeEntry", If(rbSubmitTo.Checked, ls_SpecifiedID, ls_SubmitTo), ls_EmailList)
                 End If
             Next
 

@@ -204,11 +204,6 @@ Partial Public Class SubmitForm
                 End If
 
                 If Not drIR Is Nothing AndAlso drIR.Length > 0 Then
-                    ' The workflow hook runs only for invoices the fill query actually returned.
-                    gp_ProcessWorkFlow(Page, drIR(0), "InvReview", Nothing, strSubmiteMail)
-                End If
-
-                If Not drIR Is Nothing AndAlso drIR.Length > 0 Then
                     If drIR(0).Item("ApprovalStatus") Is DBNull.Value Then
                         ' A null status is turned into 0 here, so the numeric comparisons below
                         ' never see DBNull.
@@ -320,6 +315,11 @@ Partial Public Class SubmitForm
                             strApproveID = strSubmitToId
                         End If
                     End If
+                End If
+                If Not drIR Is Nothing AndAlso drIR.Length > 0 Then
+                    ' The workflow hook runs only for invoices the fill query actually returned. A
+                    ' submitted invoice's row is sent to the approver chosen above.
+                    gp_ProcessWorkFlow(Page, drIR(0), "InvReview", If(rbApprove.Checked Or rbReject.Checked Or rbUnSubmit.Checked, "", drIR(0).Item("ApprovedBy") & ""), strSubmiteMail)
                 End If
                 '  update items to selected status
                 tstrSQLQuery = "Update TransactionTable set ApprovalStatus=" & drIR(0).Item("ApprovalStatus").ToString() & ", SubmittedBy='" & drIR(0).Item("SubmittedBy").ToString().Replace("'", "''") & "',  ApprovedBy='" & drIR(0).Item("ApprovedBy").ToString().Replace("'", "''") & "' WHERE TransactionInvNum= '" & drIR(0).Item("TransactionInvNum").ToString().Replace("'", "''") & "' AND (PayID IS NULL);"
