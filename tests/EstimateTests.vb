@@ -1,3 +1,4 @@
+Imports System.Net
 Imports System.Text.RegularExpressions
 Imports Xunit
 
@@ -25,6 +26,11 @@ Public Class EstimateTests
         b.Post(Nothing, "__EVENTTARGET", row & "$lnkSelectSrvc")
         b.Post("cmdUpdate", "txtHrs", "50")
         Assert.Contains("value=""$5,000.00"" name=""txtTotal""", b.Html)
+        ' Print opens "Estimate Details" with the chosen estimate as its selection.
+        b.Post(Nothing, "__EVENTTARGET", "lnkPrintEditTB")
+        Dim report = b.Get("ReportCenter/Report_View.aspx")
+        Assert.Contains("Estimate Details.rpt", report)
+        Assert.Contains("{Budget.BudgetID}='ES-1'", WebUtility.HtmlDecode(report))
 
         b.Get("Estimate/ConvertEstimateToBudget.aspx?Estimateid=ES-1")
         b.Post("cmdNewOk", "txtBudgetID", "EB-1", "txtBudgetDesc", "From estimate")

@@ -208,12 +208,12 @@ Partial Public Class Estimate
     End Sub
 
     Protected Sub lnkPrintEditTB_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintEditTB.Click
-        ' This is the same call as cmdPrintEditTB_Click; change both together.
-        gp_OpenReport("Estimate Details", Session, Me.Page, True, False)
+        ' The print of the chosen estimate (its selection), as cmdPrintEditTB_Click.
+        lnkPrint_Click(sender, e)
     End Sub
 
     Protected Sub cmdPrintEditTB_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdPrintEditTB.Click
-        gp_OpenReport("Estimate Details", Session, Me.Page, True, False)
+        cmdPrint_Click(sender, e)
     End Sub
 
     Protected Sub txtcreatedby_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtcreatedby.TextChanged
