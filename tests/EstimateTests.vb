@@ -38,8 +38,12 @@ Public Class EstimateTests
         b.Post(Nothing, "__EVENTTARGET", "ddBudgetId", "ddBudgetId", "EB-1")
         Assert.Contains("Estimated design", b.Html)
 
+        ' Deleting the line takes its amount out of the grand total at once.
         b.Get("Estimate/Estimate.aspx")
         b.Post(Nothing, "__EVENTTARGET", "ddEstimateId", "ddEstimateId", "ES-1")
+        b.Post(Nothing, "__EVENTTARGET", Regex.Match(b.Html, "(gridService\$ctl\d+)\$lnkSelectSrvc").Groups(1).Value & "$lnkSelectSrvc")
+        b.Post(Nothing, "__EVENTTARGET", "lnkDelete")
+        Assert.Contains("value=""$0.00"" name=""txtTotal""", b.Html)
         b.Post(Nothing, "__EVENTTARGET", "lnkDeleteEstimate")
         Assert.DoesNotContain("value=""ES-1""", b.Html)
     End Sub

@@ -166,5 +166,6 @@ Public Class TimeExpenseTests
         Dim r = Row(b, "gridService", "Design hours")
         b.Post(r & "$imgDeleteButtonSrvc")
         Assert.Equal(0, RowCount(b, "Design hours"))
+        Assert.Contains("value=""$0.00"" name=""txtTotal""", b.Html)
     End Sub
 End Class

@@ -457,6 +457,10 @@ Partial Public Class Budget
                 ' Reached when the mode is neither expense edit nor activity edit.
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert Message", "<script language=Javascript> alert('Please select a row to delete.'); </script>")
             End If
+            ' The grand total without the deleted line: both grids' totals, as the budget shows on opening.
+            fp_FillServiceGrid()
+            fp_FillExpenseGrid()
+            txtTotal.Text = FormatCurrency(totalLab + CDbl(txtMiscAmt.Text) + totalExp, Session("No_Decimals"))
 
         Catch ex As Exception
 

@@ -269,6 +269,10 @@ Partial Public Class Estimate
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Estimate), "Alert Message", "<script language=Javascript> alert('Please select a row to Delete.'); </script>")
 
             End If
+            ' The grand total without the deleted line: both grids' totals, as the estimate shows on opening.
+            fp_FillServiceGrid()
+            fp_FillExpenseGrid()
+            txtTotal.Text = FormatCurrency(totalLab + CDbl(txtMiscAmt.Text) + totalExp, Session("No_Decimals"))
 
         Catch excep As Exception
 
