@@ -144,9 +144,9 @@ Public Class ApprovalAndPaymentsTests
         b.Get("PTO/PTORequest.aspx")
         b.Post("cmdSend", "txtEmpFrom", "JDOE", "txtEmpTo", "SUPERVISOR", "txtTOPHours", "8", "txtAreaPTORequest", "holiday")
         Assert.Equal("SUPERVISOR|1", host.Sql("SELECT ApprovedBy || '|' || ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
+        ' The review opens on "All", which lists this month's request.
         b.Get("PTO/PTOReview.aspx")
-        b.Post(Nothing, "__EVENTTARGET", "ddPTOPeriod", "ddPTOPeriod", "This Month")
-        b.Post("cmdRefresh")
+        Assert.Contains("gridPTOReview$ctl02$chkSelect", b.Html)
         b.Post("cmdApprove", "gridPTOReview$ctl02$chkSelect", "on")
         Assert.Equal("2", host.Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
         b.Post("cmdReject", "gridPTOReview$ctl02$chkSelect", "on")

@@ -24,7 +24,7 @@ Partial Public Class CollectionInvoices
         Select Case ddPTOPeriod.SelectedValue.ToString.ToUpper
             Case "ALL"
                 txtDateFrom1.Text = gf_ConvertDateToString("1", "1", "1970")
-                txtDateTo1.Text = gf_ConvertDateToString("1", "1", "2020")
+                txtDateTo1.Text = gf_ConvertDateToString("1", "1", CStr(Today.Year + 1))
             Case "AS OF"
                 ldtFromDate = gf_ConvertDateToString("1", "1", "1970")   'like All
                 If txtDateTo.Text = "" Then     'if AS OF, then set a date by default(not all)

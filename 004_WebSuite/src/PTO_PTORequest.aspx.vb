@@ -91,7 +91,7 @@ Partial Class PTO_PTORequest
                 '' date to
                 ddUsageDayTo.SelectedValue = 1
                 ddUsageMonthTo.SelectedValue = 1
-                ddUsageYearTo.SelectedValue = 2020
+                ddUsageYearTo.SelectedValue = Today.Year + 1
             Case "THIS MONTH"
                 ldt_From = Now.ToString
                 ldt_To = Now.ToString

@@ -45,9 +45,10 @@ Partial Public Class MoreReports
                 Dim tmpDateValue As Date = iDataTable.Rows(0)("Q1From")
                 ddFromMonth1.SelectedValue = tmpDateValue.Month
                 ddFromDay1.SelectedValue = tmpDateValue.Day
-                ' The year is applied only for 1970 through 2020. Outside that span the year
-                ' dropdown keeps its current selection, while month and day are still set.
-                If tmpDateValue.Year >= 1970 And tmpDateValue.Year <= 2020 Then
+                ' The year is applied only within the year list (1970 through next year). Outside
+                ' that span the year dropdown keeps its current selection, while month and day are
+                ' still set.
+                If tmpDateValue.Year >= 1970 And tmpDateValue.Year <= Math.Max(2020, Year(Now) + 1) Then
                     ddFromYear1.SelectedValue = tmpDateValue.Year
                 End If
             End If
@@ -55,7 +56,7 @@ Partial Public Class MoreReports
                 Dim tmpDateValue As Date = iDataTable.Rows(0)("Q1To")
                 ddToMonth1.SelectedValue = tmpDateValue.Month
                 ddToDay1.SelectedValue = tmpDateValue.Day
-                If tmpDateValue.Year >= 1970 And tmpDateValue.Year <= 2020 Then
+                If tmpDateValue.Year >= 1970 And tmpDateValue.Year <= Math.Max(2020, Year(Now) + 1) Then
                     ddToYear1.SelectedValue = tmpDateValue.Year
                 End If
             End If
@@ -68,7 +69,7 @@ Partial Public Class MoreReports
                 Dim tmpDateValue As Date = iDataTable.Rows(0)("Q2From")
                 ddFromMonth2.SelectedValue = tmpDateValue.Month
                 ddFromDay2.SelectedValue = tmpDateValue.Day
-                If tmpDateValue.Year >= 1970 And tmpDateValue.Year <= 2020 Then
+                If tmpDateValue.Year >= 1970 And tmpDateValue.Year <= Math.Max(2020, Year(Now) + 1) Then
                     ddFromYear2.SelectedValue = tmpDateValue.Year
                 End If
             End If
@@ -76,7 +77,7 @@ Partial Public Class MoreReports
                 Dim tmpDateValue As Date = iDataTable.Rows(0)("Q2To")
                 ddToMonth2.SelectedValue = tmpDateValue.Month
                 ddToDay2.SelectedValue = tmpDateValue.Day
-                If tmpDateValue.Year >= 1970 And tmpDateValue.Year <= 2020 Then
+                If tmpDateValue.Year >= 1970 And tmpDateValue.Year <= Math.Max(2020, Year(Now) + 1) Then
                     ddToYear2.SelectedValue = tmpDateValue.Year
                 End If
             End If

@@ -295,11 +295,11 @@ Partial Public Class br
         Dim vInt As Integer
 
         Dim varPeriod As String = cmbPeriod.SelectedValue.ToString.ToUpper
-        ' ALL writes the session start date and a fixed end date directly and skips the
-        ' reformatting at the end.
+        ' ALL writes the session start date and the first day of next year directly and skips
+        ' the reformatting at the end.
         If varPeriod = "ALL" Then
             txtDateFrom.Text = CStr(Session("gd_FromDate"))
-            txtDateTo.Text = gf_ConvertDateToString("1", "1", "2020")
+            txtDateTo.Text = gf_ConvertDateToString("1", "1", CStr(Today.Year + 1))
         ElseIf varPeriod = "AS OF" Then
             vDateFrom = CDate(Session("gd_FromDate"))
             If txtDateTo.Text = "" Then

@@ -273,7 +273,7 @@ Partial Public Class ProjectCenter_frmprojcenterdocs_files
                 ddYearFrom.SelectedValue = CStr(1970)
                 ddDayTo.SelectedValue = CStr(1)
                 ddMonthTo.SelectedValue = CStr(1)
-                ddYearTo.SelectedValue = CStr(2020)
+                ddYearTo.SelectedValue = CStr(Today.Year + 1)
             Case "THIS MONTH"
                 ldDate1 = CDate(Now.ToString)
                 ldDate2 = CDate(Now.ToString)

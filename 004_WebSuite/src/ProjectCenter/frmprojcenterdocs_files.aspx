@@ -15,7 +15,7 @@
         <asp:Label id="lblViewBy" runat="server" />
         <asp:DropDownList id="ddViewBy" runat="server" />
         <asp:Label id="lblPeriod" runat="server" />
-        <asp:DropDownList id="ddPeriod" runat="server" />
+        <asp:DropDownList id="ddPeriod" runat="server" AutoPostBack="True"><asp:ListItem>All</asp:ListItem><asp:ListItem>This Month</asp:ListItem><asp:ListItem>Last Month</asp:ListItem><asp:ListItem>As of Last Month</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList>
         <asp:Label id="Label4" runat="server" />
         <asp:Panel id="pnlDateFrom" runat="server"></asp:Panel>
         <asp:DropDownList id="ddMonthFrom" runat="server" />
