@@ -23,7 +23,7 @@
         <asp:LinkButton id="lnkPrintPTO3" runat="server" Text="PrintPTO3" />
         <asp:Panel id="pnlMain" runat="server" />
         <asp:Label id="lblEmployee" runat="server" />
-        <asp:TextBox id="txtEmpFrom" runat="server" />
+        <asp:TextBox id="txtEmpFrom" runat="server" AutoPostBack="True" />
         <asp:Image id="lstFromID" runat="server" />
         <asp:Label id="lblEmployeeTo" runat="server" />
         <asp:TextBox id="txtEmpTo" runat="server" />
