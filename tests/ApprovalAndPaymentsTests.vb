@@ -108,6 +108,14 @@ Public Class ApprovalAndPaymentsTests
         Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000001' AND WorkFlowAction = 2"))
     End Sub
 
+    <Fact>
+    Public Sub WorkflowInboxRejectsAPendingTimeEntry()
+        Dim b = SelectWorkflowItem("31000000-0000-0000-0000-000000000004", "XDOE")
+        b.Post(Nothing, "__EVENTTARGET", "lnkReject")
+        Assert.Equal("4", host.Sql("SELECT ApprovalStatus FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000004'"))
+        Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000004' AND WorkFlowAction = 4"))
+    End Sub
+
     ' The reviewer grid's row of RDOE's entry (rows of one date come in no fixed order).
     Private Shared Function ReviewerRow(b As Browser) As String
         Return Text.RegularExpressions.Regex.Match(b.Html, "RDOE(?:(?!</tr>).)*name=""(grdReviewer\$ctl\d+)\$chkApproved""", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value
@@ -116,6 +124,7 @@ Public Class ApprovalAndPaymentsTests
     <Fact>
     Public Sub ReviewerApprovesAndMarksBilledTheTickedEntry()
         SeedSubmittedTime("31000000-0000-0000-0000-000000000002", "RDOE")
+        SeedSubmittedTime("31000000-0000-0000-0000-000000000005", "RDOF")
         Dim b = host.SignIn()
         b.Get("TimeExpense/Reviewer.aspx")
         ' The month's entries on one page: other tests' entries of this month can push RDOE's past the first 15 rows.
@@ -123,6 +132,8 @@ Public Class ApprovalAndPaymentsTests
         b.Post("cmdApprove", ReviewerRow(b) & "$chkApproved", "on")
         b.Post(Nothing, "__EVENTTARGET", "LnkBtnMarkBilled", ReviewerRow(b) & "$chkSelected", "on")
         Assert.Equal("2|P", host.Sql("SELECT ApprovalStatus || '|' || TEBillStatus FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000002'"))
+        ' The unticked pending entry is left alone: no "cancelled" workflow row (action 5).
+        Assert.Equal("1|0", host.Sql("SELECT MAX(ApprovalStatus) || '|' || (SELECT COUNT(*) FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000005' AND WorkFlowAction = 5) FROM TimeEntry WHERE TEID = '31000000-0000-0000-0000-000000000005'"))
     End Sub
 
     <Fact>
@@ -133,9 +144,9 @@ Public Class ApprovalAndPaymentsTests
         b.Get("PTO/PTORequest.aspx")
         b.Post("cmdSend", "txtEmpFrom", "JDOE", "txtEmpTo", "SUPERVISOR", "txtTOPHours", "8", "txtAreaPTORequest", "holiday")
         Assert.Equal("SUPERVISOR|1", host.Sql("SELECT ApprovedBy || '|' || ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
+        ' The review opens on "All", which lists this month's request.
         b.Get("PTO/PTOReview.aspx")
-        b.Post(Nothing, "__EVENTTARGET", "ddPTOPeriod", "ddPTOPeriod", "This Month")
-        b.Post("cmdRefresh")
+        Assert.Contains("gridPTOReview$ctl02$chkSelect", b.Html)
         b.Post("cmdApprove", "gridPTOReview$ctl02$chkSelect", "on")
         Assert.Equal("2", host.Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
         b.Post("cmdReject", "gridPTOReview$ctl02$chkSelect", "on")
