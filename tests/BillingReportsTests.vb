@@ -22,6 +22,18 @@ Public Class BillingReportsTests
                ON CONFLICT (TEID) DO UPDATE SET TransactionID = EXCLUDED.TransactionID, TEBillStatus = 'P';")
     End Sub
 
+    ' A second invoice of the project, 1000: listed below 1001 (numbers descending), then deleted (other tests press the first invoice).
+    Private Sub WithSecondInvoice(test As Action)
+        host.Sql("INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt,
+                 TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
+               VALUES ('12111111-2222-3333-4444-555555555555', 'P100', 'ACME', '1000', now(), now(), 700, 700, 0, 'Y', 'Y', 0, 0, 0, 0, 'SUPERVISOR') ON CONFLICT DO NOTHING;")
+        Try
+            test()
+        Finally
+            host.Sql("DELETE FROM TransactionTable WHERE TransactionID = '12111111-2222-3333-4444-555555555555'")
+        End Try
+    End Sub
+
     ' A screen opened signed in, with the seeded invoice in place.
     Private Function SignedInAt(path As String) As Browser
         SeedInvoice()
@@ -55,6 +67,18 @@ Public Class BillingReportsTests
         Assert.Contains("{TransactionTable.TransactionInvNum} = &#39;1001&#39;", b.Html)
         Assert.Contains("<td>1500.0000</td>", b.Html)
         Assert.Contains("<td>21111111-2222-3333-4444-555555555555</td>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub RenumberChangesTheTickedInvoicesNumber()
+        WithSecondInvoice(
+            Sub()
+                Dim b = OpenInvoiceReview()
+                Assert.Contains("value=""1000"" name=""gridIR$ctl03$txtInvoiceNo""", b.Html)
+                b.Post(Nothing, "__EVENTTARGET", "gridIR$ctl03$chkSelected", "gridIR$ctl03$chkSelected", "on")
+                b.Post(Nothing, "__EVENTTARGET", "lnkUpdateInvNo", "gridIR$ctl03$txtInvoiceNo", "2000")
+                Assert.Equal("2000", host.Sql("SELECT TransactionInvNum FROM TransactionTable WHERE TransactionID = '12111111-2222-3333-4444-555555555555'"))
+            End Sub)
     End Sub
 
     <Fact>
@@ -121,13 +145,16 @@ Public Class BillingReportsTests
     End Sub
     <Fact>
     Public Sub InvoiceChangeWritesTheMemoOfTheTickedInvoice()
-        Dim b = OpenInvoiceReview()
-        Dim review = b.Html, reviewUrl = b.Url
-        b.Get("Billing/InvoiceChange.aspx")
-        b.Post("cmdOk", "chkChangMemo", "on", "txtChangeMemoTo", "Thanks for your business")
-        b.Html = review : b.Url = reviewUrl
-        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "gridIR$ctl02$chkSelected", "on")
-        Assert.Equal("Thanks for your business", host.Sql("SELECT TransactionMemo FROM TransactionTable WHERE TransactionInvNum = '1001'"))
+        WithSecondInvoice(
+            Sub()
+                Dim b = OpenInvoiceReview()
+                Dim review = b.Html, reviewUrl = b.Url
+                b.Get("Billing/InvoiceChange.aspx")
+                b.Post("cmdOk", "chkChangMemo", "on", "txtChangeMemoTo", "Thanks for your business")
+                b.Html = review : b.Url = reviewUrl
+                b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "gridIR$ctl03$chkSelected", "on")
+                Assert.Equal("Thanks for your business|", host.Sql("SELECT string_agg(COALESCE(TransactionMemo, ''), '|' ORDER BY TransactionInvNum) FROM TransactionTable WHERE TransactionInvNum IN ('1000', '1001')"))
+            End Sub)
     End Sub
     <Fact>
     Public Sub BillingScheduleKeepsADatedAmountForAProject()

@@ -417,17 +417,7 @@ Partial Public Class Budget
 
     Private Sub fp_SetTemplateCellValue(ByVal gridname As String, ByVal rowID As Integer, ByVal controlName As String, ByVal value As Double)
         Dim txtBox As TextBox
-        ' DataGrid rows get client names like "gridService$ctl03$txtAmt": the first data row is
-        ' ctl03, hence rowID + 3, and numbers below 10 are padded with a zero. Row 0 gives
-        ' "ctl03", row 6 gives "ctl09", row 7 gives "ctl10". VB evaluates + before &, so rowID + 3
-        ' is added before being joined to the text.
-        If rowID < 7 Then
-            txtBox = CType(Me.FindControl(gridname & "$ctl0" & rowID + 3 & "$" & controlName), TextBox)
-        Else
-            txtBox = CType(Me.FindControl(gridname & "$ctl" & rowID + 3 & "$" & controlName), TextBox)
-        End If
-        ' If the name does not match a rendered row, nothing is found and the cell is left as it
-        ' was.
+        txtBox = CType(CType(Me.FindControl(gridname), DataGrid).Items(rowID).FindControl(controlName), TextBox)
         If Not txtBox Is Nothing Then
             txtBox.Text = FormatCurrency(value, Session("No_Decimals"))
         End If

@@ -366,11 +366,7 @@ Partial Public Class CollectionInvoices
 
     Private Sub fp_SetTemplateCellValue(ByVal rowID As Integer, ByVal controlName As String, ByVal value As Object)
         Dim txtBox As TextBox
-        If rowID < 7 Then
-            txtBox = FindControl("gridIR$ctl0" & (rowID + 3) & "$" & controlName)
-        Else
-            txtBox = FindControl("gridIR$ctl" & (rowID + 3) & "$" & controlName)
-        End If
+        txtBox = gridIR.Items(rowID).FindControl(controlName)
         If Not txtBox Is Nothing Then
             txtBox.Text = value
         End If

@@ -288,19 +288,11 @@ Partial Public Class InvReview
         End If
     End Sub
     ''' <summary>
-    ''' Writes a value into a row's TextBox by its generated ID. A missing control or one that isn't
-    ''' a TextBox is left unchanged.
+    ''' Writes a value into a TextBox of the grid's row rowID. A missing control is left unchanged.
     ''' </summary>
     Private Sub fp_SetTemplateCellValue(ByVal rowID As Integer, ByVal controlName As String, ByVal value As Object)
         Dim cnt As TextBox
-        If rowID < 7 Then
-            ' Generated item IDs are two digits, so the row index is shifted by 3 and zero-padded.
-            ' Row 0 gives "gridIR$ctl03$name", row 6 "ctl09", and row 7 takes the other branch as
-            ' "ctl10".
-            cnt = FindControl("gridIR$ctl0" & (rowID + 3) & "$" & controlName)
-        Else
-            cnt = FindControl("gridIR$ctl" & (rowID + 3) & "$" & controlName)
-        End If
+        cnt = gridIR.Items(rowID).FindControl(controlName)
 
         If Not cnt Is Nothing Then
             cnt.Text = value

@@ -278,11 +278,7 @@ Partial Public Class InvReview
     Private Function ff_GetTemplateCellValue(ByVal rowID As Int32, ByVal controlName As String) As String
 
         Dim txtBox As TextBox
-        If rowID < 7 Then
-            txtBox = CType(FindControl("gridIR$ctl0" & CStr(rowID + 3) & "$" & controlName), TextBox)
-        Else
-            txtBox = CType(FindControl("gridIR$ctl" & CStr(rowID + 3) & "$" & controlName), TextBox)
-        End If
+        txtBox = CType(gridIR.Items(rowID).FindControl(controlName), TextBox)
         If txtBox IsNot Nothing Then
             Return txtBox.Text.Trim
         Else

@@ -94,11 +94,12 @@ Partial Public Class ManualInvoice
                             If CType(Me.grdManualInv.DataSource, DataView).Table.Rows(intCounter).Item(0).ToString <> "" Then
                                 If CType(Me.grdManualInv.DataSource, DataView).Table.Rows.Count < 10 Then
                                     ' With fewer than 10 rows the ID is padded to two digits, so
-                                    ' row 4 gives grdManualInv_ctl07_txtNewItemID. The loop keeps
-                                    ' the ID of the last row whose first column is not empty.
-                                    Session("gs_MIFocusID") = "grdManualInv_ctl0" & CType(intCounter + 3, String) & "_txtNewItemID"
+                                    ' row 4 gives grdManualInv_ctl06_txtNewItemID (the grid's pager
+                                    ' and header take ctl00 and ctl01). The loop keeps the ID of
+                                    ' the last row whose first column is not empty.
+                                    Session("gs_MIFocusID") = "grdManualInv_ctl0" & CType(intCounter + 2, String) & "_txtNewItemID"
                                 Else
-                                    Session("gs_MIFocusID") = "grdManualInv_ctl" & CType(intCounter + 3, String) & "_txtNewItemID"
+                                    Session("gs_MIFocusID") = "grdManualInv_ctl" & CType(intCounter + 2, String) & "_txtNewItemID"
                                 End If
                             End If
                         Next
