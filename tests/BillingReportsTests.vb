@@ -82,6 +82,21 @@ Public Class BillingReportsTests
     End Sub
 
     <Fact>
+    Public Sub InvoiceEmailReachesTheClient()
+        host.Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_SMTPOUTGOINGMAILSERVER', '127.0.0.1'), ('BQWS2009_SMTPPORTNO', '" & (WebSuiteHost.Port - 5665) & "'),
+               ('BQWS2009_SMTPDELIVERYMETHOD', '1'), ('BQWS2009_SMTPAUTHTYPE', '1'), ('BQWS2009_SMTPOUTGOINGEMAILADD', 'billing@example.com') ON CONFLICT DO NOTHING")
+        Dim b = OpenInvoiceReview()
+        b.Post(Nothing, "__EVENTTARGET", "lnkEmail", "gridIR$ctl02$chkSelected", "on")
+        Assert.Contains("1 invoice(s) e-mailed", b.Html)
+        Dim log = Path.Combine(WebSuiteHost.Root, "run", WebSuiteHost.Port.ToString(), "smtp.log")
+        For i = 1 To 50
+            If File.ReadAllText(log).Contains("Subject: Invoice 1001") Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Matches("To: ap@acme.example\r?\nSubject: Invoice 1001", File.ReadAllText(log))
+    End Sub
+
+    <Fact>
     Public Sub PrintingWithNoInvoiceTickedPrintsNothing()
         Dim b = OpenInvoiceReview()
         b.Post(Nothing, "__EVENTTARGET", "lnkPrint")

@@ -4,6 +4,12 @@ Partial Public Class InvReview
     Inherits System.Web.UI.Page
     Private dtIR As System.Data.DataTable
 
+    Protected Sub lnkEmail_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkEmail.Click
+        fp_EmailInvoices_OrCreatePDF(True, "Client", "EMAIL")
+    End Sub
+    Private Sub cmdEmail_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdEmail.Click
+        fp_EmailInvoices_OrCreatePDF(True, "Client", "EMAIL")
+    End Sub
     Protected Sub lnkClient_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkClient.Click
         fp_EmailInvoices_OrCreatePDF(True, "Client", "EMAIL")
     End Sub
