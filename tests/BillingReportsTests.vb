@@ -57,6 +57,8 @@ Public Class BillingReportsTests
 
     <Fact>
     Public Sub InvoiceReviewListsAnInvoiceAndPrintsItFromItsOwnData()
+        host.Sql("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDescription, ELCost, ELUnits, ELDate, TransactionID)
+               VALUES ('41111111-2222-3333-4444-555555555555', 'SUPERVISOR', 'P100', 'MILEAGE', 'Site visit mileage', 0.5, 120, now(), '11111111-2222-3333-4444-555555555555') ON CONFLICT DO NOTHING")
         Dim b = OpenInvoiceReview()
         Assert.Contains("Bridge design", b.Html)
         b.Post(Nothing, "__EVENTTARGET", "gridIR$ctl02$lnkSelect")
@@ -67,6 +69,7 @@ Public Class BillingReportsTests
         Assert.Contains("{TransactionTable.TransactionInvNum} = &#39;1001&#39;", b.Html)
         Assert.Contains("<td>1500.0000</td>", b.Html)
         Assert.Contains("<td>21111111-2222-3333-4444-555555555555</td>", b.Html)
+        Assert.Contains("<td>Site visit mileage</td>", b.Html)
     End Sub
 
     <Fact>

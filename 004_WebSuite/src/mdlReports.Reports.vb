@@ -22,7 +22,7 @@ Partial Public Module mdlReports
 
     ''' <summary>
     ''' The unpaid invoice rows named in an invoice selection formula
-    ''' ({TransactionTable.TransactionInvNum} = '…', joined by "or") with their manual invoice lines and time entries.
+    ''' ({TransactionTable.TransactionInvNum} = '…', joined by "or") with their manual invoice lines, time entries and expenses.
     ''' </summary>
     Public Function gf_GetInvoiceData(ByVal pSelection As String) As DataSet
         Dim ds As New DataSet
@@ -32,6 +32,7 @@ Partial Public Module mdlReports
             fp_FillInvoiceTable(ds, "TransactionTable", "SELECT * FROM TransactionTable WHERE TransactionInvNum = ? AND PayID IS NULL", ls_InvNum, cn)
             fp_FillInvoiceTable(ds, "ManInvDetail", "SELECT ManInvDetail.* FROM ManInvDetail INNER JOIN TransactionTable ON ManInvDetail.TransactionID = TransactionTable.TransactionID WHERE TransactionTable.TransactionInvNum = ? AND TransactionTable.PayID IS NULL ORDER BY ManInvDetail.ManInvLineNum", ls_InvNum, cn)
             fp_FillInvoiceTable(ds, "TimeEntry", "SELECT TimeEntry.* FROM TimeEntry INNER JOIN TransactionTable ON TimeEntry.TransactionID = TransactionTable.TransactionID WHERE TransactionTable.TransactionInvNum = ? AND TransactionTable.PayID IS NULL", ls_InvNum, cn)
+            fp_FillInvoiceTable(ds, "ExpenseLog", "SELECT ExpenseLog.* FROM ExpenseLog INNER JOIN TransactionTable ON ExpenseLog.TransactionID = TransactionTable.TransactionID WHERE TransactionTable.TransactionInvNum = ? AND TransactionTable.PayID IS NULL", ls_InvNum, cn)
         Next
         Return ds
     End Function
