@@ -73,6 +73,17 @@ Public Class BillingReportsTests
     End Sub
 
     <Fact>
+    Public Sub ViewerExportsThePrintedInvoiceAsAFile()
+        Dim b = OpenInvoiceReview()
+        b.Post(Nothing, "__EVENTTARGET", "gridIR$ctl02$lnkSelect")
+        b.Post(Nothing, "__EVENTTARGET", "lnkPrint", "gridIR$ctl02$chkSelected", "on")
+        b.Get("ReportCenter/Report_View.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkExport", "cmbExportType", "1")
+        Assert.Contains("""TransactionInvNum""", b.Html)
+        Assert.DoesNotContain("<form", b.Html)
+    End Sub
+
+    <Fact>
     Public Sub RenumberChangesTheTickedInvoicesNumber()
         WithSecondInvoice(
             Sub()

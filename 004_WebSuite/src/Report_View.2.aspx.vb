@@ -256,6 +256,10 @@ Partial Public Class Report_View
                 strRptName = strRptName.Replace(strRptName.Substring(strRptName.LastIndexOf(".")), "")
             End If
 
+            ' The formats the e-mail path exports (GlobalEmail's EmailType 0, 1, 2).
+            cmbExportType.Items.Add(New ListItem("PDF", "0"))
+            cmbExportType.Items.Add(New ListItem("Excel", "1"))
+            cmbExportType.Items.Add(New ListItem("Word", "2"))
             ListEmail.Attributes.Add("onchange", "JavaScript:OpenEmail('ListEmail','" & strDisplay & "','" & strRptName & "','" & strFileName & "');")
             ListEmail.Attributes.Add("onblur", "JavaScript:HideObject('ListEmail');")
             cmdEmail.Attributes.Add("onclick", "JavaScript:ShowObject('ListEmail');return false")
@@ -482,4 +486,19 @@ Partial Public Class Report_View
         "</CENTER>")
     End Sub
 
+    ''' <summary>Sends the report shown here as a file in the format chosen in cmbExportType.</summary>
+    Protected Sub lnkExport_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkExport.Click
+        fp_ReLinkReport()
+        Dim rpt As ReportDocument = TryCast(CrystalReportViewer1.ReportSource, ReportDocument)
+        If rpt Is Nothing Then Exit Sub
+        Dim li_Type As Integer = Math.Max(cmbExportType.SelectedIndex, 0)
+        Dim lo_Format As ExportFormatType = {ExportFormatType.PortableDocFormat, ExportFormatType.Excel, ExportFormatType.WordForWindows}(li_Type)
+        Dim ls_Name As String = System.IO.Path.GetFileNameWithoutExtension(rpt.FileName.Replace("\", "/")) & {".pdf", ".xls", ".doc"}(li_Type)
+        Dim lo_File As System.IO.Stream = rpt.ExportToStream(lo_Format)
+        Response.Clear()
+        Response.ContentType = "application/octet-stream"
+        Response.AddHeader("Content-Disposition", "attachment; filename=""" & ls_Name & """")
+        lo_File.CopyTo(Response.OutputStream)
+        Response.End()
+    End Sub
 End Class
