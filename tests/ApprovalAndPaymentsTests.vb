@@ -80,6 +80,19 @@ Public Class ApprovalAndPaymentsTests
         Assert.DoesNotContain("value=""2003""", b.Html)
     End Sub
 
+    <Fact>
+    Public Sub CollectionsRowOpensItsProjectsJournal()
+        SeedInvoice(8)
+        Dim b = host.SignIn()
+        b.Get("CollectionInvoices.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddPTOPeriod", "ddPTOPeriod", "This Month")
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+        b.Post(Text.RegularExpressions.Regex.Match(b.Html, "value=""2008""[^>]*name=""(gridIR\$ctl\d+\$)txtInvoiceNo""").Groups(1).Value & "chkSelect")
+        b.Get(Text.RegularExpressions.Regex.Match(b.Html, "src='(Collection_Journal\.aspx[^']*)'").Groups(1).Value)
+        Assert.EndsWith("Project/ProjectJournal.aspx?jProjectID=PAY8", b.Url)
+        Assert.Matches("value=""PAY8""[^>]*name=""txtProjectID""", b.Html)
+    End Sub
+
     ' A time entry of 2 hours on project PAY4 submitted by employee emp, and its pending workflow item.
     Private Sub SeedSubmittedTime(teid As String, emp As String)
         SeedInvoice(4)
