@@ -186,6 +186,12 @@ Public Class BillingReportsTests
             End Sub)
     End Sub
     <Fact>
+    Public Sub BillingScheduleSavedWithNoProjectAsksForOne()
+        Dim b = SignedInAt("Billing/BillingSchedule.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtBill", "1", "txtAmtEdtble", "2500")
+        Assert.Contains("alert('Please select the project first')", b.Html)
+    End Sub
+    <Fact>
     Public Sub BillingScheduleKeepsADatedAmountForAProject()
         Dim b = SignedInAt("Billing/BillingSchedule.aspx")
         b.Post(Nothing, "__EVENTTARGET", "txtProj", "txtProj", "P100")

@@ -877,6 +877,10 @@ Partial Public Class Billing_BillingSchedule
     End Sub
 
     Protected Sub lnkSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkSave.Click
+        If txtProj.Text = String.Empty Or txtProj.Text = "" Then
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Billing_BillingSchedule), "Alert Message", "<script language=Javascript> alert('Please select the project first'); </script>")
+            Exit Sub
+        End If
         ' Percentages are recomputed from the amounts on the server, so saved values agree even if
         ' the client-side recalculation did not run.
         ff_CalculateValues("BSDAMOUNT")
@@ -888,10 +892,6 @@ Partial Public Class Billing_BillingSchedule
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Billing_BillingSchedule), "Alert Message", "<script language=Javascript> alert('Please enter amount first'); </script>")
                 Exit Sub
             End If
-        End If
-        If txtProj.Text = String.Empty Or txtProj.Text = "" Then
-            Page.ClientScript.RegisterClientScriptBlock(GetType(Billing_BillingSchedule), "Alert Message", "<script language=Javascript> alert('Please select the project first'); </script>")
-            Exit Sub
         End If
 
         ' A dated bill must fall after the closing date. Undated bills and an empty closing date
