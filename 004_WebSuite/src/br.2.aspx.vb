@@ -133,6 +133,7 @@ Partial Public Class br
             End If
 
         End If
+        If ls_str <> "" Then Alert.Show(ls_str.Replace(vbNewLine, "\n"), "alert")
 
         ' Initialize values to avoid re-displaying the same message containing information about Approved and unapproved TEs/ELs
         fs_UnApprovedTE = ""
@@ -407,7 +408,10 @@ Partial Public Class br
 
             ' With no filter built, nothing is queried. The table keeps only its columns and the
             ' grid binds empty.
-            If lb_Success = False Then Exit Sub
+            If lb_Success = False Then
+                Alert.Show(ls_ErrorMessage, "alert")
+                Exit Sub
+            End If
 
             ' Kept for fp_ReFillArrays, which retrieves the same bills again on the process post-back.
             ViewState("BR_Filter") = ls_Projects
