@@ -35,7 +35,7 @@
         <asp:ImageButton ID="cmdApprove" runat="server" AlternateText="cmdApprove" />
         <asp:LinkButton ID="lnkApprove" runat="server" Text="lnkApprove" />
         <asp:ImageButton ID="cmdReverse" runat="server" AlternateText="cmdReverse" />
-        <asp:LinkButton ID="lnkReverse" runat="server" Text="lnkReverse" />
+        <asp:LinkButton ID="lnkReverse" runat="server" Text="Reverse" />
         <asp:ImageButton ID="cmdMemorize" runat="server" AlternateText="cmdMemorize" />
         <asp:LinkButton ID="lnkMemorize" runat="server" Text="lnkMemorize" />
         <asp:ImageButton ID="cmdClient" runat="server" AlternateText="cmdClient" />
