@@ -136,6 +136,7 @@
 <asp:BoundColumn DataField="BARate" HeaderText="Rate" />
 <asp:BoundColumn DataField="BACostRate" HeaderText="Cost Rate" />
 <asp:BoundColumn DataField="PercentComplete" HeaderText="% Complete" />
+<asp:TemplateColumn HeaderText="Amount"><ItemTemplate><asp:TextBox ID="txtAmt" runat="server" ReadOnly="True" /></ItemTemplate></asp:TemplateColumn>
 <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgDeleteButtonSrvc" runat="server" CommandName="Select" CommandArgument="DeleteRow" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
 </Columns>
 </asp:DataGrid>
@@ -152,6 +153,7 @@
 <asp:BoundColumn DataField="BEAmt" HeaderText="Amount" />
 <asp:BoundColumn DataField="BEMarkup" HeaderText="Markup" />
 <asp:BoundColumn DataField="PercentComplete" HeaderText="% Complete" />
+<asp:TemplateColumn HeaderText="Amount"><ItemTemplate><asp:TextBox ID="txtAmountExp" runat="server" ReadOnly="True" /></ItemTemplate></asp:TemplateColumn>
 <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgDeleteButtonExpense" runat="server" CommandName="Select" CommandArgument="DeleteRow" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
 </Columns>
 </asp:DataGrid>
