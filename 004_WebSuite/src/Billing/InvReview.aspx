@@ -84,8 +84,8 @@
         <asp:CheckBox ID="chkShowLateFeeInv" runat="server" />
         <asp:CheckBox ID="chkShowVoidInvoices" runat="server" />
         <asp:ListBox ID="lbPM" runat="server" SelectionMode="Multiple" />
-        <asp:ListBox ID="lbPG" runat="server" SelectionMode="Multiple" />
-        <asp:ListBox ID="lbCG" runat="server" SelectionMode="Multiple" />
+        <asp:ListBox ID="lbPG" runat="server" SelectionMode="Multiple" DataTextField="ID" DataValueField="ID" />
+        <asp:ListBox ID="lbCG" runat="server" SelectionMode="Multiple" DataTextField="ID" DataValueField="ID" />
         <asp:Panel ID="pnlMore" runat="server"></asp:Panel>
         <asp:Label ID="Label3" runat="server" Text="Label3" />
         <asp:TextBox ID="txtPM" runat="server" />

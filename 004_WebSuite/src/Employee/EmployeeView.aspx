@@ -70,7 +70,7 @@
             <asp:ListItem>Terminated</asp:ListItem>
         </asp:DropDownList>
         <asp:Label id="lblEmpRole" runat="server" />
-        <asp:DropDownList id="ddEmpRole" runat="server" />
+        <asp:DropDownList id="ddEmpRole" runat="server" DataTextField="EmpRole" DataValueField="EmpRoleIndex" />
         <asp:Label id="lblEmpSecurity" runat="server" />
         <asp:DropDownList id="ddEmpSecurity" runat="server" />
         <asp:Label id="Label16" runat="server" />
@@ -382,7 +382,7 @@
         <asp:CheckBox id="chkEmpAutoOvertime" runat="server" Text="EmpAutoOvertime" />
         <asp:Label id="Label1" runat="server" />
         <asp:Label id="lblCTFrequency" runat="server" />
-        <asp:DropDownList id="ddCTFreq" runat="server" />
+        <asp:DropDownList id="ddCTFreq" runat="server" DataTextField="Frequency" DataValueField="No" />
         <asp:Label id="lblEmpOther3" runat="server" />
         <asp:TextBox id="txtEmpOther3" runat="server" style="top:30px;left:0px;width:150px;" />
         <asp:Label id="lblEmpOther4" runat="server" />

@@ -144,7 +144,7 @@
         <asp:Label ID="lblEmpSS" runat="server" />
         <asp:TextBox ID="txtEmpSS" runat="server" />
         <asp:Label ID="lblEmpRole" runat="server" />
-        <asp:DropDownList ID="ddEmpRole" runat="server" />
+        <asp:DropDownList ID="ddEmpRole" runat="server" DataTextField="VenRole" DataValueField="VenRoleIndex" />
         <asp:Label ID="lblEmpDep" runat="server" />
         <asp:TextBox ID="txtCompany" runat="server" />
         <asp:Label ID="lblSubmitTo" runat="server" />
