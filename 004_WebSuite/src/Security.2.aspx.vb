@@ -489,6 +489,7 @@ Partial Public Class Security
             Page.ClientScript.RegisterStartupScript(Page.GetType(), "Alert1Message", "<script language=Javascript>alert('ERROR.'); </script>")
         End Try
         HiddenField1.Value = 0
+        fp_LoadSettings()
 
 
         If txtEmployee.Text = "SUPERVISOR" Then
