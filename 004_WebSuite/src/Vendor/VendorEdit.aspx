@@ -231,7 +231,7 @@
         <asp:TextBox ID="lblTotalSpent" runat="server" />
         <asp:Panel ID="VendorHistory" runat="server" />
         <div id="ifVendorHistory" runat="server"></div>
-        <asp:HiddenField ID="hdnVenEditFocus" runat="server" />
+        <asp:HiddenField ID="hdnVenEditFocus" runat="server" Value="0" />
         <asp:HiddenField ID="txtBufferState" runat="server" />
         <asp:HiddenField ID="HiddenField1" runat="server" />
         <asp:HiddenField ID="txtDecPlaces" runat="server" />
