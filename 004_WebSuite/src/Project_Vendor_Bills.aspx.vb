@@ -394,6 +394,11 @@ Partial Public Class frmVendorBills
                         Return
                     End If
 
+                    If ff_IsDuplicateVBID(txtBillNo.Text.Trim.Replace("'", "")) Then
+                        pExitStatus = True
+                        Return
+                    End If
+
                     fp_ExecuteVendorBillQuery(ls_SQL, txtBillNo.Text.Trim.Replace("'", ""), txtVendorID.Text.Trim(), txtMemo.Text.Trim(), txtReference.Text.Trim())
                     fp_GetVendorBillIDJetSql(VendorGuid.ToString)
                     'Check if the bill no is the same as Last billing number.
