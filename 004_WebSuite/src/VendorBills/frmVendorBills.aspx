@@ -89,7 +89,7 @@
         <asp:Image ID="imgBillNo" runat="server" />
         <asp:TextBox ID="txtMemo" runat="server" />
         <asp:Label ID="lblReference" runat="server" />
-        <asp:LinkButton ID="LnkBtnViewVB" runat="server">LnkBtnViewVB</asp:LinkButton>
+        <asp:LinkButton ID="LnkBtnViewVB" runat="server">View Previous Bills</asp:LinkButton>
         <asp:LinkButton ID="lnkAttachFiles" runat="server">AttachFiles</asp:LinkButton>
         <asp:Image ID="imgSubmitVB" runat="server" />
         <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
