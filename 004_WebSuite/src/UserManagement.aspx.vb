@@ -391,6 +391,11 @@ Public Class UserManagement
         End If
 
         For i = 0 To strUnCheckEDUser.Length - 1
+            ' As in the employee and vendor editors, no web user is added past the paid seats.
+            If dtUser.Rows.Count + i >= intselectedUsers Then
+                Alert.Show("Status: You Cannot Mark Employee as BillQuick Web User as You have already assigned All Paid Users.", "alert")
+                Exit For
+            End If
             strTempquery = "INSERT INTO WebUsers (EmployeeID,ProductID) VALUES (?,?);"
             CurrentCommand.Parameters.Clear()
             CurrentCommand.Parameters.AddWithValue("?", strUnCheckEDUser(i))
