@@ -119,6 +119,16 @@ Public Class ClientsAndEmployeesTests
     End Sub
 
     <Fact>
+    Public Sub EmployeeRoleBillingIsSavedAsItsIndex()
+        Dim b = host.SignIn()
+        b.Get("Employee/Employee.aspx")
+        b.Post("cmdNew")
+        Dim billing = Regex.Match(b.Html, "(?s)name=""ddEmpRole"".*?value=""([^""]*)"">Billing<").Groups(1).Value
+        b.Post("cmdSave", "txtEmpID", "T30R", "txtEmpFName", "Ann", "txtEmpLName", "Smith", "txtEmpBR", "85", "txtEmpCR", "40", "ddEmpRole", billing)
+        Assert.Equal("2", host.Sql("SELECT EmpRole FROM Employee WHERE EmployeeID = 'T30R'"))
+    End Sub
+
+    <Fact>
     Public Sub WebUserGetsAPasswordAndSignsIn()
         Dim b = NewEmployee(host.SignIn(), "T28")
         b.Get("UserManagement.aspx")
@@ -129,5 +139,21 @@ Public Class ClientsAndEmployeesTests
         b.Post("btnSavePassword", "txtNewPwd", "pw28", "txtConfirmPwd", "pw28")
         Assert.Contains("Password changed successfully", b.Html)
         Assert.EndsWith("/wbFrmMain.aspx", host.SignIn("T28", "pw28").Url)
+    End Sub
+
+    <Fact>
+    Public Sub WebUsersScreenRefusesAWebUserPastTheLicensedSeats()
+        host.Sql(String.Concat(Enumerable.Range(1, 6).Select(Function(n) "INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('T30W" & n & "', 'Web', 'Active', 0) ON CONFLICT DO NOTHING;")))
+        Dim b = host.SignIn()
+        b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
+        Dim ticks = Regex.Matches(b.Html, "name=""(igridWebUsers\$ctl\d+\$ichkWebUsers)""[^<]*</td><td>T30W\d<").Cast(Of Match)().SelectMany(Function(m) {m.Groups(1).Value, "on"}).ToArray()
+        Try
+            b.Post("ibtnSave", ticks)
+            Assert.Contains("already assigned All Paid Users", b.Html)
+            Assert.Equal(Value(b, "itxtnoOfLicense"), host.Sql("SELECT COUNT(*) FROM WebUsers"))
+        Finally
+            host.Sql("DELETE FROM WebUsers WHERE EmployeeID LIKE 'T30W%'")
+        End Try
     End Sub
 End Class

@@ -84,15 +84,32 @@ Public Class PurchasingAndCodesTests
     End Sub
 
     <Fact>
-    Public Sub VendorBillIsEnteredWithAnExpenseLine()
-        Dim b = NewVendor(host.SignIn(), "TV5")
+    Public Sub VendorEditorRefusesADuplicateVendorID()
+        Dim b = NewVendor(NewVendor(host.SignIn(), "TV30"), "TV30")
+        Assert.Contains("duplicate Vendor ID", b.Html)
+    End Sub
+
+    Private Shared Function EnterBill(b As Browser, vendor As String, number As String) As Browser
         b.Get("VendorBills/frmVendorBills.aspx")
-        Click(b, "txtVendorID", "txtVendorID", "TV5")
+        Click(b, "txtVendorID", "txtVendorID", vendor)
         Click(b, "txtProj", "txtProj", "PP1")
         Click(b, "txtActivity", "txtActivity", "PX:MAT")
-        b.Post("cmdSave", "txtBillNo", "TVB5", "txtUnits", "3", "txtrate", "2", "TxtDescription", "Nails")
+        b.Post("cmdSave", "txtBillNo", number, "txtUnits", "3", "txtrate", "2", "TxtDescription", "Nails")
+        Return b
+    End Function
+
+    <Fact>
+    Public Sub VendorBillIsEnteredWithAnExpenseLine()
+        Dim b = EnterBill(NewVendor(host.SignIn(), "TV5"), "TV5", "TVB5")
         b.Get("VendorBills/frmVendorBills.aspx")
         Assert.Contains("TVB5", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub VendorBillNumberAlreadyUsedIsRefused()
+        Dim b = EnterBill(EnterBill(NewVendor(host.SignIn(), "TV31"), "TV31", "TVB31"), "TV31", "TVB31")
+        Assert.Contains("duplicate Bill ID", b.Html)
+        Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM VendorBill WHERE BillNumber = 'TVB31'"))
     End Sub
 
     <Fact>

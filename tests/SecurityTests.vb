@@ -39,4 +39,14 @@ Public Class SecurityTests
             b.Post("btnSave", "chkSecurity", Nothing)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub SecondSaveKeepsTheNewRights()
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T30S")
+        b.Get("Employee/Security.aspx?EmpID=T30S")
+        b.Post("btnSave", "GrdModule$ctl05$CheckBox1", Nothing)
+        b.Post("btnSave")
+        ' Module 0's settings: password|security bit|module 1|...: module 5 is off.
+        Assert.Equal("0", host.Sql("SELECT Settings FROM SecurityTable WHERE ModuleID = 0 AND EmployeeID = 'T30S'").Split("|"c)(6))
+    End Sub
 End Class
