@@ -144,7 +144,7 @@
         <asp:Label ID="lblEmpSS" runat="server" />
         <asp:TextBox ID="txtEmpSS" runat="server" />
         <asp:Label ID="lblEmpRole" runat="server" />
-        <asp:DropDownList ID="ddEmpRole" runat="server" />
+        <asp:DropDownList ID="ddEmpRole" runat="server" DataTextField="VenRole" DataValueField="VenRoleIndex" />
         <asp:Label ID="lblEmpDep" runat="server" />
         <asp:TextBox ID="txtCompany" runat="server" />
         <asp:Label ID="lblSubmitTo" runat="server" />
@@ -231,7 +231,7 @@
         <asp:TextBox ID="lblTotalSpent" runat="server" />
         <asp:Panel ID="VendorHistory" runat="server" />
         <div id="ifVendorHistory" runat="server"></div>
-        <asp:HiddenField ID="hdnVenEditFocus" runat="server" />
+        <asp:HiddenField ID="hdnVenEditFocus" runat="server" Value="0" />
         <asp:HiddenField ID="txtBufferState" runat="server" />
         <asp:HiddenField ID="HiddenField1" runat="server" />
         <asp:HiddenField ID="txtDecPlaces" runat="server" />
