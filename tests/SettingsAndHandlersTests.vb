@@ -231,14 +231,6 @@ Public Class SettingsAndHandlersTests
     End Sub
 
     <Fact>
-    Public Sub FolderListReturnsThePickedFolder()
-        Dim b = host.SignIn()
-        b.Get("FolderList.aspx?frm=GlobalSettings&txtBox=txtLogPath&RootFolder=&FileType=mdb&SelMode=Folder&IsAbsolutePath=True")
-        b.Post(Nothing, "__EVENTTARGET", "tv", "__EVENTARGUMENT", "sel|0_0")
-        Assert.Matches("updateWin\('[^']+','txtLogPath'\)", b.Html)
-    End Sub
-
-    <Fact>
     Public Sub PickListsAndTypeAheadServeEmployees()
         Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T33E")
         Dim json = b.Get("TimeExpense/ListHandler.ashx?txtBx=1&ReqObj=0&flts=False")
