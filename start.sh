@@ -28,6 +28,11 @@ stop
 # Mono watches each application folder: give it room for more than a few servers
 [ "$(cat /proc/sys/fs/inotify/max_user_instances)" -ge 1024 ] || sysctl -qw fs.inotify.max_user_instances=1024 || true
 mkdir -p "$run" "$top/004_WebSuite/src/Reports" "$top/004_WebSuite/src/Invoices"
+# jQuery 1.8.3, which the pages' script uses: the npm registry's jquery@1.8.3 (its browser build, tmp/jquery.js), fetched once into run/
+if [ ! -f "$top/004_WebSuite/src/Shared/jquery-1.8.3.js" ]; then
+  mkdir -p "$top/run/npm" && (cd "$top/run/npm" && npm pack --silent jquery@1.8.3 >/dev/null && tar -xzf jquery-1.8.3.tgz)
+  cp "$top/run/npm/package/tmp/jquery.js" "$top/004_WebSuite/src/Shared/jquery-1.8.3.js"
+fi
 if [ ! -d "$pgdata" ]; then
   install -d -o postgres "$pgdata"
   runuser -u postgres -- "$pgbin/initdb" -D "$pgdata" -U "$WEBSUITE_PGUSER" --auth=trust >"$run/initdb.log"

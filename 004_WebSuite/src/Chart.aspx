@@ -2,6 +2,8 @@
 <%@ Register TagPrefix="asp" Namespace="System.Web.UI.DataVisualization.Charting" Assembly="WebSuite" %>
 <HTML>
 <HEAD>
+    <script src="INC/clientScripts.js" type="text/javascript"></script>
+    <script src="includes/help.js" type="text/javascript"></script>
     <title>Chart</title>
 </HEAD>
 <body>

@@ -66,9 +66,9 @@
     <Meta http-equiv="Page-Enter" content="revealTrans(Duration=0,Transition=1)">
     <Meta http-equiv="Page-Exit" content="revealTrans(Duration=2,Transition=3)">
     <script src="../Shared/jquery-1.8.3.js" type="text/javascript"></script>
-    <script src="../shared/calendarDateInput_V3_2009.js" type="text/javascript"></script>
+    <script src="../Shared/calendarDateInput_V3_2009.js" type="text/javascript"></script>
     <script src="../INC/clientScripts.js" type="text/javascript"></script>
-    <script src="../shared/CustomDateValidation.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
 
     <script src="../includes/help.js"></script>
     <script type="text/javascript">

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="FolderList.aspx.vb" Inherits="WebSuite.FolderList"%>
 <HTML>
 <HEAD>
+    <script src="INC/clientScripts.js" type="text/javascript"></script>
+    <script src="includes/help.js" type="text/javascript"></script>
     <title>Folders</title>
     <script type="text/javascript">
         // The picked folder or file goes back into the calling screen's box.

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="GlobalEmail.aspx.vb" Inherits="WebSuite.GlobalEmail"%>
 <HTML>
 <HEAD>
+    <script src="INC/clientScripts.js" type="text/javascript"></script>
+    <script src="includes/help.js" type="text/javascript"></script>
     <title>E-mail</title>
 </HEAD>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="Home.aspx.vb" Inherits="WebSuite.Home"%>
 <HTML>
 <HEAD>
+    <script src="INC/clientScripts.js" type="text/javascript"></script>
+    <script src="includes/help.js" type="text/javascript"></script>
     <title>Home</title>
     <script type="text/javascript">
         // asks the server whether memorized invoices are due (Home.aspx.vb fp_CheckMemorizedInvoices)

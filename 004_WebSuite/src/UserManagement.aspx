@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="UserManagement.aspx.vb" Inherits="WebSuite.UserManagement"%>
 <HTML>
 <HEAD runat="server">
+    <script src="INC/clientScripts.js" type="text/javascript"></script>
+    <script src="includes/help.js" type="text/javascript"></script>
     <title>UserManagement</title>
 </HEAD>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="wbfrmFind.aspx.vb" Inherits="WebSuite.Wbfrm_Find"%>
 <HTML>
 <HEAD>
+    <script src="INC/clientScripts.js" type="text/javascript"></script>
+    <script src="includes/help.js" type="text/javascript"></script>
     <title>Find</title>
 </HEAD>
 <body>

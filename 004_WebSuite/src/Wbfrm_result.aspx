@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="Wbfrm_result.aspx.vb" Inherits="WebSuite.Wbfrm_result"%>
 <HTML>
 <HEAD>
+    <script src="INC/clientScripts.js" type="text/javascript"></script>
+    <script src="includes/help.js" type="text/javascript"></script>
     <title>Find Results</title>
 </HEAD>
 <body>

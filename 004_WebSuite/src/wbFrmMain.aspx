@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="wbfrmmain.aspx.vb" Inherits="WebSuite.wbFrmMain"%>
 <HTML>
 <HEAD>
+    <script src="INC/clientScripts.js" type="text/javascript"></script>
+    <script src="includes/help.js" type="text/javascript"></script>
     <title>Web Suite</title>
     <script type="text/javascript">
         // the menu and the server's start-up script open a screen in the frame

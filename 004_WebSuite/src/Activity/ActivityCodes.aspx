@@ -1,6 +1,12 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ActivityCodes.aspx.vb" Inherits="WebSuite.ActivityCodes"%>
 <HTML>
 <head runat="server" id="Head1">
+    <script src="../Shared/jquery-1.8.3.js" type="text/javascript"></script>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
+    <script src="../Shared/calendarDateInput_V3_2009.js" type="text/javascript"></script>
     <title>Activity Codes</title>
 </head>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ActivityCodesBatchChange.aspx.vb" Inherits="WebSuite.ActivityCodesBatchChange"%>
 <HTML>
 <head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Activity Batch Change</title>
 </head>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="CurrencyMultiplier.aspx.vb" Inherits="WebSuite.CurrencyMultiplier"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Currencies</title>
 </HEAD>
 <body>

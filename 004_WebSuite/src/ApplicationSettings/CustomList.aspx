@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="CustomLabel_CustomList.aspx.vb" Inherits="WebSuite.CustomLabel_CustomList"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Custom List</title>
 </HEAD>
 <body>

@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="Logviewer.aspx.vb" Inherits="WebSuite.Logviewer"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title>Log Viewer</title>
 </HEAD>
 <body>

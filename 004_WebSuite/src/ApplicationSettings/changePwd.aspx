@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="../changePwd.aspx.vb" Inherits="WebSuite.changePwd"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Change Password</title>
 </HEAD>
 <body>

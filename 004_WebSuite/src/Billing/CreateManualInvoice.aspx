@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="CreateManualInvoice.aspx.vb" Inherits="WebSuite.CreateManualInvoice"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Balance Forward</title>
 </HEAD>
 <body>

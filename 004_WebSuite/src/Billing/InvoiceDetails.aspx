@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="InvoiceDetails.aspx.vb" Inherits="WebSuite.Billing_InvoiceDetails"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Invoice Details</title>
 </HEAD>
 <body>

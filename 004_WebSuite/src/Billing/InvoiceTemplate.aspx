@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="Billing_InvoiceTemplate.aspx.vb" Inherits="WebSuite.Billing_InvoiceTemplate"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Invoice Template</title>
 </HEAD>
 <body>

@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="RetainerInvoice.aspx.vb" Inherits="WebSuite.Billing_RetainerInvoice"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <title>Retainer Invoice</title>
 </HEAD>
 <body>

@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmPaymentDetail.aspx.vb" Inherits="WebSuite.Billing_frmPaymentDetail"%>
 <HTML>
 <HEAD id="Head1" runat="server">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title>Payment Detail</title>
 </HEAD>
 <body>

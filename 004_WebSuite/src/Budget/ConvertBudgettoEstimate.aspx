@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ConvertBudgettoEstimate.aspx.vb" Inherits="WebSuite.ConvertBudgettoEstimate" %>
 <html>
-<head><title>Create Estimate</title></head>
+<head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script><title>Create Estimate</title></head>
 <body>
 <form id="Form1" method="post" runat="server">
 <asp:Panel ID="Panel2" runat="server"></asp:Panel>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="NewBudget.aspx.vb" Inherits="WebSuite.NewBudget" %>
 <html>
-<head><title>New Budget</title></head>
+<head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script><title>New Budget</title></head>
 <body>
 <form id="Form1" method="post" runat="server">
 <asp:Panel ID="Panel2" runat="server"></asp:Panel>

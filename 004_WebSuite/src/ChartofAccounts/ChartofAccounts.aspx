@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ChartOfAccounts.aspx.vb" Inherits="WebSuite.ChartOfAccounts_ChartOfAccounts"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title>Chart of Accounts</title>
 </HEAD>
 <body>

@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ChangeClientAddress.aspx.vb" Inherits="WebSuite.Client_ChangeClientAddress"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <title>Change Client Address</title>
 </HEAD>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="Client_List.aspx.vb" Inherits="WebSuite.Client"%>
 <HTML>
 <HEAD id="Head1" runat="server">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title id="title1" runat="server">Clients</title>
 </HEAD>
 <body>

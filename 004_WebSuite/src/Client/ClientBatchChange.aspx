@@ -1,6 +1,10 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ClientBatchChange.aspx.vb" Inherits="WebSuite.ClientBatchChange"%>
 <HTML>
 <HEAD runat="server">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title>Client Batch Change</title>
 </HEAD>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ClientHistory.aspx.vb" Inherits="WebSuite.ClientHistory"%>
 <HTML>
 <HEAD id="Head1" runat="server">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>ClientHistory</title>
 </HEAD>
 <body>

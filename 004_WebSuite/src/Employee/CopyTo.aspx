@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="CopyTo.aspx.vb" Inherits="WebSuite.CopyTo"%>
 <HTML>
 <HEAD runat="server">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <title>CopyTo</title>
 </HEAD>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="Employee.aspx.vb" Inherits="WebSuite.Employee_Employee"%>
 <HTML>
 <HEAD runat="server">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Employee_Employee</title>
 </HEAD>
 <body>

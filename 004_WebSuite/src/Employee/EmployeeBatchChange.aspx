@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="employee_batch_change.aspx.vb" Inherits="WebSuite.EmployeeBatchChange"%>
 <HTML>
 <HEAD runat="server">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <title>EmployeeBatchChange</title>
 </HEAD>
 <body>

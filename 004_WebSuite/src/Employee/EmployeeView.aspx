@@ -1,6 +1,12 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="EmployeeView.aspx.vb" Inherits="WebSuite.Employee_EmployeeView"%>
 <HTML>
 <HEAD id="Head1" runat="server">
+    <script src="../Shared/jquery-1.8.3.js" type="text/javascript"></script>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
+    <script src="../Shared/calendarDateInput_V3_2009.js" type="text/javascript"></script>
     <title>Employee_EmployeeView</title>
 </HEAD>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ConvertEstimateToBudget.aspx.vb" Inherits="WebSuite.Estimate_ConvertEstimateToBudget"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Convert Estimate To Budget</title>
 </HEAD>
 <body>

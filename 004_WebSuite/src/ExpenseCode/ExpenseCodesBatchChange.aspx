@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="expense_batch_change.aspx.vb" Inherits="WebSuite.ExpenseCodesBatchChange"%>
 <HTML>
 <head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Expense Batch Change</title>
 </head>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="New_EFS.aspx.vb" Inherits="WebSuite.AddNewEFS"%>
 <HTML>
 <head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>New Expense Fee Schedule</title>
 </head>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="AddNewSFS.aspx.vb" Inherits="WebSuite.AddNewSFS"%>
 <HTML>
 <head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>New Service Fee Schedule</title>
 </head>
 <body>

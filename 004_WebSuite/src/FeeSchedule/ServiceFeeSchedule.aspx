@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ServiceFeeSchedule.aspx.vb" Inherits="WebSuite.ServiceFeeSchedule"%>
 <HTML>
 <head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <title>Service Fee Schedule</title>
 </head>
 <body>

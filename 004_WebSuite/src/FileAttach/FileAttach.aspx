@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="FileAttach.aspx.vb" Inherits="WebSuite.FileAttach_FileAttach"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Linked Files</title>
 </HEAD>
 <body>

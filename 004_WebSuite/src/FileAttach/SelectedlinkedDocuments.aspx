@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="FileAttach_SelectedLinkedDocuments.aspx.vb" Inherits="WebSuite.FileAttach_SelectedLinkedDocuments"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Linked Documents</title>
 </HEAD>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="FileAttach_UploadFile.aspx.vb" Inherits="WebSuite.FileAttach_UploadFile"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Upload File</title>
 </HEAD>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="FilterPaeProjectBI.aspx.vb" Inherits="WebSuite.FilterPaeProjectBI"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Project Filter</title>
 </HEAD>
 <body>

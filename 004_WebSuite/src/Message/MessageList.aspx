@@ -21,6 +21,8 @@
 </script>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Messages</title>
 </HEAD>
 <body>

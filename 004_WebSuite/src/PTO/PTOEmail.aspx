@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="PTO_PTOEmail.aspx.vb" Inherits="WebSuite.PTO_PTOEmail"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>PTO E-mail</title>
 </HEAD>
 <body>

@@ -2,6 +2,8 @@
 <%@ Register TagPrefix="uc" TagName="DateControl" Src="~/DateControl.ascx" %>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Payments</title>
 </HEAD>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="Payment_Disbursement.aspx.vb" Inherits="WebSuite.PaymentDisbursement"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Payment Disbursement</title>
 </HEAD>
 <body>

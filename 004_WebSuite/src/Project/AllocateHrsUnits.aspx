@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="Project_AllocateHrsUnits.aspx.vb" Inherits="WebSuite.AllocateHrsUnits.Project_AllocateHrsUnits"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Allocate Hours and Units</title>
 </HEAD>
 <body>

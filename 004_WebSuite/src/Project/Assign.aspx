@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="Project_Assign.aspx.vb" Inherits="WebSuite.Project_Assign"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <title>Assign</title>
 </HEAD>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ProjectControl.aspx.vb" Inherits="WebSuite.BQWebSuite_ProjectControl.ProjectControl"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Project Control</title>
 </HEAD>
 <body>

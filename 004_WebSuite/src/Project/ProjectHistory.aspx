@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ProjectHistory.aspx.vb" Inherits="WebSuite.ProjectHistory"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Project History</title>
 </HEAD>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ProjectJournalCategory.aspx.vb" Inherits="WebSuite.Project_ProjectJournalCategory"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Journal Categories</title>
 </HEAD>
 <body>

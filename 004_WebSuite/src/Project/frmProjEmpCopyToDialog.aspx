@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmProjEmpCopyToDialog.aspx.vb" Inherits="WebSuite.Project_frmProjEmpCopyToDialog"%>
 <HTML>
 <head id="Head1" runat="server">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Copy To</title>
 </head>
 <body>

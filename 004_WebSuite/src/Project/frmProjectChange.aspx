@@ -1,6 +1,10 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmProjectChange.aspx.vb" Inherits="WebSuite.frmProjectChange"%>
 <HTML>
 <head id="Head1" runat="server">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title>Project Change</title>
 </head>
 <body>

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmProjectPhase.aspx.vb" Inherits="WebSuite.Project_frmProjectPhase"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>frmProjectPhase</title>
 </HEAD>
 <body>

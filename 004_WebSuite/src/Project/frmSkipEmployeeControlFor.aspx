@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmSkipEmployeeControlFor.aspx.vb" Inherits="WebSuite.Project_frmSkipEmployeeControlFor"%>
 <HTML>
 <HEAD runat="server">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Skip Employee Control</title>
 </HEAD>
 <body>

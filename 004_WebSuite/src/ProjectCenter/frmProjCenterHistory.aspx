@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmProjCenterHistory.aspx.vb" Inherits="WebSuite.ProjectCenter_frmProjCenterHistory"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Project History</title>
 </HEAD>
 <body>

@@ -2,6 +2,11 @@
 <%@ Register TagPrefix="asp" Namespace="System.Web.UI.DataVisualization.Charting" Assembly="WebSuite" %>
 <HTML>
 <HEAD>
+    <script src="../Shared/jquery-1.8.3.js" type="text/javascript"></script>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
+    <script src="../Shared/calendarDateInput_V3_2009.js" type="text/javascript"></script>
     <title>Project Center</title>
 </HEAD>
 <body>

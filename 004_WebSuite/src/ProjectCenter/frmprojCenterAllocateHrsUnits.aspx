@@ -1,6 +1,10 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmProjectCtrlAllocateHrsUnits.aspx.vb" Inherits="WebSuite.ProjectCenter_frmprojCenterAllocateHrsUnits"%>
 <HTML>
 <head id="Head1" runat="server">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title>Allocate Hours and Units</title>
 </head>
 <body>

@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmprojCenterTimeExpense.aspx.vb" Inherits="WebSuite.ProjectCenter_frmprojCenterTimeExpense"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title>Time and Expense</title>
 </HEAD>
 <body>

@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmprojcenterProjectControl.aspx.vb" Inherits="WebSuite.ProjectCenter_frmprojcenterProjectControl"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <title>Project Control</title>
 </HEAD>
 <body>

@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmprojcenterdocs_files.aspx.vb" Inherits="WebSuite.ProjectCenter_frmprojcenterdocs_files"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title>Documents</title>
 </HEAD>
 <body>

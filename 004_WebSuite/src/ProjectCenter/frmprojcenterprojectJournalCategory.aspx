@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmprojcenterprojectJournalCategory.aspx.vb" Inherits="WebSuite.ProjectCenter_frmprojcenterprojectJournalCategory"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Journal Categories</title>
 </HEAD>
 <body>

@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="PurchaseOrder_POtransHistory.aspx.vb" Inherits="WebSuite.PurchaseOrder_POTransHistory"%>
 <HTML>
 <head runat="server" id="Head1">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <title>Purchase Order History</title>
 </head>
 <body>

@@ -1,6 +1,10 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="PurchaseOrder.aspx.vb" Inherits="WebSuite.PurchaseOrder_PurchaseOrder"%>
 <HTML>
 <head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title>Purchase Order</title>
 </head>
 <body>

@@ -1,6 +1,10 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="PurchaseOrder_RecieveItemsCreateVendorBill.aspx.vb" Inherits="WebSuite.PurchaseOrder_RecieveItemsCreateVendorBill"%>
 <HTML>
 <head runat="server" id="Head1">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title>Receive Items</title>
 </head>
 <body>

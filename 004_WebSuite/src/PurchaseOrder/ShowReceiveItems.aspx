@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="PurchaseOrder_ShowReceiveItems.aspx.vb" Inherits="WebSuite.PurchaseOrder_ShowReceiveItems"%>
 <HTML>
 <head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Receive Items</title>
 </head>
 <body>

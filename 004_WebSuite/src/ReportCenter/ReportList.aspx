@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ReportList.aspx.vb" Inherits="WebSuite.ReportList"%>
 <HTML>
 <HEAD id="Head1" runat="server">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Report List</title>
 </HEAD>
 <body>

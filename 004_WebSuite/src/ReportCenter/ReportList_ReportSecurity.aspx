@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="ReportList_ReportSecurity.aspx.vb" Inherits="WebSuite.ReportList_ReportSecurity"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Report Security</title>
 </HEAD>
 <body>

@@ -2,6 +2,8 @@
 <%@ Register TagPrefix="CR" Namespace="CrystalDecisions.Web" Assembly="WebSuite" %>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Report Viewer</title>
 </HEAD>
 <body>

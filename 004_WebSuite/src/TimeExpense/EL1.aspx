@@ -1,6 +1,12 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="EL1.aspx.vb" Inherits="WebSuite.EL1" %>
 <html>
-<head><title>Expense Log</title>
+<head>
+    <script src="../Shared/jquery-1.8.3.js" type="text/javascript"></script>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
+    <script src="../Shared/calendarDateInput_V3_2009.js" type="text/javascript"></script><title>Expense Log</title>
 </head>
 <body>
 <form id="Form1" method="post" runat="server">

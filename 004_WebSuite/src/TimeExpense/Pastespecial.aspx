@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="PasteSpecial.aspx.vb" Inherits="WebSuite.Pastespecial" %>
 <html>
-<head><title>Paste Special</title></head>
+<head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script><title>Paste Special</title></head>
 <body>
 <form id="form1" method="post" runat="server">
 <asp:LinkButton ID="lnkHelp" runat="server">Help</asp:LinkButton>

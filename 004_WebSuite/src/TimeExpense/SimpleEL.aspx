@@ -1,6 +1,10 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="TimeExpense_SimpleEL.aspx.vb" Inherits="WebSuite.TimeExpense_SimpleEL" %>
 <html>
-<head><title>Simple Expense Log</title></head>
+<head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script><title>Simple Expense Log</title></head>
 <body>
 <form id="form1" method="post" runat="server">
 <asp:TextBox ID="txtMsg" runat="server" />

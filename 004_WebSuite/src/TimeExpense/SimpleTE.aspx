@@ -1,6 +1,10 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="TimeExpense_SimpleTE.aspx.vb" Inherits="WebSuite.TimeExpense_SimpleTE" %>
 <html>
-<head><title>Simple Time Card</title></head>
+<head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script><title>Simple Time Card</title></head>
 <body>
 <form id="form1" method="post" runat="server">
 <asp:ImageButton ID="cmdPrint" runat="server" AlternateText="Print" />

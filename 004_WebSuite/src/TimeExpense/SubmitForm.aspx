@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="..\SubmitForm.aspx.vb" Inherits="WebSuite.SubmitForm" %>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Submit</title>
 </HEAD>
 <body>

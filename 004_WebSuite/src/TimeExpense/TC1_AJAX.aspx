@@ -1,6 +1,12 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="TC1_AJAX.aspx.vb" Inherits="WebSuite.TC1_AJAX" %>
 <html>
-<head><title>Sheet View</title>
+<head>
+    <script src="../Shared/jquery-1.8.3.js" type="text/javascript"></script>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
+    <script src="../Shared/calendarDateInput_V3_2009.js" type="text/javascript"></script><title>Sheet View</title>
 <script type="text/javascript">function RefreshOpener() { document.forms[0].submit(); }</script>
 </head>
 <body>

@@ -1,6 +1,10 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="WebiTimer.aspx.vb" Inherits="WebSuite.WebiTimer" %>
 <html>
-<head><title>Timer</title>
+<head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script><title>Timer</title>
 <script type="text/javascript">
 // Start notes the clock time; Stop puts the elapsed time in txtTime (hours) and time (hh:mm) for Log.
 var timerStart = null;

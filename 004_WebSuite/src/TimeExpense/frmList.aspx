@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" %>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>List</title>
     <script type="text/javascript">
         // Pages through ListHandler.ashx (same query string as this pop-up) and puts the picked code

@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="Vendor_frmVendorHistory.aspx.vb" Inherits="WebSuite.Vendor_frmVendorHistory"%>
 <HTML>
 <head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title>Vendor History</title>
 </head>
 <body>

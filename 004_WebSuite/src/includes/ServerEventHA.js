@@ -1,0 +1,132 @@
+// Type-ahead boxes and pick lists. A type-ahead asks ServerEngines/ActEngine.aspx for the IDs that start with
+// what was typed in the table the page left in the session (SnName), and lists them under the box; a pick list
+// opens TimeExpense/frmList.aspx, which puts the picked code into the box named by reqtextbxName.
+// Needs INC/clientScripts.js (gs_AppRoot, gf_El, gf_Key).
+
+function gf_ListFor(txt, listId) {
+    var l = gf_El(listId || 'lstMatch');
+    if (!l) { l = document.createElement('select'); l.id = listId || 'lstMatch'; document.body.appendChild(l); }
+    if (l.tagName != 'SELECT') return null;
+    l.size = 8; l.style.position = 'absolute'; l.style.zIndex = 2500;
+    var r = txt.getBoundingClientRect();
+    l.style.left = (r.left + window.pageXOffset) + 'px'; l.style.top = (r.bottom + window.pageYOffset) + 'px';
+    l.style.minWidth = r.width + 'px';
+    l.onmousedown = function () { l.setAttribute('data-picking', '1'); };
+    l.onclick = function () { gf_PickFromList(l, txt); };
+    l.onkeyup = function (e) { var k = gf_Key(e); if (k == 13) gf_PickFromList(l, txt); else if (k == 27) { l.style.display = 'none'; txt.focus(); } };
+    return l;
+}
+function gf_PickFromList(l, txt) {
+    l.removeAttribute('data-picking');
+    if (l.selectedIndex < 0) return;
+    txt.value = l.options[l.selectedIndex].value;
+    l.style.display = 'none'; l.style.visibility = 'hidden';
+    txt.focus();
+    if (txt.onchange) txt.onchange();
+}
+// Lists the IDs that start with txt's text from the session table snName.
+function GetItems(txt, e, snName, flts, prevText, nextId, listId) {
+    var k = gf_Key(e), l = gf_El(listId || 'lstMatch');
+    if (k == 40 && l && l.style.display != 'none' && l.options && l.options.length) { l.focus(); l.selectedIndex = 0; return; }
+    if (k == 27 && l) { l.style.display = 'none'; return; }
+    if (k == 13 || k == 9 || (k >= 16 && k <= 20) || (k >= 33 && k <= 39)) return;
+    var v = txt.value.replace(/^\s+/, '');
+    if (v == '' || !snName) { if (l) l.style.display = 'none'; return; }
+    var req = new XMLHttpRequest();
+    req.open('GET', gs_AppRoot + 'ServerEngines/ActEngine.aspx?ids=' + encodeURIComponent(v) + '&SnName=' + encodeURIComponent(snName) + '&flts=' + (flts === false || flts == 'false' ? 'False' : 'True') + '&t=' + new Date().getTime(), true);
+    req.onload = function () {
+        if (txt.value.replace(/^\s+/, '') != v) return;
+        var rows = [];
+        try { rows = JSON.parse(req.responseText); } catch (ex) { rows = []; }
+        var list = gf_ListFor(txt, listId);
+        if (!list) return;
+        list.options.length = 0;
+        for (var i = 0; i < rows.length; i++) {
+            var t = String(rows[i].ID);
+            list.options[list.options.length] = new Option(t, t.split(' |. ')[0]);
+        }
+        list.style.display = rows.length ? '' : 'none'; list.style.visibility = rows.length ? 'visible' : 'hidden';
+    };
+    req.send();
+}
+// On leaving the box the list goes away, unless the mouse is on it.
+function hideListbox(listId, txtId) {
+    setTimeout(function () { var l = gf_El(listId); if (l && !l.getAttribute('data-picking') && document.activeElement != l) l.style.display = 'none'; }, 200);
+}
+function hideListboxGen(l, t) { hideListbox(l, t); }
+function hideListboxClient(l, t) { hideListbox(l, t); }
+function hideListboxBR(l, t) { hideListbox(l, t); }
+function hideListboxBudg(l, t) { hideListbox(l, t); }
+function hideListboxEstimate(l, t) { hideListbox(l, t); }
+function hideListboxFS(l, t) { hideListbox(l, t); }
+function hideListboxRpts(l, t) { hideListbox(l, t); }
+function hideListboxAssign(l, t) { hideListbox(l, t); }
+function hideTimerListbox(l, t) { hideListbox(l, t); }
+function gf_HideListBox(l, t, page, sep) { hideListbox(l, t); }
+function HideListBoxOnClick(el) { var l = gf_El('lstMatch'); if (l) l.style.display = 'none'; }
+function SwapListMatch(el) { }
+
+// The session table each page's type-ahead boxes read (set by the page's code-behind).
+var gs_TypeAheadTables = {
+    txtClientDefaultGroup: 'ClientGroupDataTable', txtClientGroup: 'ClientGroupDataTable', txtClientMgr: 'cEmployeeTableAjax',
+    txtcClientID: 'cClientTableAjax', txtcClientConID: 'cClientConTableAjax', txtcClientManager: 'cEmployeeTableAjax', txtcProjectID: 'cProjectTableAjax',
+    txtEmployeeDefaultGroup: 'EmployeeGroupDataTable', txtMangr: 'EmpManagerData',
+    txtEmp: 'BudgetEmployeeTableAJAX', txtCreatedby: 'BudgetEmployeeTableAJAX', txtact: 'BudgetActTableAJAX', txtExp: 'BudgetExpTableAJAX',
+    txtProj: 'InvReviewProjectTableAJAX', txtPM: 'InvReviewEmployeeTableAJAX', txtClient: 'InvReviewClientTableAJAX', txtPG: 'InvReviewProjGrpTableAJAX',
+    txtCG: 'InvReviewClientGrpTableAJAX', txtInvNo: 'InvReviewInvoiceTableAJAX'
+};
+function GetItemsClient(txt, e) { GetItems(txt, e, gs_TypeAheadTables[txt.id], true); }
+function GetItemsEmp(txt, e) { GetItems(txt, e, gs_TypeAheadTables[txt.id], true); }
+function GetItemsEmpClone(txt, e) { GetItems(txt, e, 'EmpCloneData', true); }
+function GetItemsProjClone(txt, e) { GetItems(txt, e, 'ProjCloneData', true); }
+function GetItemsBR(txt, viewBy, e) { GetItems(txt, e, 'BRTableAjax', true); }
+function GetItemsBudget(txt, listId, e) { GetItems(txt, e, gs_TypeAheadTables[txt.id], true, null, null, listId); }
+function GetItemsEstimate(txt, listId, e) { GetItems(txt, e, { txtact: 'EstimateServTb', txtExp: 'EstimateExpTb', txtcreatedby: 'BudgetEmployeeTableAJAX' }[txt.id], true, null, null, listId); }
+function GetItemsIR(txt, listId, e) { GetItems(txt, e, gs_TypeAheadTables[txt.id], true, null, null, listId); }
+function GetItemsFS(txt, kind, e) { GetItems(txt, e, { Emp: 'FeeSchSEmpTable', Exp: 'FeeSchExpTable', Act: 'FeeSchActivityTable' }[kind], true); }
+function GetItemsPC(txt, e, snName, flts) { GetItems(txt, e, snName || 'ProjCtrl2Proj', flts); }
+function GetItemsExistingTasks(txt, e, snName, flts) { GetItems(txt, e, snName, flts); }
+function GetItemsProjAssign(txt, e) { GetItems(txt, e, { txtPG: 'ProjGroupData', txtCG: 'ClientGroupDataTable', txtAssignFS: 'FeeSchActivityTable' }[txt.id], true); }
+function GetItemsPayment(txt, viewBy, e) {
+    var vb = gf_El(viewBy), t = vb && vb.selectedIndex >= 0 ? vb.options[vb.selectedIndex].text : '';
+    GetItems(txt, e, /invoice/i.test(t) ? 'PayInvoices' : (txt.id == 'txtProjectID' ? 'PayProjects' : 'PayClients'), true);
+}
+// Report filters: the table follows what the row's "other" combo names.
+function GetItemsRpts(txt, opt, e) {
+    var c = gf_El('cboother' + txt.id.replace(/^txt/, '')) || gf_El('cboother' + txt.id.replace(/^txt(\d).*/, '$1a')), t = c && c.selectedIndex >= 0 ? c.options[c.selectedIndex].text : '';
+    var sn = /group/i.test(t) && /activ/i.test(t) ? 'Rpt_AGTable' : /fee/i.test(t) ? 'Rpt_FSTable' : /activ/i.test(t) ? 'Rpt_ActivityTable' : /expen/i.test(t) ? 'Rpt_ExpenseTable' :
+        /client/i.test(t) ? 'Rpt_ClientTable' : /employee|manager/i.test(t) ? 'Rpt_EmployeeTable' : 'Rpt_ProjectTable';
+    GetItems(txt, e, sn, true);
+}
+// Time card, expense log and timer: the table follows the box and the view-by combo (employee or project first).
+function gf_TETable(txt, prefix, viewBy) {
+    var vb = gf_El(viewBy || 'cmbViewBy'), byProject = vb && vb.selectedIndex >= 0 && /proj/i.test(vb.options[vb.selectedIndex].text);
+    if (/activ/i.test(txt.id)) return prefix + 'ActivityTableAJAX';
+    if (/expense$/i.test(txt.id)) return prefix + 'ExpenseTableAJAX';
+    if (/classif/i.test(txt.id)) return 'Classification';
+    var first = !/2$/.test(txt.id);
+    return prefix + ((first != byProject) ? 'EmpVenTableAJAX' : 'ProjectTableAJAX');
+}
+function GetItemsTE(txt, viewBy, e, flts) { GetItems(txt, e, gf_TETable(txt, gf_El('txtExpense') ? 'Exp' : 'TcSV', viewBy), flts); }
+function GetItemsTimer(txt, e) { GetItems(txt, e, gf_TETable(txt, 'Timer'), true); }
+function GetDropdownItemsTEEL(txt, e, op) { GetItems(txt, e, gf_El('txtExpense') ? 'ELIncomeExpenseAccountTableAJAX' : 'TcSVIncomeExpenseAccountTableAJAX', true); }
+
+// Pick lists: frmList.aspx with the caller's query string.
+function GetFullList(query, divId, txtId) {
+    var w = window.open(gs_AppRoot + 'TimeExpense/frmList.aspx?' + query, 'List_Form', 'status=1,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');
+    if (w) w.focus();
+}
+// A list button beside a box: the list's kind follows the box's name (or the view-by combo for ID ranges).
+function SetList(txtId, viewBy, skip) {
+    var code = '1&ReqObj=0', vb = gf_El(viewBy);
+    if (vb && vb.tagName == 'SELECT') {
+        var t = vb.options[vb.selectedIndex].text;
+        code = /group/i.test(t) ? (/client/i.test(t) ? '7&ReqObj=0' : '6&ReqObj=0') : /manager|employee/i.test(t) ? '1&ReqObj=0' : /client/i.test(t) ? '5&ReqObj=0' : '1&ReqObj=1';
+    } else if (/exp/i.test(txtId)) code = '4&ReqObj=0';
+    else if (/act/i.test(txtId)) code = '3&ReqObj=0';
+    else if (/cli/i.test(txtId)) code = '5&ReqObj=0';
+    else if (/proj/i.test(txtId)) code = '1&ReqObj=1';
+    GetFullList('txtBx=' + code + '&reqtextbxName=' + txtId + '&flts=True' + (skip ? '&SkipEmployeeControl=' + skip : ''), 'divFullList', txtId);
+}
+function selectOptionBox(n) { var o = gf_El('opt' + n) || gf_El('rdo' + n); if (o) o.checked = true; }
+function ListBoxSelect(listId, txtId) { var l = gf_El(listId), t = gf_El(txtId); if (l && t && l.selectedIndex >= 0) t.value = l.options[l.selectedIndex].text; }
