@@ -79,6 +79,11 @@ Partial Public Class br
         Catch ex As Exception
         End Try
     End Sub
+    ''' <summary>A period picked in the drop-down (it posts back) fills the date boxes from it.</summary>
+    Private Sub cmbPeriod_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbPeriod.SelectedIndexChanged
+        fp_FillDateTextBox()
+    End Sub
+
     Private Sub fp_SetDateTextBoxVisibility()
         'when page loads, default settings must be loaded
         If IsPostBack = False Then

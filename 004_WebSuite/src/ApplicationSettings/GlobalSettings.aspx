@@ -17,15 +17,15 @@
         <asp:ImageButton id="cmdClose" runat="server" />
         <asp:LinkButton id="lnkClose" runat="server" />
         <asp:Panel id="pnlHdrMain" runat="server"></asp:Panel>
-        <asp:Panel id="pnlTimeExp" runat="server"></asp:Panel>
-        <asp:Panel id="pnlTabActivity" runat="server"></asp:Panel>
-        <asp:Panel id="pnlTabTemplate" runat="server"></asp:Panel>
-        <asp:Panel id="pnlTabOptions" runat="server"></asp:Panel>
-        <asp:Panel id="pnlTabMisc" runat="server"></asp:Panel>
-        <asp:Panel id="pnlTabMore" runat="server"></asp:Panel>
-        <asp:Panel id="pnlTabRules" runat="server"></asp:Panel>
-        <asp:Panel id="pnlMailSettings" runat="server"></asp:Panel>
-        <asp:Panel id="pnlTE" runat="server"></asp:Panel>
+        <asp:Panel id="pnlTimeExp" runat="server">Time/Expense</asp:Panel>
+        <asp:Panel id="pnlTabActivity" runat="server">Activity</asp:Panel>
+        <asp:Panel id="pnlTabTemplate" runat="server">Template</asp:Panel>
+        <asp:Panel id="pnlTabOptions" runat="server">Options</asp:Panel>
+        <asp:Panel id="pnlTabMisc" runat="server">Misc</asp:Panel>
+        <asp:Panel id="pnlTabMore" runat="server">More</asp:Panel>
+        <asp:Panel id="pnlTabRules" runat="server">Rules</asp:Panel>
+        <asp:Panel id="pnlMailSettings" runat="server">Mail</asp:Panel>
+        <asp:Panel id="pnlTE" runat="server">
         <asp:Label id="lblTimeEntry" runat="server" />
         <asp:CheckBox id="chkTEAuto" runat="server" />
         <asp:ImageButton id="cmdApplyAutoApproveTE" runat="server" />
@@ -80,7 +80,8 @@
         <asp:ImageButton id="cmdAutoApproveELEmp" runat="server" />
         <asp:ImageButton id="cmdAutoApproveTEEmp" runat="server" />
         <asp:HiddenField id="HiddenTETab" runat="server" />
-        <asp:Panel id="pnlActivity" runat="server"></asp:Panel>
+        </asp:Panel>
+        <asp:Panel id="pnlActivity" runat="server">
         <asp:Label id="lblActivity" runat="server" />
         <asp:Label id="Label2" runat="server" />
         <asp:Label id="Label5" runat="server" />
@@ -91,7 +92,8 @@
         <asp:DropDownList id="ddSickTime" runat="server" />
         <asp:DropDownList id="ddHolidayTime" runat="server" />
         <asp:DropDownList id="ddCompTime" runat="server" />
-        <asp:Panel id="pnlTemplate" runat="server"></asp:Panel>
+        </asp:Panel>
+        <asp:Panel id="pnlTemplate" runat="server">
         <asp:Label id="lblDefaultInvoice" runat="server" />
         <asp:Label id="lblDefaultStatement" runat="server" />
         <asp:Label id="Label22" runat="server" />
@@ -157,7 +159,8 @@
         <asp:Image id="cmdBrowseRetainer" runat="server" />
         <asp:Image id="cmdBrowseCostPlus" runat="server" />
         <asp:Image id="cmdBrowseJoint" runat="server" />
-        <asp:Panel id="pnlOptions" runat="server"></asp:Panel>
+        </asp:Panel>
+        <asp:Panel id="pnlOptions" runat="server">
         <asp:Label id="Label1" runat="server" />
         <asp:Label id="Label3" runat="server" />
         <asp:TextBox id="txtEmpStndHrsWeek" runat="server" />
@@ -207,7 +210,8 @@
         <asp:Label id="Label67" runat="server" />
         <asp:CheckBox id="chkShowReferenceNoOnInvoices" runat="server" />
         <asp:LinkButton id="lnkRemoveDCAAPassword" runat="server" />
-        <asp:Panel id="pnlMisc" runat="server"></asp:Panel>
+        </asp:Panel>
+        <asp:Panel id="pnlMisc" runat="server">
         <asp:Label id="lblBillingInvoice" runat="server" />
         <asp:CheckBox id="ichkAutoCompleteProject" runat="server" />
         <asp:Label id="lblInvoiceNo" runat="server" />
@@ -254,7 +258,8 @@
         <asp:Label id="lbleg2" runat="server" />
         <asp:Label id="lbleg3" runat="server" />
         <asp:Label id="lbleg4" runat="server" />
-        <asp:Panel id="pnlMore" runat="server"></asp:Panel>
+        </asp:Panel>
+        <asp:Panel id="pnlMore" runat="server">
         <asp:Label id="lblMaxRecords" runat="server" />
         <asp:TextBox id="itxtMaxRecords" runat="server" />
         <asp:CheckBox id="chkDntDelInv" runat="server" />
@@ -278,7 +283,8 @@
         <asp:Label id="Label76" runat="server" />
         <asp:TextBox id="txtCurrencyExRatesURL" runat="server" />
         <asp:Label id="Label77" runat="server" />
-        <asp:Panel id="pnlRules" runat="server"></asp:Panel>
+        </asp:Panel>
+        <asp:Panel id="pnlRules" runat="server">
         <asp:Label id="lblAdditionalRules" runat="server" />
         <asp:CheckBox id="chkContAmtIncTax" runat="server" />
         <asp:CheckBox id="chkMrkProCompWenBilled" runat="server" />
@@ -305,7 +311,8 @@
         <asp:CheckBox id="chkPasswordRule" runat="server" />
         <asp:CheckBox id="chkUseRatesInActivityCodes" runat="server" />
         <asp:ImageButton id="cmdUseRatesInActivityCodes" runat="server" />
-        <asp:Panel id="pnlMail" runat="server"></asp:Panel>
+        </asp:Panel>
+        <asp:Panel id="pnlMail" runat="server">
         <asp:Label id="Label47" runat="server" />
         <asp:Label id="lblOutgoingserver" runat="server" />
         <asp:TextBox id="txtOutGoingMailServer" runat="server" />
@@ -334,6 +341,7 @@
         <asp:Label id="Label61" runat="server" />
         <asp:ImageButton id="cmdTestSMTP" runat="server" />
         <div id="divSettingTest" runat="server"></div>
+        </asp:Panel>
         <asp:Panel id="pnlChangeDCAASetting" runat="server"></asp:Panel>
         <asp:Panel id="Panel2" runat="server"></asp:Panel>
         <asp:ImageButton id="cmdDACCOk" runat="server" />

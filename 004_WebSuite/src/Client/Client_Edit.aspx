@@ -41,16 +41,16 @@
         <asp:ImageButton id="cmdViewTasks" runat="server" />
         <asp:LinkButton id="lnkViewTasks" runat="server" Text="ViewTasks" />
         <asp:Panel id="Panel1" runat="server" />
-        <asp:Panel id="btnGeneral" runat="server" />
-        <asp:Panel id="btnBilling" runat="server" />
-        <asp:Panel id="btnOther" runat="server" />
-        <asp:Panel id="btnAccount" runat="server" />
+        <asp:Panel id="btnGeneral" runat="server">General</asp:Panel>
+        <asp:Panel id="btnBilling" runat="server">Billing</asp:Panel>
+        <asp:Panel id="btnOther" runat="server">Other</asp:Panel>
+        <asp:Panel id="btnAccount" runat="server">Account</asp:Panel>
         <asp:LinkButton id="lnkClientHistory" runat="server" Text="ClientHistory" />
         <asp:ImageButton id="cmdPrevious" runat="server" />
         <asp:LinkButton id="lnkPrevious" runat="server" Text="Previous" />
         <asp:ImageButton id="cmdNext" runat="server" />
         <asp:LinkButton id="lnkNext" runat="server" Text="Next" />
-        <asp:Panel id="ClientGeneral" runat="server" />
+        <asp:Panel id="ClientGeneral" runat="server">
         <asp:CheckBox id="chkAutoAdd" runat="server" Text="AutoAdd" AutoPostBack="True" />
         <asp:Panel id="pnlAddNewProj" runat="server" />
         <asp:Label id="Label14" runat="server" />
@@ -111,7 +111,8 @@
         <img id="memoTimeStamp" runat="server" />
         <asp:TextBox id="txtCliMemo" runat="server" TextMode="MultiLine" />
         <asp:LinkButton id="FilterEmpVen" runat="server" Text="FilterEmpVen" />
-        <asp:Panel id="ClientBilling" runat="server" />
+        </asp:Panel>
+        <asp:Panel id="ClientBilling" runat="server">
         <asp:Label id="Label13" runat="server" />
         <asp:Label id="Label20" runat="server" />
         <asp:DropDownList id="ddClientTerm" runat="server" />
@@ -127,7 +128,8 @@
         <asp:CheckBox id="chkJointInvoice" runat="server" Text="JointInvoice" />
         <asp:Label id="Label57" runat="server" />
         <asp:TextBox id="txtMsgOnInvoice" runat="server" />
-        <asp:Panel id="ClientAccounts" runat="server" />
+        </asp:Panel>
+        <asp:Panel id="ClientAccounts" runat="server">
         <asp:TextBox id="lblTEHours" runat="server" />
         <asp:Label id="LabelCostth" runat="server" />
         <asp:Label id="Label63" runat="server" />
@@ -195,7 +197,8 @@
         <asp:Label id="lbl_TotalSpent" runat="server" />
         <asp:TextBox id="lbl_TotalSpents" runat="server" />
         <asp:TextBox id="lblTotAmtBilled" runat="server" />
-        <asp:Panel id="ClientDetails" runat="server" />
+        </asp:Panel>
+        <asp:Panel id="ClientDetails" runat="server">
         <asp:Label id="Label35" runat="server" />
         <asp:Label id="Label36" runat="server" />
         <asp:DropDownList id="ddClientSalute" runat="server">
@@ -234,6 +237,7 @@
         <asp:TextBox id="txtOther4" runat="server" style="top:40px;left:0px;width:150px;" />
         <asp:Label id="lblClientOther5" runat="server" />
         <asp:TextBox id="txtOther5" runat="server" style="top:50px;left:0px;width:150px;" />
+        </asp:Panel>
         <asp:Panel id="ClientHistory" runat="server" />
         <iframe id="ifClientHistory" runat="server"></iframe>
         <asp:HiddenField id="txtDecPlaces" runat="server" />

@@ -41,18 +41,18 @@
         <asp:ImageButton id="cmdViewTasks" runat="server" />
         <asp:LinkButton id="lnkViewTasks" runat="server" Text="ViewTasks" />
         <asp:Panel id="EmployeeTabs" runat="server" />
-        <asp:Panel id="btnEmpGeneral" runat="server" />
-        <asp:Panel id="btnEmpRate" runat="server" />
-        <asp:Panel id="btnEmpDetail" runat="server" />
-        <asp:Panel id="btnEmpTax" runat="server" />
-        <asp:Panel id="btnEmpAllowance" runat="server" />
+        <asp:Panel id="btnEmpGeneral" runat="server">General</asp:Panel>
+        <asp:Panel id="btnEmpRate" runat="server">Rate</asp:Panel>
+        <asp:Panel id="btnEmpDetail" runat="server">Detail</asp:Panel>
+        <asp:Panel id="btnEmpTax" runat="server">Tax</asp:Panel>
+        <asp:Panel id="btnEmpAllowance" runat="server">Allowance</asp:Panel>
         <asp:LinkButton id="lnkAssign" runat="server" Text="Assign" />
-        <asp:Panel id="btnPerformance" runat="server" />
+        <asp:Panel id="btnPerformance" runat="server">Performance</asp:Panel>
         <asp:ImageButton id="cmdPrevious" runat="server" />
         <asp:LinkButton id="lnkPrevious" runat="server" Text="Previous" />
         <asp:ImageButton id="cmdNext" runat="server" />
         <asp:LinkButton id="lnkNext" runat="server" Text="Next" />
-        <asp:Panel id="EmployeeGeneral" runat="server" />
+        <asp:Panel id="EmployeeGeneral" runat="server">
         <asp:Label id="lblEmpID" runat="server" />
         <asp:TextBox id="txtEmpID" runat="server" />
         <asp:Label id="lblSalutation" runat="server" />
@@ -125,7 +125,8 @@
         <asp:TextBox id="txtEmpDedAmt2Perc" runat="server" />
         <asp:TextBox id="txtEmpDedAmt2Amt" runat="server" />
         <asp:Label id="Label6" runat="server" />
-        <asp:Panel id="EmployeePerformance" runat="server" />
+        </asp:Panel>
+        <asp:Panel id="EmployeePerformance" runat="server">
         <asp:DropDownList id="cmbDateShortCuts" runat="server" AutoPostBack="True">
             <asp:ListItem>All</asp:ListItem>
             <asp:ListItem>Today</asp:ListItem>
@@ -228,7 +229,8 @@
         <asp:CheckBox id="chkWebUser" runat="server" Text="WebUser" />
         <asp:CheckBox id="chkEmpBQUser" runat="server" Text="EmpBQUser" />
         <asp:LinkButton id="lnkEmpProjFilters" runat="server" Text="EmpProjFilters" />
-        <asp:Panel id="EmployeeRate" runat="server" />
+        </asp:Panel>
+        <asp:Panel id="EmployeeRate" runat="server">
         <asp:Label id="Label35" runat="server" />
         <asp:Label id="Label36" runat="server" />
         <asp:TextBox id="txtEmpBR" runat="server" />
@@ -298,7 +300,8 @@
                 <asp:BoundColumn DataField="IsGroup" HeaderText="Group" />
             </Columns>
         </asp:DataGrid>
-        <asp:Panel id="EmployeeTax" runat="server" />
+        </asp:Panel>
+        <asp:Panel id="EmployeeTax" runat="server">
         <asp:Label id="Label29" runat="server" />
         <asp:Label id="Label59" runat="server" />
         <asp:DropDownList id="ddEmpFedStatus" runat="server">
@@ -358,7 +361,8 @@
         <asp:TextBox id="txtEmpStateWith" runat="server" />
         <asp:Label id="Label46" runat="server" />
         <asp:TextBox id="txtEmpStateMisc" runat="server" />
-        <asp:Panel id="EmployeeDetail" runat="server" />
+        </asp:Panel>
+        <asp:Panel id="EmployeeDetail" runat="server">
         <asp:Label id="Label64" runat="server" />
         <asp:Label id="Label70" runat="server" />
         <asp:TextBox id="txtEmpDetFName" runat="server" />
@@ -398,7 +402,8 @@
         <asp:CheckBox id="chkAutoApproveTE" runat="server" Text="AutoApproveTE" />
         <asp:CheckBox id="chkAutoApproveEL" runat="server" Text="AutoApproveEL" />
         <asp:Label id="Label12" runat="server" />
-        <asp:Panel id="EmployeeAllowance" runat="server" />
+        </asp:Panel>
+        <asp:Panel id="EmployeeAllowance" runat="server">
         <asp:Label id="Label23" runat="server" />
         <asp:TextBox id="txtEmpBankRoute" runat="server" />
         <asp:CheckBox id="chkEmpAutoDep" runat="server" Text="EmpAutoDep" />
@@ -437,6 +442,7 @@
         <asp:TextBox id="lblCompEarnedHrs" runat="server" />
         <asp:TextBox id="lblCompUsedHrs" runat="server" />
         <asp:TextBox id="lblCompRemHrs" runat="server" />
+        </asp:Panel>
         <asp:TextBox id="PanelToShow" runat="server" />
     </form>
 </body>

@@ -203,7 +203,8 @@ function LogoutNavigator() {
 function showSecurityAlert(name) { alert('You do not have the security rights to access ' + name + '. Please contact your System Administrator.'); }
 function OpenCustomizedPage(url, name, features) { var w = window.open(url, name, features); if (w) w.focus(); }
 function OpenWindow(url, name, features) { var w = window.open(url, name, features); if (w) w.focus(); }
-function RefreshOpener() { document.forms[0].submit(); }
+// A New pop-up (budget, estimate, clone) calls this on its opener when it saved: the screen loads again.
+function RefreshOpener() { location.href = location.href; }
 function PrintMe() { window.print(); }
 function PrintReport() { window.print(); }
 function ff_PrintLog(id) { var d = gf_El(id), w = window.open('', 'PrintLog'); w.document.write(d ? d.innerHTML : ''); w.document.close(); w.print(); }
@@ -243,3 +244,232 @@ function PrintTEReport(view, kind) { return true; }
 function PrintELReport(kind) { return true; }
 function returnValue(id) { return encodeURIComponent(gf_Val(id)); }
 function returnPCVal() { var h = gf_El('hdnPC') || gf_El('HiddenPC'); return h ? h.value : 'True'; }
+
+// ---- small requests to MultiPurposeAJAXFunctions.aspx ----
+function gf_Ajax(query, form, done) {
+    var req = new XMLHttpRequest();
+    req.open(form ? 'POST' : 'GET', gs_AppRoot + 'MultiPurposeAJAXFunctions.aspx?' + query, true);
+    if (form) req.setRequestHeader('Content-Type', 'application/x-www-form-urlencoded');
+    req.onload = function () { if (done) done(req.responseText); };
+    req.send(form || null);
+}
+function gf_DDParts(d, m, y) { return gf_Val(d) + '$' + gf_Val(m) + '$' + gf_Val(y); }
+// PTO request: the hours of the time-off period's working days (the employee's standard day).
+function getTOPHours(txtId) {
+    gf_Ajax('operation=GETPTOHOURS&employeeID=' + encodeURIComponent(gf_Val('txtEmpFrom')) + '&dateFrom=' + gf_DDParts('ddTimeOffDayFrom', 'ddTimeOffMonthFrom', 'ddTimeOffYearFrom') +
+        '&dateTo=' + gf_DDParts('ddTimeOffDayTo', 'ddTimeOffMonthTo', 'ddTimeOffYearTo'), null, function (t) { var el = gf_El(txtId); if (el) el.value = t; });
+}
+// Employee cost rate: whether the employee has fee-schedule rows with a direct multiplier (hdnFSDirectMulti).
+function getFeeScheduleDetail() { gf_Ajax('operation=GETFEESCHEDULEDETAIL&employeeID=' + encodeURIComponent(gf_Val('txtEmpID')), null, function (t) { var h = gf_El('hdnFSDirectMulti'); if (h) h.value = t; }); }
+function getDescription(name) { gf_Ajax('operation=GETREPORTDESCRIPTION&reportName=' + name, null, function (t) { var d = gf_El('txtReportDescription'); if (d) d.value = t.replace(/&amp;/g, '&').replace(/&lt;/g, '<').replace(/&gt;/g, '>'); }); }
+// Security: after a save, whether the change goes to every employee with the same security profile.
+function UpdateEmployeeSecurity(op, id) {
+    var yes = confirm('Do you want to apply these security settings to all employees with the same security profile?');
+    gf_Ajax('operation=UPDATEEMPLOYEESECURITY', 'pOperation=' + encodeURIComponent(op) + '&yesNo=' + (yes ? 'YES' : 'NO'));
+}
+function getControlHoursSummary(el) { }
+function getControlUnitsSummary(el) { }
+
+// ---- amounts and rates on edit screens ----
+function gf_SetNum(id, v) { var el = gf_El(id); if (el) el.value = Number(v).toFixed(gf_Decimals()); }
+function gf_FormatIds() { for (var i = 0; i < arguments.length; i++) if (gf_El(arguments[i]) && gf_Val(arguments[i]) != '') gf_SetNum(arguments[i], gf_Num(gf_Val(arguments[i]))); }
+function amount() { gf_FormatIds('txtHrs', 'txtRate', 'TxtCostRate'); }
+function totalcost() { gf_FormatIds('txtUnit', 'txtCost', 'txtMU', 'txtTax1', 'txtTax2', 'txtTax3'); }
+function contractAmt() { gf_FormatIds('txtContractAmt'); }
+function fp_contractAmt() { contractAmt(); }
+function laborAmt() { gf_FormatIds('txtLaborAmt'); }
+function expenseAmt() { gf_FormatIds('txtExpAmt'); }
+function SettelementAmt() { gf_FormatIds('txtProjectSettelementAmt'); }
+// Opening balance: BBF = billed amounts and taxes less payments, discounts and retainer received (as fp_RecalcBBF).
+function CalculateBBF() {
+    var v = function (id) { return gf_Num(gf_Val(id)); };
+    gf_SetNum('txtBBF', v('txtservicebilled') + v('txtexpensebilled') + v('txtservicetaxbilled') + v('txtexpensetaxbilled') + v('txtmetbilled') + v('txtmstbilled') -
+        v('txtpaid') - v('txtdiscountsapplied') - v('txtretainerreceived'));
+}
+// Units x rate (x markup) gives the amount on purchase orders, vendor bills and expense entries.
+function calcAmount() {
+    var units = gf_Num(gf_Val('txtUnits')), rate = gf_El('txtrate') ? gf_Num(gf_Val('txtrate')) : gf_Num(gf_Val('txtCost')), mu = gf_El('txtMarkUp') ? gf_Num(gf_Val('txtMarkUp')) : gf_Num(gf_Val('txtMU'));
+    var amt = units * rate * (mu ? mu : 1);
+    if (gf_El('txtAmount')) gf_SetNum('txtAmount', amt); else if (gf_El('txtchgAmt')) gf_SetNum('txtchgAmt', amt);
+}
+function calculateMU() { var cost = gf_Num(gf_Val('txtUnits')) * gf_Num(gf_Val('txtCost')), chg = gf_Num(gf_Val('txtchgAmt')); if (cost && gf_El('txtMU')) gf_El('txtMU').value = (chg / cost).toFixed(4); }
+function CalculateELForeignAmount(flag) { var m = gf_Num(gf_Val('txtCurrencyMultiplier')); if (m && gf_El('txtForeignAmount')) gf_SetNum('txtForeignAmount', gf_Num(gf_Val('txtchgAmt')) * m); }
+function isPaid() { }
+function isReimb() { }
+function chkAmountOnChange(uid, kind, other) { }
+function OnReceivedUnits_Changed(el) { IsNumeric2(el); }
+function OnAmount_Change(el) { el.value = gf_Num(el.value).toFixed(gf_Decimals()); }
+// Billing schedule: amount and percent of the contract follow each other.
+function calculateValues(kind) {
+    var contract = gf_Num(gf_Val('txtContractAmt') || gf_Val('lblContractAmt'));
+    if (!contract) return;
+    if (kind == 'BSDAMOUNT') gf_El('txtPerCntAmtEdtble').value = (gf_Num(gf_Val('txtAmtEdtble')) * 100 / contract).toFixed(2);
+    if (kind == 'BSDPERCENT') gf_SetNum('txtAmtEdtble', gf_Num(gf_Val('txtPerCntAmtEdtble')) * contract / 100);
+}
+function fillRemainder() {
+    var applied = 0, ins = document.getElementsByTagName('input');
+    for (var i = 0; i < ins.length; i++) if (/txtAmntApp/.test(ins[i].id)) applied += gf_Num(ins[i].value);
+    if (gf_El('txtrem')) gf_SetNum('txtrem', gf_Num(gf_Val('txtAmount')) - applied);
+}
+function calculate() { fillRemainder(); }
+// Payment: a ticked invoice takes what is left of the payment, up to its balance.
+function CheckApplyPayment(chkId, balance, rem, txtId, imgId) {
+    var c = gf_El(chkId), t = gf_El(txtId);
+    if (t) t.value = c.checked ? Math.min(gf_Num(balance), gf_Num(gf_Val('txtrem'))).toFixed(gf_Decimals()) : Number(0).toFixed(gf_Decimals());
+    fillRemainder();
+}
+function ShowConfirmation(txt, inv) { var t = gf_El(txt); if (typeof txt == 'string' && t) t.value = Number(0).toFixed(gf_Decimals()); fillRemainder(); }
+function ShowDetailsIcon() {
+    var ins = document.getElementsByTagName('input');
+    for (var i = 0; i < ins.length; i++) if (/chkSelInv/.test(ins[i].id)) { var img = gf_El(ins[i].id.replace('chkSelInv', 'imgDetails')); if (img) img.style.visibility = ins[i].checked ? 'visible' : 'hidden'; }
+}
+function AutoApply() {
+    var a = gf_El('chkAutoApply'), ins = document.getElementsByTagName('input');
+    for (var i = 0; i < ins.length; i++) if (/chkSelInv/.test(ins[i].id) && !ins[i].disabled) {
+        if (a.checked && gf_Num(gf_Val('txtrem')) <= 0) break;
+        ins[i].checked = a.checked;
+        var m = /CheckApplyPayment\(([^)]*)\)/.exec(ins[i].getAttribute('onclick') || ''), p = m ? m[1].split(',') : [];
+        if (p.length >= 4) CheckApplyPayment(ins[i].id, p[1].replace(/'/g, ''), 0, p[3].replace(/['\s]/g, ''));
+    }
+}
+function UseRetainer() { fillRemainder(); }
+function AllowPaymentDisbursement() { }
+function onclicklist2() { hideListbox('lstMatch'); }
+function SavePayment() { if (gf_Num(gf_Val('txtAmount')) == 0 && !(gf_El('chkApplyRet') || {}).checked) { alert('Please enter the payment amount.'); return false; } return true; }
+function DeletePayment(isDelete) { return confirm('Are you sure you want to ' + (isDelete ? 'delete' : 'void') + ' this payment?'); }
+function DeletePaymentCM(isDelete) { return confirm('Are you sure you want to ' + (isDelete ? 'delete' : 'void') + ' this credit memo?'); }
+// Payment disbursement: a ticked row is applied its balance; an applied amount may not pass it.
+function AutoApplyPaymentDisbursement(txtId, balId, chkId) { var t = gf_El(txtId), c = gf_El(chkId || ''); if (t) t.value = (c && !c.checked) ? '0' : gf_Num((gf_El(balId) || {}).innerHTML).toFixed(gf_Decimals()); }
+function Validate(txt, balId, chkId) { var b = gf_Num((gf_El(balId) || {}).innerHTML); if (gf_Num(txt.value) > b) { alert('The amount applied is more than the balance.'); txt.value = b.toFixed(gf_Decimals()); } var c = gf_El(chkId); if (c) c.checked = gf_Num(txt.value) > 0; }
+function AutoApplyServicesAndExpenses(services) {
+    var ins = document.getElementsByTagName('input');
+    for (var i = 0; i < ins.length; i++) if (/chkApply/.test(ins[i].id) && !ins[i].disabled) { ins[i].checked = true; if (ins[i].onclick) ins[i].onclick(); }
+}
+
+// ---- project edit ----
+function fp_getPrvPrjPhaseStatus(el) { el.setAttribute('data-prev', el.value); }
+function fillProPhaseStatus(el) { var h = gf_El(el.id == 'cmbStatus' ? 'hdnPrjPhasesStatusChange' : el.id == 'txtContractAmt' ? 'hdnContractAmountChanged' : 'hdnPrjPhasesCustomInvoicenoChange'); if (h) h.value = '1'; }
+function chkProPhaseStatus() { }
+function chkProAddrsss(el, n, msg) { return true; }
+function chkAutoChk(el, dd) { }
+function DoConfirm(chkId, pctId, typeId) { }
+function getValue() { }
+function getValue2() { }
+function CheckCtrlBillable(ctrlId, billId, ctrlBillId) { var c = gf_El(ctrlId), cb = gf_El(ctrlBillId); if (cb) { cb.disabled = !c.checked; if (!c.checked) cb.checked = false; } }
+function formValidation() { return true; }
+
+// ---- time card, expense log, timer ----
+function SimpleTEOnFocus(el) { Focused(el); }
+function SimpleELOnFocus(el) { Focused(el); }
+function SimpleTEOnBlur(el) { if (el.value != '' && isNaN(el.value)) el.value = el.getAttribute('data-prev') || ''; }
+function SimpleELOnBlur(el) { SimpleTEOnBlur(el); }
+function SimpleTEHrsOnKeyUp(el, e) { }
+function SimpleELUnitsOnKeyUp(el, e) { }
+function SimpleTEOnFocus22(el) { alert(el.title || el.getAttribute('data-memo') || 'No memo.'); return false; }
+// Arrow keys move between the grid's boxes of the same column.
+function keyGridPressed(gridId, id, e) {
+    var k = gf_Key(e); if (k != 38 && k != 40) return;
+    var boxes = gf_El(gridId).getElementsByTagName('input'), col = id.replace(/.*_/, ''), list = [];
+    for (var i = 0; i < boxes.length; i++) if (boxes[i].type == 'text' && boxes[i].id.replace(/.*_/, '') == col) list.push(boxes[i]);
+    for (var j = 0; j < list.length; j++) if (list[j].id == id) { var n = list[j + (k == 40 ? 1 : -1)]; if (n) n.focus(); break; }
+}
+// Saving a week: no day's total may pass the limit of hours.
+function CalcColumnTotals(gridId, max) {
+    var g = gf_El(gridId); if (!g) return true;
+    var boxes = g.getElementsByTagName('input'), tot = {};
+    for (var i = 0; i < boxes.length; i++) { var m = /_H(\d)$/.exec(boxes[i].id) || /H(\d)_\d+$/.exec(boxes[i].id); if (m) tot[m[1]] = (tot[m[1]] || 0) + gf_Num(boxes[i].value); }
+    for (var d in tot) if (max > 0 && tot[d] > max) { alert('The total hours of a day may not be more than ' + max + '.'); return false; }
+    return DisableSave();
+}
+function DisableSave() { if (window.gb_Saving) return false; window.gb_Saving = true; setTimeout(function () { window.gb_Saving = false; }, 3000); return true; }
+function chkOnClickSTCMoreOptions() { }
+function chkMoreOptionsOnChangeEL(el) { }
+function txtMemoOnFocus(el) { }
+function txtMemoOnBlur(el) { }
+function txtMemoOnChange(el) { }
+function txtMemoOnChangeEL(el) { }
+function CloseFloatingMemoBoxKeyUp(el, e) { if (gf_Key(e) == 27) el.blur(); }
+function ShowHideUnitCost(kind) { var u = gf_El('txtUnitCost') || gf_El('txtCost'); if (u) u.disabled = kind == 'amount'; return true; }
+// Start and stop times give the hours.
+function calculatetime() {
+    var a = gf_El('ddStartTime'), b = gf_El('ddStopTime'), t = function (s) { var m = /(\d+):(\d+)\s*(AM|PM)?/i.exec(s); if (!m) return null; var h = parseInt(m[1], 10) % 12 + (/PM/i.test(m[3] || '') ? 12 : (m[3] ? 0 : parseInt(m[1], 10) - parseInt(m[1], 10) % 12)); return h + parseInt(m[2], 10) / 60; };
+    var s = t(a.options[a.selectedIndex].text), e = t(b.options[b.selectedIndex].text);
+    if (s != null && e != null && gf_El('txtTEHours')) gf_El('txtTEHours').value = (e >= s ? e - s : e + 24 - s).toFixed(2);
+}
+function ChangeAHrs() { validateNumbers(gf_El('txtaHours')); }
+function ChangeBHrs() { validateNumbers(gf_El('txtTEHours')); var a = gf_El('txtaHours'); if (a && a.value == '') a.value = gf_Val('txtTEHours'); }
+function onClickBhrs() { var c = gf_El('chkBhrs'), t = gf_El('txtBhrs'); if (c && t) t.disabled = !c.checked; }
+function CatchShowFiltersClick(el) { return true; }
+function CustomSubmitalValidate(id) { var d = gf_El(id); if (d && d.offsetParent && d.selectedIndex <= 0) { alert('Please select a value.'); return false; } return true; }
+function PTOvalidate() { if (gf_Num(gf_Val('txtTOPHours')) <= 0) { alert('Please enter the time-off hours.'); return false; } return true; }
+
+// ---- settings screens ----
+function chkIsGlobal(kind) { return confirm(kind == 'reset' ? 'Do you want to reset this custom label?' : 'Do you want to update this custom label?'); }
+function clearControls(name, el) { }
+function fillCustomLabels(status, node, tree) { }
+function GetTreeVwNodeId(e) { return true; }
+function FillMask() { var c = gf_El('cmbMask'), t = gf_El('txtMask'); if (c && t && c.selectedIndex >= 0) t.value = c.options[c.selectedIndex].text; }
+function checkStatus(id) { var h = gf_El(id); if (h) h.value = 'True'; }
+function Clear(id) { var el = gf_El(id); if (!el) return; if (el.tagName == 'SELECT') el.selectedIndex = 0; else el.value = ''; }
+function Change(el, id) { }
+// Disable(..ids..): the named boxes are turned off; on fee schedules (first argument a number) only while the changed box has a value.
+function Disable() {
+    var e = window.event, src = e ? (e.target || e.srcElement) : null, on = true;
+    if (typeof arguments[0] == 'number' && src) on = src.value != '';
+    for (var i = 0; i < arguments.length; i++) { var el = typeof arguments[i] == 'string' ? gf_El(arguments[i]) : null; if (el && el != src && !/^opt/i.test(el.id)) el.disabled = on; }
+}
+function Enable() { for (var i = 0; i < arguments.length; i++) { var el = gf_El(arguments[i]); if (el && !/^opt/i.test(el.id)) el.disabled = false; } }
+function setWritableComboAttributes(ddl, txt, lnk) { }
+function BindToWritableCombo(ddl, txt, lnk) {
+    var d = gf_El(ddl), t = gf_El(txt);
+    if (d && t && t.value != '') { d.options[d.options.length] = new Option(t.value, t.value); d.selectedIndex = d.options.length - 1; t.value = ''; }
+}
+function JSfunc_HandleCustomComboAttributes(txtId, ddlId, imgId) { var d = gf_El(ddlId), t = gf_El(txtId); if (d && t && d.selectedIndex >= 0) t.value = d.options[d.selectedIndex].text; }
+function JSfunc_HandleCustomComboImageAttributes(txtId, ddlId, imgId) { var d = gf_El(ddlId); if (d) d.style.display = d.style.display == 'none' ? '' : 'none'; }
+function dFilter(e, el, mask, type) { return true; }
+function CheckBeforeSend() { }
+function Load(txt, pnl) { var p = gf_El(pnl); if (p) p.style.display = ''; }
+function JS_showMsgToConvertToPdf(el) { }
+function txtBoxFocused(id) { Focused(gf_El(id)); }
+function txtIsValidInvNo(id) { var el = gf_El(id); if (el && el.value.replace(/\s/g, '') == '') { alert('Please enter an invoice number.'); el.value = el.getAttribute('data-prev') || ''; } }
+function js_CheckTemplateChange(el, proj, kind) { }
+function js_TrapTemplateChange(id) { }
+
+// ---- e-mail of a report: GlobalEmail.aspx exports the report kept in the session (RptInEmail) as PDF (0), Excel (1) or Word (2) ----
+function gf_OpenEmail(type, name) { gf_Open(gs_AppRoot + 'GlobalEmail.aspx?EmailType=' + type + '&FileName=' + encodeURIComponent(name), 'GlobalEmail', 800, 650, 1); }
+function OpenEmail(listId, display, rptName, fileName) {
+    var l = gf_El(listId); if (!l || l.selectedIndex < 0) return;
+    gf_OpenEmail(l.options[l.selectedIndex].value, rptName || display);
+    l.selectedIndex = -1; HideObject(listId);
+}
+function OpenEmail_Estimate(listId, display, fileName, type) { gf_OpenEmail(type, fileName); }
+// Invoice Review: the selected invoice's memo (IRMemo.aspx reads the invoice from the session).
+function ShowMemo() { gf_Open('IRMemo.aspx', 'IRMemo', 600, 450, 1); }
+
+// ---- vendor bills: the PO-receipt and unbilled-entry imports ----
+function gf_Ticked(gridId) { var b = gf_GridBoxes(gridId, 'chkSel'); for (var i = 0; i < b.length; i++) if (b[i].checked) return true; return false; }
+// Ticked receipts are imported (HiddenFieldUnReceivedPOs "True"); with none ticked the prompt is closed ("False").
+function chkUnbilledRI(label) {
+    if (gf_Ticked('gridPORecv')) { gf_El('HiddenFieldUnReceivedPOs').value = 'True'; return true; }
+    if (!confirm('No ' + (label || 'item') + ' receipt is selected. Close without importing?')) return false;
+    gf_El('HiddenFieldUnReceivedPOs').value = 'False'; return true;
+}
+function chkUnbilledTE() {
+    if (gf_Ticked('grdFrmTE')) { gf_El('HiddenFieldUnbilledTE').value = 'True'; return true; }
+    if (!confirm('No entry is selected. Close without importing?')) return false;
+    gf_El('HiddenFieldUnbilledTE').value = 'False'; return true;
+}
+
+// On load a tabbed screen shows the panel its hidden field names (PanelToShow, or the settings tab in HiddenTETab), else the first.
+function gf_RestorePanel() {
+    var p = gf_El('PanelToShow'), n = p ? parseInt(p.value, 10) || 1 : 0;
+    if (gf_El('EmployeeGeneral')) gf_ShowScreenPanel({ 2: 'Rate', 3: 'Detail', 4: 'Tax', 5: 'Allowance', 7: 'Performance' }[n] || 'General');
+    else if (gf_El('VendorGeneral')) gf_ShowScreenPanel({ 2: 'Rate', 3: 'Detail', 4: 'Account' }[n] || 'General');
+    else if (gf_El('ClientGeneral') && gf_El('ClientBilling')) gf_ShowScreenPanel({ 2: 'Billing', 3: 'Details', 4: 'Account' }[n] || 'General');
+    var tabs = document.querySelectorAll('[onclick*="showPanel("]');
+    if (tabs.length) {
+        var t = parseInt(gf_Val('HiddenTETab'), 10) || 1, m = /showPanel\(\s*'([^']+)'\s*,\s*'([^']+)'/.exec(tabs[Math.min(t, tabs.length) - 1].getAttribute('onclick'));
+        if (m) showPanel(m[1], m[2]);
+    }
+}
+if (window.addEventListener) window.addEventListener('load', gf_RestorePanel);

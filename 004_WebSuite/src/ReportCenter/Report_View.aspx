@@ -26,7 +26,7 @@
                 <asp:ImageButton ID="cmdPrint" runat="server" AlternateText="Print" />
                 <asp:LinkButton ID="lnkPrint" runat="server">Print</asp:LinkButton>
                 <asp:ImageButton ID="cmdEmail" runat="server" AlternateText="E-mail" />
-                <asp:ListBox ID="ListEmail" runat="server"></asp:ListBox>
+                <asp:ListBox ID="ListEmail" runat="server" style="display:none"><asp:ListItem Value="0">PDF</asp:ListItem><asp:ListItem Value="1">Excel</asp:ListItem><asp:ListItem Value="2">Word</asp:ListItem></asp:ListBox>
                 <asp:LinkButton ID="lnkHelp" runat="server">Help</asp:LinkButton>
                 <asp:ImageButton ID="cmdClose" runat="server" AlternateText="Close" />
                 <asp:LinkButton ID="lnkClose" runat="server">Close</asp:LinkButton>

@@ -44,7 +44,7 @@
         <asp:TextBox ID="txtEmpOther2" runat="server" style="top:0px;left:0px;width:150px;" />
         <asp:LinkButton ID="lnkCovertToEmp" runat="server">CovertToEmp</asp:LinkButton>
         <asp:LinkButton ID="LnkEmpProjFilters" runat="server">LnkEmpProjFilters</asp:LinkButton>
-        <asp:Panel ID="VendorRate" runat="server" />
+        <asp:Panel ID="VendorRate" runat="server">
         <asp:Label ID="Label35" runat="server" />
         <asp:Label ID="Label36" runat="server" />
         <asp:TextBox ID="txtEmpBR" runat="server" />
@@ -68,7 +68,8 @@
         <asp:DropDownList ID="ddReleaseYear" runat="server" />
         <asp:Label ID="lblVendorCurrency" runat="server" />
         <asp:DropDownList ID="ddVendorCurrency" runat="server" />
-        <asp:Panel ID="VendorDetail" runat="server" />
+        </asp:Panel>
+        <asp:Panel ID="VendorDetail" runat="server">
         <asp:Label ID="Label64" runat="server" />
         <asp:Label ID="Label70" runat="server" />
         <asp:TextBox ID="txtEmpDetFName" runat="server" />
@@ -112,11 +113,12 @@
         <asp:HiddenField ID="hdnConfirmStatus" runat="server" />
         <asp:HiddenField ID="CountHiddenField" runat="server" />
         <asp:HiddenField ID="currentDateString" runat="server" />
+        </asp:Panel>
         <asp:Panel ID="VendorTabs" runat="server" />
-        <asp:Panel ID="btnVenGeneral" runat="server" />
-        <asp:Panel ID="btnVenRate" runat="server" />
-        <asp:Panel ID="btnVenDetail" runat="server" />
-        <asp:Panel ID="btnVenAccount" runat="server" />
+        <asp:Panel ID="btnVenGeneral" runat="server">General</asp:Panel>
+        <asp:Panel ID="btnVenRate" runat="server">Rate</asp:Panel>
+        <asp:Panel ID="btnVenDetail" runat="server">Detail</asp:Panel>
+        <asp:Panel ID="btnVenAccount" runat="server">Account</asp:Panel>
         <asp:LinkButton ID="lnkProjHistory" runat="server">ProjHistory</asp:LinkButton>
         <asp:ImageButton ID="cmdPrevious" runat="server" AlternateText="Previous" />
         <asp:LinkButton ID="lnkPrevious" runat="server">Previous</asp:LinkButton>
@@ -144,7 +146,7 @@
         <asp:LinkButton ID="lnkTasks" runat="server">Tasks</asp:LinkButton>
         <asp:ImageButton ID="cmdViewTasks" runat="server" AlternateText="ViewTasks" />
         <asp:LinkButton ID="lnkViewTasks" runat="server">ViewTasks</asp:LinkButton>
-        <asp:Panel ID="VendorGeneral" runat="server" />
+        <asp:Panel ID="VendorGeneral" runat="server">
         <asp:Label ID="lblEmpID" runat="server" />
         <asp:TextBox ID="txtEmpID" runat="server" />
         <asp:Label ID="lblEmpSS" runat="server" />
@@ -189,7 +191,8 @@
         <asp:TextBox ID="txtEmpPerWeek" runat="server" />
         <asp:Label ID="Label95" runat="server" />
         <asp:CheckBox ID="chkEmpAutoOvertime" runat="server" />
-        <asp:Panel ID="VendorAccount" runat="server" />
+        </asp:Panel>
+        <asp:Panel ID="VendorAccount" runat="server">
         <asp:DropDownList ID="cmbDateShortCuts" runat="server" AutoPostBack="True"><asp:ListItem>Today</asp:ListItem><asp:ListItem>Yesterday</asp:ListItem><asp:ListItem>This Week</asp:ListItem><asp:ListItem>Last Week</asp:ListItem><asp:ListItem>This Month</asp:ListItem><asp:ListItem>Last Month</asp:ListItem><asp:ListItem>Month to Date</asp:ListItem><asp:ListItem>This Quarter</asp:ListItem><asp:ListItem>Last Quarter</asp:ListItem><asp:ListItem>This Year</asp:ListItem><asp:ListItem>Last Year</asp:ListItem><asp:ListItem>Year to Date</asp:ListItem><asp:ListItem Selected="True">All</asp:ListItem></asp:DropDownList>
         <asp:Label ID="Label92" runat="server" />
         <asp:TextBox ID="txtStartDate" runat="server" />
@@ -235,6 +238,7 @@
         <asp:Table runat="server"><asp:TableHeaderRow runat="server"><asp:TableHeaderCell ID="TableHeaderCell1" runat="server" /></asp:TableHeaderRow></asp:Table>
         <asp:Label ID="Label7" runat="server" />
         <asp:TextBox ID="lblTotalSpent" runat="server" />
+        </asp:Panel>
         <asp:Panel ID="VendorHistory" runat="server" />
         <div id="ifVendorHistory" runat="server"></div>
         <asp:HiddenField ID="hdnVenEditFocus" runat="server" />
