@@ -185,7 +185,7 @@ Partial Public Class frmVendorBills
             btnOkTE.Attributes.Remove("onclick")
             lnkOkTE.Attributes.Remove("onclick")
         End If
-        txtVendorID.Attributes.Add("onfocus", "if(document.getElementById('HiddenField1').value==1){getElementById('HiddenField1').value=0;__doPostBack('txtVendorID','');}")
+        txtVendorID.Attributes.Add("onfocus", "if(document.getElementById('HiddenField1').value==1){document.getElementById('HiddenField1').value=0;__doPostBack('txtVendorID','');}")
 
         'MITS 8770 : 7/23/10 : Start
         txtBillNo.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")

@@ -4,6 +4,7 @@
 <HEAD>
     <script src="../INC/clientScripts.js" type="text/javascript"></script>
     <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <title>Credit Memo</title>
 </HEAD>
 <body>

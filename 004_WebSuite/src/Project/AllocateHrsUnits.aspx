@@ -3,6 +3,8 @@
 <HEAD>
     <script src="../INC/clientScripts.js" type="text/javascript"></script>
     <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title>Allocate Hours and Units</title>
 </HEAD>
 <body>

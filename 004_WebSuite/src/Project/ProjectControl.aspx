@@ -3,6 +3,7 @@
 <HEAD>
     <script src="../INC/clientScripts.js" type="text/javascript"></script>
     <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <title>Project Control</title>
 </HEAD>
 <body>

@@ -98,17 +98,32 @@ function GetItemsRpts(txt, opt, e) {
         /client/i.test(t) ? 'Rpt_ClientTable' : /employee|manager/i.test(t) ? 'Rpt_EmployeeTable' : 'Rpt_ProjectTable';
     GetItems(txt, e, sn, true);
 }
-// Time card, expense log and timer: the table follows the box and the view-by combo (employee or project first).
-function gf_TETable(txt, prefix, viewBy) {
-    var vb = gf_El(viewBy || 'cmbViewBy'), byProject = vb && vb.selectedIndex >= 0 && /proj/i.test(vb.options[vb.selectedIndex].text);
-    if (/activ/i.test(txt.id)) return prefix + 'ActivityTableAJAX';
-    if (/expense$/i.test(txt.id)) return prefix + 'ExpenseTableAJAX';
-    if (/classif/i.test(txt.id)) return 'Classification';
-    var first = !/2$/.test(txt.id);
-    return prefix + ((first != byProject) ? 'EmpVenTableAJAX' : 'ProjectTableAJAX');
+// Time card, expense log and timer: the employee / project boxes follow the view-by combo (employee or project
+// first); before an activity or expense box lists, TimeExpense/BRINOMEXAjax.ashx builds its table for the chosen
+// employee and project (it rebuilds only when they changed).
+function gf_TEFirstIsProject(viewBy) { var vb = gf_El(viewBy || 'cmbViewBy'); return !!(vb && vb.selectedIndex >= 0 && /proj/i.test(vb.options[vb.selectedIndex].text)); }
+function gf_TEIds(viewBy) {
+    var a = gf_Val('txtEmpProj') || gf_Val('txtempProj'), b = gf_Val('txtEmpProj2') || gf_Val('txtempproj2'), p = gf_TEFirstIsProject(viewBy);
+    return { emp: (p ? b : a).split(' |. ')[0], proj: (p ? a : b).split(' |. ')[0] };
 }
-function GetItemsTE(txt, viewBy, e, flts) { GetItems(txt, e, gf_TETable(txt, gf_El('txtExpense') ? 'Exp' : 'TcSV', viewBy), flts); }
-function GetItemsTimer(txt, e) { GetItems(txt, e, gf_TETable(txt, 'Timer'), true); }
+function gf_TETable(txt, prefix, viewBy) {
+    if (/activ/i.test(txt.id)) return prefix + 'ActivityTableAJAX';
+    if (/expense$/i.test(txt.id)) return 'ExpenseTableAJAX';
+    if (/classif/i.test(txt.id)) return 'Classification';
+    return prefix + ((!/2$/.test(txt.id) != gf_TEFirstIsProject(viewBy)) ? 'EmpVenTableAJAX' : 'ProjectTableAJAX');
+}
+function gf_TEItems(txt, e, prefix, sender, viewBy, flts) {
+    var sn = gf_TETable(txt, prefix, viewBy), k = gf_Key(e);
+    if (!/activ|expense$/i.test(txt.id) || k == 40 || k == 27 || k == 13) { GetItems(txt, e, sn, flts); return; }
+    var ids = gf_TEIds(viewBy), exp = /expense$/i.test(txt.id), req = new XMLHttpRequest();
+    req.open('GET', gs_AppRoot + 'TimeExpense/BRINOMEXAjax.ashx?operation=' + (exp ? 'REFRESHEXPENSECODELIST' : sender == 'TIMER' ? 'REFRESHTIMERACTIVITYCODELIST' : 'REFRESHACTIVITYCODELIST') +
+        '&senderid=' + sender + '&employeeid=' + encodeURIComponent(ids.emp) + '&projectid=' + encodeURIComponent(ids.proj) + '&filteron=' + (flts === false || flts == 'false' ? 'False' : 'True') +
+        (exp ? '&expenseid=' : '&activityid=') + encodeURIComponent(txt.value), true);
+    req.onload = function () { GetItems(txt, { keyCode: 0 }, sn, flts); };
+    req.send();
+}
+function GetItemsTE(txt, viewBy, e, flts) { var el = !!gf_El('txtExpense'); gf_TEItems(txt, e, el ? 'Exp' : 'TcSV', el ? 'EXPENSELOG' : 'SHEETVIEW', viewBy, flts); }
+function GetItemsTimer(txt, e) { gf_TEItems(txt, e, 'Timer', 'TIMER', 'cmbViewBy', true); }
 function GetDropdownItemsTEEL(txt, e, op) { GetItems(txt, e, gf_El('txtExpense') ? 'ELIncomeExpenseAccountTableAJAX' : 'TcSVIncomeExpenseAccountTableAJAX', true); }
 
 // Pick lists: frmList.aspx with the caller's query string.
