@@ -152,6 +152,7 @@
         <asp:Label id="lblBillTo" runat="server" />
         <asp:TextBox id="lblClient" runat="server" />
         <asp:HiddenField id="hdnScrollPos" runat="server" />
+        <input type="hidden" id="hdnPostback" name="hdnPostback" value="0" />
     </form>
 </body>
 </HTML>

@@ -175,6 +175,7 @@
 <asp:ImageButton ID="imgaddExpPnlEdit" runat="server" AlternateText="imgadd Exp Pnl Edit" />
 <asp:LinkButton ID="lnkAddNewExpPnlEdit" runat="server">Add New Exp Pnl Edit</asp:LinkButton>
 <asp:ImageButton ID="imgaddActPnlEdit" runat="server" AlternateText="imgadd Act Pnl Edit" />
+        <input type="hidden" id="Hidden2" name="Hidden2" value="0" />
 </form>
 </body>
 </html>

@@ -55,6 +55,7 @@
             <asp:ImageButton id="cmdClose" runat="server" AlternateText="Close" />
             <asp:LinkButton id="lnkClose" runat="server">Close</asp:LinkButton>
         </asp:Panel>
+        <input type="hidden" id="hdnClientFocus" name="hdnClientFocus" value="0" />
     </form>
 </body>
 </HTML>

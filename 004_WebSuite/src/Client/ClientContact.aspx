@@ -127,6 +127,8 @@
         <img id="memoTimeStamp" runat="server" />
         <asp:TextBox id="TxtCliHomeFax" runat="server" />
         <asp:HiddenField id="currentDateString" runat="server" />
+        <input type="hidden" id="HdnChkReportWinFocus" name="HdnChkReportWinFocus" value="0" />
+        <input type="hidden" id="Hidden2" name="Hidden2" value="0" />
     </form>
 </body>
 </HTML>

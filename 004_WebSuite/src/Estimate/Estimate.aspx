@@ -163,6 +163,7 @@
         <asp:LinkButton id="lnkExpenses" runat="server" Text="Expenses" />
         <asp:HiddenField id="currentDateString" runat="server" />
         <div id="Conformationdiv" runat="server"></div>
+        <input type="hidden" id="Hidden2" name="Hidden2" value="0" />
     </form>
 </body>
 </HTML>

@@ -105,6 +105,7 @@
         <asp:Label ID="lblRatesTitle" runat="server" />
         <asp:TextBox ID="TxtFSAssigned" runat="server" />
         <asp:ListBox ID="LstReports" runat="server" />
+        <input type="hidden" id="Hidden1" name="Hidden1" value="0" />
     </form>
 </body>
 </HTML>

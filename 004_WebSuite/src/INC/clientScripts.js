@@ -217,7 +217,6 @@ function displayPCMessage() { }
 function GiveConfirmation(v) { var h = gf_El('hdnConfirmStatus'); if (h) h.value = v; }
 function chkTEAutoConfirmation(kind) { var c = (window.event || {}).target; return !c || !c.checked || confirm('Entries will be approved automatically when saved. Do you want to continue?'); }
 function chkHrs() { var a = gf_El('ichkShowAHrs'), b = gf_El('ichkShowBHrs'); if (a && b && !a.checked && !b.checked) { alert('At least one of the hours columns must be shown.'); return false; } return true; }
-function gf_ValidateTimeSelection(id) { return true; }
 function VacVal() { return true; }
 function SickVal() { return true; }
 function HoliVal() { return true; }
@@ -240,8 +239,8 @@ function OpenPageFrmEstimate(url, name) { location.href = url; }
 function FindScreen() { gf_Open(gs_AppRoot + 'Wbfrm_Find.aspx', 'Find', 800, 600, 1); }
 function ShowBudgetScreenOnSave() { }
 function ShowEstimateScreenOnSave() { }
-function PrintTEReport(view, kind) { return true; }
-function PrintELReport(kind) { return true; }
+function PrintTEReport(view, kind) { window.print(); return false; }
+function PrintELReport(kind) { window.print(); return false; }
 function returnValue(id) { return encodeURIComponent(gf_Val(id)); }
 function returnPCVal() { var h = gf_El('hdnPC') || gf_El('HiddenPC'); return h ? h.value : 'True'; }
 
@@ -348,9 +347,22 @@ function AutoApplyServicesAndExpenses(services) {
 
 // ---- project edit ----
 function fp_getPrvPrjPhaseStatus(el) { el.setAttribute('data-prev', el.value); }
-function fillProPhaseStatus(el) { var h = gf_El(el.id == 'cmbStatus' ? 'hdnPrjPhasesStatusChange' : el.id == 'txtContractAmt' ? 'hdnContractAmountChanged' : 'hdnPrjPhasesCustomInvoicenoChange'); if (h) h.value = '1'; }
+// Project edit with phases: a changed status, invoice numbering or contract amount is passed on to the phases
+// when the user agrees (hdnPrjPhasesStatusChange, hdnPrjPhasesCustomInvoicenoChange, hdnContAmtChangeForPhases "True").
+function gf_YesNo(id, msg) { var h = gf_El(id); if (h) h.value = confirm(msg) ? 'True' : 'False'; }
+function fillProPhaseStatus(el) {
+    if (el.id == 'cmbStatus') { if (el.value != el.getAttribute('data-prev')) gf_YesNo('hdnPrjPhasesStatusChange', 'Would you like the status to be applied to all the phases of this project?'); }
+    else if (el.id == 'txtContractAmt') { var c = gf_El('hdnContractAmountChanged'); if (c) c.value = 'True'; gf_YesNo('hdnContAmtChangeForPhases', 'Would you like the contract amount to be spread over the phases of this project?'); }
+    else gf_YesNo('hdnPrjPhasesCustomInvoicenoChange', 'Would you like the invoice numbering to be applied to all the phases of this project?');
+}
 function chkProPhaseStatus() { }
-function chkProAddrsss(el, n, msg) { return true; }
+// Address lines (0-5) go to the phases through hdnMainProjAddress, the other settings through hiddenProjPhase.
+function chkProAddrsss(el, n, msg) {
+    if (el.value == el.defaultValue) return true;
+    var h = gf_El(n <= 5 ? 'hdnMainProjAddress' : 'hiddenProjPhase');
+    if (h && h.value != 'True') h.value = confirm(msg) ? 'True' : 'False';
+    return true;
+}
 function chkAutoChk(el, dd) { }
 function DoConfirm(chkId, pctId, typeId) { }
 function getValue() { }

@@ -92,6 +92,7 @@
                 <asp:BoundColumn DataField="TransactionInvDiscount" Visible="False" />
             </Columns>
         </asp:DataGrid>
+        <input type="hidden" id="HdnDoPostBack" name="HdnDoPostBack" value="0" />
     </form>
 </body>
 </HTML>

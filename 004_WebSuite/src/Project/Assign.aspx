@@ -49,6 +49,7 @@
                 </asp:TemplateColumn>
             </Columns>
         </asp:DataGrid>
+        <input type="hidden" id="hdnListPostback" name="hdnListPostback" value="0" />
     </form>
 </body>
 </HTML>

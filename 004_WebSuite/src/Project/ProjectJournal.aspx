@@ -106,6 +106,7 @@
         <asp:CheckBox ID="chkNewJournalActive" runat="server" AutoPostBack="True" Checked="True" />
         <asp:DropDownList ID="ddJournalType" runat="server" AutoPostBack="True"></asp:DropDownList>
         <asp:Image ID="lstNewProjID" runat="server" />
+        <input type="hidden" id="Hidden2" name="Hidden2" value="0" />
     </form>
 </body>
 </HTML>

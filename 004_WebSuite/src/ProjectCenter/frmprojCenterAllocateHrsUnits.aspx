@@ -84,6 +84,7 @@
         <asp:HiddenField ID="hdnEmployee" runat="server" />
         <asp:HiddenField ID="hdnActivity" runat="server" />
         <asp:HiddenField ID="hdnExpense" runat="server" />
+        <input type="hidden" id="hdn_doPostBackProject" name="hdn_doPostBackProject" value="0" />
     </form>
 </body>
 </HTML>

@@ -39,6 +39,8 @@
         <asp:LinkButton ID="lnkSave" runat="server">Save</asp:LinkButton>
         <asp:ImageButton ID="cmbCancel" runat="server" AlternateText="cmbCancel" />
         <asp:LinkButton ID="lnkCancel" runat="server">Cancel</asp:LinkButton>
+        <input type="hidden" id="HiddnDoPostBkPONO" name="HiddnDoPostBkPONO" value="0" />
+        <input type="hidden" id="Hidden_DoPostBackTxtShipTo" name="Hidden_DoPostBackTxtShipTo" value="0" />
     </form>
 </body>
 </HTML>

@@ -45,6 +45,7 @@
         <div id="txtMsg" runat="server"></div>
         <asp:Panel ID="pnlMemo" runat="server" />
         <asp:TextBox ID="txtliMemo" runat="server" />
+        <input type="hidden" id="HiddnDoPostBkPONO" name="HiddnDoPostBkPONO" value="0" />
     </form>
 </body>
 </HTML>

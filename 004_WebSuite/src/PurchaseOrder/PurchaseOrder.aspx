@@ -119,6 +119,11 @@
         <asp:Label ID="lblTextDesc" runat="server" />
         <asp:Button ID="cmdPnlOk" runat="server" Text="PnlOk" />
         <asp:Button ID="cmdAlertCancel" runat="server" Text="AlertCancel" />
+        <input type="hidden" id="Hidden3" name="Hidden3" value="0" />
+        <input type="hidden" id="Hidden2" name="Hidden2" value="0" />
+        <input type="hidden" id="HiddnDoPostBkPONO" name="HiddnDoPostBkPONO" value="0" />
+        <input type="hidden" id="HiddencDoPostBackProject" name="HiddencDoPostBackProject" value="0" />
+        <input type="hidden" id="HiddencDoPostBackActivity" name="HiddencDoPostBackActivity" value="0" />
     </form>
 </body>
 </HTML>

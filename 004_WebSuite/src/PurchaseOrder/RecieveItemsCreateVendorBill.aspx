@@ -69,6 +69,7 @@
         <asp:Panel ID="pnlMemo" runat="server" />
         <asp:TextBox ID="txtMemo" runat="server" />
         <asp:LinkButton ID="lnkSaveMemo" runat="server">SaveMemo</asp:LinkButton>
+        <input type="hidden" id="HiddnDoPostBkPONO" name="HiddnDoPostBkPONO" value="0" />
     </form>
 </body>
 </HTML>

@@ -192,6 +192,8 @@
             <asp:BoundColumn DataField="dDate" HeaderText="dDate" />
         </Columns>
 </asp:DataGrid>
+        <input type="hidden" id="HiddencDoPostBackProject" name="HiddencDoPostBackProject" value="0" />
+        <input type="hidden" id="HiddnDoPostBkActivity" name="HiddnDoPostBkActivity" value="0" />
     </form>
 </body>
 </HTML>
