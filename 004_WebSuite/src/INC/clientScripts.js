@@ -266,8 +266,24 @@ function UpdateEmployeeSecurity(op, id) {
     var yes = confirm('Do you want to apply these security settings to all employees with the same security profile?');
     gf_Ajax('operation=UPDATEEMPLOYEESECURITY', 'pOperation=' + encodeURIComponent(op) + '&yesNo=' + (yes ? 'YES' : 'NO'));
 }
-function getControlHoursSummary(el) { }
-function getControlUnitsSummary(el) { }
+// Control hours / units: with "show control hours (units)" ticked, lblSummary shows what is assigned, used and left
+// for the entry's project and activity (expense) in the week shown.
+function gf_RowVal(el, re, fallback) {
+    var row = el; while (row && row.tagName != 'TR') row = row.parentNode;
+    var ins = row ? row.getElementsByTagName('input') : [];
+    for (var i = 0; i < ins.length; i++) if (re.test(ins[i].id)) return ins[i].value.split(' |. ')[0];
+    return gf_Val(fallback).split(' |. ')[0];
+}
+function gf_ControlSummary(el, chk, op, code, qty, codeBox) {
+    var c = gf_El(chk); if (!c || !c.checked) return;
+    var ids = typeof gf_TEIds == 'function' ? gf_TEIds('cmbViewBy') : { emp: '', proj: '' };
+    var q = 'operation=' + op + '&pProjectID=' + encodeURIComponent(gf_RowVal(el, /ProjectID$/i, '') || ids.proj) + '&pEmployeeID=' + encodeURIComponent(ids.emp || gf_Val('txtEmpProj').split(' |. ')[0]) +
+        '&' + code + '=' + encodeURIComponent(gf_RowVal(el, /(Activity|Expense)ID$/i, codeBox)) + '&pCurrentWeekDate=' + gf_Val('ddDay') + '/' + gf_Val('ddMonth') + '/' + gf_Val('ddYear') +
+        '&' + qty + '=' + encodeURIComponent(el.value) + '&pTEID=&pELID=';
+    gf_Ajax(q, null, function (t) { var l = gf_El('lblSummary'); if (l) { l.innerHTML = ''; l.appendChild(document.createTextNode(t)); } });
+}
+function getControlHoursSummary(el) { gf_ControlSummary(el, 'chkShowControlHours', 'GETCONTROLHOURSSUMMARY', 'pActivityID', 'paHours', 'txtActivity'); }
+function getControlUnitsSummary(el) { gf_ControlSummary(el, 'chkShowControlUnits', 'GETCONTROLUNITSSUMMARY', 'pExpenseID', 'pELUnits', 'txtExpense'); }
 
 // ---- amounts and rates on edit screens ----
 function gf_SetNum(id, v) { var el = gf_El(id); if (el) el.value = Number(v).toFixed(gf_Decimals()); }
@@ -293,9 +309,15 @@ function calcAmount() {
 }
 function calculateMU() { var cost = gf_Num(gf_Val('txtUnits')) * gf_Num(gf_Val('txtCost')), chg = gf_Num(gf_Val('txtchgAmt')); if (cost && gf_El('txtMU')) gf_El('txtMU').value = (chg / cost).toFixed(4); }
 function CalculateELForeignAmount(flag) { var m = gf_Num(gf_Val('txtCurrencyMultiplier')); if (m && gf_El('txtForeignAmount')) gf_SetNum('txtForeignAmount', gf_Num(gf_Val('txtchgAmt')) * m); }
-function isPaid() { }
-function isReimb() { }
-function chkAmountOnChange(uid, kind, other) { }
+// Expense log: the paid date goes with the paid tick; an entry not reimbursable is not paid.
+function isPaid() { var c = gf_El('chkPaid'), ids = ['ddMonthPaid', 'ddDayPaid', 'ddYearPaid']; for (var i = 0; i < ids.length; i++) if (gf_El(ids[i])) gf_El(ids[i]).disabled = !(c && c.checked); }
+function isReimb() { var r = gf_El('chkReimb'), p = gf_El('chkPaid'); if (r && p && !r.checked) p.checked = false; isPaid(); }
+// Manual invoice: a new line's amount is its units times its rate (row boxes start with the row's id).
+function gf_RowBox(uid, name) { var ins = document.getElementsByTagName('input'); for (var i = 0; i < ins.length; i++) if (ins[i].id.indexOf(uid + '_' + name) == 0) return ins[i]; return null; }
+function chkAmountOnChange(uid, kind, other) {
+    var u = gf_RowBox(uid, 'txtNewUnits'), r = gf_RowBox(uid, 'txtNewRate'), a = gf_RowBox(uid, 'txtNewAmount');
+    if (u && r && a) a.value = (gf_Num(u.value) * gf_Num(r.value)).toFixed(gf_Decimals());
+}
 function OnReceivedUnits_Changed(el) { IsNumeric2(el); }
 function OnAmount_Change(el) { el.value = gf_Num(el.value).toFixed(gf_Decimals()); }
 // Billing schedule: amount and percent of the contract follow each other.
@@ -417,8 +439,11 @@ function PTOvalidate() { if (gf_Num(gf_Val('txtTOPHours')) <= 0) { alert('Please
 
 // ---- settings screens ----
 function chkIsGlobal(kind) { return confirm(kind == 'reset' ? 'Do you want to reset this custom label?' : 'Do you want to update this custom label?'); }
-function clearControls(name, el) { }
-function fillCustomLabels(status, node, tree) { }
+// Custom labels: a field picked in the tree names the table and field the update / reset posts (lblTableName,
+// lblFieldName, hidoprstatus); a table picked names its own label, "(Label)".
+function gf_SetCL(table, field, status) { var t = gf_El('lblTableName'), f = gf_El('lblFieldName'), h = gf_El('hidoprstatus'); if (t) t.value = table; if (f) f.value = field; if (h) h.value = status; }
+function clearControls(name, el) { gf_SetCL(name, '(Label)', ''); }
+function fillCustomLabels(status, node, tree) { var p = decodeURIComponent(node).split('||'); gf_SetCL(p[0], p[1] || '', decodeURIComponent(status)); }
 function GetTreeVwNodeId(e) { return true; }
 function FillMask() { var c = gf_El('cmbMask'), t = gf_El('txtMask'); if (c && t && c.selectedIndex >= 0) t.value = c.options[c.selectedIndex].text; }
 function checkStatus(id) { var h = gf_El(id); if (h) h.value = 'True'; }
