@@ -393,8 +393,16 @@ function CheckCtrlBillable(ctrlId, billId, ctrlBillId) { var c = gf_El(ctrlId), 
 function formValidation() { return true; }
 
 // ---- time card, expense log, timer ----
-function SimpleTEOnFocus(el) { Focused(el); }
-function SimpleELOnFocus(el) { Focused(el); }
+// Simple time card / expense log: the row of the box in focus is the one the list buttons fill (currentProjectCell,
+// currentActivityCell / currentExpenseCell, and currentProjectValue for the activity list).
+var currentProjectCell = '', currentProjectValue = '', currentActivityCell = '', currentExpenseCell = '';
+function gf_RowBoxId(el, re) { var row = el; while (row && row.tagName != 'TR') row = row.parentNode; var ins = row ? row.getElementsByTagName('input') : []; for (var i = 0; i < ins.length; i++) if (re.test(ins[i].id)) return ins[i].id; return ''; }
+function SimpleTEOnFocus(el) {
+    Focused(el);
+    currentProjectCell = gf_RowBoxId(el, /txtProjectID/); currentProjectValue = currentProjectCell ? gf_Val(currentProjectCell).split(' |. ')[0] : '';
+    currentActivityCell = gf_RowBoxId(el, /txtActivityID/); currentExpenseCell = gf_RowBoxId(el, /txtExpID/);
+}
+function SimpleELOnFocus(el) { SimpleTEOnFocus(el); }
 function SimpleTEOnBlur(el) { if (el.value != '' && isNaN(el.value)) el.value = el.getAttribute('data-prev') || ''; }
 function SimpleELOnBlur(el) { SimpleTEOnBlur(el); }
 function SimpleTEHrsOnKeyUp(el, e) { }
