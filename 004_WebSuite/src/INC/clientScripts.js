@@ -208,7 +208,7 @@ function RefreshOpener() { location.href = location.href; }
 function PrintMe() { window.print(); }
 function PrintReport() { window.print(); }
 function ff_PrintLog(id) { var d = gf_El(id), w = window.open('', 'PrintLog'); w.document.write(d ? d.innerHTML : ''); w.document.close(); w.print(); }
-function CheckAfterSend(w) { }
+function CheckAfterSend(w) { alert('The e-mail has been sent.'); if (w.opener) w.close(); }
 function chkEmptyTxt(id) { if (gf_Val(id).replace(/\s/g, '') == '') { alert('Please enter an ID.'); gf_El(id).focus(); return false; } return true; }
 function chkBlankInvMsg(msg) { var h = gf_El('hdnConfirm'); var ok = confirm(msg); if (h) h.value = ok ? '1' : '0'; return ok; }
 function PTORejectMessageConfirm() { return confirm('Are you sure you want to reject the selected PTO Request(s)?'); }
@@ -401,6 +401,28 @@ function SimpleTEOnFocus(el) {
     Focused(el);
     currentProjectCell = gf_RowBoxId(el, /txtProjectID/); currentProjectValue = currentProjectCell ? gf_Val(currentProjectCell).split(' |. ')[0] : '';
     currentActivityCell = gf_RowBoxId(el, /txtActivityID/); currentExpenseCell = gf_RowBoxId(el, /txtExpID/);
+    if (/_[HA]\d(_\d+)?$/.test(el.id)) { currentHoursCell = el.id; gf_LoadCellOptions(); }
+}
+// A day cell keeps its memo (TEMemo<n> / ELMemo<n>) and more options (hdnSTCMoreOptions<n>: billable|OT|extra|bill status|hours;
+// hdnELMoreOptions<n>: reimbursable|paid|extra|approval|billable|billed|tax flag|tax rate) beside it; the floating memo box and
+// the option ticks edit the cell in focus.
+var currentHoursCell = '';
+var gs_TEOptionBoxes = { chkBillable: 0, chkOT: 1, chkXtra: 2 }, gs_ELOptionBoxes = { chkReimb: 0, chkPaid: 1, chkELXtra: 2, chkApproved: 3, chkBillable: 4, chkCostIncludesPurchaseTax: 6 };
+function gf_CellBox(re) { var c = gf_El(currentHoursCell); while (c && c.tagName != 'TD') c = c.parentNode; var ins = c ? c.getElementsByTagName('input') : []; for (var i = 0; i < ins.length; i++) if (re.test(ins[i].id)) return ins[i]; return null; }
+function gf_OptionBoxes() { return gf_CellBox(/hdnELMoreOptions/) ? gs_ELOptionBoxes : gs_TEOptionBoxes; }
+function gf_LoadCellOptions() {
+    var m = gf_CellBox(/(TE|EL)Memo\d/), o = gf_CellBox(/hdn(STC|EL)MoreOptions/), t = gf_El('txtMemo');
+    if (t && m) t.value = m.value;
+    if (!o) return;
+    var p = o.value.split('|'), map = gf_OptionBoxes();
+    for (var k in map) if (gf_El(k)) gf_El(k).checked = p[map[k]] == '-1' || p[map[k]] == '1' || (k == 'chkApproved' && p[map[k]] == '2');
+}
+function gf_SaveCellMemo(el) { var m = gf_CellBox(/(TE|EL)Memo\d/); if (m) m.value = el.value; }
+function gf_SaveCellOptions() {
+    var o = gf_CellBox(/hdn(STC|EL)MoreOptions/); if (!o) return;
+    var p = o.value.split('|'), map = gf_OptionBoxes();
+    for (var k in map) if (gf_El(k)) p[map[k]] = gf_El(k).checked ? (k == 'chkApproved' ? '2' : '-1') : '0';
+    o.value = p.join('|');
 }
 function SimpleELOnFocus(el) { SimpleTEOnFocus(el); }
 function SimpleTEOnBlur(el) { if (el.value != '' && isNaN(el.value)) el.value = el.getAttribute('data-prev') || ''; }
@@ -424,12 +446,12 @@ function CalcColumnTotals(gridId, max) {
     return DisableSave();
 }
 function DisableSave() { if (window.gb_Saving) return false; window.gb_Saving = true; setTimeout(function () { window.gb_Saving = false; }, 3000); return true; }
-function chkOnClickSTCMoreOptions() { }
-function chkMoreOptionsOnChangeEL(el) { }
-function txtMemoOnFocus(el) { }
-function txtMemoOnBlur(el) { }
-function txtMemoOnChange(el) { }
-function txtMemoOnChangeEL(el) { }
+function chkOnClickSTCMoreOptions() { gf_SaveCellOptions(); }
+function chkMoreOptionsOnChangeEL(el) { gf_SaveCellOptions(); }
+function txtMemoOnFocus(el) { gf_LoadCellOptions(); }
+function txtMemoOnBlur(el) { gf_SaveCellMemo(el); }
+function txtMemoOnChange(el) { gf_SaveCellMemo(el); }
+function txtMemoOnChangeEL(el) { gf_SaveCellMemo(el); }
 function CloseFloatingMemoBoxKeyUp(el, e) { if (gf_Key(e) == 27) el.blur(); }
 function ShowHideUnitCost(kind) { var u = gf_El('txtUnitCost') || gf_El('txtCost'); if (u) u.disabled = kind == 'amount'; return true; }
 // Start and stop times give the hours.
@@ -472,13 +494,19 @@ function BindToWritableCombo(ddl, txt, lnk) {
 function JSfunc_HandleCustomComboAttributes(txtId, ddlId, imgId) { var d = gf_El(ddlId), t = gf_El(txtId); if (d && t && d.selectedIndex >= 0) t.value = d.options[d.selectedIndex].text; }
 function JSfunc_HandleCustomComboImageAttributes(txtId, ddlId, imgId) { var d = gf_El(ddlId); if (d) d.style.display = d.style.display == 'none' ? '' : 'none'; }
 function dFilter(e, el, mask, type) { return true; }
-function CheckBeforeSend() { }
+function CheckBeforeSend() { if (gf_Val('txtTo') == '' && gf_Val('txtCC') == '') alert('Please enter at least one recipient.'); }
 function Load(txt, pnl) { var p = gf_El(pnl); if (p) p.style.display = ''; }
 function JS_showMsgToConvertToPdf(el) { }
 function txtBoxFocused(id) { Focused(gf_El(id)); }
 function txtIsValidInvNo(id) { var el = gf_El(id); if (el && el.value.replace(/\s/g, '') == '') { alert('Please enter an invoice number.'); el.value = el.getAttribute('data-prev') || ''; } }
-function js_CheckTemplateChange(el, proj, kind) { }
-function js_TrapTemplateChange(id) { }
+// Invoice Review: a template picked in the pop-up (which sets Hdn_CheckTemplateChange) is saved for the row's project.
+function js_TrapTemplateChange(id) { var t = gf_El(id); if (t) t.setAttribute('data-prev', t.value); }
+function js_CheckTemplateChange(el, proj, kind) {
+    gf_El('Hdn_CheckTemplateChange').value = 'false';
+    if (el.value == el.getAttribute('data-prev')) return;
+    gf_Ajax('operation=UPDATEINVOICETEMPLATE&pProjectID=' + encodeURIComponent(proj) + '&pNewInvTemplate=' + encodeURIComponent(el.value) + '&pIsInvStandardJointOrManual=' + encodeURIComponent(kind));
+    el.setAttribute('data-prev', el.value);
+}
 
 // ---- e-mail of a report: GlobalEmail.aspx exports the report kept in the session (RptInEmail) as PDF (0), Excel (1) or Word (2) ----
 function gf_OpenEmail(type, name) { gf_Open(gs_AppRoot + 'GlobalEmail.aspx?EmailType=' + type + '&FileName=' + encodeURIComponent(name), 'GlobalEmail', 800, 650, 1); }
