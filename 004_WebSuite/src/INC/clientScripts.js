@@ -546,3 +546,27 @@ function gf_RestorePanel() {
     }
 }
 if (window.addEventListener) window.addEventListener('load', gf_RestorePanel);
+
+// Timer: Start counts from the hours already in txtTime (and notes the start time), Stop holds it; txtTime keeps decimal hours.
+var stopWatch = {
+    timer: null, t0: 0, base: 0,
+    tick: function () {
+        var ms = stopWatch.base + (stopWatch.timer ? new Date().getTime() - stopWatch.t0 : 0), sec = Math.floor(ms / 1000);
+        var put = function (id, v) { var e = gf_El(id); if (e) e.innerHTML = v; };
+        put('lblHrs', Math.floor(sec / 3600)); put('lblMins', ('0' + Math.floor(sec / 60) % 60).slice(-2)); put('lblSecs', ('0' + sec % 60).slice(-2));
+        if (gf_El('txtTime')) gf_El('txtTime').value = (ms / 3600000).toFixed(2);
+    },
+    start: function () {
+        if (stopWatch.timer) return false;
+        stopWatch.base = gf_Num(gf_Val('txtTime')) * 3600000; stopWatch.t0 = new Date().getTime();
+        var st = gf_El('txtStartTime'), d = new Date();
+        if (st && st.value == '') st.value = ((d.getHours() + 11) % 12 + 1) + ':' + ('0' + d.getMinutes()).slice(-2) + ' ' + (d.getHours() < 12 ? 'AM' : 'PM');
+        stopWatch.timer = setInterval(stopWatch.tick, 1000);
+        return false;
+    },
+    stop: function () {
+        if (!stopWatch.timer) return false;
+        stopWatch.base += new Date().getTime() - stopWatch.t0; clearInterval(stopWatch.timer); stopWatch.timer = null; stopWatch.tick();
+        return false;
+    }
+};

@@ -21,9 +21,12 @@ function gf_PickFromList(l, txt) {
     if (l.selectedIndex < 0) return;
     txt.value = l.options[l.selectedIndex].value;
     l.style.display = 'none'; l.style.visibility = 'hidden';
-    txt.focus();
+    var next = gf_El(l.getAttribute('data-next') || '');
+    (next || txt).focus();
     if (txt.onchange) txt.onchange();
 }
+// Purchase-order clone boxes pass the text they last listed for (kept here) and the box that takes the focus after a pick.
+var PrevTextPO = '', PrevTextVendor = '', PrevTextCli = '';
 // Lists the IDs that start with txt's text from the session table snName.
 function GetItems(txt, e, snName, flts, prevText, nextId, listId) {
     var k = gf_Key(e), l = gf_El(listId || 'lstMatch');
@@ -40,6 +43,7 @@ function GetItems(txt, e, snName, flts, prevText, nextId, listId) {
         try { rows = JSON.parse(req.responseText); } catch (ex) { rows = []; }
         var list = gf_ListFor(txt, listId);
         if (!list) return;
+        if (nextId) list.setAttribute('data-next', nextId); else list.removeAttribute('data-next');
         list.options.length = 0;
         for (var i = 0; i < rows.length; i++) {
             var t = String(rows[i].ID);
