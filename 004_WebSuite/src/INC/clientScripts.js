@@ -183,7 +183,6 @@ function ShowToolTip(id, e) { var el = gf_El(id); if (el) el.title = el.value; }
 function HideToolTip() { }
 function ShowTooltipOnJOINTINV(ids, e) { var src = (e || window.event); src = src.target || src.srcElement; if (src) src.title = ids; }
 function gf_SetDDLToolTip(ddl) { if (ddl.selectedIndex >= 0) ddl.title = ddl.options[ddl.selectedIndex].text; }
-function getDescription(name) { window.status = decodeURIComponent(String(name).replace(/\+/g, ' ')); }
 
 // ---- messages and confirmations ----
 // 'MID' (a saved or done message) shows in the page without stopping it; any other message is an alert.
@@ -194,7 +193,8 @@ function gf_DisplayUpdateAddMessage(msg, kind) {
     d.innerHTML = ''; d.appendChild(document.createTextNode(msg)); d.style.display = '';
     setTimeout(function () { d.style.display = 'none'; }, 5000);
 }
-function gf_displayMessageAlert(no, id, outside) { gf_Open(gs_AppRoot + 'Message/MessageView.aspx?MsgID=' + encodeURIComponent(id), 'MessageAlert', 700, 500, 1); }
+// New messages: the newest unread one opens when the user wants it.
+function gf_displayMessageAlert(no, id, outside) { if (id && confirm('You have ' + no + ' new message(s). Do you want to read the latest one?')) gf_Open(gs_AppRoot + 'Message/MessageView.aspx?MessageID=' + encodeURIComponent(id), 'MessageView', 700, 500, 1); }
 // Closing a screen: a pop-up closes, a screen in the main frame goes back to Home.
 function LogoutNavigator() {
     if (window.opener && !window.opener.closed) { window.close(); return; }
