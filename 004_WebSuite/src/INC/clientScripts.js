@@ -486,11 +486,13 @@ function Disable() {
     for (var i = 0; i < arguments.length; i++) { var el = typeof arguments[i] == 'string' ? gf_El(arguments[i]) : null; if (el && el != src && !/^opt/i.test(el.id)) el.disabled = on; }
 }
 function Enable() { for (var i = 0; i < arguments.length; i++) { var el = gf_El(arguments[i]); if (el && !/^opt/i.test(el.id)) el.disabled = false; } }
-function setWritableComboAttributes(ddl, txt, lnk) { }
-function BindToWritableCombo(ddl, txt, lnk) {
-    var d = gf_El(ddl), t = gf_El(txt);
-    if (d && t && t.value != '') { d.options[d.options.length] = new Option(t.value, t.value); d.selectedIndex = d.options.length - 1; t.value = ''; }
+// A writable combo: the text box holds the value that is saved; the combo (shown by its link) copies its pick into it.
+function setWritableComboAttributes(ddl, txt, lnk) {
+    var d = gf_El(ddl), t = gf_El(txt); if (!d || !t || d.selectedIndex < 0) return;
+    var v = d.options[d.selectedIndex].text;
+    if (/^Add New/i.test(v)) { t.value = ''; t.focus(); } else t.value = v;
 }
+function BindToWritableCombo(ddl, txt, lnk) { var d = gf_El(ddl); if (d) { d.style.display = d.style.display == 'none' ? '' : 'none'; if (d.style.display == '') d.focus(); } }
 function JSfunc_HandleCustomComboAttributes(txtId, ddlId, imgId) { var d = gf_El(ddlId), t = gf_El(txtId); if (d && t && d.selectedIndex >= 0) t.value = d.options[d.selectedIndex].text; }
 function JSfunc_HandleCustomComboImageAttributes(txtId, ddlId, imgId) { var d = gf_El(ddlId); if (d) d.style.display = d.style.display == 'none' ? '' : 'none'; }
 function dFilter(e, el, mask, type) { return true; }
