@@ -385,7 +385,8 @@ function chkProAddrsss(el, n, msg) {
     if (h && h.value != 'True') h.value = confirm(msg) ? 'True' : 'False';
     return true;
 }
-function chkAutoChk(el, dd) { }
+// A custom template file named in the box ticks its "custom" box (ddMIType, ddStatType, ...); an empty box unticks it.
+function chkAutoChk(el, chk) { chk = gf_El(chk); if (chk && chk.type == 'checkbox') chk.checked = el.value.replace(/\s/g, '') != ''; }
 function DoConfirm(chkId, pctId, typeId) { }
 function getValue() { }
 function getValue2() { }
