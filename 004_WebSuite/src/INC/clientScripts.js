@@ -388,8 +388,9 @@ function chkProAddrsss(el, n, msg) {
 // A custom template file named in the box ticks its "custom" box (ddMIType, ddStatType, ...); an empty box unticks it.
 function chkAutoChk(el, chk) { chk = gf_El(chk); if (chk && chk.type == 'checkbox') chk.checked = el.value.replace(/\s/g, '') != ''; }
 function DoConfirm(chkId, pctId, typeId) { }
-function getValue() { }
-function getValue2() { }
+// Project clone: the new ID shown is code:phase (as the save builds it).
+function getValue() { var id = gf_El('txtCloneID'); if (id) id.value = gf_Val('txtCloneCode') + ':' + gf_Val('txtClonePhase'); }
+function getValue2() { getValue(); }
 function CheckCtrlBillable(ctrlId, billId, ctrlBillId) { var c = gf_El(ctrlId), cb = gf_El(ctrlBillId); if (cb) { cb.disabled = !c.checked; if (!c.checked) cb.checked = false; } }
 function formValidation() { return true; }
 
