@@ -497,7 +497,14 @@ function setWritableComboAttributes(ddl, txt, lnk) {
 function BindToWritableCombo(ddl, txt, lnk) { var d = gf_El(ddl); if (d) { d.style.display = d.style.display == 'none' ? '' : 'none'; if (d.style.display == '') d.focus(); } }
 function JSfunc_HandleCustomComboAttributes(txtId, ddlId, imgId) { var d = gf_El(ddlId), t = gf_El(txtId); if (d && t && d.selectedIndex >= 0) t.value = d.options[d.selectedIndex].text; }
 function JSfunc_HandleCustomComboImageAttributes(txtId, ddlId, imgId) { var d = gf_El(ddlId); if (d) d.style.display = d.style.display == 'none' ? '' : 'none'; }
-function dFilter(e, el, mask, type) { return true; }
+// A masked box (custom fields): what was typed is laid into the mask's 9 (digit), ? (letter) and & (either) places.
+function dFilter(e, el, mask, type) {
+    var raw = el.value.replace(type == '9' ? /[^0-9]/g : type == '?' ? /[^A-Za-z]/g : /[^A-Za-z0-9]/g, ''), out = '', k = 0;
+    if (raw == '' || !mask) return true;
+    for (var i = 0; i < mask.length && k < raw.length; i++) out += /[9?&]/.test(mask.charAt(i)) ? raw.charAt(k++) : mask.charAt(i);
+    el.value = out;
+    return true;
+}
 function CheckBeforeSend() { if (gf_Val('txtTo') == '' && gf_Val('txtCC') == '') alert('Please enter at least one recipient.'); }
 function Load(txt, pnl) { var p = gf_El(pnl); if (p) p.style.display = ''; }
 function JS_showMsgToConvertToPdf(el) { }
