@@ -1,6 +1,8 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="Client_List.aspx.vb" Inherits="WebSuite.Client"%>
 <HTML>
 <HEAD id="Head1" runat="server">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
     <title id="title1" runat="server">Clients</title>
 </HEAD>
 <body>
@@ -53,6 +55,7 @@
             <asp:ImageButton id="cmdClose" runat="server" AlternateText="Close" />
             <asp:LinkButton id="lnkClose" runat="server">Close</asp:LinkButton>
         </asp:Panel>
+        <input type="hidden" id="hdnClientFocus" name="hdnClientFocus" value="0" />
     </form>
 </body>
 </HTML>

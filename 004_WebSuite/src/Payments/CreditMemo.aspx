@@ -2,6 +2,9 @@
 <%@ Register TagPrefix="uc" TagName="DateControl" Src="~/DateControl.ascx" %>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <title>Credit Memo</title>
 </HEAD>
 <body>
@@ -89,6 +92,7 @@
                 <asp:BoundColumn DataField="TransactionInvDiscount" Visible="False" />
             </Columns>
         </asp:DataGrid>
+        <input type="hidden" id="HdnDoPostBack" name="HdnDoPostBack" value="0" />
     </form>
 </body>
 </HTML>

@@ -1,6 +1,10 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="Project_AllocateHrsUnits.aspx.vb" Inherits="WebSuite.AllocateHrsUnits.Project_AllocateHrsUnits"%>
 <HTML>
 <HEAD>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title>Allocate Hours and Units</title>
 </HEAD>
 <body>
@@ -82,6 +86,7 @@
         <asp:HiddenField ID="hdnEmployee" runat="server" />
         <asp:HiddenField ID="hdnActivity" runat="server" />
         <asp:HiddenField ID="hdnExpense" runat="server" />
+        <input type="hidden" id="hdn_doPostBackProject" name="hdn_doPostBackProject" value="0" />
     </form>
 </body>
 </HTML>

@@ -1,6 +1,10 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="frmprojcenterJournal.aspx.vb" Inherits="WebSuite.ProjectCenter_frmprojcenterJournal"%>
 <HTML>
 <head id="Head1" runat="server">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title id="title1" runat="server">Project Journal</title>
 </head>
 <body>
@@ -102,6 +106,7 @@
         <asp:CheckBox ID="chkNewJournalActive" runat="server" AutoPostBack="True" Checked="True" />
         <asp:DropDownList ID="ddJournalType" runat="server" AutoPostBack="True"></asp:DropDownList>
         <asp:Image ID="lstNewProjID" runat="server" />
+        <input type="hidden" id="Hidden2" name="Hidden2" value="0" />
     </form>
 </body>
 </HTML>

@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="PurchaseOrder_POClone.aspx.vb" Inherits="WebSuite.PurchaseOrder_POClone"%>
 <HTML>
 <head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <title>Clone Purchase Order</title>
 </head>
 <body>
@@ -36,6 +39,8 @@
         <asp:LinkButton ID="lnkSave" runat="server">Save</asp:LinkButton>
         <asp:ImageButton ID="cmbCancel" runat="server" AlternateText="cmbCancel" />
         <asp:LinkButton ID="lnkCancel" runat="server">Cancel</asp:LinkButton>
+        <input type="hidden" id="HiddnDoPostBkPONO" name="HiddnDoPostBkPONO" value="0" />
+        <input type="hidden" id="Hidden_DoPostBackTxtShipTo" name="Hidden_DoPostBackTxtShipTo" value="0" />
     </form>
 </body>
 </HTML>

@@ -1,6 +1,9 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="PurchaseOrder_POtransHistory.aspx.vb" Inherits="WebSuite.PurchaseOrder_POTransHistory"%>
 <HTML>
 <head runat="server" id="Head1">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <title>Purchase Order History</title>
 </head>
 <body>
@@ -42,6 +45,7 @@
         <div id="txtMsg" runat="server"></div>
         <asp:Panel ID="pnlMemo" runat="server" />
         <asp:TextBox ID="txtliMemo" runat="server" />
+        <input type="hidden" id="HiddnDoPostBkPONO" name="HiddnDoPostBkPONO" value="0" />
     </form>
 </body>
 </HTML>

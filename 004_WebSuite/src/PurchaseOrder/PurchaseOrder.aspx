@@ -1,6 +1,10 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="PurchaseOrder.aspx.vb" Inherits="WebSuite.PurchaseOrder_PurchaseOrder"%>
 <HTML>
 <head>
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title>Purchase Order</title>
 </head>
 <body>
@@ -115,6 +119,11 @@
         <asp:Label ID="lblTextDesc" runat="server" />
         <asp:Button ID="cmdPnlOk" runat="server" Text="PnlOk" />
         <asp:Button ID="cmdAlertCancel" runat="server" Text="AlertCancel" />
+        <input type="hidden" id="Hidden3" name="Hidden3" value="0" />
+        <input type="hidden" id="Hidden2" name="Hidden2" value="0" />
+        <input type="hidden" id="HiddnDoPostBkPONO" name="HiddnDoPostBkPONO" value="0" />
+        <input type="hidden" id="HiddencDoPostBackProject" name="HiddencDoPostBackProject" value="0" />
+        <input type="hidden" id="HiddencDoPostBackActivity" name="HiddencDoPostBackActivity" value="0" />
     </form>
 </body>
 </HTML>

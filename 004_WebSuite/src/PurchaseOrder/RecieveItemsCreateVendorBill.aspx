@@ -1,6 +1,10 @@
 <%@ Page Language="vb" AutoEventWireup="false" Codebehind="PurchaseOrder_RecieveItemsCreateVendorBill.aspx.vb" Inherits="WebSuite.PurchaseOrder_RecieveItemsCreateVendorBill"%>
 <HTML>
 <head runat="server" id="Head1">
+    <script src="../INC/clientScripts.js" type="text/javascript"></script>
+    <script src="../includes/help.js" type="text/javascript"></script>
+    <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
+    <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <title>Receive Items</title>
 </head>
 <body>
@@ -65,6 +69,7 @@
         <asp:Panel ID="pnlMemo" runat="server" />
         <asp:TextBox ID="txtMemo" runat="server" />
         <asp:LinkButton ID="lnkSaveMemo" runat="server">SaveMemo</asp:LinkButton>
+        <input type="hidden" id="HiddnDoPostBkPONO" name="HiddnDoPostBkPONO" value="0" />
     </form>
 </body>
 </HTML>
