@@ -3,6 +3,16 @@
 <HTML>
 <HEAD>
     <title>Project Center</title>
+    <script type="text/javascript">
+        // stores the memo through the page's Updatememo method
+        function saveMemo() {
+            var x = new XMLHttpRequest();
+            x.open('POST', 'frmProjectCenterDetailsView.aspx/Updatememo', true);
+            x.setRequestHeader('Content-Type', 'application/json; charset=utf-8');
+            x.send(JSON.stringify({ projID: document.getElementById('hdnprojid').value, txtmemo: document.getElementById('txtMemo').value }));
+            return false;
+        }
+    </script>
 </HEAD>
 <body>
     <form id="Form1" method="post" runat="server">
@@ -64,7 +74,7 @@
         <asp:Panel ID="pnlHistory" runat="server"></asp:Panel>
         <iframe id="ifProjectHistory" runat="server"></iframe>
         <img id="memoTimeStamp" runat="server" />
-        <asp:LinkButton ID="lnkSaveMemo" runat="server">lnkSaveMemo</asp:LinkButton>
+        <asp:LinkButton ID="lnkSaveMemo" runat="server" OnClientClick="return saveMemo();">lnkSaveMemo</asp:LinkButton>
         <asp:LinkButton ID="Lnkcleartxtmemo" runat="server">Lnkcleartxtmemo</asp:LinkButton>
         <asp:TextBox ID="txtMemo" runat="server" />
         <asp:HiddenField ID="hdnGetClientSFSnEFSConfirm" runat="server" />
