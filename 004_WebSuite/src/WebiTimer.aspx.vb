@@ -62,6 +62,7 @@ Partial Public Class WebiTimer
         End If
         'This function will add global javascript variable on page
         gp_AddGlobalClientVar(Page)
+        AddKeepAlive()
         If (Page.IsPostBack = False Or Session("SessionExpired") = True) Then
             Context.Session("LastAjaxSenderID") = Nothing
             Context.Session("LastAjaxEmployeeID") = Nothing
@@ -604,7 +605,7 @@ Partial Public Class WebiTimer
         & " { " & vbNewLine _
         & " window.status = 'Link to Server Refreshed ' + count.toString() + ' time(s)' ; " & vbNewLine _
         & " var img = new Image(1,1); " & vbNewLine _
-        & " img.src = 'Reconnect.aspx'; " & vbNewLine _
+        & " img.src = '../Reconnect.aspx'; " & vbNewLine _
         & " } " & vbNewLine _
         & " } " & vbNewLine _
         & " window.setInterval(""Reconnect()""," & ri_RefreshTime.ToString() & "); " & vbNewLine _
