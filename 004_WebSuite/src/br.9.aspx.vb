@@ -48,6 +48,9 @@ Partial Public Class br
         txtIDFrom.Text = ""
         txtIDTo.Text = ""
     End Sub
+    Protected Sub cmbPeriod_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbPeriod.SelectedIndexChanged
+        Call fp_FillDateTextBox()
+    End Sub
     Protected Sub lnkPrint_Click(sender As Object, e As EventArgs) Handles lnkPrint.Click
         Call fp_PrintReport("")
     End Sub

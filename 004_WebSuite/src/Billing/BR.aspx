@@ -30,7 +30,7 @@
         <asp:TextBox id="txtIDTo" runat="server" />
         <asp:Image id="lnkListIDTo" runat="server" />
         <asp:Label id="lblPeriod" runat="server" />
-        <asp:DropDownList id="cmbPeriod" runat="server"><asp:ListItem>All</asp:ListItem><asp:ListItem>As Of</asp:ListItem><asp:ListItem>This Month</asp:ListItem><asp:ListItem>Last Month</asp:ListItem><asp:ListItem>As Of Last Month</asp:ListItem><asp:ListItem>This Year To Date</asp:ListItem><asp:ListItem>This Year</asp:ListItem><asp:ListItem>This Fiscal Year To Date</asp:ListItem><asp:ListItem>This Fiscal Year</asp:ListItem><asp:ListItem>Last 2 Months</asp:ListItem><asp:ListItem>Last 3 Months</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList>
+        <asp:DropDownList id="cmbPeriod" runat="server" AutoPostBack="true"><asp:ListItem>All</asp:ListItem><asp:ListItem>As Of</asp:ListItem><asp:ListItem>This Month</asp:ListItem><asp:ListItem>Last Month</asp:ListItem><asp:ListItem>As Of Last Month</asp:ListItem><asp:ListItem>This Year To Date</asp:ListItem><asp:ListItem>This Year</asp:ListItem><asp:ListItem>This Fiscal Year To Date</asp:ListItem><asp:ListItem>This Fiscal Year</asp:ListItem><asp:ListItem>Last 2 Months</asp:ListItem><asp:ListItem>Last 3 Months</asp:ListItem><asp:ListItem>Custom</asp:ListItem></asp:DropDownList>
         <asp:Label id="lblDateFrom" runat="server" />
         <asp:TextBox id="txtDateFrom" runat="server" />
         <asp:Label id="lblDateTo" runat="server" />
