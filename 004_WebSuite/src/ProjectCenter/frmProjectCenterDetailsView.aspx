@@ -78,10 +78,12 @@
         <asp:Chart ID="cht_TimeLine" runat="server" />
         <asp:Panel ID="pnlHistory" runat="server"></asp:Panel>
         <iframe id="ifProjectHistory" runat="server"></iframe>
+        <div id="Advancedmemo">
         <img id="memoTimeStamp" runat="server" />
         <asp:LinkButton ID="lnkSaveMemo" runat="server" OnClientClick="return saveMemo();">lnkSaveMemo</asp:LinkButton>
         <asp:LinkButton ID="Lnkcleartxtmemo" runat="server">Lnkcleartxtmemo</asp:LinkButton>
         <asp:TextBox ID="txtMemo" runat="server" />
+        </div>
         <asp:HiddenField ID="hdnGetClientSFSnEFSConfirm" runat="server" />
         <asp:HiddenField ID="txtDecPlaces" runat="server" />
         <asp:HiddenField ID="hiddenProPercentComp" runat="server" />
