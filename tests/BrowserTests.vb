@@ -23,17 +23,76 @@ Public Class BrowserTests
                 c.Click("#ddEmployeeID option[value='T27H']")
                 c.WaitFor("return document.getElementById('QuickSummaryContent').innerHTML.indexOf('3.50') >= 0")
                 Assert.Empty(c.Errors())
-            End Using
+    
+    Assert.Empty(c.Errors())
+        End Using
         Finally
             host.Sql("DELETE FROM MessageTable WHERE MessageID = '27000000-0000-0000-0000-000000000001'; DELETE FROM TimeEntry WHERE TEID = '27000000-0000-0000-0000-000000000002'")
         End Try
     End Sub
 
+    ' Rows clicked on the client list and Change open the batch screen with those IDs; its save changes both clients.
     <Fact>
-    Public Sub ProjectCenterMemoIsStored()
+    Public Sub ClickedRowsAndChangeOpenTheBatchScreenAndItsSaveLands()
+        host.Sql("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('T27A', 'Batch A', 'Active'), ('T27B', 'Batch B', 'Active') ON CONFLICT DO NOTHING")
+        Using c = Chrome.SignIn(host)
+            c.Open("Client/Client.aspx")
+            c.Run("document.getElementById('txtFind').value = ''")
+            c.Type("#txtFind", "T27")
+            c.ClickAndWait("#cmdFind")
+            c.Click("#gridClient tr[onclick*=""'T27A'""] td:nth-child(4)")
+            c.Click("#gridClient tr[onclick*=""'T27B'""] td:nth-child(4)")
+            c.Click("#cmdChange")
+            c.SwitchWindow()
+            Assert.Contains("ClientBatchChange.aspx?CIDs=_T27A_T27B", c.Url)
+            c.Click("#chkCity")
+            c.Type("#txtClientCity", "Springfield")
+            c.Click("#lnkSave")
+            c.AcceptAlert()
+            Assert.Equal("Springfield|Springfield", host.Sql("SELECT string_agg(ClientCity, '|') FROM Client WHERE ClientID IN ('T27A', 'T27B')"))
+            Assert.Empty(c.Errors())
+        End Using
+    End Sub
+
+    ' The list button opens the pick list; the picked row fills the box.
+    <Fact>
+    Public Sub PickListFillsItsBox()
+        ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T27P")
+        Using c = Chrome.SignIn(host)
+            c.Open("TimeExpense/SimpleTE.aspx")
+            c.Click("#lstcmbEmp1")
+            Dim main = c.SwitchWindow()
+            Const row = "Array.prototype.filter.call(document.querySelectorAll('#tblList tr'), function (r) { return r.cells[0].textContent.indexOf('T27P |. ') == 0; })[0]"
+            c.WaitFor("return " & row & " != null")
+            c.Run(row & ".click()")
+            c.SwitchWindow(main)
+            c.WaitFor("return document.getElementById('txtEmpProj').value == 'T27P'")
+            Assert.Empty(c.Errors())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TypeAheadListsMatches()
+        host.Sql("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('T27TA', 'Type One', 'Active'), ('T27TB', 'Type Two', 'Active') ON CONFLICT DO NOTHING")
+        Using c = Chrome.SignIn(host)
+            c.Open("Client/ChangeClientAddress.aspx?ClientID=T27TA")
+            c.Run("document.getElementById('txtClientID').value = ''")
+            c.Type("#txtClientID", "T27T")
+            c.WaitFor("var l = document.getElementById('lstMatch'); return l != null && l.style.display != 'none' && l.options.length == 2")
+            Assert.Equal("T27TA,T27TB", c.Run("return Array.prototype.map.call(document.getElementById('lstMatch').options, function (o) { return o.text.split(' ')[0]; }).join()"))
+            Assert.Empty(c.Errors())
+        End Using
+    End Sub
+
+    ' Project Center's account tab shows its panel and hides the overview; the memo typed there is stored.
+    <Fact>
+    Public Sub ProjectCenterTabSwitchesAndItsMemoIsStored()
         host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('T27M', 'Memo project', 'Active') ON CONFLICT DO NOTHING")
         Using c = Chrome.SignIn(host)
+            c.Open("ProjectCenter/frmProjectCenterListView.aspx")
             c.Open("ProjectCenter/frmProjectCenterDetailsView.aspx?ProjectID=T27M")
+            c.Click("#btnAccount")
+            Assert.Equal("none|block", c.Run("return ['pnlGeneralTab', 'pnlAccountTab'].map(function (id) { return getComputedStyle(document.getElementById(id)).display; }).join('|')"))
             c.Type("#txtMemo", "Call the client on Monday")
             c.Click("#lnkSaveMemo")
             For i = 1 To 50
@@ -41,6 +100,20 @@ Public Class BrowserTests
                 Threading.Thread.Sleep(100)
             Next
             Assert.Equal("Call the client on Monday", host.Sql("SELECT ProjectMemo FROM Project WHERE ProjectID = 'T27M'"))
+            Assert.Empty(c.Errors())
+        End Using
+    End Sub
+
+    ' Choosing a billing review period fills its date boxes.
+    <Fact>
+    Public Sub BillingReviewPeriodChangesTheDates()
+        Dim first = New Date(Today.Year, Today.Month, 1).AddMonths(-1)
+        Using c = Chrome.SignIn(host)
+            c.Open("Billing/BR.aspx")
+            c.Click("#cmbPeriod option[value='Last Month']")
+            c.WaitFor("return document.getElementById('txtDateFrom').value == arguments[0]", first.ToString("M/d/yyyy"))
+            Assert.Equal(first.AddMonths(1).AddDays(-1).ToString("M/d/yyyy"), c.Run("return document.getElementById('txtDateTo').value"))
+            Assert.Empty(c.Errors())
         End Using
     End Sub
 End Class

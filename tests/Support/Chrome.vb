@@ -76,8 +76,21 @@ Public Class Chrome
         Return CType(Send("POST", session & "/element", New With {.[using] = "css selector", .value = css}), Dictionary(Of String, Object)).Values.First()
     End Function
 
+    ''' <summary>Clicks the element; one with no size (a picture button whose image is not in the repository, a bare tab
+    ''' holder) is clicked through the page, as the protocol refuses it.</summary>
     Public Sub Click(css As String)
-        Send("POST", session & "/element/" & Find(css) & "/click")
+        Try
+            Send("POST", session & "/element/" & Find(css) & "/click")
+        Catch ex As InvalidOperationException When ex.Message.Contains("not interactable")
+            Run("document.querySelector(arguments[0]).click()", css)
+        End Try
+    End Sub
+
+    ''' <summary>Clicks an element that posts the page back, and waits for the new page.</summary>
+    Public Sub ClickAndWait(css As String)
+        Run("window.leftPage = true")
+        Click(css)
+        WaitFor("return !window.leftPage && document.readyState == 'complete'")
     End Sub
 
     Public Sub Type(css As String, text As String)
@@ -98,9 +111,10 @@ Public Class Chrome
         Throw New TimeoutException(script)
     End Sub
 
-    ''' <summary>Goes to the newest window (a popup the page opened) or, with a handle, to that window; returns the one left.</summary>
+    ''' <summary>Goes to the newest other window (a popup the page opened), returning the one left, or to the given window.</summary>
     Public Function SwitchWindow(Optional handle As String = Nothing) As String
-        Dim current As String = Send("GET", session & "/window")
+        Dim current As String = Nothing
+        If handle Is Nothing Then current = Send("GET", session & "/window")
         For i = 1 To 100
             If handle IsNot Nothing Then Exit For
             handle = CType(Send("GET", session & "/window/handles"), Object()).Cast(Of String)().LastOrDefault(Function(h) h <> current)
