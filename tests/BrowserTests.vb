@@ -104,6 +104,28 @@ Public Class BrowserTests
         End Using
     End Sub
 
+    ' Items received on a purchase order without a bill are offered when a bill for the vendor is begun; Ok imports them.
+    <Fact>
+    Public Sub VendorBillImportsAPOReceipt()
+        PurchasingAndCodesTests.AddProjectAndCodes(host)
+        Dim b = PurchasingAndCodesTests.NewPO(PurchasingAndCodesTests.NewVendor(host.SignIn(), "T27V"), "T27PO", "T27V")
+        b.Get("PurchaseOrder/RecieveItemsCreateVendorBill.aspx?ParamPONumber=T27PO&ParamchkShowAll=True")
+        PurchasingAndCodesTests.Click(b, "CheckBox1", "CheckBox1", "on")
+        Dim row = PurchasingAndCodesTests.RowControl(b, "GridPODetail", "ChckApply").Replace("$ChckApply", "")
+        b.Post("cmdSave", "CheckBox1", "on", row & "$ChckApply", "on", row & "$TxtBxunitsRcvd", "4")
+        Using c = Chrome.SignIn(host)
+            c.Open("VendorBills/frmVendorBills.aspx")
+            c.Type("#txtVendorID", "T27V")
+            c.ClickAndWait("#txtBillNo")
+            c.ClickAndWait("#cmdPnlOk")
+            Assert.Contains(">T27PO<", c.Run("return document.getElementById('gridPORecv').innerHTML"))
+            c.ClickAndWait("#lnkOk")
+            Assert.Empty(c.Errors())
+        End Using
+        Assert.Equal("4.0000|T27V", host.Sql("SELECT r.UnitsReceived || '|' || v.VendorID FROM PurchaseOrderReceived r JOIN PurchaseOrderDetail d ON d.PODetailID = r.PODetailID
+                                             JOIN PurchaseOrder p ON p.POID = d.POID JOIN VendorBill v ON v.VendorBillID = r.VendorBillID WHERE p.PONumber = 'T27PO'"))
+    End Sub
+
     ' Choosing a billing review period fills its date boxes.
     <Fact>
     Public Sub BillingReviewPeriodChangesTheDates()

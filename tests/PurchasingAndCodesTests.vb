@@ -8,6 +8,11 @@ Public Class PurchasingAndCodesTests
 
     Public Sub New(host As WebSuiteHost)
         Me.host = host
+        AddProjectAndCodes(host)
+    End Sub
+
+    ''' <summary>The client, project, activity and expense code that purchase orders and bills name.</summary>
+    Friend Shared Sub AddProjectAndCodes(host As WebSuiteHost)
         host.Sql("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('PC1', 'Purchase Client', 'Active') ON CONFLICT DO NOTHING;" &
                  "INSERT INTO Project (ProjectID, ClientID, ProjectName, AutoApproveTE, AutoApproveEL) VALUES ('PP1', 'PC1', 'Purchase Project', 0, 0) ON CONFLICT DO NOTHING;" &
                  "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, IsInActive) VALUES ('PA:SRV', 'PA', 'SRV', 'Service', 0) ON CONFLICT DO NOTHING;" &
@@ -15,22 +20,22 @@ Public Class PurchasingAndCodesTests
     End Sub
 
     ''' <summary>The name of the first grid row control with the given id.</summary>
-    Private Shared Function RowControl(b As Browser, grid As String, id As String) As String
+    Friend Shared Function RowControl(b As Browser, grid As String, id As String) As String
         Return Regex.Match(b.Html, "(" & grid & "\$ctl\d+\$" & id & ")").Groups(1).Value
     End Function
 
-    Private Shared Function Click(b As Browser, target As String, ParamArray nameValues() As String) As String
+    Friend Shared Function Click(b As Browser, target As String, ParamArray nameValues() As String) As String
         Return b.Post(Nothing, {"__EVENTTARGET", target}.Concat(nameValues).ToArray())
     End Function
 
-    Private Shared Function NewVendor(b As Browser, id As String) As Browser
+    Friend Shared Function NewVendor(b As Browser, id As String) As Browser
         b.Get("Vendor/Vendor.aspx")
         b.Post("cmdNew")
         b.Post("cmdSave", "txtEmpID", id, "txtEmpFName", "Val", "txtEmpLName", "Vend", "txtCompany", id & " Supply")
         Return b
     End Function
 
-    Private Shared Function NewPO(b As Browser, number As String, vendor As String) As Browser
+    Friend Shared Function NewPO(b As Browser, number As String, vendor As String) As Browser
         b.Get("PurchaseOrder/PurchaseOrder.aspx")
         Click(b, "LnkNewRecord")
         b.Post("cmdSave", "TxtPONOAjx", number, "TxtAjxVendor", vendor, "cmbShipTo", "3", "txtShipAddress", "1 Main St",
