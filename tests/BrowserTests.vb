@@ -23,9 +23,7 @@ Public Class BrowserTests
                 c.Click("#ddEmployeeID option[value='T27H']")
                 c.WaitFor("return document.getElementById('QuickSummaryContent').innerHTML.indexOf('3.50') >= 0")
                 Assert.Empty(c.Errors())
-    
-    Assert.Empty(c.Errors())
-        End Using
+            End Using
         Finally
             host.Sql("DELETE FROM MessageTable WHERE MessageID = '27000000-0000-0000-0000-000000000001'; DELETE FROM TimeEntry WHERE TEID = '27000000-0000-0000-0000-000000000002'")
         End Try
@@ -47,8 +45,8 @@ Public Class BrowserTests
             Assert.Contains("ClientBatchChange.aspx?CIDs=_T27A_T27B", c.Url)
             c.Click("#chkCity")
             c.Type("#txtClientCity", "Springfield")
-            c.Click("#lnkSave")
-            c.AcceptAlert()
+            c.ClickAndWait("#lnkSave")
+            Assert.Contains("Changes applied successfully", c.Run("return document.body.textContent"))
             Assert.Equal("Springfield|Springfield", host.Sql("SELECT string_agg(ClientCity, '|') FROM Client WHERE ClientID IN ('T27A', 'T27B')"))
             Assert.Empty(c.Errors())
         End Using
@@ -116,7 +114,7 @@ Public Class BrowserTests
         Using c = Chrome.SignIn(host)
             c.Open("VendorBills/frmVendorBills.aspx")
             c.Type("#txtVendorID", "T27V")
-            c.ClickAndWait("#txtBillNo")
+            c.ClickAndWait("#txtBillNo") ' leaving the vendor box posts it back
             c.ClickAndWait("#cmdPnlOk")
             Assert.Contains(">T27PO<", c.Run("return document.getElementById('gridPORecv').innerHTML"))
             c.ClickAndWait("#lnkOk")

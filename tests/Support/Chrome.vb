@@ -44,7 +44,10 @@ Public Class Chrome
         c.Type("#txtID", user)
         c.Type("#txtPW", password)
         c.Click("#cmdOK")
-        c.WaitFor("return location.pathname.toLowerCase().indexOf('wbfrmmain.aspx') >= 0")
+        ' The main page opens its first screen in a frame; Home posts itself back once a session (the memorized-invoice
+        ' check). Done when that screen has settled, so that no request of the sign-in is still running.
+        c.WaitFor("var f = document.getElementById('f1'), d = f && f.contentDocument; return location.pathname.toLowerCase().indexOf('wbfrmmain.aspx') >= 0 &&
+                   document.readyState == 'complete' && d != null && d.readyState == 'complete' && d.documentElement.innerHTML.indexOf('fCheckMemorizedInvoices()\'') < 0")
         Return c
     End Function
 
@@ -122,17 +125,6 @@ Public Class Chrome
         Next
         Send("POST", session & "/window", New With {.handle = handle})
         Return current
-    End Function
-
-    ''' <summary>Accepts an alert or confirm box if one is open; returns its text, or Nothing.</summary>
-    Public Function AcceptAlert() As String
-        Try
-            Dim text As String = Send("GET", session & "/alert/text")
-            Send("POST", session & "/alert/accept")
-            Return text
-        Catch ex As InvalidOperationException
-            Return Nothing
-        End Try
     End Function
 
     ''' <summary>Script errors the browser logged since the last call.</summary>
