@@ -29,6 +29,16 @@ Public Class BrowserTests
         End Try
     End Sub
 
+    ' The timer page keeps the session alive: its ping reaches Reconnect.aspx from TimeExpense/.
+    <Fact>
+    Public Sub TimerKeepAliveReachesReconnect()
+        Using c = Chrome.SignIn(host)
+            c.Open("TimeExpense/WbfrmTimer.aspx")
+            c.Run("Reconnect()")
+            c.WaitFor("return performance.getEntriesByType('resource').some(function (e) { return /\/Reconnect\.aspx$/.test(e.name) && e.responseStatus == 200; })")
+        End Using
+    End Sub
+
     ' Rows clicked on the client list and Change open the batch screen with those IDs; its save changes both clients.
     <Fact>
     Public Sub ClickedRowsAndChangeOpenTheBatchScreenAndItsSaveLands()
