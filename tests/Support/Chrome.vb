@@ -19,7 +19,7 @@ Public Class Chrome
         free.Start()
         Dim port = CType(free.LocalEndpoint, IPEndPoint).Port
         free.Stop()
-        driver = Process.Start(New ProcessStartInfo("/usr/bin/chromedriver", "--port=" & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        driver = Process.Start(New ProcessStartInfo("/usr/bin/chromedriver", "--port=" & port & " --silent") With {.UseShellExecute = False})
         client = New HttpClient() With {.BaseAddress = New Uri("http://127.0.0.1:" & port & "/"), .Timeout = TimeSpan.FromMinutes(5)}
         Directory.CreateDirectory(profile)
         Dim args = {"--headless", "--no-sandbox", "--disable-gpu", "--disable-quic", "--no-first-run", "--disable-background-networking",
