@@ -53,8 +53,6 @@
         <asp:Button ID="BtnOkPnlMsgOnbilled" runat="server" Text="BtnOkPnlMsgOnbilled" />
         <asp:Button ID="BtnCancelPnlMsgOnbilled" runat="server" Text="BtnCancelPnlMsgOnbilled" />
         <asp:HiddenField ID="HiddenField1" runat="server" />
-        <input type="hidden" id="HiddencDoPostBackProject" value="0" />
-        <input type="hidden" id="HiddnDoPostBkActivity" value="0" />
         <asp:HiddenField ID="HiddenField2" runat="server" />
         <asp:HiddenField ID="hdnCancel2" runat="server" Value="0" />
         <asp:Panel ID="PanelAlert" runat="server" />
