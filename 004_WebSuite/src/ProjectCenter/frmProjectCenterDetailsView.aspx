@@ -8,6 +8,16 @@
     <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <script src="../Shared/calendarDateInput_V3_2009.js" type="text/javascript"></script>
     <title>Project Center</title>
+    <script type="text/javascript">
+        // stores the memo through the page's Updatememo method
+        function saveMemo() {
+            var x = new XMLHttpRequest();
+            x.open('POST', 'frmProjectCenterDetailsView.aspx/Updatememo', true);
+            x.setRequestHeader('Content-Type', 'application/json; charset=utf-8');
+            x.send(JSON.stringify({ projID: document.getElementById('hdnprojid').value, txtmemo: document.getElementById('txtMemo').value }));
+            return false;
+        }
+    </script>
 </HEAD>
 <body>
     <form id="Form1" method="post" runat="server">
@@ -68,10 +78,12 @@
         <asp:Chart ID="cht_TimeLine" runat="server" />
         <asp:Panel ID="pnlHistory" runat="server"></asp:Panel>
         <iframe id="ifProjectHistory" runat="server"></iframe>
+        <div id="Advancedmemo">
         <img id="memoTimeStamp" runat="server" />
-        <asp:LinkButton ID="lnkSaveMemo" runat="server">lnkSaveMemo</asp:LinkButton>
+        <asp:LinkButton ID="lnkSaveMemo" runat="server" OnClientClick="return saveMemo();">lnkSaveMemo</asp:LinkButton>
         <asp:LinkButton ID="Lnkcleartxtmemo" runat="server">Lnkcleartxtmemo</asp:LinkButton>
         <asp:TextBox ID="txtMemo" runat="server" />
+        </div>
         <asp:HiddenField ID="hdnGetClientSFSnEFSConfirm" runat="server" />
         <asp:HiddenField ID="txtDecPlaces" runat="server" />
         <asp:HiddenField ID="hiddenProPercentComp" runat="server" />
