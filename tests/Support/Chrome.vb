@@ -24,7 +24,8 @@ Public Class Chrome
         Directory.CreateDirectory(profile)
         Dim args = {"--headless", "--no-sandbox", "--disable-gpu", "--disable-quic", "--no-first-run", "--disable-background-networking",
                     "--disable-component-update", "--disable-sync", "--user-data-dir=" & profile}
-        Dim caps = New Dictionary(Of String, Object) From {{"browserName", "chrome"}, {"goog:loggingPrefs", New Dictionary(Of String, String) From {{"browser", "ALL"}}},
+        ' A prompt no test expects (the frame's "You have new messages" question, left by other tests' messages) is dismissed.
+        Dim caps = New Dictionary(Of String, Object) From {{"browserName", "chrome"}, {"unhandledPromptBehavior", "dismiss"}, {"goog:loggingPrefs", New Dictionary(Of String, String) From {{"browser", "ALL"}}},
                    {"goog:chromeOptions", New Dictionary(Of String, Object) From {{"binary", "/usr/bin/chromium"}, {"args", args}}}}
         For i = 1 To 100
             Try
@@ -57,6 +58,8 @@ Public Class Chrome
         If method = "POST" Then request.Content = New StringContent(If(body Is Nothing, "{}", Json.Serialize(body)), Text.Encoding.UTF8, "application/json")
         Dim answer = Json.DeserializeObject(client.SendAsync(request).Result.Content.ReadAsStringAsync().Result)("value")
         If TypeOf answer Is Dictionary(Of String, Object) AndAlso CType(answer, Dictionary(Of String, Object)).ContainsKey("error") Then
+            ' The prompt was dismissed (unhandledPromptBehavior): the command is sent again.
+            If CStr(answer("error")) = "unexpected alert open" Then Return Send(method, path, body)
             Throw New InvalidOperationException(path & ": " & answer("message"))
         End If
         Return answer
