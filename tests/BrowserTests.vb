@@ -29,6 +29,20 @@ Public Class BrowserTests
         End Try
     End Sub
 
+    ' A field picked in the custom label tree opens its edit controls, and Update stores its caption.
+    <Fact>
+    Public Sub CustomLabelPickedFromTheTreeIsSaved()
+        Using c = Chrome.SignIn(host)
+            c.Open("ApplicationSettings/CustomLabel.aspx")
+            c.Click("#trvCustomLabel a[href*=""Client||Other1""]")
+            c.Type("#txtcaption", "Region")
+            c.Run("window.confirm = function () { return true; }")
+            c.ClickAndWait("#cmdUpdate")
+            Assert.Equal("Region", host.Sql("SELECT cFieldCaption FROM CustomLabel WHERE cTableName = 'Client' AND cFieldName = 'Other1'"))
+            Assert.Empty(c.Errors())
+        End Using
+    End Sub
+
     ' The timer page keeps the session alive: its ping reaches Reconnect.aspx from TimeExpense/.
     <Fact>
     Public Sub TimerKeepAliveReachesReconnect()

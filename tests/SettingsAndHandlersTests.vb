@@ -82,17 +82,6 @@ Public Class SettingsAndHandlersTests
     End Sub
 
     <Fact>
-    Public Sub CustomLabelPickedFromTheTreeIsSaved()
-        Dim b = host.SignIn()
-        b.Get("ApplicationSettings/CustomLabel.aspx")
-        Assert.Contains("Client||Other1", b.Html)
-        b.Post("cmdUpdate", "lblTableName", "Client", "lblFieldName", "Other1", "txtcaption", "Region", "hidoprstatus", "0")
-        Assert.Equal("Region", host.Sql("SELECT cFieldCaption FROM CustomLabel WHERE cTableName = 'Client' AND cFieldName = 'Other1'"))
-        b.Get("ApplicationSettings/CustomLabel.aspx")
-        Assert.Contains("fillCustomLabels('Region||", System.Net.WebUtility.HtmlDecode(b.Html))
-    End Sub
-
-    <Fact>
     Public Sub FolderBrowserListsASubfolderAndReturnsItsPath()
         Dim b = host.SignIn()
         b.Get("ApplicationSettings/GlobalSettings.aspx")

@@ -470,12 +470,26 @@ function CustomSubmitalValidate(id) { var d = gf_El(id); if (d && d.offsetParent
 function PTOvalidate() { if (gf_Num(gf_Val('txtTOPHours')) <= 0) { alert('Please enter the time-off hours.'); return false; } return true; }
 
 // ---- settings screens ----
-function chkIsGlobal(kind) { return confirm(kind == 'reset' ? 'Do you want to reset this custom label?' : 'Do you want to update this custom label?'); }
+// The page disables Update / Reset on the server until a field is picked, and the host raises a disabled picture
+// button's click only when its own name is posted: the button pressed is named in the post.
+function chkIsGlobal(kind) {
+    if (!confirm(kind == 'reset' ? 'Do you want to reset this custom label?' : 'Do you want to update this custom label?')) return false;
+    var b = window.event && window.event.target, f = document.forms[0];
+    if (b && b.type == 'image' && f) { var h = document.createElement('input'); h.type = 'hidden'; h.name = b.name; h.value = '1'; f.appendChild(h); }
+    return true;
+}
 // Custom labels: a field picked in the tree names the table and field the update / reset posts (lblTableName,
 // lblFieldName, hidoprstatus); a table picked names its own label, "(Label)".
 function gf_SetCL(table, field, status) { var t = gf_El('lblTableName'), f = gf_El('lblFieldName'), h = gf_El('hidoprstatus'); if (t) t.value = table; if (f) f.value = field; if (h) h.value = status; }
-function clearControls(name, el) { gf_SetCL(name, '(Label)', ''); }
-function fillCustomLabels(status, node, tree) { var p = decodeURIComponent(node).split('||'); gf_SetCL(p[0], p[1] || '', decodeURIComponent(status)); }
+// The edit controls the page disables until a field is picked, filled from the field's stored status
+// (caption||mask||type||size||UI type||list ID), or emptied and disabled again.
+function gf_CLControls(on, v) {
+    var ids = ['txtcaption', 'txtMask', 'cmbDataType', 'txtSize', 'cmbUIType', 'cmbCustomList'], defs = ['', '', 'Text', '50', 'TextBox', ''];
+    for (var i = 0; i < ids.length; i++) { var c = gf_El(ids[i]); if (!c) continue; c.disabled = !on; if (v[i] || defs[i] || c.tagName == 'INPUT') c.value = v[i] || defs[i]; }
+    var ids2 = ['cmbMask', 'cmdUpdate', 'cmdDelete']; for (var j = 0; j < ids2.length; j++) if (gf_El(ids2[j])) gf_El(ids2[j]).disabled = !on;
+}
+function clearControls(name, el) { gf_SetCL(name, '(Label)', ''); gf_CLControls(false, []); }
+function fillCustomLabels(status, node, tree) { var p = decodeURIComponent(node).split('||'); gf_SetCL(p[0], p[1] || '', '0'); gf_CLControls(true, decodeURIComponent(status).split('||')); }
 function GetTreeVwNodeId(e) { return true; }
 function FillMask() { var c = gf_El('cmbMask'), t = gf_El('txtMask'); if (c && t && c.selectedIndex >= 0) t.value = c.options[c.selectedIndex].text; }
 function checkStatus(id) { var h = gf_El(id); if (h) h.value = 'True'; }
