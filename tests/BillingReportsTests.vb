@@ -97,7 +97,7 @@ Public Class BillingReportsTests
 
     <Fact>
     Public Sub InvoiceEmailReachesTheClient()
-        host.Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_SMTPOUTGOINGMAILSERVER', '127.0.0.1'), ('BQWS2009_SMTPPORTNO', '" & (WebSuiteHost.Port - 5665) & "'),
+        host.Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_SMTPOUTGOINGMAILSERVER', '127.0.0.1'), ('BQWS2009_SMTPPORTNO', '" & WebSuiteHost.SmtpPort & "'),
                ('BQWS2009_SMTPDELIVERYMETHOD', '1'), ('BQWS2009_SMTPAUTHTYPE', '1'), ('BQWS2009_SMTPOUTGOINGEMAILADD', 'billing@example.com') ON CONFLICT (ParamName) DO UPDATE SET ParamValue = EXCLUDED.ParamValue")
         Dim b = OpenInvoiceReview()
         b.Post(Nothing, "__EVENTTARGET", "lnkEmail", "gridIR$ctl02$chkSelected", "on")

@@ -14,7 +14,7 @@ Public Class FrameTasksMailTests
 
     ''' <summary>Points the program's SMTP settings at the test copy's mail sink.</summary>
     Private Sub UseMailSink()
-        host.Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_SMTPOUTGOINGMAILSERVER', '127.0.0.1'), ('BQWS2009_SMTPPORTNO', '" & (WebSuiteHost.Port - 5665) & "'), " &
+        host.Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_SMTPOUTGOINGMAILSERVER', '127.0.0.1'), ('BQWS2009_SMTPPORTNO', '" & WebSuiteHost.SmtpPort & "'), " &
                  "('BQWS2009_SMTPDELIVERYMETHOD', '1'), ('BQWS2009_SMTPAUTHTYPE', '1'), ('BQWS2009_SMTPUSESSL', '0'), ('BQWS2009_SMTPOUTGOINGEMAILADD', 'office@acme.test') " &
                  "ON CONFLICT (ParamName) DO UPDATE SET ParamValue = EXCLUDED.ParamValue")
     End Sub

@@ -6,8 +6,9 @@ Imports Xunit
 Public Class WebSuiteHost
     Implements IDisposable
 
-    ''' <summary>8190, or WEBSUITE_TEST_PORT (so that several checkouts can test at once); PostgreSQL on Port - 2651, the mail sink on Port - 5665.</summary>
+    ''' <summary>8190, or WEBSUITE_TEST_PORT (so that several checkouts can test at once); PostgreSQL on Port - 2651, the mail sink on Port - 5664.</summary>
     Public Shared ReadOnly Port As Integer = CInt(If(Environment.GetEnvironmentVariable("WEBSUITE_TEST_PORT"), "8190"))
+    Public Shared ReadOnly SmtpPort As Integer = Port - 5664
     Public Shared ReadOnly Root As String = FindRoot()
     Public ReadOnly SettingsFile As String = Path.Combine(Root, "004_WebSuite", "src", "Setting", "BQWEBIS2012.ini")
     Public ReadOnly DataFile As String = "wstest" & DateTime.Now.ToString("MMddHHmmss")
@@ -67,7 +68,7 @@ Public Class WebSuiteHost
             .UseShellExecute = False, .RedirectStandardOutput = True}
         psi.EnvironmentVariables("WEBSUITE_PORT") = Port.ToString()
         psi.EnvironmentVariables("WEBSUITE_PGPORT") = (Port - 2651).ToString()
-        psi.EnvironmentVariables("WEBSUITE_SMTPPORT") = (Port - 5665).ToString()
+        psi.EnvironmentVariables("WEBSUITE_SMTPPORT") = SmtpPort.ToString()
         Using p = Process.Start(psi)
             p.StandardOutput.ReadToEnd()
             p.WaitForExit()
