@@ -102,14 +102,14 @@ Public Class ClientsAndEmployeesTests
 
     <Fact>
     Public Sub ContactClonedAfterAddNewKeepsItsClient()
-        Dim b = NewClient(host.SignIn(), "T13", "Echo Co")
-        b.Get("Client/ClientContact.aspx?cliID=T13")
+        Dim b = NewClient(host.SignIn(), "T29", "Echo Co")
+        b.Get("Client/ClientContact.aspx?cliID=T29")
         b.Post("cmdAddNew")
-        b.Post("cmdSave", "txtCliConID", "T13C1", "txtFName", "Eve", "txtLastName", "Hill")
+        b.Post("cmdSave", "txtCliConID", "T29C1", "txtFName", "Eve", "txtLastName", "Hill")
         b.Post("cmdAddNew")
         b.Get("Client/ClientContactClone.aspx")
-        b.Post("cmbSave", "txtcClientConID", "T13C1", "txtCloneID", "T13C2")
-        Assert.Equal("T13", host.Sql("SELECT ClientID FROM ClientContact WHERE CliConID = 'T13C2'"))
+        b.Post("cmbSave", "txtcClientConID", "T29C1", "txtCloneID", "T29C2")
+        Assert.Equal("T29", host.Sql("SELECT ClientID FROM ClientContact WHERE CliConID = 'T29C2'"))
     End Sub
 
     <Fact>
