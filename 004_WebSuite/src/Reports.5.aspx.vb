@@ -45,10 +45,9 @@ Partial Public Class MoreReports
                 Dim tmpDateValue As Date = iDataTable.Rows(0)("Q1From")
                 ddFromMonth1.SelectedValue = tmpDateValue.Month
                 ddFromDay1.SelectedValue = tmpDateValue.Day
-                ' The year is applied only within the year list (1970 through next year). Outside
-                ' that span the year dropdown keeps its current selection, while month and day are
-                ' still set.
-                If tmpDateValue.Year >= 1970 And tmpDateValue.Year <= Math.Max(2020, Year(Now) + 1) Then
+                ' The year is applied only when the year list holds it. Otherwise the year dropdown
+                ' keeps its current selection, while month and day are still set.
+                If ddFromYear1.Items.FindByValue(CStr(tmpDateValue.Year)) IsNot Nothing Then
                     ddFromYear1.SelectedValue = tmpDateValue.Year
                 End If
             End If
@@ -56,7 +55,7 @@ Partial Public Class MoreReports
                 Dim tmpDateValue As Date = iDataTable.Rows(0)("Q1To")
                 ddToMonth1.SelectedValue = tmpDateValue.Month
                 ddToDay1.SelectedValue = tmpDateValue.Day
-                If tmpDateValue.Year >= 1970 And tmpDateValue.Year <= Math.Max(2020, Year(Now) + 1) Then
+                If ddToYear1.Items.FindByValue(CStr(tmpDateValue.Year)) IsNot Nothing Then
                     ddToYear1.SelectedValue = tmpDateValue.Year
                 End If
             End If
@@ -69,7 +68,7 @@ Partial Public Class MoreReports
                 Dim tmpDateValue As Date = iDataTable.Rows(0)("Q2From")
                 ddFromMonth2.SelectedValue = tmpDateValue.Month
                 ddFromDay2.SelectedValue = tmpDateValue.Day
-                If tmpDateValue.Year >= 1970 And tmpDateValue.Year <= Math.Max(2020, Year(Now) + 1) Then
+                If ddFromYear2.Items.FindByValue(CStr(tmpDateValue.Year)) IsNot Nothing Then
                     ddFromYear2.SelectedValue = tmpDateValue.Year
                 End If
             End If
@@ -77,7 +76,7 @@ Partial Public Class MoreReports
                 Dim tmpDateValue As Date = iDataTable.Rows(0)("Q2To")
                 ddToMonth2.SelectedValue = tmpDateValue.Month
                 ddToDay2.SelectedValue = tmpDateValue.Day
-                If tmpDateValue.Year >= 1970 And tmpDateValue.Year <= Math.Max(2020, Year(Now) + 1) Then
+                If ddToYear2.Items.FindByValue(CStr(tmpDateValue.Year)) IsNot Nothing Then
                     ddToYear2.SelectedValue = tmpDateValue.Year
                 End If
             End If
