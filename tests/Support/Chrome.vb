@@ -108,13 +108,13 @@ Public Class Chrome
         Return Send("POST", session & "/execute/sync", New With {.script = script, .args = args})
     End Function
 
-    ''' <summary>Waits up to 10 s for the script to return true; fails with the script otherwise.</summary>
+    ''' <summary>Waits up to 10 s for the script to return true; fails with the script, the page's address and its text otherwise.</summary>
     Public Sub WaitFor(script As String, ParamArray args() As Object)
         For i = 1 To 100
             If Equals(Run(script, args), True) Then Return
             Threading.Thread.Sleep(100)
         Next
-        Throw New TimeoutException(script)
+        Throw New TimeoutException(script & " - at " & Url & ": " & Left(CStr(Run("return document.body ? document.body.innerText : ''")), 400))
     End Sub
 
     ''' <summary>Goes to the newest other window (a popup the page opened), returning the one left, or to the given window.</summary>
