@@ -67,11 +67,7 @@ Public Class Chrome
 
     ''' <summary>Opens a page of the program (path under its root).</summary>
     Public Sub Open(path As String)
-        ' A request the web server's gateway dropped (nginx's 502 page, no answer from the program) is asked again, as a person would.
-        For i = 1 To 3
-            Send("POST", session & "/url", New With {.url = WebSuiteHost.BaseUrl & path})
-            If Not Equals(Run("return /^50[24] /.test(document.title)"), True) Then Exit For
-        Next
+        Send("POST", session & "/url", New With {.url = WebSuiteHost.BaseUrl & path})
     End Sub
 
     Public ReadOnly Property Url As String
