@@ -168,4 +168,36 @@ Public Class TimeExpenseTests
         Assert.Equal(0, RowCount(b, "Design hours"))
         Assert.Contains("value=""$0.00"" name=""txtTotal""", b.Html)
     End Sub
+
+    ' In the browser each line's code brings its defaults when its box is left; the employee, hours, units and prices typed
+    ' after that are saved, and the total counts two service lines and an expense line.
+    <Fact>
+    Public Sub BudgetLinesTypedInTheBrowserAreSavedAndTotalled()
+        Dim b = host.SignIn()
+        b.Get("Budget/NewBudget.aspx?CreatedBy=SUPERVISOR&SfsID=&EfsID=")
+        b.Post("cmdNewOk", "txtNewID", "TB-37", "txtNewDesc", "Browser budget")
+        Using c = Chrome.SignIn(host)
+            c.Open("Budget/Budget.aspx")
+            If c.Run("return document.getElementById('ddBudgetId').value") <> "TB-37" Then c.ClickAndWait("#ddBudgetId option[value='TB-37']")
+            Dim addLine = Sub(code As String, codeBox As String, countBox As String, count As String, priceBox As String, price As String)
+                              c.Type("#txtEmp", "SUPERVISOR")
+                              c.ClickAndWait(codeBox) ' leaving a box posts it back
+                              c.Type(codeBox, code)
+                              c.ClickAndWait(countBox)
+                              c.Run("document.getElementById(arguments[0]).value = document.getElementById(arguments[1]).value = ''", countBox.Substring(1), priceBox.Substring(1))
+                              c.Type(countBox, count)
+                              c.Type(priceBox, price)
+                              c.ClickAndWait("#cmdSave")
+                          End Sub
+            c.ClickAndWait("#lnkAddNewAct")
+            addLine("TE:DES", "#txtact", "#txtHrs", "12", "#txtRate", "100")
+            c.ClickAndWait("#lnkAddNewAct")
+            addLine("GEN:VAC", "#txtact", "#txtHrs", "4", "#txtRate", "150")
+            c.ClickAndWait("#btnExpense")
+            c.ClickAndWait("#lnkAddNewExp")
+            addLine("TE:MIL", "#txtExp", "#txtUnit", "10", "#txtCost", "2")
+            Assert.Equal("$1,820.00", c.Run("return document.getElementById('txtTotal').value"))
+            Assert.Empty(c.Errors())
+        End Using
+    End Sub
 End Class

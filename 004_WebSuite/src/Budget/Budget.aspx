@@ -15,14 +15,14 @@
 <asp:Panel ID="pnlEditPanel" runat="server"></asp:Panel>
 <asp:Label ID="Label25" runat="server" />
 <asp:Label ID="Label13" runat="server" />
-<asp:TextBox ID="txtEmp" runat="server" />
+<asp:TextBox ID="txtEmp" runat="server" AutoPostBack="True" />
 <asp:Image ID="lnkEmpList" runat="server" />
 <asp:Label ID="lblEC" runat="server" />
-<asp:TextBox ID="txtExp" runat="server" />
+<asp:TextBox ID="txtExp" runat="server" AutoPostBack="True" />
 <asp:Image ID="lnkactList" runat="server" />
 <asp:Image ID="lnkExpList" runat="server" />
 <asp:Label ID="lblAC" runat="server" />
-<asp:TextBox ID="txtact" runat="server" />
+<asp:TextBox ID="txtact" runat="server" AutoPostBack="True" />
 <asp:Label ID="lblHrs" runat="server" />
 <asp:TextBox ID="txtHrs" runat="server" />
 <asp:Label ID="lblUnit" runat="server" />
@@ -67,7 +67,7 @@
 <asp:TextBox ID="txtBudget_ItemMemo" runat="server" />
 <asp:LinkButton ID="lnkCancel0" runat="server">Cancel0</asp:LinkButton>
 <asp:LinkButton ID="lnkShowCustomFields" runat="server">Show Custom Fields</asp:LinkButton>
-<asp:Image ID="imgBudget" runat="server" />
+<asp:Image ID="imgBudget" runat="server" Visible="False" />
 <asp:HiddenField ID="txtDecPlaces" runat="server" />
 <asp:HiddenField ID="currentDateString" runat="server" />
 <asp:Panel ID="pnlBottom" runat="server"></asp:Panel>
