@@ -47,4 +47,26 @@ Public Class EstimateTests
         b.Post(Nothing, "__EVENTTARGET", "lnkDeleteEstimate")
         Assert.DoesNotContain("value=""ES-1""", b.Html)
     End Sub
+
+    ' An activity typed in the browser brings its defaults when its box is left; the hours and rate typed over them are kept.
+    <Fact>
+    Public Sub EstimateLineTypedInTheBrowserKeepsItsHoursAndRate()
+        host.Sql("INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, AC_BillRate, IsInActive) VALUES ('ES:REV', 'ES', 'REV', 'Review', 120, 0)")
+        Dim b = host.SignIn()
+        b.Get("Estimate/NewEstimate.aspx?CreatedBy=SUPERVISOR")
+        b.Post("cmdNewOk", "txtID", "ES-37", "txtDesc", "Browser estimate")
+        Using c = Chrome.SignIn(host)
+            c.Open("Estimate/Estimate.aspx")
+            If c.Run("return document.getElementById('ddEstimateId').value") <> "ES-37" Then c.ClickAndWait("#ddEstimateId option[value='ES-37']")
+            c.ClickAndWait("#lnkAddNewAct")
+            c.Type("#txtact", "ES:REV")
+            c.ClickAndWait("#txtHrs") ' leaving the box posts it back
+            c.Run("document.getElementById('txtHrs').value = document.getElementById('txtRate').value = ''")
+            c.Type("#txtHrs", "12")
+            c.Type("#txtRate", "100")
+            c.ClickAndWait("#cmdSave")
+            Assert.Empty(c.Errors())
+        End Using
+        Assert.Equal("12.0000|100.0000", host.Sql("SELECT BAHours || '|' || BARate FROM BudgetActivity WHERE BudgetID = 'ES-37'"))
+    End Sub
 End Class

@@ -95,7 +95,7 @@
         <asp:Panel id="pnlEditPanel" runat="server" />
         <asp:Label id="Label25" runat="server" />
         <asp:Label id="lblAC" runat="server" />
-        <asp:TextBox id="txtact" runat="server" />
+        <asp:TextBox id="txtact" runat="server" AutoPostBack="True" />
         <asp:Label id="lblEC" runat="server" />
         <asp:ImageButton id="imgaddExp" runat="server" AlternateText="imgaddExp" />
         <asp:LinkButton id="lnkAddNewExp" runat="server" Text="AddNewExp" />
@@ -108,7 +108,7 @@
         <asp:Panel id="pnlBottom" runat="server" />
         <asp:ImageButton id="cmdHelp" runat="server" AlternateText="Help" />
         <asp:LinkButton id="lnkHelp" runat="server" Text="Help" />
-        <asp:TextBox id="txtExp" runat="server" />
+        <asp:TextBox id="txtExp" runat="server" AutoPostBack="True" />
         <asp:Image id="lstexp" runat="server" />
         <asp:Image id="lstact" runat="server" />
         <asp:Label id="lblUnit" runat="server" />
