@@ -155,6 +155,24 @@ Public Class PurchasingAndCodesTests
         Assert.DoesNotContain("Toll fees TX", b.Html)
     End Sub
 
+    ' A markup typed in the browser does not post the page by itself, so one Save click stores the new code.
+    <Fact>
+    Public Sub NewExpenseCodeIsSavedWithOneClickAfterItsMarkup()
+        Using c = Chrome.SignIn(host)
+            c.Open("ExpenseCode/Expensecode.aspx")
+            c.ClickAndWait("#cmdNew")
+            c.Type("#txtExpCode", "TM")
+            c.Type("#txtExpSub", "ONE")
+            c.Type("#txtExpDesc", "Printing TM")
+            c.Run("document.getElementById('txtExpCost').value = document.getElementById('txtExpMark').value = ''")
+            c.Type("#txtExpCost", "1")
+            c.Type("#txtExpMark", "15")
+            c.ClickAndWait("#cmdSave")
+            Assert.Empty(c.Errors())
+        End Using
+        Assert.Equal("1.0000|15.0000", host.Sql("SELECT ExpCost || '|' || ExpMarkup FROM Expense WHERE ExpID = 'TM:ONE'"))
+    End Sub
+
     <Fact>
     Public Sub ServiceFeeScheduleKeepsARatePerEmployeeAndActivity()
         Dim b = NewVendor(host.SignIn(), "TV8")

@@ -96,7 +96,7 @@
         <asp:TextBox ID="TxtOther3" runat="server" style="top:0px;left:0px;width:150px;" />
         <asp:TextBox ID="txtExpMemo" runat="server" />
         <asp:TextBox ID="txtExpCode" runat="server" />
-        <asp:TextBox ID="txtExpMark" runat="server" AutoPostBack="True" />
+        <asp:TextBox ID="txtExpMark" runat="server" />
         <asp:TextBox ID="txtExpTax1" runat="server" />
         <asp:TextBox ID="txtExpTax2" runat="server" />
         <asp:TextBox ID="txtExpTax3" runat="server" />
