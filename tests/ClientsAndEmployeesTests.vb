@@ -143,6 +143,23 @@ Public Class ClientsAndEmployeesTests
     End Sub
 
     <Fact>
+    Public Sub EmployeeSavedTwiceKeepsItsPasswordAndRights()
+        Dim b = NewEmployee(host.SignIn(), "T39E")
+        b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
+        b.Post(Nothing, "__EVENTTARGET", Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>T39E<").Groups(1).Value & "$ctl00")
+        b.Post("btnSavePassword", "txtNewPwd", "pw39", "txtConfirmPwd", "pw39")
+        ' Every module's rights; module 0's begin with the password.
+        Const security As String = "SELECT Settings FROM SecurityTable WHERE EmployeeID = 'T39E' ORDER BY ModuleID"
+        Dim before = host.Sql(security)
+        b.Get("Employee/EmployeeView.aspx?EmployeeID=T39E")
+        b.Post("cmdSave", "txtEmpEmail", "t39@acme.test")
+        b.Post("cmdSave", "txtEmpTitle", "Clerk")
+        Assert.Equal("Clerk", host.Sql("SELECT EmpTitle FROM Employee WHERE EmployeeID = 'T39E'"))
+        Assert.Equal(before, host.Sql(security))
+    End Sub
+
+    <Fact>
     Public Sub EmployeeRoleBillingIsSavedAsItsIndex()
         Dim b = host.SignIn()
         b.Get("Employee/Employee.aspx")

@@ -7,7 +7,6 @@ Imports System.Math
 Partial Public Class Employee_EmployeeView
     Inherits System.Web.UI.Page
 
-    Dim fsLastNSS As String
     Dim fSkipDDChange As Boolean
     Dim fs_StartDate As Date
     Dim fs_EndDate As Date  'Holds start and end dates
@@ -107,7 +106,7 @@ Partial Public Class Employee_EmployeeView
         Dim Tbl_Template As DataTable
         ' Templates are reapplied only when the selection differs from the last saved one, or when
         ' the caller forces it.
-        If ddEmpSecurity.Text <> fsLastNSS Or explicitlyUpdate Then
+        If ddEmpSecurity.Text <> ViewState("fsLastNSS") Or explicitlyUpdate Then
             ' Assign security defaults (set in the drop-down).
             Select Case ddEmpSecurity.Text
                 ' "Default" or no selection writes default settings for every module instead of
@@ -176,7 +175,7 @@ Partial Public Class Employee_EmployeeView
                         lcmnd_Security.Dispose() : lcmnd_Security = Nothing
                         ' This runs in Finally, so the template name is recorded even when a step
                         ' above failed.
-                        fsLastNSS = ddEmpSecurity.Text.Trim()
+                        ViewState("fsLastNSS") = ddEmpSecurity.Text.Trim()
                     End Try
             End Select
         End If

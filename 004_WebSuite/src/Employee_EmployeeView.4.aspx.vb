@@ -207,7 +207,7 @@ Partial Class Employee_EmployeeView
         lnkClone.Enabled = False
         ' The disabled link's client handler is removed as well, so clicking it runs no script.
         lnkClone.Attributes.Remove("onclick")
-        fsLastNSS = ""
+        ViewState("fsLastNSS") = ""
         ' CBool of a missing permission gives False, so buttons stay disabled unless the
         ' permission was set in the session.
         cmdGroup.Enabled = CBool(Session("AllowGroupToUse_Emp"))

@@ -264,9 +264,9 @@ Partial Class Employee_EmployeeView
                             gf_HandleMissingComboItem(ddEmpSecurity, mReader("EmpNSS"))
                         End If
                         ddEmpSecurity.Text = mReader("EmpNSS") & ""
-                        ' fsLastNSS keeps the security value exactly as loaded, including an empty
-                        ' string for a null.
-                        fsLastNSS = ddEmpSecurity.Text
+                        ' ViewState keeps the security value exactly as loaded, including an empty
+                        ' string for a null, for the saves that follow.
+                        ViewState("fsLastNSS") = ddEmpSecurity.Text
 
                         ' EmpRole and SubmitTo hold list positions, not values, so the item order
                         ' in both lists must match what was stored. A null becomes "", which
