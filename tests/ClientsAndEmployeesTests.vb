@@ -81,6 +81,17 @@ Public Class ClientsAndEmployeesTests
     End Sub
 
     <Fact>
+    Public Sub ClientOpensFromAFindResultInAFreshSession()
+        NewClient(host.SignIn(), "T39C", "Zeta Co")
+        Dim b = host.SignIn()
+        b.Get("Wbfrm_Find.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lb_DataTables", "lb_DataTables", "Client")
+        b.Post("cmdFind", "ckb_1", "on", "txt_keyword1", "T39C", "cmbMatch1", "Start of Field", "ckb_2", "on", "txt_keyword2", "Zeta")
+        b.Get(Regex.Match(System.Net.WebUtility.HtmlDecode(b.Html), "parent\.pageLoad\('([^']*ClientID=T39C)'").Groups(1).Value)
+        Assert.Equal("Zeta Co", Value(b, "txtCliCo"))
+    End Sub
+
+    <Fact>
     Public Sub ClientContactsAreAddedUpdatedClonedAndDeleted()
         Dim b = NewClient(host.SignIn(), "T12", "Delta Co")
         b.Get("Client/ClientContact.aspx?cliID=T12")

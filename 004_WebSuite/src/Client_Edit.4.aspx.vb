@@ -40,7 +40,10 @@ Partial Public Class Client_Edit
 
         If Not Page.IsPostBack Then
 
-            'Apply client security
+            'Apply client security. Find opens the editor with no client list seen this session, so
+            'the permissions it checks are loaded here when they are not yet.
+            If Session("AllowToUse_Client") Is Nothing Then gf_GetClientSecurity(Session("gs_UserID").ToString(), Me.Page)
+            If Session("AllowAddNew_ProjthroClient") Is Nothing Then Client.fp_GetProjectSecurity(Session("gs_UserID").ToString(), Session)
             fp_ImplementClientSecurity()
 
             ' fs_MaxRecords is set only on the first load. On postbacks it keeps its default of 0.

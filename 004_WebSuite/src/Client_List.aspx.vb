@@ -106,7 +106,7 @@ Public Class Client
 
             'Implement Security Permissions
             gf_GetClientSecurity(Session("gs_UserID").ToString(), Me.Page)
-            fp_GetProjectSecurity(Session("gs_UserID").ToString())
+            fp_GetProjectSecurity(Session("gs_UserID").ToString(), Session)
             fp_ImplementClientSecurity()
 
             'Control attributes
@@ -226,7 +226,7 @@ Public Class Client
         Catch
         End Try
     End Sub
-    Private Sub fp_GetProjectSecurity(ByVal UID As String)
+    Friend Shared Sub fp_GetProjectSecurity(ByVal UID As String, ByVal Session As System.Web.SessionState.HttpSessionState)
         'Declaration --S
         Dim intLen As Short
         Dim pstrSec As String
