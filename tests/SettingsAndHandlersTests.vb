@@ -230,6 +230,20 @@ Public Class SettingsAndHandlersTests
         Assert.Equal("[{""ID"":""T33E |. Ann Smith |. EMP""}]", b.Get("ServerEngines/ActEngine.aspx?ids=T33&SnName=TcSVEmpVenTableAJAX"))
     End Sub
 
+    <Fact>
+    Public Sub EmployeePickListPagesListEachEmployeeOnce()
+        ' IDs that sort first, added last-first: the table's own order is not the list's.
+        host.Sql(String.Concat(Enumerable.Range(1, 31).Reverse().Select(Function(n) "INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('A39L" & n.ToString("00") & "', 'Pick', 'Active', 0) ON CONFLICT DO NOTHING;")))
+        Dim b = host.SignIn()
+        Dim ids = Function(json As String) Regex.Matches(json, """ID"":""([^""]+)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value)
+        Dim listed = ids(b.Get("TimeExpense/ListHandler.ashx?txtBx=1&ReqObj=0&flts=False")).ToList()
+        For page = 2 To CInt(Find(b, """PageData"":""(\d+),"))
+            listed.AddRange(ids(b.Get("TimeExpense/ListHandler.ashx?PageNumber=" & page)))
+        Next
+        Assert.Equal(listed.Count, listed.Distinct().Count())
+        Assert.Equal(Enumerable.Range(1, 31).Select(Function(n) "A39L" & n.ToString("00")), listed.Where(Function(id) id.StartsWith("A39L")).Select(Function(id) id.Substring(0, 6)))
+    End Sub
+
     ' The simple time card lists every activity: a new data file's GEN activities among them.
     <Fact>
     Public Sub TimeCardTypeAheadListsTheGeneralActivities()

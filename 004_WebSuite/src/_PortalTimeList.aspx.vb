@@ -122,7 +122,8 @@ Partial Public Class ListHandler
     Private Function ff_GetNextPage(ByVal pPageNumber) As DataTable
         Dim dt As DataTable = Nothing
         Try
-            dt = mdlGProc.gf_GetDataTable(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), CType(HttpContext.Current.Session("lstsSQL"), String), pPageNumber, 30, HttpContext.Current.Session("MaximumRecords"), True)
+            ' Page 1's sorted table: the later pages go on in its order, whatever list it holds.
+            dt = CType(HttpContext.Current.Session("ListTble"), DataTable)
         Catch ex As Exception
         End Try
         Return dt

@@ -7,7 +7,6 @@ Partial Module mdlGProc
     ''' first column "ID" in the program's "code |. description" form, then the columns the list shows.
     ''' With FiltersOn the user's own filter list (CLIENT_FILTERS, PROJ_FILTERS, EMP_FILTERS,
     ''' ACTIVITY_FILTERS, EXPENSE_FILTERS) narrows the records. A name with no list gives an empty table.
-    ''' The SQL is kept in Session("lstsSQL") for the pop-up's next pages.
     ''' </summary>
     Public Function ff_Build_ddTables(ByVal pTableName As String, ByVal FiltersOn As Boolean, ByVal pUserID As String,
                                       ByVal MaxRecords As Integer, ByVal pDataProvider As String, ByRef CN As OleDbConnection,
@@ -69,8 +68,6 @@ Partial Module mdlGProc
             If list <> "" Then where = AndWhere(where, filterField & " IN (" & list & ")")
         End If
         If where <> "" Then sql &= " WHERE " & where
-        ' ListHandler's later pages (PageNumber) run the same SQL again from here.
-        HttpContext.Current.Session("lstsSQL") = sql
         Return gf_GetDataTable(CN, sql, 0, 0, MaxRecords, True)
     End Function
 
