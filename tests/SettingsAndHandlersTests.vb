@@ -104,6 +104,26 @@ Public Class SettingsAndHandlersTests
     End Sub
 
     <Fact>
+    Public Sub ChangeIdProjectListKeepsToTheProjectFilter()
+        ' IDs that sort first, so that the filter screen's first page shows them.
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('A39P1', 'Kept', 'Active'), ('A39P2', 'Left out', 'Active') ON CONFLICT DO NOTHING;")
+        Dim b = host.SignIn()
+        b.Get("Filters/FilterPageProjectBI.aspx")
+        Dim kept = Find(b, "name=""(gridProject\$ctl\d+\$chkProj)""[^<]*</td><td>A39P1<")
+        b.Post("cmdSaveProjFilters", kept, "on")
+        Try
+            b.Get("ApplicationSettings/ChangeID.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "SelectIDtoChange$5", "SelectIDtoChange", "Project")
+            Dim list = b.Get("TimeExpense/ListHandler.ashx?txtBx=29&ReqObj=3&flts=True")
+            Assert.Contains("A39P1 |. Kept", list)
+            Assert.DoesNotContain("A39P2", list)
+        Finally
+            b.Get("Filters/FilterPageProjectBI.aspx")
+            b.Post("cmdSaveProjFilters", kept, Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ChartOfAccountsKeepsSubAccountsInTheTree()
         Dim b = host.SignIn()
         b.Get("ChartofAccounts/ChartofAccounts.aspx")

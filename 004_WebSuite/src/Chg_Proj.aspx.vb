@@ -160,9 +160,9 @@ Partial Public Class ChangeID
                         lsProjects = lsProjects.Substring(0, lsProjects.Length - 1)
                     End If
                     ' An empty setting adds no filter. The filter is added before UNION, so it
-                    ' limits only project rows, not project groups.
+                    ' limits only project rows, not project groups; with no join it starts the WHERE.
                     If lsProjects <> "" Then
-                        lsSql = lsSql & " AND ProjectID IN(" & lsProjects & ") "
+                        lsSql = lsSql & If(lsSql.EndsWith(" FROM Project"), " WHERE", " AND") & " ProjectID IN(" & lsProjects & ") "
                     End If
                     lsSql = lsSql & " UNION "
 
