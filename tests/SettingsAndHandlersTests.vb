@@ -105,7 +105,7 @@ Public Class SettingsAndHandlersTests
 
     <Fact>
     Public Sub ChangeIdProjectListKeepsToTheProjectFilter()
-        ' IDs that sort first, so that the filter screen's first page shows them.
+        ' IDs that sort first, so that the filter screen's first page shows them (taken out again, as for the pick list).
         host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('A39P1', 'Kept', 'Active'), ('A39P2', 'Left out', 'Active') ON CONFLICT DO NOTHING;")
         Dim b = host.SignIn()
         b.Get("Filters/FilterPageProjectBI.aspx")
@@ -120,6 +120,7 @@ Public Class SettingsAndHandlersTests
         Finally
             b.Get("Filters/FilterPageProjectBI.aspx")
             b.Post("cmdSaveProjFilters", kept, Nothing)
+            host.Sql("DELETE FROM Project WHERE ProjectID LIKE 'A39P%'")
         End Try
     End Sub
 
@@ -252,16 +253,21 @@ Public Class SettingsAndHandlersTests
 
     <Fact>
     Public Sub EmployeePickListPagesListEachEmployeeOnce()
-        ' IDs that sort first, added last-first: the table's own order is not the list's.
+        ' IDs that sort first, added last-first: the table's own order is not the list's. Taken out again, as they
+        ' would push other tests' rows off the first page of lists.
         host.Sql(String.Concat(Enumerable.Range(1, 31).Reverse().Select(Function(n) "INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('A39L" & n.ToString("00") & "', 'Pick', 'Active', 0) ON CONFLICT DO NOTHING;")))
-        Dim b = host.SignIn()
-        Dim ids = Function(json As String) Regex.Matches(json, """ID"":""([^""]+)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value)
-        Dim listed = ids(b.Get("TimeExpense/ListHandler.ashx?txtBx=1&ReqObj=0&flts=False")).ToList()
-        For page = 2 To CInt(Find(b, """PageData"":""(\d+),"))
-            listed.AddRange(ids(b.Get("TimeExpense/ListHandler.ashx?PageNumber=" & page)))
-        Next
-        Assert.Equal(listed.Count, listed.Distinct().Count())
-        Assert.Equal(Enumerable.Range(1, 31).Select(Function(n) "A39L" & n.ToString("00")), listed.Where(Function(id) id.StartsWith("A39L")).Select(Function(id) id.Substring(0, 6)))
+        Try
+            Dim b = host.SignIn()
+            Dim ids = Function(json As String) Regex.Matches(json, """ID"":""([^""]+)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value)
+            Dim listed = ids(b.Get("TimeExpense/ListHandler.ashx?txtBx=1&ReqObj=0&flts=False")).ToList()
+            For page = 2 To CInt(Find(b, """PageData"":""(\d+),"))
+                listed.AddRange(ids(b.Get("TimeExpense/ListHandler.ashx?PageNumber=" & page)))
+            Next
+            Assert.Equal(listed.Count, listed.Distinct().Count())
+            Assert.Equal(Enumerable.Range(1, 31).Select(Function(n) "A39L" & n.ToString("00")), listed.Where(Function(id) id.StartsWith("A39L")).Select(Function(id) id.Substring(0, 6)))
+        Finally
+            host.Sql("DELETE FROM Employee WHERE EmployeeID LIKE 'A39L%'")
+        End Try
     End Sub
 
     ' The simple time card lists every activity: a new data file's GEN activities among them.
