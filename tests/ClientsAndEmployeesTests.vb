@@ -81,6 +81,17 @@ Public Class ClientsAndEmployeesTests
     End Sub
 
     <Fact>
+    Public Sub ClientOpensFromAFindResultInAFreshSession()
+        NewClient(host.SignIn(), "T39C", "Zeta Co")
+        Dim b = host.SignIn()
+        b.Get("Wbfrm_Find.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lb_DataTables", "lb_DataTables", "Client")
+        b.Post("cmdFind", "ckb_1", "on", "txt_keyword1", "T39C", "cmbMatch1", "Start of Field", "ckb_2", "on", "txt_keyword2", "Zeta")
+        b.Get(Regex.Match(System.Net.WebUtility.HtmlDecode(b.Html), "parent\.pageLoad\('([^']*ClientID=T39C)'").Groups(1).Value)
+        Assert.Equal("Zeta Co", Value(b, "txtCliCo"))
+    End Sub
+
+    <Fact>
     Public Sub ClientContactsAreAddedUpdatedClonedAndDeleted()
         Dim b = NewClient(host.SignIn(), "T12", "Delta Co")
         b.Get("Client/ClientContact.aspx?cliID=T12")
@@ -140,6 +151,23 @@ Public Class ClientsAndEmployeesTests
         b.Get("Employee/EmployeeView.aspx?EmployeeID=T26B")
         Assert.Equal("$90.00", Value(b, "txtEmpBR"))
         Assert.Equal("Smith", Value(b, "txtEmpLName"))
+    End Sub
+
+    <Fact>
+    Public Sub EmployeeSavedTwiceKeepsItsPasswordAndRights()
+        Dim b = NewEmployee(host.SignIn(), "T39E")
+        b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
+        b.Post(Nothing, "__EVENTTARGET", Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>T39E<").Groups(1).Value & "$ctl00")
+        b.Post("btnSavePassword", "txtNewPwd", "pw39", "txtConfirmPwd", "pw39")
+        ' Every module's rights; module 0's begin with the password.
+        Const security As String = "SELECT Settings FROM SecurityTable WHERE EmployeeID = 'T39E' ORDER BY ModuleID"
+        Dim before = host.Sql(security)
+        b.Get("Employee/EmployeeView.aspx?EmployeeID=T39E")
+        b.Post("cmdSave", "txtEmpEmail", "t39@acme.test")
+        b.Post("cmdSave", "txtEmpTitle", "Clerk")
+        Assert.Equal("Clerk", host.Sql("SELECT EmpTitle FROM Employee WHERE EmployeeID = 'T39E'"))
+        Assert.Equal(before, host.Sql(security))
     End Sub
 
     <Fact>
