@@ -179,17 +179,28 @@ Public Class BillingReportsTests
         Assert.Matches("Unbilled Hours\|+[^|]+\|+6\|", rows)
         Assert.Matches("Billed Hours\|+[^|]+\|+2\|", rows)
     End Sub
+    ' Two invoices ticked in the browser, Change, a memo and OK: the pop-up's OK posts the review page, which writes the memo on both.
     <Fact>
-    Public Sub InvoiceChangeWritesTheMemoOfTheTickedInvoice()
+    Public Sub InvoiceChangeWritesTheMemoOfTheTickedInvoices()
         WithSecondInvoice(
             Sub()
-                Dim b = OpenInvoiceReview()
-                Dim review = b.Html, reviewUrl = b.Url
-                b.Get("Billing/InvoiceChange.aspx")
-                b.Post("cmdOk", "chkChangMemo", "on", "txtChangeMemoTo", "Thanks for your business")
-                b.Html = review : b.Url = reviewUrl
-                b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "gridIR$ctl03$chkSelected", "on")
-                Assert.Equal("Thanks for your business|", host.Sql("SELECT string_agg(COALESCE(TransactionMemo, ''), '|' ORDER BY TransactionInvNum) FROM TransactionTable WHERE TransactionInvNum IN ('1000', '1001')"))
+                SeedInvoice()
+                Using c = Chrome.SignIn(host)
+                    c.Open("Billing/InvReview.aspx")
+                    c.ClickAndWait("#lnkRefresh")
+                    For Each invoice In {"1000", "1001"}
+                        c.ClickAndWait("#" & CStr(c.Run("return document.querySelector(""input[name$='$txtInvoiceNo'][value='" & invoice & "']"").id")).Replace("txtInvoiceNo", "chkSelected"))
+                    Next
+                    c.Run("window.leftPage = true")
+                    c.Click("#LnkBtnChangeInvoice")
+                    Dim review = c.SwitchWindow()
+                    c.Click("#chkChangMemo")
+                    c.Type("#txtChangeMemoTo", "Thanks for your business")
+                    c.Run("document.getElementById('lnkOk').click()")
+                    c.SwitchWindow(review)
+                    c.WaitFor("return !window.leftPage && document.readyState == 'complete'")
+                    Assert.Equal("Thanks for your business|Thanks for your business", host.Sql("SELECT string_agg(COALESCE(TransactionMemo, ''), '|' ORDER BY TransactionInvNum) FROM TransactionTable WHERE TransactionInvNum IN ('1000', '1001')"))
+                End Using
             End Sub)
     End Sub
     <Fact>
