@@ -80,17 +80,25 @@ Public Class ApprovalAndPaymentsTests
         Assert.DoesNotContain("value=""2003""", b.Html)
     End Sub
 
+    ' The collections tab shows the screen with the journal frame beside it; a row picked in the browser opens its project's journal there.
     <Fact>
     Public Sub CollectionsRowOpensItsProjectsJournal()
         SeedInvoice(8)
-        Dim b = host.SignIn()
-        b.Get("CollectionInvoices.aspx")
-        b.Post(Nothing, "__EVENTTARGET", "ddPTOPeriod", "ddPTOPeriod", "This Month")
-        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
-        b.Post(Text.RegularExpressions.Regex.Match(b.Html, "value=""2008""[^>]*name=""(gridIR\$ctl\d+\$)txtInvoiceNo""").Groups(1).Value & "chkSelect")
-        b.Get(Text.RegularExpressions.Regex.Match(b.Html, "src='(Collection_Journal\.aspx[^']*)'").Groups(1).Value)
-        Assert.EndsWith("Project/ProjectJournal.aspx?jProjectID=PAY8", b.Url)
-        Assert.Matches("value=""PAY8""[^>]*name=""txtProjectID""", b.Html)
+        Using c = Chrome.SignIn(host)
+            c.Click("#tab_collection")
+            c.SwitchFrame("#f1")
+            c.SwitchFrame("#f1")
+            ' The screen's fixed toolbar table covers what lies below its first screenful: Refresh and the row are pressed through the page.
+            For Each press In {"document.getElementById('lnkRefresh')", "document.getElementById(document.querySelector(""input[name$='$txtInvoiceNo'][value='2008']"").id.replace('txtInvoiceNo', 'chkSelect'))"}
+                c.WaitFor("return document.readyState == 'complete' && " & press & " != null")
+                c.Run("window.leftPage = true; " & press & ".click()")
+                c.WaitFor("return !window.leftPage && document.readyState == 'complete'")
+            Next
+            c.SwitchFrame()
+            c.SwitchFrame("#f1")
+            c.SwitchFrame("#f2")
+            c.WaitFor("var t = document.getElementById('txtProjectID'); return /ProjectJournal\.aspx\?jProjectID=PAY8$/.test(location.href) && t != null && t.value == 'PAY8'")
+        End Using
     End Sub
 
     ' A time entry of 2 hours on project PAY4 submitted by employee emp, and its pending workflow item.

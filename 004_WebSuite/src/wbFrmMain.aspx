@@ -58,7 +58,7 @@
         <a id="tab_Statements" runat="server" href="javascript:pageLoad('Billing/Statements.aspx')">Statements</a>
         <a id="tab_retainerhistory" runat="server" href="javascript:pageLoad('Billing/RetainerHistory.aspx')">retainerhistory</a>
         <a id="tab_creditmemo" runat="server" href="javascript:pageLoad('Payments/CreditMemo.aspx')">creditmemo</a>
-        <a id="tab_collection" runat="server" href="javascript:pageLoad('CollectionInvoices.aspx')">collection</a>
+        <a id="tab_collection" runat="server" href="javascript:pageLoad('Collection.htm')">collection</a>
         <a id="tab_budget" runat="server">budget</a>
         <a id="tab_estimate" runat="server">estimate</a>
         <a id="tab_sfs" runat="server" href="javascript:pageLoad('FeeSchedule/ServiceFeeSchedule.aspx')">sfs</a>

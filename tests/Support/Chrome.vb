@@ -130,6 +130,11 @@ Public Class Chrome
         Return current
     End Function
 
+    ''' <summary>Goes into the frame the selector names in the current page, or back to the top page when none is named.</summary>
+    Public Sub SwitchFrame(Optional css As String = Nothing)
+        Send("POST", session & "/frame", New With {.id = If(css Is Nothing, Nothing, New Dictionary(Of String, Object) From {{"element-6066-11e4-a52e-4f735466cecf", Find(css)}})})
+    End Sub
+
     ''' <summary>Script errors the browser logged since the last call.</summary>
     Public Function Errors() As String()
         Return CType(Send("POST", session & "/se/log", New With {.type = "browser"}), Object()).Cast(Of Dictionary(Of String, Object)) _
