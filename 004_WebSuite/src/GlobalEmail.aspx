@@ -4,6 +4,7 @@
     <script src="INC/clientScripts.js" type="text/javascript"></script>
     <script src="includes/help.js" type="text/javascript"></script>
     <title>E-mail</title>
+<script type="text/javascript">function RefreshOpener() { document.forms[0].submit(); }</script>
 </HEAD>
 <body>
     <form id="form1" method="post" runat="server">
@@ -20,8 +21,8 @@
         <asp:TextBox id="txtSubject" runat="server" />
         <asp:TextBox id="txtTo" runat="server" />
         <asp:TextBox id="txtCC" runat="server" />
-        <asp:Panel id="pnlUserAttachments" runat="server"></asp:Panel>
-        <asp:TextBox id="txtMessage" runat="server" />
+        <asp:Panel id="pnlUserAttachments" runat="server" Height="20px"></asp:Panel>
+        <asp:TextBox id="txtMessage" runat="server" Height="240px" style="top:160px" />
         <asp:TextBox id="txtAttachment" runat="server" />
         <asp:Label id="lblTo" runat="server" />
         <asp:Label id="lblCC" runat="server" />

@@ -6,7 +6,9 @@
     <script src="../includes/help.js" type="text/javascript"></script>
     <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
-    <script src="../Shared/calendarDateInput_V3_2009.js" type="text/javascript"></script><title>Budget</title></head>
+    <script src="../Shared/calendarDateInput_V3_2009.js" type="text/javascript"></script><title>Budget</title>
+<script type="text/javascript">function RefreshOpener() { document.forms[0].submit(); }</script>
+</head>
 <body>
 <form id="Form1" method="post" runat="server">
 <asp:LinkButton ID="lnkAddNewActPnlEdit" runat="server">Add New Act Pnl Edit</asp:LinkButton>

@@ -8,6 +8,7 @@
     <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <script src="../Shared/calendarDateInput_V3_2009.js" type="text/javascript"></script>
     <title>Estimate</title>
+<script type="text/javascript">function RefreshOpener() { document.forms[0].submit(); }</script>
 </HEAD>
 <body>
     <form id="Form1" method="post" runat="server">

@@ -5,6 +5,7 @@
     <script src="../includes/help.js" type="text/javascript"></script>
     <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <title>Service Fee Schedule</title>
+<script type="text/javascript">function RefreshOpener() { document.forms[0].submit(); }</script>
 </head>
 <body>
     <form id="Form1" method="post" runat="server">

@@ -203,7 +203,8 @@ function LogoutNavigator() {
 function showSecurityAlert(name) { alert('You do not have the security rights to access ' + name + '. Please contact your System Administrator.'); }
 function OpenCustomizedPage(url, name, features) { var w = window.open(url, name, features); if (w) w.focus(); }
 function OpenWindow(url, name, features) { var w = window.open(url, name, features); if (w) w.focus(); }
-// A New pop-up (budget, estimate, clone) calls this on its opener when it saved: the screen loads again.
+// A pop-up (a clone, a new record) calls this on its opener when it saved: the screen loads again. A screen that takes
+// the pop-up's result on its post-back defines its own, which posts its form.
 function RefreshOpener() { location.href = location.href; }
 function PrintMe() { window.print(); }
 function PrintReport() { window.print(); }
