@@ -118,6 +118,25 @@ Public Class ProjectsTests
         Assert.Equal("$0.00", Value(b, "lblTotalAmtOwed"))
     End Sub
 
+    ' In the browser, a project's ID picked in the Project Center list opens its details with its totals.
+    <Fact>
+    Public Sub ProjectCenterListRowOpensItsDetailsInTheBrowser()
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('PCL1');
+                  INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectIsPhase) VALUES ('PCL1:', 'PCL1', 'Picked', 'Active', 0);
+                  INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, TEXtraWork, TEPosted)
+                    VALUES ('40000000-0000-0000-0000-000000000001', 'SUPERVISOR', 'PCL1:', current_date, 2, 2, 100, 50, 1, 0, 0, 0, -1, 0, 0);")
+        Using c = Chrome.SignIn(host)
+            c.Open("ProjectCenter/frmProjectCenterListView.aspx")
+            c.Run("document.getElementById('txtFind').value = ''")
+            c.Type("#txtFind", "PCL1:")
+            c.ClickAndWait("#cmdFind")
+            c.ClickAndWait("#gridProject > tbody > tr:nth-child(2) > td:nth-child(3)")
+            Assert.Contains("frmProjectCenterDetailsView.aspx", c.Url)
+            Assert.Equal("$200.00", c.Run("return document.getElementById('lblNetLaborBillAmt').value"))
+            Assert.Empty(c.Errors())
+        End Using
+    End Sub
+
     <Fact>
     Public Sub JournalAddsListsAndDeletesNotes()
         Dim b = WithProject("JRN1")

@@ -281,6 +281,10 @@ Partial Class ProjectCenter_frmProjectCenterListView
 
             If e.Item.Cells(2).Text = "&nbsp;" Then
                 CType(e.Item.FindControl("ImageP"), ImageButton).Attributes.Remove("onclick")
+            Else
+                ' The ID opens the project's details, which step Previous / Next from pRowindex through Session("TempTableProjectID").
+                e.Item.Cells(2).Attributes.Add("onclick", "javascript:window.location.href='frmProjectCenterDetailsView.aspx?RowIndexForSelection=" & CType(gridProject.PageSize * gridProject.CurrentPageIndex + e.Item.ItemIndex + 1, String) & "&ProjectID=" & System.Web.HttpUtility.UrlEncode(e.Item.Cells(2).Text) & "&CurrentPageNo=" & gridProject.CurrentPageIndex & "&pRowindex=" & e.Item.ItemIndex & "';")
+                e.Item.Cells(2).Attributes.Add("onMouseOver", "this.style.cursor='pointer'")
             End If
 
             If CType(e.Item.FindControl("ImageP"), ImageButton).ImageUrl = "~/images/treeLineImages/tminus.gif" Or CType(e.Item.FindControl("ImageP"), ImageButton).ImageUrl = "~/images/treeLineImages/tplus.gif" Then
