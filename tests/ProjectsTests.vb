@@ -152,6 +152,33 @@ Public Class ProjectsTests
         Assert.DoesNotContain(">Called the client</td>", b.Html)
     End Sub
 
+    ' In the browser, two notes saved from New are listed when the journal is viewed by their project for all periods
+    ' (the user has no saved journal settings, which would fill the boxes).
+    <Fact>
+    Public Sub JournalListsSavedNotesByProjectInTheBrowser()
+        host.Sql("DELETE FROM BQSTable WHERE ParamName LIKE '%_SUPERVISOR_PROJECTJ_SETTINGS';
+                  INSERT INTO Client (ClientID) VALUES ('JRNB'); INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus) VALUES ('JRNB1', 'JRNB', 'Journal', 'Active')")
+        Using c = Chrome.SignIn(host)
+            c.Open("Project/ProjectJournal.aspx")
+            c.ClickAndWait("#lnkNew")
+            c.Type("#txtProjID", "JRNB1")
+            c.ClickAndWait("#txtNewJournalNote") ' leaving the project box posts it back
+            c.Type("#txtNewJournalNote", "Called the client")
+            c.ClickAndWait("#lnkNewJournalSave")
+            c.ClickAndWait("#lnkNew") ' the project box keeps JRNB1
+            c.Type("#txtNewJournalNote", "Sent the plans")
+            c.ClickAndWait("#lnkNewJournalSave")
+            c.ClickAndWait("#ddViewBy option[value='Project']")
+            c.Type("#txtProjectID", "JRNB1")
+            c.ClickAndWait("#ddPeriod option[value='All']")
+            c.ClickAndWait("#lnkRefresh")
+            Dim grid = CStr(c.Run("return document.getElementById('grdProjectJournal').innerText"))
+            Assert.Contains("Called the client", grid)
+            Assert.Contains("Sent the plans", grid)
+            Assert.Empty(c.Errors())
+        End Using
+    End Sub
+
     <Fact>
     Public Sub JournalCategoryIsAdded()
         Dim b = host.SignIn()
