@@ -118,6 +118,25 @@ Public Class ProjectsTests
         Assert.Equal("$0.00", Value(b, "lblTotalAmtOwed"))
     End Sub
 
+    ' In the browser, a project's ID picked in the Project Center list opens its details with its totals.
+    <Fact>
+    Public Sub ProjectCenterListRowOpensItsDetailsInTheBrowser()
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('PCL1');
+                  INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectIsPhase) VALUES ('PCL1:', 'PCL1', 'Picked', 'Active', 0);
+                  INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, TEXtraWork, TEPosted)
+                    VALUES ('40000000-0000-0000-0000-000000000001', 'SUPERVISOR', 'PCL1:', current_date, 2, 2, 100, 50, 1, 0, 0, 0, -1, 0, 0);")
+        Using c = Chrome.SignIn(host)
+            c.Open("ProjectCenter/frmProjectCenterListView.aspx")
+            c.Run("document.getElementById('txtFind').value = ''")
+            c.Type("#txtFind", "PCL1:")
+            c.ClickAndWait("#cmdFind")
+            c.ClickAndWait("#gridProject > tbody > tr:nth-child(2) > td:nth-child(3)")
+            Assert.Contains("frmProjectCenterDetailsView.aspx", c.Url)
+            Assert.Equal("$200.00", c.Run("return document.getElementById('lblNetLaborBillAmt').value"))
+            Assert.Empty(c.Errors())
+        End Using
+    End Sub
+
     <Fact>
     Public Sub JournalAddsListsAndDeletesNotes()
         Dim b = WithProject("JRN1")
@@ -131,6 +150,33 @@ Public Class ProjectsTests
         b.Post("cmdDelete")
         b.Post("cmdRefresh", "txtProjectID", "JRN1:", "ddPeriod", "All")
         Assert.DoesNotContain(">Called the client</td>", b.Html)
+    End Sub
+
+    ' In the browser, two notes saved from New are listed when the journal is viewed by their project for all periods
+    ' (the user has no saved journal settings, which would fill the boxes).
+    <Fact>
+    Public Sub JournalListsSavedNotesByProjectInTheBrowser()
+        host.Sql("DELETE FROM BQSTable WHERE ParamName LIKE '%_SUPERVISOR_PROJECTJ_SETTINGS';
+                  INSERT INTO Client (ClientID) VALUES ('JRNB'); INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus) VALUES ('JRNB1', 'JRNB', 'Journal', 'Active')")
+        Using c = Chrome.SignIn(host)
+            c.Open("Project/ProjectJournal.aspx")
+            c.ClickAndWait("#lnkNew")
+            c.Type("#txtProjID", "JRNB1")
+            c.ClickAndWait("#txtNewJournalNote") ' leaving the project box posts it back
+            c.Type("#txtNewJournalNote", "Called the client")
+            c.ClickAndWait("#lnkNewJournalSave")
+            c.ClickAndWait("#lnkNew") ' the project box keeps JRNB1
+            c.Type("#txtNewJournalNote", "Sent the plans")
+            c.ClickAndWait("#lnkNewJournalSave")
+            c.ClickAndWait("#ddViewBy option[value='Project']")
+            c.Type("#txtProjectID", "JRNB1")
+            c.ClickAndWait("#ddPeriod option[value='All']")
+            c.ClickAndWait("#lnkRefresh")
+            Dim grid = CStr(c.Run("return document.getElementById('grdProjectJournal').innerText"))
+            Assert.Contains("Called the client", grid)
+            Assert.Contains("Sent the plans", grid)
+            Assert.Empty(c.Errors())
+        End Using
     End Sub
 
     <Fact>
