@@ -22,7 +22,8 @@ CREATE OR REPLACE FUNCTION citext_cmp(citext, citext) RETURNS integer IMMUTABLE 
 CREATE OR REPLACE FUNCTION citext_hash(citext) RETURNS integer IMMUTABLE STRICT PARALLEL SAFE LANGUAGE plpgsql AS 'BEGIN RETURN hashtext(lower(rtrim($1::text))); END';
 CREATE OR REPLACE FUNCTION citext_hash_extended(citext, bigint) RETURNS bigint IMMUTABLE STRICT PARALLEL SAFE LANGUAGE plpgsql AS 'BEGIN RETURN hashtextextended(lower(rtrim($1::text)), $2); END';
 
--- Dates plus/minus whole days, a date compared with date text, a date difference with days.
+-- Dates plus/minus whole days, a date compared with date text or with a whole number (days since 1/1/1900,
+-- as SQL Server converts it), a date difference with days.
 CREATE OR REPLACE FUNCTION ss_adddays(timestamp, integer) RETURNS timestamp IMMUTABLE LANGUAGE sql AS 'SELECT $1 + $2 * interval ''1 day''';
 CREATE OR REPLACE FUNCTION ss_subdays(timestamp, integer) RETURNS timestamp IMMUTABLE LANGUAGE sql AS 'SELECT $1 - $2 * interval ''1 day''';
 CREATE OPERATOR + (leftarg = timestamp, rightarg = integer, function = ss_adddays);
@@ -33,6 +34,8 @@ BEGIN
     n := n + 1;
     EXECUTE format('CREATE OR REPLACE FUNCTION ss_datecmp%s(timestamp, text) RETURNS boolean STABLE LANGUAGE sql AS %L', n, 'SELECT $1 ' || o || ' $2::timestamp');
     EXECUTE format('CREATE OPERATOR %s (leftarg = timestamp, rightarg = text, function = ss_datecmp%s)', o, n);
+    EXECUTE format('CREATE OR REPLACE FUNCTION ss_datenumcmp%s(timestamp, integer) RETURNS boolean IMMUTABLE LANGUAGE sql AS %L', n, 'SELECT $1 ' || o || ' ss_adddays(''1900-01-01'', $2)');
+    EXECUTE format('CREATE OPERATOR %s (leftarg = timestamp, rightarg = integer, function = ss_datenumcmp%s)', o, n);
     EXECUTE format('CREATE OR REPLACE FUNCTION ss_daycmp%s(interval, numeric) RETURNS boolean IMMUTABLE LANGUAGE sql AS %L', n, 'SELECT extract(epoch FROM $1) / 86400 ' || o || ' $2');
     EXECUTE format('CREATE OPERATOR %s (leftarg = interval, rightarg = numeric, function = ss_daycmp%s)', o, n);
   END LOOP;

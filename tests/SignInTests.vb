@@ -62,4 +62,21 @@ Public Class SignInTests
         Assert.Contains("Invalid", b.Text("lblMessage"))
         Assert.Contains("Days remaining = ", host.SignIn().Text("lblEvalMsg"))
     End Sub
+
+    ' Home's memorized-invoice check counts a schedule whose next date (its start plus the days processed) has come and is
+    ' not past its end date (a day number); the answer opens the list of due memorized invoices.
+    <Fact>
+    Public Sub ADueMemorizedInvoiceIsCountedOnHome()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('T36M', 'Recurring', 'Active') ON CONFLICT DO NOTHING;
+                  INSERT INTO RecurringSchedules (RecurringID, EmployeeID, ProjectID, IsInActive, ProcessCounter, StartDate, RecurOption, RecurValue)
+                  VALUES ('36000000-0000-0000-0000-000000000001', 'SUPERVISOR', 'T36M', 0, 1, current_date - 2, 2, current_date - 1 - date '1899-12-30')")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Home.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "CheckMemorizedInvoices")
+            Assert.Contains("window.open('Billing/MemorizedInvoicesList.aspx'", b.Html)
+        Finally
+            host.Sql("DELETE FROM RecurringSchedules WHERE RecurringID = '36000000-0000-0000-0000-000000000001'")
+        End Try
+    End Sub
 End Class
