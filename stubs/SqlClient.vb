@@ -26,15 +26,15 @@ Namespace Global.System.Data.SqlClient
             CommandText = cmdText
             Me.Connection = connection
         End Sub
-        Protected Friend Overrides Function NewReader(r As NpgsqlDataReader, cn As StandInConnection, names As Dictionary(Of String, String), side As NpgsqlConnection) As StandInReader
-            Return New SqlDataReader(r, cn, names, side)
+        Protected Friend Overrides Function NewReader(c As NpgsqlCommand, cn As StandInConnection, names As Dictionary(Of String, String), behavior As CommandBehavior) As StandInReader
+            Return New SqlDataReader(c, cn, names, behavior)
         End Function
     End Class
 
     Public Class SqlDataReader
         Inherits StandInReader
-        Friend Sub New(r As NpgsqlDataReader, cn As StandInConnection, names As Dictionary(Of String, String), side As NpgsqlConnection)
-            MyBase.New(r, cn, names, side)
+        Friend Sub New(c As NpgsqlCommand, cn As StandInConnection, names As Dictionary(Of String, String), behavior As CommandBehavior)
+            MyBase.New(c, cn, names, behavior)
         End Sub
     End Class
 

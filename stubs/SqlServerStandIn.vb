@@ -15,7 +15,6 @@ Namespace Global.SqlServerStandIn
         Private _cs As String = "", _db As String = "", _src As String = "", _jet As Boolean
         Friend Pg As NpgsqlConnection
         Friend PgConnectionString As String
-        Friend ActiveReader As StandInReader
         Friend DbNames As Dictionary(Of String, String)
 
         ' Databases set up in this process, with the spelling of their names (lower case -> as created).
@@ -377,7 +376,7 @@ Namespace Global.SqlServerStandIn
             End Get
         End Property
 
-        Protected Friend MustOverride Function NewReader(r As NpgsqlDataReader, cn As StandInConnection, names As Dictionary(Of String, String), side As NpgsqlConnection) As StandInReader
+        Protected Friend MustOverride Function NewReader(c As NpgsqlCommand, cn As StandInConnection, names As Dictionary(Of String, String), behavior As CommandBehavior) As StandInReader
 
         Public Overrides Sub Cancel()
         End Sub
@@ -390,17 +389,10 @@ Namespace Global.SqlServerStandIn
         End Function
 
         ' The PostgreSQL command: rewritten SQL, "?" parameters in order as @p1.., named ones by name.
-        ' While a reader is open on the connection it runs on a second one, as SQLOLEDB does.
-        Private Function Build(ByRef rw As TSqlRewriter, ByRef side As NpgsqlConnection) As NpgsqlCommand
+        Private Function Build(ByRef rw As TSqlRewriter) As NpgsqlCommand
             rw = New TSqlRewriter(CommandText)
-            Dim pc = Connection.Pg
-            If Connection.ActiveReader IsNot Nothing AndAlso Not Connection.ActiveReader.IsClosed Then
-                side = New NpgsqlConnection(Connection.PgConnectionString)
-                side.Open()
-                pc = side
-            End If
-            Dim c As New NpgsqlCommand(rw.Sql, pc) With {.CommandTimeout = CommandTimeout}
-            If side Is Nothing AndAlso DbTransaction IsNot Nothing Then c.Transaction = CType(DbTransaction, NpgsqlTransaction)
+            Dim c As New NpgsqlCommand(rw.Sql, Connection.Pg) With {.CommandTimeout = CommandTimeout}
+            If DbTransaction IsNot Nothing Then c.Transaction = CType(DbTransaction, NpgsqlTransaction)
             If CommandType = CommandType.StoredProcedure Then c.CommandType = CommandType.StoredProcedure
             For i = 0 To _params.Count - 1
                 Dim p = CType(_params(i), StandInParameter)
@@ -411,17 +403,15 @@ Namespace Global.SqlServerStandIn
         End Function
 
         Private Function Run(Of T)(f As Func(Of NpgsqlCommand, T)) As T
-            Dim rw As TSqlRewriter = Nothing, side As NpgsqlConnection = Nothing
+            Dim rw As TSqlRewriter = Nothing
             Try
-                Using c = Build(rw, side)
+                Using c = Build(rw)
                     Dim r = f(c)
                     If rw.DdlNames.Count > 0 Then Connection.RecordNames(c.Connection, rw.DdlNames)
                     Return r
                 End Using
             Catch ex As NpgsqlException
                 Throw Connection.Failure(ex)
-            Finally
-                If side IsNot Nothing Then side.Dispose()
             End Try
         End Function
 
@@ -442,40 +432,78 @@ Namespace Global.SqlServerStandIn
         End Function
 
         Protected Overrides Function ExecuteDbDataReader(behavior As CommandBehavior) As DbDataReader
-            Dim rw As TSqlRewriter = Nothing, side As NpgsqlConnection = Nothing
+            Dim rw As TSqlRewriter = Nothing
             Try
-                Dim c = Build(rw, side)
-                Dim r = NewReader(c.ExecuteReader(behavior), Connection, rw.Names, side)
-                If side Is Nothing Then Connection.ActiveReader = r
-                Return r
+                Dim c = Build(rw)
+                Return NewReader(c, Connection, rw.Names, behavior)
             Catch ex As NpgsqlException
-                If side IsNot Nothing Then side.Dispose()
                 Throw Connection.Failure(ex)
             End Try
         End Function
     End Class
 
-    ' Hands columns back under the names the SQL (or the schema script) spells.
+    ' Hands columns back under the names the SQL (or the schema script) spells. The rows are read in full when the
+    ' command runs (the data files are small), so that the connection is free for the next command at once, read
+    ' or not, closed or not: SQLOLEDB runs a command given while a result is still being read on an extra connection
+    ' that goes with that result, and code written for it leaves readers open.
     Public MustInherit Class StandInReader
         Inherits DbDataReader
 
-        Private ReadOnly _r As NpgsqlDataReader, _cn As StandInConnection, _names As Dictionary(Of String, String), _side As NpgsqlConnection
+        Private ReadOnly _c As NpgsqlCommand, _cn As StandInConnection, _names As Dictionary(Of String, String), _behavior As CommandBehavior
+        Private ReadOnly _results As New List(Of Result)
+        Private _at As Integer, _row As Integer = -1, _closed As Boolean, _affected As Integer
 
-        Protected Sub New(r As NpgsqlDataReader, cn As StandInConnection, names As Dictionary(Of String, String), side As NpgsqlConnection)
-            _r = r : _cn = cn : _names = names : _side = side
+        ' A result: its columns' names (as spelled), types and type names, and its rows.
+        Private Class Result
+            Public ReadOnly Names As New List(Of String), Types As New List(Of Type), TypeNames As New List(Of String), Rows As New List(Of Object())
+        End Class
+
+        Protected Sub New(c As NpgsqlCommand, cn As StandInConnection, names As Dictionary(Of String, String), behavior As CommandBehavior)
+            _c = c : _cn = cn : _names = names : _behavior = behavior
+            Using r = Execute(CommandBehavior.Default)
+                Do
+                    Dim res As New Result
+                    For i = 0 To r.FieldCount - 1
+                        res.Names.Add(cn.MapName(r.GetName(i), names)) : res.Types.Add(r.GetFieldType(i)) : res.TypeNames.Add(r.GetDataTypeName(i))
+                    Next
+                    While r.Read()
+                        Dim row(r.FieldCount - 1) As Object
+                        r.GetValues(row)
+                        res.Rows.Add(row)
+                    End While
+                    _results.Add(res)
+                Loop While r.NextResult()
+                _affected = r.RecordsAffected
+            End Using
         End Sub
 
+        ' The command on PostgreSQL; the connection is closed with this reader (CloseConnection), not with Npgsql's.
+        Private Function Execute(extra As CommandBehavior) As NpgsqlDataReader
+            Return _c.ExecuteReader((_behavior And Not CommandBehavior.CloseConnection) Or extra)
+        End Function
+
+        Private ReadOnly Property Current As Result
+            Get
+                Return _results(_at)
+            End Get
+        End Property
+
         Public Overrides Sub Close()
-            _r.Close()
-            If _side IsNot Nothing Then _side.Dispose()
+            _closed = True
+            If (_behavior And CommandBehavior.CloseConnection) <> 0 Then _cn.Close()
         End Sub
 
         Public Overrides Function GetName(ordinal As Integer) As String
-            Return _cn.MapName(_r.GetName(ordinal), _names)
+            Return Current.Names(ordinal)
         End Function
 
+        ' Read again, without rows, when asked for (DataTable.Load, FillSchema, a command builder).
         Public Overrides Function GetSchemaTable() As DataTable
-            Dim t = _r.GetSchemaTable()
+            Dim t As DataTable
+            Using r = Execute(CommandBehavior.SchemaOnly)
+                For i = 1 To _at : r.NextResult() : Next
+                t = r.GetSchemaTable()
+            End Using
             If t Is Nothing Then Return Nothing
             For i = 0 To t.Rows.Count - 1
                 Dim row = t.Rows(i)
@@ -490,7 +518,7 @@ Namespace Global.SqlServerStandIn
         End Function
 
         Public Overrides Function GetValue(ordinal As Integer) As Object
-            Return _r.GetValue(ordinal)
+            Return Current.Rows(_row)(ordinal)
         End Function
 
         Public Overrides Function GetValues(values() As Object) As Integer
@@ -512,7 +540,9 @@ Namespace Global.SqlServerStandIn
         End Property
 
         Public Overrides Function GetOrdinal(name As String) As Integer
-            Return _r.GetOrdinal(name)
+            Dim i = Current.Names.FindIndex(Function(n) String.Equals(n, name, StringComparison.OrdinalIgnoreCase))
+            If i < 0 Then Throw New IndexOutOfRangeException(name)
+            Return i
         End Function
 
         Public Overrides Function GetDecimal(ordinal As Integer) As Decimal
@@ -525,43 +555,46 @@ Namespace Global.SqlServerStandIn
 
         Public Overrides ReadOnly Property Depth As Integer
             Get
-                Return _r.Depth
+                Return 0
             End Get
         End Property
         Public Overrides ReadOnly Property FieldCount As Integer
             Get
-                Return _r.FieldCount
+                Return Current.Names.Count
             End Get
         End Property
         Public Overrides ReadOnly Property HasRows As Boolean
             Get
-                Return _r.HasRows
+                Return Current.Rows.Count > 0
             End Get
         End Property
         Public Overrides ReadOnly Property IsClosed As Boolean
             Get
-                Return _r.IsClosed
+                Return _closed
             End Get
         End Property
         Public Overrides ReadOnly Property RecordsAffected As Integer
             Get
-                Return _r.RecordsAffected
+                Return _affected
             End Get
         End Property
         Public Overrides Function Read() As Boolean
-            Return _r.Read()
+            _row = Math.Min(_row + 1, Current.Rows.Count)
+            Return _row < Current.Rows.Count
         End Function
         Public Overrides Function NextResult() As Boolean
-            Return _r.NextResult()
+            If _at + 1 >= _results.Count Then Return False
+            _at += 1 : _row = -1
+            Return True
         End Function
         Public Overrides Function IsDBNull(ordinal As Integer) As Boolean
-            Return _r.IsDBNull(ordinal)
+            Return TypeOf GetValue(ordinal) Is DBNull
         End Function
         Public Overrides Function GetFieldType(ordinal As Integer) As Type
-            Return _r.GetFieldType(ordinal)
+            Return Current.Types(ordinal)
         End Function
         Public Overrides Function GetDataTypeName(ordinal As Integer) As String
-            Return _r.GetDataTypeName(ordinal)
+            Return Current.TypeNames(ordinal)
         End Function
         Public Overrides Function GetEnumerator() As IEnumerator
             Return New DbEnumerator(Me)
@@ -573,16 +606,16 @@ Namespace Global.SqlServerStandIn
             Return Convert.ToByte(GetValue(ordinal))
         End Function
         Public Overrides Function GetBytes(ordinal As Integer, dataOffset As Long, buffer() As Byte, bufferOffset As Integer, length As Integer) As Long
-            Return _r.GetBytes(ordinal, dataOffset, buffer, bufferOffset, length)
+            Return CopyOut(CType(GetValue(ordinal), Byte()), dataOffset, buffer, bufferOffset, length)
         End Function
         Public Overrides Function GetChar(ordinal As Integer) As Char
-            Return _r.GetChar(ordinal)
+            Return GetString(ordinal)(0)
         End Function
         Public Overrides Function GetChars(ordinal As Integer, dataOffset As Long, buffer() As Char, bufferOffset As Integer, length As Integer) As Long
-            Return _r.GetChars(ordinal, dataOffset, buffer, bufferOffset, length)
+            Return CopyOut(GetString(ordinal).ToCharArray(), dataOffset, buffer, bufferOffset, length)
         End Function
         Public Overrides Function GetDateTime(ordinal As Integer) As Date
-            Return _r.GetDateTime(ordinal)
+            Return Convert.ToDateTime(GetValue(ordinal))
         End Function
         Public Overrides Function GetDouble(ordinal As Integer) As Double
             Return Convert.ToDouble(GetValue(ordinal))
@@ -591,7 +624,7 @@ Namespace Global.SqlServerStandIn
             Return Convert.ToSingle(GetValue(ordinal))
         End Function
         Public Overrides Function GetGuid(ordinal As Integer) As Guid
-            Return _r.GetGuid(ordinal)
+            Return CType(GetValue(ordinal), Guid)
         End Function
         Public Overrides Function GetInt16(ordinal As Integer) As Short
             Return Convert.ToInt16(GetValue(ordinal))
@@ -601,6 +634,13 @@ Namespace Global.SqlServerStandIn
         End Function
         Public Overrides Function GetInt64(ordinal As Integer) As Long
             Return Convert.ToInt64(GetValue(ordinal))
+        End Function
+        ' GetBytes, GetChars: the whole length when no buffer is given, else what was copied from dataOffset on.
+        Private Shared Function CopyOut(value As Array, dataOffset As Long, buffer As Array, bufferOffset As Integer, length As Integer) As Long
+            If buffer Is Nothing Then Return value.Length
+            Dim n = CInt(Math.Max(0, Math.Min(length, value.Length - dataOffset)))
+            Array.Copy(value, dataOffset, buffer, bufferOffset, n)
+            Return n
         End Function
     End Class
 

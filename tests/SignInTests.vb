@@ -79,4 +79,26 @@ Public Class SignInTests
             host.Sql("DELETE FROM RecurringSchedules WHERE RecurringID = '36000000-0000-0000-0000-000000000001'")
         End Try
     End Sub
+
+    ''' <summary>The connections PostgreSQL has open on the data file (this query's own included).</summary>
+    Private Function Connections() As Integer
+        Return CInt(host.Sql("SELECT count(*) FROM pg_stat_activity WHERE datname = current_database()"))
+    End Function
+
+    ''' <summary>Home as a browser shows it: the page, and the messages and reminders its script fetches.</summary>
+    Private Shared Sub ViewHome(b As Browser)
+        b.Get("Home.aspx")
+        b.Get("MultiPurposeAJAXFunctions.aspx?operation=GETMESSAGEDATA")
+        b.Get("MultiPurposeAJAXFunctions.aspx?operation=GETREMINDERDATA")
+    End Sub
+
+    ' The reminders leave a dozen readers open on the session's connection; none of them keeps a connection.
+    <Fact>
+    Public Sub HomeViewedTwentyTimesLeavesTheConnectionCountWhereItWas()
+        Dim b = host.SignIn()
+        ViewHome(b)
+        Dim before = Connections()
+        For i = 1 To 20 : ViewHome(b) : Next
+        Assert.InRange(Connections(), 0, before + 3)
+    End Sub
 End Class
