@@ -173,8 +173,18 @@ Namespace Global.SqlServerStandIn
             Return t
         End Function
 
+        ' Dispose(False) is the finalizer's: a connection the program drops without closing goes back to the pool
+        ' when it is collected, as OleDb's does. Its Npgsql connection is still held by Npgsql's pool, so it is
+        ' whole then; an exception there would end the process.
         Protected Overrides Sub Dispose(disposing As Boolean)
-            If disposing AndAlso Pg IsNot Nothing Then Pg.Dispose()
+            If disposing AndAlso Pg IsNot Nothing Then
+                Pg.Dispose()
+            ElseIf Pg IsNot Nothing Then
+                Try
+                    Pg.Close()
+                Catch ex As Exception
+                End Try
+            End If
             MyBase.Dispose(disposing)
         End Sub
     End Class

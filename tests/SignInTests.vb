@@ -101,4 +101,25 @@ Public Class SignInTests
         For i = 1 To 20 : ViewHome(b) : Next
         Assert.InRange(Connections(), 0, before + 3)
     End Sub
+
+    ' Logout drops the session's connection without closing it (the program's own rule): it is freed when the server
+    ' collects it, which the server does as its memory fills. After 30 cycles two large posts fill it; the next 20
+    ' sign-ins then take up the freed connections.
+    <Fact>
+    Public Sub TwentySignInLogoutCyclesLeaveTheConnectionCountWhereItWas()
+        Dim b = host.SignIn()
+        Dim cycle = Sub()
+                        b.Get("wbFrmMain.aspx")
+                        b.Post(Nothing, "__EVENTTARGET", "lnkLogOut")
+                        b.Post("cmdOK", "txtID", "supervisor", "txtPW", "supervisor")
+                        ViewHome(b)
+                    End Sub
+        For i = 1 To 30 : cycle() : Next
+        b.Get("Home.aspx")
+        b.Post(Nothing, "pad", New String("x"c, 16 << 20))
+        b.Post(Nothing, "pad", New String("x"c, 16 << 20))
+        Dim before = Connections()
+        For i = 1 To 20 : cycle() : Next
+        Assert.InRange(Connections(), 0, before + 3)
+    End Sub
 End Class
