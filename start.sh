@@ -53,4 +53,4 @@ http { access_log off; client_max_body_size 50m;
 CONF
 nginx -c "$run/nginx.conf"
 for i in $(seq 90); do case $(curl -s -o /dev/null -w "%{http_code}" "http://127.0.0.1:$WEBSUITE_PORT/") in 000|502) sleep 1;; *) break;; esac; done
-echo "WebSuite: http://127.0.0.1:$WEBSUITE_PORT/  (set-up: http://127.0.0.1:$WEBSUITE_PORT/Admin/frmStartupOptions.aspx)"
+echo "WebSuite: http://127.0.0.1:$WEBSUITE_PORT/Default.aspx"
