@@ -62,4 +62,64 @@ Public Class SignInTests
         Assert.Contains("Invalid", b.Text("lblMessage"))
         Assert.Contains("Days remaining = ", host.SignIn().Text("lblEvalMsg"))
     End Sub
+
+    ' Home's memorized-invoice check counts a schedule whose next date (its start plus the days processed) has come and is
+    ' not past its end date (a day number); the answer opens the list of due memorized invoices.
+    <Fact>
+    Public Sub ADueMemorizedInvoiceIsCountedOnHome()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('T36M', 'Recurring', 'Active') ON CONFLICT DO NOTHING;
+                  INSERT INTO RecurringSchedules (RecurringID, EmployeeID, ProjectID, IsInActive, ProcessCounter, StartDate, RecurOption, RecurValue)
+                  VALUES ('36000000-0000-0000-0000-000000000001', 'SUPERVISOR', 'T36M', 0, 1, current_date - 2, 2, current_date - 1 - date '1899-12-30')")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Home.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "CheckMemorizedInvoices")
+            Assert.Contains("window.open('Billing/MemorizedInvoicesList.aspx'", b.Html)
+        Finally
+            host.Sql("DELETE FROM RecurringSchedules WHERE RecurringID = '36000000-0000-0000-0000-000000000001'")
+        End Try
+    End Sub
+
+    ''' <summary>The connections PostgreSQL has open on the data file (this query's own included).</summary>
+    Private Function Connections() As Integer
+        Return CInt(host.Sql("SELECT count(*) FROM pg_stat_activity WHERE datname = current_database()"))
+    End Function
+
+    ''' <summary>Home as a browser shows it: the page, and the messages and reminders its script fetches.</summary>
+    Private Shared Sub ViewHome(b As Browser)
+        b.Get("Home.aspx")
+        b.Get("MultiPurposeAJAXFunctions.aspx?operation=GETMESSAGEDATA")
+        b.Get("MultiPurposeAJAXFunctions.aspx?operation=GETREMINDERDATA")
+    End Sub
+
+    ' The reminders leave a dozen readers open on the session's connection; none of them keeps a connection.
+    <Fact>
+    Public Sub HomeViewedTwentyTimesLeavesTheConnectionCountWhereItWas()
+        Dim b = host.SignIn()
+        ViewHome(b)
+        Dim before = Connections()
+        For i = 1 To 20 : ViewHome(b) : Next
+        Assert.InRange(Connections(), 0, before + 3)
+    End Sub
+
+    ' Logout drops the session's connection without closing it (the program's own rule): it is freed when the server
+    ' collects it, which the server does as its memory fills. After 30 cycles two large posts fill it; the next 20
+    ' sign-ins then take up the freed connections.
+    <Fact>
+    Public Sub TwentySignInLogoutCyclesLeaveTheConnectionCountWhereItWas()
+        Dim b = host.SignIn()
+        Dim cycle = Sub()
+                        b.Get("wbFrmMain.aspx")
+                        b.Post(Nothing, "__EVENTTARGET", "lnkLogOut")
+                        b.Post("cmdOK", "txtID", "supervisor", "txtPW", "supervisor")
+                        ViewHome(b)
+                    End Sub
+        For i = 1 To 30 : cycle() : Next
+        b.Get("Home.aspx")
+        b.Post(Nothing, "pad", New String("x"c, 16 << 20))
+        b.Post(Nothing, "pad", New String("x"c, 16 << 20))
+        Dim before = Connections()
+        For i = 1 To 20 : cycle() : Next
+        Assert.InRange(Connections(), 0, before + 3)
+    End Sub
 End Class
