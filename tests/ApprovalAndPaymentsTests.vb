@@ -80,7 +80,7 @@ Public Class ApprovalAndPaymentsTests
         Assert.DoesNotContain("value=""2003""", b.Html)
     End Sub
 
-    ' The collections tab shows the screen with the journal frame beside it; a row picked in the browser opens its project's journal there.
+    ' The collections tab shows the screen with the journal frame beside it; a period, Refresh and a row clicked in the browser open the row's project journal there.
     <Fact>
     Public Sub CollectionsRowOpensItsProjectsJournal()
         SeedInvoice(8)
@@ -88,12 +88,10 @@ Public Class ApprovalAndPaymentsTests
             c.Click("#tab_collection")
             c.SwitchFrame("#f1")
             c.SwitchFrame("#f1")
-            ' The screen's fixed toolbar table covers what lies below its first screenful: Refresh and the row are pressed through the page.
-            For Each press In {"document.getElementById('lnkRefresh')", "document.getElementById(document.querySelector(""input[name$='$txtInvoiceNo'][value='2008']"").id.replace('txtInvoiceNo', 'chkSelect'))"}
-                c.WaitFor("return document.readyState == 'complete' && " & press & " != null")
-                c.Run("window.leftPage = true; " & press & ".click()")
-                c.WaitFor("return !window.leftPage && document.readyState == 'complete'")
-            Next
+            c.WaitFor("return document.readyState == 'complete' && document.getElementById('lnkRefresh') != null")
+            c.ClickAndWait("#ddPTOPeriod option[value='This Month']")
+            c.ClickAndWait("#lnkRefresh")
+            c.ClickAndWait("#" & CStr(c.Run("return document.querySelector(""input[name$='$txtInvoiceNo'][value='2008']"").id.replace('txtInvoiceNo', 'chkSelect')")))
             c.SwitchFrame()
             c.SwitchFrame("#f1")
             c.SwitchFrame("#f2")

@@ -284,8 +284,9 @@
         </div>
 
 
-
-<%-- Controls the code-behind declares (filters, toolbar, invoice grid, statistics) --%>
+</div></div></td></tr></table>
+<%-- Controls the code-behind declares (filters, toolbar, invoice grid, statistics): below the fixed toolbar table (97% of the window high) and drawn over it as the page scrolls --%>
+<div style="position: relative; top: 97vh; background-color: #ffffff">
 <asp:LinkButton ID="lnkProjectManager" runat="server" Text="ProjectManager" />
 <asp:ImageButton ID="cmdSWPreview" runat="server" />
 <asp:LinkButton ID="lnkSWPreview" runat="server" Text="SWPreview" />
@@ -457,6 +458,7 @@
 </Columns>
 </asp:DataGrid>
 <asp:DataGrid ID="grdPaymentHistory" runat="server" />
+</div>
     </form>
 </body>
 </HTML>
