@@ -69,4 +69,20 @@ Public Class EstimateTests
         End Using
         Assert.Equal("12.0000|100.0000", host.Sql("SELECT BAHours || '|' || BARate FROM BudgetActivity WHERE BudgetID = 'ES-37'"))
     End Sub
+
+    ' The activity box's type-ahead lists the codes that start with what was typed.
+    <Fact>
+    Public Sub EstimateActivityBoxListsTheCodesTyped()
+        Dim b = host.SignIn()
+        b.Get("Estimate/NewEstimate.aspx?CreatedBy=SUPERVISOR")
+        b.Post("cmdNewOk", "txtID", "ES-TA", "txtDesc", "Type-ahead estimate")
+        Using c = Chrome.SignIn(host)
+            c.Open("Estimate/Estimate.aspx")
+            c.ClickAndWait("#lnkAddNewAct")
+            c.Type("#txtact", "GEN:V")
+            c.WaitFor("var l = document.getElementById('lstMatch'); return l != null && l.style.display != 'none' && l.options.length == 1")
+            Assert.Equal("GEN:VAC |. Vacation", c.Run("return document.getElementById('lstMatch').options[0].text"))
+            Assert.Empty(c.Errors())
+        End Using
+    End Sub
 End Class

@@ -92,6 +92,21 @@ Partial Public Class Estimate
             ddEstimateId.DataTextField = "myText"
             ddEstimateId.DataSource = gf_GetDataTable(Session("cnGlobal"), sSql, 1, 10, Session("MaximumRecords"), True)
             ddEstimateId.DataBind()
+
+            ' The type-ahead boxes (GetItemsEstimate) read these tables, as Budget's read its own: the code and its description in a column ID.
+            Dim lsSql() As String
+            If UCase(Session("gs_DataProvider")) = "SQL" Then
+                lsSql = {"SELECT ActivityID + ' |. ' + coalesce(ActivityDescription,'') as ID FROM Activity WHERE IsInActive = 0",
+                         "SELECT ExpID + ' |. ' + coalesce(ExpDescription,'') as ID FROM Expense WHERE IsInActive = 0",
+                         "SELECT EmployeeID + ' |. ' + coalesce(EmpLName,'') + ' |. ' + coalesce(EmpFName,'') as ID FROM Employee WHERE Status = 'Active' AND IsSub = 0"}
+            Else
+                lsSql = {"SELECT ActivityID & "" |. "" & ActivityDescription as ID FROM Activity WHERE IsInActive = 0",
+                         "SELECT ExpID & "" |. "" & ExpDescription as ID FROM Expense WHERE IsInActive = 0",
+                         "SELECT EmployeeID & "" |. "" & EmpLName & "" |. "" & EmpFName as ID FROM Employee WHERE Status = 'Active' AND IsSub = 0"}
+            End If
+            Session("EstimateActTableAJAX") = gf_GetDataTable(Session("cnGlobal"), lsSql(0), 1, 10, Session("MaximumRecords"), True)
+            Session("EstimateExpTableAJAX") = gf_GetDataTable(Session("cnGlobal"), lsSql(1), 1, 10, Session("MaximumRecords"), True)
+            Session("EstimateEmployeeTableAJAX") = gf_GetDataTable(Session("cnGlobal"), lsSql(2), 1, 10, Session("MaximumRecords"), True)
         Catch ex As Exception
         End Try
     End Sub

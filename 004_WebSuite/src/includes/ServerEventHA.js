@@ -85,7 +85,7 @@ function GetItemsEmpClone(txt, e) { GetItems(txt, e, 'EmpCloneData', true); }
 function GetItemsProjClone(txt, e) { GetItems(txt, e, 'ProjCloneData', true); }
 function GetItemsBR(txt, viewBy, e) { GetItems(txt, e, 'BRTableAjax', true); }
 function GetItemsBudget(txt, listId, e) { GetItems(txt, e, gs_TypeAheadTables[txt.id], true, null, null, listId); }
-function GetItemsEstimate(txt, listId, e) { GetItems(txt, e, { txtact: 'EstimateServTb', txtExp: 'EstimateExpTb', txtcreatedby: 'BudgetEmployeeTableAJAX' }[txt.id], true, null, null, listId); }
+function GetItemsEstimate(txt, listId, e) { GetItems(txt, e, { txtact: 'EstimateActTableAJAX', txtExp: 'EstimateExpTableAJAX', txtcreatedby: 'EstimateEmployeeTableAJAX' }[txt.id], true, null, null, listId); }
 function GetItemsIR(txt, listId, e) { GetItems(txt, e, gs_TypeAheadTables[txt.id], true, null, null, listId); }
 function GetItemsFS(txt, kind, e) { GetItems(txt, e, { Emp: 'FeeSchSEmpTable', Exp: 'FeeSchExpTable', Act: 'FeeSchActivityTable' }[kind], true); }
 function GetItemsPC(txt, e, snName, flts) { GetItems(txt, e, snName || 'ProjCtrl2Proj', flts); }
