@@ -20,8 +20,8 @@
         <asp:TextBox id="txtSubject" runat="server" />
         <asp:TextBox id="txtTo" runat="server" />
         <asp:TextBox id="txtCC" runat="server" />
-        <asp:Panel id="pnlUserAttachments" runat="server"></asp:Panel>
-        <asp:TextBox id="txtMessage" runat="server" />
+        <asp:Panel id="pnlUserAttachments" runat="server" Height="24px"></asp:Panel>
+        <asp:TextBox id="txtMessage" runat="server" Height="200px" style="top: 0px" />
         <asp:TextBox id="txtAttachment" runat="server" />
         <asp:Label id="lblTo" runat="server" />
         <asp:Label id="lblCC" runat="server" />
