@@ -115,4 +115,21 @@ Public Class FrameTasksMailTests
         other.Post("btnSend", "txtTo", "t28r@acme.test")
         Assert.Contains("alert('Unable to send email", other.Html)
     End Sub
+
+    ' A file attached through the upload pop-up is listed, ticked, on the e-mail.
+    <Fact>
+    Public Sub AFileAttachedToAnEmailIsListed()
+        Dim note = Path.Combine(Path.GetTempPath(), "t37note.txt")
+        File.WriteAllText(note, "note")
+        Using c = Chrome.SignIn(host)
+            c.Open("GlobalEmail.aspx?EmailType=0&FileName=Nothing&EasyName=T37%20attach")
+            c.Click("#lnkAttach")
+            Dim main = c.SwitchWindow()
+            c.Type("#myFile", note)
+            c.Click("#cmdAttach")
+            c.SwitchWindow(main)
+            c.WaitFor("var x = document.querySelector('#pnlUserAttachments input'); return x != null && x.checked && x.parentNode.textContent.indexOf('t37note') >= 0")
+            Assert.Empty(c.Errors())
+        End Using
+    End Sub
 End Class

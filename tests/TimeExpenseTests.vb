@@ -200,4 +200,21 @@ Public Class TimeExpenseTests
             Assert.Empty(c.Errors())
         End Using
     End Sub
+
+    ' New → OK: the pop-up closes and the budget screen shows the new budget, not the first one.
+    <Fact>
+    Public Sub NewBudgetIsShownWhenItsPopUpCloses()
+        host.Sql("INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate) VALUES ('AA-37', 'First budget', 'Active', 0) ON CONFLICT DO NOTHING")
+        Using c = Chrome.SignIn(host)
+            c.Open("Budget/Budget.aspx")
+            c.Click("#lnkNew")
+            Dim main = c.SwitchWindow()
+            c.Type("#txtNewID", "TB-NEW")
+            c.Type("#txtNewDesc", "Pop-up budget")
+            c.Click("#cmdNewOk")
+            c.SwitchWindow(main)
+            c.WaitFor("var d = document.getElementById('ddBudgetId'); return d != null && d.value == 'TB-NEW'")
+            Assert.Empty(c.Errors())
+        End Using
+    End Sub
 End Class

@@ -203,8 +203,8 @@ function LogoutNavigator() {
 function showSecurityAlert(name) { alert('You do not have the security rights to access ' + name + '. Please contact your System Administrator.'); }
 function OpenCustomizedPage(url, name, features) { var w = window.open(url, name, features); if (w) w.focus(); }
 function OpenWindow(url, name, features) { var w = window.open(url, name, features); if (w) w.focus(); }
-// A New pop-up (budget, estimate, clone) calls this on its opener when it saved: the screen loads again.
-function RefreshOpener() { location.href = location.href; }
+// A New pop-up (budget, estimate, clone) calls this on its opener when it saved: the screen posts back, where its code picks up what the pop-up left.
+function RefreshOpener() { document.forms[0].submit(); }
 function PrintMe() { window.print(); }
 function PrintReport() { window.print(); }
 function ff_PrintLog(id) { var d = gf_El(id), w = window.open('', 'PrintLog'); w.document.write(d ? d.innerHTML : ''); w.document.close(); w.print(); }
