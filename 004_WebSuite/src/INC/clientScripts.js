@@ -185,11 +185,11 @@ function ShowTooltipOnJOINTINV(ids, e) { var src = (e || window.event); src = sr
 function gf_SetDDLToolTip(ddl) { if (ddl.selectedIndex >= 0) ddl.title = ddl.options[ddl.selectedIndex].text; }
 
 // ---- messages and confirmations ----
-// 'MID' (a saved or done message) shows in the page without stopping it or catching clicks; any other message is an alert.
+// 'MID' (a saved or done message) shows in the page without stopping it; any other message is an alert.
 function gf_DisplayUpdateAddMessage(msg, kind) {
     if (kind != 'MID' || !document.body) { alert(msg); return; }
     var d = gf_El('divUpdateAddMessage');
-    if (!d) { d = document.createElement('div'); d.id = 'divUpdateAddMessage'; d.style.cssText = 'position:fixed;top:0;left:40%;padding:4px 12px;background:#ffffc0;border:1px solid #999;z-index:3000;pointer-events:none'; document.body.appendChild(d); }
+    if (!d) { d = document.createElement('div'); d.id = 'divUpdateAddMessage'; d.style.cssText = 'position:fixed;top:0;left:40%;padding:4px 12px;background:#ffffc0;border:1px solid #999;z-index:3000'; document.body.appendChild(d); }
     d.innerHTML = ''; d.appendChild(document.createTextNode(msg)); d.style.display = '';
     setTimeout(function () { d.style.display = 'none'; }, 5000);
 }
@@ -203,9 +203,8 @@ function LogoutNavigator() {
 function showSecurityAlert(name) { alert('You do not have the security rights to access ' + name + '. Please contact your System Administrator.'); }
 function OpenCustomizedPage(url, name, features) { var w = window.open(url, name, features); if (w) w.focus(); }
 function OpenWindow(url, name, features) { var w = window.open(url, name, features); if (w) w.focus(); }
-// A pop-up (a clone, a new record) calls this on its opener when it saved: the screen loads again. A screen that takes
-// the pop-up's result on its post-back defines its own, which posts its form.
-function RefreshOpener() { location.href = location.href; }
+// A New pop-up (budget, estimate, clone) calls this on its opener when it saved: the screen posts back, where its code picks up what the pop-up left.
+function RefreshOpener() { document.forms[0].submit(); }
 function PrintMe() { window.print(); }
 function PrintReport() { window.print(); }
 function ff_PrintLog(id) { var d = gf_El(id), w = window.open('', 'PrintLog'); w.document.write(d ? d.innerHTML : ''); w.document.close(); w.print(); }
