@@ -64,19 +64,24 @@ Public Class SignInTests
     End Sub
 
     ' Home's memorized-invoice check counts a schedule whose next date (its start plus the days processed) has come and is
-    ' not past its end date (a day number); the answer opens the list of due memorized invoices.
+    ' not past its end date (a day number); the answer opens the list of due memorized invoices, which lists it and not a
+    ' schedule whose days processed have reached its repeat.
     <Fact>
-    Public Sub ADueMemorizedInvoiceIsCountedOnHome()
+    Public Sub ADueMemorizedInvoiceIsListedByThePopUpHomeOpens()
         host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('T36M', 'Recurring', 'Active') ON CONFLICT DO NOTHING;
-                  INSERT INTO RecurringSchedules (RecurringID, EmployeeID, ProjectID, IsInActive, ProcessCounter, StartDate, RecurOption, RecurValue)
-                  VALUES ('36000000-0000-0000-0000-000000000001', 'SUPERVISOR', 'T36M', 0, 1, current_date - 2, 2, current_date - 1 - date '1899-12-30')")
+                  INSERT INTO RecurringSchedules (RecurringID, RecurringName, EmployeeID, ProjectID, IsInActive, ProcessCounter, StartDate, RecurOption, RecurValue)
+                  VALUES ('36000000-0000-0000-0000-000000000001', 'T36 due', 'SUPERVISOR', 'T36M', 0, 1, current_date - 2, 2, current_date - 1 - date '1899-12-30'),
+                         ('36000000-0000-0000-0000-000000000002', 'T36 run out', 'SUPERVISOR', 'T36M', 0, 30, current_date - 40, 3, 30)")
         Try
             Dim b = host.SignIn()
             b.Get("Home.aspx")
             b.Post(Nothing, "__EVENTTARGET", "CheckMemorizedInvoices")
             Assert.Contains("window.open('Billing/MemorizedInvoicesList.aspx'", b.Html)
+            b.Get("Billing/MemorizedInvoicesList.aspx")
+            Assert.Contains("T36 due", b.Html)
+            Assert.DoesNotContain("T36 run out", b.Html)
         Finally
-            host.Sql("DELETE FROM RecurringSchedules WHERE RecurringID = '36000000-0000-0000-0000-000000000001'")
+            host.Sql("DELETE FROM RecurringSchedules WHERE RecurringID IN ('36000000-0000-0000-0000-000000000001', '36000000-0000-0000-0000-000000000002')")
         End Try
     End Sub
 
