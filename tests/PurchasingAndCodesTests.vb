@@ -65,6 +65,20 @@ Public Class PurchasingAndCodesTests
         Assert.Contains("TPO2", b.Html)
     End Sub
 
+    ' The editor's Clone opens Vendor/VendorClone.aspx on the vendor it shows; the copy is a vendor with its fields.
+    <Fact>
+    Public Sub VendorClonedFromTheEditorIsANewVendorWithItsFields()
+        Dim b = NewVendor(host.SignIn(), "T40V")
+        b.Get("Vendor/VendorEdit.aspx?EmployeeID=T40V")
+        b.Get("Vendor/VendorClone.aspx")
+        b.Post("cmbSave", "txtCloneID", "T40W")
+        b.Get("Vendor/Vendor.aspx")
+        b.Post("cmdFind", "txtFind", "T40W")
+        Assert.Contains("EmployeeID=T40W", b.Html)
+        b.Get("Vendor/VendorEdit.aspx?EmployeeID=T40W")
+        Assert.Contains("value=""T40V Supply""", b.Html)
+    End Sub
+
     <Fact>
     Public Sub PurchaseOrderIsSavedClonedAndShowsItsHistory()
         Dim b = NewPO(NewVendor(host.SignIn(), "TV3"), "TPO3", "TV3")
