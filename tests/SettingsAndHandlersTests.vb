@@ -124,6 +124,33 @@ Public Class SettingsAndHandlersTests
         End Try
     End Sub
 
+    ' The project editor's employee filter pop-up: the employee ticked and saved there, once Return has closed it, is
+    ' the only one of the two that the editor's manager box offers with Filters on.
+    <Fact>
+    Public Sub EmployeeFilterTickedInThePopUpNarrowsTheCallersList()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, EmpFName, Status, IsSub) VALUES ('T41A', 'Adams', 'Ann', 'Active', 0), ('T41B', 'Brown', 'Bob', 'Active', 0) ON CONFLICT DO NOTHING;
+                  INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('T41P', 'Filtered', 'Active') ON CONFLICT DO NOTHING")
+        Try
+            Using c = Chrome.SignIn(host)
+                c.Open("Project/ProjectEdit.aspx?ProjectID=T41P")
+                c.Run("window.leftPage = true")
+                c.Click("#lnkEmpProjFilters")
+                Dim editor = c.SwitchWindow()
+                c.Click("#chkFilterList input[value='T41A']")
+                c.ClickAndWait("#lnkSaveFilters")
+                c.Run("document.getElementById('LinkReturn').click()")
+                c.SwitchWindow(editor)
+                c.WaitFor("return !window.leftPage && document.readyState == 'complete'")
+                c.ClickAndWait("#chkFilters")
+                c.Run("document.getElementById('txtMangr').value = ''")
+                c.Type("#txtMangr", "T41")
+                c.WaitFor("var l = document.getElementById('lstMatch'); return l != null && l.style.display != 'none' && l.options.length == 1 && l.options[0].text.indexOf('T41A |. ') == 0")
+            End Using
+        Finally
+            host.Sql("DELETE FROM BQSTable WHERE ParamName = 'BQWS2009_SUPERVISOR_EMP_FILTERS'; DELETE FROM Employee WHERE EmployeeID IN ('T41A', 'T41B'); DELETE FROM Project WHERE ProjectID = 'T41P'")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ChartOfAccountsKeepsSubAccountsInTheTree()
         Dim b = host.SignIn()
