@@ -203,6 +203,30 @@ Public Class BillingReportsTests
                 End Using
             End Sub)
     End Sub
+    ' A column unticked in Invoice Review's column chooser: OK closes the pop-up and posts the review page, whose grid no longer shows it.
+    <Fact>
+    Public Sub ColumnHiddenInTheChooserIsHiddenOnInvoiceReview()
+        SeedInvoice()
+        Try
+            Using c = Chrome.SignIn(host)
+                c.Open("Billing/InvReview.aspx")
+                c.ClickAndWait("#lnkRefresh")
+                Const grid = "return document.getElementById('gridIR').textContent"
+                Assert.Contains("Bridge design", c.Run(grid))
+                c.Run("window.leftPage = true")
+                c.Click("#lnkColChooser")
+                Dim review = c.SwitchWindow()
+                c.Click("#chkColumns input[value='Project Name']")
+                c.Run("document.getElementById('cmdOK').click()")
+                c.SwitchWindow(review)
+                c.WaitFor("return !window.leftPage && document.readyState == 'complete'")
+                Assert.DoesNotContain("Project Name", c.Run(grid))
+                Assert.DoesNotContain("Bridge design", c.Run(grid))
+            End Using
+        Finally
+            host.Sql("DELETE FROM BQSTable WHERE ParamName = 'BQWS2009_SUPERVISOR_CCGRIDIRIR'")
+        End Try
+    End Sub
     <Fact>
     Public Sub BillingScheduleSavedWithNoProjectAsksForOne()
         Dim b = SignedInAt("Billing/BillingSchedule.aspx")
