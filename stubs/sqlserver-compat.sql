@@ -4,6 +4,10 @@
 CREATE EXTENSION IF NOT EXISTS citext;
 SET datestyle = 'ISO, MDY';
 DO $$BEGIN EXECUTE format('ALTER DATABASE %I SET datestyle = %L', current_database(), 'ISO, MDY'); END$$;
+-- UNION, DISTINCT and GROUP BY drop duplicates by sorting (SQL Server's distinct sort), not by hashing: the rows
+-- come in the order of their columns and keep it when one of them changes (Project Control pages a UNION with no ORDER BY).
+SET enable_hashagg = off;
+DO $$BEGIN EXECUTE format('ALTER DATABASE %I SET enable_hashagg = off', current_database()); END$$;
 
 -- String joins with +: NULL if either side is NULL; the result compares without regard to case.
 CREATE OR REPLACE FUNCTION ss_concat(text, text) RETURNS citext IMMUTABLE STRICT LANGUAGE sql AS 'SELECT ($1 || $2)::citext';

@@ -190,8 +190,10 @@ Public Class ProjectsTests
         Assert.Contains(">Site visit</span>", b.Html)
     End Sub
 
+    ' More employees than a page holds, and the planner statistics a data file in use has (autovacuum gathers them).
     <Fact>
     Public Sub ProjectControlAssignsAnEmployee()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) SELECT 'ZPC' || n, 'Zed', 'Active', 0 FROM generate_series(10, 40) n ON CONFLICT DO NOTHING; ANALYZE Employee, ProjectControl")
         Dim b = WithProject("CTRL1")
         b.Get("Project/ProjectControl.aspx?pSViewBY=pPC&pReturnFrom=pProject")
         b.Post(Nothing, "__EVENTTARGET", "rbEmployee", "AssignType", "rbEmployee")
