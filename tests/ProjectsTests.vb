@@ -230,6 +230,7 @@ Public Class ProjectsTests
         b.Get("Project/ProjectEdit.aspx?ProjectID=REAS1:&ProjectLevel=1")
         b.Get("Project/ProjectControl.aspx?pSViewBY=pPC&pReturnFrom=pProject")
         b.Post(Nothing, "__EVENTTARGET", "rbEmployee", "AssignType", "rbEmployee")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "500") ' other tests' employees may sort before RA1 and RA2
         Assert.Matches(">RA2</td><td>[^<]*</td><td>\s*<input[^>]*checked", b.Html)
         Assert.DoesNotMatch(">RA1</td><td>[^<]*</td><td>\s*<input[^>]*checked", b.Html)
     End Sub
