@@ -47,9 +47,15 @@ CREATE OR REPLACE FUNCTION ss_uuideq(uuid, text) RETURNS boolean IMMUTABLE LANGU
 CREATE OPERATOR = (leftarg = text, rightarg = uuid, function = ss_uuideq, commutator = =);
 CREATE OPERATOR = (leftarg = uuid, rightarg = text, function = ss_uuideq, commutator = =);
 
--- A number matched with LIKE (SQL Server converts it to text first).
+-- A number, date or GUID matched with LIKE (SQL Server converts it to text first: a date in its default
+-- style, 'Jan  5 2024 12:00AM'; text matches without regard to case).
 CREATE OR REPLACE FUNCTION ss_numlike(numeric, text) RETURNS boolean IMMUTABLE LANGUAGE sql AS 'SELECT $1::text LIKE $2';
 CREATE OPERATOR ~~ (leftarg = numeric, rightarg = text, function = ss_numlike);
+CREATE OR REPLACE FUNCTION ss_datelike(timestamp, text) RETURNS boolean STABLE LANGUAGE sql AS
+  'SELECT (to_char($1, ''Mon '') || lpad(to_char($1, ''FMDD''), 2) || to_char($1, '' YYYY '') || lpad(to_char($1, ''FMHH12''), 2) || to_char($1, '':MIAM''))::citext LIKE $2';
+CREATE OPERATOR ~~ (leftarg = timestamp, rightarg = text, function = ss_datelike);
+CREATE OR REPLACE FUNCTION ss_uuidlike(uuid, text) RETURNS boolean IMMUTABLE LANGUAGE sql AS 'SELECT $1::text::citext LIKE $2';
+CREATE OPERATOR ~~ (leftarg = uuid, rightarg = text, function = ss_uuidlike);
 
 -- Functions of SQL Server that PostgreSQL lacks.
 CREATE OR REPLACE FUNCTION getdate() RETURNS timestamp STABLE LANGUAGE sql AS 'SELECT localtimestamp';

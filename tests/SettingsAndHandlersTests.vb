@@ -216,6 +216,22 @@ Public Class SettingsAndHandlersTests
         Assert.Contains(">T32E<", b.Html)
     End Sub
 
+    ' "All fields" (the default) puts every column under LIKE, the entry's date and amounts too.
+    <Fact>
+    Public Sub FindListsAnExpenseByAWordOfItsDescriptionInAllFields()
+        host.Sql("INSERT INTO ExpenseLog (ELID, EmployeeID, ELDate, ELUnits, ELDescription) VALUES ('36a00000-0000-0000-0000-000000000001', 'SUPERVISOR', current_date, 2, 'Ferry crossing')")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Wbfrm_Find.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "lb_DataTables", "lb_DataTables", "Expense Log")
+            b.Post("cmdFind", "ckb_1", "on", "txt_keyword1", "ferry")
+            Assert.Contains(">Ferry crossing<", b.Html)
+            Assert.Contains("TimeExpense/EL1.aspx?ShowSubmittedEmpID=SUPERVISOR", b.Html)
+        Finally
+            host.Sql("DELETE FROM ExpenseLog WHERE ELID = '36a00000-0000-0000-0000-000000000001'")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AutoCompleteEntryIsSaved()
         Dim b = host.SignIn()
