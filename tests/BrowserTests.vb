@@ -53,6 +53,31 @@ Public Class BrowserTests
         End Using
     End Sub
 
+    ' Screens opened while other requests of the same browser run (the keep-alive, pop-ups, AJAX) keep the session:
+    ' Mono's session store handed an overlapping request a new session now and then, and each screen after it said
+    ' that the session had expired.
+    <Fact>
+    Public Sub ScreensOpenedWhileOtherRequestsRunKeepTheSession()
+        Const cookie = "return document.cookie.match(/ASP.NET_SessionId=(\w+)/)[1]"
+        Dim screens = {"PurchaseOrder/PurchaseOrder.aspx", "TimeExpense/SimpleTE.aspx", "Project/Project.aspx"}
+        Using c = Chrome.SignIn(host)
+            Dim id = c.Run(cookie)
+            Dim until = Now.AddSeconds(30), i = 0
+            Do While Now < until
+                ' The screen opens in the frame while six keep-alive requests run for two seconds (each at its own address, as
+                ' the browser sends requests for one address one after another).
+                c.Run("window.busy = 7; document.getElementById('f1').onload = function () { window.busy--; }; pageLoad(arguments[0]);
+                       var end = Date.now() + 2000, n = 0;
+                       function ping() { if (Date.now() > end) window.busy--; else fetch('Reconnect.aspx?n=' + n++).then(function (r) { return r.text(); }).then(ping, ping); }
+                       for (var k = 0; k < 6; k++) ping();", screens(i Mod screens.Length))
+                c.WaitFor("return window.busy == 0")
+                Assert.Equal(id, c.Run(cookie))
+                Assert.DoesNotContain("session has expired", CStr(c.Run("return document.getElementById('f1').contentDocument.documentElement.innerHTML")))
+                i += 1
+            Loop
+        End Using
+    End Sub
+
     ' Rows clicked on the client list and Change open the batch screen with those IDs; its save changes both clients.
     <Fact>
     Public Sub ClickedRowsAndChangeOpenTheBatchScreenAndItsSaveLands()
