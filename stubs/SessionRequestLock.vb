@@ -1,3 +1,5 @@
+' Host fix, not program code: makes up for a race in Mono's in-process session store (the web server here), which
+' ASP.NET on IIS does not have. Compiled into 004 and registered in its web.config.
 Imports System.Collections.Concurrent
 Imports System.Threading
 Imports System.Web.Configuration
