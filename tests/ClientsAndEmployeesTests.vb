@@ -69,6 +69,16 @@ Public Class ClientsAndEmployeesTests
     End Sub
 
     <Fact>
+    Public Sub NewClientSavedWithAutoAddGetsItsProject()
+        Dim b = host.SignIn()
+        b.Get("Client/Client.aspx")
+        b.Post("cmdNew")
+        b.Post(Nothing, "__EVENTTARGET", "chkAutoAdd", "chkAutoAdd", "on", "txtCliID", "T39N")
+        b.Post("cmdSave", "txtCliCo", "Nu Co", "txtCliCity", "Austin")
+        Assert.Equal("T39N|Nu Co|Austin", host.Sql("SELECT ClientID || '|' || ProjectName || '|' || ProjectCity FROM Project WHERE ProjectCode = 'T39N'"))
+    End Sub
+
+    <Fact>
     Public Sub ClientOpensFromItsListRowAndSaves()
         ' The row's link hands the ID on with a blank after it ("ClientID=T13 &CurrentPageNo=0").
         Dim b = NewClient(host.SignIn(), "T13", "Epsilon Co")

@@ -43,14 +43,22 @@ Partial Public Class Client_Edit
     End Sub
 
     ''' <summary>
-    ''' Takes the auto-add project's code, phase and the project to copy from off the form into the
-    ''' fields fp_AutoAddNewProject reads. False when the project code is blank (with a message when
-    ''' pShowMessage).
+    ''' Takes the auto-add project's code, phase and the project to copy from, and the client's ID,
+    ''' company, address and manager, off the form into the fields fp_AutoAddNewProject reads. False
+    ''' when the project code is blank (with a message when pShowMessage).
     ''' </summary>
     Private Function ChkNewProjValues(ByVal pShowMessage As Boolean) As Boolean
         f_strProjCode = txtProjCode.Text.Trim
         f_strProjPhase = txtProjPhase.Text.Trim
         f_strcmbProj = txtcProjectID.Text.Trim
+        f_strCliID = txtCliID.Text.Trim
+        f_strCliCo = txtCliCo.Text.Trim
+        f_strCliSt = txtCliSt.Text.Trim
+        f_strCliCity = txtCliCity.Text.Trim
+        f_strCliState = txtCliState.Text.Trim
+        f_strCliZip = txtCliZip.Text.Trim
+        f_strCliMgr = txtcClientManager.Text.Trim
+        f_strCliCountry = txtCliCountry.Text.Trim
         If f_strProjCode = "" Then
             If pShowMessage Then
                 Page.ClientScript.RegisterStartupScript(Me.GetType, "Alert Message", "<script language=Javascript> alert('Project Code is a required field and cannot be left blank.'); </script>")
