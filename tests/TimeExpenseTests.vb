@@ -91,6 +91,30 @@ Public Class TimeExpenseTests
         Assert.Equal(0, RowCount(b, "Site trip"))
     End Sub
 
+    ' In the browser the cost is typed into the cost box the form shows (the code's own cost is 0.5): the charge shown and the
+    ' entry saved are units times the typed cost.
+    <Fact>
+    Public Sub ExpenseTypedInTheBrowserKeepsItsCostAndCharge()
+        Using c = Chrome.SignIn(host)
+            c.Click("#tab_expenselog")
+            c.SwitchFrame("#f1")
+            c.WaitFor("return document.readyState == 'complete' && document.getElementById('cmdNew') != null")
+            c.ClickAndWait("#cmdNew")
+            c.Run("document.getElementById('txtEmpProj').value = document.getElementById('txtUnits').value = ''")
+            c.Type("#txtEmpProj", "SUPERVISOR")
+            c.Type("#txtEmpProj2", "TEP1")
+            c.Type("#txtExpense", "TE:MIL")
+            c.Type("#txtUnits", "10")
+            Dim costBox = CStr(c.Run("return [].filter.call(document.querySelectorAll('#txtCost, #txtForeignCost'), function (e) { return e.offsetParent != null; })[0].id"))
+            c.Type("#" & costBox, "0.25" & ChrW(&HE004)) ' Tab
+            Assert.Equal("2.50", c.Run("return document.getElementById('txtchgAmt').value"))
+            c.Type("#txtELDescription", "Typed parking")
+            c.ClickAndWait("#cmdSave")
+            Assert.Empty(c.Errors())
+        End Using
+        Assert.Equal("10.0000|0.2500|2.5000", host.Sql("SELECT ELUnits || '|' || ELCost || '|' || ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Typed parking'"))
+    End Sub
+
     <Fact>
     Public Sub SimpleTimeCardSavesAWeekRow()
         Dim b = host.SignIn()

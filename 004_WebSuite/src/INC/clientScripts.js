@@ -303,7 +303,7 @@ function CalculateBBF() {
 }
 // Units x rate (x markup) gives the amount on purchase orders, vendor bills and expense entries.
 function calcAmount() {
-    var units = gf_Num(gf_Val('txtUnits')), rate = gf_El('txtrate') ? gf_Num(gf_Val('txtrate')) : gf_Num(gf_Val('txtCost')), mu = gf_El('txtMarkUp') ? gf_Num(gf_Val('txtMarkUp')) : gf_Num(gf_Val('txtMU'));
+    var units = gf_Num(gf_Val('txtUnits')), rate = gf_El('txtrate') ? gf_Num(gf_Val('txtrate')) : gf_Num(gf_Val('txtForeignCost')) / (gf_Num(gf_Val('txtCurrencyMultiplier')) || 1), mu = gf_El('txtMarkUp') ? gf_Num(gf_Val('txtMarkUp')) : gf_Num(gf_Val('txtMU'));
     var amt = units * rate * (mu ? mu : 1);
     if (gf_El('txtAmount')) gf_SetNum('txtAmount', amt); else if (gf_El('txtchgAmt')) gf_SetNum('txtchgAmt', amt);
 }

@@ -19,7 +19,7 @@
 <asp:Label ID="lblUnits" runat="server" />
 <asp:TextBox ID="txtUnits" runat="server" />
 <asp:Label ID="lblCost" runat="server" />
-<asp:TextBox ID="txtCost" runat="server" />
+<asp:TextBox ID="txtCost" runat="server" style="display:none" />
 <asp:TextBox ID="txtForeignCost" runat="server" />
 <asp:Label ID="lblmu" runat="server" />
 <asp:TextBox ID="txtMU" runat="server" />
