@@ -151,6 +151,15 @@ Public Class SettingsAndHandlersTests
         End Try
     End Sub
 
+    ' The time sheet's employee filter link opens ../Filters/filterpageemployee.aspx; the file is FilterPageEmployee.aspx.
+    ' IIS serves a URL whatever its case; here it answered 404 until the folder's pages had been compiled.
+    <Fact>
+    Public Sub PageOpenedUnderAnotherCaseAnswersWithItsScreen()
+        Dim b = host.SignIn()
+        b.Get("Filters/filterpageemployee.aspx")
+        Assert.Contains("<title>Employee Filter</title>", b.Html)
+    End Sub
+
     <Fact>
     Public Sub ChartOfAccountsKeepsSubAccountsInTheTree()
         Dim b = host.SignIn()
