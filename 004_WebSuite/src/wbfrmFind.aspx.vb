@@ -267,7 +267,7 @@ Partial Public Class Wbfrm_Find
 
                 'Activity and Expense are double link of Activity code edit has been used
                 'careful. if you add other parameters to link, datagrid.js CheckChanges needs to be updated for comparison only against the first 2 parameters
-                Session("FindURLPart1") = "javascript: parent.pageLoad('ExpenseCode/Expensecode.aspx?ExpenseID="
+                Session("FindURLPart1") = "javascript: parent.pageLoad('ExpenseCode/ExpenseCode.aspx?ExpenseID="
                 Session("FindURLPart2") = "','ts_list', '" & Session("EC_CustomLabel") & "', 'tab_expense'); parent.pageLoadfromTabs(null, 'ts_list', '" & Session("EC_CustomLabel") & "', 'tab_expense');"
 
             Case "Client"
@@ -277,7 +277,7 @@ Partial Public Class Wbfrm_Find
                     "ClientOther2", "ClientOther3", "ClientOther4", "ClientOther5"}
                 ddl_values.DataSource = lArrayCombo
                 ddl_values.DataBind()
-                Session("FindURLPart1") = "javascript: parent.pageLoad('Client/Client_Edit.aspx?ClientID="
+                Session("FindURLPart1") = "javascript: parent.pageLoad('Client/client_Edit.aspx?ClientID="
                 Session("FindURLPart2") = "','ts_list', '" & Session("Client_CustomLabel") & "', 'tab_client'); parent.pageLoadfromTabs(null, 'ts_list', '" & Session("Client_CustomLabel") & "', 'tab_client');"
 
 
