@@ -85,4 +85,24 @@ Public Class EstimateTests
             Assert.Empty(c.Errors())
         End Using
     End Sub
+
+    ' Create budget → OK, answered yes to opening it: the pop-up closes and the estimate screen opens the new budget with the estimate's lines.
+    <Fact>
+    Public Sub EstimateConvertedToABudgetOpensTheBudget()
+        host.Sql("INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate) VALUES ('ES-CE', 'Estimate to convert', 'Active', -1);" &
+                 "INSERT INTO BudgetActivity (BAID, BudgetID, ActivityID, EGID, EmployeeID, BAHours, BARate, BACostRate, BADescription) VALUES (gen_random_uuid(), 'ES-CE', 'GEN:VAC', 'ALL', '', 10, 100, 50, 'Estimated survey')")
+        Using c = Chrome.SignIn(host)
+            c.Open("Estimate/Estimate.aspx")
+            If c.Run("return document.getElementById('ddEstimateId').value") <> "ES-CE" Then c.ClickAndWait("#ddEstimateId option[value='ES-CE']")
+            c.ClickAndWait("#LinkButton1")
+            Dim main = c.SwitchWindow()
+            c.Run("window.confirm = function () { return true; }")
+            c.Type("#txtBudgetID", "EB-CE")
+            c.Click("#cmdNewOk")
+            c.SwitchWindow(main)
+            ' The estimate screen posts back and opens the budget screen in its window Nwnd.
+            c.WaitFor("try { var d = Nwnd.document; return d.readyState == 'complete' && d.getElementById('ddBudgetId').value == 'EB-CE' && d.body.innerText.indexOf('Estimated survey') >= 0 } catch (e) { return false }")
+            Assert.Empty(c.Errors())
+        End Using
+    End Sub
 End Class

@@ -217,4 +217,24 @@ Public Class TimeExpenseTests
             Assert.Empty(c.Errors())
         End Using
     End Sub
+
+    ' Create Estimate → OK, answered yes to opening it: the pop-up closes and the budget screen opens the new estimate with the budget's lines.
+    <Fact>
+    Public Sub BudgetConvertedToAnEstimateOpensTheEstimate()
+        host.Sql("INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate) VALUES ('TB-CE', 'Budget to convert', 'Active', 0);" &
+                 "INSERT INTO BudgetActivity (BAID, BudgetID, ActivityID, EGID, EmployeeID, BAHours, BARate, BACostRate, BADescription) VALUES (gen_random_uuid(), 'TB-CE', 'TE:DES', 'ALL', 'SUPERVISOR', 10, 100, 50, 'Converted design')")
+        Using c = Chrome.SignIn(host)
+            c.Open("Budget/Budget.aspx")
+            If c.Run("return document.getElementById('ddBudgetId').value") <> "TB-CE" Then c.ClickAndWait("#ddBudgetId option[value='TB-CE']")
+            c.ClickAndWait("#lnkCreateEst")
+            Dim main = c.SwitchWindow()
+            c.Run("window.confirm = function () { return true; }")
+            c.Type("#txtEstimateID", "ES-CB")
+            c.Click("#cmdEstimateOk")
+            c.SwitchWindow(main)
+            ' The budget screen posts back and opens the estimate screen in its window Nwnd.
+            c.WaitFor("try { var d = Nwnd.document; return d.readyState == 'complete' && d.getElementById('ddEstimateId').value == 'ES-CB' && d.body.innerText.indexOf('Converted design') >= 0 } catch (e) { return false }")
+            Assert.Empty(c.Errors())
+        End Using
+    End Sub
 End Class

@@ -21,6 +21,7 @@
 <asp:TextBox ID="txtMarkupSer" runat="server" />
 <asp:Label ID="Label1" runat="server" />
 <asp:Label ID="Label2" runat="server" />
+<input type="hidden" id="HiddenShowEstimate" name="HiddenShowEstimate" value="0" />
 </form>
 </body>
 </html>

@@ -19,6 +19,7 @@
         <asp:TextBox id="txtBudgetID" runat="server" />
         <asp:Label id="lblEstimateDesc" runat="server" />
         <asp:Label id="lblEstimateID" runat="server" />
+        <input type="hidden" id="HiddenShowBudget" name="HiddenShowBudget" value="0" />
     </form>
 </body>
 </HTML>

@@ -213,6 +213,8 @@ function chkEmptyTxt(id) { if (gf_Val(id).replace(/\s/g, '') == '') { alert('Ple
 function chkBlankInvMsg(msg) { var h = gf_El('hdnConfirm'); var ok = confirm(msg); if (h) h.value = ok ? '1' : '0'; return ok; }
 function PTORejectMessageConfirm() { return confirm('Are you sure you want to reject the selected PTO Request(s)?'); }
 function MsgInCaseChangedToInactivePO(label) { var c = gf_El('ChkIsActive'); if (c && !c.checked) alert('This ' + label + ' will be marked inactive.'); }
+// A question whose answer the page's code reads from a hidden field: "1" for yes, "0" for no.
+function gf_AskInto(id, msg) { gf_El(id).value = confirm(msg) ? '1' : '0'; }
 function displayPCMessage() { }
 function GiveConfirmation(v) { var h = gf_El('hdnConfirmStatus'); if (h) h.value = v; }
 function chkTEAutoConfirmation(kind) { var c = (window.event || {}).target; return !c || !c.checked || confirm('Entries will be approved automatically when saved. Do you want to continue?'); }
@@ -237,8 +239,9 @@ function OpenTEELDetailsScreen(url) { gf_Open(url, 'TEELDetails', 900, 600, 1); 
 function OpenPageFrmBudget(url, name) { location.href = url; }
 function OpenPageFrmEstimate(url, name) { location.href = url; }
 function FindScreen() { gf_Open(gs_AppRoot + 'Wbfrm_Find.aspx', 'Find', 800, 600, 1); }
-function ShowBudgetScreenOnSave() { }
-function ShowEstimateScreenOnSave() { }
+// Convert pop-ups' OK: "1" in HiddenShowBudget / HiddenShowEstimate has the screen that opened the pop-up open the new budget / estimate.
+function ShowBudgetScreenOnSave() { gf_AskInto('HiddenShowBudget', 'Do you want to open the new budget when it is saved?'); }
+function ShowEstimateScreenOnSave() { gf_AskInto('HiddenShowEstimate', 'Do you want to open the new estimate when it is saved?'); }
 function PrintTEReport(view, kind) { window.print(); return false; }
 function PrintELReport(kind) { window.print(); return false; }
 function returnValue(id) { return encodeURIComponent(gf_Val(id)); }
