@@ -284,4 +284,22 @@ Public Class ProjectsTests
         Assert.Contains("/Project/ProjectEdit.aspx", b.Url)
         Assert.Contains("name=""txtCode""", b.Html)
     End Sub
+
+    ' Clone, answered yes to copying the project control: the new project gets the project's control rows.
+    <Fact>
+    Public Sub CloneCopiesTheProjectControlWhenAsked()
+        WithProject("PCC1", "Controlled")
+        host.Sql("INSERT INTO ProjectControl (ProjectControlID, ProjectID, ControlType, ControlID, Classification, Billable) VALUES (gen_random_uuid(), 'PCC1:', 1, 'SUPERVISOR', '', -1)")
+        Using c = Chrome.SignIn(host)
+            c.Open("Project/ProjectEdit.aspx?ProjectID=PCC1:&ProjectLevel=1")
+            c.Click("#lnkClone")
+            Dim main = c.SwitchWindow()
+            c.Run("window.confirm = function () { return true; }; window.opener.leftPage = true")
+            c.Type("#txtCloneCode", "PCC2")
+            c.Click("#cmdSave")
+            c.SwitchWindow(main)
+            c.WaitFor("return !window.leftPage && document.readyState == 'complete'") ' the pop-up saved and refreshed the editor
+        End Using
+        Assert.Equal("1|SUPERVISOR", host.Sql("SELECT ControlType || '|' || ControlID FROM ProjectControl WHERE ProjectID = 'PCC2:'"))
+    End Sub
 End Class

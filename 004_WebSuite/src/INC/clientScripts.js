@@ -215,7 +215,8 @@ function PTORejectMessageConfirm() { return confirm('Are you sure you want to re
 function MsgInCaseChangedToInactivePO(label) { var c = gf_El('ChkIsActive'); if (c && !c.checked) alert('This ' + label + ' will be marked inactive.'); }
 // A question whose answer the page's code reads from a hidden field: "1" for yes, "0" for no.
 function gf_AskInto(id, msg) { gf_El(id).value = confirm(msg) ? '1' : '0'; }
-function displayPCMessage() { }
+// Project clone: "1" in ProjectControlMesgStatus copies the project's project control rows to the new project.
+function displayPCMessage() { gf_AskInto('ProjectControlMesgStatus', 'Do you want to copy the project control of this project to the new project?'); }
 function GiveConfirmation(v) { var h = gf_El('hdnConfirmStatus'); if (h) h.value = v; }
 function chkTEAutoConfirmation(kind) { var c = (window.event || {}).target; return !c || !c.checked || confirm('Entries will be approved automatically when saved. Do you want to continue?'); }
 function chkHrs() { var a = gf_El('ichkShowAHrs'), b = gf_El('ichkShowBHrs'); if (a && b && !a.checked && !b.checked) { alert('At least one of the hours columns must be shown.'); return false; } return true; }
