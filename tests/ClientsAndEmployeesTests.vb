@@ -208,4 +208,21 @@ Public Class ClientsAndEmployeesTests
             host.Sql("DELETE FROM WebUsers WHERE EmployeeID LIKE 'T30W%'")
         End Try
     End Sub
+
+    ' Ticking "main contact" on another contact makes it the client's only main contact, and the client takes its name.
+    <Fact>
+    Public Sub ContactTickedAsMainBecomesTheClientsMainContact()
+        NewClient(host.SignIn(), "T40", "Main Co")
+        host.Sql("INSERT INTO ClientContact (CliConID, ClientID, CliConFName, CliConLName, CliConMain) VALUES ('T40A', 'T40', 'Ann', 'First', -1), ('T40B', 'T40', 'Ben', 'Second', 0)")
+        Using c = Chrome.SignIn(host)
+            c.Open("Client/ClientContact.aspx?cliID=T40")
+            Dim link = c.Run("return [].filter.call(document.querySelectorAll('#gridClientContact a'), function (a) { return a.textContent == 'T40B' })[0].getAttribute('href')")
+            c.ClickAndWait("#gridClientContact a[href=""" & link & """]")
+            c.Click("#chkCliMainContact")
+            c.ClickAndWait("#cmdUpdate")
+            Assert.Empty(c.Errors())
+        End Using
+        Assert.Equal("T40B", host.Sql("SELECT string_agg(CliConID, ',') FROM ClientContact WHERE ClientID = 'T40' AND CliConMain = -1"))
+        Assert.Equal("Ben Second", host.Sql("SELECT ClientFName || ' ' || ClientLName FROM Client WHERE ClientID = 'T40'"))
+    End Sub
 End Class

@@ -129,6 +129,7 @@
         <asp:HiddenField id="currentDateString" runat="server" />
         <input type="hidden" id="HdnChkReportWinFocus" name="HdnChkReportWinFocus" value="0" />
         <input type="hidden" id="Hidden2" name="Hidden2" value="0" />
+        <input type="hidden" id="Hidden1" name="Hidden1" value="0" />
     </form>
 </body>
 </HTML>

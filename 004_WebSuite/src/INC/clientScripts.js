@@ -226,7 +226,8 @@ function HoliVal() { return true; }
 function CompVal() { return true; }
 function chkWebUser(id) { }
 function StoreState(id) { }
-function chkclientContactIsMain() { }
+// Client contact: "1" in Hidden1 makes the ticked contact the client's only main contact, whose details the client takes.
+function chkclientContactIsMain() { gf_El('Hidden1').value = gf_El('chkCliMainContact').checked ? '1' : '0'; }
 function CheckMe() { }
 function CheckMe_ddl() { }
 function resetbuttons() { }
