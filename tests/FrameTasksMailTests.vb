@@ -116,20 +116,31 @@ Public Class FrameTasksMailTests
         Assert.Contains("alert('Unable to send email", other.Html)
     End Sub
 
-    ' A file attached through the upload pop-up is listed, ticked, on the e-mail.
+    ' A file attached through the upload pop-up is listed, ticked, on the e-mail; unticked, it is left out of the e-mail, and the report goes.
     <Fact>
-    Public Sub AFileAttachedToAnEmailIsListed()
+    Public Sub AFileAttachedToAnEmailIsListedAndLeftOutWhenUnticked()
+        UseMailSink()
+        ClientsAndEmployeesTests.NewClient(host.SignIn(), "T37M", "T37 Mail Inc")
         Dim note = Path.Combine(Path.GetTempPath(), "t37note.txt")
         File.WriteAllText(note, "note")
         Using c = Chrome.SignIn(host)
-            c.Open("GlobalEmail.aspx?EmailType=0&FileName=Nothing&EasyName=T37%20attach")
+            c.Open("Client/ClientContact.aspx?cliID=T37M")
+            c.ClickAndWait("#cmdPrint")
+            c.Open("ReportCenter/Report_View.aspx")
+            c.Open("GlobalEmail.aspx?EmailType=0&FileName=ClientContactList&EasyName=T37%20attach")
             c.Click("#lnkAttach")
             Dim main = c.SwitchWindow()
             c.Type("#myFile", note)
             c.Click("#cmdAttach")
             c.SwitchWindow(main)
             c.WaitFor("var x = document.querySelector('#pnlUserAttachments input'); return x != null && x.checked && x.parentNode.textContent.indexOf('t37note') >= 0")
+            c.Click("#pnlUserAttachments input")
+            c.Type("#txtTo", "t37m@acme.test")
+            c.ClickAndWait("#btnSend")
             Assert.Empty(c.Errors())
         End Using
+        Dim mail = MailWithSubject("T37 attach")
+        Assert.Contains("filename=ClientContactList.pdf", mail)
+        Assert.DoesNotContain("t37note", mail)
     End Sub
 End Class

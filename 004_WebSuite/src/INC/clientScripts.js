@@ -225,7 +225,8 @@ function SickVal() { return true; }
 function HoliVal() { return true; }
 function CompVal() { return true; }
 function chkWebUser(id) { }
-function StoreState(id) { }
+// E-mail: the attachment boxes unticked are listed in DynamicCheckBoxState ("chk0*chk2"), and their files are not sent.
+function StoreState(id) { var h = gf_El('DynamicCheckBoxState'), l = h.value ? h.value.split('*') : [], i = l.indexOf(id); if (i >= 0) l.splice(i, 1); if (!gf_El(id).checked) l.push(id); h.value = l.join('*'); }
 // Client contact: "1" in Hidden1 makes the ticked contact the client's only main contact, whose details the client takes.
 function chkclientContactIsMain() { gf_El('Hidden1').value = gf_El('chkCliMainContact').checked ? '1' : '0'; }
 function CheckMe() { }
