@@ -275,4 +275,30 @@ Public Class BillingReportsTests
         PressFirstRowButton(b, "gridMI", "imgDeleteButton")
         Assert.Equal("0", host.Sql("SELECT COUNT(*) FROM RecurringSchedules WHERE RecurringName = 'Monthly design fee'"))
     End Sub
+
+    ' Mark Printed, answered yes to a PDF copy: the invoice is posted and its PDF saved.
+    <Fact>
+    Public Sub MarkPrintedSavesAPdfCopyWhenAsked()
+        SeedInvoice()
+        host.Sql("INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt,
+                 TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
+               VALUES ('14111111-2222-3333-4444-555555555555', 'P100', 'ACME', '1040', now(), now(), 400, 400, 0, 'Y', 'Y', 0, 0, 0, 0, 'SUPERVISOR')")
+        Dim exports = Path.Combine(WebSuiteHost.Root, "004_WebSuite", "src", "ReportExports")
+        Try
+            Using c = Chrome.SignIn(host)
+                c.Open("Billing/InvReview.aspx")
+                c.ClickAndWait("#lnkRefresh")
+                Dim row = c.Run("return document.querySelector(""input[name$='txtInvoiceNo'][value='1040']"").name.replace('$txtInvoiceNo', '')")
+                c.ClickAndWait("#gridIR a[href*='" & row & "$lnkSelect']")
+                c.ClickAndWait("[name='" & row & "$chkSelected']")
+                c.Run("window.confirm = function () { return true; }")
+                c.ClickAndWait("#lnkMarkPrinted")
+            End Using
+            Assert.Equal("B", host.Sql("SELECT TransactionInvSendBillFlag FROM TransactionTable WHERE TransactionInvNum = '1040'"))
+            Assert.Single(Directory.GetFiles(exports, "1040.pdf", SearchOption.AllDirectories))
+        Finally
+            host.Sql("DELETE FROM TransactionTable WHERE TransactionID = '14111111-2222-3333-4444-555555555555'")
+            If Directory.Exists(exports) Then Array.ForEach(Directory.GetFiles(exports, "1040.pdf", SearchOption.AllDirectories), Sub(f) File.Delete(f))
+        End Try
+    End Sub
 End Class

@@ -527,7 +527,8 @@ function dFilter(e, el, mask, type) {
 }
 function CheckBeforeSend() { if (gf_Val('txtTo') == '' && gf_Val('txtCC') == '') alert('Please enter at least one recipient.'); }
 function Load(txt, pnl) { var p = gf_El(pnl); if (p) p.style.display = ''; }
-function JS_showMsgToConvertToPdf(el) { }
+// Invoice Review's Mark Printed: "true" in Hdn_ConvertToPdfFlag saves a PDF copy of each invoice posted.
+function JS_showMsgToConvertToPdf(el) { gf_El('Hdn_ConvertToPdfFlag').value = String(confirm('Do you want to save a PDF copy of the invoice?')); }
 function txtBoxFocused(id) { Focused(gf_El(id)); }
 function txtIsValidInvNo(id) { var el = gf_El(id); if (el && el.value.replace(/\s/g, '') == '') { alert('Please enter an invoice number.'); el.value = el.getAttribute('data-prev') || ''; } }
 // Invoice Review: a template picked in the pop-up (which sets Hdn_CheckTemplateChange) is saved for the row's project.
