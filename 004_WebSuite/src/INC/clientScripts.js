@@ -213,7 +213,10 @@ function chkEmptyTxt(id) { if (gf_Val(id).replace(/\s/g, '') == '') { alert('Ple
 function chkBlankInvMsg(msg) { var h = gf_El('hdnConfirm'); var ok = confirm(msg); if (h) h.value = ok ? '1' : '0'; return ok; }
 function PTORejectMessageConfirm() { return confirm('Are you sure you want to reject the selected PTO Request(s)?'); }
 function MsgInCaseChangedToInactivePO(label) { var c = gf_El('ChkIsActive'); if (c && !c.checked) alert('This ' + label + ' will be marked inactive.'); }
-function displayPCMessage() { }
+// A question whose answer the page's code reads from a hidden field: "1" for yes, "0" for no.
+function gf_AskInto(id, msg) { gf_El(id).value = confirm(msg) ? '1' : '0'; }
+// Project clone: "1" in ProjectControlMesgStatus copies the project's project control rows to the new project.
+function displayPCMessage() { gf_AskInto('ProjectControlMesgStatus', 'Do you want to copy the project control of this project to the new project?'); }
 function GiveConfirmation(v) { var h = gf_El('hdnConfirmStatus'); if (h) h.value = v; }
 function chkTEAutoConfirmation(kind) { var c = (window.event || {}).target; return !c || !c.checked || confirm('Entries will be approved automatically when saved. Do you want to continue?'); }
 function chkHrs() { var a = gf_El('ichkShowAHrs'), b = gf_El('ichkShowBHrs'); if (a && b && !a.checked && !b.checked) { alert('At least one of the hours columns must be shown.'); return false; } return true; }
@@ -222,8 +225,10 @@ function SickVal() { return true; }
 function HoliVal() { return true; }
 function CompVal() { return true; }
 function chkWebUser(id) { }
-function StoreState(id) { }
-function chkclientContactIsMain() { }
+// E-mail: the attachment boxes unticked are listed in DynamicCheckBoxState ("chk0*chk2"), and their files are not sent.
+function StoreState(id) { var h = gf_El('DynamicCheckBoxState'), l = h.value ? h.value.split('*') : [], i = l.indexOf(id); if (i >= 0) l.splice(i, 1); if (!gf_El(id).checked) l.push(id); h.value = l.join('*'); }
+// Client contact: "1" in Hidden1 makes the ticked contact the client's only main contact, whose details the client takes.
+function chkclientContactIsMain() { gf_El('Hidden1').value = gf_El('chkCliMainContact').checked ? '1' : '0'; }
 function CheckMe() { }
 function CheckMe_ddl() { }
 function resetbuttons() { }
@@ -237,8 +242,9 @@ function OpenTEELDetailsScreen(url) { gf_Open(url, 'TEELDetails', 900, 600, 1); 
 function OpenPageFrmBudget(url, name) { location.href = url; }
 function OpenPageFrmEstimate(url, name) { location.href = url; }
 function FindScreen() { gf_Open(gs_AppRoot + 'Wbfrm_Find.aspx', 'Find', 800, 600, 1); }
-function ShowBudgetScreenOnSave() { }
-function ShowEstimateScreenOnSave() { }
+// Convert pop-ups' OK: "1" in HiddenShowBudget / HiddenShowEstimate has the screen that opened the pop-up open the new budget / estimate.
+function ShowBudgetScreenOnSave() { gf_AskInto('HiddenShowBudget', 'Do you want to open the new budget when it is saved?'); }
+function ShowEstimateScreenOnSave() { gf_AskInto('HiddenShowEstimate', 'Do you want to open the new estimate when it is saved?'); }
 function PrintTEReport(view, kind) { window.print(); return false; }
 function PrintELReport(kind) { window.print(); return false; }
 function returnValue(id) { return encodeURIComponent(gf_Val(id)); }
@@ -521,7 +527,8 @@ function dFilter(e, el, mask, type) {
 }
 function CheckBeforeSend() { if (gf_Val('txtTo') == '' && gf_Val('txtCC') == '') alert('Please enter at least one recipient.'); }
 function Load(txt, pnl) { var p = gf_El(pnl); if (p) p.style.display = ''; }
-function JS_showMsgToConvertToPdf(el) { }
+// Invoice Review's Mark Printed: "true" in Hdn_ConvertToPdfFlag saves a PDF copy of each invoice posted.
+function JS_showMsgToConvertToPdf(el) { gf_El('Hdn_ConvertToPdfFlag').value = String(confirm('Do you want to save a PDF copy of the invoice?')); }
 function txtBoxFocused(id) { Focused(gf_El(id)); }
 function txtIsValidInvNo(id) { var el = gf_El(id); if (el && el.value.replace(/\s/g, '') == '') { alert('Please enter an invoice number.'); el.value = el.getAttribute('data-prev') || ''; } }
 // Invoice Review: a template picked in the pop-up (which sets Hdn_CheckTemplateChange) is saved for the row's project.
