@@ -91,28 +91,47 @@ Public Class TimeExpenseTests
         Assert.Equal(0, RowCount(b, "Site trip"))
     End Sub
 
-    ' In the browser the cost is typed into the cost box the form shows (the code's own cost is 0.5): the charge shown and the
-    ' entry saved are units times the typed cost.
+    ''' <summary>The expense log's new entry in the browser, for SUPERVISOR and project TEP1.</summary>
+    Private Function NewExpense() As Chrome
+        Dim c = Chrome.SignIn(host)
+        c.Click("#tab_expenselog")
+        c.SwitchFrame("#f1")
+        c.WaitFor("return document.readyState == 'complete' && document.getElementById('cmdNew') != null")
+        c.ClickAndWait("#cmdNew")
+        c.Run("document.getElementById('txtEmpProj').value = document.getElementById('txtUnits').value = ''")
+        c.Type("#txtEmpProj", "SUPERVISOR")
+        c.Type("#txtEmpProj2", "TEP1")
+        Return c
+    End Function
+
+    ''' <summary>Keys that select all of a box's text, so that what is typed next replaces it (the code's cost, put in by the page).</summary>
+    Private Shared ReadOnly SelectAll As String = ChrW(&HE009) & "a" & ChrW(&HE000)
+    Private Shared ReadOnly Tab As String = ChrW(&HE004)
+
+    ''' <summary>Gives the entry its description and saves it, with no script error on the way.</summary>
+    Private Shared Sub SaveExpense(c As Chrome, description As String)
+        c.Type("#txtELDescription", description)
+        c.ClickAndWait("#cmdSave")
+        Assert.Empty(c.Errors())
+    End Sub
+
+    ' In the browser the cost is typed into the cost box the form shows (the code's own cost is 0.5), and the markup is a
+    ' percentage, as the save computes the charge (units x cost x (1 + markup / 100)) from the values as typed (the cost 0.125
+    ' shows as 0.13): the charge shown before Save is the one saved, and a charge typed in gives its markup.
     <Fact>
-    Public Sub ExpenseTypedInTheBrowserKeepsItsCostAndCharge()
-        Using c = Chrome.SignIn(host)
-            c.Click("#tab_expenselog")
-            c.SwitchFrame("#f1")
-            c.WaitFor("return document.readyState == 'complete' && document.getElementById('cmdNew') != null")
-            c.ClickAndWait("#cmdNew")
-            c.Run("document.getElementById('txtEmpProj').value = document.getElementById('txtUnits').value = ''")
-            c.Type("#txtEmpProj", "SUPERVISOR")
-            c.Type("#txtEmpProj2", "TEP1")
+    Public Sub ExpenseTypedInTheBrowserKeepsItsCostMarkupAndCharge()
+        Using c = NewExpense()
             c.Type("#txtExpense", "TE:MIL")
             c.Type("#txtUnits", "10")
-            Dim costBox = CStr(c.Run("return [].filter.call(document.querySelectorAll('#txtCost, #txtForeignCost'), function (e) { return e.offsetParent != null; })[0].id"))
-            c.Type("#" & costBox, "0.25" & ChrW(&HE004)) ' Tab
-            Assert.Equal("2.50", c.Run("return document.getElementById('txtchgAmt').value"))
-            c.Type("#txtELDescription", "Typed parking")
-            c.ClickAndWait("#cmdSave")
-            Assert.Empty(c.Errors())
+            c.Type("#txtForeignCost", SelectAll & "0.125" & Tab)
+            Assert.Equal("1.25", c.Run("return document.getElementById('txtchgAmt').value"))
+            c.Type("#txtMU", "10" & Tab)
+            Assert.Equal("1.38", c.Run("return document.getElementById('txtchgAmt').value"))
+            c.Type("#txtchgAmt", SelectAll & "1.5" & Tab)
+            Assert.Equal("20.0000", c.Run("return document.getElementById('txtMU').value"))
+            SaveExpense(c, "Typed parking")
         End Using
-        Assert.Equal("10.0000|0.2500|2.5000", host.Sql("SELECT ELUnits || '|' || ELCost || '|' || ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Typed parking'"))
+        Assert.Equal("10.0000|0.1250|20|1.5000", host.Sql("SELECT ELUnits || '|' || ELCost || '|' || ELMarkup || '|' || ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Typed parking'"))
     End Sub
 
     <Fact>

@@ -60,8 +60,10 @@ function insertTimeStamp(id, pattern) {
 function Focused(el) { el.setAttribute('data-prev', el.value); if (el.select) el.select(); }
 function FocusedTEandEL(el) { Focused(el); }
 function RestorePreviousTax(el) { if (el.value == '' || isNaN(el.value)) el.value = el.getAttribute('data-prev') || '0'; }
-function fp_SaveActualValues(el) { el.setAttribute('data-actual', el.value); }
-function fp_SaveActualChargeAmount(el) { fp_SaveActualValues(el); }
+// The value as typed goes into the box's hdnActual… field: the expense log's save reads that field before the box, which is then rounded.
+function fp_SaveActualValues(el) { var h = gf_El(el.id.replace(/^txt/, 'hdnActual')); if (h) h.value = el.value; }
+function fp_SaveActualChargeAmount(el) { var h = gf_El('hdnActualChargeAmt'); if (h) h.value = el.value; }
+function gf_Actual(id) { var h = gf_El(id.replace(/^txt/, 'hdnActual')); return gf_Num(h && h.value !== '' ? h.value : gf_Val(id)); }
 function RatesEdited(id, dec) { var el = gf_El(id); if (!el) return; var n = dec == null || dec === '' ? gf_Decimals() : parseInt(dec, 10); el.value = gf_Num(el.value).toFixed(n); }
 function EnforceNumberOfGlobalDecimals(el, kind) { if (el && el.type == 'text') el.value = gf_Num(el.value).toFixed(gf_Decimals()); }
 function CheckDecimalChar(id, kind, dec) { RatesEdited(id, kind == 'BRMULT' ? 2 : dec); }
@@ -301,13 +303,16 @@ function CalculateBBF() {
     gf_SetNum('txtBBF', v('txtservicebilled') + v('txtexpensebilled') + v('txtservicetaxbilled') + v('txtexpensetaxbilled') + v('txtmetbilled') + v('txtmstbilled') -
         v('txtpaid') - v('txtdiscountsapplied') - v('txtretainerreceived'));
 }
-// Units x rate (x markup) gives the amount on purchase orders, vendor bills and expense entries.
+// Units x rate plus the markup (a percentage) gives the amount on purchase orders, vendor bills and expense entries; the
+// expense log's rate is the typed cost over the currency multiplier, and its values are read as its save reads them.
+function gf_ELCost() { return gf_Actual('txtForeignCost') / (gf_Num(gf_Val('txtCurrencyMultiplier')) || 1); }
 function calcAmount() {
-    var units = gf_Num(gf_Val('txtUnits')), rate = gf_El('txtrate') ? gf_Num(gf_Val('txtrate')) : gf_Num(gf_Val('txtForeignCost')) / (gf_Num(gf_Val('txtCurrencyMultiplier')) || 1), mu = gf_El('txtMarkUp') ? gf_Num(gf_Val('txtMarkUp')) : gf_Num(gf_Val('txtMU'));
-    var amt = units * rate * (mu ? mu : 1);
+    var units = gf_Actual('txtUnits'), rate = gf_El('txtrate') ? gf_Num(gf_Val('txtrate')) : gf_ELCost(), mu = gf_El('txtMarkUp') ? gf_Num(gf_Val('txtMarkUp')) : gf_Actual('txtMU');
+    var amt = units * rate * (1 + mu / 100);
     if (gf_El('txtAmount')) gf_SetNum('txtAmount', amt); else if (gf_El('txtchgAmt')) gf_SetNum('txtchgAmt', amt);
 }
-function calculateMU() { var cost = gf_Num(gf_Val('txtUnits')) * gf_Num(gf_Val('txtCost')), chg = gf_Num(gf_Val('txtchgAmt')); if (cost && gf_El('txtMU')) gf_El('txtMU').value = (chg / cost).toFixed(4); }
+// Leaving the expense log's charge box: the markup (a percentage) that gives the typed charge.
+function calculateMU() { var cost = gf_Actual('txtUnits') * gf_ELCost(), mu = gf_El('txtMU'); if (cost && mu) { mu.value = ((gf_Num(gf_Val('txtchgAmt')) / cost - 1) * 100).toFixed(4); fp_SaveActualValues(mu); } }
 function CalculateELForeignAmount(flag) { var m = gf_Num(gf_Val('txtCurrencyMultiplier')); if (m && gf_El('txtForeignAmount')) gf_SetNum('txtForeignAmount', gf_Num(gf_Val('txtchgAmt')) * m); }
 // Expense log: the paid date goes with the paid tick; an entry not reimbursable is not paid.
 function isPaid() { var c = gf_El('chkPaid'), ids = ['ddMonthPaid', 'ddDayPaid', 'ddYearPaid']; for (var i = 0; i < ids.length; i++) if (gf_El(ids[i])) gf_El(ids[i]).disabled = !(c && c.checked); }
