@@ -134,6 +134,28 @@ Public Class TimeExpenseTests
         Assert.Equal("10.0000|0.1250|20|1.5000", host.Sql("SELECT ELUnits || '|' || ELCost || '|' || ELMarkup || '|' || ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Typed parking'"))
     End Sub
 
+    ' An entry opened from the list after another was typed in and saved is saved with its own units and cost: the values
+    ' typed for the other one, kept for the save (hdnActual…), are dropped.
+    <Fact>
+    Public Sub ExpenseOpenedAfterAnotherWasTypedKeepsItsOwnValues()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/EL1.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "TEP1", "txtExpense", "TE:MIL", "txtUnits", "4", "txtForeignCost", "0.5", "txtELDescription", "Earlier trip")
+        Using c = NewExpense()
+            c.Type("#txtExpense", "TE:MIL")
+            c.Type("#txtUnits", "10")
+            c.Type("#txtForeignCost", SelectAll & "0.25" & Tab)
+            SaveExpense(c, "Later trip")
+            c.ClickAndWait("#cmdReturn")
+            c.ClickAndWait("#cmdRefresh")
+            c.Run("[].filter.call(document.querySelectorAll('tr'), function (r) { return r.innerText.indexOf('Earlier trip') >= 0; }).pop().querySelector('a[href*=ctl00]').id = 'earlierTrip'")
+            c.ClickAndWait("#earlierTrip")
+            SaveExpense(c, SelectAll & "Earlier trip, edited")
+        End Using
+        Assert.Equal("4.0000|0.5000", host.Sql("SELECT ELUnits || '|' || ELCost FROM ExpenseLog WHERE ELDescription = 'Earlier trip, edited'"))
+    End Sub
+
     <Fact>
     Public Sub SimpleTimeCardSavesAWeekRow()
         Dim b = host.SignIn()

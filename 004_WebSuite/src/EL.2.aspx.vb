@@ -117,6 +117,8 @@ Partial Class EL1
             txtMU.Text = dtEL.Rows(0).Item("ELMarkup")
             Session("PreviousMarkUP") = dtEL.Rows(0).Item("ELMarkup")
             txtchgAmt.Text = dtEL.Rows(0).Item("ELChgAmt")
+            ' The values typed for the entry shown before (hdnActual…, which the save reads before the boxes) are not this one's.
+            hdnActualChargeAmt.Value = "" : hdnActualForeignAmount.Value = "" : hdnActualForeignCost.Value = "" : hdnActualMU.Value = "" : hdnActualUnits.Value = ""
 
 
             txtELTax1.Text = dtEL.Rows(0).Item("ELTax1")
