@@ -134,6 +134,27 @@ Public Class TimeExpenseTests
         Assert.Equal("10.0000|0.1250|20|1.5000", host.Sql("SELECT ELUnits || '|' || ELCost || '|' || ELMarkup || '|' || ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Typed parking'"))
     End Sub
 
+    ' A code picked from the type-ahead list puts its cost into the cost box the save reads: left as it is, the entry saves at it.
+    <Fact>
+    Public Sub ExpenseCodePickedInTheBrowserFillsItsCost()
+        Using c = NewExpense()
+            ' In the code box once the lists of the boxes left have gone (200 ms after), one key (no Shift) typed, so that no
+            ' later answer redraws the list.
+            c.Click("#txtExpense")
+            Threading.Thread.Sleep(300)
+            c.Run("document.getElementById('txtExpense').value = 'TE:'")
+            c.Type("#txtExpense", "m")
+            c.WaitFor("var l = document.getElementById('lstMatch'); return l != null && l.style.display != 'none' && l.options.length == 1 && l.options[0].value == 'TE:MIL'")
+            c.Type("#txtExpense", ChrW(&HE015)) ' Down
+            c.Type("#lstMatch", ChrW(&HE007)) ' Enter
+            c.WaitFor("return document.getElementById('txtForeignCost').value == '0.50'")
+            c.Type("#txtUnits", "10" & Tab)
+            Assert.Equal("5.00", c.Run("return document.getElementById('txtchgAmt').value"))
+            SaveExpense(c, "Picked mileage")
+        End Using
+        Assert.Equal("TE:MIL|0.5000|5.0000", host.Sql("SELECT ExpID || '|' || ELCost || '|' || ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Picked mileage'"))
+    End Sub
+
     ' An entry opened from the list after another was typed in and saved is saved with its own units and cost: the values
     ' typed for the other one, kept for the save (hdnActual…), are dropped.
     <Fact>

@@ -36,7 +36,7 @@
         }
         function pick(id) {
             var box = window.opener && window.opener.document.getElementById(getParam('reqtextbxName'));
-            if (box) { box.value = id.split(' |. ')[0]; if (box.onchange) box.onchange(); }
+            if (box) { box.value = id.split(' |. ')[0]; if (window.opener.gf_Picked) window.opener.gf_Picked(box); else if (box.onchange) box.onchange(); }
             window.close();
         }
     </script>

@@ -23,8 +23,10 @@ function gf_PickFromList(l, txt) {
     l.style.display = 'none'; l.style.visibility = 'hidden';
     var next = gf_El(l.getAttribute('data-next') || '');
     (next || txt).focus();
-    if (txt.onchange) txt.onchange();
+    gf_Picked(txt);
 }
+// A code picked from a list: the box's change handler runs; the expense log's code box asks for the code's rates (gf_TEItems).
+function gf_Picked(txt) { if (txt.onchange) txt.onchange(); else if (txt.id == 'txtExpense' && gf_El('txtForeignCost')) txt.onkeyup({ keyCode: 0 }); }
 // Purchase-order clone boxes pass the text they last listed for (kept here) and the box that takes the focus after a pick.
 var PrevTextPO = '', PrevTextVendor = '', PrevTextCli = '';
 // Lists the IDs that start with txt's text from the session table snName.
@@ -119,12 +121,19 @@ function gf_TETable(txt, prefix, viewBy) {
 function gf_TEItems(txt, e, prefix, sender, viewBy, flts) {
     var sn = gf_TETable(txt, prefix, viewBy), k = gf_Key(e);
     if (!/activ|expense$/i.test(txt.id) || k == 40 || k == 27 || k == 13) { GetItems(txt, e, sn, flts); return; }
-    var ids = gf_TEIds(viewBy), exp = /expense$/i.test(txt.id), req = new XMLHttpRequest();
+    var ids = gf_TEIds(viewBy), exp = /expense$/i.test(txt.id), req = new XMLHttpRequest(), code = txt.value, cost = gf_Val('txtForeignCost');
     req.open('GET', gs_AppRoot + 'TimeExpense/BRINOMEXAjax.ashx?operation=' + (exp ? 'REFRESHEXPENSECODELIST' : sender == 'TIMER' ? 'REFRESHTIMERACTIVITYCODELIST' : 'REFRESHACTIVITYCODELIST') +
         '&senderid=' + sender + '&employeeid=' + encodeURIComponent(ids.emp) + '&projectid=' + encodeURIComponent(ids.proj) + '&filteron=' + (flts === false || flts == 'false' ? 'False' : 'True') +
         (exp ? '&expenseid=' : '&activityid=') + encodeURIComponent(txt.value), true);
-    req.onload = function () { GetItems(txt, { keyCode: 0 }, sn, flts); };
+    req.onload = function () { gf_ELCodeCost(txt, code, cost, req.responseText); if (k) GetItems(txt, { keyCode: 0 }, sn, flts); };
     req.send();
+}
+// The expense log's answer (ELSV, the code's cost at 6) puts the cost into the cost box the save reads, in the entry's currency:
+// for a code other than the one the page came with, still in the code box, while the cost box is as it was when asked.
+function gf_ELCodeCost(txt, code, cost, answer) {
+    var p = answer.split(' |. '), box = gf_El('txtForeignCost');
+    if (p[0] != 'ELSV' || !box || txt.value != code || code == txt.defaultValue || box.value != cost || document.activeElement == box) return;
+    gf_SetNum(box, gf_Num(p[6]) * (gf_Num(gf_Val('txtCurrencyMultiplier')) || 1)); fp_SaveActualValues(box); calcAmount();
 }
 function GetItemsTE(txt, viewBy, e, flts) { var el = !!gf_El('txtExpense'); gf_TEItems(txt, e, el ? 'Exp' : 'TcSV', el ? 'EXPENSELOG' : 'SHEETVIEW', viewBy, flts); }
 function GetItemsTimer(txt, e) { gf_TEItems(txt, e, 'Timer', 'TIMER', 'cmbViewBy', true); }
