@@ -67,6 +67,65 @@ Public Class ManualInvoiceTests
         Assert.Contains("value=""$5.00"" name=""lblTotal""", b.Html)
     End Sub
 
+    ' Time details in the browser: an entry unticked in the pop-up and saved stays off the invoice when the manual
+    ' invoice, sent back to itself, loads its time again.
+    <Fact>
+    Public Sub TimeEntryUntickedInTheTimeDetailsStaysOffTheManualInvoice()
+        SeedProject("ZMI4")
+        host.Sql("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, ApprovalStatus, TEPosted, TEDescription)
+              VALUES (gen_random_uuid(), 'SUPERVISOR', 'ZMI4', 'GEN:ADMIN', current_date, 2, 2, 100, 50, 1, 0, 0, 0, -1, 1, -1, 'Quay soundings'),
+                     (gen_random_uuid(), 'SUPERVISOR', 'ZMI4', 'GEN:ADMIN', current_date, 3, 3, 100, 50, 1, 0, 0, 0, -1, 1, -1, 'Quay drawings');")
+        Try
+            Using c = Chrome.SignIn(host)
+                Const total = "return document.getElementById('lblTotal').value"
+                c.Open("Billing/ManualInvoice.aspx")
+                c.Type("#txtProjectID", "ZMI4")
+                c.Run("window.leftPage = true; __doPostBack('txtProjectID', '')")
+                c.WaitFor("return !window.leftPage && document.readyState == 'complete'")
+                c.ClickAndWait("#lnkRefreshTE")
+                Assert.Equal("$500.00", c.Run(total))
+                c.Click("#lnkTD")
+                Dim invoice = c.SwitchWindow()
+                c.Run("[].forEach.call(document.querySelectorAll('#gridDetails tr'), function (r) { if (r.textContent.indexOf('Quay drawings') >= 0) r.querySelector('input').click(); })")
+                c.Click("#lnkSave")
+                c.SwitchWindow(invoice)
+                c.WaitFor("return document.readyState == 'complete' && document.getElementById('txtProjectID').value == 'ZMI4' && document.getElementById('lblTotal').value == '$0.00'")
+                c.ClickAndWait("#lnkRefreshTE")
+                Assert.Equal("$200.00", c.Run(total))
+            End Using
+        Finally
+            host.Sql("DELETE FROM TimeEntry WHERE ProjectID = 'ZMI4';")
+        End Try
+    End Sub
+
+    ' Expense details the same way over HTTP: an expense unticked there is left off when the manual invoice loads again.
+    <Fact>
+    Public Sub ExpenseUntickedInTheExpenseDetailsStaysOffTheManualInvoice()
+        SeedProject("ZMI5")
+        host.Sql("UPDATE Project SET METNoItemTax = 0 WHERE ProjectID = 'ZMI5';
+            INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, DefaultGroupID, ExpMarkup, PurchaseTaxRate, Tax1_Rate, Tax2_Rate, Tax3_Rate)
+              VALUES ('ZMI:TRIP', 'ZMI', 'TRIP', 'Trip', -1, 0.5, 'ALL', 0, 0, 0, 0, 0) ON CONFLICT DO NOTHING;
+            INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELCostForeign, ELMarkup, ELChgAmt, ELTax1, ELTax2, ELTax3, WUD, ELBillable, ELPosted, ApprovalStatus, CurrencyMultiplier, PurchaseTaxRate, ELDescription)
+              VALUES (gen_random_uuid(), 'SUPERVISOR', 'ZMI5', 'ZMI:TRIP', current_date, 10, 0.5, 0.5, 0, 5, 0, 0, 0, 1, -1, -1, 1, 1, 0, 'Quay trip'),
+                     (gen_random_uuid(), 'SUPERVISOR', 'ZMI5', 'ZMI:TRIP', current_date, 20, 0.5, 0.5, 0, 10, 0, 0, 0, 1, -1, -1, 1, 1, 0, 'Dock trip');")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/ManualInvoice.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMI5")
+            b.Post(Nothing, "__EVENTTARGET", "lnkRefreshTE")
+            Assert.Contains("value=""$15.00"" name=""lblTotal""", b.Html)
+            b.Post(Nothing, "__EVENTTARGET", "lnkExpDetails")
+            Assert.Contains("OpenTEELDetailsScreen('../Billing/ExpDetails.aspx')", b.Html)
+            b.Get("Billing/ExpDetails.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "lnkSave", Text.RegularExpressions.Regex.Match(b.Html, "Dock trip(?:(?!</tr>).)*name=""([^""]+chkInclude)""", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value, Nothing)
+            b.Get("Billing/ManualInvoice.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "lnkRefreshTE")
+            Assert.Contains("value=""$5.00"" name=""lblTotal""", b.Html)
+        Finally
+            host.Sql("DELETE FROM ExpenseLog WHERE ProjectID = 'ZMI5';")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub BalanceForwardEnteredFromProjectHistoryCountsInItsTotal()
         SeedProject("ZMI2")
