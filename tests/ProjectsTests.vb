@@ -302,4 +302,25 @@ Public Class ProjectsTests
         End Using
         Assert.Equal("1|SUPERVISOR", host.Sql("SELECT ControlType || '|' || ControlID FROM ProjectControl WHERE ProjectID = 'PCC2:'"))
     End Sub
+
+    ' Saving a phase with phases of its own, its contract amount changed and the recalculation agreed to: its parent's
+    ' contract amount takes the change and the phase's percentage follows, once, however often the page is saved again.
+    <Fact>
+    Public Sub PhaseContractAmountChangeRecalculatesTheParentOnce()
+        Dim b = WithProject("CAP1", "Root")
+        b.Post("cmdSave", "cmbContractType", "Fixed", "txtContractAmt", "10000")
+        b.Get("Project/frmProjectPhase.aspx")
+        b.Post("cmdSave", "txtProjPhase", "A", "cmbContractType", "Fixed", "txtProjTotalPercent", "40", "txtprojContractAmt", "4000")
+        b.Get("Project/ProjectEdit.aspx?ProjectID=CAP1:A&ProjectLevel=2")
+        b.Get("Project/frmProjectPhase.aspx")
+        b.Post("cmdSave", "txtProjPhase", "X", "cmbContractType", "Fixed", "txtProjTotalPercent", "50", "txtprojContractAmt", "2000")
+        Using c = Chrome.SignIn(host)
+            c.Open("Project/ProjectEdit.aspx?ProjectID=CAP1:A&ProjectLevel=2")
+            c.Run("window.confirm = function () { return true; }; document.getElementById('txtContractAmt').value = '5000'")
+            c.ClickAndWait("#lnkSave")
+            c.Run("window.confirm = function () { return true; }")
+            c.ClickAndWait("#lnkSave")
+        End Using
+        Assert.Equal("11000.0000 45.0000", host.Sql("SELECT p.ProjectConAmt || ' ' || a.PhasePercent FROM Project p, Project a WHERE p.ProjectID = 'CAP1:' AND a.ProjectID = 'CAP1:A'"))
+    End Sub
 End Class

@@ -161,6 +161,11 @@ Partial Public Class Project_ProjectEdit
                 fp_Update()
 
                 fp_RecalcContractAmountsAndPercentages()
+                ' Done once: a later postback or save must not add the same change to the parent again,
+                ' nor write back the percentage the recalculation replaced.
+                hdnContractAmountPhaseChanged.Value = ""
+                ContractAmountValue.Value = txtContractAmt.Text
+                txtPhasePercent.Text = fp_CreateCommand("SELECT PhasePercent FROM Project WHERE ProjectID = ?", lblID.Text).ExecuteScalar() & ""
 
             End If
             If Not Session("dblPostBack") Then

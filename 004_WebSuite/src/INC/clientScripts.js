@@ -393,7 +393,13 @@ function chkProAddrsss(el, n, msg) {
 }
 // A custom template file named in the box ticks its "custom" box (ddMIType, ddStatType, ...); an empty box unticks it.
 function chkAutoChk(el, chk) { chk = gf_El(chk); if (chk && chk.type == 'checkbox') chk.checked = el.value.replace(/\s/g, '') != ''; }
-function DoConfirm(chkId, pctId, typeId) { }
+// Saving a phase (chkId ticked, a percentage, not hourly) whose contract amount changed: hdnContractAmountPhaseChanged "True" saves it
+// and recalculates its parent's contract amount and the phases' percentages; "False" saves nothing.
+function DoConfirm(chkId, pctId, typeId) {
+    gf_El('hdnContractAmountPhaseChanged').value = '';
+    if (gf_El(chkId).checked && gf_Num(gf_Val(pctId)) != 0 && !/^Hourly/.test(gf_Val(typeId)) && gf_Num(gf_Val('txtContractAmt')) != gf_Num(gf_Val('ContractAmountValue')))
+        gf_YesNo('hdnContractAmountPhaseChanged', 'The contract amount of this phase has changed: the contract amount of its parent and the percentages of the phases will be recalculated. Do you want to continue?');
+}
 // Project clone: the new ID shown is code:phase (as the save builds it).
 function getValue() { var id = gf_El('txtCloneID'); if (id) id.value = gf_Val('txtCloneCode') + ':' + gf_Val('txtClonePhase'); }
 function getValue2() { getValue(); }
