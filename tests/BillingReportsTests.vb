@@ -276,14 +276,14 @@ Public Class BillingReportsTests
         Assert.Equal("0", host.Sql("SELECT COUNT(*) FROM RecurringSchedules WHERE RecurringName = 'Monthly design fee'"))
     End Sub
 
-    ' Mark Printed, answered yes to a PDF copy: the invoice is posted and its PDF saved.
+    ' Mark Printed, answered yes to a PDF copy: the invoice is posted and its PDF saved in the folder the message names.
     <Fact>
     Public Sub MarkPrintedSavesAPdfCopyWhenAsked()
         SeedInvoice()
         host.Sql("INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt,
                  TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
                VALUES ('14111111-2222-3333-4444-555555555555', 'P100', 'ACME', '1040', now(), now(), 400, 400, 0, 'Y', 'Y', 0, 0, 0, 0, 'SUPERVISOR')")
-        Dim exports = Path.Combine(WebSuiteHost.Root, "004_WebSuite", "src", "ReportExports")
+        Dim pdf = Path.Combine(Path.GetPathRoot(WebSuiteHost.Root), "BillQuickData", "2012", "ReportExports", "1040.pdf")
         Try
             Using c = Chrome.SignIn(host)
                 c.Open("Billing/InvReview.aspx")
@@ -295,10 +295,10 @@ Public Class BillingReportsTests
                 c.ClickAndWait("#lnkMarkPrinted")
             End Using
             Assert.Equal("B", host.Sql("SELECT TransactionInvSendBillFlag FROM TransactionTable WHERE TransactionInvNum = '1040'"))
-            Assert.Single(Directory.GetFiles(exports, "1040.pdf", SearchOption.AllDirectories))
+            Assert.True(File.Exists(pdf))
         Finally
             host.Sql("DELETE FROM TransactionTable WHERE TransactionID = '14111111-2222-3333-4444-555555555555'")
-            If Directory.Exists(exports) Then Array.ForEach(Directory.GetFiles(exports, "1040.pdf", SearchOption.AllDirectories), Sub(f) File.Delete(f))
+            File.Delete(pdf)
         End Try
     End Sub
 End Class

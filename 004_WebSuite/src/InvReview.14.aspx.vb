@@ -7,8 +7,9 @@ Partial Public Class InvReview
     ''' <summary>
     ''' Sends each ticked, not void invoice by e-mail (pMode "EMAIL") to the address pMailTo names
     ''' (Client, Client Manager, Project Manager; "No Preview" and "Other" go to the client), or
-    ''' saves it as a file (pMode "PDF") in the session's export folder. With pMarkSent the
-    ''' invoices e-mailed get today's LastEmailedOn.
+    ''' saves it as a file (pMode "PDF") in \BillQuickData\2012\ReportExports\ on the application's
+    ''' drive, the folder Mark Printed's message names. With pMarkSent the invoices e-mailed get
+    ''' today's LastEmailedOn.
     ''' </summary>
     Private Sub fp_EmailInvoices_OrCreatePDF(ByVal pMarkSent As Boolean, ByVal pMailTo As String, ByVal pMode As String)
         Dim dt As DataTable = Session("dtIR")
@@ -34,7 +35,7 @@ Partial Public Class InvReview
             Dim ls_Selection As String = "{TransactionTable.TransactionInvNum} = '" & ls_InvNum.Replace("'", "''") & "'"
             Dim ls_Result As String
             If pMode.ToUpper = "PDF" Then
-                Dim ls_Folder As String = Request.PhysicalApplicationPath & "ReportExports\" & Session.SessionID
+                Dim ls_Folder As String = Server.MapPath(".").Substring(0, Server.MapPath(".").IndexOf(":") + 1) & "\BillQuickData\2012\ReportExports"
                 System.IO.Directory.CreateDirectory(ls_Folder)
                 ls_Result = mdlReports.gp_PrintReportNET("PDF", Session("InvoicesPath") & "\" & ls_Template, ls_Selection, 0, Nothing, Nothing, "", False, "", False,
                                                          gf_GetInvoiceData(ls_Selection), "", False, False, ls_Folder & "\" & ls_InvNum & ".pdf", Nothing, "", "")
