@@ -175,6 +175,22 @@ Public Class ApprovalAndPaymentsTests
         Assert.Equal("4", host.Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
     End Sub
 
+    ' Reject, once confirmed, asks whether to message the employees rejected: yes opens Message Compose with them chosen.
+    <Fact>
+    Public Sub PtoRejectOpensAMessageToTheRejectedEmployee()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub, BQUser) VALUES ('PMSG', 'Doe', 'Active', 0, -1) ON CONFLICT DO NOTHING;
+                  INSERT INTO PTORequests (PTOID, EmployeeID, ApprovalStatus, ApprovedBy, DateRequested, StartDate, EndDate, TotalHours)
+                    VALUES ('41000000-0000-0000-0000-000000000001', 'PMSG', 1, 'SUPERVISOR', now(), current_date, current_date, 8) ON CONFLICT DO NOTHING")
+        Using c = Chrome.SignIn(host)
+            c.Open("PTO/PTOReview.aspx")
+            c.ClickAndWait("#" & CStr(c.Run("return [].filter.call(document.querySelectorAll('#gridPTOReview tr'), function (r) { return r.innerText.indexOf('PMSG') >= 0 })[0].querySelector(""input[name$='$chkSelect']"").id")))
+            c.Run("window.confirm = function () { return true; }")
+            c.Click("#lnkReject")
+            c.WaitFor("var f = document.getElementById('f1'), t = f && f.contentDocument && f.contentDocument.getElementById('txtEmployeeIDS'); return t != null && t.value == '1 Selected'")
+        End Using
+        Assert.Equal("4", host.Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'PMSG'"))
+    End Sub
+
     <Fact>
     Public Sub CreditMemoIsAppliedToAnOpenInvoice()
         SeedInvoice(6)

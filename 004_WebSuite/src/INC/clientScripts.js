@@ -213,7 +213,8 @@ function ff_PrintLog(id) { var d = gf_El(id), w = window.open('', 'PrintLog'); w
 function CheckAfterSend(w) { alert('The e-mail has been sent.'); if (w.opener) w.close(); }
 function chkEmptyTxt(id) { if (gf_Val(id).replace(/\s/g, '') == '') { alert('Please enter an ID.'); gf_El(id).focus(); return false; } return true; }
 function chkBlankInvMsg(msg) { var h = gf_El('hdnConfirm'); var ok = confirm(msg); if (h) h.value = ok ? '1' : '0'; return ok; }
-function PTORejectMessageConfirm() { return confirm('Are you sure you want to reject the selected PTO Request(s)?'); }
+// PTO review: after the reject is confirmed, "1" in HiddenMessage opens Message Compose for the employees rejected.
+function PTORejectMessageConfirm() { if (!confirm('Are you sure you want to reject the selected PTO Request(s)?')) return false; gf_AskInto('HiddenMessage', 'Do you want to send a message to the employee(s) whose PTO request(s) are rejected?'); return true; }
 function MsgInCaseChangedToInactivePO(label) { var c = gf_El('ChkIsActive'); if (c && !c.checked) alert('This ' + label + ' will be marked inactive.'); }
 // A question whose answer the page's code reads from a hidden field: "1" for yes, "0" for no.
 function gf_AskInto(id, msg) { gf_El(id).value = confirm(msg) ? '1' : '0'; }
