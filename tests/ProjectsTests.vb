@@ -323,4 +323,21 @@ Public Class ProjectsTests
         End Using
         Assert.Equal("11000.0000 45.0000", host.Sql("SELECT p.ProjectConAmt || ' ' || a.PhasePercent FROM Project p, Project a WHERE p.ProjectID = 'CAP1:' AND a.ProjectID = 'CAP1:A'"))
     End Sub
+
+    ' A new status not passed on to the phases (no) keeps the project from the save that follows only: a later save saves it.
+    <Fact>
+    Public Sub SaveAfterAStatusKeptFromThePhasesSavesAgain()
+        Dim b = WithProject("STK1", "Root")
+        b.Get("Project/frmProjectPhase.aspx")
+        b.Post("cmdSave", "txtProjPhase", "A", "cmbContractType", "Hourly")
+        Using c = Chrome.SignIn(host)
+            c.Open("Project/ProjectEdit.aspx?ProjectID=STK1:&ProjectLevel=1")
+            c.Run("window.confirm = function () { return false; }")
+            c.ClickAndWait("#cmbStatus option[value='Hold']")
+            c.ClickAndWait("#lnkSave")
+            c.Run("document.getElementById('txtName').value = 'Renamed'")
+            c.ClickAndWait("#lnkSave")
+        End Using
+        Assert.Equal("Renamed Hold Active", host.Sql("SELECT p.ProjectName || ' ' || p.ProjectStatus || ' ' || a.ProjectStatus FROM Project p, Project a WHERE p.ProjectID = 'STK1:' AND a.ProjectID = 'STK1:A'"))
+    End Sub
 End Class

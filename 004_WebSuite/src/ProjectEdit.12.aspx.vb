@@ -397,6 +397,8 @@ Partial Public Class Project_ProjectEdit
         And Session("ProjectMode") = "Edit" Then
             'اذا اجمالي العقد او الحالة اليها تغيير و لم يتم التعديل و الضغط على ابقاء
             If hdnPrjPhasesStatusChange.Value = "False" OrElse hdnContractAmountPhaseChanged.Value = "False" Then
+                ' The answer holds for this save only: the next save saves.
+                hdnPrjPhasesStatusChange.Value = ""
             Else
                 Session("ProjectID") = lblID.Text
                 If fs_isUpdate = False Then fp_Update()
