@@ -138,13 +138,16 @@ Public Class TimeExpenseTests
     <Fact>
     Public Sub ExpenseCodePickedInTheBrowserFillsItsCost()
         Using c = NewExpense()
-            ' In the code box once the lists of the boxes left have gone (200 ms after), one key (no Shift) typed, so that no
-            ' later answer redraws the list.
+            ' The project's list shown, the code box is clicked and one key (no Shift) typed in it, so that no later answer redraws
+            ' the list: the list it shows is still there once the project box's timer (200 ms after it was left) has run.
+            Dim listed = "var l = document.getElementById('lstMatch'); return l != null && l.style.display != 'none' && l.options.length == 1 && l.options[0].value == arguments[0]"
+            c.WaitFor(listed, "TEP1")
             c.Click("#txtExpense")
-            Threading.Thread.Sleep(300)
             c.Run("document.getElementById('txtExpense').value = 'TE:'")
             c.Type("#txtExpense", "m")
-            c.WaitFor("var l = document.getElementById('lstMatch'); return l != null && l.style.display != 'none' && l.options.length == 1 && l.options[0].value == 'TE:MIL'")
+            c.WaitFor(listed, "TE:MIL")
+            Threading.Thread.Sleep(300)
+            Assert.True(CBool(c.Run(listed, "TE:MIL")), "the code box's list is hidden")
             c.Type("#txtExpense", ChrW(&HE015)) ' Down
             c.Type("#lstMatch", ChrW(&HE007)) ' Enter
             c.WaitFor("return document.getElementById('txtForeignCost').value == '0.50'")

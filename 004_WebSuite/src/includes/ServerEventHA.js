@@ -10,7 +10,7 @@ function gf_ListFor(txt, listId) {
     l.size = 8; l.style.position = 'absolute'; l.style.zIndex = 2500;
     var r = txt.getBoundingClientRect();
     l.style.left = (r.left + window.pageXOffset) + 'px'; l.style.top = (r.bottom + window.pageYOffset) + 'px';
-    l.style.minWidth = r.width + 'px';
+    l.style.minWidth = r.width + 'px'; l.setAttribute('data-box', txt.id);
     l.onmousedown = function () { l.setAttribute('data-picking', '1'); };
     l.onclick = function () { gf_PickFromList(l, txt); };
     l.onkeyup = function (e) { var k = gf_Key(e); if (k == 13) gf_PickFromList(l, txt); else if (k == 27) { l.style.display = 'none'; txt.focus(); } };
@@ -55,9 +55,10 @@ function GetItems(txt, e, snName, flts, prevText, nextId, listId) {
     };
     req.send();
 }
-// On leaving the box the list goes away, unless the mouse is on it.
+// On leaving the box its list goes away, unless the mouse is on it or the next box has shown the list for itself since.
 function hideListbox(listId, txtId) {
-    setTimeout(function () { var l = gf_El(listId); if (l && !l.getAttribute('data-picking') && document.activeElement != l) l.style.display = 'none'; }, 200);
+    var l = gf_El(listId), box = l && l.getAttribute('data-box');
+    setTimeout(function () { if (l && l.getAttribute('data-box') == box && !l.getAttribute('data-picking') && document.activeElement != l) l.style.display = 'none'; }, 200);
 }
 function hideListboxGen(l, t) { hideListbox(l, t); }
 function hideListboxClient(l, t) { hideListbox(l, t); }
