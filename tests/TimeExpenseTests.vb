@@ -116,22 +116,28 @@ Public Class TimeExpenseTests
     End Sub
 
     ' In the browser the cost is typed into the cost box the form shows (the code's own cost is 0.5), and the markup is a
-    ' percentage, as the save computes the charge (units x cost x (1 + markup / 100)) from the values as typed (the cost 0.125
-    ' shows as 0.13): the charge shown before Save is the one saved, and a charge typed in gives its markup.
+    ' percentage, as the save computes the charge (units x cost / (1 + purchase tax / 100) x (1 + markup / 100) x (1 + taxes
+    ' / 100)) from the values as typed (the cost 0.125 shows as 0.13): the charge shown before Save is the one saved, and a
+    ' charge typed in gives its markup. The tax 1 box is shown by a user setting that no screen writes.
     <Fact>
-    Public Sub ExpenseTypedInTheBrowserKeepsItsCostMarkupAndCharge()
+    Public Sub ExpenseTypedInTheBrowserKeepsItsCostMarkupTaxesAndCharge()
+        host.Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_SUPERVISOR_SHOW_TAX1_FLD_EE', 'True') ON CONFLICT (ParamName) DO UPDATE SET ParamValue = 'True'")
         Using c = NewExpense()
             c.Type("#txtExpense", "TE:MIL")
             c.Type("#txtUnits", "10")
             c.Type("#txtForeignCost", SelectAll & "0.125" & Tab)
             Assert.Equal("1.25", c.Run("return document.getElementById('txtchgAmt').value"))
+            c.Type("#txtELPurchaseTaxRate", "25" & Tab)
+            Assert.Equal("1.00", c.Run("return document.getElementById('txtchgAmt').value"))
+            c.Type("#txtELTax1", SelectAll & "20" & Tab)
+            Assert.Equal("1.20", c.Run("return document.getElementById('txtchgAmt').value"))
             c.Type("#txtMU", "10" & Tab)
-            Assert.Equal("1.38", c.Run("return document.getElementById('txtchgAmt').value"))
+            Assert.Equal("1.32", c.Run("return document.getElementById('txtchgAmt').value"))
             c.Type("#txtchgAmt", SelectAll & "1.5" & Tab)
-            Assert.Equal("20.0000", c.Run("return document.getElementById('txtMU').value"))
+            Assert.Equal("25.0000", c.Run("return document.getElementById('txtMU').value"))
             SaveExpense(c, "Typed parking")
         End Using
-        Assert.Equal("10.0000|0.1250|20|1.5000", host.Sql("SELECT ELUnits || '|' || ELCost || '|' || ELMarkup || '|' || ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Typed parking'"))
+        Assert.Equal("10.0000|0.1250|25|25|20.0000|1.5000", host.Sql("SELECT ELUnits || '|' || ELCost || '|' || ELMarkup || '|' || PurchaseTaxRate || '|' || ELTax1 || '|' || ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Typed parking'"))
     End Sub
 
     ' A code picked from the type-ahead list puts its cost into the cost box the save reads: left as it is, the entry saves at it.

@@ -312,13 +312,15 @@ function CalculateBBF() {
 // Units x rate plus the markup (a percentage) gives the amount on purchase orders, vendor bills and expense entries; the
 // expense log's rate is the typed cost over the currency multiplier, and its values are read as its save reads them.
 function gf_ELCost() { return gf_Actual('txtForeignCost') / (gf_Num(gf_Val('txtCurrencyMultiplier')) || 1); }
+// The expense log's save also takes its purchase tax out of the cost and adds its taxes 1-3 (pages without those boxes: 1).
+function gf_ELTaxes() { return (1 + (gf_Num(gf_Val('txtELTax1')) + gf_Num(gf_Val('txtELTax2')) + gf_Num(gf_Val('txtELTax3'))) / 100) / (1 + gf_Num(gf_Val('txtELPurchaseTaxRate')) / 100); }
 function calcAmount() {
     var units = gf_Actual('txtUnits'), rate = gf_El('txtrate') ? gf_Num(gf_Val('txtrate')) : gf_ELCost(), mu = gf_El('txtMarkUp') ? gf_Num(gf_Val('txtMarkUp')) : gf_Actual('txtMU');
-    var amt = units * rate * (1 + mu / 100);
+    var amt = units * rate * (1 + mu / 100) * gf_ELTaxes();
     if (gf_El('txtAmount')) gf_SetNum('txtAmount', amt); else if (gf_El('txtchgAmt')) gf_SetNum('txtchgAmt', amt);
 }
 // Leaving the expense log's charge box: the markup (a percentage) that gives the typed charge.
-function calculateMU() { var cost = gf_Actual('txtUnits') * gf_ELCost(), mu = gf_El('txtMU'); if (cost && mu) { mu.value = ((gf_Num(gf_Val('txtchgAmt')) / cost - 1) * 100).toFixed(4); fp_SaveActualValues(mu); } }
+function calculateMU() { var cost = gf_Actual('txtUnits') * gf_ELCost() * gf_ELTaxes(), mu = gf_El('txtMU'); if (cost && mu) { mu.value = ((gf_Num(gf_Val('txtchgAmt')) / cost - 1) * 100).toFixed(4); fp_SaveActualValues(mu); } }
 function CalculateELForeignAmount(flag) { var m = gf_Num(gf_Val('txtCurrencyMultiplier')); if (m && gf_El('txtForeignAmount')) gf_SetNum('txtForeignAmount', gf_Num(gf_Val('txtchgAmt')) * m); }
 // Expense log: the paid date goes with the paid tick; an entry not reimbursable is not paid.
 function isPaid() { var c = gf_El('chkPaid'), ids = ['ddMonthPaid', 'ddDayPaid', 'ddYearPaid']; for (var i = 0; i < ids.length; i++) if (gf_El(ids[i])) gf_El(ids[i]).disabled = !(c && c.checked); }
