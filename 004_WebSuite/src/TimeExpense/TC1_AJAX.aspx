@@ -7,7 +7,6 @@
     <script src="../includes/ServerEventHA.js" type="text/javascript"></script>
     <script src="../Shared/CustomDateValidation.js" type="text/javascript"></script>
     <script src="../Shared/calendarDateInput_V3_2009.js" type="text/javascript"></script><title>Sheet View</title>
-<script type="text/javascript">function RefreshOpener() { document.forms[0].submit(); }</script>
 </head>
 <body>
 <form id="Form1" method="post" runat="server">
