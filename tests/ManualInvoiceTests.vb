@@ -67,62 +67,47 @@ Public Class ManualInvoiceTests
         Assert.Contains("value=""$5.00"" name=""lblTotal""", b.Html)
     End Sub
 
-    ' Time details in the browser: an entry unticked in the pop-up and saved stays off the invoice when the manual
-    ' invoice, sent back to itself, loads its time again.
+    ' Time and expense details in the browser: an entry unticked in either pop-up and saved is off the invoice the manual
+    ' invoice shows on its return, and stays unbilled when the invoice is processed (Process, its question, Yes).
     <Fact>
-    Public Sub TimeEntryUntickedInTheTimeDetailsStaysOffTheManualInvoice()
+    Public Sub EntriesUntickedInTheDetailsStayUnbilledWhenTheManualInvoiceIsProcessed()
         SeedProject("ZMI4")
-        host.Sql("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, ApprovalStatus, TEPosted, TEDescription)
+        host.Sql("UPDATE Project SET METNoItemTax = 0 WHERE ProjectID = 'ZMI4';
+            INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, DefaultGroupID, ExpMarkup, PurchaseTaxRate, Tax1_Rate, Tax2_Rate, Tax3_Rate)
+              VALUES ('ZMI:TRIP', 'ZMI', 'TRIP', 'Trip', -1, 0.5, 'ALL', 0, 0, 0, 0, 0) ON CONFLICT DO NOTHING;
+            INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELCostForeign, ELMarkup, ELChgAmt, ELTax1, ELTax2, ELTax3, WUD, ELBillable, ELPosted, ApprovalStatus, CurrencyMultiplier, PurchaseTaxRate, ELDescription)
+              VALUES (gen_random_uuid(), 'SUPERVISOR', 'ZMI4', 'ZMI:TRIP', current_date, 10, 0.5, 0.5, 0, 5, 0, 0, 0, 1, -1, -1, 1, 1, 0, 'Quay trip'),
+                     (gen_random_uuid(), 'SUPERVISOR', 'ZMI4', 'ZMI:TRIP', current_date, 20, 0.5, 0.5, 0, 10, 0, 0, 0, 1, -1, -1, 1, 1, 0, 'Dock trip');
+            INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, ApprovalStatus, TEPosted, TEDescription)
               VALUES (gen_random_uuid(), 'SUPERVISOR', 'ZMI4', 'GEN:ADMIN', current_date, 2, 2, 100, 50, 1, 0, 0, 0, -1, 1, -1, 'Quay soundings'),
                      (gen_random_uuid(), 'SUPERVISOR', 'ZMI4', 'GEN:ADMIN', current_date, 3, 3, 100, 50, 1, 0, 0, 0, -1, 1, -1, 'Quay drawings');")
         Try
             Using c = Chrome.SignIn(host)
-                Const total = "return document.getElementById('lblTotal').value"
                 c.Open("Billing/ManualInvoice.aspx")
                 c.Type("#txtProjectID", "ZMI4")
                 c.Run("window.leftPage = true; __doPostBack('txtProjectID', '')")
                 c.WaitFor("return !window.leftPage && document.readyState == 'complete'")
                 c.ClickAndWait("#lnkRefreshTE")
-                Assert.Equal("$500.00", c.Run(total))
-                c.Click("#lnkTD")
-                Dim invoice = c.SwitchWindow()
-                c.Run("[].forEach.call(document.querySelectorAll('#gridDetails tr'), function (r) { if (r.textContent.indexOf('Quay drawings') >= 0) r.querySelector('input').click(); })")
-                c.Click("#lnkSave")
-                c.SwitchWindow(invoice)
-                c.WaitFor("return document.readyState == 'complete' && document.getElementById('txtProjectID').value == 'ZMI4' && document.getElementById('lblTotal').value == '$0.00'")
-                c.ClickAndWait("#lnkRefreshTE")
-                Assert.Equal("$200.00", c.Run(total))
+                Assert.Equal("$515.00", c.Run("return document.getElementById('lblTotal').value"))
+                For Each d In {"#lnkTD|Quay drawings|$215.00", "#lnkExpDetails|Dock trip|$205.00"}
+                    Dim f = d.Split("|"c)
+                    c.Click(f(0))
+                    Dim invoice = c.SwitchWindow()
+                    c.Run("var t = arguments[0]; [].forEach.call(document.querySelectorAll('#gridDetails tr'), function (r) { if (r.textContent.indexOf(t) >= 0) r.querySelector('input').click(); })", f(1))
+                    c.Click("#lnkSave")
+                    c.SwitchWindow(invoice)
+                    c.WaitFor("return document.readyState == 'complete' && document.getElementById('lblTotal').value == arguments[0]", f(2))
+                Next
+                c.ClickAndWait("#lnkProcess")
+                Assert.Contains("time and expense entries of this Project as billed", CStr(c.Run("return document.getElementById('conformationPanel').innerText")))
+                c.ClickAndWait("#btnYes")
             End Using
+            Assert.Equal("205.0000", host.Sql("SELECT TransactionInvBillAmt FROM TransactionTable WHERE ProjectID = 'ZMI4'"))
+            Assert.Equal("Quay drawings N|Quay soundings P", host.Sql("SELECT string_agg(TEDescription || ' ' || TEBillStatus, '|' ORDER BY TEDescription) FROM TimeEntry WHERE ProjectID = 'ZMI4'"))
+            Assert.Equal("Dock trip N|Quay trip P", host.Sql("SELECT string_agg(ELDescription || ' ' || ELBilled, '|' ORDER BY ELDescription) FROM ExpenseLog WHERE ProjectID = 'ZMI4'"))
         Finally
-            host.Sql("DELETE FROM TimeEntry WHERE ProjectID = 'ZMI4';")
-        End Try
-    End Sub
-
-    ' Expense details the same way over HTTP: an expense unticked there is left off when the manual invoice loads again.
-    <Fact>
-    Public Sub ExpenseUntickedInTheExpenseDetailsStaysOffTheManualInvoice()
-        SeedProject("ZMI5")
-        host.Sql("UPDATE Project SET METNoItemTax = 0 WHERE ProjectID = 'ZMI5';
-            INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, DefaultGroupID, ExpMarkup, PurchaseTaxRate, Tax1_Rate, Tax2_Rate, Tax3_Rate)
-              VALUES ('ZMI:TRIP', 'ZMI', 'TRIP', 'Trip', -1, 0.5, 'ALL', 0, 0, 0, 0, 0) ON CONFLICT DO NOTHING;
-            INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELCostForeign, ELMarkup, ELChgAmt, ELTax1, ELTax2, ELTax3, WUD, ELBillable, ELPosted, ApprovalStatus, CurrencyMultiplier, PurchaseTaxRate, ELDescription)
-              VALUES (gen_random_uuid(), 'SUPERVISOR', 'ZMI5', 'ZMI:TRIP', current_date, 10, 0.5, 0.5, 0, 5, 0, 0, 0, 1, -1, -1, 1, 1, 0, 'Quay trip'),
-                     (gen_random_uuid(), 'SUPERVISOR', 'ZMI5', 'ZMI:TRIP', current_date, 20, 0.5, 0.5, 0, 10, 0, 0, 0, 1, -1, -1, 1, 1, 0, 'Dock trip');")
-        Try
-            Dim b = host.SignIn()
-            b.Get("Billing/ManualInvoice.aspx")
-            b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMI5")
-            b.Post(Nothing, "__EVENTTARGET", "lnkRefreshTE")
-            Assert.Contains("value=""$15.00"" name=""lblTotal""", b.Html)
-            b.Post(Nothing, "__EVENTTARGET", "lnkExpDetails")
-            Assert.Contains("OpenTEELDetailsScreen('../Billing/ExpDetails.aspx')", b.Html)
-            b.Get("Billing/ExpDetails.aspx")
-            b.Post(Nothing, "__EVENTTARGET", "lnkSave", Text.RegularExpressions.Regex.Match(b.Html, "Dock trip(?:(?!</tr>).)*name=""([^""]+chkInclude)""", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value, Nothing)
-            b.Get("Billing/ManualInvoice.aspx")
-            b.Post(Nothing, "__EVENTTARGET", "lnkRefreshTE")
-            Assert.Contains("value=""$5.00"" name=""lblTotal""", b.Html)
-        Finally
-            host.Sql("DELETE FROM ExpenseLog WHERE ProjectID = 'ZMI5';")
+            host.Sql("DELETE FROM TimeEntry WHERE ProjectID = 'ZMI4'; DELETE FROM ExpenseLog WHERE ProjectID = 'ZMI4';")
+            RemoveInvoices("ZMI4")
         End Try
     End Sub
 

@@ -302,11 +302,12 @@ Partial Public Class ManualInvoice
             ls_dtTo = mdlGProc.MakeUSDATE(CType(ls_dtTo, Date), False)
             If fb_IsTEELEdited = False Then
                 fp_ProcessTEELforN()
-                fi_CurrTEProcessed = -1
                 fp_CurrTEProcessedForL(ls_dtFrom, ls_dtTo)
-                fi_CurrExpProcessed = -1
                 fp_CurrExpProcessedForL(ls_dtFrom, ls_dtTo)
             End If
+            ' The invoice holds its entries either way (those ticked in the details once edited): processing holds no others.
+            fi_CurrTEProcessed = -1
+            fi_CurrExpProcessed = -1
             fb_IsTEELEdited = False
             fp_PopupateGridTE(False)
             fp_PopupateGridEL()

@@ -134,6 +134,8 @@ Partial Public Class ManualInvoice
         lblEstimate.Text = Session("Estimate_CustomLabel")
         Label4.Text = Session("gs_Project_CusLabels_0").ToString & " Retainer"
         Label15.Text = Session("Client_CustomLabel").ToString & " Retainer"
+        ' Process's question: Yes (ff_process(True)) bills the entries the invoice holds and, where it has taken up none, the project's unbilled ones.
+        lblconformationText.Text = "Do you want to mark the time and expense entries of this " & Session("gs_Project_CusLabels_0").ToString & " as billed on this invoice?"
     End Sub
     Private Sub fp_ResetGlobalVariables(Optional ByVal TEEditFlag As Boolean = False)
         fg_TermID = System.Guid.Empty

@@ -30,6 +30,7 @@ Partial Public Class ManualInvoice
             If Session("ReturnURL") = "ManualInvoice.aspx" AndAlso fb_IsTEELEdited Then
                 Session("ReturnURL") = Nothing
                 fp_getLastSettings()
+                AutoFill()
             Else
                 fp_NewMInvoice()
                 fp_GetLastUserInfo()

@@ -139,12 +139,13 @@
         <asp:TextBox id="txtExpTaxAmt" runat="server" />
         <asp:Label id="Label18" runat="server" />
         <asp:TextBox id="TaxAmt" runat="server" />
-        <asp:Panel id="conformationPanel" runat="server" />
+        <asp:Panel id="conformationPanel" runat="server" Visible="False">
         <asp:Label id="lblconformationCap" runat="server" />
         <asp:Label id="lblconformationText" runat="server" />
         <asp:Button id="btnYes" runat="server" Text="Yes" />
         <asp:Button id="btnNo" runat="server" Text="No" />
         <asp:Button id="btnCancel" runat="server" Text="Cancel" />
+        </asp:Panel>
         <asp:Panel id="pnlMemo" runat="server" />
         <asp:TextBox id="txtMemo" runat="server" />
         <asp:Label id="Label10" runat="server" />
