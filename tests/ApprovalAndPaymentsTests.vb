@@ -80,22 +80,49 @@ Public Class ApprovalAndPaymentsTests
         Assert.DoesNotContain("value=""2003""", b.Html)
     End Sub
 
-    ' The collections tab shows the screen with the journal frame beside it; a period, Refresh and a row clicked in the browser open the row's project journal there.
+    ' The collections tab (the screen in f1 of Collection.htm, the journal frame f2 beside it) with this month's invoices,
+    ' open invoice 2008's row marked "row2008" and its Payments cell "pay2008".
+    Private Function OpenCollections() As Chrome
+        SeedInvoice(8)
+        Dim c = Chrome.SignIn(host)
+        c.Click("#tab_collection")
+        c.SwitchFrame("#f1")
+        c.SwitchFrame("#f1")
+        c.WaitFor("return document.readyState == 'complete' && document.getElementById('lnkRefresh') != null")
+        c.ClickAndWait("#ddPTOPeriod option[value='This Month']")
+        c.ClickAndWait("#lnkRefresh")
+        c.Run("var r = document.querySelector(""input[name$='$txtInvoiceNo'][value='2008']"").parentNode.parentNode; r.id = 'row2008';
+               r.cells[[].map.call(r.parentNode.rows[0].cells, function (h) { return h.textContent; }).indexOf('Payments')].id = 'pay2008'")
+        Return c
+    End Function
+
+    ' A row clicked in the browser opens the row's project journal in f2.
     <Fact>
     Public Sub CollectionsRowOpensItsProjectsJournal()
-        SeedInvoice(8)
-        Using c = Chrome.SignIn(host)
-            c.Click("#tab_collection")
-            c.SwitchFrame("#f1")
-            c.SwitchFrame("#f1")
-            c.WaitFor("return document.readyState == 'complete' && document.getElementById('lnkRefresh') != null")
-            c.ClickAndWait("#ddPTOPeriod option[value='This Month']")
-            c.ClickAndWait("#lnkRefresh")
-            c.ClickAndWait("#" & CStr(c.Run("return document.querySelector(""input[name$='$txtInvoiceNo'][value='2008']"").id.replace('txtInvoiceNo', 'chkSelect')")))
+        Using c = OpenCollections()
+            c.ClickAndWait("#row2008 input[name$='chkSelect']")
             c.SwitchFrame()
             c.SwitchFrame("#f1")
             c.SwitchFrame("#f2")
             c.WaitFor("var t = document.getElementById('txtProjectID'); return /ProjectJournal\.aspx\?jProjectID=PAY8$/.test(location.href) && t != null && t.value == 'PAY8'")
+        End Using
+    End Sub
+
+    ' With security off, the row's payment cell opens its project's payments and its Journal link shows its journal over
+    ' the main page.
+    <Fact>
+    Public Sub CollectionsPaymentCellAndJournalLinkOpenTheRowsPaymentsAndJournal()
+        Using c = OpenCollections()
+            c.Click("#pay2008")
+            Dim main = c.SwitchWindow()
+            c.WaitFor("return /Payment\.aspx\?PaymentcalledFrom=RetainerHistory&pProjectID=PAY8$/.test(location.href)")
+            c.SwitchWindow(main)
+            c.SwitchFrame("#f1")
+            c.SwitchFrame("#f1")
+            c.Click("#row2008 a[id*='lstProjJournal']")
+            c.SwitchFrame()
+            c.SwitchFrame("#ifrOverlay")
+            c.WaitFor("var t = document.getElementById('txtProjectID'); return /ProjectJournal\.aspx\?jProjectID=PAY8&/.test(location.href) && t != null && t.value == 'PAY8'")
         End Using
     End Sub
 

@@ -282,13 +282,13 @@ Partial Public Class CollectionInvoices
                 Session("Collection_AllowToBill_BR") = False
             End If
 
-            ' The client receives the text "True" or "False". The finer payment-read setting is
-            ' consulted only when main payment security is "True".
-            Hdn_AllowReadPayment.Value = CStr(Session("MainSecurity_PAYMENT"))
-            If Hdn_AllowReadPayment.Value = "True" Then
-                Hdn_AllowReadPayment.Value = gf_GetSingleSecuritySetting(FormSecurity_Payments.COLLECTION_PAYMENT_ALLOWREAD, 0, 11)
-            End If
+        End If
 
+        ' The client receives the text "True" or "False", with security off too (the rows' payment links read it). The
+        ' finer payment-read setting is consulted only when main payment security is "True".
+        Hdn_AllowReadPayment.Value = CStr(Session("MainSecurity_PAYMENT"))
+        If Hdn_AllowReadPayment.Value = "True" Then
+            Hdn_AllowReadPayment.Value = gf_GetSingleSecuritySetting(FormSecurity_Payments.COLLECTION_PAYMENT_ALLOWREAD, 0, 11)
         End If
     End Sub
 

@@ -205,6 +205,15 @@ function LogoutNavigator() {
 function showSecurityAlert(name) { alert('You do not have the security rights to access ' + name + '. Please contact your System Administrator.'); }
 function OpenCustomizedPage(url, name, features) { var w = window.open(url, name, features); if (w) w.focus(); }
 function OpenWindow(url, name, features) { var w = window.open(url, name, features); if (w) w.focus(); }
+// A screen shown over the main page in the frame ifrOverlay (the collections screen's Journal link: url under the
+// application's root, show 'true'); that screen hides it again with ('', 'false'). False: the link posts nothing back.
+function showHideoverlay(url, show) {
+    var f = gf_El('ifrOverlay');
+    if (!f) { f = document.createElement('iframe'); f.id = 'ifrOverlay'; f.style.cssText = 'position:fixed;left:5%;top:5%;width:90%;height:90%;background:#fff;z-index:100'; document.body.appendChild(f); }
+    if (show == 'true') f.src = gs_AppRoot + url;
+    f.style.display = show == 'true' ? '' : 'none';
+    return false;
+}
 // A New pop-up (budget, estimate, clone) calls this on its opener when it saved: the screen posts back, where its code picks up what the pop-up left.
 function RefreshOpener() { document.forms[0].submit(); }
 function PrintMe() { window.print(); }
