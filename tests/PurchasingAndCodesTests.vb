@@ -131,6 +131,26 @@ Public Class PurchasingAndCodesTests
         Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM VendorBill WHERE BillNumber = 'TVB31'"))
     End Sub
 
+    ' A saved bill takes another line through its grid's Add: the bill keeps both lines, its total their sum.
+    <Fact>
+    Public Sub VendorBillTakesASecondLine()
+        EnterBill(NewVendor(host.SignIn(), "TV44"), "TV44", "TVB44")
+        Using c = Chrome.SignIn(host)
+            c.Open("VendorBills/frmVendorBills.aspx?VendorBillIDFrmOtherScreen=" & host.Sql("SELECT VendorBillID FROM VendorBill WHERE BillNumber = 'TVB44'"))
+            c.ClickAndWait("#gridVendorBills [id$=btnAdd]")
+            c.Type("#txtProj", "PP1")
+            c.ClickAndWait("#TxtDescription")
+            c.Type("#txtActivity", "PX:MAT")
+            c.ClickAndWait("#TxtDescription")
+            c.Type("#TxtDescription", "Screws")
+            c.Run("document.getElementById('txtUnits').value = '4'; document.getElementById('txtrate').value = '5'")
+            c.ClickAndWait("#cmdSave")
+            Assert.Contains("Total Amount: $26.00", c.Run("return document.body.textContent"))
+            Assert.Empty(c.Errors())
+        End Using
+        Assert.Equal("Nails|Screws", host.Sql("SELECT string_agg(ELDescription, '|' ORDER BY ELDescription) FROM ExpenseLog WHERE VendorBillID = (SELECT VendorBillID FROM VendorBill WHERE BillNumber = 'TVB44')"))
+    End Sub
+
     <Fact>
     Public Sub ActivityCodesAreAddedEditedBatchChangedAndDeleted()
         Dim b = host.SignIn()

@@ -132,7 +132,7 @@
         <asp:DataGrid ID="gridVendorBills" runat="server" AutoGenerateColumns="False">
         <Columns>
             <asp:TemplateColumn HeaderText="Type"><ItemTemplate><asp:LinkButton ID="lnkSelect" runat="server" CommandName="Select" CommandArgument="SelectRow">Edit</asp:LinkButton><asp:Image ID="imgSubmit" runat="server" /></ItemTemplate></asp:TemplateColumn>
-            <asp:TemplateColumn HeaderText=""><ItemTemplate><asp:ImageButton ID="btnDel" runat="server" CommandName="Select" CommandArgument="DeleteRow" AlternateText="Delete" /><asp:ImageButton ID="btnDel2" runat="server" Visible="False" /></ItemTemplate></asp:TemplateColumn>
+            <asp:TemplateColumn HeaderText=""><HeaderTemplate><asp:ImageButton ID="btnAdd" runat="server" OnClick="btnAdd_Click" AlternateText="Add" /></HeaderTemplate><ItemTemplate><asp:ImageButton ID="btnDel" runat="server" CommandName="Select" CommandArgument="DeleteRow" AlternateText="Delete" /><asp:ImageButton ID="btnDel2" runat="server" Visible="False" /></ItemTemplate></asp:TemplateColumn>
             <asp:BoundColumn DataField="dDate" HeaderText="Date" />
             <asp:BoundColumn DataField="ProjectID" HeaderText="ProjectID" />
             <asp:BoundColumn DataField="ItemID" HeaderText="ItemID" />
