@@ -402,6 +402,12 @@ Partial Public Class PurchaseOrder_PurchaseOrder
 
     End Sub
     Protected Sub txtItemIDajxForPoDet_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtItemIDajxForPoDet.TextChanged
+        ' An activity makes the line a service (its rates, ItemType 1) and an expense code an expense, as the vendor bill's
+        ' fp_ExpenseOrService tells them apart (a code in both is an expense).
+        Using cmd As New OleDbCommand("SELECT COUNT(*) FROM Activity WHERE ActivityID = ? AND ActivityID NOT IN (SELECT ExpID FROM Expense)", Session("cnGlobal"))
+            cmd.Parameters.AddWithValue("?", txtItemIDajxForPoDet.Text.Trim)
+            chkdServiceOrExp.Checked = CInt(cmd.ExecuteScalar()) > 0
+        End Using
         '**********Start Code : gets the item rate and adds it to the PO detail Amount
         If Not Me.txtProjectIDajxForPoDet.Text.Trim = "" And Not Me.txtItemIDajxForPoDet.Text.Trim = "" Then
 

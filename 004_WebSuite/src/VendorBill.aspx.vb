@@ -263,6 +263,8 @@ Partial Public Class frmVendorBills
     Protected Sub txtActivity_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtActivity.TextChanged
         Dim sSQL As String
         Call fp_ClearPreviousItemDetails()
+        ' An activity makes the line a service and an expense code an expense; the steps below and the save read the box.
+        chkdServiceOrExp.Checked = (fp_ExpenseOrService(txtActivity.Text.Trim) = 1)
 
         If txtProj.Text.Trim <> "" And txtActivity.Text.Trim <> "" Then
             If chkdServiceOrExp.Checked = True Then
