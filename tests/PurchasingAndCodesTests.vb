@@ -15,7 +15,7 @@ Public Class PurchasingAndCodesTests
     Friend Shared Sub AddProjectAndCodes(host As WebSuiteHost)
         host.Sql("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('PC1', 'Purchase Client', 'Active') ON CONFLICT DO NOTHING;" &
                  "INSERT INTO Project (ProjectID, ClientID, ProjectName, AutoApproveTE, AutoApproveEL) VALUES ('PP1', 'PC1', 'Purchase Project', 0, 0) ON CONFLICT DO NOTHING;" &
-                 "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, IsInActive) VALUES ('PA:SRV', 'PA', 'SRV', 'Service', 0) ON CONFLICT DO NOTHING;" &
+                 "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, AC_CostRate, IsInActive) VALUES ('PA:SRV', 'PA', 'SRV', 'Service', 40, 0) ON CONFLICT DO NOTHING;" &
                  "INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, IsInActive) VALUES ('PX:MAT', 'PX', 'MAT', 'Material', 0) ON CONFLICT DO NOTHING;")
     End Sub
 
@@ -35,11 +35,11 @@ Public Class PurchasingAndCodesTests
         Return b
     End Function
 
-    Friend Shared Function NewPO(b As Browser, number As String, vendor As String) As Browser
+    Friend Shared Function NewPO(b As Browser, number As String, vendor As String, Optional item As String = "PX:MAT") As Browser
         b.Get("PurchaseOrder/PurchaseOrder.aspx")
         Click(b, "LnkNewRecord")
         b.Post("cmdSave", "TxtPONOAjx", number, "TxtAjxVendor", vendor, "cmbShipTo", "3", "txtShipAddress", "1 Main St",
-               "txtProjectIDajxForPoDet", "PP1", "txtItemIDajxForPoDet", "PX:MAT", "txtUnits", "10", "txtrate", "5", "TxtDescription", "Bolts")
+               "txtProjectIDajxForPoDet", "PP1", "txtItemIDajxForPoDet", item, "txtUnits", "10", "txtrate", "5", "TxtDescription", "Bolts")
         Return b
     End Function
 
@@ -108,11 +108,11 @@ Public Class PurchasingAndCodesTests
         Assert.Contains("duplicate Vendor ID", b.Html)
     End Sub
 
-    Private Shared Function EnterBill(b As Browser, vendor As String, number As String) As Browser
+    Private Shared Function EnterBill(b As Browser, vendor As String, number As String, Optional item As String = "PX:MAT") As Browser
         b.Get("VendorBills/frmVendorBills.aspx")
         Click(b, "txtVendorID", "txtVendorID", vendor)
         Click(b, "txtProj", "txtProj", "PP1")
-        Click(b, "txtActivity", "txtActivity", "PX:MAT")
+        Click(b, "txtActivity", "txtActivity", item)
         b.Post("cmdSave", "txtBillNo", number, "txtUnits", "3", "txtrate", "2", "TxtDescription", "Nails")
         Return b
     End Function
@@ -129,6 +129,28 @@ Public Class PurchasingAndCodesTests
         Dim b = EnterBill(EnterBill(NewVendor(host.SignIn(), "TV31"), "TV31", "TVB31"), "TV31", "TVB31")
         Assert.Contains("duplicate Bill ID", b.Html)
         Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM VendorBill WHERE BillNumber = 'TVB31'"))
+    End Sub
+
+    ' An activity as a purchase order's item makes a service line at the activity's cost rate (its box can't be ticked in a browser).
+    <Fact>
+    Public Sub PurchaseOrderLineWithAnActivityIsAService()
+        NewPO(NewVendor(host.SignIn(), "TV45"), "TPO45", "TV45", "PA:SRV")
+        Assert.Equal("1|40.0000", host.Sql("SELECT d.ItemType || '|' || d.Rate FROM PurchaseOrderDetail d JOIN PurchaseOrder p ON p.POID = d.POID WHERE p.PONumber = 'TPO45'"))
+    End Sub
+
+    ' The item box's pick list (purchase order, vendor bill) offers activities as well as expense codes.
+    <Fact>
+    Public Sub ItemPickListOffersActivitiesAndExpenseCodes()
+        Dim list = host.SignIn().Get("TimeExpense/ListHandler.ashx?txtBx=19&ReqObj=0&flts=False")
+        Assert.Contains("PA:SRV |. Service", list)
+        Assert.Contains("PX:MAT |. PX", list)
+    End Sub
+
+    ' An activity on a vendor bill's line makes it time, not an expense.
+    <Fact>
+    Public Sub VendorBillLineWithAnActivityIsTime()
+        EnterBill(NewVendor(host.SignIn(), "TV46"), "TV46", "TVB46", "PA:SRV")
+        Assert.Equal("PA:SRV|3.0000|0", host.Sql("SELECT string_agg(ActivityID || '|' || TEHours, ',') || '|' || (SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = 'TV46') FROM TimeEntry WHERE EmployeeID = 'TV46'"))
     End Sub
 
     ' A saved bill takes another line through its grid's Add: the bill keeps both lines, its total their sum.

@@ -30,7 +30,12 @@ Partial Module mdlGProc
                 sql = "SELECT ActivityID + ' |. ' + ISNULL(ActivityDescription,'') AS ID, ActivityDescription FROM Activity"
                 where = "(IsInActive = 0 OR IsInActive IS NULL)"
                 filterKey = "ACTIVITY_FILTERS" : filterField = "ActivityID"
-            Case "EXPENSE", "CONTROLEXPENSES", "POACTEXP"
+            Case "POACTEXP"
+                ' The purchase order's and vendor bill's item box takes an activity (a service) or an expense code.
+                Dim items As DataTable = ff_Build_ddTables("ACTIVITY", FiltersOn, pUserID, MaxRecords, pDataProvider, CN, pProjectID, pEmployeeID)
+                items.Merge(ff_Build_ddTables("EXPENSE", FiltersOn, pUserID, MaxRecords, pDataProvider, CN, pProjectID, pEmployeeID))
+                Return items
+            Case "EXPENSE", "CONTROLEXPENSES"
                 sql = "SELECT ExpID + ' |. ' + ISNULL(ExpCode,'') AS ID, ExpCode FROM Expense"
                 where = "(IsInActive = 0 OR IsInActive IS NULL)"
                 filterKey = "EXPENSE_FILTERS" : filterField = "ExpID"
