@@ -163,6 +163,20 @@ Public Class ClientsAndEmployeesTests
         Assert.Equal("Smith", Value(b, "txtEmpLName"))
     End Sub
 
+    ' The editor's General tab shows the manager, address, phone, e-mail, memo and Web User boxes (they stood under Performance); a street typed there is saved.
+    <Fact>
+    Public Sub EmployeeAddressTypedOnTheGeneralTabIsSaved()
+        NewEmployee(host.SignIn(), "T44E")
+        Using c = Chrome.SignIn(host)
+            c.Open("Employee/EmployeeView.aspx?EmployeeID=T44E")
+            Assert.Equal(True, c.Run("return ['txtMangr', 'txtEmpStreet', 'txtEmpPhone', 'txtEmpEmail', 'txtEmpMemo', 'chkWebUser'].every(function (id) { return document.getElementById(id).offsetParent != null; })"))
+            c.Type("#txtEmpStreet", "12 Oak St")
+            c.ClickAndWait("#cmdSave")
+            Assert.Empty(c.Errors())
+        End Using
+        Assert.Equal("12 Oak St", host.Sql("SELECT EmpStreet FROM Employee WHERE EmployeeID = 'T44E'"))
+    End Sub
+
     <Fact>
     Public Sub EmployeeSavedTwiceKeepsItsPasswordAndRights()
         Dim b = NewEmployee(host.SignIn(), "T39E")

@@ -94,6 +94,42 @@
             <asp:ListItem>Manager</asp:ListItem>
         </asp:DropDownList>
         <asp:Label id="lblEmpManager" runat="server" />
+        <asp:TextBox id="txtMangr" runat="server" />
+        <asp:Image id="lstcmbEmpMgr" runat="server" />
+        <asp:Label id="lblEmpSS" runat="server" />
+        <asp:TextBox id="txtEmpSS" runat="server" />
+        <asp:Label id="lblEmpStreet" runat="server" />
+        <asp:TextBox id="txtEmpStreet" runat="server" />
+        <asp:Label id="lblEmpStreet2" runat="server" />
+        <asp:TextBox id="txtEmpstreet2" runat="server" />
+        <asp:Label id="lblEmpCity" runat="server" />
+        <asp:TextBox id="txtEmpCity" runat="server" />
+        <asp:Label id="lblEmpState" runat="server" />
+        <asp:TextBox id="txtEmpState" runat="server" />
+        <asp:Label id="lblEmpZip" runat="server" />
+        <asp:TextBox id="txtEmpZip" runat="server" />
+        <asp:Label id="lblEmpCountry" runat="server" />
+        <asp:TextBox id="txtEmpCountry" runat="server" />
+        <asp:Label id="lblEmpPhone" runat="server" />
+        <asp:TextBox id="txtEmpPhone" runat="server" />
+        <asp:Label id="lblEmpExt" runat="server" />
+        <asp:TextBox id="txtEmpExt" runat="server" />
+        <asp:Label id="lblEmpFax" runat="server" />
+        <asp:TextBox id="txtEmpFax" runat="server" />
+        <asp:Label id="lblMobNo" runat="server" />
+        <asp:TextBox id="txtMobNo" runat="server" />
+        <asp:Label id="lblEmpEmail" runat="server" />
+        <asp:TextBox id="txtEmpEmail" runat="server" />
+        <asp:Label id="lblEmpOther1" runat="server" />
+        <asp:TextBox id="txtEmpOther1" runat="server" style="top:10px;left:0px;width:150px;" />
+        <asp:Label id="lblEmpOther2" runat="server" />
+        <asp:TextBox id="txtEmpOther2" runat="server" style="top:20px;left:0px;width:150px;" />
+        <asp:Label id="lblMemo" runat="server" />
+        <img id="memoTimeStamp" runat="server" />
+        <asp:TextBox id="txtEmpMemo" runat="server" TextMode="MultiLine" />
+        <asp:CheckBox id="chkWebUser" runat="server" Text="WebUser" />
+        <asp:CheckBox id="chkEmpBQUser" runat="server" Text="EmpBQUser" />
+        <asp:LinkButton id="lnkEmpProjFilters" runat="server" Text="EmpProjFilters" />
         <asp:TextBox id="txtEmpAccNo" runat="server" />
         <asp:Label id="Label7" runat="server" />
         <asp:Label id="Label8" runat="server" />
@@ -193,42 +229,6 @@
         <td id="td_billablecost" runat="server" />
         <asp:TextBox id="lblBillableAmt_Cost" runat="server" />
         <asp:TextBox id="lblBillableAmt_Profit" runat="server" />
-        <asp:TextBox id="txtMangr" runat="server" />
-        <asp:Image id="lstcmbEmpMgr" runat="server" />
-        <asp:Label id="lblEmpSS" runat="server" />
-        <asp:TextBox id="txtEmpSS" runat="server" />
-        <asp:Label id="lblEmpStreet" runat="server" />
-        <asp:TextBox id="txtEmpStreet" runat="server" />
-        <asp:Label id="lblEmpStreet2" runat="server" />
-        <asp:TextBox id="txtEmpstreet2" runat="server" />
-        <asp:Label id="lblEmpCity" runat="server" />
-        <asp:TextBox id="txtEmpCity" runat="server" />
-        <asp:Label id="lblEmpState" runat="server" />
-        <asp:TextBox id="txtEmpState" runat="server" />
-        <asp:Label id="lblEmpZip" runat="server" />
-        <asp:TextBox id="txtEmpZip" runat="server" />
-        <asp:Label id="lblEmpCountry" runat="server" />
-        <asp:TextBox id="txtEmpCountry" runat="server" />
-        <asp:Label id="lblEmpPhone" runat="server" />
-        <asp:TextBox id="txtEmpPhone" runat="server" />
-        <asp:Label id="lblEmpExt" runat="server" />
-        <asp:TextBox id="txtEmpExt" runat="server" />
-        <asp:Label id="lblEmpFax" runat="server" />
-        <asp:TextBox id="txtEmpFax" runat="server" />
-        <asp:Label id="lblMobNo" runat="server" />
-        <asp:TextBox id="txtMobNo" runat="server" />
-        <asp:Label id="lblEmpEmail" runat="server" />
-        <asp:TextBox id="txtEmpEmail" runat="server" />
-        <asp:Label id="lblEmpOther1" runat="server" />
-        <asp:TextBox id="txtEmpOther1" runat="server" style="top:10px;left:0px;width:150px;" />
-        <asp:Label id="lblEmpOther2" runat="server" />
-        <asp:TextBox id="txtEmpOther2" runat="server" style="top:20px;left:0px;width:150px;" />
-        <asp:Label id="lblMemo" runat="server" />
-        <img id="memoTimeStamp" runat="server" />
-        <asp:TextBox id="txtEmpMemo" runat="server" TextMode="MultiLine" />
-        <asp:CheckBox id="chkWebUser" runat="server" Text="WebUser" />
-        <asp:CheckBox id="chkEmpBQUser" runat="server" Text="EmpBQUser" />
-        <asp:LinkButton id="lnkEmpProjFilters" runat="server" Text="EmpProjFilters" />
         </asp:Panel>
         <asp:Panel id="EmployeeRate" runat="server">
         <asp:Label id="Label35" runat="server" />
