@@ -55,6 +55,8 @@ CREATE OPERATOR = (leftarg = uuid, rightarg = text, function = ss_uuideq, commut
 -- style, 'Jan  5 2024 12:00AM'; text matches without regard to case).
 CREATE OR REPLACE FUNCTION ss_numlike(numeric, text) RETURNS boolean IMMUTABLE LANGUAGE sql AS 'SELECT $1::text LIKE $2';
 CREATE OPERATOR ~~ (leftarg = numeric, rightarg = text, function = ss_numlike);
+CREATE OR REPLACE FUNCTION ss_floatlike(float8, text) RETURNS boolean IMMUTABLE LANGUAGE sql AS 'SELECT $1::text LIKE $2';
+CREATE OPERATOR ~~ (leftarg = float8, rightarg = text, function = ss_floatlike);
 CREATE OR REPLACE FUNCTION ss_datelike(timestamp, text) RETURNS boolean STABLE LANGUAGE sql AS
   'SELECT (to_char($1, ''Mon '') || lpad(to_char($1, ''FMDD''), 2) || to_char($1, '' YYYY '') || lpad(to_char($1, ''FMHH12''), 2) || to_char($1, '':MIAM''))::citext LIKE $2';
 CREATE OPERATOR ~~ (leftarg = timestamp, rightarg = text, function = ss_datelike);

@@ -137,7 +137,7 @@ Public Class TimeExpenseTests
             Assert.Equal("25.0000", c.Run("return document.getElementById('txtMU').value"))
             SaveExpense(c, "Typed parking")
         End Using
-        Assert.Equal("10.0000|0.1250|25|25|20.0000|1.5000", host.Sql("SELECT ELUnits || '|' || ELCost || '|' || ELMarkup || '|' || PurchaseTaxRate || '|' || ELTax1 || '|' || ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Typed parking'"))
+        Assert.Equal("10|0.1250|25|25|20.0000|1.5000", host.Sql("SELECT ELUnits || '|' || ELCost || '|' || ELMarkup || '|' || PurchaseTaxRate || '|' || ELTax1 || '|' || ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Typed parking'"))
     End Sub
 
     ' A code picked from the type-ahead list puts its cost into the cost box the save reads: left as it is, the entry saves at it.
@@ -183,7 +183,7 @@ Public Class TimeExpenseTests
             c.ClickAndWait("#earlierTrip")
             SaveExpense(c, SelectAll & "Earlier trip, edited")
         End Using
-        Assert.Equal("4.0000|0.5000", host.Sql("SELECT ELUnits || '|' || ELCost FROM ExpenseLog WHERE ELDescription = 'Earlier trip, edited'"))
+        Assert.Equal("4|0.5000", host.Sql("SELECT ELUnits || '|' || ELCost FROM ExpenseLog WHERE ELDescription = 'Earlier trip, edited'"))
     End Sub
 
     <Fact>
@@ -233,6 +233,22 @@ Public Class TimeExpenseTests
         b.Get("TimeExpense/EL1.aspx")
         b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR", "cmbPeriod", "Month")
         Assert.Contains("$3.50", Regex.Match(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*Weekly miles.*?</tr>").Value)
+    End Sub
+
+    ' An entry of the expense log with a tax (3 x 20 + 10 %) is saved again by the card only when its cell is changed.
+    <Fact>
+    Public Sub SimpleExpenseLogSavesOnlyAChangedCell()
+        host.Sql("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDescription, ELDate, ELUnits, ELCost, ELTax1, ELChgAmt, ELBillable) " &
+                 "VALUES ('46a00000-0000-0000-0000-000000000001', 'SUPERVISOR', 'TEP1', 'TE:MIL', 'Taxed miles', current_date, 3, 20, 10, 66, -1)")
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/SimpleEL.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR")
+        b.Post("cmdSave")
+        Assert.Equal("66.0000", host.Sql("SELECT ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Taxed miles'"))
+        Threading.Thread.Sleep(3100)
+        Dim cell = Regex.Match(b.Html, "<input(?=[^>]*value=""3[.""])[^>]*name=""(gridELSimple\$ctl\d+\$H\d)""").Groups(1).Value
+        b.Post("cmdSave", cell, "4")
+        Assert.Equal("t", host.Sql("SELECT ELUnits = 4 FROM ExpenseLog WHERE ELDescription = 'Taxed miles'"))
     End Sub
 
     <Fact>

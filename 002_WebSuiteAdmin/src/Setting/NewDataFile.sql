@@ -654,7 +654,7 @@ CREATE TABLE ExpenseLog (
     ExpID nvarchar(50),
     ELDescription nvarchar(255),
     ELCost decimal(18,4),
-    ELUnits decimal(18,4),
+    ELUnits float,
     ELMarkup float,
     ELTax1 decimal(18,4),
     ELTax2 decimal(18,4),
