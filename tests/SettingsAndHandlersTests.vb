@@ -171,6 +171,20 @@ Public Class SettingsAndHandlersTests
         Assert.Contains(">1010 |. Petty Cash</option>", b.Html)
     End Sub
 
+    ' New, after an account was picked in the tree (its details shown), clears the form with no alert.
+    <Fact>
+    Public Sub ChartOfAccountsNewAfterPickingAnAccountClearsTheForm()
+        Dim b = host.SignIn()
+        b.Get("ChartofAccounts/ChartofAccounts.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtaccno", "1100", "txtaccname", "Savings", "DDAcctype", "0")
+        b.Get("ChartofAccounts/ChartofAccounts.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "TreeView1", "__EVENTARGUMENT", Find(b, "(sel\|[\d_]+)&#39;\)""[^>]*>1100 \( Savings \) <"))
+        Assert.Contains("value=""Savings""", b.Html)
+        b.Post("cmdNew")
+        Assert.DoesNotContain("alert(", b.Html)
+        Assert.DoesNotContain("value=""Savings""", b.Html)
+    End Sub
+
     <Fact>
     Public Sub CurrenciesAndTermsAreAddedAndEdited()
         Dim b = host.SignIn()
