@@ -58,6 +58,7 @@ Public Class SettingsAndHandlersTests
         b.PostFile("cmdAddLogo", "myFile", "logo.bmp", bmp)
         b.Get("Company/frmCompanyLogo.aspx")
         Assert.StartsWith("BM", b.Html)
+        Assert.Equal("200x100", host.Sql("SELECT get_byte(CompanyLogo, 18) + 256 * get_byte(CompanyLogo, 19) || 'x' || get_byte(CompanyLogo, 22) FROM Company"))
     End Sub
 
     <Fact>

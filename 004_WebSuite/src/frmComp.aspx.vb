@@ -1003,6 +1003,7 @@ Partial Class frmComp
             End If
 
             img = System.Drawing.Image.FromStream(New MemoryStream(File.ReadAllBytes(strFilePath))) ' read through Mono's IO (backslash paths), not GDI+
+            If img.HorizontalResolution = 0 Then CType(img, System.Drawing.Bitmap).SetResolution(96, 96) ' no resolution read (any BMP here): 96, as Windows reports
 
             actual_pictureheight = img.Height
             actual_picturewidth = img.Width
