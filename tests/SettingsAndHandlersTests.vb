@@ -58,6 +58,7 @@ Public Class SettingsAndHandlersTests
         b.PostFile("cmdAddLogo", "myFile", "logo.bmp", bmp)
         b.Get("Company/frmCompanyLogo.aspx")
         Assert.StartsWith("BM", b.Html)
+        Assert.Equal("200x100", host.Sql("SELECT get_byte(CompanyLogo, 18) + 256 * get_byte(CompanyLogo, 19) || 'x' || get_byte(CompanyLogo, 22) FROM Company"))
     End Sub
 
     <Fact>
@@ -169,6 +170,20 @@ Public Class SettingsAndHandlersTests
         b.Get("ChartofAccounts/ChartofAccounts.aspx")
         Assert.Contains(">1000 ( Operating Cash ) <", b.Html)
         Assert.Contains(">1010 |. Petty Cash</option>", b.Html)
+    End Sub
+
+    ' New, after an account was picked in the tree (its details shown), clears the form with no alert.
+    <Fact>
+    Public Sub ChartOfAccountsNewAfterPickingAnAccountClearsTheForm()
+        Dim b = host.SignIn()
+        b.Get("ChartofAccounts/ChartofAccounts.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtaccno", "1100", "txtaccname", "Savings", "DDAcctype", "0")
+        b.Get("ChartofAccounts/ChartofAccounts.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "TreeView1", "__EVENTARGUMENT", Find(b, "(sel\|[\d_]+)&#39;\)""[^>]*>1100 \( Savings \) <"))
+        Assert.Contains("value=""Savings""", b.Html)
+        b.Post("cmdNew")
+        Assert.DoesNotContain("alert(", b.Html)
+        Assert.DoesNotContain("value=""Savings""", b.Html)
     End Sub
 
     <Fact>
