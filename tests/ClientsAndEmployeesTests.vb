@@ -235,4 +235,19 @@ Public Class ClientsAndEmployeesTests
         Assert.Equal("T40B", host.Sql("SELECT string_agg(CliConID, ',') FROM ClientContact WHERE ClientID = 'T40' AND CliConMain = -1"))
         Assert.Equal("Ben Second", host.Sql("SELECT ClientFName || ' ' || ClientLName FROM Client WHERE ClientID = 'T40'"))
     End Sub
+
+    ' Clone clicked at once after Update, the saved message lying over it (as in a wider window): the click reaches Clone.
+    <Fact>
+    Public Sub CloneAnswersWhileTheSavedMessageShows()
+        NewClient(host.SignIn(), "T43", "Message Co")
+        Using c = Chrome.SignIn(host)
+            c.Open("Client/Client_Edit.aspx?ClientID=T43")
+            c.ClickAndWait("#lnkUpdate")
+            Assert.Equal("Data updated successfully", c.Run("var d = document.getElementById('divUpdateAddMessage'), r = document.getElementById('lnkClone').getBoundingClientRect();
+                d.style.left = r.left + 'px'; d.style.top = r.top + 'px'; return d.style.display == 'none' ? '' : d.innerText"))
+            c.Click("#lnkClone")
+            c.SwitchWindow()
+            Assert.Contains("ClientClone.aspx", c.Url)
+        End Using
+    End Sub
 End Class

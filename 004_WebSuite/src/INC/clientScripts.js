@@ -187,11 +187,11 @@ function ShowTooltipOnJOINTINV(ids, e) { var src = (e || window.event); src = sr
 function gf_SetDDLToolTip(ddl) { if (ddl.selectedIndex >= 0) ddl.title = ddl.options[ddl.selectedIndex].text; }
 
 // ---- messages and confirmations ----
-// 'MID' (a saved or done message) shows in the page without stopping it; any other message is an alert.
+// 'MID' (a saved or done message) shows in the page without stopping it or catching clicks; any other message is an alert.
 function gf_DisplayUpdateAddMessage(msg, kind) {
     if (kind != 'MID' || !document.body) { alert(msg); return; }
     var d = gf_El('divUpdateAddMessage');
-    if (!d) { d = document.createElement('div'); d.id = 'divUpdateAddMessage'; d.style.cssText = 'position:fixed;top:0;left:40%;padding:4px 12px;background:#ffffc0;border:1px solid #999;z-index:3000'; document.body.appendChild(d); }
+    if (!d) { d = document.createElement('div'); d.id = 'divUpdateAddMessage'; d.style.cssText = 'position:fixed;top:0;left:40%;padding:4px 12px;background:#ffffc0;border:1px solid #999;z-index:3000;pointer-events:none'; document.body.appendChild(d); }
     d.innerHTML = ''; d.appendChild(document.createTextNode(msg)); d.style.display = '';
     setTimeout(function () { d.style.display = 'none'; }, 5000);
 }
