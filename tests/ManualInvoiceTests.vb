@@ -147,6 +147,27 @@ Public Class ManualInvoiceTests
         Assert.Contains("value=""$500.00"" name=""txtservicebilled""", b.Html)
     End Sub
 
+    ' In the browser: the history, refreshed as the opening balance pop-up refreshes its opener once saved, lists the new invoice.
+    <Fact>
+    Public Sub BalanceForwardIsListedInTheHistoryItsPopUpRefreshes()
+        SeedProject("ZMI6")
+        Try
+            Using c = Chrome.SignIn(host)
+                c.Open("Project/ProjectEdit.aspx?ProjectID=ZMI6")
+                c.Open("Project/ProjectHistory.aspx")
+                Dim b = host.SignIn()
+                b.Get("Project/ProjectEdit.aspx?ProjectID=ZMI6")
+                b.Get("Billing/CreateManualInvoice.aspx?fBBFInvNum=")
+                b.Post(Nothing, "__EVENTTARGET", "lnkProcess", "txtservicebilled", "800", "txtpaid", "250")
+                Assert.Contains("window.opener.RefreshOpener()", b.Html)
+                c.Run("RefreshOpener()")
+                c.WaitFor("return document.readyState == 'complete' && document.getElementById('grdProjectHistory').textContent.indexOf('ZMI6-1') >= 0")
+            End Using
+        Finally
+            RemoveInvoices("ZMI6")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ChangeAddressPopupSavesTheClientsNewAddress()
         SeedProject("ZMI3")

@@ -285,9 +285,10 @@ Public Class ProjectsTests
         Assert.Contains("name=""txtCode""", b.Html)
     End Sub
 
-    ' Clone, answered yes to copying the project control: the new project gets the project's control rows.
+    ' Clone, answered yes to copying the project control: the new project gets the project's control rows; the editor,
+    ' loaded again, saves the project (posted back it took the new-project path: "duplicate").
     <Fact>
-    Public Sub CloneCopiesTheProjectControlWhenAsked()
+    Public Sub CloneCopiesTheProjectControlWhenAskedAndTheEditorSavesAfter()
         WithProject("PCC1", "Controlled")
         host.Sql("INSERT INTO ProjectControl (ProjectControlID, ProjectID, ControlType, ControlID, Classification, Billable) VALUES (gen_random_uuid(), 'PCC1:', 1, 'SUPERVISOR', '', -1)")
         Using c = Chrome.SignIn(host)
@@ -299,8 +300,11 @@ Public Class ProjectsTests
             c.Click("#cmdSave")
             c.SwitchWindow(main)
             c.WaitFor("return !window.leftPage && document.readyState == 'complete'") ' the pop-up saved and refreshed the editor
+            c.Run("document.getElementById('txtName').value = 'Renamed'")
+            c.ClickAndWait("#lnkSave")
         End Using
         Assert.Equal("1|SUPERVISOR", host.Sql("SELECT ControlType || '|' || ControlID FROM ProjectControl WHERE ProjectID = 'PCC2:'"))
+        Assert.Equal("Renamed", host.Sql("SELECT ProjectName FROM Project WHERE ProjectID = 'PCC1:'"))
     End Sub
 
     ' Saving a phase with phases of its own, its contract amount changed and the recalculation agreed to: its parent's

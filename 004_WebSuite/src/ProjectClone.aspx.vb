@@ -253,7 +253,8 @@ Public Class ProjectClone
                 Session("NewPCloneID") = Me.txtCloneID.Text.Trim
             End If
 
-            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectClone), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
+            ' The editor is loaded again, not posted back: the clone has reset ProjectMode and ProjectID, which its load sets.
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectClone), "MyWin", "<script language=Javascript>window.close(); try{window.opener.location.href = window.opener.location.href}catch(e){window.close();};</script>")
             Try
                 mdlGProc.WriteToEventLogFile(CStr(Session("gs_UserID").ToString), "Project", "Clone", CStr(Ldr_AddNew.Item("ProjectID")))
             Catch ex As Exception

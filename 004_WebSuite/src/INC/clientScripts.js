@@ -205,7 +205,8 @@ function LogoutNavigator() {
 function showSecurityAlert(name) { alert('You do not have the security rights to access ' + name + '. Please contact your System Administrator.'); }
 function OpenCustomizedPage(url, name, features) { var w = window.open(url, name, features); if (w) w.focus(); }
 function OpenWindow(url, name, features) { var w = window.open(url, name, features); if (w) w.focus(); }
-// A New pop-up (budget, estimate, clone) calls this on its opener when it saved: the screen posts back, where its code picks up what the pop-up left.
+// A pop-up (a new budget or estimate, a change, a clone) calls this on its opener when it saved: the screen posts back, where its code picks up
+// what the pop-up left. A screen that reads its data on its first load only defines its own, which loads it again.
 function RefreshOpener() { document.forms[0].submit(); }
 function PrintMe() { window.print(); }
 function PrintReport() { window.print(); }

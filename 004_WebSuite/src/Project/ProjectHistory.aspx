@@ -4,6 +4,7 @@
     <script src="../INC/clientScripts.js" type="text/javascript"></script>
     <script src="../includes/help.js" type="text/javascript"></script>
     <title>Project History</title>
+<script type="text/javascript">function RefreshOpener() { location.href = location.href; }</script>
 </HEAD>
 <body>
     <form id="form1" method="post" runat="server">
