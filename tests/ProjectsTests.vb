@@ -344,4 +344,17 @@ Public Class ProjectsTests
         End Using
         Assert.Equal("Renamed Hold Active", host.Sql("SELECT p.ProjectName || ' ' || p.ProjectStatus || ' ' || a.ProjectStatus FROM Project p, Project a WHERE p.ProjectID = 'STK1:' AND a.ProjectID = 'STK1:A'"))
     End Sub
+
+    ' A new address saved and passed on to the phases, then Clone: the clone is made from the project.
+    <Fact>
+    Public Sub CloneAfterAnAddressPassedOnToThePhases()
+        Dim b = WithProject("CAD1", "Root")
+        b.Get("Project/frmProjectPhase.aspx")
+        b.Post("cmdSave", "txtProjPhase", "A", "cmbContractType", "Hourly")
+        b.Get("Project/ProjectEdit.aspx?ProjectID=CAD1:&ProjectLevel=1")
+        b.Post("cmdSave", "txtCity", "Leeds", "hdnMainProjAddress", "True")
+        b.Get("Project/ProjectClone.aspx")
+        b.Post("cmdSave", "txtCloneCode", "CAD2")
+        Assert.Equal("Leeds", host.Sql("SELECT ProjectCity FROM Project WHERE ProjectID = 'CAD2:'"))
+    End Sub
 End Class

@@ -207,6 +207,7 @@ Partial Public Class Project_ProjectEdit
                     hiddenProjPhase.Value = ""
                     hdnMainProjAddress.Value = ""
                     FSChildNodes.Clear()
+                    Session("ProjectID") = lblID.Text
                     Exit Sub
                 ElseIf hiddenProjPhase.Value = "False" Or hdnMainProjAddress.Value = "False" Then
                     Session("ProjectID") = "'" & lblID.Text & "'"
