@@ -28,6 +28,16 @@ Public Class ProjectsTests
         Return If(input <> "", Regex.Match(input, "value=""([^""]*)""").Groups(1).Value, sel.Groups(1).Value)
     End Function
 
+    ''' <summary>Signs in in the browser and finds the project in the Project Center list.</summary>
+    Private Function FoundInProjectCenter(id As String) As Chrome
+        Dim c = Chrome.SignIn(host)
+        c.Open("ProjectCenter/frmProjectCenterListView.aspx")
+        c.Run("document.getElementById('txtFind').value = ''")
+        c.Type("#txtFind", id)
+        c.ClickAndWait("#cmdFind")
+        Return c
+    End Function
+
     ''' <summary>Opens the project in the editor and reads one of its fields.</summary>
     Private Shared Function Field(b As Browser, id As String, name As String, Optional level As Integer = 1) As String
         b.Get("Project/ProjectEdit.aspx?ProjectID=" & id & "&ProjectLevel=" & level)
@@ -125,11 +135,7 @@ Public Class ProjectsTests
                   INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectIsPhase) VALUES ('PCL1:', 'PCL1', 'Picked', 'Active', 0);
                   INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, TEXtraWork, TEPosted)
                     VALUES ('40000000-0000-0000-0000-000000000001', 'SUPERVISOR', 'PCL1:', current_date, 2, 2, 100, 50, 1, 0, 0, 0, -1, 0, 0);")
-        Using c = Chrome.SignIn(host)
-            c.Open("ProjectCenter/frmProjectCenterListView.aspx")
-            c.Run("document.getElementById('txtFind').value = ''")
-            c.Type("#txtFind", "PCL1:")
-            c.ClickAndWait("#cmdFind")
+        Using c = FoundInProjectCenter("PCL1:")
             c.ClickAndWait("#gridProject > tbody > tr:nth-child(2) > td:nth-child(3)")
             Assert.Contains("frmProjectCenterDetailsView.aspx", c.Url)
             Assert.Equal("$200.00", c.Run("return document.getElementById('lblNetLaborBillAmt').value"))
@@ -356,5 +362,22 @@ Public Class ProjectsTests
         b.Get("Project/ProjectClone.aspx")
         b.Post("cmdSave", "txtCloneCode", "CAD2")
         Assert.Equal("Leeds", host.Sql("SELECT ProjectCity FROM Project WHERE ProjectID = 'CAD2:'"))
+    End Sub
+
+    ' In the browser, Update of a project's % complete in the Project Center list shows the list with it, and does not post
+    ' the page again (a reload of the posted page, which posted the update again and again).
+    <Fact>
+    Public Sub ProjectCenterUpdateIsPostedOnce()
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('PCU1');
+                  INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectIsPhase, PercentComplete) VALUES ('PCU1:', 'PCU1', 'Percent', 'Active', 0, 0);")
+        Using c = FoundInProjectCenter("PCU1:")
+            c.Run("document.getElementsByName('gridProject$ctl02$txtPercentComplete')[0].value = '40'")
+            c.ClickAndWait("a[href*='gridProject$ctl02$lnkUpdate']")
+            c.WaitFor("return document.getElementsByName('gridProject$ctl02$txtPercentComplete')[0].value == '40.0000' &&
+                       document.getElementById('divUpdateAddMessage').innerText == 'Data Updated successfully'")
+            host.Sql("UPDATE Project SET PercentComplete = 0 WHERE ProjectID = 'PCU1:'")
+            Threading.Thread.Sleep(3000)
+        End Using
+        Assert.Equal("0.0000", host.Sql("SELECT PercentComplete FROM Project WHERE ProjectID = 'PCU1:'"))
     End Sub
 End Class

@@ -321,14 +321,15 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
         End If
         If e.CommandName = "UPDATE" Then
             Session("ProjectCenter_projID") = e.Item.Cells(2).Text
-            Call fp_GetManagers_filters()
             ' A blank percent-complete box leaves the value unchanged.
             If DirectCast(e.Item.FindControl("txtPercentComplete"), TextBox).Text + "" <> "" Then
                 Dim result As Boolean = fp_updateCP(DirectCast(e.Item.FindControl("txtPercentComplete"), TextBox).Text)
                 If result = False Then
-                    Page.ClientScript.RegisterClientScriptBlock(GetType(ActivityCodes), "Confirmation Message", "<script language=Javascript> window.location.reload(); gf_DisplayUpdateAddMessage('Data Updated successfully','MID');  </script>")
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(ActivityCodes), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Data Updated successfully','MID');  </script>")
                 End If
             End If
+            ' The grid is filled again after the update, so that it shows the new value.
+            Call fp_GetManagers_filters()
         End If
     End Sub
 
