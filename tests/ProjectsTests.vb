@@ -380,4 +380,17 @@ Public Class ProjectsTests
         End Using
         Assert.Equal("0.0000", host.Sql("SELECT PercentComplete FROM Project WHERE ProjectID = 'PCU1:'"))
     End Sub
+
+    ' The details' five tabs show their captions, and a click on the Journal tab opens the project's journal beside them.
+    <Fact>
+    Public Sub ProjectCenterDetailsTabsShowAndOpen()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('TAB43', 'Tabbed', 'Active')")
+        Using c = Chrome.SignIn(host)
+            c.Open("ProjectCenter/frmProjectCenterDetailsView.aspx?ProjectID=TAB43")
+            Assert.Equal("Overview|Time and Expense|Journal|Documents|Account", c.Run("return ['btnOverview', 'btnTimeexpense', 'btnJournal', 'btndocs_files', 'btnAccount'].map(function (id) {
+                var t = document.getElementById(id); return t.offsetHeight > 0 ? t.innerText : '' }).join('|')"))
+            c.Click("#btnJournal")
+            c.WaitFor("var f = document.getElementById('ifProjectHistory'); return f.src.indexOf('frmprojcenterJournal.aspx?projID=TAB43') >= 0 && f.contentDocument.readyState == 'complete'")
+        End Using
+    End Sub
 End Class

@@ -105,13 +105,13 @@
         <asp:ImageButton ID="ImageButton1" runat="server" AlternateText="ImageButton1" />
         <asp:LinkButton ID="lnk_return" runat="server">lnk_return</asp:LinkButton>
         <asp:Panel ID="pnlTab" runat="server"></asp:Panel>
-        <asp:Panel ID="btnOverview" runat="server"></asp:Panel>
-        <asp:Panel ID="btnTimeexpense" runat="server"></asp:Panel>
-        <asp:Panel ID="btnJournal" runat="server"></asp:Panel>
-        <asp:Panel ID="btndocs_files" runat="server"></asp:Panel>
+        <asp:Panel ID="btnOverview" runat="server">Overview</asp:Panel>
+        <asp:Panel ID="btnTimeexpense" runat="server">Time and Expense</asp:Panel>
+        <asp:Panel ID="btnJournal" runat="server">Journal</asp:Panel>
+        <asp:Panel ID="btndocs_files" runat="server">Documents</asp:Panel>
         <asp:LinkButton ID="Lnk_assign" runat="server">Lnk_assign</asp:LinkButton>
         <asp:LinkButton ID="lnkAllocate" runat="server">lnkAllocate</asp:LinkButton>
-        <asp:Panel ID="btnAccount" runat="server"></asp:Panel>
+        <asp:Panel ID="btnAccount" runat="server">Account</asp:Panel>
         <asp:LinkButton ID="lnkProjHistory" runat="server">lnkProjHistory</asp:LinkButton>
         <asp:ImageButton ID="cmdClose" runat="server" AlternateText="cmdClose" />
         <asp:LinkButton ID="Lnkclose" runat="server">Lnkclose</asp:LinkButton>
