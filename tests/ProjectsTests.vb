@@ -28,6 +28,16 @@ Public Class ProjectsTests
         Return If(input <> "", Regex.Match(input, "value=""([^""]*)""").Groups(1).Value, sel.Groups(1).Value)
     End Function
 
+    ''' <summary>Signs in in the browser and finds the project in the Project Center list.</summary>
+    Private Function FoundInProjectCenter(id As String) As Chrome
+        Dim c = Chrome.SignIn(host)
+        c.Open("ProjectCenter/frmProjectCenterListView.aspx")
+        c.Run("document.getElementById('txtFind').value = ''")
+        c.Type("#txtFind", id)
+        c.ClickAndWait("#cmdFind")
+        Return c
+    End Function
+
     ''' <summary>Opens the project in the editor and reads one of its fields.</summary>
     Private Shared Function Field(b As Browser, id As String, name As String, Optional level As Integer = 1) As String
         b.Get("Project/ProjectEdit.aspx?ProjectID=" & id & "&ProjectLevel=" & level)
@@ -125,11 +135,7 @@ Public Class ProjectsTests
                   INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectIsPhase) VALUES ('PCL1:', 'PCL1', 'Picked', 'Active', 0);
                   INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, TEXtraWork, TEPosted)
                     VALUES ('40000000-0000-0000-0000-000000000001', 'SUPERVISOR', 'PCL1:', current_date, 2, 2, 100, 50, 1, 0, 0, 0, -1, 0, 0);")
-        Using c = Chrome.SignIn(host)
-            c.Open("ProjectCenter/frmProjectCenterListView.aspx")
-            c.Run("document.getElementById('txtFind').value = ''")
-            c.Type("#txtFind", "PCL1:")
-            c.ClickAndWait("#cmdFind")
+        Using c = FoundInProjectCenter("PCL1:")
             c.ClickAndWait("#gridProject > tbody > tr:nth-child(2) > td:nth-child(3)")
             Assert.Contains("frmProjectCenterDetailsView.aspx", c.Url)
             Assert.Equal("$200.00", c.Run("return document.getElementById('lblNetLaborBillAmt').value"))
@@ -285,9 +291,10 @@ Public Class ProjectsTests
         Assert.Contains("name=""txtCode""", b.Html)
     End Sub
 
-    ' Clone, answered yes to copying the project control: the new project gets the project's control rows.
+    ' Clone, answered yes to copying the project control: the new project gets the project's control rows; the editor,
+    ' loaded again, saves the project (posted back it took the new-project path: "duplicate").
     <Fact>
-    Public Sub CloneCopiesTheProjectControlWhenAsked()
+    Public Sub CloneCopiesTheProjectControlWhenAskedAndTheEditorSavesAfter()
         WithProject("PCC1", "Controlled")
         host.Sql("INSERT INTO ProjectControl (ProjectControlID, ProjectID, ControlType, ControlID, Classification, Billable) VALUES (gen_random_uuid(), 'PCC1:', 1, 'SUPERVISOR', '', -1)")
         Using c = Chrome.SignIn(host)
@@ -299,8 +306,11 @@ Public Class ProjectsTests
             c.Click("#cmdSave")
             c.SwitchWindow(main)
             c.WaitFor("return !window.leftPage && document.readyState == 'complete'") ' the pop-up saved and refreshed the editor
+            c.Run("document.getElementById('txtName').value = 'Renamed'")
+            c.ClickAndWait("#lnkSave")
         End Using
         Assert.Equal("1|SUPERVISOR", host.Sql("SELECT ControlType || '|' || ControlID FROM ProjectControl WHERE ProjectID = 'PCC2:'"))
+        Assert.Equal("Renamed", host.Sql("SELECT ProjectName FROM Project WHERE ProjectID = 'PCC1:'"))
     End Sub
 
     ' Saving a phase with phases of its own, its contract amount changed and the recalculation agreed to: its parent's
@@ -339,5 +349,48 @@ Public Class ProjectsTests
             c.ClickAndWait("#lnkSave")
         End Using
         Assert.Equal("Renamed Hold Active", host.Sql("SELECT p.ProjectName || ' ' || p.ProjectStatus || ' ' || a.ProjectStatus FROM Project p, Project a WHERE p.ProjectID = 'STK1:' AND a.ProjectID = 'STK1:A'"))
+    End Sub
+
+    ' A new address saved and passed on to the phases, then Clone: the clone is made from the project.
+    <Fact>
+    Public Sub CloneAfterAnAddressPassedOnToThePhases()
+        Dim b = WithProject("CAD1", "Root")
+        b.Get("Project/frmProjectPhase.aspx")
+        b.Post("cmdSave", "txtProjPhase", "A", "cmbContractType", "Hourly")
+        b.Get("Project/ProjectEdit.aspx?ProjectID=CAD1:&ProjectLevel=1")
+        b.Post("cmdSave", "txtCity", "Leeds", "hdnMainProjAddress", "True")
+        b.Get("Project/ProjectClone.aspx")
+        b.Post("cmdSave", "txtCloneCode", "CAD2")
+        Assert.Equal("Leeds", host.Sql("SELECT ProjectCity FROM Project WHERE ProjectID = 'CAD2:'"))
+    End Sub
+
+    ' In the browser, Update of a project's % complete in the Project Center list shows the list with it, and does not post
+    ' the page again (a reload of the posted page, which posted the update again and again).
+    <Fact>
+    Public Sub ProjectCenterUpdateIsPostedOnce()
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('PCU1');
+                  INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectIsPhase, PercentComplete) VALUES ('PCU1:', 'PCU1', 'Percent', 'Active', 0, 0);")
+        Using c = FoundInProjectCenter("PCU1:")
+            c.Run("document.getElementsByName('gridProject$ctl02$txtPercentComplete')[0].value = '40'")
+            c.ClickAndWait("a[href*='gridProject$ctl02$lnkUpdate']")
+            c.WaitFor("return document.getElementsByName('gridProject$ctl02$txtPercentComplete')[0].value == '40.0000' &&
+                       document.getElementById('divUpdateAddMessage').innerText == 'Data Updated successfully'")
+            host.Sql("UPDATE Project SET PercentComplete = 0 WHERE ProjectID = 'PCU1:'")
+            Threading.Thread.Sleep(3000)
+        End Using
+        Assert.Equal("0.0000", host.Sql("SELECT PercentComplete FROM Project WHERE ProjectID = 'PCU1:'"))
+    End Sub
+
+    ' The details' five tabs show their captions, and a click on the Journal tab opens the project's journal beside them.
+    <Fact>
+    Public Sub ProjectCenterDetailsTabsShowAndOpen()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('TAB43', 'Tabbed', 'Active')")
+        Using c = Chrome.SignIn(host)
+            c.Open("ProjectCenter/frmProjectCenterDetailsView.aspx?ProjectID=TAB43")
+            Assert.Equal("Overview|Time and Expense|Journal|Documents|Account", c.Run("return ['btnOverview', 'btnTimeexpense', 'btnJournal', 'btndocs_files', 'btnAccount'].map(function (id) {
+                var t = document.getElementById(id); return t.offsetHeight > 0 ? t.innerText : '' }).join('|')"))
+            c.Click("#btnJournal")
+            c.WaitFor("var f = document.getElementById('ifProjectHistory'); return f.src.indexOf('frmprojcenterJournal.aspx?projID=TAB43') >= 0 && f.contentDocument.readyState == 'complete'")
+        End Using
     End Sub
 End Class

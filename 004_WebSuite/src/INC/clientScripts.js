@@ -187,11 +187,11 @@ function ShowTooltipOnJOINTINV(ids, e) { var src = (e || window.event); src = sr
 function gf_SetDDLToolTip(ddl) { if (ddl.selectedIndex >= 0) ddl.title = ddl.options[ddl.selectedIndex].text; }
 
 // ---- messages and confirmations ----
-// 'MID' (a saved or done message) shows in the page without stopping it; any other message is an alert.
+// 'MID' (a saved or done message) shows in the page without stopping it or catching clicks; any other message is an alert.
 function gf_DisplayUpdateAddMessage(msg, kind) {
     if (kind != 'MID' || !document.body) { alert(msg); return; }
     var d = gf_El('divUpdateAddMessage');
-    if (!d) { d = document.createElement('div'); d.id = 'divUpdateAddMessage'; d.style.cssText = 'position:fixed;top:0;left:40%;padding:4px 12px;background:#ffffc0;border:1px solid #999;z-index:3000'; document.body.appendChild(d); }
+    if (!d) { d = document.createElement('div'); d.id = 'divUpdateAddMessage'; d.style.cssText = 'position:fixed;top:0;left:40%;padding:4px 12px;background:#ffffc0;border:1px solid #999;z-index:3000;pointer-events:none'; document.body.appendChild(d); }
     d.innerHTML = ''; d.appendChild(document.createTextNode(msg)); d.style.display = '';
     setTimeout(function () { d.style.display = 'none'; }, 5000);
 }
@@ -214,7 +214,8 @@ function showHideoverlay(url, show) {
     f.style.display = show == 'true' ? '' : 'none';
     return false;
 }
-// A New pop-up (budget, estimate, clone) calls this on its opener when it saved: the screen posts back, where its code picks up what the pop-up left.
+// A pop-up (a new budget or estimate, a change, a clone) calls this on its opener when it saved: the screen posts back, where its code picks up
+// what the pop-up left. A screen that reads its data on its first load only defines its own, which loads it again.
 function RefreshOpener() { document.forms[0].submit(); }
 function PrintMe() { window.print(); }
 function PrintReport() { window.print(); }
