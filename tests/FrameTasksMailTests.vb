@@ -126,6 +126,10 @@ Public Class FrameTasksMailTests
         Using c = Chrome.SignIn(host)
             c.Open("Client/ClientContact.aspx?cliID=T37M")
             c.ClickAndWait("#cmdPrint")
+            ' The report window Print opens is closed, so that the upload pop-up is the one switched to below.
+            Dim contacts = c.SwitchWindow()
+            c.Run("window.close()")
+            c.SwitchWindow(contacts)
             c.Open("ReportCenter/Report_View.aspx")
             c.Open("GlobalEmail.aspx?EmailType=0&FileName=ClientContactList&EasyName=T37%20attach")
             c.Click("#lnkAttach")
