@@ -11,14 +11,7 @@ Public Class BillingReviewTests
 
     <Fact>
     Public Sub ProcessingABillInvoicesTheUnbilledTime()
-        ' A project as its screen saves it (numeric settings 0) with 7.5 approved billable hours at 100.
-        host.Sql("INSERT INTO Client (ClientID, ClientCompany) VALUES ('BRC', 'Review Client');
-            INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectStatus, EmployeeID) VALUES ('BR100', 'Review project', 'BRC', 'Hourly', 'Active', 'SUPERVISOR');
-            DO $$ DECLARE c text; BEGIN FOR c IN SELECT column_name FROM information_schema.columns WHERE table_name = 'project' AND data_type IN ('smallint', 'integer', 'numeric')
-                LOOP EXECUTE format('UPDATE project SET %I = COALESCE(%I, 0) WHERE projectid = ''BR100''', c, c); END LOOP; END $$;
-            INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, TEBillRate, WUD, TEBill, TEPosted, TEBillStatus, TEXtraWork, TETax1, TETax2, TETax3)
-              VALUES (gen_random_uuid(), 'SUPERVISOR', 'BR100', 'DESIGN', current_date, 5, 100, 1, -1, -1, 'N', 0, 0, 0, 0),
-                     (gen_random_uuid(), 'SUPERVISOR', 'BR100', 'DESIGN', current_date, 2.5, 100, 1, -1, -1, 'N', 0, 0, 0, 0);")
+        AddProject("BR100", "'N', NULL", "5, 2.5")
         Dim b = host.SignIn()
         b.Get("Billing/BR.aspx")
         b.Post(Nothing, "__EVENTTARGET", "cmbViewBy", "cmbViewBy", "Project")
@@ -32,5 +25,36 @@ Public Class BillingReviewTests
         Assert.Contains("Review project", b.Html)
         ' Other tests press the first invoice of invoice review.
         host.Sql("DELETE FROM TransactionTable WHERE ProjectID = 'BR100';")
+    End Sub
+
+    ' An entry left held (BRID) by a manual invoice it was unticked on makes billing review ask to unlock it; OK
+    ' releases it and shows the review again, which lists it.
+    <Fact>
+    Public Sub UnlockOnTheLockConfirmListsTheHeldEntry()
+        AddProject("BR200", "'L', gen_random_uuid()", "4")
+        Try
+            Using c = Chrome.SignIn(host)
+                c.Open("Billing/BR.aspx?ID=BR200&ScheduledDate=12/31/2099")
+                c.AcceptPrompt()
+                c.WaitFor("return document.readyState == 'complete' && !document.getElementById('divProcessing')")
+                c.ClickAndWait("#lnkRefresh")
+                Assert.Contains("value=""400.00""", CStr(c.Run("return document.body.innerHTML")))
+                Assert.Empty(c.Errors())
+            End Using
+        Finally
+            host.Sql("DELETE FROM TimeEntry WHERE ProjectID = 'BR200';")
+        End Try
+    End Sub
+
+    ''' <summary>A project as its screen saves it (numeric settings 0) with an approved billable entry at 100 an hour for
+    ''' each of the hours listed, of the given bill status and hold (BRID).</summary>
+    Private Sub AddProject(id As String, statusAndHold As String, hours As String)
+        host.Sql("INSERT INTO Client (ClientID, ClientCompany) VALUES ('BRC', 'Review Client') ON CONFLICT DO NOTHING;
+            INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectStatus, EmployeeID) VALUES ('" & id & "', 'Review project', 'BRC', 'Hourly', 'Active', 'SUPERVISOR');
+            DO $$ DECLARE c text; BEGIN FOR c IN SELECT column_name FROM information_schema.columns WHERE table_name = 'project' AND data_type IN ('smallint', 'integer', 'numeric')
+                LOOP EXECUTE format('UPDATE project SET %I = COALESCE(%I, 0) WHERE projectid = ''" & id & "''', c, c); END LOOP; END $$;
+            INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, TEBillRate, WUD, TEBill, TEPosted, TEBillStatus, BRID, TEXtraWork, TETax1, TETax2, TETax3)
+              SELECT gen_random_uuid(), 'SUPERVISOR', '" & id & "', 'DESIGN', current_date, h, 100, 1, -1, -1, " & statusAndHold & ", 0, 0, 0, 0
+              FROM unnest(ARRAY[" & hours & "]) h;")
     End Sub
 End Class

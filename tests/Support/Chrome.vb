@@ -135,6 +135,11 @@ Public Class Chrome
         Send("POST", session & "/frame", New With {.id = If(css Is Nothing, Nothing, New Dictionary(Of String, Object) From {{"element-6066-11e4-a52e-4f735466cecf", Find(css)}})})
     End Sub
 
+    ''' <summary>Answers OK to the prompt the page shows (one its load asks, which no script of a test can answer beforehand).</summary>
+    Public Sub AcceptPrompt()
+        Send("POST", session & "/alert/accept")
+    End Sub
+
     ''' <summary>Script errors the browser logged since the last call.</summary>
     Public Function Errors() As String()
         Return CType(Send("POST", session & "/se/log", New With {.type = "browser"}), Object()).Cast(Of Dictionary(Of String, Object)) _

@@ -228,6 +228,15 @@ function PTORejectMessageConfirm() { if (!confirm('Are you sure you want to reje
 function MsgInCaseChangedToInactivePO(label) { var c = gf_El('ChkIsActive'); if (c && !c.checked) alert('This ' + label + ' will be marked inactive.'); }
 // A question whose answer the page's code reads from a hidden field: "1" for yes, "0" for no.
 function gf_AskInto(id, msg) { gf_El(id).value = confirm(msg) ? '1' : '0'; }
+// Billing review's lock confirm, OK: the progress page (ResetBrID) releases the entries held by other reviews and manual
+// invoices while the page says it is working; then billing review loads again and can list them.
+function UnlockTEELWithWait() {
+    document.body.insertAdjacentHTML('beforeend', "<div id='divProcessing'><b>Processing, please wait...</b></div>");
+    var req = new XMLHttpRequest();
+    req.open('GET', gs_AppRoot + 'Billing/Progress.aspx?ResetBrID=1', true);
+    req.onload = function () { location.replace(location.href); };
+    req.send(null);
+}
 // Project clone: "1" in ProjectControlMesgStatus copies the project's project control rows to the new project.
 function displayPCMessage() { gf_AskInto('ProjectControlMesgStatus', 'Do you want to copy the project control of this project to the new project?'); }
 function GiveConfirmation(v) { var h = gf_El('hdnConfirmStatus'); if (h) h.value = v; }
