@@ -153,20 +153,29 @@ Public Class PurchasingAndCodesTests
         Assert.Equal("PA:SRV|3.0000|0", host.Sql("SELECT string_agg(ActivityID || '|' || TEHours, ',') || '|' || (SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = 'TV46') FROM TimeEntry WHERE EmployeeID = 'TV46'"))
     End Sub
 
-    ' A saved bill takes another line through its grid's Add: the bill keeps both lines, its total their sum.
+    ' A new bill typed in the browser takes its first line once its vendor is chosen; after a line's Save no line box is
+    ' shown until the grid's Add brings them back for another line: the bill keeps both lines, its total their sum.
     <Fact>
     Public Sub VendorBillTakesASecondLine()
-        EnterBill(NewVendor(host.SignIn(), "TV44"), "TV44", "TVB44")
+        NewVendor(host.SignIn(), "TV44")
         Using c = Chrome.SignIn(host)
-            c.Open("VendorBills/frmVendorBills.aspx?VendorBillIDFrmOtherScreen=" & host.Sql("SELECT VendorBillID FROM VendorBill WHERE BillNumber = 'TVB44'"))
+            Dim saveLine = Sub(description As String, units As String, rate As String)
+                               c.Type("#txtProj", "PP1")
+                               c.ClickAndWait("#TxtDescription")
+                               c.Type("#txtActivity", "PX:MAT")
+                               c.ClickAndWait("#TxtDescription")
+                               c.Type("#TxtDescription", description)
+                               c.Run("document.getElementById('txtUnits').value = arguments[0]; document.getElementById('txtrate').value = arguments[1]", units, rate)
+                               c.ClickAndWait("#cmdSave")
+                               Assert.Null(c.Run("return ['txtProj', 'txtActivity', 'TxtDescription', 'txtUnits', 'txtrate', 'txtMarkUp'].find(function (id) { return document.getElementById(id).offsetParent != null; })"))
+                           End Sub
+            c.Open("VendorBills/frmVendorBills.aspx")
+            c.Type("#txtVendorID", "TV44")
+            c.ClickAndWait("#txtBillNo") ' leaving the vendor box posts it back
+            c.Run("document.getElementById('txtBillNo').value = 'TVB44'")
+            saveLine("Nails", "3", "2")
             c.ClickAndWait("#gridVendorBills [id$=btnAdd]")
-            c.Type("#txtProj", "PP1")
-            c.ClickAndWait("#TxtDescription")
-            c.Type("#txtActivity", "PX:MAT")
-            c.ClickAndWait("#TxtDescription")
-            c.Type("#TxtDescription", "Screws")
-            c.Run("document.getElementById('txtUnits').value = '4'; document.getElementById('txtrate').value = '5'")
-            c.ClickAndWait("#cmdSave")
+            saveLine("Screws", "4", "5")
             Assert.Contains("Total Amount: $26.00", c.Run("return document.body.textContent"))
             Assert.Empty(c.Errors())
         End Using

@@ -48,7 +48,7 @@
         <asp:ImageButton ID="btnCloseTE" runat="server" AlternateText="btnCloseTE" />
         <asp:ImageButton ID="btnOkTE" runat="server" AlternateText="btnOkTE" />
         <asp:LinkButton ID="lnkOkTE" runat="server">OkTE</asp:LinkButton>
-        <asp:Panel ID="PnlUnbilledTes" runat="server" />
+        <asp:Panel ID="PnlUnbilledTes" runat="server" Visible="False" />
         <asp:Label ID="LblMsgUnbilledTendEl" runat="server" />
         <asp:Button ID="BtnOkPnlMsgOnbilled" runat="server" Text="BtnOkPnlMsgOnbilled" />
         <asp:Button ID="BtnCancelPnlMsgOnbilled" runat="server" Text="BtnCancelPnlMsgOnbilled" />
@@ -99,11 +99,11 @@
         <asp:CheckBox ID="chkFilters" runat="server" AutoPostBack="True" />
         <asp:CheckBox ID="chkChangeBillNo" runat="server" AutoPostBack="True" />
         <asp:TextBox ID="txtChangeBillNo" runat="server" />
-        <asp:Panel ID="Panel3" runat="server" />
+        <asp:Panel ID="Panel3" runat="server" Visible="False" />
         <asp:Label ID="lblTextDesc" runat="server" />
         <asp:Button ID="cmdPnlOk" runat="server" Text="PnlOk" />
         <asp:Button ID="Button1" runat="server" Text="Button1" />
-        <asp:Panel ID="PanelAdEditSFSdetail" runat="server" />
+        <asp:Panel ID="PanelAdEditSFSdetail" runat="server">
         <asp:TextBox ID="txtrate" runat="server" />
         <asp:TextBox ID="txtUnits" runat="server" />
         <asp:Label ID="lblItem" runat="server" />
@@ -129,6 +129,7 @@
         <asp:TextBox ID="txtClassification" runat="server" />
         <asp:TextBox ID="txtMarkUp" runat="server" />
         <asp:Label ID="lblMarkUp" runat="server" />
+        </asp:Panel>
         <asp:DataGrid ID="gridVendorBills" runat="server" AutoGenerateColumns="False">
         <Columns>
             <asp:TemplateColumn HeaderText="Type"><ItemTemplate><asp:LinkButton ID="lnkSelect" runat="server" CommandName="Select" CommandArgument="SelectRow">Edit</asp:LinkButton><asp:Image ID="imgSubmit" runat="server" /></ItemTemplate></asp:TemplateColumn>
