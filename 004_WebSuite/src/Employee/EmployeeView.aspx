@@ -229,6 +229,13 @@
         <td id="td_billablecost" runat="server" />
         <asp:TextBox id="lblBillableAmt_Cost" runat="server" />
         <asp:TextBox id="lblBillableAmt_Profit" runat="server" />
+        <asp:TextBox id="lblBillableAmt_Profit_Percent" runat="server" />
+        <asp:Label id="Label95" runat="server" />
+        <asp:TextBox id="lblBilledAmt_1" runat="server" />
+        <td id="td_billedcost" runat="server" />
+        <asp:TextBox id="lblBilledAmt1_Cost" runat="server" />
+        <asp:TextBox id="lblBilledAmt1_Profit" runat="server" />
+        <asp:TextBox id="lblBilledAmt1_Profit_Percent" runat="server" />
         </asp:Panel>
         <asp:Panel id="EmployeeRate" runat="server">
         <asp:Label id="Label35" runat="server" />
@@ -408,13 +415,6 @@
         <asp:TextBox id="txtEmpBankRoute" runat="server" />
         <asp:CheckBox id="chkEmpAutoDep" runat="server" Text="EmpAutoDep" />
         <asp:Label id="Label22" runat="server" />
-        <asp:TextBox id="lblBillableAmt_Profit_Percent" runat="server" />
-        <asp:Label id="Label95" runat="server" />
-        <asp:TextBox id="lblBilledAmt_1" runat="server" />
-        <td id="td_billedcost" runat="server" />
-        <asp:TextBox id="lblBilledAmt1_Cost" runat="server" />
-        <asp:TextBox id="lblBilledAmt1_Profit" runat="server" />
-        <asp:TextBox id="lblBilledAmt1_Profit_Percent" runat="server" />
         <asp:Label id="Label90" runat="server" />
         <asp:Label id="Label86" runat="server" />
         <asp:Label id="Label87" runat="server" />
