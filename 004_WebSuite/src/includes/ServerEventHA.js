@@ -106,9 +106,9 @@ function GetItemsRpts(txt, opt, e) {
     GetItems(txt, e, sn, true);
 }
 // Time card, expense log and timer: the employee / project boxes follow the view-by combo (employee or project
-// first); before an activity or expense box lists, TimeExpense/BRINOMEXAjax.ashx builds its table for the chosen
-// employee and project (it rebuilds only when they changed).
-function gf_TEFirstIsProject(viewBy) { var vb = gf_El(viewBy || 'cmbViewBy'); return !!(vb && vb.selectedIndex >= 0 && /proj/i.test(vb.options[vb.selectedIndex].text)); }
+// first; the timer, which has none, has its project first, txtempProj); before an activity or expense box lists,
+// TimeExpense/BRINOMEXAjax.ashx builds its table for the chosen employee and project (it rebuilds only when they changed).
+function gf_TEFirstIsProject(viewBy) { var vb = gf_El(viewBy || 'cmbViewBy'); return vb ? vb.selectedIndex >= 0 && /proj/i.test(vb.options[vb.selectedIndex].text) : !!gf_El('txtempProj'); }
 function gf_TEIds(viewBy) {
     var a = gf_Val('txtEmpProj') || gf_Val('txtempProj'), b = gf_Val('txtEmpProj2') || gf_Val('txtempproj2'), p = gf_TEFirstIsProject(viewBy);
     return { emp: (p ? b : a).split(' |. ')[0], proj: (p ? a : b).split(' |. ')[0] };
