@@ -17,6 +17,7 @@ Public Class TimeExpenseTests
                  "INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectConType) VALUES ('TEP1', 'TEC1', 'Site', 'Active', 'Hourly');" &
                  "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, DefaultGroupID) VALUES ('TE:DES', 'TE', 'DES', 'Design', -1, 'ALL');" &
                  "INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, DefaultGroupID) VALUES ('TE:MIL', 'TE', 'MIL', 'Mileage', -1, 0.5, 'ALL');" &
+                 "INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, ExpMarkup, Tax1_Rate, PurchaseTaxRate, Reimbursable, DefaultGroupID) VALUES ('TE:HOT', 'TE', 'HOT', 'Hotel', -1, 20, 20, 10, 25, -1, 'ALL');" &
                  "DO $$ DECLARE t text; c text; BEGIN FOR t, c IN SELECT table_name, column_name FROM information_schema.columns " &
                  "WHERE table_name IN ('client', 'project', 'activity', 'expense') AND data_type IN ('smallint', 'integer', 'numeric', 'double precision') LOOP " &
                  "EXECUTE format('UPDATE %I SET %I = 0 WHERE %I IS NULL', t, c, c); END LOOP; END $$;")
@@ -71,6 +72,19 @@ Public Class TimeExpenseTests
         Assert.Equal(1, RowCount(b, "Sheet rework"))
     End Sub
 
+    ' In the browser the answer for the activity typed ticks the billable box that the save reads: a billable activity is stored billable.
+    <Fact>
+    Public Sub ActivityTypedOnTheTimeSheetIsStoredBillable()
+        Using c = NewEntry("#tab_sheetview")
+            c.Type("#txtActivity", "TE:DES")
+            c.WaitFor("return document.getElementById('chkBillable').checked")
+            c.Type("#txtaHours", "3")
+            c.Type("#txtTEDescription", "Billable design")
+            c.ClickAndWait("#cmdSave")
+        End Using
+        Assert.Equal("-1", host.Sql("SELECT TEBill FROM TimeEntry WHERE TEDescription = 'Billable design'"))
+    End Sub
+
     <Fact>
     Public Sub ExpenseLogSavesEditsAndDeletesExpenses()
         Dim b = host.SignIn()
@@ -91,20 +105,20 @@ Public Class TimeExpenseTests
         Assert.Equal(0, RowCount(b, "Site trip"))
     End Sub
 
-    ''' <summary>The expense log's new entry in the browser, for SUPERVISOR and project TEP1.</summary>
-    Private Function NewExpense() As Chrome
+    ''' <summary>A new entry in the browser of the expense log (or the screen of the frame's tab given), for SUPERVISOR and project TEP1.</summary>
+    Private Function NewEntry(Optional tab As String = "#tab_expenselog") As Chrome
         Dim c = Chrome.SignIn(host)
-        c.Click("#tab_expenselog")
+        c.Click(tab)
         c.SwitchFrame("#f1")
         c.WaitFor("return document.readyState == 'complete' && document.getElementById('cmdNew') != null")
         c.ClickAndWait("#cmdNew")
-        c.Run("document.getElementById('txtEmpProj').value = document.getElementById('txtUnits').value = ''")
+        c.Run("document.getElementById('txtEmpProj').value = (document.getElementById('txtUnits') || {}).value = ''")
         c.Type("#txtEmpProj", "SUPERVISOR")
         c.Type("#txtEmpProj2", "TEP1")
         Return c
     End Function
 
-    ''' <summary>Keys that select all of a box's text, so that what is typed next replaces it (the code's cost, put in by the page).</summary>
+    ''' <summary>Keys that select all of a box's text, so that what is typed next replaces it (the code's values, put in by the page).</summary>
     Private Shared ReadOnly SelectAll As String = ChrW(&HE009) & "a" & ChrW(&HE000)
     Private Shared ReadOnly Tab As String = ChrW(&HE004)
 
@@ -122,16 +136,16 @@ Public Class TimeExpenseTests
     <Fact>
     Public Sub ExpenseTypedInTheBrowserKeepsItsCostMarkupTaxesAndCharge()
         host.Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_SUPERVISOR_SHOW_TAX1_FLD_EE', 'True') ON CONFLICT (ParamName) DO UPDATE SET ParamValue = 'True'")
-        Using c = NewExpense()
+        Using c = NewEntry()
             c.Type("#txtExpense", "TE:MIL")
             c.Type("#txtUnits", "10")
             c.Type("#txtForeignCost", SelectAll & "0.125" & Tab)
             Assert.Equal("1.25", c.Run("return document.getElementById('txtchgAmt').value"))
-            c.Type("#txtELPurchaseTaxRate", "25" & Tab)
+            c.Type("#txtELPurchaseTaxRate", SelectAll & "25" & Tab)
             Assert.Equal("1.00", c.Run("return document.getElementById('txtchgAmt').value"))
             c.Type("#txtELTax1", SelectAll & "20" & Tab)
             Assert.Equal("1.20", c.Run("return document.getElementById('txtchgAmt').value"))
-            c.Type("#txtMU", "10" & Tab)
+            c.Type("#txtMU", SelectAll & "10" & Tab)
             Assert.Equal("1.32", c.Run("return document.getElementById('txtchgAmt').value"))
             c.Type("#txtchgAmt", SelectAll & "1.5" & Tab)
             Assert.Equal("25.0000", c.Run("return document.getElementById('txtMU').value"))
@@ -140,28 +154,29 @@ Public Class TimeExpenseTests
         Assert.Equal("10|0.1250|25|25|20.0000|1.5000", host.Sql("SELECT ELUnits || '|' || ELCost || '|' || ELMarkup || '|' || PurchaseTaxRate || '|' || ELTax1 || '|' || ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Typed parking'"))
     End Sub
 
-    ' A code picked from the type-ahead list puts its cost into the cost box the save reads: left as it is, the entry saves at it.
+    ' A code picked from the type-ahead list puts its cost, markup, taxes and reimbursable tick into the boxes the save reads: left
+    ' as they are, the charge shown (3 x 20 / 1.25 purchase tax x 1.2 markup x 1.1 tax) is the one saved.
     <Fact>
-    Public Sub ExpenseCodePickedInTheBrowserFillsItsCost()
-        Using c = NewExpense()
+    Public Sub ExpenseCodePickedInTheBrowserFillsItsCostMarkupAndTaxes()
+        Using c = NewEntry()
             ' The project's list shown, the code box is clicked and one key (no Shift) typed in it, so that no later answer redraws
             ' the list: the list it shows is still there once the project box's timer (200 ms after it was left) has run.
             Dim listed = "var l = document.getElementById('lstMatch'); return l != null && l.style.display != 'none' && l.options.length == 1 && l.options[0].value == arguments[0]"
             c.WaitFor(listed, "TEP1")
             c.Click("#txtExpense")
             c.Run("document.getElementById('txtExpense').value = 'TE:'")
-            c.Type("#txtExpense", "m")
-            c.WaitFor(listed, "TE:MIL")
+            c.Type("#txtExpense", "h")
+            c.WaitFor(listed, "TE:HOT")
             Threading.Thread.Sleep(300)
-            Assert.True(CBool(c.Run(listed, "TE:MIL")), "the code box's list is hidden")
+            Assert.True(CBool(c.Run(listed, "TE:HOT")), "the code box's list is hidden")
             c.Type("#txtExpense", ChrW(&HE015)) ' Down
             c.Type("#lstMatch", ChrW(&HE007)) ' Enter
-            c.WaitFor("return document.getElementById('txtForeignCost').value == '0.50'")
-            c.Type("#txtUnits", "10" & Tab)
-            Assert.Equal("5.00", c.Run("return document.getElementById('txtchgAmt').value"))
-            SaveExpense(c, "Picked mileage")
+            c.WaitFor("return document.getElementById('txtForeignCost').value == '20.00'")
+            c.Type("#txtUnits", "3" & Tab)
+            Assert.Equal("63.36", c.Run("return document.getElementById('txtchgAmt').value"))
+            SaveExpense(c, "Picked hotel")
         End Using
-        Assert.Equal("TE:MIL|0.5000|5.0000", host.Sql("SELECT ExpID || '|' || ELCost || '|' || ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Picked mileage'"))
+        Assert.Equal("TE:HOT|20.0000|20|10.0000|25|-1|63.3600", host.Sql("SELECT ExpID || '|' || ELCost || '|' || ELMarkup || '|' || ELTax1 || '|' || PurchaseTaxRate || '|' || Reimbursable || '|' || ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Picked hotel'"))
     End Sub
 
     ' An entry opened from the list after another was typed in and saved is saved with its own units and cost: the values
@@ -172,7 +187,7 @@ Public Class TimeExpenseTests
         b.Get("TimeExpense/EL1.aspx")
         b.Post("cmdNew")
         b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "TEP1", "txtExpense", "TE:MIL", "txtUnits", "4", "txtForeignCost", "0.5", "txtELDescription", "Earlier trip")
-        Using c = NewExpense()
+        Using c = NewEntry()
             c.Type("#txtExpense", "TE:MIL")
             c.Type("#txtUnits", "10")
             c.Type("#txtForeignCost", SelectAll & "0.25" & Tab)

@@ -25,8 +25,9 @@ function gf_PickFromList(l, txt) {
     (next || txt).focus();
     gf_Picked(txt);
 }
-// A code picked from a list: the box's change handler runs; the expense log's code box asks for the code's rates (gf_TEItems).
-function gf_Picked(txt) { if (txt.onchange) txt.onchange(); else if (txt.id == 'txtExpense' && gf_El('txtForeignCost')) txt.onkeyup({ keyCode: 0 }); }
+// A code picked from a list: the box's change handler runs; the code box of the expense log, time sheet and timer asks for the
+// code's values (gf_TEItems).
+function gf_Picked(txt) { if (txt.onchange) txt.onchange(); else if (/^txt(Expense|Activity)$/.test(txt.id) && /GetItemsT/.test(txt.getAttribute('onkeyup'))) txt.onkeyup({ keyCode: 0 }); }
 // Purchase-order clone boxes pass the text they last listed for (kept here) and the box that takes the focus after a pick.
 var PrevTextPO = '', PrevTextVendor = '', PrevTextCli = '';
 // Lists the IDs that start with txt's text from the session table snName.
@@ -126,15 +127,24 @@ function gf_TEItems(txt, e, prefix, sender, viewBy, flts) {
     req.open('GET', gs_AppRoot + 'TimeExpense/BRINOMEXAjax.ashx?operation=' + (exp ? 'REFRESHEXPENSECODELIST' : sender == 'TIMER' ? 'REFRESHTIMERACTIVITYCODELIST' : 'REFRESHACTIVITYCODELIST') +
         '&senderid=' + sender + '&employeeid=' + encodeURIComponent(ids.emp) + '&projectid=' + encodeURIComponent(ids.proj) + '&filteron=' + (flts === false || flts == 'false' ? 'False' : 'True') +
         (exp ? '&expenseid=' : '&activityid=') + encodeURIComponent(txt.value), true);
-    req.onload = function () { gf_ELCodeCost(txt, code, cost, req.responseText); if (k) GetItems(txt, { keyCode: 0 }, sn, flts); };
+    req.onload = function () { gf_TECodeValues(txt, code, cost, req.responseText); if (k) GetItems(txt, { keyCode: 0 }, sn, flts); };
     req.send();
 }
-// The expense log's answer (ELSV, the code's cost at 6) puts the cost into the cost box the save reads, in the entry's currency:
-// for a code other than the one the page came with, still in the code box, while the cost box is as it was when asked.
-function gf_ELCodeCost(txt, code, cost, answer) {
-    var p = answer.split(' |. '), box = gf_El('txtForeignCost');
-    if (p[0] != 'ELSV' || !box || txt.value != code || code == txt.defaultValue || box.value != cost || document.activeElement == box) return;
-    gf_SetNum(box, gf_Num(p[6]) * (gf_Num(gf_Val('txtCurrencyMultiplier')) || 1)); fp_SaveActualValues(box); calcAmount();
+// The boxes that the fields of each answer are for, by position: the expense log's (ELSV; its cost, at 6, apart), the time sheet's
+// (TCSV) and the timer's (TIMER).
+var gs_TECodeBoxes = {
+    ELSV: { 4: 'txtClassification', 7: 'txtELPurchaseTaxRate', 8: 'txtMU', 9: 'chkReimb', 10: 'txtELTax1', 11: 'txtELTax2', 12: 'txtELTax3', 13: 'txtIncomeAccount', 14: 'txtExpenseAccount' },
+    TCSV: { 4: 'txtClassification', 5: 'txtTEBillRate', 6: 'txtTECostRate', 7: 'chkBillable', 8: 'txtTETax1', 9: 'txtTETax2', 10: 'txtTETax3', 11: 'txtIncomeAccount', 12: 'txtExpenseAccount' },
+    TIMER: { 4: 'txtBR', 5: 'txtCR', 6: 'chkBillable', 7: 'TxtTax1', 8: 'TxtTax2', 9: 'TxtTax3' }
+};
+// The answer to the entry's code box (not the weekly card's rows) puts the code's values into the page's boxes that the save reads,
+// the cost in the entry's currency, and the amount shown follows: for a code other than the one the page came with, still in the code
+// box, while the cost box is as it was when asked.
+function gf_TECodeValues(txt, code, cost, answer) {
+    var p = answer.split(' |. '), boxes = gs_TECodeBoxes[p[0]], box = gf_El('txtForeignCost');
+    if (!boxes || !/^txt(Expense|Activity)$/.test(txt.id) || txt.value != code || code == txt.defaultValue || (box && (box.value != cost || document.activeElement == box))) return;
+    for (var i in boxes) { var b = gf_El(boxes[i]); if (b && b.type == 'checkbox') b.checked = gf_Num(p[i]) != 0; else if (b) { b.value = p[i]; fp_SaveActualValues(b); } }
+    if (p[0] == 'ELSV' && box) { gf_SetNum(box, gf_Num(p[6]) * (gf_Num(gf_Val('txtCurrencyMultiplier')) || 1)); fp_SaveActualValues(box); calcAmount(); }
 }
 function GetItemsTE(txt, viewBy, e, flts) { var el = !!gf_El('txtExpense'); gf_TEItems(txt, e, el ? 'Exp' : 'TcSV', el ? 'EXPENSELOG' : 'SHEETVIEW', viewBy, flts); }
 function GetItemsTimer(txt, e) { gf_TEItems(txt, e, 'Timer', 'TIMER', 'cmbViewBy', true); }
