@@ -17,11 +17,60 @@ Public Class ManualInvoiceTests
               VALUES ('" & projectID & "', 'Quay survey', 'ZMICLI', 'Hourly', 'Active', 0, 0, 0, 0, -1, '" & projectID & "-', 0, '') ON CONFLICT DO NOTHING;")
     End Sub
 
-    ' Takes the project's invoices out again: invoice review tests elsewhere work on the first listed invoice.
+    ' Takes the project's invoices out again (invoice review tests elsewhere work on the first listed invoice), with the
+    ' entries and schedule lines SeedEntries and the tests give it.
     Private Sub RemoveInvoices(projectID As String)
-        host.Sql("DELETE FROM ManInvDetail WHERE TransactionID IN (SELECT TransactionID FROM TransactionTable WHERE ProjectID = '" & projectID & "');
+        host.Sql("DELETE FROM TimeEntry WHERE ProjectID = '" & projectID & "'; DELETE FROM ExpenseLog WHERE ProjectID = '" & projectID & "';
+            DELETE FROM BillingScheduleDetail WHERE ProjectID = '" & projectID & "';
+            DELETE FROM ManInvDetail WHERE TransactionID IN (SELECT TransactionID FROM TransactionTable WHERE ProjectID = '" & projectID & "');
             DELETE FROM Payment WHERE PayID IN (SELECT PayID FROM TransactionTable WHERE ProjectID = '" & projectID & "');
             DELETE FROM TransactionTable WHERE ProjectID = '" & projectID & "';")
+    End Sub
+
+    ' Approved billable entries of the project: time of 2 h and 3 h at 100, ticked as extra work (which a billing schedule
+    ' invoice takes up), and expenses of 5 and 10.
+    Private Sub SeedEntries(projectID As String)
+        host.Sql("UPDATE Project SET METNoItemTax = 0 WHERE ProjectID = '" & projectID & "';
+            INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, DefaultGroupID, ExpMarkup, PurchaseTaxRate, Tax1_Rate, Tax2_Rate, Tax3_Rate)
+              VALUES ('ZMI:TRIP', 'ZMI', 'TRIP', 'Trip', -1, 0.5, 'ALL', 0, 0, 0, 0, 0) ON CONFLICT DO NOTHING;
+            INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELCostForeign, ELMarkup, ELChgAmt, ELTax1, ELTax2, ELTax3, WUD, ELBillable, ELPosted, ApprovalStatus, CurrencyMultiplier, PurchaseTaxRate, ELDescription)
+              VALUES (gen_random_uuid(), 'SUPERVISOR', '" & projectID & "', 'ZMI:TRIP', current_date, 10, 0.5, 0.5, 0, 5, 0, 0, 0, 1, -1, -1, 1, 1, 0, 'Quay trip'),
+                     (gen_random_uuid(), 'SUPERVISOR', '" & projectID & "', 'ZMI:TRIP', current_date, 20, 0.5, 0.5, 0, 10, 0, 0, 0, 1, -1, -1, 1, 1, 0, 'Dock trip');
+            INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, ApprovalStatus, TEPosted, TEXtraWork, TEDescription)
+              VALUES (gen_random_uuid(), 'SUPERVISOR', '" & projectID & "', 'GEN:ADMIN', current_date, 2, 2, 100, 50, 1, 0, 0, 0, -1, 1, -1, -1, 'Quay soundings'),
+                     (gen_random_uuid(), 'SUPERVISOR', '" & projectID & "', 'GEN:ADMIN', current_date, 3, 3, 100, 50, 1, 0, 0, 0, -1, 1, -1, -1, 'Quay drawings');")
+    End Sub
+
+    ' In the browser: the manual invoice with the project typed in, filled by the element clicked, shows the total.
+    Private Sub OpenManualInvoice(c As Chrome, projectID As String, fill As String, total As String)
+        c.Open("Billing/ManualInvoice.aspx")
+        c.Type("#txtProjectID", projectID)
+        c.Run("window.leftPage = true; __doPostBack('txtProjectID', '')")
+        c.WaitFor("return !window.leftPage && document.readyState == 'complete'")
+        c.ClickAndWait(fill)
+        Assert.Equal(total, c.Run("return document.getElementById('lblTotal').value"))
+    End Sub
+
+    ' Unticks the entry in the details pop-up the link opens and saves; the invoice, back, shows the total.
+    Private Sub UntickInTheDetails(c As Chrome, link As String, entry As String, total As String)
+        c.Click(link)
+        Dim invoice = c.SwitchWindow()
+        c.Run("var t = arguments[0]; [].forEach.call(document.querySelectorAll('#gridDetails tr'), function (r) { if (r.textContent.indexOf(t) >= 0) r.querySelector('input').click(); })", entry)
+        c.Click("#lnkSave")
+        c.SwitchWindow(invoice)
+        c.WaitFor("return document.readyState == 'complete' && document.getElementById('lblTotal').value == arguments[0]", total)
+    End Sub
+
+    ' The project's time entries with their bill status.
+    Private Function TimeBilled(projectID As String) As String
+        Return host.Sql("SELECT string_agg(TEDescription || ' ' || TEBillStatus, '|' ORDER BY TEDescription) FROM TimeEntry WHERE ProjectID = '" & projectID & "'")
+    End Function
+
+    ' Process, its question, Yes.
+    Private Sub Process(c As Chrome)
+        c.ClickAndWait("#lnkProcess")
+        Assert.Contains("time and expense entries of this Project as billed", CStr(c.Run("return document.getElementById('conformationPanel').innerText")))
+        c.ClickAndWait("#btnYes")
     End Sub
 
     <Fact>
@@ -72,41 +121,18 @@ Public Class ManualInvoiceTests
     <Fact>
     Public Sub EntriesUntickedInTheDetailsStayUnbilledWhenTheManualInvoiceIsProcessed()
         SeedProject("ZMI4")
-        host.Sql("UPDATE Project SET METNoItemTax = 0 WHERE ProjectID = 'ZMI4';
-            INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, DefaultGroupID, ExpMarkup, PurchaseTaxRate, Tax1_Rate, Tax2_Rate, Tax3_Rate)
-              VALUES ('ZMI:TRIP', 'ZMI', 'TRIP', 'Trip', -1, 0.5, 'ALL', 0, 0, 0, 0, 0) ON CONFLICT DO NOTHING;
-            INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELCostForeign, ELMarkup, ELChgAmt, ELTax1, ELTax2, ELTax3, WUD, ELBillable, ELPosted, ApprovalStatus, CurrencyMultiplier, PurchaseTaxRate, ELDescription)
-              VALUES (gen_random_uuid(), 'SUPERVISOR', 'ZMI4', 'ZMI:TRIP', current_date, 10, 0.5, 0.5, 0, 5, 0, 0, 0, 1, -1, -1, 1, 1, 0, 'Quay trip'),
-                     (gen_random_uuid(), 'SUPERVISOR', 'ZMI4', 'ZMI:TRIP', current_date, 20, 0.5, 0.5, 0, 10, 0, 0, 0, 1, -1, -1, 1, 1, 0, 'Dock trip');
-            INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, ApprovalStatus, TEPosted, TEDescription)
-              VALUES (gen_random_uuid(), 'SUPERVISOR', 'ZMI4', 'GEN:ADMIN', current_date, 2, 2, 100, 50, 1, 0, 0, 0, -1, 1, -1, 'Quay soundings'),
-                     (gen_random_uuid(), 'SUPERVISOR', 'ZMI4', 'GEN:ADMIN', current_date, 3, 3, 100, 50, 1, 0, 0, 0, -1, 1, -1, 'Quay drawings');")
+        SeedEntries("ZMI4")
         Try
             Using c = Chrome.SignIn(host)
-                c.Open("Billing/ManualInvoice.aspx")
-                c.Type("#txtProjectID", "ZMI4")
-                c.Run("window.leftPage = true; __doPostBack('txtProjectID', '')")
-                c.WaitFor("return !window.leftPage && document.readyState == 'complete'")
-                c.ClickAndWait("#lnkRefreshTE")
-                Assert.Equal("$515.00", c.Run("return document.getElementById('lblTotal').value"))
-                For Each d In {"#lnkTD|Quay drawings|$215.00", "#lnkExpDetails|Dock trip|$205.00"}
-                    Dim f = d.Split("|"c)
-                    c.Click(f(0))
-                    Dim invoice = c.SwitchWindow()
-                    c.Run("var t = arguments[0]; [].forEach.call(document.querySelectorAll('#gridDetails tr'), function (r) { if (r.textContent.indexOf(t) >= 0) r.querySelector('input').click(); })", f(1))
-                    c.Click("#lnkSave")
-                    c.SwitchWindow(invoice)
-                    c.WaitFor("return document.readyState == 'complete' && document.getElementById('lblTotal').value == arguments[0]", f(2))
-                Next
-                c.ClickAndWait("#lnkProcess")
-                Assert.Contains("time and expense entries of this Project as billed", CStr(c.Run("return document.getElementById('conformationPanel').innerText")))
-                c.ClickAndWait("#btnYes")
+                OpenManualInvoice(c, "ZMI4", "#lnkRefreshTE", "$515.00")
+                UntickInTheDetails(c, "#lnkTD", "Quay drawings", "$215.00")
+                UntickInTheDetails(c, "#lnkExpDetails", "Dock trip", "$205.00")
+                Process(c)
             End Using
             Assert.Equal("205.0000", host.Sql("SELECT TransactionInvBillAmt FROM TransactionTable WHERE ProjectID = 'ZMI4'"))
-            Assert.Equal("Quay drawings N|Quay soundings P", host.Sql("SELECT string_agg(TEDescription || ' ' || TEBillStatus, '|' ORDER BY TEDescription) FROM TimeEntry WHERE ProjectID = 'ZMI4'"))
+            Assert.Equal("Quay drawings N|Quay soundings P", TimeBilled("ZMI4"))
             Assert.Equal("Dock trip N|Quay trip P", host.Sql("SELECT string_agg(ELDescription || ' ' || ELBilled, '|' ORDER BY ELDescription) FROM ExpenseLog WHERE ProjectID = 'ZMI4'"))
         Finally
-            host.Sql("DELETE FROM TimeEntry WHERE ProjectID = 'ZMI4'; DELETE FROM ExpenseLog WHERE ProjectID = 'ZMI4';")
             RemoveInvoices("ZMI4")
         End Try
     End Sub
