@@ -137,6 +137,28 @@ Public Class ManualInvoiceTests
         End Try
     End Sub
 
+    ' A billing schedule line (1,000, as its screen saves it) picked in the browser shows at once with the entries it takes
+    ' up; a time entry unticked in the details then is off the invoice built again on the return, the line kept; Process,
+    ' Yes bills the line with the invoice and leaves the unticked entry unbilled.
+    <Fact>
+    Public Sub ScheduleLineInvoiceKeepsTheLineAndLeavesAnEntryUntickedInTheDetailsUnbilled()
+        SeedProject("ZMI7")
+        SeedEntries("ZMI7")
+        host.Sql("INSERT INTO BillingScheduleDetail (BSDCounter, ProjectID, BSDBillNum, BSDAmount, BSDPercent, BSDInclExp, BSDInclExtra, BSDRetainerAppliedAmt, BSDRetainerAppliedPerc, BSShowNotesonInv, calc_BSDNetBill)
+              VALUES (gen_random_uuid(), 'ZMI7', '1', 1000, 0, 0, 0, 0, 0, 0, 1000);")
+        Try
+            Using c = Chrome.SignIn(host)
+                OpenManualInvoice(c, "ZMI7", "#ddBillingSchedule option[value='1']", "$1,515.00")
+                UntickInTheDetails(c, "#lnkTD", "Quay drawings", "$1,215.00")
+                Process(c)
+            End Using
+            Assert.Equal("1215.0000 P", host.Sql("SELECT TransactionInvBillAmt || ' ' || BSDStatus FROM TransactionTable t JOIN BillingScheduleDetail b ON b.TransactionID = t.TransactionID WHERE t.ProjectID = 'ZMI7'"))
+            Assert.Equal("Quay drawings N|Quay soundings P", TimeBilled("ZMI7"))
+        Finally
+            RemoveInvoices("ZMI7")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub BalanceForwardEnteredFromProjectHistoryCountsInItsTotal()
         SeedProject("ZMI2")

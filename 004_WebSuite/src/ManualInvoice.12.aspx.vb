@@ -411,6 +411,7 @@ Partial Public Class ManualInvoice
             Session("chkNonBilllableItems") = chkNonBilllableItems.Checked
             Session("chkShowDates") = chkShowDates.Checked
             Session("TransID") = ddInvNum.SelectedValue
+            Session("TEBillSched") = ddBillingSchedule.SelectedValue
             'Validate if there are any time entries for the selected project
             If Not fp_TimeEntriesExist() Then
                 Exit Sub

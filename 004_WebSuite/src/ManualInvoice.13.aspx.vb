@@ -57,6 +57,7 @@ Partial Public Class ManualInvoice
             Session("MIProjRetAva") = Me.txtRetAva.Text.Trim
 
             Session("TransID") = ddInvNum.SelectedValue
+            Session("TEBillSched") = ddBillingSchedule.SelectedValue
 
             Session("chkNonBilllableItems") = chkNonBilllableItems.Checked
             Session("chkShowDates") = chkShowDates.Checked

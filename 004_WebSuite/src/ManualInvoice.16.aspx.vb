@@ -319,11 +319,12 @@ L0:
             ' call only.
             If fb_IsTEELEdited = False Then
                 Call fp_ProcessTEELforN()
-                fi_CurrTEProcessed = -1
                 Call fp_CurrTEProcessedForL(ls_FromDate, ls_ToDate)
-                fi_CurrExpProcessed = -1
                 Call fp_CurrExpProcessedForL(ls_FromDate, ls_ToDate)
             End If
+            ' As in AutoFill, the invoice holds its entries either way, by the details once edited.
+            fi_CurrTEProcessed = -1
+            fi_CurrExpProcessed = -1
             fb_IsTEELEdited = False
 
             ls_SQL = "SELECT MainServiceTax FROM Project WHERE ProjectID='" & Replace(ProjectID.Trim(), "'", "''") & "'"
@@ -333,7 +334,6 @@ L0:
             End If
             Dim li_Count As Integer
             li_Count = 0
-            dtBS.Clear()
             dtBS = Session("MInvdtBS")
             ' With no matching row, ldr_BS(0) throws and the Catch ends the method before the grid
             ' table is cleared.

@@ -114,6 +114,9 @@ Partial Public Class ManualInvoice
             ' Kept in step with the zero totals just displayed.
             fs_CurrTaxAmt = "0"
             fs_CurrTotal = "0"
+            ' The project's billing schedule lines, with the one picked before the details.
+            FillBillingScheduleCombo(txtProjectID.Text.Trim)
+            ddBillingSchedule.SelectedValue = Session("TEBillSched") & ""
         Catch ex As Exception
 
         End Try

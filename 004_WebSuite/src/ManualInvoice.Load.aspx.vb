@@ -30,7 +30,15 @@ Partial Public Class ManualInvoice
             If Session("ReturnURL") = "ManualInvoice.aspx" AndAlso fb_IsTEELEdited Then
                 Session("ReturnURL") = Nothing
                 fp_getLastSettings()
-                AutoFill()
+                If fi_CurrBSProcessed = -1 Then
+                    ' The billing schedule line picked before the details is built again, with the entries held, into the grid's empty rows.
+                    fp_PopulateManualInvoiceGrid()
+                    CreateInvoiceFromBS(ddBillingSchedule.SelectedValue, txtProjectID.Text.Trim)
+                Else
+                    AutoFill()
+                End If
+                ' The details' choice holds for the next load too, so that a line picked now takes up the ticked entries only.
+                fb_IsTEELEdited = True
             Else
                 fp_NewMInvoice()
                 fp_GetLastUserInfo()

@@ -49,10 +49,10 @@ Partial Public Class ManualInvoice
 
     'Variables declared for Criteria transferring from timeandEl pages
     ''' <summary>
-    ''' Declared with Dim, so it resets to 0 on every request while its Shared neighbours keep their
-    ''' values.
+    ''' -1 once a billing schedule line is picked: kept, as its Shared neighbours are, until Process
+    ''' associates the line with the invoice (fp_AssocBillSched).
     ''' </summary>
-    Dim fi_CurrBSProcessed As Integer
+    Shared fi_CurrBSProcessed As Integer
     Shared fb_IsInvByEstimate As Boolean
     Shared fb_IsInvByBudget As Boolean
 

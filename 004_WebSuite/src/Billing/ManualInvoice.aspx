@@ -40,7 +40,7 @@
         <asp:Label id="lblBudget" runat="server" />
         <asp:Label id="lblEstimate" runat="server" />
         <asp:Label id="lblPrevInvoiceNo" runat="server" />
-        <asp:DropDownList id="ddBillingSchedule" runat="server" />
+        <asp:DropDownList id="ddBillingSchedule" runat="server" AutoPostBack="True" />
         <asp:Label id="lblBillingSchedule" runat="server" />
         <asp:Panel id="pnlLoadFromTE" runat="server" />
         <asp:DropDownList id="ddTEDayFrom" runat="server" />
