@@ -240,7 +240,11 @@ Public Class BillingReportsTests
         b.Post("cmdNew")
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtBill", "1", "ddMonth", "3", "ddDay", "15", "ddYear", "2019", "txtAmtEdtble", "2500", "txtPerCntAmtEdtble", "25", "txtBSNotesEdtble", "First phase")
         Assert.Contains("First phase", b.Html)
-        Assert.Equal("1|2500.0000|2019-03-15", host.Sql("SELECT BSDBillNum || '|' || BSDAmount || '|' || to_char(BSDDate, 'YYYY-MM-DD') FROM BillingScheduleDetail WHERE ProjectID = 'P100'"))
+        ' A line with its date picks left as New leaves them is stored undated.
+        b.Post("cmdNew")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtBill", "2", "ddMonth", "MM", "ddDay", "DD", "ddYear", "YYYY", "txtAmtEdtble", "700", "txtBSNotesEdtble", "Second phase")
+        Assert.Contains("Second phase", b.Html)
+        Assert.Equal("1|2500.0000|2019-03-15 2|700.0000|", host.Sql("SELECT string_agg(BSDBillNum || '|' || BSDAmount || '|' || COALESCE(to_char(BSDDate, 'YYYY-MM-DD'), ''), ' ' ORDER BY BSDBillNum) FROM BillingScheduleDetail WHERE ProjectID = 'P100'"))
     End Sub
     <Fact>
     Public Sub ReversedInvoiceIsGoneAndItsTimeIsUnbilledAgain()

@@ -117,7 +117,8 @@ Public Class ManualInvoiceTests
     End Sub
 
     ' Time and expense details in the browser: an entry unticked in either pop-up and saved is off the invoice the manual
-    ' invoice shows on its return, and stays unbilled when the invoice is processed (Process, its question, Yes).
+    ' invoice shows on its return, and stays unbilled when the invoice is processed (Process, its question, Yes); the
+    ' invoice is stored with the project's client.
     <Fact>
     Public Sub EntriesUntickedInTheDetailsStayUnbilledWhenTheManualInvoiceIsProcessed()
         SeedProject("ZMI4")
@@ -129,7 +130,7 @@ Public Class ManualInvoiceTests
                 UntickInTheDetails(c, "#lnkExpDetails", "Dock trip", "$205.00")
                 Process(c)
             End Using
-            Assert.Equal("205.0000", host.Sql("SELECT TransactionInvBillAmt FROM TransactionTable WHERE ProjectID = 'ZMI4'"))
+            Assert.Equal("205.0000 ZMICLI", host.Sql("SELECT TransactionInvBillAmt || ' ' || ClientID FROM TransactionTable WHERE ProjectID = 'ZMI4'"))
             Assert.Equal("Quay drawings N|Quay soundings P", TimeBilled("ZMI4"))
             Assert.Equal("Dock trip N|Quay trip P", host.Sql("SELECT string_agg(ELDescription || ' ' || ELBilled, '|' ORDER BY ELDescription) FROM ExpenseLog WHERE ProjectID = 'ZMI4'"))
         Finally

@@ -28,7 +28,7 @@ Partial Public Class ManualInvoice
     Private Sub fp_getLastSettings()
         Try
             Dim ldt_StartDate, ldt_EndDate As DateTime
-            Dim ls_CurrUser As String
+            Dim ls_CurrUser, ls_ClientId, ls_CliConID As String
 
             Session("MInvdtBudget") = Nothing
             Session("MInvdtProject") = Nothing
@@ -45,7 +45,11 @@ Partial Public Class ManualInvoice
             ddBudget.SelectedValue = ""
             ddEstimate.SelectedValue = ""
             ddPrevInvoice.SelectedValue = ""
+            ls_ClientId = fs_CurrClientID
+            ls_CliConID = fs_CurrCliConID
             fp_ResetGlobalVariables(False)
+            fs_CurrClientID = ls_ClientId
+            fs_CurrCliConID = ls_CliConID
             fb_IsTEELEdited = True
 
             txtProjectID.Text = Session("TEProjID")

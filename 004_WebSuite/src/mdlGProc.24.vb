@@ -78,9 +78,11 @@ Partial Public Module mdlGProc
 
     ''' <summary>
     ''' Short date text in the current culture from day, month (number or month name) and year drop-down
-    ''' values; a day past the month's end becomes its last day.
+    ''' values; a day past the month's end becomes its last day. A part left empty or at its placeholder
+    ''' (DD, MM, YYYY) gives an empty string.
     ''' </summary>
     Public Function gf_ConvertDateToString(ByVal pDay As String, ByVal pMonth As String, ByVal pYear As String) As String
+        If Not IsNumeric(pDay) OrElse Not IsNumeric(pYear) Then Return String.Empty
         Dim li_Month As Integer
         If IsNumeric(pMonth) Then
             li_Month = CInt(pMonth)
@@ -89,6 +91,7 @@ Partial Public Module mdlGProc
             li_Month = Array.FindIndex(dtf.MonthNames, Function(m) String.Equals(m, pMonth, StringComparison.CurrentCultureIgnoreCase)) + 1
             If li_Month = 0 Then li_Month = Array.FindIndex(dtf.AbbreviatedMonthNames, Function(m) String.Equals(m, pMonth, StringComparison.CurrentCultureIgnoreCase)) + 1
         End If
+        If li_Month = 0 Then Return String.Empty
         Dim li_Year As Integer = CInt(pYear)
         Dim li_Day As Integer = Math.Min(CInt(pDay), DateTime.DaysInMonth(li_Year, li_Month))
         Return New Date(li_Year, li_Month, li_Day).ToShortDateString()
