@@ -435,14 +435,14 @@ Public Class Logviewer
     End Sub
     Private Sub fp_SaveSetings()
 
-        ' Stores the indexes and values that fp_getLastSettings reads back. The dates go through
-        ' gf_ConvertDateToString and are read back as DateTime.
+        ' Stores the indexes and values that fp_getLastSettings reads back. The dates are stored as
+        ' dates; a date part left unpicked stops here and keeps the dates and rows saved before.
         Try
             Session.Item("LogViewBy") = Me.cmbViewBy.SelectedIndex
             Session.Item("LogAction") = Me.cmbAction.SelectedIndex
             Session.Item("LogPeriod") = Me.cmbPeriod.SelectedIndex
-            Session.Item("LogDateFrom") = gf_ConvertDateToString(ddFromDay.SelectedValue, ddFromMonth.SelectedValue, ddFromYear.SelectedValue)
-            Session.Item("LogDateTo") = gf_ConvertDateToString(ddToDay.SelectedValue, ddToMonth.SelectedValue, ddToYear.SelectedValue)
+            Session.Item("LogDateFrom") = CDate(gf_ConvertDateToString(ddFromDay.SelectedValue, ddFromMonth.SelectedValue, ddFromYear.SelectedValue))
+            Session.Item("LogDateTo") = CDate(gf_ConvertDateToString(ddToDay.SelectedValue, ddToMonth.SelectedValue, ddToYear.SelectedValue))
             Session.Item("LogddRows") = ddRows.SelectedValue
         Catch ex As Exception
 
