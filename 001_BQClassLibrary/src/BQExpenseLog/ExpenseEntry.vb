@@ -559,6 +559,7 @@ Namespace BQExpenseLog
         ''' </summary>
         Private Sub GetELDataTableSchema(ByVal sql As String)
             _da_EL = New SqlClient.SqlDataAdapter(sql, _Connection)
+            _dt_EL.Clear()
             _da_EL.Fill(_dt_EL)
             _cb_EL = New SqlClient.SqlCommandBuilder(_da_EL)
         End Sub
@@ -571,6 +572,7 @@ Namespace BQExpenseLog
             ' Written for handeling expenseentry from workflow screen
             Dim vmyOLECmd As SqlClient.SqlCommand = Nothing
             If Not GetExpenseEntryDetails(ELID) Then Exit Sub
+            _ELID = ELID
             gp_SetDecFormat(_Connection)
             fp_RedoProjectAmtsChg(False, True)
             vmyOLECmd = New SqlClient.SqlCommand("DELETE FROM ExpenseLog WHERE ELID=@ELID", _Connection)
@@ -774,7 +776,7 @@ Namespace BQExpenseLog
             End If
 
             ' Order from here: description default, fee schedule, classification, charge, contract
-            ' lock, totals, save. When a schedule line matches, its markup and rates replace the
+            ' lock, save, totals. When a schedule line matches, its markup and rates replace the
             ' ones settled above.
             If _ELDescription.Length <= 0 Then
                 _ELDescription = _ExpenseTable.Rows(0)("ExpDescription")
@@ -790,7 +792,6 @@ Namespace BQExpenseLog
                 lb_NeedsRefresh = True
                 Return False
             End If
-            fp_RedoProjectAmtsChg()
             If Not _ELID = String.Empty Then
                 ls_GUID = _ELID
             Else
@@ -802,9 +803,10 @@ Namespace BQExpenseLog
             Else
                 _InsertedGUIDArray = _InsertedGUIDArray & "," & ls_GUID
             End If
-            ' SaveRecord always returns True. A failed save shows only in ErrorMessage, and this
-            ' method still returns True.
-            SaveRecord(ls_GUID)
+            ' SaveRecord returns False when the save fails, with the reason in ErrorMessage. The
+            ' project totals are raised only after a successful save.
+            If Not SaveRecord(ls_GUID) Then Return False
+            fp_RedoProjectAmtsChg()
             Return True
         End Function
         Public Function GetDataTable(ByRef pcnGlobal As SqlClient.SqlConnection, ByVal SQL As String, _
@@ -1063,6 +1065,7 @@ Namespace BQExpenseLog
                 _da_EL = New SqlClient.SqlDataAdapter("SELECT * FROM ExpenseLog WHERE ELID=@ELID", _Connection)
                 _da_EL.SelectCommand.Parameters.AddWithValue("@ELID", "{" & ELID & "}")
             End If
+            If _ds_EL.Tables.Contains("ExpenseEntryDetails") Then _ds_EL.Tables("ExpenseEntryDetails").Clear()
             _da_EL.Fill(_ds_EL, "ExpenseEntryDetails")
 
             myTable = _ds_EL.Tables("ExpenseEntryDetails")
@@ -1267,7 +1270,7 @@ Namespace BQExpenseLog
 
         ''' <summary>
         ''' Builds a new ExpenseLog row from the fields and inserts it. Any exception lands in
-        ''' ErrorMessage prefixed "Error:--- ", and the function still returns True.
+        ''' ErrorMessage prefixed "Error:--- ", and the function returns False.
         ''' </summary>
         Private Function SaveRecord(Optional ByVal pGUID As String = "") As Boolean
             Try
@@ -1431,6 +1434,7 @@ Namespace BQExpenseLog
                 _ReturnMessage = "Data saved successfully."
             Catch ex As Exception
                 _ErrorMessage = "Error:--- " & ex.Message
+                Return False
             End Try
             Return True
         End Function
@@ -1448,6 +1452,7 @@ Namespace BQExpenseLog
             Dim lb_ELBillable As Boolean = True
             Dim lb_OldELBillable As Boolean = False
             Dim lc_OldAmountInDB As Double
+            Dim lc_OldChgAmtInDB As Double
             '-- G5 : Vendor Bill Payment
             Dim ldr_Projects() As DataRow
             Dim lsng_ELBillable As Short
@@ -1497,7 +1502,7 @@ Namespace BQExpenseLog
                     Dim ls_SQL_OriginalAmount As String
                     ' If no stored row is found, nothing is backed out: the old billable flag
                     ' stays False and the old amount 0.
-                    ls_SQL_OriginalAmount = "SELECT ELBillable,(ELCost*ELUnits) AS OrginalAmount FROM ExpenseLog WHERE "
+                    ls_SQL_OriginalAmount = "SELECT ELBillable,(ELCost*ELUnits) AS OrginalAmount,ELChgAmt FROM ExpenseLog WHERE "
                     If _databaseType = DataBaseType.MSAccess Then
                         ls_SQL_OriginalAmount = ls_SQL_OriginalAmount + "ELID={guid {" & ff_GuidText(_ELID) & "}};"
                     ElseIf _databaseType = DataBaseType.SQL Then
@@ -1506,12 +1511,20 @@ Namespace BQExpenseLog
                     cmd = New SqlClient.SqlCommand(ls_SQL_OriginalAmount, _Connection)
                     cmd.Parameters.AddWithValue("@ELID", "{" & _ELID & "}")
                     dr = cmd.ExecuteReader
-                    While dr.Read
-                        lb_OldELBillable = dr(0)
-                        lc_OldAmountInDB = FormatCurrency(CDbl(dr(1)), DecimalPlaces)
-                    End While
-                    cmd.Dispose()
-                    dr.Close()
+                    Try
+                        While dr.Read
+                            lb_OldELBillable = dr(0)
+                            lc_OldAmountInDB = FormatCurrency(CDbl(dr(1)), DecimalPlaces)
+                            If Not IsDBNull(dr(2)) Then
+                                lc_OldChgAmtInDB = CDbl(dr(2))
+                            Else
+                                lc_OldChgAmtInDB = lc_OldAmountInDB
+                            End If
+                        End While
+                    Finally
+                        cmd.Dispose()
+                        dr.Close()
+                    End Try
 
                     Select Case lb_OldELBillable
                         Case True
@@ -1521,8 +1534,8 @@ Namespace BQExpenseLog
                             '-- THis value has markup added to it and billed to the client. 
                             ls_ExpTotal = CDbl(ls_ExpTotal) - lc_OldAmountInDB
                             ls_ProjCost = CDbl(ls_ProjCost) - lc_OldAmountInDB
-                            ls_ExpBilledTotal = CDbl(ls_ExpBilledTotal) - lc_OldAmountInDB
-                            ls_TotalBill = CDbl(ls_TotalBill) - lc_OldAmountInDB
+                            ls_ExpBilledTotal = CDbl(ls_ExpBilledTotal) - lc_OldChgAmtInDB
+                            ls_TotalBill = CDbl(ls_TotalBill) - lc_OldChgAmtInDB
                         Case False
                             '   if editing an old expense entry which was not billable make calculation and update total
                             ls_NonReimbEXPTotal = CDbl(ls_NonReimbEXPTotal) - lc_OldAmountInDB
@@ -1735,8 +1748,11 @@ Namespace BQExpenseLog
                     Else
                         ls_SQLExp = ls_SQLExp & " AND ELID='{" & ls_CurELID & "}'"
                     End If
-                    ls_SQLExp = ls_SQLExp & " UNION ALL"
-                    ls_SQLExp = ls_SQLExp & " SELECT SUM((ELCost*ELUnits) + (ELCost*ELUnits*(ELMarkup/100)) + (((ELCost*ELUnits)+ (ELCost*ELUnits*(ELMarkup/100)))*((ELTax1+ELTax2+ELTax3)/100))  )  as Amount"
+                    ls_AmountSpent = gf_ExecuteQueryScalar(ls_SQLExp, _Connection)
+                    If ls_AmountSpent <> "" Then
+                        fp_OriginalAmount = CDbl(ls_AmountSpent)
+                    End If
+                    ls_SQLExp = "SELECT SUM((ELCost*ELUnits) + (ELCost*ELUnits*(ELMarkup/100)) + (((ELCost*ELUnits)+ (ELCost*ELUnits*(ELMarkup/100)))*((ELTax1+ELTax2+ELTax3)/100))  )  as Amount"
                     ls_SQLExp = ls_SQLExp & " From ExpenseLog"
                     ls_SQLExp = ls_SQLExp & " Where ELBillable=-1 AND ELXtra=0 AND ProjectID='" & ls_ProjectID & "'"
                     If gs_DataProvider = "JET" Then
@@ -1746,7 +1762,7 @@ Namespace BQExpenseLog
                     End If
                     ls_AmountSpent = gf_ExecuteQueryScalar(ls_SQLExp, _Connection)
                     If ls_AmountSpent <> "" Then
-                        fp_OriginalAmount = CDbl(ls_AmountSpent)
+                        fp_OriginalAmount = fp_OriginalAmount + CDbl(ls_AmountSpent)
                     End If
                 Else
                     ' JF003  find the Sum (cost + markup + tax)* units from the Exp log where billable =true
