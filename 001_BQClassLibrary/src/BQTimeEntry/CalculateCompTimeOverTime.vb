@@ -174,8 +174,7 @@ Namespace BQTimeEntry
                     _EndDate = DateAdd(DateInterval.Month, 1, _StartDate)
                     _EndDate = DateAdd(DateInterval.Day, -1, _EndDate)
                 Case CompTimeFrequency.SemiMonthly
-                    ' The date text is built in the order of the short date pattern, so it parses
-                    ' to day 1-15 or day 16 to month end.
+                    ' The period is day 1-15 or day 16 to month end.
                     If System.Globalization.DateTimeFormatInfo.CurrentInfo.ShortDatePattern = "d/MM/yyyy" Then
                         If _StartDate.Day < 16 Then
                             _StartDate = "#1/" & _StartDate.Month & "/" & _StartDate.Year & "#"
@@ -186,11 +185,11 @@ Namespace BQTimeEntry
                         End If
                     Else
                         If _StartDate.Day < 16 Then
-                            _StartDate = "#" & _StartDate.Month & "/1/" & _StartDate.Year & "#"
-                            _EndDate = "#" & _StartDate.Month & "/15/" & _StartDate.Year & "#"
+                            _StartDate = New Date(_StartDate.Year, _StartDate.Month, 1)
+                            _EndDate = New Date(_StartDate.Year, _StartDate.Month, 15)
                         Else
-                            _StartDate = "#" & _StartDate.Month & "/16/" & _StartDate.Year & "#"
-                            _EndDate = "#" & _StartDate.Month & "/" & DateTime.DaysInMonth(_StartDate.Year, _StartDate.Month) & "/" & _StartDate.Year & "#"
+                            _StartDate = New Date(_StartDate.Year, _StartDate.Month, 16)
+                            _EndDate = New Date(_StartDate.Year, _StartDate.Month, DateTime.DaysInMonth(_StartDate.Year, _StartDate.Month))
                         End If
                     End If
                 Case CompTimeFrequency.Weekly
@@ -321,7 +320,7 @@ Namespace BQTimeEntry
                 OledbCommand.CommandText = "SELECT ParamValue FROM BQSTable WHERE ParamName = 'ACTIVITY_COMP' ;"
                 ' Appending "" turns a null result into an empty string, so blank parameters keep
                 ' the default.
-                temp = OledbCommand.ExecuteScalar() & ""
+                temp = gf_ExecuteQueryScalar(OledbCommand.CommandText, _connection) & ""
                 If temp.Trim <> "" Then
                     _CustomizableActivityCodes(3) = temp
                 End If
@@ -331,7 +330,7 @@ Namespace BQTimeEntry
 
             Try
                 OledbCommand.CommandText = "SELECT ParamValue FROM BQSTable WHERE ParamName ='ACTIVITY_HOL';"
-                temp = OledbCommand.ExecuteScalar() & ""
+                temp = gf_ExecuteQueryScalar(OledbCommand.CommandText, _connection) & ""
                 If temp.Trim <> "" Then
                     _CustomizableActivityCodes(2) = temp
                 End If
@@ -341,7 +340,7 @@ Namespace BQTimeEntry
 
             Try
                 OledbCommand.CommandText = "SELECT ParamValue FROM BQSTable WHERE ParamName ='ACTIVITY_SICK';"
-                temp = OledbCommand.ExecuteScalar() & ""
+                temp = gf_ExecuteQueryScalar(OledbCommand.CommandText, _connection) & ""
                 If temp.Trim <> "" Then
                     _CustomizableActivityCodes(1) = temp
                 End If
@@ -352,7 +351,7 @@ Namespace BQTimeEntry
 
             Try
                 OledbCommand.CommandText = "SELECT ParamValue FROM BQSTable WHERE ParamName ='ACTIVITY_VAC';"
-                temp = OledbCommand.ExecuteScalar() & ""
+                temp = gf_ExecuteQueryScalar(OledbCommand.CommandText, _connection) & ""
                 If temp.Trim <> "" Then
                     _CustomizableActivityCodes(0) = temp
                 End If
@@ -378,6 +377,8 @@ Namespace BQTimeEntry
             ' The original entry is kept because _aHours is overwritten below. Set aHours again
             ' before every call, or the split hours are split a second time.
             Dim NewAHours As Double = _aHours
+            _IsOTEntry = False
+            _CompTime = False
             FinalOTHours = _aHours
             NewCompTimeHours = _aHours
 
@@ -481,7 +482,7 @@ Namespace BQTimeEntry
             End If
 
             If _IsOTEntry Then
-                For Count As Integer = 0 To _CustomizableActivityCodes.Length - 1
+                For Count As Integer = 0 To _CustomizableActivityCodes.Length - 2
                     If _ActivityCode = _CustomizableActivityCodes(Count) And _IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = True Then
                         _IsOTEntry = False
                         ' Each split's two parts always add back to the hours originally entered,
