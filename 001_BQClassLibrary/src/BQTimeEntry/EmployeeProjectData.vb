@@ -83,6 +83,7 @@ Public Class EmployeeProjectData
         Set(ByVal Value As String)
             _ProjectID = Value
             _GetEmployeeProjectDataQuery = "SELECT * FROM EmployeeProjectData WHERE EmployeeProjectData.PROJECTID=@ProjectID;"
+            _getEmployeeProjectData()
         End Set
 
     End Property
@@ -185,6 +186,7 @@ Public Class EmployeeProjectData
 
         _da_EmployeeProjectData = New SqlDataAdapter(_GetEmployeeProjectDataQuery, _Connection)
         _da_EmployeeProjectData.SelectCommand.Parameters.AddWithValue("@ProjectID", _ProjectID)
+        _cb_Transaction = New SqlCommandBuilder(_da_EmployeeProjectData)
 
         If Not _ds_EmployeeProjectData.Tables(_TableName) Is Nothing Then
             _ds_EmployeeProjectData.Tables(_TableName).Clear()
@@ -220,7 +222,7 @@ Public Class EmployeeProjectData
             _dt_EmployeeProjectData = GetEmployeeProjectData
         End If
 
-        dr = _dt_EmployeeProjectData.Select("ProjectID='" & _ProjectID & "'" & " AND " & "EmployeeID='" & _EmployeeID & "'" & " AND " & "ID='" & ID & "'")
+        dr = _dt_EmployeeProjectData.Select("ProjectID='" & EscapeLiteral(_ProjectID) & "'" & " AND " & "EmployeeID='" & EscapeLiteral(_EmployeeID) & "'" & " AND " & "ID='" & EscapeLiteral(ID) & "'")
 
         If dr.Length = 0 Then
             Return True
@@ -307,7 +309,7 @@ Public Class EmployeeProjectData
                     _dt_EmployeeProjectData.Rows.Add(dr)
                     rows_affected = _da_EmployeeProjectData.Update(_dt_EmployeeProjectData)
 
-                    str_rtn = "3"
+                    str_rtn += "3"
 
                 Else
                     str_rtn += "2"
@@ -317,7 +319,7 @@ Public Class EmployeeProjectData
             End If
 
 
-            If str_rtn = "1" Or str_rtn = "2" Or str_rtn = "12" Then
+            If str_rtn.Contains("1") Or str_rtn.Contains("2") Then
 
                 _RtnMessage = "Some of the entries were not successfully saved as they would create duplicate entries."
                 Return False
@@ -331,6 +333,8 @@ Public Class EmployeeProjectData
             Return True
 
         Catch ex As Exception
+
+            _RtnMessage = "An error occurred while saving an entry."
 
             Return False
 
@@ -431,6 +435,9 @@ Public Class EmployeeProjectData
             dr_list(0).Item("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now())
             dr_list(0).EndEdit()
 
+        Else
+            _RtnMessage = "The entry to update was not found."
+            Return False
         End If
 
         Try
@@ -445,6 +452,7 @@ Public Class EmployeeProjectData
             Return True
         Catch ex As Exception
 
+            _RtnMessage = "An error occurred while updating an entry."
             Return False
 
         End Try
@@ -458,9 +466,11 @@ Public Class EmployeeProjectData
         Dim dr() As DataRow = Nothing
 
         If Not CheckForDuplicateRecord(ID) Then
-            dr = _dt_EmployeeProjectData.Select("ProjectID='" & _ProjectID & "'" & " AND " & _
-                    "EmployeeID='" & _EmployeeID & "'" & " AND " & _
-                    "ID='" & ID & "'")
+            dr = _dt_EmployeeProjectData.Select("ProjectID='" & EscapeLiteral(_ProjectID) & "'" & " AND " & _
+                    "EmployeeID='" & EscapeLiteral(_EmployeeID) & "'" & " AND " & _
+                    "ID='" & EscapeLiteral(ID) & "'")
+
+            If dr.Length = 0 Then Return 0
 
             _EUnits = CType(dr(0).Item("Units"), Double)
             _AUnits = CType(dr(0).Item("Units"), Double)
@@ -617,7 +627,7 @@ Public Class EmployeeProjectData
 
                             strQuery = strQuery & "AND EmployeeID='" & strEmpVendID.Trim() & "' AND ExpID='" & strID.Trim() & "' "
                             If Not strTEELID = "" Then
-                                strQuery = strQuery & "AND ELID <> '{" & strTEELID.Trim() & "}') "
+                                strQuery = strQuery & "AND ELID <> '{" & strTEELID.Trim() & "}' "
 
                             End If
                             strQuery = strQuery & ");"
@@ -627,7 +637,7 @@ Public Class EmployeeProjectData
 
                             strQuery = strQuery & "AND EmployeeID='" & strEmpVendID.Trim() & "' AND ExpID='" & strID.Trim() & "' "
                             If Not strTEELID = "" Then
-                                strQuery = strQuery & "AND ELID <> {guid {" & strTEELID.Trim() & "}}) "
+                                strQuery = strQuery & "AND ELID <> {guid {" & strTEELID.Trim() & "}} "
 
                             End If
                             strQuery = strQuery & ");"
@@ -1199,7 +1209,7 @@ Public Class EmployeeProjectData
                         strQuery = strQuery & "INNER JOIN ExpenseGroupDetail ON ExpenseLog.ExpID = ExpenseGroupDetail.ExpID "
 
                         strQuery = strQuery & "WHERE ((EmployeeGroupDetail.EGID='" & EscapeLiteral(strEGID) & "') "
-                        strQuery = strQuery & "AND ((ExpenseGroupDetail.XGID='" & EscapeLiteral(strGXID) & "') "
+                        strQuery = strQuery & "AND (ExpenseGroupDetail.XGID='" & EscapeLiteral(strGXID) & "') "
 
                         If gs_DataProvider = "SQL" Then
                             strQuery = strQuery & "AND (ExpenseLog.ELDate >= '" & MakeUSDATE(strStartDate) & "') "
