@@ -110,6 +110,11 @@ Public Class RatesForTimeEntry
         _connection = connection
     End Sub
 
+    Private Function EmpBillRateOf(ByVal row As DataRow) As Object
+        If IsDBNull(row.Item("EmpBillRate")) Then Return row.Item("Emp1BillRate")
+        Return row.Item("EmpBillRate")
+    End Function
+
     Private Function GetRatesFromFeeSchedule(ByVal FSID As String) As Boolean
         Dim ls_TempCostRate As String = String.Empty
         Dim ls_TempBillRate As String = String.Empty
@@ -135,7 +140,7 @@ Public Class RatesForTimeEntry
         ' Employee cost rates come back already multiplied by OverheadFactor, so the branches
         ' below use EmpCostRate and EmpOTCostRate as they are and never apply the factor again.
         ls_STCommand &= "Employee.EmpBillRate, Employee.EmpCostRate*Employee.OverheadFactor AS EmpCostRate,  "
-        ls_STCommand &= "Employee.EmpOTBillRate, Employee_1.EmpBillRate, Employee_1.EmpOTCostRate*Employee_1.OverheadFactor AS EmpOTCostRate "
+        ls_STCommand &= "Employee.EmpOTBillRate, Employee_1.EmpBillRate AS Emp1BillRate, Employee_1.EmpOTCostRate*Employee_1.OverheadFactor AS EmpOTCostRate "
         ls_STCommand &= " FROM Employee RIGHT JOIN (((FeeScheduleDetail AS fsd LEFT JOIN ActivityGroupDetail "
         ls_STCommand &= "ON fsd.AGID = ActivityGroupDetail.AGID) LEFT JOIN EmployeeGroupDetail ON "
         ls_STCommand &= "fsd.EGID = EmployeeGroupDetail.EGID) LEFT JOIN Employee AS Employee_1 ON "
@@ -189,9 +194,9 @@ Public Class RatesForTimeEntry
                     If ls_TempOTMulti <> "" And ls_TempOTMulti <> "0" Then
                         ls_TempRate2 = .Rows(0).Item("FSBillRate") & ""
                         If ls_TempRate2 = "" Then
-                            ls_TempRate2 = .Rows(0).Item("Employee_1.EmpBillRate")
+                            ls_TempRate2 = EmpBillRateOf(.Rows(0))
                         ElseIf ls_TempRate2 = "0" And bol_YesThereIsAnOTRate = False Then
-                            ls_TempRate2 = .Rows(0).Item("Employee_1.EmpBillRate")
+                            ls_TempRate2 = EmpBillRateOf(.Rows(0))
                         End If
                         ' Worked example: FSBillRate 100 with FSOTMulti 1.5 gives 150, rounded to
                         ' two decimals by FormatNumber before going back into the Double.
@@ -265,7 +270,7 @@ Public Class RatesForTimeEntry
                 If _IsOT = True And ls_TempOTMulti <> "" Then
                     ls_TempRate2 = .Rows(0).Item("FSBillRate") & ""
                     If ls_TempRate2 = "" Then
-                        ls_TempRate2 = .Rows(0).Item("EmpBillRate")
+                        ls_TempRate2 = EmpBillRateOf(.Rows(0))
                     End If
                     _BillRate = CDbl(CDec(CDbl(ls_TempRate2) * CDbl(.Rows(0).Item("FSOTMulti"))))
 
@@ -289,7 +294,7 @@ Public Class RatesForTimeEntry
                     ' markup 1.25 gives 100, and EmpCostRate 40 with multiplier 2.5 also gives
                     ' 100.
                     If ls_TempBRMarkup <> "" Then
-                        _BillRate = CDbl(CDec(CDbl(.Rows(0).Item("EmpBillRate")) * CDbl(.Rows(0).Item("FSBRMarkup"))))
+                        _BillRate = CDbl(CDec(CDbl(EmpBillRateOf(.Rows(0))) * CDbl(.Rows(0).Item("FSBRMarkup"))))
                     ElseIf ls_TempDirectMulti <> "" Then
                         _BillRate = CDbl(CDec(CDbl(.Rows(0).Item("EmpCostRate")) * CDbl(.Rows(0).Item("FSDirectMulti"))))
                     End If
@@ -373,7 +378,7 @@ Public Class RatesForTimeEntry
     Private Sub GetRatesFromEmployeeTable()
         If _IsOT = True And _IGNORE_OTRatesFor_COMP_VAC_SICK_HOL = False Then
             'bill rate
-            ls_TempRate = IIf(_EmployeeTable.Rows(0).Item("EmpOTBillRate") Is DBNull.Value, 0, _EmployeeTable.Rows(0).Item("EmpOTBillRate"))
+            ls_TempRate = IIf(_EmployeeTable.Rows(0).Item("EmpOTBillRate") Is DBNull.Value, "", _EmployeeTable.Rows(0).Item("EmpOTBillRate"))
             If ls_TempRate <> "" Then
                 _BillRate = CDec(ls_TempRate)
             Else
@@ -407,7 +412,7 @@ Public Class RatesForTimeEntry
             End If
 
             'Cost Rate
-            ls_TempRate = _EmployeeTable.Rows(0).Item("EmpCostRate")
+            ls_TempRate = _EmployeeTable.Rows(0).Item("EmpCostRate").ToString
             If ls_TempRate <> "" Then
                 _CostRate = CDec(ls_TempRate)
             End If
