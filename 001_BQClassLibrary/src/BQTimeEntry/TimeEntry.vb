@@ -1389,6 +1389,7 @@ Public Class TimeEntry
         End If
 
 
+        _dt_TE.Clear()
         If _databaseType = DataBaseType.MSAccess Then
             GetTEDataTableSchema("SELECT * FROM TimeEntry WHERE TEID = {guid {" & New Guid(Me.TEID).ToString() & "}};")
         ElseIf _databaseType = DataBaseType.SQL Then
@@ -1551,9 +1552,9 @@ Public Class TimeEntry
             lsSql = lsSql & ff_SqlValue(_TEID) & "',"
 
             If UCase(gs_DataProvider) = "SQL" Then
-                lsSql = lsSql & "'" & CStr(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now())) & "')"
+                lsSql = lsSql & "'" & gf_ConvertDateToISOFormat(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now())) & "')"
             Else
-                lsSql = lsSql & "#" & CStr(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now())) & "#)"
+                lsSql = lsSql & gf_GetDecimalDate(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now())) & ")"
             End If
             gf_ExecuteQuery(lsSql, _Connection)
         End If
@@ -1724,6 +1725,7 @@ Public Class TimeEntry
         End If
         If _TEMemo = "" Then
             _TEMemo = _objCorrectrates.Memo
+            If _TEMemo <> "" Then _TEMemoExists = -1
         End If
 
         _Classification = _objCorrectrates.Classification
@@ -1776,13 +1778,14 @@ Public Class TimeEntry
                     _InsertedGUIDArray = _InsertedGUIDArray & "," & guid
                 End If
 
-                Me.SaveRecord(guid)
+                If Not Me.SaveRecord(guid) Then Return False
 
                 If _ExtraHours > 0 Then
 
                     _TEHours = ld_CalculatedTEHours - _aHours
                     _aHours = ld_CalculatedAHours - _aHours
                     _TEBill = False
+                    _TEID = String.Empty
                     'insert record
                     If _TEID <> String.Empty Then
                         guid = _TEID
@@ -1797,7 +1800,7 @@ Public Class TimeEntry
                         _InsertedGUIDArray = _InsertedGUIDArray & "," & guid
                     End If
 
-                    Me.SaveRecord(guid)
+                    If Not Me.SaveRecord(guid) Then Return False
 
                     _ReturnMessage = "You have exceeded the contract amount." _
                  & " System will adjust the hours to fit within the contract and if applicable a Non-Billable time entry will be added for the remaining time. " & _ReturnMessage
@@ -1866,6 +1869,7 @@ Public Class TimeEntry
                     End Try
 
                     SaveRecord(guid)
+                    _TEID = String.Empty
 
                     _StartTime = _StopTime
                     _StopTime = Dblamount
@@ -2024,6 +2028,7 @@ Public Class TimeEntry
         End If
         Dim drtesp As DataRow
         Dim dtTEDetails As New DataTable
+        If _ds_TE.Tables.Contains("TimeEntryDetails") Then _ds_TE.Tables("TimeEntryDetails").Clear()
         _da_TE.Fill(_ds_TE, "TimeEntryDetails")
         dtTEDetails = _ds_TE.Tables("TimeEntryDetails")
 
@@ -2077,7 +2082,7 @@ Public Class TimeEntry
 
         End Try
 
-        _ApprovedBy = IIf(IsDBNull(drtesp("ApprovedBy")), 0, drtesp("ApprovedBy"))
+        _ApprovedBy = IIf(IsDBNull(drtesp("ApprovedBy")), "", drtesp("ApprovedBy"))
         If Not IsDBNull(drtesp("ApprovalStatus")) Then _ApprovalStatus = CInt(drtesp("ApprovalStatus")) Else _ApprovalStatus = 0
 
         Try
