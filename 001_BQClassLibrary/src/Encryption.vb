@@ -40,13 +40,13 @@ Public Class Encryption
         cryptStream.Close()
 
         ' convert encrypted data to string
-        Dim strIPEncrypted As String = Encoding.ASCII.GetString(memStream.ToArray())
+        Dim strIPEncrypted As String = Encoding.GetEncoding(28591).GetString(memStream.ToArray())
 
         Return strIPEncrypted
     End Function
     Public Function Decrypt(ByVal str As String) As String
         ' convert IP to array of bytes
-        Dim byteIP As Byte() = Encoding.ASCII.GetBytes(str)
+        Dim byteIP As Byte() = Encoding.GetEncoding(28591).GetBytes(str)
 
         'initialize the crypto stream
         Dim memStream As New MemoryStream()
@@ -147,6 +147,7 @@ Public Class Encryption
                 objCryptoStream.Write(byteTempStorage, 0, byteTempStorage.Length)
                 intFileLength = getStream.Length + Convert.ToUInt32((byteTempStorage.Length) \ objDES.BlockSize * objDES.BlockSize)
             End While
+            objCryptoStream.FlushFinalBlock()
 
             'now get string from bytes
             Dim strReturnString As String
