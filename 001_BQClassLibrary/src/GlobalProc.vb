@@ -69,7 +69,7 @@ Public Class GlobalProc
             gf_GetDataTableSQL = oTable
 
         Catch ex As Exception
-            Return Nothing
+            Throw
         Finally
             oDA.Dispose()
         End Try
