@@ -116,21 +116,28 @@ Public Class Project
 
 
             If (bIsTEProj And bIsELProj) Then
+                Dim sProjFrom As String = "Project"
+                If pLastUpdated <> "" Or pWhereClause <> "" Then
+                    sProjFrom = "(SELECT * FROM Project WHERE 1 = 1"
+                    If pLastUpdated <> "" Then sProjFrom = sProjFrom & " AND ( (LastUpdated > '" & pLastUpdated & "') OR (LastUpdated IS NULL) )"
+                    If pWhereClause <> "" Then sProjFrom = sProjFrom & " AND (" & pWhereClause & ")"
+                    sProjFrom = sProjFrom & ") Project"
+                End If
                 Dim sSQLMain2 As String = "SELECT Project.ProjectID, ProjectName, ClientID, ProjectStreet, ProjectZip, 1 AS IsTEProj , 1 AS IsELProj "
-                sSQLMain2 = sSQLMain2 & " FROM Project LEFT JOIN ProjectControl ON Project.ProjectID = ProjectControl.ProjectID "
+                sSQLMain2 = sSQLMain2 & " FROM " & sProjFrom & " LEFT JOIN ProjectControl ON Project.ProjectID = ProjectControl.ProjectID "
                 sSQLMain2 = sSQLMain2 & " WHERE (ProjectStatus = 'Active') AND (PreventTEEL <> -1) AND ProjectControlOff = 0 "
                 sSQLMain2 = sSQLMain2 & " AND (ProjectControl.ProjectID IS NOT NULL) AND (ProjectControl.ControlType=1) AND (ProjectControl.ControlID='" & pEmployeeID & "') "
 
                 sSQLMain2 = sSQLMain2 & " UNION "
                 sSQLMain2 = sSQLMain2 & " SELECT Project.ProjectID, ProjectName, ClientID, ProjectStreet, ProjectZip,1 AS IsTEProj , 1 AS IsELProj "
-                sSQLMain2 = sSQLMain2 & " FROM Project LEFT JOIN "
+                sSQLMain2 = sSQLMain2 & " FROM " & sProjFrom & " LEFT JOIN "
                 sSQLMain2 = sSQLMain2 & " (SELECT ProjectControl.ProjectID FROM ProjectControl WHERE ControlType=1) dProjectControl "
                 sSQLMain2 = sSQLMain2 & " ON Project.ProjectID = dProjectControl.ProjectID "
                 sSQLMain2 = sSQLMain2 & " WHERE (ProjectStatus = 'Active') AND (PreventTEEL <> -1)  AND  (((dProjectControl.ProjectID) Is  Null)) AND ProjectControlOff = 0 "
 
                 sSQLMain2 = sSQLMain2 & " UNION "
                 sSQLMain2 = sSQLMain2 & " SELECT Project.ProjectID, ProjectName, ClientID, ProjectStreet, ProjectZip,1 AS IsTEProj , 1 AS IsELProj"
-                sSQLMain2 = sSQLMain2 & " FROM Project WHERE (ProjectStatus = 'Active') AND (PreventTEEL <> -1) AND ProjectControlOff = -1 "
+                sSQLMain2 = sSQLMain2 & " FROM " & sProjFrom & " WHERE (ProjectStatus = 'Active') AND (PreventTEEL <> -1) AND ProjectControlOff = -1 "
 
                 Return gf_GetDataTableSQL(sSQLMain2, cnGlobal)
             Else
