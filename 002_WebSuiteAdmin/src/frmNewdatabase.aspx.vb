@@ -121,6 +121,7 @@ Partial Public Class frmNewdatabase
                     ls_ErrMsg = fp_checkValidDB(cn_Temp)
                     If ls_ErrMsg <> "" Then
                         txtMessage.Text = ls_ErrMsg
+                        cn_Temp.Close()
                         Exit Sub
                     End If
                 Catch e1 As OleDbException
@@ -133,9 +134,7 @@ Partial Public Class frmNewdatabase
 
                     sb = "Web Suite encountered problem when trying to open your database.<BR><BR>"
 
-                    sb += "Database Connection String : " & HttpContext.Current.Session("gs_ConnectString") & "<BR>"
                     sb += "Error Message:-  " & ex.Message & "<BR>"
-                    sb += "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
                     sb += "Error Source :-  " & ex.Source & "<BR><BR><BR>"
 
                     details = "Please contact Web Suite administrator and refer to installation guide section - Security Permission.<BR>"
@@ -246,6 +245,7 @@ Partial Public Class frmNewdatabase
                             ls_ErrMsg = fp_checkValidDB(MyConn)
                             If ls_ErrMsg <> "" Then
                                 txtMessage.Text = ls_ErrMsg
+                                MyConn.Close()
                                 Exit Sub
                             End If
                         Catch e1 As OleDbException
@@ -283,6 +283,7 @@ Partial Public Class frmNewdatabase
 
                             End If
 
+                            If MyConn.State <> ConnectionState.Open Then
                             Dim sb As String
                             Dim details As String
 
@@ -298,6 +299,7 @@ Partial Public Class frmNewdatabase
                             HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(sb, details, ""))
 
                             HttpContext.Current.Response.End()
+                            End If
 
                         Catch ex As Exception
 
@@ -306,9 +308,7 @@ Partial Public Class frmNewdatabase
 
                             sb = "Web Suite encountered problem when trying to open your database.<BR><BR>"
 
-                            sb += "Database Connection String : " & HttpContext.Current.Session("gs_ConnectString") & "<BR>"
                             sb += "Error Message:-  " & ex.Message & "<BR>"
-                            sb += "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
                             sb += "Error Source :-  " & ex.Source & "<BR><BR><BR>"
 
                             details = "Please contact Web Suite administrator and refer to installation guide section - Security Permission.<BR>"
@@ -678,6 +678,9 @@ Partial Public Class frmNewdatabase
 
         Catch ex As Exception
 
+        Finally
+            If oleDR_ActCode IsNot Nothing Then oleDR_ActCode.Close()
+            If oleCNActivity IsNot Nothing Then oleCNActivity.Close()
         End Try
     End Sub
 #End Region
@@ -699,7 +702,7 @@ Partial Public Class frmNewdatabase
         ls_Code = ""
         ls_sub = ""
         ls_Desc = ""
-        On Error Resume Next
+        Try
 
         '---------------------------
         ' update Activity database
@@ -731,7 +734,6 @@ Partial Public Class frmNewdatabase
         End With
 
         OleDR_ActCode = OleCMD_ActCode.ExecuteReader
-        If OleDR_ActCode Is Nothing Then Exit Sub 'seed file not opened: under Resume Next the loop below would never end
 
         With OleCMD_MainActCode
             .Connection = CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection)
@@ -798,6 +800,10 @@ Partial Public Class frmNewdatabase
         oleCNActivity.Close()
         oleCNActivity = Nothing
 
+        Catch ex As Exception
+        Finally
+            If oleCNActivity IsNot Nothing Then oleCNActivity.Close()
+        End Try
 
     End Sub
 
@@ -868,6 +874,9 @@ Partial Public Class frmNewdatabase
 
         Catch ex As Exception
 
+        Finally
+            If oleDR_ActCode IsNot Nothing Then oleDR_ActCode.Close()
+            If oleCNActivity IsNot Nothing Then oleCNActivity.Close()
         End Try
     End Sub
 
@@ -920,6 +929,9 @@ Partial Public Class frmNewdatabase
 
         Catch ex As Exception
 
+        Finally
+            If oleDR_ActCode IsNot Nothing Then oleDR_ActCode.Close()
+            If oleCNActivity IsNot Nothing Then oleCNActivity.Close()
         End Try
     End Sub
 
@@ -984,6 +996,9 @@ Partial Public Class frmNewdatabase
 
         Catch ex As Exception
 
+        Finally
+            If oleDR_ActCode IsNot Nothing Then oleDR_ActCode.Close()
+            If oleCNActivity IsNot Nothing Then oleCNActivity.Close()
         End Try
     End Sub
 
@@ -1043,6 +1058,9 @@ Partial Public Class frmNewdatabase
 
         Catch ex As Exception
 
+        Finally
+            If oleDR_ActCode IsNot Nothing Then oleDR_ActCode.Close()
+            If oleCNActivity IsNot Nothing Then oleCNActivity.Close()
         End Try
     End Sub
 
@@ -1497,32 +1515,37 @@ Partial Public Class frmNewdatabase
                                             "WHERE ParamName LIKE '" & pLastyearPName & "';", System.Web.HttpContext.Current.Session("cnGlobal"))
 
             lrst_Settings = lcmd_Temp.ExecuteReader
-            If lrst_Settings.HasRows Then
-                While lrst_Settings.Read
-                    ls_NewSetting = Replace(lrst_Settings("ParamName"), CStr(pCurrentYear - 1), CStr(pCurrentYear))
+            Dim ldt_Settings As New DataTable
+            ldt_Settings.Load(lrst_Settings)
+            lrst_Settings.Close()
+            If ldt_Settings.Rows.Count > 0 Then
+                For Each ldr_Setting As DataRow In ldt_Settings.Rows
+                    ls_NewSetting = Replace(ldr_Setting("ParamName"), CStr(pCurrentYear - 1), CStr(pCurrentYear))
 
                     ls_RecCount = gf_ExecuteQueryScalar("SELECT COUNT(ParamName) FROM BQSTable " & _
                                                                     "WHERE ParamName='" & ls_NewSetting & "'", Session("cnGlobal"))
                     If ls_RecCount = "0" Or ls_RecCount = "" Then
                         ls_SQL = "UPDATE BQSTable SET ParamName='" & ls_NewSetting & "' WHERE ParamName = '" & _
-                                            lrst_Settings.Item("ParamName") & "'"
+                                            ldr_Setting.Item("ParamName") & "'"
                         gf_ExecuteQuery(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), ls_SQL)
                     Else
                         ls_RecCount = gf_ExecuteQueryScalar("SELECT COUNT(ParamName) FROM BQSTable " & _
-                                                                    "WHERE ParamName='" & lrst_Settings.Item("ParamName") & "'", Session("cnGlobal"))
+                                                                    "WHERE ParamName='" & ldr_Setting.Item("ParamName") & "'", Session("cnGlobal"))
                         If ls_RecCount <> "0" And ls_RecCount <> "" Then
                             gf_ExecuteQuery(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), "DELETE FROM BQSTable " & _
                                                                             "WHERE ParamName='" & ls_NewSetting & "'")
                             ls_SQL = "UPDATE BQSTable SET ParamName='" & ls_NewSetting & "' WHERE ParamName = '" & _
-                                                lrst_Settings.Item("ParamName") & "'"
+                                                ldr_Setting.Item("ParamName") & "'"
                             gf_ExecuteQuery(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), ls_SQL)
                         End If
                     End If
-                End While
+                Next
             End If
 
         Catch ex As Exception
 
+        Finally
+            If lrst_Settings IsNot Nothing Then lrst_Settings.Close()
         End Try
     End Sub
 #End Region
