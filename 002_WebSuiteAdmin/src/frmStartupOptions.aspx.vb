@@ -261,6 +261,7 @@ Public Class frmStartupOptions
             lsResult = fp_checkValidDB(pCon)
             If Not lsResult = "" Then
                 'not the latest version
+                pCon.Close()
                 HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(lsResult, "", ""))
                 HttpContext.Current.Response.End()
                 Exit Sub
@@ -306,6 +307,7 @@ Public Class frmStartupOptions
             ErrMessage += "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
             ErrMessage += "Error Source :-  " & ex.Source & "<BR><BR><BR>"
             Dim ls_recommendation As String = "Please contact " + Session("gs_MyProductName") + " administrator and refer to installation guide section - Security Permission.<BR>"
+            pCon.Close()
             HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ErrMessage, ls_recommendation, ""))
             HttpContext.Current.Response.End()
             Exit Sub
@@ -339,8 +341,11 @@ Public Class frmStartupOptions
 
         Dim strReturnURL As String = Session("strRequestReturnURL") & ""
         If strReturnURL.Length > 0 Then
-            strReturnURL = strReturnURL.Substring(0, strReturnURL.LastIndexOf("/"))
-            Response.Redirect(strReturnURL & "/default.aspx", True)
+            Dim luTarget As Uri = Nothing
+            If Uri.TryCreate(Request.Url, strReturnURL, luTarget) AndAlso String.Equals(luTarget.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase) Then
+                strReturnURL = strReturnURL.Substring(0, strReturnURL.LastIndexOf("/"))
+                Response.Redirect(strReturnURL & "/default.aspx", True)
+            End If
         End If
 
     End Sub
