@@ -258,6 +258,7 @@ Public Module mdlGProc
         Dim ls_char As String = String.Empty
         Dim li_i As Integer
         sReturned = ""
+        sInput = Trim(sInput)
         For li_i = 1 To Len(Trim(sInput))
             ls_char = Mid(sInput, li_i, 1)
             If ls_char = "'" Then
@@ -312,7 +313,7 @@ Public Module mdlGProc
         Dim oda As New OleDbDataAdapter(SQL, pcnGlobal)
         Dim dst As New DataSet
         Dim dt As New DataTable
-        Dim i As Int32 = pCurrentPage * pPageSize
+        Dim i As Int32 = CType(pCurrentPage, Int32) * pPageSize
         Try
             dst.EnforceConstraints = False
 
@@ -341,7 +342,7 @@ Public Module mdlGProc
 
     '********************************************************************************************************************************************************************
     ' Function Name: f_WriteSettings
-    ' Parameters   : ParamNAme =  BQWS2012
+    ' Parameters   : ParamNAme =  BQWS2009
     ' Output       : None
     ' Purpose     : This function is used to write/udpate system parameters in the BQSTable.
     '- IsUserPref    - if true, add UserID by default.
@@ -359,18 +360,18 @@ Public Module mdlGProc
             If ParamName.ToUpper.StartsWith("GENERAL") = True Then 'special treatment for this
                 strKeyName = ParamName.ToUpper
             Else
-                strKeyName = "BQWS2012_" & UserID & "_" & ParamName.ToUpper
+                strKeyName = "BQWS2009_" & UserID.ToUpper & "_" & ParamName.ToUpper
             End If
         ElseIf ParamName.ToUpper.StartsWith("GENERAL") = True Then
             strKeyName = ParamName.ToUpper
         Else
-            strKeyName = "BQWS2012_" & ParamName.ToUpper
+            strKeyName = "BQWS2009_" & ParamName.ToUpper
         End If
         strKeyName = Replace(strKeyName, "'", "''")
 
         strSQL = "SELECT Count(ParamName) FROM BQSTable WHERE ParamName = '" & strKeyName & "';"
         objCmd = New OleDbCommand(strSQL, pcnGlobal)
-        On Error Resume Next
+        On Error GoTo 0
         RecCount = CType(objCmd.ExecuteScalar(), Int64)
         objCmd.Cancel()
         Err.Clear()
@@ -778,14 +779,13 @@ Public Module mdlGProc
             strLastInvNum = "1000"
         End If
 
-        gs_LastInvNum = strLastInvNum
-
-        If gs_LastInvNum.IndexOf("}") > 0 Then
+        If strLastInvNum.IndexOf("}") > 0 Then
             '-- Do not add curly bracket - Version introduced problem
         Else
-            gs_LastInvNum = gp_AddCurlyBrackets(session, gs_LastInvNum)
+            strLastInvNum = gp_AddCurlyBrackets(session, strLastInvNum)
         End If
-        session("LastInvNum") = gs_LastInvNum
+        session("LastInvNum") = strLastInvNum
+        gs_LastInvNum = strLastInvNum
 
         Dim ls_LastDraftInvNum As String = "1000"
         ls_LastDraftInvNum = gf_GetSettings(CType(session("cnGlobal"), OleDbConnection), "GENERAL_LASTDRAFTINVNUM", "1000")
@@ -871,9 +871,8 @@ datastartall:
                 Return String.Empty
             End Try
 
-            If CType(lsMajor, Integer) >= CType(lsMajor1, Integer) And _
-                CType(lsMinor, Integer) >= CType(lsMinor1, Integer) And _
-                CType(lsBuildNo, Integer) > CType(lsBuildNo1, Integer) Then
+            If New System.Version(CType(lsMajor, Integer), CType(lsMinor, Integer), CType(lsBuildNo, Integer)) > _
+                New System.Version(CType(lsMajor1, Integer), CType(lsMinor1, Integer), CType(lsBuildNo1, Integer)) Then
                 If lsDownloadDir <> "1" Then
 
 
@@ -987,16 +986,16 @@ datastartall:
         '9/12/06
         StrHTML.Append("<tr>")
         StrHTML.Append("<td width=""100"" align=""right"" bgcolor=""#eeeeee"" class=""header1"" nowrap>IP Address</td>")
-        StrHTML.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & HttpContext.Current.Request.ServerVariables("REMOTE_ADDR") & "</td>")
+        StrHTML.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & HttpUtility.HtmlEncode(HttpContext.Current.Request.ServerVariables("REMOTE_ADDR")) & "</td>")
         StrHTML.Append("</tr>")
         '9/12/06
         StrHTML.Append("<tr>")
         StrHTML.Append("<td width=""100"" align=""right"" bgcolor=""#eeeeee"" class=""header1"" nowrap>User Agent</td>")
-        StrHTML.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & HttpContext.Current.Request.ServerVariables("HTTP_USER_AGENT") & "</td>")
+        StrHTML.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & HttpUtility.HtmlEncode(HttpContext.Current.Request.ServerVariables("HTTP_USER_AGENT")) & "</td>")
         StrHTML.Append("</tr>")
         StrHTML.Append("<tr>")
         StrHTML.Append("<td width=""100"" align=""right"" bgcolor=""#eeeeee"" class=""header1"" nowrap>Page</td>")
-        StrHTML.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & HttpContext.Current.Request.Url.AbsoluteUri & "</td>")
+        StrHTML.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & HttpUtility.HtmlEncode(HttpContext.Current.Request.Url.AbsoluteUri) & "</td>")
         StrHTML.Append("</tr>")
         '9/12/06
         StrHTML.Append("<tr>")
@@ -1006,7 +1005,7 @@ datastartall:
         '9/12/06
         StrHTML.Append("<tr>")
         StrHTML.Append("<td width=""100"" align=""right"" bgcolor=""#eeeeee"" class=""header1"" nowrap>Query String</td>")
-        StrHTML.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & HttpContext.Current.Request.ServerVariables("QUERY_STRING") & "</td>")
+        StrHTML.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & HttpUtility.HtmlEncode(HttpContext.Current.Request.ServerVariables("QUERY_STRING")) & "</td>")
         StrHTML.Append("</tr>")
         '9/12/06
         StrHTML.Append("<tr>")
@@ -1442,6 +1441,7 @@ datastartall:
                     Dim cn1 As New OleDbConnection(CType(HttpContext.Current.Session("gs_ConnectString"), String))
                     Try
                         cn1.Open()
+                        CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection).Close()
                         HttpContext.Current.Session("cnGlobal") = cn1
                     Catch ex As Exception
 
@@ -1628,7 +1628,7 @@ datastartall:
             ' Add the FileSystemAccessRule to the security settings.
             Dim myFSAR As New System.Security.AccessControl.FileSystemAccessRule( _
                 lsMachineName & "\IUSR", _
-                System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.AccessControlType.Allow)
+                System.Security.AccessControl.FileSystemRights.ReadAndExecute, System.Security.AccessControl.AccessControlType.Allow)
             fSecurity.AddAccessRule(myFSAR)
 
             ' Set the new access settings.
