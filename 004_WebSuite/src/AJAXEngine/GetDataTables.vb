@@ -664,11 +664,11 @@ Public Class GetDataTables
                 ' named on a line directly, or by belonging to an employee group (EGID) named on
                 ' one.
                 If pCallingPage = BQENUMS.BQWS_CallingPage.TimeCardPage Then
-                    budgetFilter = " AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID = '" & SqlSafe(BudgetID) & "'))" & _
-                    " OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID = '" & SqlSafe(BudgetID) & "')) "
+                    budgetFilter = " AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID = '" & SqlSafe(BudgetID) & "'))" & _
+                    " OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE BudgetActivity.BudgetID = '" & SqlSafe(BudgetID) & "'))) "
                 Else
-                    budgetFilter = " AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID = '" & SqlSafe(BudgetID) & "'))" & _
-                    " OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID = '" & SqlSafe(BudgetID) & "')) "
+                    budgetFilter = " AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID = '" & SqlSafe(BudgetID) & "'))" & _
+                    " OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE BudgetExpense.BudgetID = '" & SqlSafe(BudgetID) & "'))) "
                 End If
 
                 _ssql += budgetFilter
@@ -742,6 +742,8 @@ Public Class GetDataTables
                 SQLText += " (ProjectStatus = 'Active')  AND ((PreventTEEL <> -1) OR (PreventEL <> -1))"
             ElseIf _Status = BQWS_Status.All Then
                 SQLText += " ((PreventTEEL <> -1) OR (PreventEL <> -1))"
+            ElseIf _Status = BQWS_Status.InActive Then
+                SQLText += " (ProjectStatus = 'InActive') AND ((PreventTEEL <> -1) OR (PreventEL <> -1))"
             End If
 
             ' Here the logged-in user is matched against the project's own EmployeeID column, not
@@ -786,7 +788,8 @@ Public Class GetDataTables
                 If _Status = BQWS_Status.Active Then
                     _ssql += "WHERE (ProjectStatus = 'Active') "
                 ElseIf _Status = BQWS_Status.All Then
-                    'Don't need any condition, All projects are needed
+                    'No status condition, All projects are needed
+                    _ssql += "WHERE (1=1) "
                 ElseIf _Status = BQWS_Status.InActive Then
                     _ssql += "WHERE (ProjectStatus = 'InActive')  "
                 End If
@@ -810,7 +813,8 @@ Public Class GetDataTables
                 If _Status = BQWS_Status.Active Then
                     _ssql += " WHERE (ProjectStatus = 'Active')  "
                 ElseIf _Status = BQWS_Status.All Then
-                    'Don't need any condition, All projects are needed
+                    'No status condition, All projects are needed
+                    _ssql += " WHERE (1=1) "
                 ElseIf _Status = BQWS_Status.InActive Then
                     _ssql += " WHERE (ProjectStatus = 'InActive') "
                 End If
@@ -1101,9 +1105,9 @@ Public Class GetDataTables
                 ' on a budget expense line directly, or by belonging to an expense group (XGID) on
                 ' one. The saved user filter is then skipped, since the two tests are If and
                 ' ElseIf.
-                SQLText = "AND (ExpID IN (SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID = '" & SqlSafe(BudgetID) & "')) OR " &
+                SQLText = "AND ((ExpID IN (SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID = '" & SqlSafe(BudgetID) & "')) OR " &
                     "(ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID " &
-                    "WHERE BudgetExpense.BudgetID = '" & SqlSafe(BudgetID) & "')) "
+                    "WHERE BudgetExpense.BudgetID = '" & SqlSafe(BudgetID) & "'))) "
                 _ssql += SQLText
 
             ElseIf CDbl(aProjectControlCount) = 0 And _FiltersONOFF = True Then
@@ -1218,7 +1222,7 @@ Public Class GetDataTables
                     _ssql = "SELECT ActivityID,ActivityID + ' |. ' + ActivityDescription + ' |. ' + " & _
                             "(CASE WHEN Activity.ActivityBillable = '-1' THEN 'B' ELSE 'NB' END) + ' |. ' " & _
                             "+  cast(AC_MinHours as varchar) AS ID FROM Activity where IsInActive<>-1 AND ActivityID IN (SELECT ControlID AS ID FROM EmployeeControl WHERE ControlType= 2 AND EmployeeID='" & SqlSafe(_CurrentProjectID) & "')"
-                    _ssql += "UNION SELECT DISTINCT (ActivityGroupDetail.AGID)  + ' |. ' + 'Service'  + ' |. ' + 'IsGroup' AS ID FROM ActivityGroupDetail"
+                    _ssql += "UNION SELECT DISTINCT ActivityGroupDetail.AGID, (ActivityGroupDetail.AGID)  + ' |. ' + 'Service'  + ' |. ' + 'IsGroup' AS ID FROM ActivityGroupDetail"
                     _ssql += " INNER JOIN  EmployeeControl ON ActivityGroupDetail.ActivityID = EmployeeControl.ControlID "
                     _ssql += " WHERE (((EmployeeControl.EmployeeID)='" & SqlSafe(_CurrentProjectID) & "') AND ((EmployeeControl.ControlType)=2)) "
                 ElseIf _ProjectControl = True And _ProjectControlOnEmployeeControl = True Then
@@ -1328,7 +1332,7 @@ Public Class GetDataTables
                             _ssql = "SELECT ActivityID,ActivityID + ' |. ' + ActivityDescription + ' |. ' " & _
                             "+ (CASE WHEN Activity.ActivityBillable = '-1' THEN 'B' ELSE 'NB' END) + ' |. ' +  cast(AC_MinHours as varchar) AS ID FROM Activity  where IsInActive<>-1 AND ActivityID IN (SELECT ControlID AS ID FROM ProjectControl WHERE ControlType= 2 AND ProjectID='" & SqlSafe(_CurrentProjectID) & "')"
 
-                            _ssql += "UNION SELECT DISTINCT (ActivityGroupDetail.AGID) + ' |. ' + 'Service' + ' |. ' + 'IsGroup' AS ID,ActivityGroupDetail.AGID"
+                            _ssql += "UNION SELECT DISTINCT ActivityGroupDetail.AGID, (ActivityGroupDetail.AGID) + ' |. ' + 'Service' + ' |. ' + 'IsGroup' AS ID"
                             _ssql += " FROM ActivityGroupDetail INNER JOIN ProjectControl ON ActivityGroupDetail.ActivityID = ProjectControl.ControlID"
                             _ssql += " WHERE (((ProjectControl.ProjectID)='" & SqlSafe(_CurrentProjectID) & "') AND ((ProjectControl.ControlType)=2))"
 
@@ -1352,8 +1356,8 @@ Public Class GetDataTables
         If aProjectControlCount = "0" And Not BudgetID Is String.Empty And UseACfromBudgetOnly Then
             ' An activity qualifies by being on a budget activity line directly, or by belonging
             ' to an activity group (AGID) on one.
-            _ssql += " AND (ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID = '" & SqlSafe(BudgetID) & "'))" & _
-            " OR (ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID = '" & SqlSafe(BudgetID) & "'))"
+            _ssql += " AND ((ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID = '" & SqlSafe(BudgetID) & "'))" & _
+            " OR (ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID = '" & SqlSafe(BudgetID) & "')))"
 
         ElseIf aProjectControlCount = "0" And _FiltersONOFF = True Then
             _FilterList = gf_GetSettings(_Connection, "ACTIVITY_FILTERS", "", True, _CurrentUserLoggedIn)
@@ -1825,9 +1829,9 @@ Public Class GetDataTables
             'get the expenses from the BudgetExpense table...if UseECFromBudgetOnly bit field is set (true) for the project
             If CDbl(aProjectControlCount) = 0 And Not BudgetID.Length = 0 And UseECfromBudgetOnly Then
 
-                SQLText = "AND (ExpID IN (SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID = '" & SqlSafe(BudgetID) & "')) OR " &
+                SQLText = "AND ((ExpID IN (SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID = '" & SqlSafe(BudgetID) & "')) OR " &
                     "(ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID " &
-                    "WHERE BudgetExpense.BudgetID = '" & SqlSafe(BudgetID) & "')) "
+                    "WHERE BudgetExpense.BudgetID = '" & SqlSafe(BudgetID) & "'))) "
                 _ssql += SQLText
 
             ElseIf CDbl(aProjectControlCount) = 0 And _FiltersONOFF = True Then
@@ -1894,7 +1898,7 @@ Public Class GetDataTables
                         _ssql = "SELECT ActivityID,ActivityID + ' |. ' + ActivityDescription + ' |. ' + " & _
                                 "(CASE WHEN Activity.ActivityBillable = '-1' THEN 'B' ELSE 'NB' END) + ' |. ' " & _
                                 "+  cast(AC_MinHours as varchar) AS ID FROM Activity where IsInActive<>-1 AND ActivityID IN (SELECT ControlID AS ID FROM EmployeeControl WHERE ControlType= 2 AND EmployeeID='" & SqlSafe(_CurrentProjectID) & "')"
-                        _ssql += "UNION SELECT DISTINCT (ActivityGroupDetail.AGID)  + ' |. ' + 'Service'  + ' |. ' + 'IsGroup' AS ID FROM ActivityGroupDetail"
+                        _ssql += "UNION SELECT DISTINCT ActivityGroupDetail.AGID, (ActivityGroupDetail.AGID)  + ' |. ' + 'Service'  + ' |. ' + 'IsGroup' AS ID FROM ActivityGroupDetail"
                         _ssql += " INNER JOIN  EmployeeControl ON ActivityGroupDetail.ActivityID = EmployeeControl.ControlID "
                         _ssql += " WHERE (((EmployeeControl.EmployeeID)='" & SqlSafe(_CurrentProjectID) & "') AND ((EmployeeControl.ControlType)=2)) "
                     Else
@@ -2013,8 +2017,8 @@ Public Class GetDataTables
             'get the activities from the BudgetActivity table... if UseACfromBudgetOnly bit field is set (true) for the project
             'for Activity combo, including groups
             If aProjectControlCount = "0" And Not BudgetID Is String.Empty And UseACfromBudgetOnly Then
-                SQLText = " AND (ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID = '" & SqlSafe(BudgetID) & "'))" & _
-                " OR (ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID = '" & SqlSafe(BudgetID) & "'))"
+                SQLText = " AND ((ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID = '" & SqlSafe(BudgetID) & "'))" & _
+                " OR (ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID WHERE BudgetActivity.BudgetID = '" & SqlSafe(BudgetID) & "')))"
                 _ssql += SQLText
 
             ElseIf aProjectControlCount = "0" And _FiltersONOFF = True Then
@@ -2077,7 +2081,8 @@ Public Class GetDataTables
                     If _Status = BQWS_Status.Active Then
                         _ssql += "WHERE (ProjectStatus = 'Active') "
                     ElseIf _Status = BQWS_Status.All Then
-                        'Don't need any condition, All projects are needed
+                        'No status condition, All projects are needed
+                        _ssql += "WHERE (1=1) "
                     ElseIf _Status = BQWS_Status.InActive Then
                         _ssql += "WHERE (ProjectStatus = 'InActive')  "
                     End If
@@ -2089,7 +2094,8 @@ Public Class GetDataTables
                     If _Status = BQWS_Status.Active Then
                         _ssql += " WHERE (ProjectStatus = 'Active')  "
                     ElseIf _Status = BQWS_Status.All Then
-                        'Don't need any condition, All projects are needed
+                        'No status condition, All projects are needed
+                        _ssql += " WHERE (1=1) "
                     ElseIf _Status = BQWS_Status.InActive Then
                         _ssql += " WHERE (ProjectStatus = 'InActive') "
                     End If
