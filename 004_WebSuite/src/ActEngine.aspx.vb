@@ -28,7 +28,7 @@ Public Class ServerEngines_ActEngine
 
         m_InputDataString = Request.QueryString.Item("ids")
 
-        If m_InputDataString.Trim = String.Empty Then
+        If m_InputDataString Is Nothing OrElse m_InputDataString.Trim = String.Empty Then
             Exit Sub
         End If
         m_InputDataString = m_InputDataString.Replace("'", "''")
@@ -71,12 +71,12 @@ Public Class ServerEngines_ActEngine
         m_DV.RowFilter = "ID Like '" & CType(m_InputDataString, String) & "%'"
         m_DV1 = m_DV
         Dim lsItem As String
-        Dim i As Int16
+        Dim i As Integer
 
         '' for optimization  *************************
         Dim writer As JsonWriter = New JsonTextWriter(Response.Output)
         writer.WriteStartArray()
-        For i = 0 To CType(m_DV1.Count - 1, Int16)
+        For i = 0 To m_DV1.Count - 1
             writer.WriteStartObject()
             writer.WriteMember("ID")
             If Not IsDBNull(m_DV(i).Item("ID")) Then
@@ -89,10 +89,10 @@ Public Class ServerEngines_ActEngine
             writer.WriteEndObject()
             Try
                 If Session("NOOFAJAXRECORDS") Is Nothing Then
-                    If i > 29 Then    ' if control reaching here means its source string is satisfied so showing only first 30 records
+                    If i >= 29 Then    ' if control reaching here means its source string is satisfied so showing only first 30 records
                         Exit For
                     End If
-                ElseIf i > Session("NOOFAJAXRECORDS") Then
+                ElseIf i >= Session("NOOFAJAXRECORDS") Then
                     Exit For
                 End If
             Catch
