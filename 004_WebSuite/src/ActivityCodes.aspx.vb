@@ -459,7 +459,6 @@ Public Class ActivityCodes
             txtactbillrate.Visible = False
             txtactcostrate.Visible = False
             txtactotbillrate.Visible = False
-            gridActivity.Columns(9).Visible = False
             gridActivity.Columns(10).Visible = False
             gridActivity.Columns(11).Visible = False
         End If
@@ -1145,7 +1144,7 @@ Public Class ActivityCodes
 
             Dim cmdAcount As OleDbCommand
             Dim ls_ID As String = ""
-            If Request.QueryString("ActivityID") Is Nothing Then
+            If Request.QueryString("ActivityID") Is Nothing OrElse gridActivity.SelectedIndex >= 0 Then
                 ls_ID = gridActivity.SelectedItem.Cells(1).Text.Trim
             Else
                 ls_ID = Request.QueryString("ActivityID")
@@ -1439,7 +1438,7 @@ Public Class ActivityCodes
             txtBufferState.Value = "0"
 
         Catch ex As Exception
-
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ActivityCodes), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Error! Ocurred while updating data.'); </script>")
         Finally
 
         End Try
@@ -1474,7 +1473,7 @@ Public Class ActivityCodes
 
         strCurrActivityID = ""
 
-        If Request.QueryString("ActivityID") Is Nothing Then
+        If Request.QueryString("ActivityID") Is Nothing OrElse gridActivity.SelectedIndex >= 0 Then
             strCurrActivityID = gridActivity.SelectedItem.Cells(1).Text.Trim
         Else
             strCurrActivityID = Request.QueryString("ActivityID")
@@ -1748,7 +1747,7 @@ Public Class ActivityCodes
                     End If
                     Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ActivityCodes), "Alert Message", "<script language=Javascript> alert('Your search did not return any data. Please enter correct search value. To display data without any search criterion,\n leave the search box blank and click on Find.'); </script>")
                     Me.gridActivity.CurrentPageIndex = 0
-                    lsSQLTotcnt &= Session("fs_OrderBy_AC") & ";"
+                    lsSQLTotcnt &= ";"
 
                     dt = gf_GetDataTable(Session("cnGlobal"), lsSQLTotcnt, 0, CShort(ddRows.SelectedValue), Session("MaximumRecords"))
                     BindGrid(CStr(Session("fs_OrderBy_AC")))
