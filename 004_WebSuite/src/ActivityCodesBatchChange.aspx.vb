@@ -67,6 +67,7 @@ Public Class ActivityCodesBatchChange
             cmbChangeACTExpAccID.DataBind()
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         Finally
             l_dt_AccountCodes = Nothing
         End Try
