@@ -81,7 +81,7 @@ Partial Public Class AddNewSFS
             dafeesch.Fill(dtbfeesch)
             dtrfeesch = dtbfeesch.NewRow
 
-            dtrfeesch("FSID") = txtSFSID.Text
+            dtrfeesch("FSID") = txtSFSID.Text.Trim
             dtrfeesch("FSName") = txtSFSDesc.Text
 
             If SFSBasedOn.Checked Then
@@ -101,6 +101,10 @@ Partial Public Class AddNewSFS
 
             dtbfeesch.Rows.Add(dtrfeesch)
             dafeesch.Update(dtbfeesch)
+            ' The detail rows are copied only when the schedule is based on an existing one.
+            If SFSBasedOn.Checked Then
+                IsertSFSDetail()
+            End If
 
             ' The script runs only once the response reaches the browser, so the Session values
             ' below are already set when the opener refreshes. If the opener call fails, the catch
@@ -112,10 +116,6 @@ Partial Public Class AddNewSFS
         Catch ex As Exception
             Page.ClientScript.RegisterClientScriptBlock(GetType(AddNewSFS), "Alert Message", "<script language=Javascript> alert('Error! Ocurred while saving data.' ); </script>")
         End Try
-        ' The detail rows are copied only when the schedule is based on an existing one.
-        If SFSBasedOn.Checked Then
-            IsertSFSDetail()
-        End If
     End Sub
 
     ''' <summary>
@@ -171,7 +171,7 @@ Partial Public Class AddNewSFS
             ' not written back.
             da.Update(dt)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     ''' <summary>
@@ -200,7 +200,7 @@ Partial Public Class AddNewSFS
             dafeesch.Fill(dtbfeesch)
             dtrfeesch = dtbfeesch.NewRow
 
-            dtrfeesch("FSID") = txtSFSID.Text
+            dtrfeesch("FSID") = txtSFSID.Text.Trim
             dtrfeesch("FSName") = txtSFSDesc.Text
 
             If SFSBasedOn.Checked Then
@@ -217,6 +217,9 @@ Partial Public Class AddNewSFS
 
             dtbfeesch.Rows.Add(dtrfeesch)
             dafeesch.Update(dtbfeesch)
+            If SFSBasedOn.Checked Then
+                IsertSFSDetail()
+            End If
             Page.ClientScript.RegisterClientScriptBlock(GetType(AddNewSFS), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
             Session("NewSFSID") = txtSFSID.Text.Trim
             Session("ShowNewInfo") = True
@@ -224,10 +227,6 @@ Partial Public Class AddNewSFS
         Catch ex As Exception
             Page.ClientScript.RegisterClientScriptBlock(GetType(AddNewSFS), "Alert Message", "<script language=Javascript> alert('Error! Ocurred while saving data.' ); </script>")
         End Try
-
-        If SFSBasedOn.Checked Then
-            IsertSFSDetail()
-        End If
     End Sub
 
     Private Sub LnlClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LnlClose.Click
