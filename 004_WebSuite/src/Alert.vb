@@ -15,11 +15,11 @@ Public Class Alert
     ''' <remarks>Last Updated 4/23/2010</remarks>
     ''' <history>[12/16/09]</history>
     Public Shared Sub Show(ByVal pMessage As String, Optional ByVal AlterBlockName As String = "alert")
-        Dim CleanMessage As String = RemoveSingleQuotes(pMessage)
+        Dim CleanMessage As String = System.Web.HttpUtility.JavaScriptStringEncode(pMessage).Replace("\\n", "\n")
 
         Dim strScript As String = " <script language=javascript type=text/javascript> alert( " & "'" & CleanMessage & "'" & "); </script> "
         Dim pg As Page = CType(System.Web.HttpContext.Current.CurrentHandler, Page)
-        If Not (pg Is Nothing) And Not pg.ClientScript.IsClientScriptBlockRegistered(AlterBlockName) Then
+        If Not (pg Is Nothing) AndAlso Not pg.ClientScript.IsClientScriptBlockRegistered(AlterBlockName) Then
             pg.ClientScript.RegisterClientScriptBlock(GetType(Alert), AlterBlockName, strScript)
         End If
     End Sub
@@ -29,7 +29,7 @@ Public Class Alert
     ''' </summary>
     Public Shared Function RemoveSingleQuotes(ByVal pStringWithQuotes As String) As String
 
-        Dim singleQuote As Regex = New Regex("(\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')[^\']")
+        Dim singleQuote As Regex = New Regex("(^'|\w'|\s'|!'|@'|#'|\$'|%'|\^'|&'|\*'|\('|\)'|\-'|\+'|='|:'|;'|""'|,'|<'|\.'|>'|/'|\?'|\['|\]'|\{'|\}'|'')([^\']|\z)")
         Dim quotes As MatchCollection = singleQuote.Matches(pStringWithQuotes)
         For i As Integer = 0 To quotes.Count - 1
             pStringWithQuotes = pStringWithQuotes.Replace(quotes(i).Value, quotes(i).Value.Replace("'", "\'"))
