@@ -125,7 +125,7 @@ Partial Public Class Project_AllocateHrsUnits
         lnkSave.Enabled = True
 
         If Not Session("gs_UserID").ToUpper = "SUPERVISOR" Then
-            objAjaxEngine.CurrentProjectID = Session("gs_UserID").ToString
+            objAjaxEngine.CurrentProjectID = Session("ProjIdSelecte").ToString.Trim
             objAjaxEngine.CurrentUserLoggedIn = Session("gs_UserID").ToString
             If Not Session("gs_UserID").ToUpper = "SUPERVISOR" Then
                 If Session("Allocate_EmployeeControl") = "False" Then
@@ -863,14 +863,14 @@ Partial Public Class Project_AllocateHrsUnits
                 imgList.Attributes.Add("OnClick", "javascript: var win1=window.open('../TimeExpense/frmList.aspx?txtBx=25&ReqObj=1&reqtextbxName=txtProject&CRul=False&flts=False&FromPC=True&cEID=" & Session("gs_UserID") & "' ,'List_Form','status=1,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');win1.focus();document.getElementById('hdn_doPostBackProject').value=1;")
             End If
 
-            If gridEmpControlData.SelectedIndex <> -1 Then
-                lnkDelete.Attributes.Add("onclick", "javascript:return confirm('Are you sure you want to delete the selected record?');")
-                cmddelete.Attributes.Add("onclick", "javascript:return confirm('Are you sure you want to delete the selected record?');")
-            Else
-                lnkDelete.Attributes.Remove("onclick")
-                cmddelete.Attributes.Remove("onclick")
-            End If
+        End If
 
+        If gridEmpControlData.SelectedIndex <> -1 Then
+            lnkDelete.Attributes.Add("onclick", "javascript:return confirm('Are you sure you want to delete the selected record?');")
+            cmddelete.Attributes.Add("onclick", "javascript:return confirm('Are you sure you want to delete the selected record?');")
+        Else
+            lnkDelete.Attributes.Remove("onclick")
+            cmddelete.Attributes.Remove("onclick")
         End If
     End Sub
 
