@@ -269,7 +269,11 @@ Partial Public Class AutoComplete
             End If
 
             'Get Record Count
-            ls_RecCount = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM AutoComplete;", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            If Session("gs_UserID").ToString().ToUpper = "SUPERVISOR" Then
+                ls_RecCount = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM AutoComplete;", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            Else
+                ls_RecCount = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM AutoComplete WHERE EmployeeID='" & Session("gs_UserID").ToString().ToUpper().Replace("'", "''") & "' OR IsShared<>0;", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            End If
 
             ' Implicit conversion stores "1", so an empty result is never taken for an empty table
             ' below.
@@ -410,6 +414,7 @@ Partial Public Class AutoComplete
                 End If
             Else
                 ls_Sort = e.SortExpression.ToString & " ASC"
+                ViewState("LastSortOrder") = "ASC"
             End If
 
             ViewState("LastSortString") = ls_Sort
@@ -448,9 +453,8 @@ Partial Public Class AutoComplete
             'Bug Fix: Use of the function BindGrid() consistently on every situiation to bind the control with data source overcoming the problem of grid(s)' not sorting data properly
 
             If dt.Rows.Count = 0 Then
-                ls_Sql = "SELECT * FROM AutoComplete" & " ORDER BY " & ViewState("SQLOrderBy") & ";"
                 dt = Nothing
-                dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), CStr(Session("fs_CliesSQL")), gridAutoComp.CurrentPageIndex, CShort(ddRows.SelectedValue), Session("MaximumRecords"), False)
+                dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_Sql, gridAutoComp.CurrentPageIndex, CShort(ddRows.SelectedValue), Session("MaximumRecords"), False)
             End If
             BindGrid(gridAutoComp, dt)
 
@@ -740,7 +744,11 @@ Partial Public Class AutoComplete
         Dim sql As String = ""
         dtForExcel = Nothing
 
-        sql = "SELECT ACompID as Shortcut, ACompText as Phrase, isShared as [Share this Shortcut]  FROM AutoComplete;"
+        If Session("gs_UserID").ToString().ToUpper = "SUPERVISOR" Then
+            sql = "SELECT ACompID as Shortcut, ACompText as Phrase, isShared as [Share this Shortcut]  FROM AutoComplete;"
+        Else
+            sql = "SELECT ACompID as Shortcut, ACompText as Phrase, isShared as [Share this Shortcut]  FROM AutoComplete WHERE EmployeeID='" & Session("gs_UserID").ToString().ToUpper().Replace("'", "''") & "' OR IsShared<>0;"
+        End If
 
         Try
             If gridAutoComp.Items.Count = 1 Then
@@ -780,7 +788,9 @@ Partial Public Class AutoComplete
             ' ThreadAbortException it raises is not stopped by the Catch below.
             lcontext.Response.End()
 
-        Catch ex As Exception
+        Catch ex As Exception When Not TypeOf ex Is System.Threading.ThreadAbortException
+            lcontext.Response.Clear()
+            Alert.Show(ex.Message, "alert")
         Finally
             If Not dtForExcel Is Nothing Then dtForExcel = Nothing
         End Try
@@ -890,9 +900,9 @@ Partial Public Class AutoComplete
                     ' The old ID is matched case-sensitively. StrComp with 0 is a binary compare
                     ' in Jet, and the CS_AS collation does the same in SQL Server. IDs that differ
                     ' only in case stay distinct, in line with fp_CheckForDupeID.
-                    ls_SqlIns = ls_SqlIns & " WHERE STRCOMP(ACompID,?,0)= 0;"
+                    ls_SqlIns = ls_SqlIns & " WHERE STRCOMP(ACompID,?,0)= 0 AND EmployeeID = ?;"
                 Else
-                    ls_SqlIns = ls_SqlIns & " WHERE ACompID COLLATE SQL_Latin1_General_CP1_CS_AS = ?;"
+                    ls_SqlIns = ls_SqlIns & " WHERE ACompID COLLATE SQL_Latin1_General_CP1_CS_AS = ? AND EmployeeID = ?;"
                 End If
 
                 ls_SuccessMessage = "Data Updated Successfully."
@@ -927,13 +937,15 @@ Partial Public Class AutoComplete
 
             ' OleDb binds parameters by position, not by name. The AddWithValue calls must follow
             ' the order of the ? marks: EmployeeID, ACompID, ACompText, and for an update the old
-            ' ACompID used in the WHERE clause.
+            ' ACompID and the row's owner used in the WHERE clause.
             lcmdSqlCommand = New OleDb.OleDbCommand(ls_SqlIns, CType(Session("cnGlobal"), OleDb.OleDbConnection))
             lcmdSqlCommand.Parameters.AddWithValue("@EmployeeID", Session("gs_UserID").ToString().ToUpper())
             lcmdSqlCommand.Parameters.AddWithValue("@ACompID", txtAutoCompID.Text.Trim())
             lcmdSqlCommand.Parameters.AddWithValue("@ACompText", txtAutoCompText.Text.Trim())
             If pIsExisting = True Then
                 lcmdSqlCommand.Parameters.AddWithValue("@OldACompID", gridAutoComp.SelectedItem.Cells(1).Text.Trim)
+                lcmdSqlCommand.Parameters("@EmployeeID").Value = gridAutoComp.SelectedItem.Cells(7).Text.Trim.ToUpper()
+                lcmdSqlCommand.Parameters.AddWithValue("@OwnerID", gridAutoComp.SelectedItem.Cells(7).Text.Trim.ToUpper())
             End If
             Try
                 If pIsExisting = True Then
@@ -958,8 +970,10 @@ Partial Public Class AutoComplete
             ' instead of the pop-up.
             If lb_RetVal = True And Session("TurnOffSaveUpdateMsgAlerts") = -1 Then
                 Me.Page.ClientScript.RegisterClientScriptBlock(GetType(AutoComplete), "Alert Message", "<script language=Javascript>window.status='" & ls_SuccessMessage & "' </script>")
-            Else
+            ElseIf lb_RetVal = True Then
                 Me.Page.ClientScript.RegisterClientScriptBlock(GetType(AutoComplete), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('" & ls_SuccessMessage & "','MID'); </script>")
+            Else
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(AutoComplete), "Alert Message", "<script language=Javascript>window.status='Error Occurred while trying to save data';</script>")
             End If
         End If
         Return lb_RetVal
@@ -1060,6 +1074,7 @@ Partial Public Class AutoComplete
 
         Dim lsSearchSQL As String = ""
         Dim lsFilterSQL As String = ""
+        Dim lsOwnerSQL As String = ""
         Dim dv As DataView
 
         ' The search column defaults to ACompID when no sort has been chosen.
@@ -1067,14 +1082,18 @@ Partial Public Class AutoComplete
             ViewState("LastSortedField") = "ACompID"
         End If
 
+        If Not Session("gs_UserID").ToString().ToUpper = "SUPERVISOR" Then
+            lsOwnerSQL = " WHERE (EmployeeID='" & Session("gs_UserID").ToString().ToUpper().Replace("'", "''") & "' OR IsShared<>0)"
+        End If
+
         If txtFind.Text.Trim() = "" Then
-            lsSearchSQL = "SELECT * FROM AutoComplete;"
+            lsSearchSQL = "SELECT * FROM AutoComplete" & lsOwnerSQL & ";"
             lsFilterSQL = ""
         Else
             ' The same LIKE filter is applied in SQL and again to the DataView. The SQL uses the
             ' text untrimmed, the filter trimmed. An empty search box lists every row with no
             ' filter.
-            lsSearchSQL = "SELECT * FROM AutoComplete " & " WHERE " & ViewState("LastSortedField") & " LIKE " & "'%" & txtFind.Text.Replace("'", "''") & "%';"
+            lsSearchSQL = "SELECT * FROM AutoComplete " & IIf(lsOwnerSQL = "", " WHERE ", lsOwnerSQL & " AND ") & ViewState("LastSortedField") & " LIKE " & "'%" & txtFind.Text.Replace("'", "''") & "%';"
             lsFilterSQL = ViewState("LastSortedField") & " LIKE " & "'%" & txtFind.Text.Trim().Replace("'", "''") & "%'"
         End If
 
