@@ -430,9 +430,10 @@ Public Class BL_Payments
                 fs_Bal(fi_TotRows) = fs_BillAmt(fi_TotRows) - fs_Paid(fi_TotRows)
                 fs_InvNum(fi_TotRows) = dr("InvNum") & ""
                 fs_CurMult(fi_TotRows) = dr("Multiplier") & ""
+                If fs_CurMult(fi_TotRows) = "" Then fs_CurMult(fi_TotRows) = "0"
                 ' Foreign is the balance times the currency multiplier, e.g. 150 * 1.25 = 187.5. A
-                ' null Multiplier becomes "", which cannot convert, so the whole call ends in the
-                ' Catch and returns Nothing.
+                ' null Multiplier is taken as "0", so Foreign is 0, the
+                ' column's default.
                 fs_Foreign(fi_TotRows) = fs_Bal(fi_TotRows) * fs_CurMult(fi_TotRows)
 
                 'RETAINER
@@ -561,22 +562,22 @@ Public Class BL_Payments
                     DR("PaymentID") = intRow + 1
                     DR("ClientID") = .Rows(intRow)("ClientID") & ""
                     DR("PayID") = .Rows(intRow)("PayID")
-                    ' A null PayDate becomes "", which the DateTime column rejects. The Catch then
-                    ' stops the loop, and the rows added so far are returned.
-                    DR("PayDate") = .Rows(intRow)("PayDate") & ""
+                    ' A null PayDate is left as DBNull, because "" cannot be stored in the
+                    ' DateTime column.
+                    If IsDBNull(.Rows(intRow)("PayDate")) = False Then DR("PayDate") = .Rows(intRow)("PayDate") & ""
                     ' The Project view puts TransactionPayAmtApplied into PayAmt; the other views
                     ' use the payment's own PayAmt.
                     If m_ViewBy = BQENUMS.BQWS_ViewBY.Client Or m_ViewBy = BQENUMS.BQWS_ViewBY.Invoice Or m_ViewBy = BQENUMS.BQWS_ViewBY.ReferenceNum Then
-                        DR("PayAmt") = .Rows(intRow)("PayAmt") & ""
+                        If IsDBNull(.Rows(intRow)("PayAmt")) = False Then DR("PayAmt") = .Rows(intRow)("PayAmt") & ""
                     Else
-                        DR("PayAmt") = .Rows(intRow)("TransactionPayAmtApplied") & ""
+                        If IsDBNull(.Rows(intRow)("TransactionPayAmtApplied")) = False Then DR("PayAmt") = .Rows(intRow)("TransactionPayAmtApplied") & ""
                     End If
 
                     DR("PayRef") = .Rows(intRow)("PayRef") & ""
                     DR("PayMethod") = .Rows(intRow)("PayMethod") & ""
                     DR("PayMemo") = .Rows(intRow)("PayMemo") & ""
                     DR("TransactionInvNum") = .Rows(intRow)("TransactionInvNum") & ""
-                    DR("TransactionPayAmtApplied") = .Rows(intRow)("TransactionPayAmtApplied") & ""
+                    If IsDBNull(.Rows(intRow)("TransactionPayAmtApplied")) = False Then DR("TransactionPayAmtApplied") = .Rows(intRow)("TransactionPayAmtApplied") & ""
                     ' PayRetainer is left as DBNull when the source is null, because "" cannot be
                     ' stored in the Double column.
                     If IsDBNull(.Rows(intRow)("PayRetainer")) = False Then
