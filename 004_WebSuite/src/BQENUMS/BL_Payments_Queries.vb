@@ -415,7 +415,11 @@ Namespace BQENUMS
                 m_Query.Append(" TransactionArchive.ProjectID, PaymentArchive.PayID, TransactionArchive.TransactionPayAmtApplied,'1' AS IsVoid")
                 m_Query.Append(" FROM PaymentArchive INNER JOIN TransactionArchive ON PaymentArchive.PayID = TransactionArchive.PayID")
                 If m_ReferenceNum <> "" Then
-                    m_Query.Append(" WHERE TransactionArchive.ReferenceNum = '" & SqlText(m_ReferenceNum) & "'")
+                    If m_ReferenceField <> "" Then
+                        m_Query.Append(" WHERE TransactionArchive." + SqlName(m_ReferenceField) + " = '" & SqlText(m_ReferenceNum) & "'")
+                    Else
+                        m_Query.Append(" WHERE TransactionArchive.ReferenceNum = '" & SqlText(m_ReferenceNum) & "'")
+                    End If
                 End If
             End If
 
@@ -499,12 +503,12 @@ Namespace BQENUMS
             If m_RetrieveClientProjects = True Then
                 m_Query.Append(" WHERE ClientID = '" & SqlText(m_ClientID) & "'")
                 If m_ShowActiveOnly = True Then
-                    m_Query.Append(" AND ProjectStatus='Active' or ProjectStatus IS NULL ")
+                    m_Query.Append(" AND (ProjectStatus='Active' or ProjectStatus IS NULL) ")
                 End If
             ElseIf m_RetrieveEmployeeProjectsOnly = True Then
                 m_Query.Append(" WHERE EmployeeID = '" & SqlText(m_EmployeeID) & "'")
                 If m_ShowActiveOnly = True Then
-                    m_Query.Append(" AND ProjectStatus='Active' or ProjectStatus IS NULL ")
+                    m_Query.Append(" AND (ProjectStatus='Active' or ProjectStatus IS NULL) ")
                 End If
             ElseIf m_ShowActiveOnly = True Then
                 m_Query.Append(" WHERE ProjectStatus='Active' or ProjectStatus IS NULL ")
@@ -634,7 +638,11 @@ Namespace BQENUMS
                 m_Query.Append(" ON TransactionTable.ProjectID = EC.ControlID ")
 
             End If
-            m_Query.Append(" WHERE (isDraft IS NULL OR isDraft = 0) and (ReferenceNum IS NOT NULL)")
+            If m_ReferenceField <> "" Then
+                m_Query.Append(" WHERE (isDraft IS NULL OR isDraft = 0) and (" + SqlName(m_ReferenceField) + " IS NOT NULL)")
+            Else
+                m_Query.Append(" WHERE (isDraft IS NULL OR isDraft = 0) and (ReferenceNum IS NOT NULL)")
+            End If
             m_Query.Append(" GROUP BY TransactionInvNum HAVING (SUM(TransactionPayAmtApplied) IS NULL")
             m_Query.Append(" OR (SUM(TransactionInvBillAmt) - SUM(TransactionPayAmtApplied)) > 0)")
 
