@@ -23,12 +23,32 @@ Partial Public Class CreditMemo
     Private fbInNewMode As Boolean = False
     Private sortField As String = String.Empty
     Private sortField2 As String = String.Empty
-    Private Shared blnToggle As Boolean
+    Private Property blnToggle As Boolean
+        Get
+            If Me.ViewState("blnToggle") Is Nothing Then Return False
+            Return CBool(Me.ViewState("blnToggle"))
+        End Get
+        Set(ByVal value As Boolean)
+            Me.ViewState("blnToggle") = value
+        End Set
+    End Property
     Private Shared bToggle As Boolean
     Private Dtemp As DataTable
     Protected Obj_DL_Payment As DL_Payments
     Protected Obj_BL_Payment As BL_Payments
-    Friend Shared fdt_PayDetails As New DataTable
+    Friend Shared Property fdt_PayDetails As DataTable
+        Get
+            Dim dt As DataTable = TryCast(HttpContext.Current.Session("CreditMemo_PayDetails"), DataTable)
+            If dt Is Nothing Then
+                dt = New DataTable
+                HttpContext.Current.Session("CreditMemo_PayDetails") = dt
+            End If
+            Return dt
+        End Get
+        Set(ByVal value As DataTable)
+            HttpContext.Current.Session("CreditMemo_PayDetails") = value
+        End Set
+    End Property
 
 #End Region
 
@@ -1071,7 +1091,7 @@ Partial Public Class CreditMemo
             If Me.fp_AddNew() Then
                 Page.ClientScript.RegisterClientScriptBlock(GetType(CreditMemo), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Payment recorded successfully!','MID'); </script>")
             Else
-
+                Page.ClientScript.RegisterClientScriptBlock(GetType(CreditMemo), "Alert Message", "<script language=Javascript> alert('Credit Memo could not be saved.'); </script>")
             End If
         Catch ex As System.Exception
         Finally
@@ -1109,7 +1129,9 @@ Partial Public Class CreditMemo
                 End If
 
                 If Me.ViewState("fbAllowUpdate") = True Then
-                    Call ff_GenericNonQueryExecute(sSQL)
+                    If ff_GenericNonQueryExecute(sSQL) = 0 Then
+                        Page.ClientScript.RegisterClientScriptBlock(GetType(CreditMemo), "Alert Message", "<script language=Javascript> alert('Credit Memo could not be updated.'); </script>")
+                    End If
                 Else
                     Page.ClientScript.RegisterClientScriptBlock(GetType(CreditMemo), "Alert Message", "<script language=Javascript> alert('Cannot update credit memo! , please check your security settings.'); </script>")
                 End If
@@ -1301,7 +1323,10 @@ Partial Public Class CreditMemo
 
             End If
 
-            Me.ff_CopyPayment()
+            If Not Me.ff_CopyPayment() Then
+                Page.ClientScript.RegisterClientScriptBlock(GetType(CreditMemo), "Alert Message", "<script language=Javascript> alert('Credit Memo could not be voided.'); </script>")
+                Exit Sub
+            End If
 
             If Me.ViewState("fb_deleteRetPay") = True Then
                 fp_VoidPayment()
@@ -1321,7 +1346,11 @@ Partial Public Class CreditMemo
         Dim cmdToExecute As New OleDbCommand
         ls_PayID = gridCmbCreditMemo.SelectedItem.Cells(2).Text
         sSQL = "DELETE FROM Payment "
-        sSQL = sSQL & "WHERE Payment.PayID ='" & ls_PayID.ToString & "';"
+        If UCase(Session("gs_DataProvider")) = "SQL" Then
+            sSQL = sSQL & "WHERE Payment.PayID ='" & ls_PayID.ToString & "';"
+        Else
+            sSQL = sSQL & "WHERE Payment.PayID ={guid {" & ls_PayID.ToString & "}};"
+        End If
 
         With cmdToExecute
             .Connection = Session("cnGlobal")
@@ -1331,7 +1360,11 @@ Partial Public Class CreditMemo
         End With
 
         sSQL = "DELETE FROM TransactionTable "
-        sSQL = sSQL & "WHERE TransactionTable.PayID ='" & ls_PayID.ToString & "';"
+        If UCase(Session("gs_DataProvider")) = "SQL" Then
+            sSQL = sSQL & "WHERE TransactionTable.PayID ='" & ls_PayID.ToString & "';"
+        Else
+            sSQL = sSQL & "WHERE TransactionTable.PayID ={guid {" & ls_PayID.ToString & "}};"
+        End If
         cmdToExecute.CommandText = sSQL
         cmdToExecute.ExecuteNonQuery()
         cmdToExecute.Dispose()
@@ -1351,7 +1384,11 @@ Partial Public Class CreditMemo
             PayID = gridCmbCreditMemo.SelectedItem.Cells(2).Text
 
             'Copy data to corresponding tables
-            sSQL = "SELECT * FROM TransactionTable WHERE TransactionTable.PayID ='" & PayID.ToString & "';"
+            If UCase(Session("gs_DataProvider")) = "SQL" Then
+                sSQL = "SELECT * FROM TransactionTable WHERE TransactionTable.PayID ='" & PayID.ToString & "';"
+            Else
+                sSQL = "SELECT * FROM TransactionTable WHERE TransactionTable.PayID ={guid {" & PayID.ToString & "}};"
+            End If
             As_DSet = New DataSet
             O_DA = New OleDbDataAdapter(sSQL, CType(Session("cnGlobal"), OleDbConnection))
             O_DA.Fill(As_DSet, "TransactionTable")
@@ -1368,7 +1405,11 @@ Partial Public Class CreditMemo
             O_DAArchive.Update(As_DSet, "TransactionArchive")
 
             As_DSet.Clear()
-            sSQL = "SELECT * FROM Payment WHERE Payment.PayID ='" & PayID.ToString & "';"
+            If UCase(Session("gs_DataProvider")) = "SQL" Then
+                sSQL = "SELECT * FROM Payment WHERE Payment.PayID ='" & PayID.ToString & "';"
+            Else
+                sSQL = "SELECT * FROM Payment WHERE Payment.PayID ={guid {" & PayID.ToString & "}};"
+            End If
             O_DA = New OleDbDataAdapter(sSQL, CType(Session("cnGlobal"), OleDbConnection))
             O_DA.Fill(As_DSet, "Payment")
             sSQL = "SELECT * FROM PaymentArchive WHERE 1=2"
