@@ -26,6 +26,7 @@ Partial Public Class Payment
         If ddViewBy.SelectedIndex = 0 Then
             chkShowActiveClientOnly.Enabled = True
             txtInv_ClientID.Enabled = True
+            lstclient.Enabled = True
             txtProjectID.Enabled = True
             If chkShowActiveClientOnly.Checked Then
                 Obj_BL_Payment.ShowActiveOnly = True
@@ -362,15 +363,21 @@ Partial Public Class Payment
         ' CDate uses the current culture and throws if the cell is not a date.
         Payment_DateControl.PDate = CDate(gridPreviousPayments.SelectedItem.Cells(4).Text) 'Date
         ' An empty bound cell renders as "&nbsp;". Skipping it keeps that entity out of the box,
-        ' but the box then keeps its earlier value.
+        ' and the box is emptied instead.
         If gridPreviousPayments.SelectedItem.Cells(8).Text <> "&nbsp;" Then
             txtReference.Text = gridPreviousPayments.SelectedItem.Cells(8).Text 'REference
+        Else
+            txtReference.Text = String.Empty
         End If
         If gridPreviousPayments.SelectedItem.Cells(10).Text <> "&nbsp;" Then
             txtMemo.Text = gridPreviousPayments.SelectedItem.Cells(10).Text 'Memo
+        Else
+            txtMemo.Text = String.Empty
         End If
         If gridPreviousPayments.SelectedItem.Cells(6).Text <> "&nbsp;" Then
             txtAmount.Text = gridPreviousPayments.SelectedItem.Cells(6).Text 'Amount
+        Else
+            txtAmount.Text = String.Empty
         End If
         PaymentMethod = gridPreviousPayments.SelectedItem.Cells(9).Text 'Payment Method - Previous Payment
         ' "A" maps to list position 9. Numeric codes are one-based, so code 3 selects index 2. Any
