@@ -221,7 +221,7 @@ Partial Public Class Payment
     ''' <summary>
     ''' Returns at once when character 2 of PaymentSecurity is "0" or there is one paid user.
     ''' txtAmount.Enabled separates applying a new payment (enabled) from viewing a previous one
-    ''' (disabled). Any exception, such as a non-numeric cell, is swallowed and leaves the details
+    ''' (disabled). Any exception, such as a non-numeric cell, is shown as an alert and leaves the details
     ''' unchanged.
     ''' </summary>
     Private Sub fp_GetDetails(ByVal e As DataGridCommandEventArgs)
@@ -283,7 +283,7 @@ Partial Public Class Payment
                     End If
                 End If
             Catch ex As Exception
-                'Do nothing
+                Alert.Show(ex.Message, "alert")
             End Try
         End If
 
@@ -413,7 +413,7 @@ Partial Public Class Payment
         If isInEditMode Then
             ' This must run before DeleteP, which retags the payment's records. Copying afterwards
             ' would capture the tagged values instead of the originals.
-            Call fp_CopyEditPayment()
+            If Not fp_CopyEditPayment() Then Exit Sub
         End If
 
         'Call the DeleteP function passing in the status (Void or Delete) - This proc renames and tags payments and transactions with Deleted or Void in the ReferenceNum field
