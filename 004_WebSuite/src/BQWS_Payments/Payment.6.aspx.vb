@@ -57,11 +57,11 @@ Namespace BQWS_Payments
                 ' Add number substitute for reports (which is not in dB) by replacing the setting with "1"s until the length
                 ' is the same as the number of permissionable items.
                 Const minimumLength As Integer = 22
-                ' Each loop step adds two characters, so the loop stops only when a string of even
-                ' length reaches exactly 22, which is 11 "x|" pairs. Strings longer than 22 are
+                ' Each loop step adds two characters, so the loop stops once the length reaches
+                ' 22, which is 11 "x|" pairs, or 23 for an odd length. Strings longer than 22 are
                 ' left as they are.
                 If lsString.Length <= minimumLength Then
-                    While lsString.Length <> minimumLength
+                    While lsString.Length < minimumLength
                         lsString &= "1|"
                     End While
                 End If
@@ -377,6 +377,7 @@ Namespace BQWS_Payments
                 grdApplyPayments.DataBind()
 
             Catch ex As Exception
+                Page.ClientScript.RegisterStartupScript(Me.GetType(), "GridPLoadError", "alert('The invoices could not be loaded.');", True)
             Finally
             End Try
 
@@ -437,6 +438,7 @@ Namespace BQWS_Payments
                 txtBalance.Text = FormatCurrency(Obj_BL_Payment.NetBalance, Session("DecimalPlacesForAmounts"))
 
             Catch ex As Exception
+                Page.ClientScript.RegisterStartupScript(Me.GetType(), "GridPreviousPaymentsLoadError", "alert('The previous payments could not be loaded.');", True)
             Finally
                 If ldtPayments Is Nothing = False Then
 
