@@ -75,7 +75,7 @@ Partial Public Class Payment
                     Return False
                 End If
         End Select
-        ' Any exception ends the save. The function then returns the status reached so far.
+        ' Any exception ends the save. The function then returns False.
         Try
             ' With Apply Retainer checked, the entered amount is saved only as a retainer and no
             ' invoices are paid.
@@ -111,7 +111,7 @@ Partial Public Class Payment
                         Obj_DL_Payment.ProjectID = txtProjectID.Text.Trim
                     End If
                     'saving the payment records
-                    If Obj_DL_Payment.SaveRetainerTransactionTable(False) = True Then
+                    If gblnStatus AndAlso Obj_DL_Payment.SaveRetainerTransactionTable(False) = True Then
                         Page.ClientScript.RegisterStartupScript(GetType(Payment), "Alert Message", "<script language=Javascript> alert('Payment recorded successfully with unused amount as retainer payment.'); </script>")
                         gblnStatus = True
                         WriteToEventLogFile(Session("gs_UserID").ToString(), "Payment", "New", txtInv_ClientID.Text.Trim + ":" + txtProjectID.Text.Trim)
@@ -125,6 +125,8 @@ Partial Public Class Payment
                 End If
             End If
         Catch Err As Exception
+            gblnStatus = False
+            gp_ExceptionHandler(Err)
         End Try
         SavePayment = gblnStatus
     End Function
@@ -409,7 +411,7 @@ Partial Public Class Payment
                 ' Any other text is shown as an alert.
                 If ls_formulavalue <> "" Then
                     If ls_formulavalue <> "False" Then
-                        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Payment), "Alert Message", "<script language=Javascript> alert('" + ls_formulavalue + "' ); </script>")
+                        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Payment), "Alert Message", "<script language=Javascript> alert('" + System.Web.HttpUtility.JavaScriptStringEncode(ls_formulavalue) + "' ); </script>")
                     End If
                 Else
                     Page.ClientScript.RegisterClientScriptBlock(GetType(Payment), "MyWin", "<script language=Javascript> var RptWnd=window.open('../ReportCenter/Report_View.aspx','" + lstr_ReportName + "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
@@ -471,6 +473,7 @@ Partial Public Class Payment
                 End If
             End If
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         End Try
     End Sub
     'On cancel button click Re-Enter payment after deleting a payment
