@@ -173,9 +173,9 @@ Public Class CalculateCompTimeOverTime
                 _EndDate = DateAdd(DateInterval.Month, 1, _StartDate)
                 _EndDate = DateAdd(DateInterval.Day, -1, _EndDate)
             Case BQWS_CompTimeFrequency.SemiMonthly
-                ' The day and month order in the built string must match the current short date
-                ' pattern or CDate reads them swapped. Only these three patterns are treated as
-                ' day first.
+                ' In the first branch the day and month order in the built string must match the
+                ' current short date pattern or CDate reads them swapped. Only these three patterns
+                ' are treated as day first; otherwise the dates are built from their parts.
                 If (System.Globalization.DateTimeFormatInfo.CurrentInfo.ShortDatePattern = "d/MM/yyyy") Or (System.Globalization.DateTimeFormatInfo.CurrentInfo.ShortDatePattern = "dd/MM/yyyy") Or (System.Globalization.DateTimeFormatInfo.CurrentInfo.ShortDatePattern = "d.M.yyyy") Then
                     If _StartDate.Day < 16 Then
                         _StartDate = CDate("#1" & mdlGProc.gs_DateSeparator & _StartDate.Month & mdlGProc.gs_DateSeparator & _StartDate.Year & "#")
@@ -186,11 +186,11 @@ Public Class CalculateCompTimeOverTime
                     End If
                 Else
                     If _StartDate.Day < 16 Then
-                        _StartDate = CDate("#" & _StartDate.Month & mdlGProc.gs_DateSeparator & "1" & mdlGProc.gs_DateSeparator & _StartDate.Year & "#")
-                        _EndDate = CDate("#" & _StartDate.Month & mdlGProc.gs_DateSeparator & "15" & mdlGProc.gs_DateSeparator & _StartDate.Year & "#")
+                        _StartDate = New Date(_StartDate.Year, _StartDate.Month, 1)
+                        _EndDate = New Date(_StartDate.Year, _StartDate.Month, 15)
                     Else
-                        _StartDate = CDate("#" & _StartDate.Month & mdlGProc.gs_DateSeparator & "16" & mdlGProc.gs_DateSeparator & _StartDate.Year & "#")
-                        _EndDate = CDate("#" & _StartDate.Month & mdlGProc.gs_DateSeparator & DateTime.DaysInMonth(_StartDate.Year, _StartDate.Month) & mdlGProc.gs_DateSeparator & _StartDate.Year & "#")
+                        _StartDate = New Date(_StartDate.Year, _StartDate.Month, 16)
+                        _EndDate = New Date(_StartDate.Year, _StartDate.Month, DateTime.DaysInMonth(_StartDate.Year, _StartDate.Month))
                     End If
                 End If
             Case BQWS_CompTimeFrequency.Weekly
@@ -403,6 +403,8 @@ Public Class CalculateCompTimeOverTime
         Dim laHours As Double = _aHours
         Dim lNewOvertimeHours As Double = _aHours
         Dim lNewCTHours As Double = _aHours
+        _IsOTEntry = False
+        _CompTime = False
         ' Must run first, because it fills the three logged totals that every split below relies
         ' on.
         Call GetLoggedHours()
@@ -507,7 +509,7 @@ Public Class CalculateCompTimeOverTime
         ' Uses the per-session flag and the codes loaded from BQSTable, which are separate from
         ' the session defaults used to filter the logged totals.
         If _IsOTEntry = True AndAlso HttpContext.Current.Session("IGNORE_OTRatesFor_COMP_VAC_SICK_HOL") = True Then
-            For i As Integer = 0 To _CustomizableActivityCodes.Length - 1
+            For i As Integer = 0 To _CustomizableActivityCodes.Length - 2
                 If _ActivityCode = _CustomizableActivityCodes(i) Then
                     _IsOTEntry = False 'Make this false it true entry not required
                     ' Puts the whole entry back as regular hours. Example: 2 regular plus 2
