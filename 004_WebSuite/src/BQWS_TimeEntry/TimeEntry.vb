@@ -850,6 +850,7 @@ Namespace BQWS_TimeEntry
 
             Try
                 Dim row As DataRow
+                Dim lv_JournalSql As String = ""
                 GetTEDataTableSchema("SELECT * FROM TimeEntry WHERE 1=2;")
                 'Use the given Guid as TEID, otherwise generate a new one.
                 row = _dt_TE.NewRow
@@ -926,7 +927,7 @@ Namespace BQWS_TimeEntry
                         Else
                             i_sql = i_sql & "'" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "' )"
                         End If
-                        gf_ExecuteQuery(_Connection, i_sql)
+                        lv_JournalSql = i_sql
                     End If
                 End If 'End If of _TEMemo <>""
                 row("TECostRate") = _TECostRate
@@ -948,7 +949,8 @@ Namespace BQWS_TimeEntry
                 row("TETaxFlag") = _TETaxFlag
                 ' IsSub is re-read from the employee record on every insert, so any value set by
                 ' the caller is replaced.
-                _isSub = CInt(gf_ExecuteQueryScalar("SELECT isSub FROM Employee WHERE EmployeeID='" & SqlText(EmployeeID.ToString()) & "';", Current.Session("cnGlobal")))
+                Dim lv_IsSubText As String = gf_ExecuteQueryScalar("SELECT isSub FROM Employee WHERE EmployeeID='" & SqlText(EmployeeID.ToString()) & "';", Current.Session("cnGlobal"))
+                If lv_IsSubText = "" Then _isSub = 0 Else _isSub = CInt(lv_IsSubText)
                 row("IsSub") = _isSub
 
                 row("StartTime") = _StartTime
@@ -1000,6 +1002,7 @@ Namespace BQWS_TimeEntry
 
                 _dt_TE.Rows.Add(row)
                 _da_TE.Update(_dt_TE)
+                If lv_JournalSql <> "" Then gf_ExecuteQuery(_Connection, lv_JournalSql)
                 _ReturnMessage = "Data saved successfully."
                 ' Only entries saved with ApprovalStatus 2 are written to the workflow log.
                 If _ApprovalStatus = 2 Then gf_WriteToWorkFlow(_TEID.ToString, 8, 2, Current.Session("gs_UserID"), _EmployeeID & "", "", "Billing and Payroll", Nothing, Nothing, "", -1)
@@ -1070,6 +1073,7 @@ Namespace BQWS_TimeEntry
             End If
             ' Reloading here also rebuilds the adapter and command builder used by the final
             ' Update. GetTimeEntryDetails leaves _da_TE without a builder.
+            _dt_TE.Clear()
             If _databaseType = BQWS_DataBaseType.MSAccess Then
                 GetTEDataTableSchema("SELECT * FROM TimeEntry WHERE TEID = {guid {" & GuidText(TEID) & "}};")
             ElseIf _databaseType = BQWS_DataBaseType.SQL Then
@@ -1250,8 +1254,6 @@ Namespace BQWS_TimeEntry
                 Catch ex As Exception
                 End Try
                 row("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now())
-                row("ShowMemoOnInvoice") = _ShowMemoOnInvoice
-                row("ShowMemoOnJournal") = _ShowMemoOnJournal
                 row("Other1") = _Other1
                 row("Other2") = _Other2
                 row("Other3") = _Other3
@@ -1339,6 +1341,7 @@ Namespace BQWS_TimeEntry
             Dim lv_tmphr1 As Double = _aHours
             Dim TEGuid As String = ""
             _InsertedGUIDArray = ""
+            _IsContractAmountExceeding = False
 
             Dim l_sql As String = "SELECT IsSub FROM Employee WHERE EmployeeID = '" & SqlText(_EmployeeID) & "';"
             Dim lv_IsSub As String
@@ -1556,7 +1559,7 @@ Namespace BQWS_TimeEntry
             End If
 
             'first evaluates billable amount and updates project Table accordingly 
-            If _TEXtraWork = 0 AndAlso UpdateProjectTable(_TEHours) Then
+            If UpdateProjectTable(_TEHours) AndAlso _TEXtraWork = 0 Then
                 'finally saves the billable record to the TimeEntry Table
                 _aHours = _TEHours
                 TEGuid = Guid.NewGuid.ToString
@@ -1565,7 +1568,7 @@ Namespace BQWS_TimeEntry
                 Else
                     _InsertedGUIDArray = _InsertedGUIDArray & "," & TEGuid
                 End If
-                SaveRecord(TEGuid)
+                If Not SaveRecord(TEGuid) Then Return False
 
                 If _ExtraHours > 0 Then
                     ' Remainder row: TEHours and aHours are the entered values minus the billable
@@ -1580,13 +1583,14 @@ Namespace BQWS_TimeEntry
                     Else
                         _InsertedGUIDArray = _InsertedGUIDArray & "," & TEGuid
                     End If
-                    SaveRecord(TEGuid)
+                    If Not SaveRecord(TEGuid) Then Return False
                     _ReturnMessage = "You have exceeded the contract amount. " + Current.Session("gs_MyProductName") + " will adjust the hours to fit within the contract and if applicable a Non-Billable time entry will be added for the remaining time. " & _ReturnMessage
                 End If
                 Return True
 
             Else
                 Dim lcl_time As Double
+                If _IsContractAmountExceeding Then Return False
                 If _calCompTimeOtime Is Nothing Then _calCompTimeOtime = New CalculateCompTimeOverTime(_Connection, _databaseType)
                 _calCompTimeOtime.ActivityCode = _ActivityID
                 _calCompTimeOtime.EmployeeDataTable = _EmployeeTable
@@ -1932,7 +1936,7 @@ Namespace BQWS_TimeEntry
                     _sstopTime = _GeneralTEFunction.ConvertToTimeFormat(IIf(IsDBNull(row("StopTime")) = True, 0, row("StopTime")))
                 Catch ex As Exception
                 End Try
-                _ApprovedBy = IIf(IsDBNull(row("ApprovedBy")) = True, 0, row("ApprovedBy"))
+                _ApprovedBy = IIf(IsDBNull(row("ApprovedBy")) = True, "", row("ApprovedBy"))
 
                 If IsDBNull(row("ApprovalStatus")) = False Then
                     _ApprovalStatus = row("ApprovalStatus")
