@@ -288,6 +288,9 @@ Namespace BQWS_ToDoLists
                 _da_TODO.Update(_dt_TODO)
                 Return True
             Catch ex As Exception
+                If dr.RowState <> DataRowState.Detached Then
+                    _dt_TODO.Rows.Remove(dr)
+                End If
                 Return False
             End Try
         End Function
@@ -295,12 +298,12 @@ Namespace BQWS_ToDoLists
 
 #Region "Update existing todo entry"
         ''' <summary>
-        ''' Always edits Rows(0), so SaveRecord has to load the matching row first. On an empty
+        ''' Always edits the last row, so SaveRecord has to load the matching row first. On an empty
         ''' table the indexer throws before the Try, and the exception reaches the caller instead of
         ''' returning False.
         ''' </summary>
         Public Function UpdateExistingEntry(ByVal pGuid As String) As Boolean
-            Dim dr As DataRow = _dt_TODO.Rows(0)
+            Dim dr As DataRow = _dt_TODO.Rows(_dt_TODO.Rows.Count - 1)
             Try
                 dr("Subject") = Subject
                 If _StartDate.HasValue Then
@@ -333,6 +336,7 @@ Namespace BQWS_ToDoLists
                 _da_TODO.Update(_dt_TODO)
                 Return True
             Catch ex As Exception
+                dr.RejectChanges()
                 Return False
             End Try
         End Function
