@@ -953,8 +953,8 @@ Public Class BL_ProjectControl
 
         'Get All the Project Control Matching the Project ID
         DataTableProjectControl = _obj_DL_ProjCtrl.GetDataTable(GetConnection, "SELECT * FROM ProjectControl WHERE (ControlType=2 AND ProjectID='" + SqlText(_ProjectID) + "')", CurrentPage, PageSize, GetAllRows)
-        ' Any exception from the match, delete or insert steps is caught and dropped. Work done
-        ' before it stays, later items are not saved, and the caller is not told.
+        ' Any exception from the match, delete or insert steps is caught and passed on to the
+        ' caller. Work done before it stays, and later items are not saved.
         Try
             ' First for loop to find out which ID is not in the Database
             For Each dr In DataTableProjectControl.Rows
@@ -1024,7 +1024,7 @@ Public Class BL_ProjectControl
                 DL_PC = Nothing
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub 'SaveActivitiesIntoProjectControl
 
