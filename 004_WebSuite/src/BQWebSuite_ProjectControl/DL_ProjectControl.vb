@@ -121,7 +121,7 @@ Public Class DL_ProjectControl
         str_Query.Append("','")
         str_Query.Append(_Billable)
         str_Query.Append("','")
-        str_Query.Append(_EClassification)
+        str_Query.Append(Replace(_EClassification, "'", "''"))
         str_Query.Append("','")
         str_Query.Append(MakeUSDATE(_LastUpdated, True))
         str_Query.Append("');")
@@ -178,6 +178,7 @@ Public Class DL_ProjectControl
             oledbCmd.CommandText = str_Query.ToString
             oledbCmd.ExecuteNonQuery()
         Catch ex_2 As Exception
+            Throw
             '============================================
             'Return error
             '============================================
@@ -268,6 +269,7 @@ Public Class DL_ProjectControl
             oledbCmd.CommandType = CommandType.Text
             oledbCmd.ExecuteNonQuery()
         Catch ex_2 As Exception
+            Throw
             '============================================
             'Return error
             '============================================
