@@ -1038,7 +1038,13 @@ Partial Public Class ProjectControl
                 If Grate(4) = 0 Then
                     ' Replaces the page-level obj. When this runs from Page_Load, the table
                     ' lookups that follow use this instance, not the one Page_Load built.
-                    obj = New WebSuite.AJAXEngine.GetDataTables(CType(Session("cnGlobal"), OleDbConnection), WebSuite.BQENUMS.BQWS_DataBaseType.MSAccess)
+                    If Session("gs_DataProvider").ToUpper = "JET" Then
+                        obj = New WebSuite.AJAXEngine.GetDataTables(CType(Session("cnGlobal"), OleDbConnection), WebSuite.BQENUMS.BQWS_DataBaseType.MSAccess)
+                    Else
+                        obj = New WebSuite.AJAXEngine.GetDataTables(CType(Session("cnGlobal"), OleDbConnection), WebSuite.BQENUMS.BQWS_DataBaseType.SQL)
+                    End If
+                    obj.FiltersONOFF = True
+                    obj.GetAllEmployeeData = True
                     obj.Allow_View_all_proj = "False"
                     obj.CurrentUserLoggedIn = CStr(Session("gs_UserID"))
                 End If
