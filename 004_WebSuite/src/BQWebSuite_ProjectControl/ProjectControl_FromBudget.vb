@@ -100,12 +100,12 @@ Public Class ProjectControl_FromBudget
 
     Private Function GetBudgetEmployees() As String(,)
         m_Query = "SELECT Count(EmployeeID) FROM Employee " _
-                & "WHERE Status = 'Active' AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID =?)) " _
+                & "WHERE Status = 'Active' AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID =?)) " _
                 & "OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID " _
                 & "WHERE BudgetActivity.BudgetID =?)) " _
                 & "OR (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID =?)) " _
                 & "OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID " _
-                & "WHERE BudgetExpense.BudgetID =?))"
+                & "WHERE BudgetExpense.BudgetID =?)))"
         oledbCmd.CommandText = m_Query
         ' All four placeholders take the same BudgetID.
         SetQueryParameters(m_BudgetID, 4)
@@ -133,12 +133,12 @@ Public Class ProjectControl_FromBudget
 
         'Build the query that will retrieve the mentioned values
         m_Query = "SELECT EmployeeID,EmpTitle FROM Employee " _
-                & "WHERE Status = 'Active' AND (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID =?)) " _
+                & "WHERE Status = 'Active' AND ((EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetActivity WHERE BudgetID =?)) " _
                 & "OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail ON BudgetActivity.EGID = EmployeeGroupDetail.EGID " _
                 & "WHERE BudgetActivity.BudgetID =?)) " _
                 & "OR (EmployeeID IN(SELECT DISTINCT EmployeeID FROM BudgetExpense WHERE BudgetID =?)) " _
                 & "OR (EmployeeID IN(SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail ON BudgetExpense.EGID = EmployeeGroupDetail.EGID " _
-                & "WHERE BudgetExpense.BudgetID =?))"
+                & "WHERE BudgetExpense.BudgetID =?)))"
         oledbCmd.CommandText = m_Query
         SetQueryParameters(m_BudgetID, 4)
 
@@ -177,9 +177,9 @@ Public Class ProjectControl_FromBudget
 
     Private Function GetBudgetActivities() As String(,)
 
-        m_Query = "SELECT Count(ActivityID) FROM Activity  WHERE (isInActive = 0 or isInActive Is NULL) AND   (ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID =?)) " _
+        m_Query = "SELECT Count(ActivityID) FROM Activity  WHERE (isInActive = 0 or isInActive Is NULL) AND   ((ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID =?)) " _
                 & "OR (ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID " _
-                & "WHERE BudgetActivity.BudgetID =?))"
+                & "WHERE BudgetActivity.BudgetID =?)))"
         oledbCmd.CommandText = m_Query
         SetQueryParameters(m_BudgetID, 2)
         m_RecordCount = oledbCmd.ExecuteScalar
@@ -200,9 +200,9 @@ Public Class ProjectControl_FromBudget
         'Two columns to hold ActivityID , billable status 
 
         'Build the query that will retrieve the mentioned values
-        m_Query = "SELECT ActivityID,ActivityBillable FROM Activity  WHERE (isInActive = 0 or isInActive Is NULL) AND  (ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID =?)) " _
+        m_Query = "SELECT ActivityID,ActivityBillable FROM Activity  WHERE (isInActive = 0 or isInActive Is NULL) AND  ((ActivityID IN(SELECT DISTINCT ActivityID FROM BudgetActivity WHERE BudgetID =?)) " _
                 & "OR (ActivityID IN(SELECT ActivityGroupDetail.ActivityID FROM BudgetActivity INNER JOIN ActivityGroupDetail ON BudgetActivity.AGID = ActivityGroupDetail.AGID " _
-                & "WHERE BudgetActivity.BudgetID =?))"
+                & "WHERE BudgetActivity.BudgetID =?)))"
 
         oledbCmd.CommandText = m_Query
         SetQueryParameters(m_BudgetID, 2)
@@ -236,9 +236,9 @@ Public Class ProjectControl_FromBudget
     End Function
 
     Private Function GetBudgetExpenses() As String(,)
-        m_Query = " SELECT Count(ExpID) FROM Expense  WHERE (isInActive = 0 or isInActive Is NULL) AND (ExpID IN(SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID =?))" _
+        m_Query = " SELECT Count(ExpID) FROM Expense  WHERE (isInActive = 0 or isInActive Is NULL) AND ((ExpID IN(SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID =?))" _
                 & "OR (ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID " _
-                & "WHERE BudgetExpense.BudgetID =?))"
+                & "WHERE BudgetExpense.BudgetID =?)))"
         oledbCmd.CommandText = m_Query
         SetQueryParameters(m_BudgetID, 2)
         m_RecordCount = oledbCmd.ExecuteScalar
@@ -259,9 +259,9 @@ Public Class ProjectControl_FromBudget
         'Two columns to hold ExpID & ExpenseBillable 
 
         'Build the query that will retrieve the mentioned values
-        m_Query = " SELECT ExpID, ExpDescription, ExpBillable FROM Expense  WHERE (isInActive = 0 or isInActive Is NULL) AND (ExpID IN(SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID =?))" _
+        m_Query = " SELECT ExpID, ExpDescription, ExpBillable FROM Expense  WHERE (isInActive = 0 or isInActive Is NULL) AND ((ExpID IN(SELECT DISTINCT ExpID FROM BudgetExpense WHERE BudgetID =?))" _
                 & "OR (ExpID IN(SELECT ExpenseGroupDetail.ExpID FROM BudgetExpense INNER JOIN ExpenseGroupDetail ON BudgetExpense.XGID = ExpenseGroupDetail.XGID " _
-                & "WHERE BudgetExpense.BudgetID =?))"
+                & "WHERE BudgetExpense.BudgetID =?)))"
         oledbCmd.CommandText = m_Query
         SetQueryParameters(m_BudgetID, 2)
 
@@ -401,6 +401,7 @@ Public Class ProjectControl_FromBudget
     Private Sub fp_getBudgetedHrsToEmpProjData(ByVal strprojectID As String,
                                                 ByVal lsBudgetID As String)
 
+        Dim rdr As OleDbDataReader = Nothing
         Try
             Dim chkbyEmployee As Boolean = False
             Dim chkbyGroup As Boolean = False
@@ -409,7 +410,6 @@ Public Class ProjectControl_FromBudget
             Dim empProdapt As OleDbDataAdapter
             Dim cmdBuilderemp As OleDbCommandBuilder
             Dim NewRow As DataRow
-            Dim rdr As OleDbDataReader
             Dim intCount As Integer
             Dim strQRY As String
             Dim errmsg As String = ""
@@ -488,6 +488,7 @@ Public Class ProjectControl_FromBudget
         Catch ex As Exception
             Return
         Finally
+            If Not rdr Is Nothing Then rdr.Close()
         End Try
 
     End Sub
