@@ -94,10 +94,13 @@ Partial Public Class br
                         If lsProvider = "JET" Then
                             lsSQL = "SELECT DISTINCT(Client.ClientID & ' |. ' & Client.ClientCompany)  as ID "
                         Else
-                            lsSQL = "SELECT DISTINCT(Client.ClientID + ' |. ' + Client.ClientCompany)  as ID "
+                            lsSQL = "SELECT DISTINCT(Client.ClientID + ' |. ' + ISNULL(Client.ClientCompany,''))  as ID "
                         End If
                         lsSQL &= " FROM Client INNER JOIN Project ON Client.ClientID = Project.ClientID  "
                         lsSQL &= " WHERE Project.EmployeeID ='" & Replace(Session("gs_UserID").ToString, "'", "''") & "' AND Project.ProjectStatus <> 'Main' "
+                        If lb_Filtered AndAlso Session("fs_ClientFilterList") <> "" Then
+                            lsSQL &= " AND (Client.ClientID IN(" & Session("fs_ClientFilterList") & ")) "
+                        End If
                     Else
                         If Session("BR_ClientListSortField") = "" Then
                             Session("BR_ClientListSortField") = "ClientID"
