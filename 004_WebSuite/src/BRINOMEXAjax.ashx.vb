@@ -680,9 +680,9 @@ Public Class BRINOMEXAjax
                 l_OleDbCommand = New OleDbCommand(l_sSQL, context.Session("cnGlobal"))
                 l_RsRateTable = l_OleDbCommand.ExecuteReader(CommandBehavior.CloseConnection)
                 While l_RsRateTable.Read()
-                    pEFSAmount = l_RsRateTable("Amount") & ""
-                    pCostRate = l_RsRateTable("ExpCost") & ""
-                    pMarkUp = l_RsRateTable("FSExpMarkup") & ""
+                    pEFSAmount = IIf(IsDBNull(l_RsRateTable("Amount")), 0, l_RsRateTable("Amount"))
+                    pCostRate = IIf(IsDBNull(l_RsRateTable("ExpCost")), 0, l_RsRateTable("ExpCost"))
+                    pMarkUp = IIf(IsDBNull(l_RsRateTable("FSExpMarkup")), 0, l_RsRateTable("FSExpMarkup"))
                     pTax1 = IIf(IsDBNull(l_RsRateTable("Tax1_Rate")), 0, l_RsRateTable("Tax1_Rate"))
                     pTax2 = IIf(IsDBNull(l_RsRateTable("Tax2_Rate")), 0, l_RsRateTable("Tax2_Rate"))
                     pTax3 = IIf(IsDBNull(l_RsRateTable("Tax3_Rate")), 0, l_RsRateTable("Tax3_Rate"))
@@ -748,7 +748,12 @@ Public Class BRINOMEXAjax
         End If
 
         If context.Session("TcSVIncomeExpenseAccountTableAJAX") Is Nothing Then
-            Dim mo_GetDataTable As WebSuite.AJAXEngine.GetDataTables = Nothing
+            Dim mo_GetDataTable As WebSuite.AJAXEngine.GetDataTables
+            If context.Session("gs_DataProvider").ToString.ToUpper = "JET" Then
+                mo_GetDataTable = New WebSuite.AJAXEngine.GetDataTables(context.Session("cnGlobal"), BQENUMS.BQWS_DataBaseType.MSAccess)
+            Else
+                mo_GetDataTable = New WebSuite.AJAXEngine.GetDataTables(context.Session("cnGlobal"), BQENUMS.BQWS_DataBaseType.SQL)
+            End If
             context.Session("TcSVIncomeExpenseAccountTableAJAX") = mo_GetDataTable.GetDataTable(WebSuite.BQENUMS.BQWS_TableName.IncomeExpenseAccount, WebSuite.BQENUMS.BQWS_Status.Active, WebSuite.BQENUMS.BQWS_CallingPage.TimeCardPage, "")
         End If
         Dim l_IncomesExpensesTable As DataTable = CType(context.Session("TcSVIncomeExpenseAccountTableAJAX"), DataTable)
