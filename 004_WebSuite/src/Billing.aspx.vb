@@ -290,8 +290,8 @@ Partial Public Class br
                     If CDec(clientRetainerUsed) > CDec(clientRetAvail) Then
                         clientRetainerUsed = "0"
                     End If
-                    retainerAmount = CDec(retAvail) + CDec(clientRetAvail)
                     clientRetAvail = CDec(clientRetAvail) - CDec(clientRetainerUsed)
+                    retainerAmount = CDec(retAvail) + CDec(clientRetAvail)
                 ElseIf CDec(retainerAmount) > CDec(retAvail) Then
                     clientRetainerUsed = fp_GetClientRetainerUsed(clientID)
                     If CDec(clientRetainerUsed) > CDec(clientRetAvail) Then
@@ -382,8 +382,8 @@ Partial Public Class br
                 End If
                 ' Splits the service amount with the ratio. Example: 1055 / 1.055 gives 1000
                 ' service and 55 tax.
-                ServiceAmt = CDec(newServAmount) / CDec(gpct)
-                serviceTaxAmt = CDec(newServAmount) - CDec(ServiceAmt)
+                ServiceAmt = (CDec(newServAmount) - CDec(fixedFeeAmt)) / CDec(gpct)
+                serviceTaxAmt = CDec(newServAmount) - CDec(fixedFeeAmt) - CDec(ServiceAmt)
 
                 ' The fixed fee is added back after the split, so no tax is taken out of it.
                 ServiceAmt = CDec(ServiceAmt) + CDec(fixedFeeAmt)
