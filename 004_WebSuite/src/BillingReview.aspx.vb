@@ -472,8 +472,8 @@ Partial Public Class br
 
                 'get date of most current invoice
                 lsTransquery = "SELECT Max(TransactionTable.InvoiceDate) AS TDate, TransactionTable.ProjectID"
-                lsTransquery = lsTransquery & " From TransactionTable Where (((TransactionTable.TransactionInvBillAmt) > 0))"
-                lsTransquery = lsTransquery & " OR (TransactionTable.InvRetainerAmtApplied > 0)"
+                lsTransquery = lsTransquery & " From TransactionTable Where ((((TransactionTable.TransactionInvBillAmt) > 0))"
+                lsTransquery = lsTransquery & " OR (TransactionTable.InvRetainerAmtApplied > 0))"
                 lsTransquery = lsTransquery & " AND (TransactionTable.IsLateFeeInvoice IS NULL OR TransactionTable.IsLateFeeInvoice = 0) "
                 lsTransquery = lsTransquery & " GROUP BY TransactionTable.ProjectID HAVING (((TransactionTable.ProjectID)='" & Replace(lsProjID, "'", "''") & "'));"
 
@@ -620,7 +620,7 @@ Partial Public Class br
 
                     End If
                 Catch ex As Exception
-
+                    Throw
                 End Try
 AddRecord:
                 lblnSkip = False
@@ -712,11 +712,16 @@ NextRecord:
             Exit Sub
 
         Catch ex As Exception
-
+            Throw
         Finally
 
+            If Not ldrAct Is Nothing AndAlso Not ldrAct.IsClosed Then
+                ldrAct.Close()
+            End If
             lds.Dispose()
-            ladpt.Dispose()
+            If Not ladpt Is Nothing Then
+                ladpt.Dispose()
+            End If
             lcmd.Dispose()
             lblnSkip = False
 
