@@ -156,6 +156,9 @@ Partial Public Class Budget
                         Catch ex As Exception
                         End Try
                     Catch ex As Exception
+                        msg = "The " + CStr(Session("Activity_CustomLabel")) + " entry could not be saved."
+                        Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert message", "<script language = javascript> alert('" & msg & "');</script>")
+                        Exit Sub
                     Finally
                         ' cmd is a page field. It is cleared after disposal so no later path
                         ' reuses a disposed command.
@@ -267,6 +270,9 @@ Partial Public Class Budget
                         lnkAddNewExp.Enabled = Session("AllowUpdate_Budget")
 
                     Catch ex As Exception
+                        msg = "The " + CStr(Session("EC_CustomLabel")) + " entry could not be saved."
+                        Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert message", "<script language = javascript> alert('" & msg & "');</script>")
+                        Exit Sub
                     Finally
                         If Not cmd Is Nothing Then
                             cmd.Dispose()
