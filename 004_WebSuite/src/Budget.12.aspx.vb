@@ -77,6 +77,8 @@ Partial Public Class Budget
 
     Private Sub GridExpense_SortCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles GridExpense.SortCommand
         Dim llstrsort As String
+        Dim loPrevOrder As Object = Session("BudgGridExp_LastSortOrder")
+        Dim loPrevOrderBy As Object = Session("fs_BudgExpOrderBy")
 
         Try
             ' Clicking the same column again flips the direction, and a new column always starts
@@ -104,7 +106,7 @@ Partial Public Class Budget
             BindGrid(GridExpense, dt)
             fp_FillAmtGridColumn("Expenses")
             ' The field is recorded only after the rebind. If an exception occurs above, the
-            ' previous field stays, but the order flag has already been changed.
+            ' previous field stays and the Catch puts back the order flag.
             Session("BudgGridExp_LastSortField") = e.SortExpression.ToString
             GridExpense.SelectedIndex = -1
 
@@ -112,12 +114,16 @@ Partial Public Class Budget
             ' session.
             gf_WriteSettings(Session("cnGlobal"), "BUDGEXP_GRID_SORTFLD", llstrsort, True, Session("gs_UserID").ToUpper)
         Catch ex As Exception
-
+            Session("BudgGridExp_LastSortOrder") = loPrevOrder
+            Session("fs_BudgExpOrderBy") = loPrevOrderBy
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Sort Error", "<script language=Javascript>alert('Unable to sort the expense list.'); </script>")
         End Try
     End Sub
 
     Private Sub gridService_SortCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles gridService.SortCommand
         Dim llstrsort As String
+        Dim loPrevOrder As Object = Session("BudgGridServ_LastSortOrder")
+        Dim loPrevOrderBy As Object = Session("fs_BudgServOrderBy")
 
         Try
             ' Clicking the same column again flips the direction, and a new column always starts
@@ -148,7 +154,9 @@ Partial Public Class Budget
 
             gf_WriteSettings(Session("cnGlobal"), "BUDGSERV_GRID_SORTFLD", llstrsort, True, Session("gs_UserID").ToUpper)
         Catch ex As Exception
-
+            Session("BudgGridServ_LastSortOrder") = loPrevOrder
+            Session("fs_BudgServOrderBy") = loPrevOrderBy
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Sort Error", "<script language=Javascript>alert('Unable to sort the service list.'); </script>")
         End Try
     End Sub
 
@@ -366,6 +374,11 @@ Partial Public Class Budget
             End If
 
         Catch ex As Exception
+            If gridService.Visible = True Then
+                txtRate.Text = 0
+                TxtCostRate.Text = 0
+            End If
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Employee Error", "<script language=Javascript>alert('Unable to load the employee details.'); </script>")
         Finally
             If Not cmd Is Nothing Then
                 cmd.Dispose()
