@@ -103,6 +103,9 @@ Partial Public Class Budget
             cmdAssign.Enabled = False
             lnkAssign.Enabled = False
 
+            lnkInvoice.Attributes.Remove("href")
+            lnkAssign.Attributes.Remove("href")
+
         End If
 
         lnkbtnshowEst.Attributes.Add("href", "javascript:OpenPageFrmBudget('../Estimate/Estimate.aspx?EstCalledFrm=Budget','Estimate')")
@@ -264,7 +267,7 @@ Partial Public Class Budget
                     fp_ExpenseCode()
                 End If
             Catch ex As Exception
-
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Employee Error", "<script language=Javascript>alert('Unable to load the employee details.'); </script>")
             Finally
                 If Not (cmd Is Nothing) Then
                     cmd.Dispose()
@@ -316,7 +319,7 @@ Partial Public Class Budget
                 End If
 
             Catch ex As Exception
-
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Employee Error", "<script language=Javascript>alert('Unable to load the employee details.'); </script>")
 
             Finally
                 If Not (cmd Is Nothing) Then
