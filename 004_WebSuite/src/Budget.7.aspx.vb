@@ -165,9 +165,9 @@ Partial Public Class Budget
                 ddStatus.SelectedValue = dreader("Status") & ""
                 ddSFS.SelectedValue = dreader("FSID") & ""
                 ddEFS.SelectedValue = dreader("FSExpID") & ""
-                ' IsLocked is turned into text and then into a Boolean. A null value gives "",
-                ' which cannot be converted, so the Catch skips the rest of the load.
-                chkApprove.Checked = dreader("IsLocked") & ""
+                ' IsLocked is turned into text and then into a Boolean. A null value leaves the
+                ' box unchecked.
+                chkApprove.Checked = Not IsDBNull(dreader("IsLocked")) AndAlso CBool(dreader("IsLocked") & "")
                 txtMiscAmt.Text = dreader("BudgetMiscAmt") & ""
             End While
             dreader.Close()
@@ -302,10 +302,9 @@ Partial Public Class Budget
             dreader = cmd.ExecuteReader()
 
             While dreader.Read()
-                ' A null hours or rate value makes CDbl("") throw. The Catch then ends the method,
-                ' so the labour total and the row amounts are not written.
-                hrs = CDbl(dreader("BAHours") & "")
-                ratecharged = CDbl(dreader("BARate") & "")
+                ' A null hours or rate value counts as 0, as the tax rates do.
+                hrs = IIf(IsDBNull(dreader("BAHours")), 0, dreader("BAHours") & "")
+                ratecharged = IIf(IsDBNull(dreader("BARate")), 0, dreader("BARate") & "")
 
                 Tax1_Rate = IIf(IsDBNull(dreader("BATax1_Rate")), 0, dreader("BATax1_Rate") & "")
                 Tax2_Rate = IIf(IsDBNull(dreader("BATax2_Rate")), 0, dreader("BATax2_Rate") & "")
@@ -378,7 +377,7 @@ Partial Public Class Budget
                         ltax2_Rate = IIf(IsDBNull(foundRows(0)("BATax2_Rate")), 0, foundRows(0)("BATax2_Rate"))
                         ltax3_Rate = IIf(IsDBNull(foundRows(0)("BATax3_Rate")), 0, foundRows(0)("BATax3_Rate"))
                         rowtotal = 0
-                        rowtotal = foundRows(0)("BARate") * foundRows(0)("BAHours")
+                        rowtotal = IIf(IsDBNull(foundRows(0)("BARate")), 0, foundRows(0)("BARate")) * IIf(IsDBNull(foundRows(0)("BAHours")), 0, foundRows(0)("BAHours"))
                         ' This must give the same result as the running total in
                         ' fp_FillServiceGrid, or the row amounts will not add up to the labour
                         ' total.
@@ -395,16 +394,16 @@ Partial Public Class Budget
 
                         foundRows = dtRate.Select("BEID='" & GridExpense.Items(row).Cells(0).Text & "'")
                         gcostcharged = 0
-                        gcostcharged = foundRows(0)("BEUnits") * foundRows(0)("BEAmt")
+                        gcostcharged = IIf(IsDBNull(foundRows(0)("BEUnits")), 0, foundRows(0)("BEUnits")) * IIf(IsDBNull(foundRows(0)("BEAmt")), 0, foundRows(0)("BEAmt"))
 
-                        If foundRows(0)("BEMarkup") <> 0 Then
+                        If Not IsDBNull(foundRows(0)("BEMarkup")) AndAlso foundRows(0)("BEMarkup") <> 0 Then
                             gcostcharged = gcostcharged + (gcostcharged * (foundRows(0)("BEMarkup") / 100))
                         End If
 
                         ' This must give the same result as the running total in
                         ' fp_FillExpenseGrid, or the row amounts will not add up to the expense
                         ' total.
-                        gcostcharged = gcostcharged + (gcostcharged * (foundRows(0)("BETax1_Rate") / 100)) + (gcostcharged * (foundRows(0)("BETax2_Rate") / 100) + (gcostcharged * (foundRows(0)("BETax3_Rate") / 100)))
+                        gcostcharged = gcostcharged + (gcostcharged * (IIf(IsDBNull(foundRows(0)("BETax1_Rate")), 0, foundRows(0)("BETax1_Rate")) / 100)) + (gcostcharged * (IIf(IsDBNull(foundRows(0)("BETax2_Rate")), 0, foundRows(0)("BETax2_Rate")) / 100) + (gcostcharged * (IIf(IsDBNull(foundRows(0)("BETax3_Rate")), 0, foundRows(0)("BETax3_Rate")) / 100)))
                         fp_SetTemplateCellValue("GridExpense", row, "txtAmountExp", gcostcharged)
                     Next
             End Select
@@ -467,12 +466,12 @@ Partial Public Class Budget
             cmd.Parameters.AddWithValue("@BudgetID", ddBudgetId.SelectedValue.ToString())
             dreader = cmd.ExecuteReader
             While dreader.Read()
-                Unit = CDbl(dreader("BEUnits") & "")
-                charged = CDbl(dreader("BEAmt") & "")
-                Markup = CDbl(dreader("BEMarkup") & "")
-                Tax1_Rate = CDbl(dreader("BETax1_Rate") & "")
-                Tax2_Rate = CDbl(dreader("BETax2_Rate") & "")
-                Tax3_Rate = CDbl(dreader("BETax3_Rate") & "")
+                Unit = IIf(IsDBNull(dreader("BEUnits")), 0, dreader("BEUnits") & "")
+                charged = IIf(IsDBNull(dreader("BEAmt")), 0, dreader("BEAmt") & "")
+                Markup = IIf(IsDBNull(dreader("BEMarkup")), 0, dreader("BEMarkup") & "")
+                Tax1_Rate = IIf(IsDBNull(dreader("BETax1_Rate")), 0, dreader("BETax1_Rate") & "")
+                Tax2_Rate = IIf(IsDBNull(dreader("BETax2_Rate")), 0, dreader("BETax2_Rate") & "")
+                Tax3_Rate = IIf(IsDBNull(dreader("BETax3_Rate")), 0, dreader("BETax3_Rate") & "")
 
                 If Not IsDBNull(Markup) Then
                     Mrate = Markup / 100
