@@ -43,10 +43,11 @@ Partial Public Class Budget
     Protected Sub GridExpense_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles GridExpense.PageIndexChanged
         Try
             ' The page index must be set before the refill so the grid binds the new page. Errors
-            ' are swallowed and leave the grid as it was.
+            ' are reported to the user and leave the grid as it was.
             GridExpense.CurrentPageIndex = e.NewPageIndex
             fp_FillExpenseGrid()
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Error Message", "<script language=Javascript> alert('Unable to load the requested page of expense lines.'); </script>")
         Finally
         End Try
     End Sub
@@ -157,6 +158,7 @@ Partial Public Class Budget
             End If
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Error Message", "<script language=Javascript> alert('Unable to load the selected expense line.'); </script>")
         Finally
             ' The reader and command are class fields. They are closed, disposed and cleared
             ' whether or not the load failed.
@@ -281,6 +283,7 @@ Partial Public Class Budget
             End If
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Error Message", "<script language=Javascript> alert('Unable to load the selected activity line.'); </script>")
         Finally
             If Not dreader Is Nothing Then
                 dreader.Close()
