@@ -11,7 +11,7 @@ Partial Public Class Budget
     ''' <summary>
     ''' Saves the budget header, then updates the selected activity or expense line when the page is
     ''' in an edit mode, refreshes both grids and the total, and resets the mode. Any error is
-    ''' swallowed, so the user gets no message.
+    ''' reported to the user in an alert.
     ''' </summary>
     Private Sub fp_UpdateBudget()
             Dim sMessage As String
@@ -257,7 +257,7 @@ Partial Public Class Budget
                 Session("BudgetMode") = ""
          
             Catch ex As Exception
-            
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Budget), "Alert message", "<script language = javascript> alert('The changes could not be saved.');</script>")
             Finally
                 ' cmd is a shared field, so it is released here and set to Nothing whether or not
                 ' the update succeeded.
@@ -271,7 +271,7 @@ Partial Public Class Budget
         
         ''' <summary>
         ''' Writes the header fields and miscellaneous amount to the Budget row chosen in the
-        ''' dropdown. Errors are swallowed here, so the caller cannot tell whether the write failed.
+        ''' dropdown. Errors are passed on to the caller, so it can tell whether the write failed.
         ''' </summary>
         Private Sub fp_UpdateExistingBudget()
             Dim lApprove As Short
@@ -316,7 +316,7 @@ Partial Public Class Budget
                 cmd.Parameters.AddWithValue("@BudgetID", ddBudgetId.SelectedValue)
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
-            
+                Throw
             End Try
             
         End Sub
