@@ -87,16 +87,17 @@ Partial Public Class Client_ChangeClientAddress
         txtFax.Text = gf_FormatPhoneNumber2(drToUse.Item("ClientFax") & "", CStr(ViewState("ClientDetFaxFrmt")), "Phone")
         txtCliMobile.Text = gf_FormatPhoneNumber2(drToUse.Item("MobileNumber") & "", CStr(ViewState("ClientDetMobileFrmt")), "Phone")
 
-        drToUse.Close()
       End If
+      drToUse.Close()
 
       drToUse = Nothing
       cmdToExecute.Dispose()
       cmdToExecute = Nothing
 
     Catch ex As Exception
+      Me.Page.ClientScript.RegisterStartupScript(GetType(Client_ChangeClientAddress), "LoadClientError", "alert('The client data could not be loaded completely.');", True)
     Finally
-
+      If drToUse IsNot Nothing Then drToUse.Close()
     End Try
 
   End Sub
@@ -174,6 +175,8 @@ Partial Public Class Client_ChangeClientAddress
       Session("ChangeClientAddressTableAjax") = ClientDr
 
     Catch ex As Exception
+      Session("ChangeClientAddressTableAjax") = Nothing
+      Me.Page.ClientScript.RegisterStartupScript(GetType(Client_ChangeClientAddress), "LoadClientListError", "alert('The client list could not be loaded.');", True)
     Finally
 
     End Try
