@@ -41,10 +41,12 @@ Partial Class ChangeID
                     lsSql = lsSql & "WHERE EmployeeID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
                     gf_ExecuteQuery((CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection)), lsSql)
                     sBQTableName = "Employee"
-                    lsSql = "UPDATE Employee "
-                    lsSql = lsSql & "SET EmpManager = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
-                    lsSql = lsSql & "WHERE (EmpManager = '" & gf_CleanString(Trim(txtOldID.Text)) & "');"
-                    gf_ExecuteQuery((CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection)), lsSql)
+                End If
+                lsSql = "UPDATE Employee "
+                lsSql = lsSql & "SET EmpManager = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
+                lsSql = lsSql & "WHERE (EmpManager = '" & gf_CleanString(Trim(txtOldID.Text)) & "');"
+                gf_ExecuteQuery((CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection)), lsSql)
+                If chkMerge.Checked = False Then
 
                     lsSql = "UPDATE Employee "
                     lsSql = lsSql & "SET LoginID = '" & gf_CleanString(gf_ValidateID("Employee",
@@ -286,16 +288,22 @@ Partial Class ChangeID
                 lsSql = "UPDATE ToDoTable "
                 lsSql = lsSql & "SET LinkedRecordID = '" & gf_CleanString(Trim(Me.txtNewID.Text)) & "' "
                 lsSql = lsSql & "WHERE LinkedRecordID = '" & gf_CleanString(Trim(Me.txtOldID.Text)) & "' "
-                lsSql = lsSql & " AND EntryType = " & 6 & ";"
+                If SelectIDtoChange.SelectedValue = "Vendor" Then
+                    lsSql = lsSql & " AND EntryType = " & enTables.Vendor & ";"
+                Else
+                    lsSql = lsSql & " AND EntryType = " & enTables.Employee & ";"
+                End If
                 gf_ExecuteQuery((CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection)), lsSql)
 
             Else
 
                 sBQTableName = "EmployeeGroup"
-                lsSql = "UPDATE EmployeeGroup "
-                lsSql = lsSql & "SET EGID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
-                lsSql = lsSql & "WHERE EGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
-                gf_ExecuteQuery((CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection)), lsSql)
+                If chkMerge.Checked = False Then
+                    lsSql = "UPDATE EmployeeGroup "
+                    lsSql = lsSql & "SET EGID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
+                    lsSql = lsSql & "WHERE EGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
+                    gf_ExecuteQuery((CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection)), lsSql)
+                End If
                 lsSql = "UPDATE BudgetActivity "
                 lsSql = lsSql & "SET EGID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
                 lsSql = lsSql & "WHERE EGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "';"
@@ -322,8 +330,13 @@ Partial Class ChangeID
                 gf_ExecuteQuery((CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection)), lsSql)
             End If
             If chkMerge.Checked = True Then
-                lsSql = "DELETE FROM Employee "
-                lsSql = lsSql & "WHERE (EmployeeID = '" & gf_CleanString(Trim(txtOldID.Text)) & "');"
+                If fb_IsGroup = False Then
+                    lsSql = "DELETE FROM Employee "
+                    lsSql = lsSql & "WHERE (EmployeeID = '" & gf_CleanString(Trim(txtOldID.Text)) & "');"
+                Else
+                    lsSql = "DELETE FROM EmployeeGroup "
+                    lsSql = lsSql & "WHERE (EGID = '" & gf_CleanString(Trim(txtOldID.Text)) & "');"
+                End If
                 gf_ExecuteQuery((CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection)), lsSql)
             End If
             '*** update the report query tables (primary and join)
