@@ -391,7 +391,11 @@ Partial Public Class ChangeID
             End If
 
 
-            fs_UpdateQueryTable("ExpID", Trim(txtOldID.Text), Trim(txtNewID.Text))
+            If fb_IsGroup = False Then
+                fs_UpdateQueryTable("ExpID", Trim(txtOldID.Text), Trim(txtNewID.Text))
+            Else
+                fs_UpdateQueryTable("XGID", Trim(txtOldID.Text), Trim(txtNewID.Text))
+            End If
 
 
             If fb_IsGroup = False Then
