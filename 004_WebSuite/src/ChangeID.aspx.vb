@@ -253,13 +253,12 @@ Partial Public Class ChangeID
 
                         ' This reuses the key set just above, so after this line ViewState holds
                         ' only the manager setting. SQL AND binds tighter than OR, so this OR
-                        ' clause is joined to the whole preceding filter and its rows are not
-                        ' limited by the IsSub test.
+                        ' clause repeats the IsSub test to keep its rows limited by it.
                         ViewState("giEmployee_SkipEmployeeControl") = gf_GetSingleSecuritySetting(9, 12, 13)
                         If ViewState("giEmployee_SkipEmployeeControl") <> False Then
                             ' The manager ? comes after the self ? in the SQL, and its value is
                             ' added second to match, since OLE DB binds placeholders by position.
-                            fs_SQL = fs_SQL + " OR EmpManager = ?"
+                            fs_SQL = fs_SQL + " OR (EmpManager = ? AND (IsSub IS NULL OR IsSub = 0))"
                             lo_Params.Add(Session("gs_UserID") & "")
                         End If
 
@@ -297,6 +296,8 @@ Partial Public Class ChangeID
                                 Session("SelectedID") = Nothing
                                 imgListOld.Attributes.Remove("onclick")
                                 Exit Sub
+                            Else
+                                txtNewID.MaxLength = f_dsCommon.Tables("Emp").Columns("EmployeeID").MaxLength
                             End If
                         End If
                         'clear merge ID box
