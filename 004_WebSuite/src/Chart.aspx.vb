@@ -44,6 +44,14 @@ Public Class Chart
         iMangID = Request.QueryString("ID") & ""
         iMangID = Replace(iMangID, "'", "''")
 
+        If Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR" And String.Compare(iMangID, strUserID, True) <> 0 Then
+            If CDbl(gf_ExecuteQueryScalar("SELECT COUNT(*) FROM Employee " & _
+                "WHERE EmployeeID='" & iMangID & "' AND EmpManager='" & strUserID & "'", _
+                Session("cnGlobal"), "")) = 0 Then
+                Exit Sub
+            End If
+        End If
+
         strSQL = ""
 
         If iCount = 0 And Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR" Then
