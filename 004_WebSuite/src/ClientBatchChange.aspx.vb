@@ -65,6 +65,11 @@ Public Class ClientBatchChange
                 cmdSave.Enabled = False
                 lnkSave.Enabled = False
             End If
+        Else
+            optClientGroup.Enabled = False
+            txtClientGroup.Enabled = False
+            cmdSave.Enabled = False
+            lnkSave.Enabled = False
         End If
 
     End Sub
@@ -215,7 +220,10 @@ Public Class ClientBatchChange
             lo_DatarowNew = Nothing
 
         Catch ex As Exception
-            lo_DataTable.Dispose()
+            gp_ExceptionHandler(ex)
+            If lo_DataTable IsNot Nothing Then
+                lo_DataTable.Dispose()
+            End If
             lo_DataTable = Nothing
             lo_DatarowNew = Nothing
 
@@ -231,6 +239,11 @@ Public Class ClientBatchChange
 
     Private Sub fp_ApplyBatchChange()
         'An alternative would have been Multiselect Listbox.
+        If Session("AllowToUse_Client") = False Or Session("AllowUpdate_Client") = False Or _
+            (optClientGroup.Checked And Session("AllowGroupUpdate_Client") = False) Then
+            Alert.Show("You do not have permission to change " & Session("Client_CustomLabel") & "(s)", "alert")
+            Exit Sub
+        End If
         If optClients.Checked Then
             ' The check relies on the "Not Set" text, not on the grid ticks.
             If txtClientSelections.Text.Trim = "Not Set" Then
@@ -267,6 +280,10 @@ Public Class ClientBatchChange
                         lo_Params.Add(gridClient.Items(li_Cntr).Cells(1).Text.Trim)
                     End If
                 Next
+                If lo_Params.Count = 0 Then
+                    Alert.Show("Please select " & Session("Client_CustomLabel") & "(s) to be changed", "alert")
+                    Exit Sub
+                End If
                 ' Drops the trailing comma from the placeholder list. For example, two ticked rows
                 ' give "SELECT Client.* FROM Client WHERE ClientID IN (?,?)".
                 lstr_SQL = lstr_Command.ToString.Substring(0, lstr_Command.ToString.Length - 1) & ")"
@@ -383,11 +400,11 @@ Public Class ClientBatchChange
                     ldt_Clients.Rows(li_Cntr)("ClientMainFax") = txtMainConFax.Text.Trim
                 End If
 
-                If chkPaymentTerm.Checked = True And ddClientTerm.SelectedIndex <> -1 Then
+                If chkPaymentTerm.Checked = True And ddClientTerm.SelectedIndex > 0 Then
                     ldt_Clients.Rows(li_Cntr)("TermID") = ddClientTerm.SelectedValue.ToString
                 End If
 
-                If chkCurrency.Checked = True And ddClientCurrency.SelectedIndex <> -1 Then
+                If chkCurrency.Checked = True And ddClientCurrency.SelectedIndex > 0 Then
                     ldt_Clients.Rows(li_Cntr)("CurrencyID") = ddClientCurrency.SelectedValue.ToString
                 End If
 
