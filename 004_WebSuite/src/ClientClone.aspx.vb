@@ -225,8 +225,11 @@ Partial Class ClientClone
             Catch ex As Exception
             End Try
 
-        Catch ex As Exception
+        Catch ex As IndexOutOfRangeException
             Page.ClientScript.RegisterClientScriptBlock(GetType(ClientClone), "Alert Message", "<script language=Javascript> alert('Status: Record used for Cloning is not available in the BillQuick Database. It may be deleted by another user.') </script>")
+        Catch ex As Exception
+            Dim sMsg As String = ex.Message.Replace("\", "\\").Replace("'", "\'").Replace(vbCr, " ").Replace(vbLf, " ").Replace("<", " ")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ClientClone), "Alert Message", "<script language=Javascript> alert('Status: The clone could not be completed and may be incomplete. " & sMsg & "') </script>")
         Finally
             ' Runs on every path, including the early validation exits, so the clone box is always
             ' left empty.
@@ -248,6 +251,7 @@ Partial Class ClientClone
             End If
 
         Catch ex As Exception
+            Throw
         Finally
             oCmd.Dispose()
         End Try
