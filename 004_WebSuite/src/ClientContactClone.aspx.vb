@@ -153,7 +153,7 @@ Public Class ClientContactClone
             End If
 
         Catch ex As Exception
-
+            Throw
         Finally
 
             dbcmdCount.Dispose()
