@@ -7,10 +7,10 @@ Public Class ClientHistory
     Dim fs_MaxRecords As Integer
     Dim sortField As String = String.Empty
     ''' <summary>
-    ''' Shared, so one value serves every request and every user of the application, and each sort
-    ''' click flips it for all of them.
+    ''' Sort direction for this page. It is kept in ViewState between postbacks, so each user's sort
+    ''' clicks flip only their own direction.
     ''' </summary>
-    Private Shared toggle As Boolean
+    Private toggle As Boolean
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
@@ -44,12 +44,13 @@ Public Class ClientHistory
 
         grdClientHistory.ShowFooter = True
 
+        ' fs_MaxRecords is set on every request, so postbacks pass the configured limit to
+        ' gf_GetDataTable as well.
+        fs_MaxRecords = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), ("MAX_RECORDS"), Session("MaximumRecords"), False, "")
+
         If Not (Page.IsPostBack) Then
 
             Call gp_FillNumofGridRowsDropdown(ddRows)
-            ' This is the only place fs_MaxRecords is set, so on postbacks it keeps its default of
-            ' 0 when passed to gf_GetDataTable.
-            fs_MaxRecords = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), ("MAX_RECORDS"), Session("MaximumRecords"), False, "")
 
             ' The total must be reset before the fill, because fp_FillHistoryGrid adds to it.
             Session("TotAmt") = 0
@@ -156,7 +157,7 @@ Public Class ClientHistory
                 For i = 0 To ld_dt.Rows.Count - 1
                     ' The sum is kept in Session because postbacks do not add to it again, and
                     ' Page_Load shows the stored value on every request.
-                    Session("TotAmt") = Session("TotAmt") + ld_dt.Rows(i)("Amount")
+                    If Not IsDBNull(ld_dt.Rows(i)("Amount")) Then Session("TotAmt") = Session("TotAmt") + ld_dt.Rows(i)("Amount")
                 Next
             Else
                 ld_dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), ls_SQl, PageNumber, ddRows.SelectedValue, fs_MaxRecords, False)
@@ -168,19 +169,21 @@ Public Class ClientHistory
             ' column replaces this default entirely.
             ld_dv.Sort = "Invoice, TranDate"
             If sortField <> "" Then
+                toggle = ViewState("toggle") IsNot Nothing AndAlso CBool(ViewState("toggle"))
                 If toggle Then
                     ld_dv.Sort = sortField & " DESC "
                 Else
                     ld_dv.Sort = sortField & " ASC "
                 End If
                 toggle = Not toggle
+                ViewState("toggle") = toggle
             End If
 
             grdClientHistory.DataSource = ld_dv
             grdClientHistory.DataBind()
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ClientHistory), "Alert Message", "<script language=Javascript> alert('The history could not be loaded.'); </script>")
         End Try
 
     End Sub
@@ -204,7 +207,7 @@ Public Class ClientHistory
     End Sub
 
     Protected Sub grdClientHistory_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles grdClientHistory.ItemDataBound
-        If e.Item.Cells(0).Text = "Invoice" Then
+        If e.Item.Cells(0).Text.Trim() = "Invoice" Then
             e.Item.BackColor = Drawing.Color.AliceBlue
         End If
 
