@@ -172,7 +172,7 @@ Partial Public Class Client_Edit
             vInsertCString = vInsertCString & "DefaultGroupID = ?,"
             vCmdObj.Parameters.AddWithValue("@DefaultGroupID", txtClientDefaultGroup.Text)
 
-            If txtMsgOnInvoice.Text.Length > 255 Then txtMsgOnInvoice.Text = txtMsgOnInvoice.Text.Substring(0, 254)
+            If txtMsgOnInvoice.Text.Length > 255 Then txtMsgOnInvoice.Text = txtMsgOnInvoice.Text.Substring(0, 255)
 
             vInsertCString = vInsertCString & mdlGProc.gf_AppendSQLUpdateString("MessageOnInvoice", mdlGProc.gf_CleanString(txtMsgOnInvoice.Text.Replace("'", "")), "String", Session("gs_DataProvider")) & ""
             vInsertCString = vInsertCString + " WHERE ClientID = ?;"
@@ -187,6 +187,7 @@ Partial Public Class Client_Edit
             End Try
             If (chkAutoAdd.Checked And txtProjCode.Text = "") Then
                 Page.ClientScript.RegisterClientScriptBlock(Me.GetType, "Alert Message", "<script language=Javascript> alert('You have chosen to create a new Project for this client automatically. This operation can not be completed if the Project Code is blank.'); </script>")
+                fp_UpdateInactiveClientProjects(Request.Form("Hidden1"))
                 Exit Sub
             Else
                 'added for changes in project tab
@@ -390,8 +391,8 @@ Partial Public Class Client_Edit
         fp_ControlAttributesClientDetails()
         If cmdUpdate.Enabled = True Then
             'Code to open the Contact popup
-            cmdContact.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Client/ClientContact.aspx?cliID=" & txtCliID.Text & "','ClientContact','status=0,top=70,left=70,toolbar=0,height=560,scrollbars=1,resizable=0,width=960');Nwnd.focus();return false;")
-            LnkContact.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Client/ClientContact.aspx?cliID=" & txtCliID.Text & "','ClientContact','status=0,top=70,left=70,toolbar=0,height=560,scrollbars=1,resizable=0,width=960');Nwnd.focus();return false;")
+            cmdContact.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Client/ClientContact.aspx?cliID=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(txtCliID.Text)) & "','ClientContact','status=0,top=70,left=70,toolbar=0,height=560,scrollbars=1,resizable=0,width=960');Nwnd.focus();return false;")
+            LnkContact.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Client/ClientContact.aspx?cliID=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(txtCliID.Text)) & "','ClientContact','status=0,top=70,left=70,toolbar=0,height=560,scrollbars=1,resizable=0,width=960');Nwnd.focus();return false;")
         Else
             cmdContact.Attributes.Remove("onclick")
             LnkContact.Attributes.Remove("onclick")
