@@ -21,6 +21,8 @@ Partial Public Class Client_Edit
             ' permission.
             Page.ClientScript.RegisterStartupScript(GetType(Client_Edit), "Alert Message", "<script language=Javascript>alert('You do not have Permission to Add new project'); </script>")
             chkAutoAdd.Checked = False
+            chkAutoAdd.Style.Add("top", "61px")
+            Me.pnlAddNewProj.Visible = False
             Exit Sub
         End If
 
