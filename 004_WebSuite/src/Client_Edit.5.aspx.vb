@@ -371,7 +371,7 @@ Partial Class Client_Edit
                 If wStrProcessMsg <> "False" Then
                     ' ASP.NET registers a script block only once per type and key pair. Both
                     ' blocks share one type, so their keys must differ.
-                    Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> alert('" & wStrProcessMsg & "' ); </script>")
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(wStrProcessMsg) & "' ); </script>")
                 End If
             Else
                 '2. We want to open the crystal control on a tab
