@@ -660,9 +660,9 @@ Partial Public Class Client_Edit
         lblExtraExpBilled.Text = FormatCurrency(TotExtraExpBilledAmt, gs_DecimalPlacesForAmounts)
         lblTotalExpBilled.Text = FormatCurrency(TotExpBilledAmt, gs_DecimalPlacesForAmounts)
         lblTotalBilled.Text = FormatCurrency(TotServicesBilled + TotExpBilledAmt, gs_DecimalPlacesForAmounts)
-        ' This reads back the text of lblNetAmtBilled and lblRetainerAvail, so it must stay below
-        ' the lines that set them. Otherwise it would parse the initial zero or a stale value.
-        lblTotAmtBilled.Text = FormatCurrency(CDec(lblNetAmtBilled.Text) + (CDec(TotPayAmt) - CDec(lblRetainerAvail.Text)) - ResultPayAmt, gs_DecimalPlacesForAmounts)
+        ' This reads back the text of lblNetAmtBilled, so it must stay below
+        ' the line that sets it. Otherwise it would parse the initial zero or a stale value.
+        lblTotAmtBilled.Text = FormatCurrency(CDec(lblNetAmtBilled.Text), gs_DecimalPlacesForAmounts)
         lblServicesUnbilled.Text = FormatCurrency(TotBilledAmount, gs_DecimalPlacesForAmounts)
         lblExtraServicesUnbilled.Text = FormatCurrency(TotTEXTBill, gs_DecimalPlacesForAmounts)
         lblTotalServicesUnbilled.Text = FormatCurrency(TotServUnbilled, gs_DecimalPlacesForAmounts)
@@ -687,6 +687,7 @@ PROC_ERR:
         End If
 
         On Error Resume Next
+        If rdoQuerys IsNot Nothing Then rdoQuerys.Close()
         cmdQuerys = Nothing
 
     End Sub
