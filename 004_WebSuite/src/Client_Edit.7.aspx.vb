@@ -81,7 +81,7 @@ Partial Public Class Client_Edit
             drTerms = Nothing
 
         Catch ex As Exception
-            dtTerms.Dispose()
+            If dtTerms IsNot Nothing Then dtTerms.Dispose()
             dtTerms = Nothing
             drTerms = Nothing
 
@@ -460,7 +460,7 @@ Partial Public Class Client_Edit
             lcProjCount = New OleDbCommand("SELECT Count(*) FROM Project WHERE ClientID = ?;", CType(Session("cnGlobal"), OleDbConnection))
             lcProjCount.Parameters.AddWithValue("@ClientID", Trim(Session("cClientID")))
             ' The count is stored in a Short, so more than 32767 projects overflows. The Catch
-            ' then swallows it and no delete is attempted.
+            ' then reports it and no delete is attempted.
             lnProject = lcProjCount.ExecuteScalar()
 
 
@@ -487,9 +487,10 @@ Partial Public Class Client_Edit
                 End If
             End If
         Catch ex As Exception
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Alert Message", "<script language=Javascript>alert('The client could not be deleted.');</script>")
         Finally
             ' This Finally always runs fp_CancelCP, so the buttons are reset whether the client
-            ' was deleted, the delete was blocked by projects, or an error was swallowed.
+            ' was deleted, the delete was blocked by projects, or an error was reported.
             lcProjCount.Dispose()
             lcProjCount = Nothing
             lnResult = 0
