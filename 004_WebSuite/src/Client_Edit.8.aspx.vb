@@ -272,6 +272,7 @@ Partial Public Class Client_Edit
                     End If
                 End If
             Catch Ex As Exception
+                ClientScript.RegisterStartupScript(Me.GetType(), "ClientLoadError", "alert('The client record could not be loaded completely. Please check the values shown before saving.');", True)
             Finally
                 ' This close covers a failure before the reader was closed in the normal path.
                 If lds_CommError Is Nothing = False Then
