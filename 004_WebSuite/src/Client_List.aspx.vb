@@ -543,6 +543,7 @@ Public Class Client
 
             fp_BindGrid(gridClient, dt)
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Client), "Alert Message", "<script language=Javascript> alert('The client list could not be loaded.'); </script>")
         Finally
             strClientTemp = Nothing
             strOrderBy = Nothing
@@ -775,11 +776,11 @@ Public Class Client
                 ' is false for a click and true for a hover.
                 e.Item.Attributes.Add("onclick", "javascript:" & _
                                       "SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), Image).ClientID & _
-                                      "','" & e.Item.Cells(2).Text & "',event,false);")
+                                      "','" & System.Web.HttpUtility.JavaScriptStringEncode(e.Item.Cells(2).Text) & "',event,false);")
 
                 e.Item.Attributes.Add("onmouseover", "javascript:" & _
                                       "SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), Image).ClientID & _
-                                      "','" & e.Item.Cells(2).Text & "',event,true);")
+                                      "','" & System.Web.HttpUtility.JavaScriptStringEncode(e.Item.Cells(2).Text) & "',event,true);")
                 e.Item.Style("cursor") = "hand"
                 e.Item.ToolTip = "Click to select multiple rows or use CTRL+hover to select rows in a sequence"
             Else
@@ -789,7 +790,7 @@ Public Class Client
 
             End If
         End If
-        If e.Item.Cells(5).Text = "InActive" Then
+        If e.Item.DataItem IsNot Nothing AndAlso DataBinder.Eval(e.Item.DataItem, "Status") & "" = "InActive" Then
             e.Item.ToolTip = "InActive"
             e.Item.ForeColor = System.Drawing.Color.FromArgb(0, 128, 128, 128)
         End If
@@ -880,6 +881,7 @@ Public Class Client
                 End If
             Else
                 strSort = "Client." & e.SortExpression.ToString & " ASC"
+                Session("fs_ClieLastSortOrder") = "ASC"
             End If
 
             ' The sort column is also the search column, because FindID filters on ClieSortField.
@@ -1007,6 +1009,7 @@ Public Class Client
                 End If
             End If
         Catch sqlEx As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Client), "Alert Message", "<script language=Javascript> alert('The client could not be deleted.'); </script>")
         Finally
             cmd.Dispose()
             cmd = Nothing
@@ -1063,14 +1066,12 @@ Public Class Client
                 If intCount = 0 Then
                     commandCPCount.Dispose()
                     Page.ClientScript.RegisterClientScriptBlock(GetType(Client), "Alert Message", "<script language=Javascript> alert('Your search did not return any data. Please enter correct search value. To display data without any search criterion, leave the search box blank and click on Find.'); </script>")
-                    Session("fs_CliesSQL") = Session("fs_ClieSelect") & Session("fs_ClieOrderBy") & ";"
-                    gridClient.CurrentPageIndex = 0
-                    dt = gf_GetDataTable(Session("cnGlobal"), Session("fs_CliesSQL"), 0, ddRows.SelectedValue, Session("MaximumRecords"))
-                    fp_RefreshGrid(dt, False, gridClient.CurrentPageIndex)
+                    fp_PopulateClientGrid(0)
                     gridClient.SelectedIndex = -1
                     Exit Sub
                 Else
                     gridClient.VirtualItemCount = intCount
+                    Session("ClientVirtualCount") = intCount
                 End If
                 Session("fs_CliesSQL") = Session("fs_ClieSelect") & Session("fs_ClieWhere") & Session("fs_ClieOrderBy") & ";"
                 gridClient.CurrentPageIndex = 0
@@ -1138,6 +1139,7 @@ Public Class Client
 
 	Protected Sub chk_Status_CheckedChanged(sender As Object, e As System.EventArgs) Handles chk_Status.CheckedChanged
 		gridClient.CurrentPageIndex = 0
+		Session("fs_ClieWhere") = ""
 
 		fp_PopulateClientGrid(gridClient.CurrentPageIndex)
 
