@@ -306,7 +306,7 @@ Partial Public Class CollectionInvoices
                 ddPTOPeriod.Text = "As Of"
                 txtDateFrom1.Text = CStr(Session("gd_FromDate"))
                 If txtDateTo1.Text = "" Then
-                    txtDateTo.Text = Now.ToShortDateString()
+                    txtDateTo1.Text = Now.ToShortDateString()
                 End If
             End If
         End If
