@@ -42,6 +42,11 @@ Partial Public Class CollectionInvoices
             txtDateTo1.Text = txtDateFrom1.Text
         End If
 
+        If txtDateFrom1.Text = "" Then
+            Alert.Show("please enter a date.", "alert")
+            Exit Sub
+        End If
+
         Dim sDate1 As String = MakeUSDATE(CDate(txtDateFrom1.Text), False)
         Dim sDate2 As String = MakeUSDATE(CDate(txtDateTo1.Text), False)
 
@@ -157,7 +162,7 @@ Partial Public Class CollectionInvoices
         sql &= " Max(TransactionTable.TransactionInvBillAmt) as cMaxAmt, Max(TransactionTable.EmployeeID) as [Emp ID],"
         sql &= "Min(TransactionTable.TransactionJointInv) AS TransactionJointInv, "
         If Session("gs_DataProvider").ToUpper() = "SQL" Then
-            sql &= "SUM(TransactionTable.TransactionPayAmtApplied) as Paid,Sum(TransactionTable.TransactionInvBillAmt) - SUM(CASE WHEN TransactionTable.TransactionPayAmtApplied IS NULL THEN 0 ELSE TransactionTable.TransactionPayAmtApplied END) AS Balance, Max(Project.ProjectInvoiceType) AS InvType, Max(Project.ProjectMIType) "
+            sql &= "SUM(CASE WHEN TransactionTable.TransactionPayAmtApplied IS NULL THEN 0 ELSE TransactionTable.TransactionPayAmtApplied END) as Paid,Sum(TransactionTable.TransactionInvBillAmt) - SUM(CASE WHEN TransactionTable.TransactionPayAmtApplied IS NULL THEN 0 ELSE TransactionTable.TransactionPayAmtApplied END) AS Balance, Max(Project.ProjectInvoiceType) AS InvType, Max(Project.ProjectMIType) "
         Else
             sql &= "Sum(IIf(TransactionTable.TransactionPayAmtApplied Is NULL, 0, TransactionTable.TransactionPayAmtApplied)) AS Paid,Sum(TransactionTable.TransactionInvBillAmt) - Sum(IIf(TransactionTable.TransactionPayAmtApplied Is NULL, 0, TransactionTable.TransactionPayAmtApplied))  AS  Balance, Max(Project.ProjectInvoiceType) AS InvType, Max(Project.ProjectMIType) "
         End If
