@@ -56,11 +56,12 @@ Partial Class CollectionInvoices
 
             'must use dtIR to apply color code on page refresh
             'otherwise Color is LOST
-            Dim drv() As DataRow = dtIR.Select("Row=" & gridIR.Items(lngCtr).Cells(27).Text)
+            Dim drv() As DataRow = Nothing
+            drv = dtIR.Select("Row=" & gridIR.Items(lngCtr).Cells(27).Text)
 
             'To show the voided invoice color,checked the IsVoid value 
             Dim chkBoxIsVoid As CheckBox = gridIR.Items(lngCtr).FindControl("chkIsVoid")
-            If chkBoxIsVoid.Checked Then
+            If chkBoxIsVoid IsNot Nothing AndAlso chkBoxIsVoid.Checked Then
                 gridIR.Items(lngCtr).ForeColor = gColor_DefaultGridRowTextColor
             End If
 
@@ -77,7 +78,7 @@ Partial Class CollectionInvoices
 
             ' This check runs after the void check, so a billed row that is also void shows the
             ' billed colour.
-            If drv(0)("TransactionInvSendBill") & "" = "B" Then
+            If drv IsNot Nothing AndAlso drv.Length > 0 AndAlso drv(0)("TransactionInvSendBill") & "" = "B" Then
                 gridIR.Items(lngCtr).ForeColor = gColor_BilledGridRowTextColor
 
                 ' Removing the href as well as disabling the link stops the journal pop-up script
@@ -122,7 +123,7 @@ Partial Class CollectionInvoices
     Protected Sub lnkColChooser_Click(sender As Object, e As System.EventArgs) Handles lnkColChooser.Click
         Dim lstString As String = ""
         lstString = Me.gridIR.Columns(0).HeaderText & "|"
-        lstString = Me.gridIR.Columns(2).HeaderText & "|"
+        lstString = lstString & Me.gridIR.Columns(2).HeaderText & "|"
         lstString = lstString & Me.gridIR.Columns(3).HeaderText & "|"
         lstString = lstString & Me.gridIR.Columns(4).HeaderText & "|"
         lstString = lstString & Me.gridIR.Columns(5).HeaderText & "|"
