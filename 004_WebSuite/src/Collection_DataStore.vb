@@ -100,12 +100,12 @@ Public Class clsCollection_DataStore
 
             ' The returned table takes its columns from the query, so it also carries ProjectID
             ' and TranID. The four-column table built by GetDataTable survives only when the
-            ' invoice number is empty or any step throws, and then it has no rows.
+            ' invoice number is empty, and then it has no rows.
             dt = gf_GetDataTable2(CType(System.Web.HttpContext.Current.Session("cnGlobal"), System.Data.OleDb.OleDbConnection), ls_SQL)
 
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
