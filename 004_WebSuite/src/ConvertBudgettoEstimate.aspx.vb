@@ -114,6 +114,8 @@ Partial Class ConvertBudgettoEstimate
         Dim lv_CurrentDate As DateTime
 
         lv_CurrentDate = DateTime.Now()
+        fp_EstimateSecurity(Session("gs_UserID").ToString)
+        If Session("AllowAddNew_Estimate") = False Then Exit Sub
         If BudgetName = "" Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(ConvertBudgettoEstimate), "Alert Message", "<script language=Javascript> alert('There is no " & Session("Budget_CustomLabel") & " to convert')</script>")
             Exit Sub
@@ -276,6 +278,7 @@ Partial Class ConvertBudgettoEstimate
 
             gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), lv_ExpID, "Expense", Session("gs_DataProvider"), "")
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Private Sub fp_addMiscAct()
@@ -309,6 +312,7 @@ Partial Class ConvertBudgettoEstimate
             daActMisc.Update(dtActMisc)
             gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), "GEN:MISC", "Activity", Session("gs_DataProvider"), "")
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Function ff_DuplicatebudgetID(ByVal lv_NewId As String) As Boolean
@@ -323,6 +327,8 @@ Partial Class ConvertBudgettoEstimate
                 ff_DuplicatebudgetID = False
             End If
         Catch
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ConvertBudgettoEstimate), "Alert Message", "<script language =javascript>alert('Error! While Saving Record')</script>")
+            ff_DuplicatebudgetID = True
         Finally
             cmd.Dispose()
             cmd = Nothing
