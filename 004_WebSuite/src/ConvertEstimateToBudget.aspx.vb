@@ -1,6 +1,8 @@
 Partial Class Estimate_ConvertEstimateToBudget
     Inherits System.Web.UI.Page
 
+    Private mTrans As System.Data.Common.DbTransaction
+
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' A session whose stored ID differs from the current SessionID is treated as expired.
         ' Response.End stops all further processing.
@@ -99,11 +101,14 @@ Partial Class Estimate_ConvertEstimateToBudget
             End If
             ' Order matters. The copied services and expenses carry EGID 'ALL', so the budget row
             ' and the ALL group are created before them.
+            mTrans = CType(Session("cnGlobal"), OleDb.OleDbConnection).BeginTransaction()
             fp_addBudget()
             fp_checkforGroup_ALL()
             fp_addBudetServices()
             fp_addExpenses()
             fp_addMiscActExp()
+            mTrans.Commit()
+            mTrans = Nothing
             ' When the posted HiddenShowBudget field is 1, the opener is refreshed and the new ID
             ' is left in session for it. Otherwise a confirmation alert is shown.
             If Request.Form("HiddenShowBudget") = 1 Then
@@ -115,6 +120,13 @@ Partial Class Estimate_ConvertEstimateToBudget
 
         Catch ex As Exception
             ' Any failure in the steps above ends here with a single generic alert.
+            If mTrans IsNot Nothing Then
+                Try
+                    mTrans.Rollback()
+                Catch
+                End Try
+                mTrans = Nothing
+            End If
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Estimate_ConvertEstimateToBudget), "Alert Message", "<script language=Javascript> alert('Error Saving Data!');window.close() </script>")
         End Try
 
@@ -128,6 +140,7 @@ Partial Class Estimate_ConvertEstimateToBudget
 
         Try
             Comm = New OleDb.OleDbCommand("Select count(*)from Activity where ActivityID='GEN:MISC'", Session("cnGlobal"))
+            Comm.Transaction = mTrans
             ' GEN:MISC is inserted only when it is absent, so repeated conversions do not
             ' duplicate it.
             If Comm.ExecuteScalar > 0 Then
@@ -135,6 +148,7 @@ Partial Class Estimate_ConvertEstimateToBudget
             Else
                 'Add "GEN:MISC" To Activity  Table
                 myDataAdapter = New OleDb.OleDbDataAdapter("Select * from Activity where 1=2", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+                myDataAdapter.SelectCommand.Transaction = mTrans
                 myCmdBuilder = New OleDb.OleDbCommandBuilder(myDataAdapter)
                 myDataAdapter.Fill(dt)
 
@@ -158,6 +172,7 @@ Partial Class Estimate_ConvertEstimateToBudget
         Dim Comm As OleDb.OleDbCommand
         Try
             Comm = New OleDb.OleDbCommand("Select Count(*) from EmployeeGroup where EGID='ALL'", Session("cnGlobal"))
+            Comm.Transaction = mTrans
             If Comm.ExecuteScalar < 1 Then
                 'Add Employee Group 
                 Comm.CommandText = "Insert into EmployeeGroup (EGID,EGName,IsVendorGroup,IncludesAll) values ('ALL','All Employees',0,-1);"
@@ -177,6 +192,7 @@ Partial Class Estimate_ConvertEstimateToBudget
         Try
             'Add Budget Services
             myDataAdapter = New OleDb.OleDbDataAdapter("Select * from BudgetActivity where BudgetID=?", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            myDataAdapter.SelectCommand.Transaction = mTrans
             ' The estimate's rows are read by matching BudgetID against the Estimateid query
             ' value.
             myDataAdapter.SelectCommand.Parameters.AddWithValue("@BudgetID", If(Request.QueryString("Estimateid"), ""))
@@ -213,6 +229,7 @@ Partial Class Estimate_ConvertEstimateToBudget
         Try
             'Add Budget Expenses
             myDataAdapter = New OleDb.OleDbDataAdapter("Select * from BudgetExpense where BudgetID=?", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            myDataAdapter.SelectCommand.Transaction = mTrans
             myDataAdapter.SelectCommand.Parameters.AddWithValue("@BudgetID", If(Request.QueryString("Estimateid"), ""))
             myCmdBuilder = New OleDb.OleDbCommandBuilder(myDataAdapter)
             myDataAdapter.Fill(dt)
@@ -243,6 +260,7 @@ Partial Class Estimate_ConvertEstimateToBudget
         Dim myCmdBuilder As OleDb.OleDbCommandBuilder
         Try
             myDataAdapter = New OleDb.OleDbDataAdapter("Select * from Budget where BudgetID=?", CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            myDataAdapter.SelectCommand.Transaction = mTrans
             myDataAdapter.SelectCommand.Parameters.AddWithValue("@BudgetID", If(Request.QueryString("Estimateid"), ""))
             myCmdBuilder = New OleDb.OleDbCommandBuilder(myDataAdapter)
             myDataAdapter.Fill(dt)
