@@ -92,7 +92,7 @@ Public Class CopyTo
             cmdSelect.CommandText = strArr
             cmdSelect.Parameters.AddWithValue("@EmployeeID", tempEmp)
             strArr = String.Empty
-            Dim dr As OleDb.OleDbDataReader = cmdSelect.ExecuteReader
+            dr = cmdSelect.ExecuteReader
 
             strArr = "SELECT SecurityTable.* FROM SecurityTable"
             dap = New OleDb.OleDbDataAdapter(strArr, CType(Session("CnGlobal"), OleDb.OleDbConnection))
@@ -133,6 +133,7 @@ Public Class CopyTo
                 End If
 
             End While
+            dr.Close()
 
             dap.Update(dt)
 
@@ -142,9 +143,10 @@ Public Class CopyTo
                 If strEmpNss <> "" Then
                     Dim cmdNss As OleDb.OleDbCommand = New OleDb.OleDbCommand(strEmpNss, CType(Session("cnGlobal"), OleDb.OleDbConnection))
                     cmdNss.Parameters.AddWithValue("@EmployeeID", Me.txtEmpClone.Text.ToUpper)
-                    strNNS = cmdNss.ExecuteScalar()
+                    strNNS = cmdNss.ExecuteScalar() & ""
                 End If
             Catch ex As Exception
+                Throw
             End Try
 
             strEmpNss = "UPDATE Employee SET EmpNSS=? where EmployeeID=?;"
@@ -156,11 +158,14 @@ Public Class CopyTo
                     cmdNss.ExecuteNonQuery()
                 End If
             Catch ex As Exception
+                Throw
             End Try
             Exit Sub
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(CopyTo), "Alert Message", "<script language=Javascript> alert('Status: The copy could not be completed.') </script>")
             Exit Sub
         Finally
+            If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
         End Try
     End Sub
     Protected Sub Page_PreRender(ByVal sender As Object, ByVal e As EventArgs) Handles Me.PreRender
