@@ -501,7 +501,8 @@ Partial Public Class frmNewdatabase
             gp_cnGlobal(False)
 
             ls_strRequestReturnURL = Session("strRequestReturnURL") & ""
-            If ls_strRequestReturnURL.Length > 0 Then
+            Dim luTarget As Uri = Nothing
+            If ls_strRequestReturnURL.Length > 0 AndAlso Uri.TryCreate(Request.Url, ls_strRequestReturnURL, luTarget) AndAlso String.Equals(luTarget.Host, Request.Url.Host, StringComparison.OrdinalIgnoreCase) Then
 
                 ls_strRequestReturnURL = ls_strRequestReturnURL.Substring(0, ls_strRequestReturnURL.LastIndexOf("/"))
 
