@@ -226,6 +226,16 @@ Public Class ProjectsTests
         Assert.DoesNotContain(">GEN:VAC</td>", b.Html)
     End Sub
 
+    ' A project with its own activities lists the group they belong to as AGID |. Service |. IsGroup.
+    <Fact>
+    Public Sub AllocationActivityListNamesTheGroupOfTheProjectsActivities()
+        Dim b = WithProject("ALLOC2")
+        host.Sql("INSERT INTO ProjectControl (ProjectControlID, ProjectID, ControlType, ControlID) VALUES (gen_random_uuid(), 'ALLOC2:', 1, 'SUPERVISOR'), (gen_random_uuid(), 'ALLOC2:', 2, 'GEN:VAC')")
+        b.Get("Project/AllocateHrsUnits.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "txtProject", "txtProject", "ALLOC2:")
+        Assert.Contains("""ID"":""ALL |. Service |. IsGroup""", b.Get("ServerEngines/ActEngine.aspx?ids=ALL&SnName=ProjCtrl2Act"))
+    End Sub
+
     <Fact>
     Public Sub ReAssignMovesControlRowsToAnotherEmployee()
         host.Sql("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, Status, IsSub) VALUES ('RA1', 'Ann', 'One', 'Active', 0), ('RA2', 'Bob', 'Two', 'Active', 0);" &
