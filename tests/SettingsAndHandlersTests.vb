@@ -214,6 +214,18 @@ Public Class SettingsAndHandlersTests
     End Sub
 
     <Fact>
+    Public Sub ChangeIDMovesAVendorsTasksToTheNewID()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, EmpFName, Status, IsSub) VALUES ('T57V', 'Vance', 'Val', 'Active', -1) ON CONFLICT DO NOTHING;
+                  INSERT INTO ToDoTable (ToDoID, EntryType, LinkedRecordID, Subject) VALUES ('5f57a1e0-0000-4000-8000-000000000057', 1, 'T57V', 'Call the vendor') ON CONFLICT DO NOTHING")
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/ChangeID.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "SelectIDtoChange$7", "SelectIDtoChange", "Vendor")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtOldID", "T57V", "txtNewID", "T57W")
+        Assert.Contains("ID has been changed successfully", b.Html)
+        Assert.Equal("T57W", host.Sql("SELECT LinkedRecordID FROM ToDoTable WHERE Subject = 'Call the vendor'"))
+    End Sub
+
+    <Fact>
     Public Sub MessageIsSentListedReadAndRepliedTo()
         Dim b = host.SignIn()
         b.Get("Message/MessageCompose.aspx")
