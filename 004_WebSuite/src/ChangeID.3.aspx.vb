@@ -86,7 +86,7 @@ Partial Public Class ChangeID
                 sSQL = "UPDATE ToDoTable "
                 sSQL = sSQL & "SET LinkedRecordID = '" & gf_CleanString(Trim(txtNewID.Text)) & "' "
                 sSQL = sSQL & "WHERE LinkedRecordID = '" & gf_CleanString(Trim(txtOldID.Text)) & "' "
-                sSQL = sSQL & " AND EntryType = " & FileAttachmentEntryType.Client & ";"
+                sSQL = sSQL & " AND EntryType = " & enTables.Client & ";"
                 Call gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), sSQL)
                 '20110908: Should Not be allowed to ADD "Client" OR "Group" to the next part
                 'so used OLDID and NEWID
