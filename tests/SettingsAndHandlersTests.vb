@@ -206,9 +206,11 @@ Public Class SettingsAndHandlersTests
     <Fact>
     Public Sub ChangeIDRenamesAClientEverywhere()
         Dim b = ClientsAndEmployeesTests.NewClient(host.SignIn(), "T34", "Epsilon Co")
+        host.Sql("INSERT INTO ToDoTable (ToDoID, EntryType, LinkedRecordID, Subject) VALUES ('5f57a1e0-0000-4000-8000-000000000034', 2, 'T34', 'Call the client')")
         b.Get("ApplicationSettings/ChangeID.aspx")
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtOldID", "T34", "txtNewID", "T34R")
         Assert.Contains("ID has been changed successfully", b.Html)
+        Assert.Equal("T34R", host.Sql("SELECT LinkedRecordID FROM ToDoTable WHERE Subject = 'Call the client'"))
         b.Get("Client/Client_Edit.aspx?ClientID=T34R")
         Assert.Contains("value=""Epsilon Co""", b.Html)
     End Sub
