@@ -27,7 +27,7 @@ Partial Public Class CollectionInvoices
                 txtDateTo1.Text = gf_ConvertDateToString("1", "1", CStr(Today.Year + 1))
             Case "AS OF"
                 ldtFromDate = gf_ConvertDateToString("1", "1", "1970")   'like All
-                If txtDateTo.Text = "" Then     'if AS OF, then set a date by default(not all)
+                If txtDateTo1.Text = "" Then     'if AS OF, then set a date by default(not all)
                     ldtToDate = Now.ToShortDateString
                 Else
                     ldtToDate = txtDateTo1.Text
