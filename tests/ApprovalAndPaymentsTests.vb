@@ -78,6 +78,13 @@ Public Class ApprovalAndPaymentsTests
         b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "chkDraftInv", "on")
         Assert.Contains("value=""2009""", b.Html)
         Assert.DoesNotContain("value=""2003""", b.Html)
+        ' Unpaid invoice 2003 (no payment applied) is an open invoice; Refresh with both dates cleared asks for a date.
+        b.Post(Nothing, "__EVENTTARGET", "chkDraftInv", "chkDraftInv", Nothing)
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "chkISO", "on")
+        Assert.Contains("value=""2003""", b.Html)
+        b.Post(Nothing, "__EVENTTARGET", "ddPTOPeriod", "ddPTOPeriod", "Custom")
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "txtDateFrom1", "", "txtDateTo1", "")
+        Assert.Contains("please enter a date.", b.Html)
     End Sub
 
     ' The collections tab (the screen in f1 of Collection.htm, the journal frame f2 beside it) with this month's invoices,
