@@ -1027,7 +1027,13 @@ Public Class ProjectCenter_frmprojcenterProjectControl
             Session("PCSecurity") = PermSet
             'CR - T-259
             If PermSet(4) = 0 Then
-                obj = New AJAXEngine.GetDataTables(Session("cnGlobal"), BQENUMS.BQWS_DataBaseType.MSAccess)
+                If Session("gs_DataProvider").ToUpper = "JET" Then
+                    obj = New AJAXEngine.GetDataTables(Session("cnGlobal"), BQENUMS.BQWS_DataBaseType.MSAccess)
+                Else
+                    obj = New AJAXEngine.GetDataTables(Session("cnGlobal"), BQENUMS.BQWS_DataBaseType.SQL)
+                End If
+                obj.FiltersONOFF = True
+                obj.GetAllEmployeeData = True
                 obj.Allow_View_all_proj = "False"
                 obj.CurrentUserLoggedIn = Session("gs_UserID")
             End If
