@@ -295,6 +295,18 @@ Public Class TimeExpenseTests
         Assert.Contains("value=""$0.00"" name=""txtTotal""", b.Html)
     End Sub
 
+    ' Lines stored without hours, markup or tax rates count them as 0, and the total still holds every line.
+    <Fact>
+    Public Sub BudgetTotalCountsLinesStoredWithoutHoursOrMarkup()
+        host.Sql("INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate, IsLocked) VALUES ('TB-NL', 'Budget with blanks', 'Active', 0, NULL);" &
+                 "INSERT INTO BudgetActivity (BAID, BudgetID, ActivityID, EmployeeID, BAHours, BARate, BADescription) VALUES (gen_random_uuid(), 'TB-NL', 'TE:DES', 'SUPERVISOR', 10, 100, 'Hours set'), (gen_random_uuid(), 'TB-NL', 'TE:DES', 'SUPERVISOR', NULL, 100, 'Hours blank');" &
+                 "INSERT INTO BudgetExpense (BEID, BudgetID, ExpID, EmployeeID, BEUnits, BEAmt, BEDescription) VALUES (gen_random_uuid(), 'TB-NL', 'TE:MIL', 'SUPERVISOR', 5, 2, 'Mileage')")
+        Dim b = host.SignIn()
+        b.Get("Budget/Budget.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddBudgetId", "ddBudgetId", "TB-NL")
+        Assert.Contains("value=""$1,010.00"" name=""txtTotal""", b.Html)
+    End Sub
+
     ' In the browser each line's code brings its defaults when its box is left; the employee, hours, units and prices typed
     ' after that are saved, and the total counts two service lines and an expense line.
     <Fact>
