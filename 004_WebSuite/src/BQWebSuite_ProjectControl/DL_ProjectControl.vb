@@ -410,9 +410,8 @@ Public Class DL_ProjectControl
         Dim objTmpTable As New DataTable
         Dim iLowerBound As Integer
         ' Pages are zero-based: page 2 with 25 rows per page starts at row 50 and returns rows 50
-        ' to 74. The product is a Short, so it must stay within 32767; a larger one throws before
-        ' the Try.
-        iLowerBound = pCurrentPage * pPageSize
+        ' to 74.
+        iLowerBound = CInt(pCurrentPage) * pPageSize
         ' Any failure inside returns Nothing, so callers must check for it.
         Try
             'GetAllRows =  True Gets all the data in the DB
