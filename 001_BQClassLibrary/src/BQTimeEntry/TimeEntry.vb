@@ -897,8 +897,6 @@ Public Class TimeEntry
                     Else
                         LsSql = LsSql & gf_GetDecimalDate(TimeZone.CurrentTimeZone.ToUniversalTime(Now)) & ")"
                     End If
-
-                    gf_ExecuteQuery(LsSql, _Connection)
                 End If
             End If
             lv_dtrnew("TECostRate") = _TECostRate
@@ -943,6 +941,7 @@ Public Class TimeEntry
             lv_dtrnew("Classification") = _Classification
             _dt_TE.Rows.Add(lv_dtrnew)
             _da_TE.Update(_dt_TE)
+            If LsSql <> "" Then gf_ExecuteQuery(LsSql, _Connection)
 
             ' Code for checking if the Time entry is approved or not. If entry is approved then we are about to send WorkFlow Email.
             Try
