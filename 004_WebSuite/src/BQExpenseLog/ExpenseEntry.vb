@@ -914,6 +914,7 @@ Public Class ExpenseEntry
 
     Public Function UpdateExpenseEntry() As Boolean
         Dim ldr_Data As DataRow
+        _dt_EL.Clear()
         If _databaseType = DataBaseType.MSAccess Then
             Call GetELDataTableSchema("SELECT * FROM ExpenseLog WHERE ELID = {guid {" & fp_SqlGuid(ELID) & "}};")
         ElseIf _databaseType = DataBaseType.SQL Then
@@ -1209,6 +1210,7 @@ Public Class ExpenseEntry
 
         _ds_EL.EnforceConstraints = False
 
+        If _ds_EL.Tables.Contains("ExpenseEntryDetails") Then _ds_EL.Tables("ExpenseEntryDetails").Clear()
         Try
             _da_EL.Fill(_ds_EL, "ExpenseEntryDetails")
         Catch ex As Exception
