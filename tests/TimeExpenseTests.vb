@@ -14,7 +14,7 @@ Public Class TimeExpenseTests
         seeded = True
         ' A project, an activity and an expense code (numbers as the editors store them: 0, not empty).
         host.Sql("INSERT INTO Client (ClientID) VALUES ('TEC1');" &
-                 "INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectConType) VALUES ('TEP1', 'TEC1', 'Site', 'Active', 'Hourly');" &
+                 "INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectConType) VALUES ('TEP1', 'TEC1', 'Site', 'Active', 'Hourly'), ('TEP2', 'TEC1', 'Fee', 'Active', 'Fixed Fee');" &
                  "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, DefaultGroupID) VALUES ('TE:DES', 'TE', 'DES', 'Design', -1, 'ALL');" &
                  "INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, DefaultGroupID) VALUES ('TE:MIL', 'TE', 'MIL', 'Mileage', -1, 0.5, 'ALL');" &
                  "INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, ExpMarkup, Tax1_Rate, PurchaseTaxRate, Reimbursable, DefaultGroupID) VALUES ('TE:HOT', 'TE', 'HOT', 'Hotel', -1, 20, 20, 10, 25, -1, 'ALL');" &
@@ -70,6 +70,21 @@ Public Class TimeExpenseTests
         b.Post("cmdDelete")
         b.Post("cmdRefresh")
         Assert.Equal(1, RowCount(b, "Sheet rework"))
+    End Sub
+
+    ' An extra-work entry (2 h at cost 40) is booked into the project's extra labor cost, and its delete takes it out again.
+    <Fact>
+    Public Sub ExtraWorkEntryIsBookedAndBackedOutOfTheProjectTotals()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "TEP2", "txtActivity", "TE:DES", "txtaHours", "2", "txtTEHours", "2",
+               "txtTEBillRate", "100", "txtTECostRate", "40", "chkXtra", "on", "txtTEDescription", "Extra survey")
+        Assert.Equal("80", host.Sql("SELECT calc_TotLaborCostExtra::float FROM Project WHERE ProjectID = 'TEP2'"))
+        b.Post("cmdRefresh")
+        b.Post(Nothing, "__EVENTTARGET", Row(b, "gridTE", "Extra survey") & "$ctl00")
+        b.Post("cmdDelete")
+        Assert.Equal("0", host.Sql("SELECT calc_TotLaborCostExtra::float FROM Project WHERE ProjectID = 'TEP2'"))
     End Sub
 
     ' In the browser the answer for the activity typed ticks the billable box that the save reads: a billable activity is stored billable.
