@@ -75,7 +75,7 @@ Public Class ServerEnginesRpt_getProjects
 
         Dim writer As New JsonTextWriter(Response.Output)
         Dim value As String
-        Dim i As Int16
+        Dim i As Integer
         writer.WriteStartArray()
         For i = 0 To m_DV1.Count - 1 Step 1
 
@@ -95,12 +95,12 @@ Public Class ServerEnginesRpt_getProjects
 
             Try
                 If Session("NOOFAJAXRECORDS") Is Nothing Then
-                    If i > 29 Then
+                    If i >= 29 Then
                         Exit For
                     End If
 
                 Else
-                    If i > Session("NOOFAJAXRECORDS") Then
+                    If i >= Session("NOOFAJAXRECORDS") Then
                         Exit For
                     End If
                 End If
