@@ -204,6 +204,17 @@ Public Class PurchasingAndCodesTests
     End Sub
 
     <Fact>
+    Public Sub ActivityCodeOpenedFromFindDeletesTheRowWhoseDeleteIsClicked()
+        host.Sql("INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, IsInActive) VALUES ('TD8:ONE', 'TD8', 'ONE', 'Kept TD8', 0), ('TD8:TWO', 'TD8', 'TWO', 'Dropped TD8', 0)")
+        Dim b = host.SignIn()
+        b.Get("Activity/ActivityCodes.aspx?ActivityID=TD8:ONE")
+        b.Post("cmdFind", "txtFind", "TD8:")
+        b.Post(Regex.Matches(b.Html, "(gridActivity\$ctl\d+\$imgDeleteButton)")(1).Groups(1).Value)
+        b.Post("cmdPnlOk")
+        Assert.Equal("TD8:ONE", host.Sql("SELECT string_agg(ActivityID, '|') FROM Activity WHERE ActivityCode = 'TD8'"))
+    End Sub
+
+    <Fact>
     Public Sub ExpenseCodesAreAddedBatchChangedAndDeleted()
         Dim b = host.SignIn()
         b.Get("ExpenseCode/Expensecode.aspx")

@@ -322,6 +322,16 @@ Public Class SettingsAndHandlersTests
     End Sub
 
     <Fact>
+    Public Sub AutoCompleteEditOfAnotherUsersSharedEntryKeepsItsOwner()
+        host.Sql("INSERT INTO AutoComplete (EmployeeID, ACompID, ACompText, isShared) VALUES ('T41E', 'tq', 'Shared text', -1)")
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/AutoComplete.aspx")
+        b.Post(Nothing, "__EVENTTARGET", Find(b, "<td>tq</td><td><a href=""javascript:__doPostBack\(&#39;([^&]+)&#39;"))
+        b.Post("cmdSave", "txtAutoCompText", "Shared text, edited")
+        Assert.Equal("T41E|Shared text, edited", host.Sql("SELECT EmployeeID || '|' || ACompText FROM AutoComplete WHERE ACompID = 'tq'"))
+    End Sub
+
+    <Fact>
     Public Sub PickListsAndTypeAheadServeEmployees()
         Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T33E")
         Dim json = b.Get("TimeExpense/ListHandler.ashx?txtBx=1&ReqObj=0&flts=False")
