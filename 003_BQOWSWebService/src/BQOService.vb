@@ -243,7 +243,7 @@ Public Class BQOService
             Dim lo_EL As New BQExpenseLog.ExpenseEntry(mdlGlobal.cnGlobal, BQExpenseLog.DataBaseType.SQL) With {.ELID = lo_Item.ELID & ""}
             Dim lb_Exists As Boolean = lo_Item.ELID <> "" AndAlso lo_EL.GetExpenseEntryDetails(lo_Item.ELID)
             If lo_Item.ToBeDeleted Then
-                If lb_Exists Then lo_EL.DeleteExpenseEntry()
+                If lb_Exists Then lo_EL.ProjectTable = fp_Table("Project", "ProjectID", lo_EL.ProjectID) : lo_EL.DeleteExpenseEntry()
                 Return fp_Outcome(lo_Item.ELID, lb_Exists, True, lo_EL.ReturnMessage)
             End If
             lo_EL.ProjectTable = fp_Table("Project", "ProjectID", lo_Item.ProjectID)
