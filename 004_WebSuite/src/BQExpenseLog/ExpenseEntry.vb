@@ -542,6 +542,7 @@ Public Class ExpenseEntry
 
     Private Sub GetELDataTableSchema(ByVal sql As String)
         _da_EL = New OleDbDataAdapter(sql, _Connection)
+        _dt_EL.Clear()
         Try
             _da_EL.Fill(_dt_EL)
         Catch ex As Exception
@@ -560,6 +561,7 @@ Public Class ExpenseEntry
     Public Sub DeleteExpenseEntry(ByVal ELID As Object)
 
         If GetExpenseEntryDetails(ELID) = False Then Exit Sub
+        _ELID = ELID
 
         Call fp_RedoProjectAmtsChg(False, True)
 
@@ -887,9 +889,6 @@ Public Class ExpenseEntry
             Return False
         End If
 
-        '*** Recalculate project amounts after all validation.
-        Call fp_RedoProjectAmtsChg()
-
         '*** Handle Expense Entry from Time Entry Multiple Module
         '***Reason: Expense Entries are not inserted in a sequence 
         Dim ls_Guid As String
@@ -907,14 +906,15 @@ Public Class ExpenseEntry
             _ApprovalStatus = "2"
         End If
 
-        Call SaveRecord(ls_Guid)
+        If Not SaveRecord(ls_Guid) Then Return False
+        '*** Recalculate project amounts after a successful save.
+        Call fp_RedoProjectAmtsChg()
 
         Return True
     End Function
 
     Public Function UpdateExpenseEntry() As Boolean
         Dim ldr_Data As DataRow
-        _dt_EL.Clear()
         If _databaseType = DataBaseType.MSAccess Then
             Call GetELDataTableSchema("SELECT * FROM ExpenseLog WHERE ELID = {guid {" & fp_SqlGuid(ELID) & "}};")
         ElseIf _databaseType = DataBaseType.SQL Then
@@ -1647,6 +1647,7 @@ Public Class ExpenseEntry
             _ReturnMessage = "Data saved successfully."
         Catch ex As Exception
             _ErrorMessage = "Error:--- " & ex.Message
+            Return False
         End Try
 
         Return True
@@ -1659,6 +1660,7 @@ Public Class ExpenseEntry
         '******************************************************************************************
         Dim OriginalELBillable As Boolean
         Dim OriginalChgAmount As Double
+        Dim OriginalBillAmount As Double
 
         '******************************************************************************************
         Dim lb_ELBillable As Short = _ELBillable
@@ -1717,7 +1719,7 @@ Public Class ExpenseEntry
                 Dim ld_CheckOrgEntryData As System.Data.OleDb.OleDbCommand
                 Dim ldr_CheckOrgEntryData As System.Data.OleDb.OleDbDataReader
                 Dim ls_chkELBilbl As String
-                ls_chkELBilbl = "SELECT ELBillable,(ELCost*ELUnits) AS OrginalAmount FROM ExpenseLog WHERE "
+                ls_chkELBilbl = "SELECT ELBillable,(ELCost*ELUnits) AS OrginalAmount,ELChgAmt FROM ExpenseLog WHERE "
                 If _databaseType = DataBaseType.MSAccess Then
                     ls_chkELBilbl = ls_chkELBilbl & "ELID={guid {" & fp_SqlGuid(_ELID) & "}};"
                 ElseIf _databaseType = DataBaseType.SQL Then
@@ -1727,13 +1729,16 @@ Public Class ExpenseEntry
                 ld_CheckOrgEntryData = New OleDbCommand(ls_chkELBilbl, _Connection)
                 ldr_CheckOrgEntryData = ld_CheckOrgEntryData.ExecuteReader
 
-                Do While ldr_CheckOrgEntryData.Read
-                    OriginalELBillable = ldr_CheckOrgEntryData(0)
-                    OriginalChgAmount = FormatCurrency(CDbl(ldr_CheckOrgEntryData(1)), System.Web.HttpContext.Current.Session("DecimalPlacesForAmounts"))
-                Loop
-
-                ld_CheckOrgEntryData.Dispose()
-                ldr_CheckOrgEntryData.Close()
+                Try
+                    Do While ldr_CheckOrgEntryData.Read
+                        OriginalELBillable = ldr_CheckOrgEntryData(0)
+                        OriginalChgAmount = FormatCurrency(CDbl(ldr_CheckOrgEntryData(1)), System.Web.HttpContext.Current.Session("DecimalPlacesForAmounts"))
+                        OriginalBillAmount = IIf(IsDBNull(ldr_CheckOrgEntryData(2)), OriginalChgAmount, ldr_CheckOrgEntryData(2))
+                    Loop
+                Finally
+                    ld_CheckOrgEntryData.Dispose()
+                    ldr_CheckOrgEntryData.Close()
+                End Try
 
                 '*** Process if Entry 'Is Billable'
                 If OriginalELBillable = False Then
@@ -1742,8 +1747,8 @@ Public Class ExpenseEntry
                     str_ReimbCost = CType(str_ReimbCost, Double) - OriginalChgAmount
                     str_TotalExpCost = CType(str_TotalExpCost, Double) - OriginalChgAmount
                     str_ProjectCost = CType(str_ProjectCost, Double) - OriginalChgAmount
-                    str_TotalExpBill = CType(str_TotalExpBill, Double) - OriginalChgAmount
-                    str_TotalAmtBill = CType(str_TotalAmtBill, Double) - OriginalChgAmount
+                    str_TotalExpBill = CType(str_TotalExpBill, Double) - OriginalBillAmount
+                    str_TotalAmtBill = CType(str_TotalAmtBill, Double) - OriginalBillAmount
                 Else
                     str_ProjCost = CType(str_ProjCost, Double) - OriginalChgAmount
                     str_ReimbCost = str_ReimbCost
@@ -1951,8 +1956,11 @@ Public Class ExpenseEntry
                     str_SQL &= " AND ELID='{" & ls_CurELID & "}'"
                 End If
 
-                str_SQL &= " UNION ALL"
-                str_SQL &= " SELECT SUM((ELCost*ELUnits) + (ELCost*ELUnits*(ELMarkup/100)) + (((ELCost*ELUnits)+ (ELCost*ELUnits*(ELMarkup/100)))*((ELTax1+ELTax2+ELTax3)/100))  )  as Amount"
+                ls_DBAmt = gf_ExecuteQueryScalar(str_SQL, _Connection)
+                If ls_DBAmt <> "" Then
+                    ld_OrigningAmt = CType(ls_DBAmt, Double)
+                End If
+                str_SQL = " SELECT SUM((ELCost*ELUnits) + (ELCost*ELUnits*(ELMarkup/100)) + (((ELCost*ELUnits)+ (ELCost*ELUnits*(ELMarkup/100)))*((ELTax1+ELTax2+ELTax3)/100))  )  as Amount"
                 str_SQL &= " From ExpenseLog"
                 str_SQL &= " Where ELBillable=-1 AND ELXtra=0 AND ProjectID='" & ls_ProjectID & "'"
                 'Include markup and tax in formula
@@ -1966,7 +1974,7 @@ Public Class ExpenseEntry
                 ls_DBAmt = gf_ExecuteQueryScalar(str_SQL, _Connection)
 
                 If ls_DBAmt <> "" Then
-                    ld_OrigningAmt = CType(ls_DBAmt, Double)
+                    ld_OrigningAmt = ld_OrigningAmt + CType(ls_DBAmt, Double)
                 End If
             Else
                 'Billably Status of Expense is considered to calculate contract amt spent
