@@ -165,6 +165,11 @@ Public Class RatesForTimeEntry
     End Property
 
 
+    Private Function EmpBillRateOf(ByVal row As DataRow) As Object
+        If IsDBNull(row("EmpBillRate")) Then Return row("Emp1BillRate")
+        Return row("EmpBillRate")
+    End Function
+
     ''-------------------------------------
     Private Function GetRatesFromFeeSchedule(ByVal FSID As String) As Boolean
         Dim lSQLMainQuery As String = String.Empty
@@ -192,7 +197,7 @@ Public Class RatesForTimeEntry
         ' Cost rates come back already multiplied by OverheadFactor. Later code must not apply the
         ' overhead to EmpCostRate or EmpOTCostRate again.
         lSQLMainQuery = lSQLMainQuery & "Employee.EmpBillRate, Employee.EmpCostRate*Employee.OverheadFactor AS EmpCostRate,  "
-        lSQLMainQuery = lSQLMainQuery & "Employee.EmpOTBillRate, Employee_1.EmpBillRate, Employee_1.EmpOTCostRate*Employee_1.OverheadFactor AS EmpOTCostRate "
+        lSQLMainQuery = lSQLMainQuery & "Employee.EmpOTBillRate, Employee_1.EmpBillRate AS Emp1BillRate, Employee_1.EmpOTCostRate*Employee_1.OverheadFactor AS EmpOTCostRate "
         ' Employee joins through the employee group, and Employee_1 joins through the employee
         ' named directly on the detail row.
         lSQLMainQuery = lSQLMainQuery & " FROM Employee RIGHT JOIN (((FeeScheduleDetail AS fsd LEFT JOIN ActivityGroupDetail "
@@ -259,9 +264,9 @@ Public Class RatesForTimeEntry
                         If ls_TempOTMulti <> "" And ls_TempOTMulti <> "0" Then
                             ls_EmpBillRate = .Rows(0)("FSBillRate") & ""
                             If ls_EmpBillRate = "" Then
-                                ls_EmpBillRate = .Rows(0)("Employee_1.EmpBillRate")
+                                ls_EmpBillRate = EmpBillRateOf(.Rows(0))
                             ElseIf ls_EmpBillRate = "0" And AllowZeroRatesInSFS = "0" Then
-                                ls_EmpBillRate = .Rows(0)("Employee_1.EmpBillRate")
+                                ls_EmpBillRate = EmpBillRateOf(.Rows(0))
                             End If
                             ' For example, 100 × FSOTMulti 1.5 = 150, then rounded to the
                             ' session's DecimalPlacesForRates.
@@ -338,7 +343,7 @@ Public Class RatesForTimeEntry
                     ' bill rate and cost rate by FSOTMulti.
                     If _IsOT And ls_TempOTMulti <> "" Then
                         ls_EmpBillRate = .Rows(0)("FSBillRate") & ""
-                        If ls_EmpBillRate = "" Then ls_EmpBillRate = .Rows(0)("EmpBillRate")
+                        If ls_EmpBillRate = "" Then ls_EmpBillRate = EmpBillRateOf(.Rows(0))
                         _BillRate = CDec(CDbl(ls_EmpBillRate) * CDbl(.Rows(0)("FSOTMulti")))
 
                         ls_TempCostRate = .Rows(0)("FSCostRate") & ""
@@ -362,7 +367,7 @@ Public Class RatesForTimeEntry
                         ' 100, or 40 × overhead 1.5 = 60, × 3 = 180. With neither set, _BillRate
                         ' keeps its previous value.
                         If ls_BRMarkup <> "" Then
-                            _BillRate = CDec(CDbl(.Rows(0)("EmpBillRate")) * CDbl(.Rows(0)("FSBRMarkup")))
+                            _BillRate = CDec(CDbl(EmpBillRateOf(.Rows(0))) * CDbl(.Rows(0)("FSBRMarkup")))
                         ElseIf ls_TempDirectMulti <> "" Then
                             _BillRate = CDec(CDbl(.Rows(0)("EmpCostRate")) * CDbl(.Rows(0)("FSDirectMulti")))
                         End If
@@ -447,9 +452,8 @@ Public Class RatesForTimeEntry
     ''-------------------------------------
     Private Sub GetRatesFromEmployeeTable()
         If _IsOT And Not _IGNORE_OTRatesFor_COMP_VAC_SICK_HOL Then
-            ' A null overtime bill rate counts as 0 and is used as 0, not replaced by the regular
-            ' bill rate.
-            ls_TempRate = IIf(_EmployeeTable.Rows(0)("EmpOTBillRate") Is DBNull.Value, 0, _EmployeeTable.Rows(0)("EmpOTBillRate"))
+            ' A null overtime bill rate is replaced by the regular bill rate.
+            ls_TempRate = IIf(_EmployeeTable.Rows(0)("EmpOTBillRate") Is DBNull.Value, "", _EmployeeTable.Rows(0)("EmpOTBillRate"))
             If ls_TempRate <> "" Then
                 _BillRate = CDec(ls_TempRate)
             Else
@@ -481,7 +485,7 @@ Public Class RatesForTimeEntry
                 _BillRate = CDec(ls_TempRate)
             End If
 
-            ls_TempRate = _EmployeeTable.Rows(0)("EmpCostRate")
+            ls_TempRate = _EmployeeTable.Rows(0)("EmpCostRate").ToString
             If ls_TempRate <> "" Then
                 _CostRate = CDec(ls_TempRate)
             End If
