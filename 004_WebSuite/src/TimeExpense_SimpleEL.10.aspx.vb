@@ -335,6 +335,14 @@ Partial Public Class TimeExpense_SimpleEL
                     el = New WebSuite.BQExpenseLog.ExpenseEntry(Session("cnGlobal"), WebSuite.BQExpenseLog.DataBaseType.SQL)
                 End If
 
+                ' The entry's project totals are backed out through ProjectTable.
+                If el.GetExpenseEntryDetails(pELID) Then
+                    Dim da_Project As New OleDbDataAdapter("SELECT * FROM Project WHERE ProjectID = ?", CType(Session("cnGlobal"), OleDbConnection))
+                    Dim dt_Project As New DataTable
+                    da_Project.SelectCommand.Parameters.AddWithValue("@ProjectID", el.ProjectID)
+                    da_Project.Fill(dt_Project)
+                    If dt_Project.Rows.Count > 0 Then el.ProjectTable = dt_Project
+                End If
                 el.DeleteExpenseEntry(pELID)
 
                 '**************************************************************
