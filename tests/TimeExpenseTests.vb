@@ -281,6 +281,23 @@ Public Class TimeExpenseTests
         Assert.Equal("t", host.Sql("SELECT ELUnits = 4 FROM ExpenseLog WHERE ELDescription = 'Taxed miles'"))
     End Sub
 
+    ' A billed hotel night (marked up and taxed) raises the project's billed total by its charge; deleting it takes that off.
+    <Fact>
+    Public Sub SimpleExpenseLogDeletionTakesTheChargeOffTheProject()
+        Dim billed = Function() CDec(host.Sql("SELECT calc_TotalExpBillAmt FROM Project WHERE ProjectID = 'TEP1'"))
+        Dim before = billed()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/SimpleEL.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR")
+        Dim r = InputRow(b, "gridELSimple", "txtProjectID", "")
+        b.Post("cmdSave", r & "$txtProjectID", "TEP1", r & "$txtExpID", "TE:HOT", r & "$H3", "2", r & "$txtELDescription", "Billed hotel")
+        Assert.Equal(before + CDec(host.Sql("SELECT ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Billed hotel'")), billed())
+        Threading.Thread.Sleep(3100)
+        b.Post("cmdSave", InputRow(b, "gridELSimple", "txtELDescription", "Billed hotel") & "$H3", "")
+        Assert.Equal("0", host.Sql("SELECT count(*) FROM ExpenseLog WHERE ELDescription = 'Billed hotel'"))
+        Assert.Equal(before, billed())
+    End Sub
+
     <Fact>
     Public Sub TimerLogsTheElapsedTimeAsATimeEntry()
         Dim b = host.SignIn()
