@@ -502,7 +502,7 @@ Partial Public Module mdlGProc
                             strSQL &= "FROM (ExpenseLog INNER JOIN EmployeeGroupDetail ON ExpenseLog.EmployeeID = EmployeeGroupDetail.EmployeeID) "
                             strSQL &= "INNER JOIN ExpenseGroupDetail ON ExpenseLog.ExpID = ExpenseGroupDetail.ExpID "
                             strSQL &= "WHERE ((EmployeeGroupDetail.EGID='" & strEGID & "') "
-                            strSQL &= "AND ((ExpenseGroupDetail.XGID='" & strXGID & "') "
+                            strSQL &= "AND (ExpenseGroupDetail.XGID='" & strXGID & "') "
                             If UCase(HttpContext.Current.Session("gs_DataProvider")) = "SQL" Then
                                 strSQL &= "AND (ExpenseLog.ELDate >= '" & MakeUSDATE(CDate(strStartDate), False) & "') "
                                 strSQL &= "AND (ExpenseLog.ELDate <= '" & MakeUSDATE(CDate(strEndDate), False) & "') "
