@@ -6,10 +6,21 @@ Partial Public Class Payment
 
 #Region " Web Form Designer Generated Code "
     ''' <summary>
-    ''' Shared, so one table exists per application domain rather than per page instance or per
-    ''' session. Every request that loads this page reads and writes the same table.
+    ''' Kept in the session, so each user's requests read and write their own table.
     ''' </summary>
-    Friend Shared fdt_PayDetails As New DataTable
+    Friend Shared Property fdt_PayDetails As DataTable
+        Get
+            Dim dt As DataTable = TryCast(HttpContext.Current.Session("Payment_PayDetails"), DataTable)
+            If dt Is Nothing Then
+                dt = New DataTable
+                HttpContext.Current.Session("Payment_PayDetails") = dt
+            End If
+            Return dt
+        End Get
+        Set(ByVal value As DataTable)
+            HttpContext.Current.Session("Payment_PayDetails") = value
+        End Set
+    End Property
 
     'This call is required by the Web Form Designer.
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
