@@ -187,14 +187,14 @@ Partial Public Class ManualInvoice
             Dim dv As Data.DataView
             dv = f_dtManInv.DefaultView
             If sortField <> "" Then
-                If bToggle Then
+                If ViewState("bToggle") = True Then
                     dv.Sort = sortField + " DESC "
                 Else
                     dv.Sort = sortField + " ASC "
                 End If
                 ' While sortField is set, each rebind flips the direction, so consecutive calls
                 ' alternate DESC and ASC.
-                bToggle = Not bToggle
+                ViewState("bToggle") = Not ViewState("bToggle") = True
             End If
             grdManualInv.DataSource = dv
             grdManualInv.DataBind()

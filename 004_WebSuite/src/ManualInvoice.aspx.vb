@@ -28,11 +28,6 @@ Partial Public Class ManualInvoice
     Dim dtitems As New DataTable
     Dim dtBS As New DataTable
 
-    ''' <summary>
-    ''' Shared members exist once per application domain, not once per page. Every request and every
-    ''' session reads and writes the same value, and it outlives the request that set it.
-    ''' </summary>
-    Shared bToggle As Boolean
     'var maxrows for grid
     Const MAXROWS As Integer = 200
 
