@@ -23,7 +23,6 @@ Partial Class ProjectCenter_frmprojcenterJournal
     Dim dt As DataTable = New DataTable
     Private fs_MaxRecords As Integer
     Dim sortField As String = String.Empty
-    Shared bToggle As Boolean
     Shared fb_isNew As Boolean
     Shared fb_isNewUpdate As Boolean
     Dim ls_tempdatefrom, ls_tempdateto As String
@@ -804,12 +803,12 @@ Partial Class ProjectCenter_frmprojcenterJournal
 
             If sortField <> "" Then
                 ldv_proj.Sort = ""
-                If bToggle Then
+                If ViewState("bToggle") = True Then
                     ldv_proj.Sort = sortField & " DESC "
                 Else
                     ldv_proj.Sort = sortField & " ASC "
                 End If
-                bToggle = Not bToggle
+                ViewState("bToggle") = Not ViewState("bToggle") = True
             End If
 
 
