@@ -432,7 +432,7 @@ Partial Public Class br
             strTempInvNum = gs_LastInvNum
 
         Catch ex As Exception
-
+            Alert.Show(ex.Message, "alert")
         Finally
 
         End Try
