@@ -1589,7 +1589,7 @@ Private Sub fp_ProcessSessionVariables(ByVal pDoReset As Boolean, Optional ByVal
 
             If pErrorString <> "" Then
                 If pErrorString <> "False" Then
-                    Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> alert('" & pErrorString & "' ); </script>")
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(pErrorString) & "' ); </script>")
                 End If
             Else
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "MyWin", "<script language=Javascript> var RptWnd=window.open('../ReportCenter/Report_View.aspx','" & strfilesave & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
