@@ -1380,7 +1380,7 @@ Public Class CreateManualInvoice
         If RetError = "" Then
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(CreateManualInvoice), "MyWin", "<script language=Javascript> var RptWnd=window.open('../ReportCenter/Report_View.aspx','" & WinTitle & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
         ElseIf RetError <> "False" Then
-            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(CreateManualInvoice), "Alert Message", "<script language=Javascript> alert('" & RetError & "' ); </script>")
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(CreateManualInvoice), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(RetError) & "' ); </script>")
         End If
         Exit Sub
 DisplayError:
