@@ -318,7 +318,7 @@ Partial Class Employee_EmployeeView
             ' shown as an alert.
             If (mMsg <> "") Then
                 If Not mMsg = "False" Then
-                    Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> alert('" & mMsg & "' ); </script>")
+                    Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(mMsg) & "' ); </script>")
                 End If
             Else
                 Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "MyWin", "<script language=Javascript> var RptWnd=window.open('../ReportCenter/Report_View.aspx','" + NewStr + "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
