@@ -331,7 +331,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
                 ' shown to the user as an alert.
                 If ls_ProcessInfo <> "" Then
                     If ls_ProcessInfo <> "False" Then
-                        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "Alert Message", "<script language=Javascript> alert('" & ls_ProcessInfo & "' ); </script>")
+                        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(ls_ProcessInfo) & "' ); </script>")
                     End If
                 Else
                     Me.Page.ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "MyWin", "<script language=Javascript> var RptWnd=window.open('../ReportCenter/Report_View.aspx','" & ls_ReportNameUnderscore & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
