@@ -133,7 +133,7 @@ Partial Public Class Project_ProjectEdit
             If ls_status <> "" Then
                 If ls_status <> "False" Then
                     Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message",
-                        "<script language=Javascript> alert('" & ls_status & "' ); </script>")
+                        "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(ls_status) & "' ); </script>")
 
                 End If
             Else
@@ -206,7 +206,7 @@ Partial Public Class Project_ProjectEdit
             If ls_status <> "" Then
                 If ls_status <> "False" Then
                     Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message",
-                        "<script language=Javascript> alert('" & ls_status & "' ); </script>")
+                        "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(ls_status) & "' ); </script>")
 
                 End If
             Else
@@ -280,7 +280,7 @@ Partial Public Class Project_ProjectEdit
             If ls_status <> "" Then
                 If ls_status <> "False" Then
                     Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message",
-                        "<script language=Javascript> alert('" & ls_status & "' ); </script>")
+                        "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(ls_status) & "' ); </script>")
 
                 End If
             Else
