@@ -294,7 +294,7 @@ Partial Public Class Reviewer
 
                     If ls_ErrorMessage <> "" Then
                         If ls_ErrorMessage <> "False" Then
-                            CType(Me.Page, System.Web.UI.Page).ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "Alert Message", "<script language=Javascript> alert('" & ls_ErrorMessage & "' ); </script>")
+                            CType(Me.Page, System.Web.UI.Page).ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(ls_ErrorMessage) & "' ); </script>")
                         End If
                     Else
                     CType(Me.Page, System.Web.UI.Page).ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "MyWin", "<script language=Javascript> var RptWnd=window.open('../ReportCenter/Report_View.aspx','" & ls_Temp & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
