@@ -223,7 +223,7 @@ Partial Public Class TimeExpense_SimpleEL
 
             If ls_ErrMsg <> "" Then
                 If ls_ErrMsg <> "False" Then
-                    Page.ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "Alert Message", "<script language=Javascript> alert('" & ls_ErrMsg & "' ); </script>")
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(ls_ErrMsg) & "' ); </script>")
                 End If
             Else
                 Page.ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "MyWin", "<script language=Javascript> var RptWnd=window.open('../ReportCenter/Report_View.aspx','" & strTempTitle & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
