@@ -251,7 +251,7 @@ Partial Class TimeExpense_SimpleTE
                     ' An empty message means the report is ready and the viewer opens. The text
                     ' "False" is suppressed, and any other text is shown as an alert.
                     If ls_message <> "False" Then
-                        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(TimeExpense_SimpleTE), "Alert Message", "<script language=Javascript> alert('" & ls_message & "' ); </script>")
+                        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(TimeExpense_SimpleTE), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(ls_message) & "' ); </script>")
 
                     End If
                 Else
