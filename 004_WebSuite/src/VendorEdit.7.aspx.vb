@@ -393,7 +393,7 @@ Partial Public Class Vendor_VendorEdit
             ' An empty result means the report was produced and the viewer is opened. The text
             ' "False" shows nothing. Any other text is shown to the user as an alert.
             If MyWin <> "" Then
-                If MyWin <> "False" Then Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_VendorEdit), "Alert Message", "<script language=Javascript> alert('" & MyWin & "' ); </script>")
+                If MyWin <> "False" Then Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_VendorEdit), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(MyWin) & "' ); </script>")
             Else
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_VendorEdit), "MyWin", "<script language=Javascript> var RptWnd=window.open('../ReportCenter/Report_View.aspx','" & strWinName & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
             End If
