@@ -123,7 +123,7 @@ Partial Public Class br
                 If ls_info <> "" Then
                     If ls_info <> "False" Then
                         Page.ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "Alert Message", _
-                           "<script language=Javascript> alert('" + ls_info + "' ); </script>")
+                           "<script language=Javascript> alert('" + System.Web.HttpUtility.JavaScriptStringEncode(ls_info) + "' ); </script>")
                     End If
                 Else
                     Page.ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "MyWin", "<script language=Javascript> var RptWnd=window.open('../ReportCenter/Report_View.aspx','" + ls_PrintFile + "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
