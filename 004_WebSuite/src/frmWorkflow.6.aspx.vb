@@ -281,7 +281,7 @@ Partial Public Class Workflow_frmWorkflow
                 If ls_SuccessMsg <> "" Then
                     If ls_SuccessMsg <> "False" Then
                         Page.ClientScript.RegisterClientScriptBlock(GetType(Workflow_frmWorkflow), "Alert Message", _
-                        "<script language=Javascript> alert('" & ls_SuccessMsg & "' ); </script>")
+                        "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(ls_SuccessMsg) & "' ); </script>")
                     End If
                 Else
 
