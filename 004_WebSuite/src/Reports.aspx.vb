@@ -869,7 +869,7 @@ Partial Public Class Billing_Statements
 
                     If libRet <> "False" Then
 
-                        Page.ClientScript.RegisterClientScriptBlock(GetType(Billing_Statements), "Alert Message", "<script language=Javascript> alert('" & libRet & "' ); </script>")
+                        Page.ClientScript.RegisterClientScriptBlock(GetType(Billing_Statements), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(libRet) & "' ); </script>")
                     End If
 
                 Else
