@@ -324,7 +324,7 @@ Partial Public Class MoreReports
         Dim ls_Msg As String = gp_PrintReportNET("PV", ls_ReportFile, ls_FilterString, 0, ls_Field, ls_FieldName, "", lb_Append, "", False, ldsFilters, "", False, False, "", Nothing, "", ViewState("fsSyncSoftware"))
         If ls_Msg <> "" Then
             If ls_Msg <> "False" Then
-                Page.ClientScript.RegisterClientScriptBlock(GetType(MoreReports), "Alert Message", "<script language=Javascript> alert('" & ls_Msg & "' ); </script>")
+                Page.ClientScript.RegisterClientScriptBlock(GetType(MoreReports), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(ls_Msg) & "' ); </script>")
             End If
         Else
             Page.ClientScript.RegisterClientScriptBlock(GetType(MoreReports), "MyWin", "<script language=Javascript> var RptWnd=window.open('" & lsRef & "','" & ls_RptName & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
