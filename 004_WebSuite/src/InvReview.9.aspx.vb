@@ -464,7 +464,7 @@ Partial Public Class InvReview
           ' is shown as an alert.
           If strParam <> "" Then
             If strParam <> "False" Then
-              Page.ClientScript.RegisterClientScriptBlock(GetType(WebSuite.InvReview), "Alert Message", "<script language=Javascript> alert('" & strParam & "' ); </script>")
+              Page.ClientScript.RegisterClientScriptBlock(GetType(WebSuite.InvReview), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(strParam) & "' ); </script>")
             End If
           Else
             Page.ClientScript.RegisterClientScriptBlock(GetType(WebSuite.InvReview), "MyWin", "<script language=Javascript> var RptWnd=window.open('../ReportCenter/Report_View.aspx','" + strReportFileName + "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
