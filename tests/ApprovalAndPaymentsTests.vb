@@ -43,6 +43,16 @@ Public Class ApprovalAndPaymentsTests
         Assert.Equal("300.0000", host.Sql("SELECT TransactionPayAmtApplied FROM TransactionTable WHERE TransactionInvNum = '0' AND ProjectID = '{CLIENT RETAINER}' AND ClientID = 'PAYCO1'"))
     End Sub
 
+    ' An invoice saved with no currency multiplier is still listed and paid.
+    <Fact>
+    Public Sub InvoiceWithoutCurrencyMultiplierIsPaid()
+        SeedInvoice(7)
+        host.Sql("UPDATE TransactionTable SET CurrentMultiplier = NULL WHERE TransactionInvNum = '2007'")
+        Dim b = OpenPayments(7)
+        PayInvoice(b, "Check", "400", "400")
+        Assert.Equal("400.0000", host.Sql("SELECT SUM(TransactionPayAmtApplied) FROM TransactionTable WHERE TransactionInvNum = '2007'"))
+    End Sub
+
     <Fact>
     Public Sub RetainerPaysOnlyWhatIsAvailableAndAVoidedPaymentLeavesTheBooks()
         host.Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_FRMINVREV_VOIDINVOICES', '-1') ON CONFLICT (ParamName) DO UPDATE SET ParamValue = '-1'")
