@@ -27,6 +27,26 @@ Public Class BillingReviewTests
         host.Sql("DELETE FROM TransactionTable WHERE ProjectID = 'BR100';")
     End Sub
 
+    ' Cost + fixed fee: 1000 of time and a 200 fee (10000 of a 50000 contract). The amount due typed as 1100 leaves
+    ' the fee whole and 900 of service.
+    <Fact>
+    Public Sub AmountDueTypedKeepsTheFixedFeeOnce()
+        AddProject("BR300", "'N', NULL", "5, 5")
+        host.Sql("UPDATE Project SET ProjectConType = 'Cost + Fixed Fee', FixedFee = 10000, ProjectConAmt = 50000 WHERE ProjectID = 'BR300'")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/BR.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "cmbViewBy", "cmbViewBy", "Project")
+            b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "txtIDFrom", "BR300", "txtIDTo", "BR300", "cmbPeriod", "Custom", "txtDateFrom", "1/1/2000", "txtDateTo", "12/31/2099")
+            Assert.Contains("value=""1,200.00""", b.Html)
+            b.Post(Nothing, "__EVENTTARGET", "gridBR$ctl02$txtAmtNextDue", "gridBR$ctl02$txtAmtNextDue", "1100")
+            Assert.Contains("$1,100.00", b.Html)
+            Assert.DoesNotContain("$1,300.00", b.Html)
+        Finally
+            host.Sql("DELETE FROM TimeEntry WHERE ProjectID = 'BR300';")
+        End Try
+    End Sub
+
     ' An entry left held (BRID) by a manual invoice it was unticked on makes billing review ask to unlock it; OK
     ' releases it and shows the review again, which lists it.
     <Fact>
