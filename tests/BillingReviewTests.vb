@@ -34,10 +34,7 @@ Public Class BillingReviewTests
         AddProject("BR300", "'N', NULL", "5, 5")
         host.Sql("UPDATE Project SET ProjectConType = 'Cost + Fixed Fee', FixedFee = 10000, ProjectConAmt = 50000 WHERE ProjectID = 'BR300'")
         Try
-            Dim b = host.SignIn()
-            b.Get("Billing/BR.aspx")
-            b.Post(Nothing, "__EVENTTARGET", "cmbViewBy", "cmbViewBy", "Project")
-            b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "txtIDFrom", "BR300", "txtIDTo", "BR300", "cmbPeriod", "Custom", "txtDateFrom", "1/1/2000", "txtDateTo", "12/31/2099")
+            Dim b = OpenReview("BR300")
             Assert.Contains("value=""1,200.00""", b.Html)
             b.Post(Nothing, "__EVENTTARGET", "gridBR$ctl02$txtAmtNextDue", "gridBR$ctl02$txtAmtNextDue", "1100")
             Assert.Contains("$1,100.00", b.Html)
@@ -46,6 +43,30 @@ Public Class BillingReviewTests
             host.Sql("DELETE FROM TimeEntry WHERE ProjectID = 'BR300';")
         End Try
     End Sub
+
+    ' Monthly recurring 250, last billed 65 days ago: two months are due. A late-fee invoice of 5 days ago is no billing.
+    <Fact>
+    Public Sub RecurringBillIsDueWhateverALateFeeInvoice()
+        AddProject("BR400", "'N', NULL", "0")
+        host.Sql("DELETE FROM TimeEntry WHERE ProjectID = 'BR400';
+            UPDATE Project SET ProjectConType = 'Recurring', ProjectBillSchedFreq = 'Monthly', ProjectBillSchedRecurrAmt = 250 WHERE ProjectID = 'BR400';
+            INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionInvBillAmt, IsDraft, IsLateFeeInvoice)
+              VALUES (gen_random_uuid(), 'BR400', 'BRC', '4001', now() - interval '65 days', 250, 0, 0), (gen_random_uuid(), 'BR400', 'BRC', '4002', now() - interval '5 days', 10, 0, 1);")
+        Try
+            Assert.Contains("$500.00", OpenReview("BR400").Html)
+        Finally
+            host.Sql("DELETE FROM TransactionTable WHERE ProjectID = 'BR400'; UPDATE Project SET ProjectStatus = 'Inactive' WHERE ProjectID = 'BR400';")
+        End Try
+    End Sub
+
+    ''' <summary>Billing review of the one project, over all dates.</summary>
+    Private Function OpenReview(id As String) As Browser
+        Dim b = host.SignIn()
+        b.Get("Billing/BR.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "cmbViewBy", "cmbViewBy", "Project")
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "txtIDFrom", id, "txtIDTo", id, "cmbPeriod", "Custom", "txtDateFrom", "1/1/2000", "txtDateTo", "12/31/2099")
+        Return b
+    End Function
 
     ' An entry left held (BRID) by a manual invoice it was unticked on makes billing review ask to unlock it; OK
     ' releases it and shows the review again, which lists it.
