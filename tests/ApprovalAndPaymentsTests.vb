@@ -43,6 +43,16 @@ Public Class ApprovalAndPaymentsTests
         Assert.Equal("300.0000", host.Sql("SELECT TransactionPayAmtApplied FROM TransactionTable WHERE TransactionInvNum = '0' AND ProjectID = '{CLIENT RETAINER}' AND ClientID = 'PAYCO1'"))
     End Sub
 
+    ' An invoice saved with no currency multiplier is still listed and paid.
+    <Fact>
+    Public Sub InvoiceWithoutCurrencyMultiplierIsPaid()
+        SeedInvoice(7)
+        host.Sql("UPDATE TransactionTable SET CurrentMultiplier = NULL WHERE TransactionInvNum = '2007'")
+        Dim b = OpenPayments(7)
+        PayInvoice(b, "Check", "400", "400")
+        Assert.Equal("400.0000", host.Sql("SELECT SUM(TransactionPayAmtApplied) FROM TransactionTable WHERE TransactionInvNum = '2007'"))
+    End Sub
+
     <Fact>
     Public Sub RetainerPaysOnlyWhatIsAvailableAndAVoidedPaymentLeavesTheBooks()
         host.Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_FRMINVREV_VOIDINVOICES', '-1') ON CONFLICT (ParamName) DO UPDATE SET ParamValue = '-1'")
@@ -78,6 +88,13 @@ Public Class ApprovalAndPaymentsTests
         b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "chkDraftInv", "on")
         Assert.Contains("value=""2009""", b.Html)
         Assert.DoesNotContain("value=""2003""", b.Html)
+        ' Unpaid invoice 2003 (no payment applied) is an open invoice; Refresh with both dates cleared asks for a date.
+        b.Post(Nothing, "__EVENTTARGET", "chkDraftInv", "chkDraftInv", Nothing)
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "chkISO", "on")
+        Assert.Contains("value=""2003""", b.Html)
+        b.Post(Nothing, "__EVENTTARGET", "ddPTOPeriod", "ddPTOPeriod", "Custom")
+        b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "txtDateFrom1", "", "txtDateTo1", "")
+        Assert.Contains("please enter a date.", b.Html)
     End Sub
 
     ' The collections tab (the screen in f1 of Collection.htm, the journal frame f2 beside it) with this month's invoices,

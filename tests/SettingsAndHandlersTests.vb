@@ -206,11 +206,25 @@ Public Class SettingsAndHandlersTests
     <Fact>
     Public Sub ChangeIDRenamesAClientEverywhere()
         Dim b = ClientsAndEmployeesTests.NewClient(host.SignIn(), "T34", "Epsilon Co")
+        host.Sql("INSERT INTO ToDoTable (ToDoID, EntryType, LinkedRecordID, Subject) VALUES ('5f57a1e0-0000-4000-8000-000000000034', 2, 'T34', 'Call the client')")
         b.Get("ApplicationSettings/ChangeID.aspx")
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtOldID", "T34", "txtNewID", "T34R")
         Assert.Contains("ID has been changed successfully", b.Html)
+        Assert.Equal("T34R", host.Sql("SELECT LinkedRecordID FROM ToDoTable WHERE Subject = 'Call the client'"))
         b.Get("Client/Client_Edit.aspx?ClientID=T34R")
         Assert.Contains("value=""Epsilon Co""", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ChangeIDMovesAVendorsTasksToTheNewID()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, EmpFName, Status, IsSub) VALUES ('T57V', 'Vance', 'Val', 'Active', -1) ON CONFLICT DO NOTHING;
+                  INSERT INTO ToDoTable (ToDoID, EntryType, LinkedRecordID, Subject) VALUES ('5f57a1e0-0000-4000-8000-000000000057', 1, 'T57V', 'Call the vendor') ON CONFLICT DO NOTHING")
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/ChangeID.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "SelectIDtoChange$7", "SelectIDtoChange", "Vendor")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtOldID", "T57V", "txtNewID", "T57W")
+        Assert.Contains("ID has been changed successfully", b.Html)
+        Assert.Equal("T57W", host.Sql("SELECT LinkedRecordID FROM ToDoTable WHERE Subject = 'Call the vendor'"))
     End Sub
 
     <Fact>
@@ -305,6 +319,16 @@ Public Class SettingsAndHandlersTests
         b.Post("cmdSave", "txtAutoCompText", "Thanks a lot")
         Assert.Equal("Thanks a lot", host.Sql("SELECT ACompText FROM AutoComplete WHERE EmployeeID = 'SUPERVISOR' AND ACompID = 'tw'"))
         Assert.Equal("Other user", host.Sql("SELECT ACompText FROM AutoComplete WHERE EmployeeID = 'T31E'"))
+    End Sub
+
+    <Fact>
+    Public Sub AutoCompleteEditOfAnotherUsersSharedEntryKeepsItsOwner()
+        host.Sql("INSERT INTO AutoComplete (EmployeeID, ACompID, ACompText, isShared) VALUES ('T41E', 'tq', 'Shared text', -1)")
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/AutoComplete.aspx")
+        b.Post(Nothing, "__EVENTTARGET", Find(b, "<td>tq</td><td><a href=""javascript:__doPostBack\(&#39;([^&]+)&#39;"))
+        b.Post("cmdSave", "txtAutoCompText", "Shared text, edited")
+        Assert.Equal("T41E|Shared text, edited", host.Sql("SELECT EmployeeID || '|' || ACompText FROM AutoComplete WHERE ACompID = 'tq'"))
     End Sub
 
     <Fact>

@@ -14,7 +14,7 @@ Public Class TimeExpenseTests
         seeded = True
         ' A project, an activity and an expense code (numbers as the editors store them: 0, not empty).
         host.Sql("INSERT INTO Client (ClientID) VALUES ('TEC1');" &
-                 "INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectConType) VALUES ('TEP1', 'TEC1', 'Site', 'Active', 'Hourly');" &
+                 "INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectConType) VALUES ('TEP1', 'TEC1', 'Site', 'Active', 'Hourly'), ('TEP2', 'TEC1', 'Fee', 'Active', 'Fixed Fee');" &
                  "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, DefaultGroupID) VALUES ('TE:DES', 'TE', 'DES', 'Design', -1, 'ALL');" &
                  "INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, DefaultGroupID) VALUES ('TE:MIL', 'TE', 'MIL', 'Mileage', -1, 0.5, 'ALL');" &
                  "INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, ExpMarkup, Tax1_Rate, PurchaseTaxRate, Reimbursable, DefaultGroupID) VALUES ('TE:HOT', 'TE', 'HOT', 'Hotel', -1, 20, 20, 10, 25, -1, 'ALL');" &
@@ -70,6 +70,21 @@ Public Class TimeExpenseTests
         b.Post("cmdDelete")
         b.Post("cmdRefresh")
         Assert.Equal(1, RowCount(b, "Sheet rework"))
+    End Sub
+
+    ' An extra-work entry (2 h at cost 40) is booked into the project's extra labor cost, and its delete takes it out again.
+    <Fact>
+    Public Sub ExtraWorkEntryIsBookedAndBackedOutOfTheProjectTotals()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "TEP2", "txtActivity", "TE:DES", "txtaHours", "2", "txtTEHours", "2",
+               "txtTEBillRate", "100", "txtTECostRate", "40", "chkXtra", "on", "txtTEDescription", "Extra survey")
+        Assert.Equal("80", host.Sql("SELECT calc_TotLaborCostExtra::float FROM Project WHERE ProjectID = 'TEP2'"))
+        b.Post("cmdRefresh")
+        b.Post(Nothing, "__EVENTTARGET", Row(b, "gridTE", "Extra survey") & "$ctl00")
+        b.Post("cmdDelete")
+        Assert.Equal("0", host.Sql("SELECT calc_TotLaborCostExtra::float FROM Project WHERE ProjectID = 'TEP2'"))
     End Sub
 
     ' In the browser the answer for the activity typed ticks the billable box that the save reads: a billable activity is stored billable.
@@ -266,6 +281,23 @@ Public Class TimeExpenseTests
         Assert.Equal("t", host.Sql("SELECT ELUnits = 4 FROM ExpenseLog WHERE ELDescription = 'Taxed miles'"))
     End Sub
 
+    ' A billed hotel night (marked up and taxed) raises the project's billed total by its charge; deleting it takes that off.
+    <Fact>
+    Public Sub SimpleExpenseLogDeletionTakesTheChargeOffTheProject()
+        Dim billed = Function() CDec(host.Sql("SELECT calc_TotalExpBillAmt FROM Project WHERE ProjectID = 'TEP1'"))
+        Dim before = billed()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/SimpleEL.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR")
+        Dim r = InputRow(b, "gridELSimple", "txtProjectID", "")
+        b.Post("cmdSave", r & "$txtProjectID", "TEP1", r & "$txtExpID", "TE:HOT", r & "$H3", "2", r & "$txtELDescription", "Billed hotel")
+        Assert.Equal(before + CDec(host.Sql("SELECT ELChgAmt FROM ExpenseLog WHERE ELDescription = 'Billed hotel'")), billed())
+        Threading.Thread.Sleep(3100)
+        b.Post("cmdSave", InputRow(b, "gridELSimple", "txtELDescription", "Billed hotel") & "$H3", "")
+        Assert.Equal("0", host.Sql("SELECT count(*) FROM ExpenseLog WHERE ELDescription = 'Billed hotel'"))
+        Assert.Equal(before, billed())
+    End Sub
+
     <Fact>
     Public Sub TimerLogsTheElapsedTimeAsATimeEntry()
         Dim b = host.SignIn()
@@ -293,6 +325,18 @@ Public Class TimeExpenseTests
         b.Post(r & "$imgDeleteButtonSrvc")
         Assert.Equal(0, RowCount(b, "Design hours"))
         Assert.Contains("value=""$0.00"" name=""txtTotal""", b.Html)
+    End Sub
+
+    ' Lines stored without hours, markup or tax rates count them as 0, and the total still holds every line.
+    <Fact>
+    Public Sub BudgetTotalCountsLinesStoredWithoutHoursOrMarkup()
+        host.Sql("INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate, IsLocked) VALUES ('TB-NL', 'Budget with blanks', 'Active', 0, NULL);" &
+                 "INSERT INTO BudgetActivity (BAID, BudgetID, ActivityID, EmployeeID, BAHours, BARate, BADescription) VALUES (gen_random_uuid(), 'TB-NL', 'TE:DES', 'SUPERVISOR', 10, 100, 'Hours set'), (gen_random_uuid(), 'TB-NL', 'TE:DES', 'SUPERVISOR', NULL, 100, 'Hours blank');" &
+                 "INSERT INTO BudgetExpense (BEID, BudgetID, ExpID, EmployeeID, BEUnits, BEAmt, BEDescription) VALUES (gen_random_uuid(), 'TB-NL', 'TE:MIL', 'SUPERVISOR', 5, 2, 'Mileage')")
+        Dim b = host.SignIn()
+        b.Get("Budget/Budget.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddBudgetId", "ddBudgetId", "TB-NL")
+        Assert.Contains("value=""$1,010.00"" name=""txtTotal""", b.Html)
     End Sub
 
     ' In the browser each line's code brings its defaults when its box is left; the employee, hours, units and prices typed

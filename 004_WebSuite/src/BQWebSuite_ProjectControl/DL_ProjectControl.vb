@@ -121,7 +121,7 @@ Public Class DL_ProjectControl
         str_Query.Append("','")
         str_Query.Append(_Billable)
         str_Query.Append("','")
-        str_Query.Append(_EClassification)
+        str_Query.Append(Replace(_EClassification, "'", "''"))
         str_Query.Append("','")
         str_Query.Append(MakeUSDATE(_LastUpdated, True))
         str_Query.Append("');")
@@ -178,6 +178,7 @@ Public Class DL_ProjectControl
             oledbCmd.CommandText = str_Query.ToString
             oledbCmd.ExecuteNonQuery()
         Catch ex_2 As Exception
+            Throw
             '============================================
             'Return error
             '============================================
@@ -268,6 +269,7 @@ Public Class DL_ProjectControl
             oledbCmd.CommandType = CommandType.Text
             oledbCmd.ExecuteNonQuery()
         Catch ex_2 As Exception
+            Throw
             '============================================
             'Return error
             '============================================
@@ -408,9 +410,8 @@ Public Class DL_ProjectControl
         Dim objTmpTable As New DataTable
         Dim iLowerBound As Integer
         ' Pages are zero-based: page 2 with 25 rows per page starts at row 50 and returns rows 50
-        ' to 74. The product is a Short, so it must stay within 32767; a larger one throws before
-        ' the Try.
-        iLowerBound = pCurrentPage * pPageSize
+        ' to 74.
+        iLowerBound = CInt(pCurrentPage) * pPageSize
         ' Any failure inside returns Nothing, so callers must check for it.
         Try
             'GetAllRows =  True Gets all the data in the DB
