@@ -66,6 +66,16 @@ Partial Public Module mdlGProc
         Return gf_GetDataTable(pcnGlobal, SQL)
     End Function
 
+    ''' <summary>The session's own table under this key; an empty one is stored the first time.</summary>
+    Public Function gf_SessionTable(ByVal key As String) As DataTable
+        Dim dt As DataTable = TryCast(HttpContext.Current.Session(key), DataTable)
+        If dt Is Nothing Then
+            dt = New DataTable
+            HttpContext.Current.Session(key) = dt
+        End If
+        Return dt
+    End Function
+
     ''' <summary>Rows of SQL on the session connection; Nothing on error.</summary>
     Public Function gf_GetDataRows(ByVal SQL As String) As DataRowCollection
         Dim dt As DataTable = gf_GetDataTable(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), SQL)

@@ -38,12 +38,7 @@ Partial Public Class CreditMemo
     Protected Obj_BL_Payment As BL_Payments
     Friend Shared Property fdt_PayDetails As DataTable
         Get
-            Dim dt As DataTable = TryCast(HttpContext.Current.Session("CreditMemo_PayDetails"), DataTable)
-            If dt Is Nothing Then
-                dt = New DataTable
-                HttpContext.Current.Session("CreditMemo_PayDetails") = dt
-            End If
-            Return dt
+            Return gf_SessionTable("CreditMemo_PayDetails")
         End Get
         Set(ByVal value As DataTable)
             HttpContext.Current.Session("CreditMemo_PayDetails") = value

@@ -10,12 +10,7 @@ Partial Public Class Payment
     ''' </summary>
     Friend Shared Property fdt_PayDetails As DataTable
         Get
-            Dim dt As DataTable = TryCast(HttpContext.Current.Session("Payment_PayDetails"), DataTable)
-            If dt Is Nothing Then
-                dt = New DataTable
-                HttpContext.Current.Session("Payment_PayDetails") = dt
-            End If
-            Return dt
+            Return gf_SessionTable("Payment_PayDetails")
         End Get
         Set(ByVal value As DataTable)
             HttpContext.Current.Session("Payment_PayDetails") = value
