@@ -262,18 +262,10 @@ Partial Public Class AutoComplete
                 ViewState("SQLOrderBy") = "ACOMPID"
             End If
 
-            If Session("gs_UserID").ToString().ToUpper = "SUPERVISOR" Then
-                ls_Sql = "SELECT * FROM AutoComplete" & " ORDER BY " & ViewState("SQLOrderBy") & " ;"
-            Else
-                ls_Sql = "SELECT * FROM AutoComplete" & " WHERE EmployeeID='" & Session("gs_UserID").ToString().ToUpper().Replace("'", "''") & "' OR IsShared<>0" & " ORDER BY " & ViewState("SQLOrderBy") & ";"
-            End If
+            ls_Sql = "SELECT * FROM AutoComplete" & fp_OwnerWhere() & " ORDER BY " & ViewState("SQLOrderBy") & ";"
 
             'Get Record Count
-            If Session("gs_UserID").ToString().ToUpper = "SUPERVISOR" Then
-                ls_RecCount = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM AutoComplete;", CType(Session("cnGlobal"), OleDb.OleDbConnection))
-            Else
-                ls_RecCount = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM AutoComplete WHERE EmployeeID='" & Session("gs_UserID").ToString().ToUpper().Replace("'", "''") & "' OR IsShared<>0;", CType(Session("cnGlobal"), OleDb.OleDbConnection))
-            End If
+            ls_RecCount = gf_ExecuteQueryScalar("SELECT COUNT(*) FROM AutoComplete" & fp_OwnerWhere() & ";", CType(Session("cnGlobal"), OleDb.OleDbConnection))
 
             ' Implicit conversion stores "1", so an empty result is never taken for an empty table
             ' below.
@@ -442,11 +434,7 @@ Partial Public Class AutoComplete
             ViewState("SQLOrderBy") = ls_Sort
             ' populate grid acording to selected sort order
             Dim ls_Sql As String = ""
-            If Session("gs_UserID").ToString().ToUpper = "SUPERVISOR" Then
-                ls_Sql = "SELECT * FROM AutoComplete" & " ORDER BY " & ViewState("SQLOrderBy") & " ;"
-            Else
-                ls_Sql = "SELECT * FROM AutoComplete" & " WHERE EmployeeID='" & Session("gs_UserID").ToString().ToUpper().Replace("'", "''") & "' OR IsShared<>0" & " ORDER BY " & ViewState("SQLOrderBy") & ";"
-            End If
+            ls_Sql = "SELECT * FROM AutoComplete" & fp_OwnerWhere() & " ORDER BY " & ViewState("SQLOrderBy") & ";"
 
             dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), ls_Sql, gridAutoComp.CurrentPageIndex, CShort(ddRows.SelectedValue), Session("MaximumRecords"), False)
 
@@ -744,11 +732,7 @@ Partial Public Class AutoComplete
         Dim sql As String = ""
         dtForExcel = Nothing
 
-        If Session("gs_UserID").ToString().ToUpper = "SUPERVISOR" Then
-            sql = "SELECT ACompID as Shortcut, ACompText as Phrase, isShared as [Share this Shortcut]  FROM AutoComplete;"
-        Else
-            sql = "SELECT ACompID as Shortcut, ACompText as Phrase, isShared as [Share this Shortcut]  FROM AutoComplete WHERE EmployeeID='" & Session("gs_UserID").ToString().ToUpper().Replace("'", "''") & "' OR IsShared<>0;"
-        End If
+        sql = "SELECT ACompID as Shortcut, ACompText as Phrase, isShared as [Share this Shortcut]  FROM AutoComplete" & fp_OwnerWhere() & ";"
 
         Try
             If gridAutoComp.Items.Count = 1 Then
@@ -1069,21 +1053,23 @@ Partial Public Class AutoComplete
         End Try
     End Sub
 #End Region
+    ''' <summary>" WHERE (...)" that keeps the user's own and the shared entries; empty for SUPERVISOR, who sees every row.</summary>
+    Private Function fp_OwnerWhere() As String
+        If Session("gs_UserID").ToString().ToUpper = "SUPERVISOR" Then Return ""
+        Return " WHERE (EmployeeID='" & Session("gs_UserID").ToString().ToUpper().Replace("'", "''") & "' OR IsShared<>0)"
+    End Function
+
     Protected Sub cmdFind_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdFind.Click
         ' Purpose: Find the business records based on user selected field and search text. 
 
         Dim lsSearchSQL As String = ""
         Dim lsFilterSQL As String = ""
-        Dim lsOwnerSQL As String = ""
+        Dim lsOwnerSQL As String = fp_OwnerWhere()
         Dim dv As DataView
 
         ' The search column defaults to ACompID when no sort has been chosen.
         If String.IsNullOrEmpty(ViewState("LastSortedField")) Then
             ViewState("LastSortedField") = "ACompID"
-        End If
-
-        If Not Session("gs_UserID").ToString().ToUpper = "SUPERVISOR" Then
-            lsOwnerSQL = " WHERE (EmployeeID='" & Session("gs_UserID").ToString().ToUpper().Replace("'", "''") & "' OR IsShared<>0)"
         End If
 
         If txtFind.Text.Trim() = "" Then
