@@ -409,12 +409,13 @@ Public Class CurrencyMultiplier
                 Dim blnValid As Boolean = ff_CanBeDeleted(strCurrencyID.ToString.Trim)
                 If blnValid Then
                     If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "DELETE FROM CurrencyMultiplier WHERE CurrencyID IN (" & _
-                                "'" & strCurrencyID & "');") > 0 Then
+                                If(UCase(CType(Session("gs_DataProvider"), String)) = "JET", "{guid {" & strCurrencyID & "}}", "'" & strCurrencyID & "'") & ");") > 0 Then
                         If strCurrencyID <> "" Then
                             Call gp_ChangeIDHistoryAddRecord(1, "CurrencyMultiplier", strCurrencyID, strCurrencyID, System.Web.HttpContext.Current.Session("gs_UserID").ToString())
 
                         End If
                         mdlGProc.WriteToEventLogFile(Session("gs_UserID").ToString(), "Currency", "Deleted", lblCountry.Text)
+                        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(CurrencyMultiplier), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Entry deleted successfully.'); </script>")
                     End If
                 Else
                     Dim message As String = "You cannot delete this currency type, because it is being used in some transaction."
@@ -422,8 +423,6 @@ Public Class CurrencyMultiplier
                     Return
                 End If
             End If
-
-            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(CurrencyMultiplier), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Entry deleted successfully.'); </script>")
 
             gridCM.EditItemIndex = -1
             gridCM.ShowFooter = CBool(Session("giCM_AllowAdd"))
@@ -433,6 +432,7 @@ Public Class CurrencyMultiplier
             Call Bindgrid(CType(gridCM.CurrentPageIndex, Int32?))
 
         Catch ex As Exception
+            Alert.Show(ex.Message.ToString, "alert")
         End Try
     End Sub
     Private Function ff_CanBeDeleted(ByVal strCurID As String) As Boolean
@@ -477,7 +477,11 @@ Public Class CurrencyMultiplier
             End If
 
             ' 2. Check the Project which is using the strCurID 
-            lsSQLQuery = "SELECT COUNT(*) FROM Project WHERE CurrencyID='{" & strCurID & "}'"
+            If Session("gs_DataProvider").ToUpper = "JET" Then
+                lsSQLQuery = "SELECT COUNT(*) FROM Project WHERE CurrencyID={guid {" & strCurID & "}}"
+            Else
+                lsSQLQuery = "SELECT COUNT(*) FROM Project WHERE CurrencyID='{" & strCurID & "}'"
+            End If
             lvCommand = New OleDbCommand(lsSQLQuery, CType(Session("cnGlobal"), OleDbConnection))
             lvRowsAffected = Val(lvCommand.ExecuteScalar & "")
             If (lvRowsAffected > 0) Then
@@ -603,7 +607,8 @@ Public Class CurrencyMultiplier
             End If
 
             gridCM.SelectedIndex = 0
-        Catch
+        Catch ex As Exception
+            Alert.Show(ex.Message.ToString, "alert")
         Finally
             ' Overall housekeeping - Dispose of the command object
             MyCommand.Dispose()
