@@ -175,6 +175,7 @@ Public Class CustomLabel_CustomList
                 fp_FillGridList()
             End If
         Catch ex As Exception
+            Alert.Show(ex.Message, "alert")
         End Try
     End Sub
 
@@ -212,7 +213,7 @@ Public Class CustomLabel_CustomList
                     fp_FillGridList()
                     WriteToEventLogFile(Session("gs_UserID").ToString, "Custom List", "Modify", ddItemList.SelectedItem.Text)
                 Catch ex As Exception
-
+                    Alert.Show(ex.Message, "alert")
                 End Try
             Else
                 Alert.Show("Please enter Description.", "alert")
@@ -266,7 +267,7 @@ Public Class CustomLabel_CustomList
                 fp_FillGridList()
                 WriteToEventLogFile(Session("gs_UserID").ToString, "Custom List", "Modify", ddItemList.SelectedItem.Text)
             Catch ex As Exception
-
+                Alert.Show(ex.Message, "alert")
             End Try
         Else
             Alert.Show("Please enter Description.", "alert")
@@ -303,7 +304,7 @@ Public Class CustomLabel_CustomList
                 Alert.Show("List used in Custom Label cannot be deleted.", "alert")
             End If
         Catch ex As Exception
-
+            Alert.Show(ex.Message, "alert")
         End Try
 
     End Sub
