@@ -99,12 +99,12 @@ Public Class wbFrmLogin
 
         If HttpContext.Current.Session("Mode") = "HOST" Then
             If Request.QueryString.Count > 0 Then
-                If Request.QueryString("DBID").ToString.ToUpper() <> "" And Request.QueryString("SID").ToString.ToUpper() <> "" Then
+                If Request.QueryString("DBID") & "" <> "" And Request.QueryString("SID") & "" <> "" Then
                     'retrieve and set the basic information from databasename, server name, actid and adid
                     HttpContext.Current.Session.Item("DBID") = Request.QueryString("DBID").ToString
                     HttpContext.Current.Session.Item("SID") = Request.QueryString("SID").ToString
-                    HttpContext.Current.Session.Item("actID") = Request.QueryString("actID").ToString
-                    HttpContext.Current.Session.Item("adID") = Request.QueryString("adID").ToString
+                    HttpContext.Current.Session.Item("actID") = Request.QueryString("actID") & ""
+                    HttpContext.Current.Session.Item("adID") = Request.QueryString("adID") & ""
                     'setting the product flavor from the license key
                     HttpContext.Current.Session.Item("LicKey") = Request.QueryString("LicKey").ToString
                     Select Case HttpContext.Current.Session.Item("LicKey")
@@ -124,7 +124,7 @@ Public Class wbFrmLogin
                     ls_Query += " WHERE adID ='{" & CStr(Session("adID")).Replace("'", "''") & "}';"
                     ldt_AccountDetail = gf_GetDataTableNative(CType(Session("cnGlobalHost"), SqlClient.SqlConnection), ls_Query, 1, 1000, 1000, True)
                     'Assign it to Email.
-                    If ldt_AccountDetail IsNot Nothing Then
+                    If ldt_AccountDetail IsNot Nothing AndAlso ldt_AccountDetail.Rows.Count > 0 Then
                         Session("adEmail") = ldt_AccountDetail.Rows(0)("adEmail")
                         Session("IsOwner") = ldt_AccountDetail.Rows(0)("IsOwner")
                     End If
@@ -144,7 +144,7 @@ Public Class wbFrmLogin
                                     CType(HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection).Open()
                                 Catch exp As Exception
                                     ls_ErrMsg = Session("gs_MyProductName") & " encountered problem when trying to open your database.<BR><BR>"
-                                    ls_ErrMsg = ls_ErrMsg & "Database Connection String : " & HttpContext.Current.Session.Item("gs_ConnectString") & "<BR>"
+                                    ls_ErrMsg = ls_ErrMsg & "Database : " & HttpUtility.HtmlEncode(HttpContext.Current.Session.Item("gs_InitialCatalog") & "") & "<BR>"
                                     ls_ErrMsg = ls_ErrMsg & "Error Message:-  " & exp.Message & "<BR>"
                                     ls_ErrMsg = ls_ErrMsg & "Error Stack Trace :-  " & exp.StackTrace & "<BR>"
                                     ls_ErrMsg = ls_ErrMsg & "Error Source :-  " & exp.Source & "<BR><BR><BR>"
@@ -161,10 +161,11 @@ Public Class wbFrmLogin
                             'Try to open the connection
                             Try
                                 lcnTempConnection.Open()
+                                CType(HttpContext.Current.Session.Item("cnGlobal"), OleDbConnection).Close()
                                 HttpContext.Current.Session.Item("cnGlobal") = lcnTempConnection
                             Catch exp As OleDb.OleDbException
                                 ls_ErrMsg = Session("gs_MyProductName") & " encountered problem when trying to open your database.<BR><BR>"
-                                ls_ErrMsg = ls_ErrMsg & "Database Connection String : " & HttpContext.Current.Session.Item("gs_ConnectString") & "<BR>"
+                                ls_ErrMsg = ls_ErrMsg & "Database : " & HttpUtility.HtmlEncode(HttpContext.Current.Session.Item("gs_InitialCatalog") & "") & "<BR>"
                                 ls_ErrMsg = ls_ErrMsg & "Error Message:-  " & exp.Message & "<BR>"
                                 ls_ErrMsg = ls_ErrMsg & "Error Stack Trace :-  " & exp.StackTrace & "<BR>"
                                 ls_ErrMsg = ls_ErrMsg & "Error Source :-  " & exp.Source & "<BR><BR><BR>"
@@ -187,7 +188,7 @@ Public Class wbFrmLogin
                                 If exp.Message.ToLower.Contains("not a valid password") Then
                                     'Authentication error.
                                     ls_ErrMsg = Session("gs_MyProductName") & " encountered problem when trying to open your database.<BR><BR>"
-                                    ls_ErrMsg = ls_ErrMsg & "Database Connection String : " & HttpContext.Current.Session.Item("gs_ConnectString") & "<BR>"
+                                    ls_ErrMsg = ls_ErrMsg & "Database : " & HttpUtility.HtmlEncode(HttpContext.Current.Session.Item("gs_InitialCatalog") & "") & "<BR>"
                                     ls_ErrMsg += "Your data file password is incorrect. "
                                     'Message for automatic email
                                     ls_EmailMsg = "If you are administrator, please click on below link and open your existing data file."""
@@ -202,7 +203,7 @@ Public Class wbFrmLogin
                                 '"Login failed for user.
                                 If exp.Message.ToLower.Contains("login failed for user") Then
                                     ls_ErrMsg = Session("gs_MyProductName") & " encountered problem when trying to open your database.<BR><BR>"
-                                    ls_ErrMsg = ls_ErrMsg & "Database Connection String : " & HttpContext.Current.Session.Item("gs_ConnectString") & "<BR>"
+                                    ls_ErrMsg = ls_ErrMsg & "Database : " & HttpUtility.HtmlEncode(HttpContext.Current.Session.Item("gs_InitialCatalog") & "") & "<BR>"
                                     ls_ErrMsg += "Your database password is incorrect. "
                                     'Message for automatic email
                                     ls_EmailMsg = "If you are administrator, please click on below link and open your existing data file."""
@@ -213,7 +214,7 @@ Public Class wbFrmLogin
                                 End If
                             End If
                             ls_ErrMsg = Session("gs_MyProductName") & " encountered problem when trying to open your database.<BR><BR>"
-                            ls_ErrMsg = ls_ErrMsg & "Database Connection String : " & HttpContext.Current.Session.Item("gs_ConnectString") & "<BR>"
+                            ls_ErrMsg = ls_ErrMsg & "Database : " & HttpUtility.HtmlEncode(HttpContext.Current.Session.Item("gs_InitialCatalog") & "") & "<BR>"
                             ls_ErrMsg = ls_ErrMsg & "Error Message:-  " & exp.Message & "<BR>"
                             ls_ErrMsg = ls_ErrMsg & "Error Stack Trace :-  " & exp.StackTrace & "<BR>"
                             ls_ErrMsg = ls_ErrMsg & "Error Source :-  " & exp.Source & "<BR><BR><BR>"
@@ -223,7 +224,7 @@ Public Class wbFrmLogin
                             HttpContext.Current.Response.End()
                         Catch exp As Exception
                             ls_ErrMsg = Session("gs_MyProductName") & " encountered problem when trying to open your database.<BR><BR>"
-                            ls_ErrMsg = ls_ErrMsg & "Database Connection String : " & HttpContext.Current.Session.Item("gs_ConnectString") & "<BR>"
+                            ls_ErrMsg = ls_ErrMsg & "Database : " & HttpUtility.HtmlEncode(HttpContext.Current.Session.Item("gs_InitialCatalog") & "") & "<BR>"
                             ls_ErrMsg = ls_ErrMsg & "Error Message:-  " & exp.Message & "<BR>"
                             ls_ErrMsg = ls_ErrMsg & "Error Stack Trace :-  " & exp.StackTrace & "<BR>"
                             ls_ErrMsg = ls_ErrMsg & "Error Source :-  " & exp.Source & "<BR><BR><BR>"
