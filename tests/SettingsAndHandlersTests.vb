@@ -207,6 +207,7 @@ Public Class SettingsAndHandlersTests
     Public Sub ChangeIDRenamesAClientEverywhere()
         Dim b = ClientsAndEmployeesTests.NewClient(host.SignIn(), "T34", "Epsilon Co")
         host.Sql("INSERT INTO ToDoTable (ToDoID, EntryType, LinkedRecordID, Subject) VALUES ('5f57a1e0-0000-4000-8000-000000000034', 2, 'T34', 'Call the client')")
+        host.Sql("DELETE FROM BQUsers WHERE EmployeeID <> 'SUPERVISOR'") ' an ID changes only with every other user logged off
         b.Get("ApplicationSettings/ChangeID.aspx")
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtOldID", "T34", "txtNewID", "T34R")
         Assert.Contains("ID has been changed successfully", b.Html)
@@ -218,7 +219,8 @@ Public Class SettingsAndHandlersTests
     <Fact>
     Public Sub ChangeIDMovesAVendorsTasksToTheNewID()
         host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, EmpFName, Status, IsSub) VALUES ('T57V', 'Vance', 'Val', 'Active', -1) ON CONFLICT DO NOTHING;
-                  INSERT INTO ToDoTable (ToDoID, EntryType, LinkedRecordID, Subject) VALUES ('5f57a1e0-0000-4000-8000-000000000057', 1, 'T57V', 'Call the vendor') ON CONFLICT DO NOTHING")
+                  INSERT INTO ToDoTable (ToDoID, EntryType, LinkedRecordID, Subject) VALUES ('5f57a1e0-0000-4000-8000-000000000057', 1, 'T57V', 'Call the vendor') ON CONFLICT DO NOTHING;
+                  DELETE FROM BQUsers WHERE EmployeeID <> 'SUPERVISOR'")
         Dim b = host.SignIn()
         b.Get("ApplicationSettings/ChangeID.aspx")
         b.Post(Nothing, "__EVENTTARGET", "SelectIDtoChange$7", "SelectIDtoChange", "Vendor")

@@ -38,11 +38,11 @@ Partial Public Class ChangeID
 
             '--------------------
             sSQL = "SELECT COUNT(EmployeeID) FROM BQUsers WHERE EmployeeID NOT IN ( '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "');"
-            ' Counts BQUsers rows other than the current user. The change goes ahead when that
-            ' count is 0 or 1 and stops at 2 or more. Single quotes in the user ID are doubled to
+            ' Counts BQUsers rows other than the current user. The change goes ahead only when that
+            ' count is 0 and stops at 1 or more. Single quotes in the user ID are doubled to
             ' keep the SQL literal intact.
             i_userCount = gf_ExecuteQueryScalar(sSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
-            If i_userCount > 1 Then
+            If i_userCount > 0 Then
                 Alert.Show("Make sure all the users are logged off and then try again!", "alert")
                 Exit Sub
             End If
@@ -124,17 +124,17 @@ Partial Public Class ChangeID
                     ' IsGroup = -1 marks group rows. Vendor filters on EmployeeID, the same column
                     ' as Employee. This filter uses the untrimmed old ID, unlike the database
                     ' queries.
-                    lsSelectedGroupID = "(IsGroup = -1) AND (EmployeeID='" & txtOldID.Text & "')"
+                    lsSelectedGroupID = "(IsGroup = -1) AND (EmployeeID='" & txtOldID.Text.Replace("'", "''") & "')"
                 Case "Client"
-                    lsSelectedGroupID = "(IsGroup = -1) AND (ClientID='" & txtOldID.Text & "')"
+                    lsSelectedGroupID = "(IsGroup = -1) AND (ClientID='" & txtOldID.Text.Replace("'", "''") & "')"
                 Case "Vendor"
-                    lsSelectedGroupID = "(IsGroup = -1) AND (EmployeeID='" & txtOldID.Text & "')"
+                    lsSelectedGroupID = "(IsGroup = -1) AND (EmployeeID='" & txtOldID.Text.Replace("'", "''") & "')"
                 Case "Project"
-                    lsSelectedGroupID = "(IsGroup = -1) AND (ProjectID='" & txtOldID.Text & "')"
+                    lsSelectedGroupID = "(IsGroup = -1) AND (ProjectID='" & txtOldID.Text.Replace("'", "''") & "')"
                 Case "Activity"
-                    lsSelectedGroupID = "(IsGroup = -1) AND (ActivityID='" & txtOldID.Text & "')"
+                    lsSelectedGroupID = "(IsGroup = -1) AND (ActivityID='" & txtOldID.Text.Replace("'", "''") & "')"
                 Case "Expense"
-                    lsSelectedGroupID = "(IsGroup = -1) AND (ExpID='" & txtOldID.Text & "')"
+                    lsSelectedGroupID = "(IsGroup = -1) AND (ExpID='" & txtOldID.Text.Replace("'", "''") & "')"
             End Select
 
             ' For SFS, EFS, Budget and Estimate the filter stays empty, and DataTable.Select("")
@@ -160,7 +160,7 @@ Partial Public Class ChangeID
                 txtNewID.Text = CmbMergeID.Text.Trim
             End If
             If SelectIDtoChange.SelectedValue = "Client" Then
-                DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("ClientID = '" & txtNewID.Text.Trim() & "'")
+                DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("ClientID = '" & txtNewID.Text.Trim().Replace("'", "''") & "'")
                 If Not fb_IsGroup Then
                     ' Plain records are checked against the record table with a 65-character
                     ' limit. Groups are checked against the group table with a 15-character limit.
@@ -182,7 +182,7 @@ Partial Public Class ChangeID
                     Page.ClientScript.RegisterClientScriptBlock(GetType(ChangeID), "Alert Message", "<script language=Javascript> alert('Current User is a reserved ID. Please use a different ID'); </script>")
                     Exit Sub
                 End If
-                DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("EmployeeID = '" & txtNewID.Text.Trim() & "'")
+                DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("EmployeeID = '" & txtNewID.Text.Trim().Replace("'", "''") & "'")
                 If Not fb_IsGroup Then
                     lb_changeIDExists = (gf_ExecuteQueryScalar("SELECT COUNT(EmployeeID) FROM Employee WHERE EmployeeID ='" & txtNewID.Text.Trim().Replace("'", "''") & "';", CType(Session("cnGlobal"), OleDb.OleDbConnection)) <> "0")
                     li_MaxCompStrLength = 65
@@ -194,11 +194,11 @@ Partial Public Class ChangeID
             ' Fee schedule IDs are only checked against the listed rows, not the database, and are
             ' limited to 10 characters.
             If SelectIDtoChange.SelectedValue = "SFS" Then
-                DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("FSID = '" & txtNewID.Text.Trim() & "'")
+                DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("FSID = '" & txtNewID.Text.Trim().Replace("'", "''") & "'")
                 li_MaxCompStrLength = 10
             End If
             If SelectIDtoChange.SelectedValue = "EFS" Then
-                DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("FSExpID = '" & txtNewID.Text.Trim() & "'")
+                DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("FSExpID = '" & txtNewID.Text.Trim().Replace("'", "''") & "'")
                 li_MaxCompStrLength = 10
             End If
 
@@ -246,7 +246,7 @@ Partial Public Class ChangeID
                     End If
                 End If
                 If SelectIDtoChange.SelectedValue = "Project" Then
-                    DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("ProjectID = '" & txtNewID.Text.Trim() & "'")
+                    DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("ProjectID = '" & txtNewID.Text.Trim().Replace("'", "''") & "'")
                     If Not fb_IsGroup Then
                         lb_changeIDExists = (gf_ExecuteQueryScalar("SELECT COUNT(ProjectID) FROM Project WHERE ProjectID ='" & txtNewID.Text.Trim().Replace("'", "''") & "';", CType(Session("cnGlobal"), OleDb.OleDbConnection)) <> "0")
                         li_MaxCompStrLength = 65
@@ -258,7 +258,7 @@ Partial Public Class ChangeID
                     End If
                 End If
                 If SelectIDtoChange.SelectedValue = "Activity" Then
-                    DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("ActivityID = '" & txtNewID.Text.Trim() & "'")
+                    DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("ActivityID = '" & txtNewID.Text.Trim().Replace("'", "''") & "'")
                     If Not fb_IsGroup Then
                         lb_changeIDExists = (gf_ExecuteQueryScalar("SELECT COUNT(ActivityID) FROM Activity WHERE ActivityID ='" & txtNewID.Text.Trim().Replace("'", "''") & "';", CType(Session("cnGlobal"), OleDb.OleDbConnection)) <> "0")
                         li_MaxCompStrLength = 31
@@ -269,7 +269,7 @@ Partial Public Class ChangeID
 
                 End If
                 If SelectIDtoChange.SelectedValue = "Expense" Then
-                    DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("ExpID = '" & txtNewID.Text.Trim() & "'")
+                    DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("ExpID = '" & txtNewID.Text.Trim().Replace("'", "''") & "'")
                     If Not fb_IsGroup Then
                         lb_changeIDExists = (gf_ExecuteQueryScalar("SELECT COUNT(ExpID) FROM Expense WHERE ExpID ='" & txtNewID.Text.Trim().Replace("'", "''") & "';", CType(Session("cnGlobal"), OleDb.OleDbConnection)) <> "0")
                         li_MaxCompStrLength = 31
@@ -283,11 +283,11 @@ Partial Public Class ChangeID
             ' Budgets and estimates share the BudgetID column and are only checked against the
             ' listed rows.
             If SelectIDtoChange.SelectedValue = "Budget" Then
-                DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("BudgetID = '" & txtNewID.Text.Trim() & "'")
+                DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("BudgetID = '" & txtNewID.Text.Trim().Replace("'", "''") & "'")
                 li_MaxCompStrLength = 21
             End If
             If SelectIDtoChange.SelectedValue = "Estimate" Then
-                DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("BudgetID = '" & txtNewID.Text.Trim() & "'")
+                DRarray = DirectCast(Session("SelectedDataDatable"), DataTable).Select("BudgetID = '" & txtNewID.Text.Trim().Replace("'", "''") & "'")
                 li_MaxCompStrLength = 21
             End If
 
