@@ -38,6 +38,7 @@ Partial Class EL1
             End If
 
             gridEL.PageSize = ddRows.SelectedValue
+            If gridEL.SelectedItem Is Nothing Then Exit Sub
             Dim sID As String = gridEL.SelectedItem.Cells(2).Text
 
             'get name from Grid
@@ -279,7 +280,7 @@ Partial Class EL1
             End If
 
             'Populate additional info
-            chkBillable.Checked = dtEL.Rows(0).Item("ELBillable") & ""
+            If Not IsDBNull(dtEL.Rows(0).Item("ELBillable")) Then chkBillable.Checked = dtEL.Rows(0).Item("ELBillable") & ""
             txtClassification.Text = dtEL.Rows(0).Item("Classification") & ""
 
             If Not IsDBNull(dtEL.Rows(0).Item("ELBilled")) Then
