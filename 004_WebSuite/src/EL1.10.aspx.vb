@@ -304,6 +304,12 @@ Partial Public Class EL1
 
             cmd = New OleDbCommand(vl_strSQL, CType(Session("cnGlobal"), OleDbConnection))
             cmd.Parameters.AddWithValue("@ExpID", txtExpense.Text)
+            Dim vl_strFieldType(3) As String
+            For vl_i As Integer = 1 To 3
+                If Array.IndexOf(New String() {"Numeric", "Date", "Currency"}, Session("Other" & vl_i & "TypeExpens") & "") >= 0 Then
+                    vl_strFieldType(vl_i) = gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Expense Code' and cFieldName='Other" & vl_i & "'", Session("cnGlobal")).ToString
+                End If
+            Next
             dr = cmd.ExecuteReader
 
             If dr.HasRows Then
@@ -326,20 +332,20 @@ Partial Public Class EL1
                             ' there is still Numeric.
                             If TxtCstm1.Text <> "" AndAlso IsNumeric(TxtCstm1.Text) Then
                             Else
-                                TxtCstm1.Text = IIf(gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Expense Code' and cFieldName='Other1'", Session("cnGlobal")).ToString = "Numeric", dr("Other1") & "", "")
+                                TxtCstm1.Text = IIf(vl_strFieldType(1) = "Numeric", dr("Other1") & "", "")
                             End If
 
                         Case "Date"
 
                             If TxtCstm1.Text <> "" AndAlso IsDate(TxtCstm1.Text) Then
                             Else
-                                TxtCstm1.Text = IIf(gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Expense Code' and cFieldName='Other1'", Session("cnGlobal")).ToString = "Date", dr("Other1") & "", "")
+                                TxtCstm1.Text = IIf(vl_strFieldType(1) = "Date", dr("Other1") & "", "")
                             End If
 
                         Case "Currency"
                             ' Currency never keeps typed text. The box always gets the stored
                             ' value, or "" when CustomLabel no longer says Currency.
-                            TxtCstm1.Text = IIf(gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Expense Code' and cFieldName='Other1'", Session("cnGlobal")).ToString = "Currency", dr("Other1") & "", "")
+                            TxtCstm1.Text = IIf(vl_strFieldType(1) = "Currency", dr("Other1") & "", "")
 
                     End Select
 
@@ -353,18 +359,18 @@ Partial Public Class EL1
                         Case "Numeric"
                             If TxtCstm2.Text <> "" AndAlso IsNumeric(TxtCstm2.Text) Then
                             Else
-                                TxtCstm2.Text = IIf(gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Expense Code' and cFieldName='Other2'", Session("cnGlobal")).ToString = "Numeric", dr("Other2") & "", "")
+                                TxtCstm2.Text = IIf(vl_strFieldType(2) = "Numeric", dr("Other2") & "", "")
                             End If
 
                         Case "Date"
 
                             If TxtCstm2.Text <> "" AndAlso IsDate(TxtCstm2.Text) Then
                             Else
-                                TxtCstm2.Text = IIf(gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Expense Code' and cFieldName='Other2'", Session("cnGlobal")).ToString = "Date", dr("Other2") & "", "")
+                                TxtCstm2.Text = IIf(vl_strFieldType(2) = "Date", dr("Other2") & "", "")
                             End If
 
                         Case "Currency"
-                            TxtCstm2.Text = IIf(gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Expense Code' and cFieldName='Other2'", Session("cnGlobal")).ToString = "Currency", dr("Other2") & "", "")
+                            TxtCstm2.Text = IIf(vl_strFieldType(2) = "Currency", dr("Other2") & "", "")
 
                     End Select
 
@@ -380,18 +386,18 @@ Partial Public Class EL1
                         Case "Numeric"
                             If TxtCstm3.Text <> "" AndAlso IsNumeric(TxtCstm3.Text) Then
                             Else
-                                TxtCstm3.Text = IIf(gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Expense Code' and cFieldName='Other3'", Session("cnGlobal")).ToString = "Numeric", dr("Other3") & "", "")
+                                TxtCstm3.Text = IIf(vl_strFieldType(3) = "Numeric", dr("Other3") & "", "")
                             End If
 
                         Case "Date"
 
                             If TxtCstm3.Text <> "" AndAlso IsDate(TxtCstm3.Text) Then
                             Else
-                                TxtCstm3.Text = IIf(gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Expense Code' and cFieldName='Other3'", Session("cnGlobal")).ToString = "Date", dr("Other3") & "", "")
+                                TxtCstm3.Text = IIf(vl_strFieldType(3) = "Date", dr("Other3") & "", "")
                             End If
 
                         Case "Currency"
-                            TxtCstm3.Text = IIf(gf_ExecuteQueryScalar("Select cFieldType from CustomLabel where cTablename='Expense Code' and cFieldName='Other3'", Session("cnGlobal")).ToString = "Currency", dr("Other3") & "", "")
+                            TxtCstm3.Text = IIf(vl_strFieldType(3) = "Currency", dr("Other3") & "", "")
 
                     End Select
 
