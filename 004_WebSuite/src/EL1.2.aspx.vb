@@ -148,6 +148,21 @@ Partial Public Class EL1
             Session("EL_CurrentEmployeeID") = ""
             Session("EL_CurrentExpenseID") = ""
 
+            'FilL Date dropdowns
+            gp_FillDateDropdowns(ddMonth, ddDay, ddYear, True)
+            gp_FillDateDropdowns(ddMonth2, ddDay2, ddYear2, True)
+            gp_FillDateDropdowns(ddMonthPaid, ddDayPaid, ddYearPaid, False)
+
+            'Get info on the last entry and use these defaults in the Date fields
+            fp_GetLastUserInfo()
+
+            ' This runs after the saved view is restored and before the labels, IDs, project control
+            ' and lookup tables are built, so a visit from InvoiceDetails opens in View By Project.
+            If Page.Request.UrlReferrer IsNot Nothing AndAlso Page.Request.UrlReferrer.ToString.Contains("InvoiceDetails.aspx") Then
+                ViewState("CalledFromInvoiceDetails") = True
+                cmbViewBy.SelectedIndex = 1
+            End If
+
             'Fill Employee or Project dropdown based on View By
             If cmbViewBy.SelectedIndex = 0 Then
                 lblEmpProj.Text = Session("gs_Employee_CusLabels_0") & ":"
@@ -163,14 +178,6 @@ Partial Public Class EL1
                 lblEmpProj2.Text = Session("gs_Employee_CusLabels_0") & "/" & Session("VNDRCustonLabel") & ":"
                 Session("ViewBy") = Session("gs_Project_CusLabels_0")
             End If
-
-            'FilL Date dropdowns
-            gp_FillDateDropdowns(ddMonth, ddDay, ddYear, True)
-            gp_FillDateDropdowns(ddMonth2, ddDay2, ddYear2, True)
-            gp_FillDateDropdowns(ddMonthPaid, ddDayPaid, ddYearPaid, False)
-
-            'Get info on the last entry and use these defaults in the Date fields
-            fp_GetLastUserInfo()
 
             'Control Attributes that are placed here are not fired if the object is disabled
             'therefore, none of the AJAX client-side events fire.
@@ -207,7 +214,7 @@ Partial Public Class EL1
                     Dim isVendor As Boolean = False
                     ' Single quotes are doubled so the ID stays inside the SQL literal. Rows with
                     ' isSub set are vendors and open in View By Vendor.
-                    isVendor = CType(gf_ExecuteQueryScalar("SELECT isSub FROM Employee WHERE EmployeeID='" & Session("ShowSubmittedEmpID").ToString.Replace("'", "''") & "';", Session("cnGlobal")), Boolean)
+                    isVendor = CType(gf_ExecuteQueryScalar("SELECT isSub FROM Employee WHERE EmployeeID='" & Split(Session("ShowSubmittedEmpID"), " |. ")(0).Replace("'", "''") & "';", Session("cnGlobal")), Boolean)
                     If (isVendor) Then
                         cmbViewBy.SelectedIndex = 2
                     Else
@@ -283,13 +290,6 @@ Partial Public Class EL1
             '//Get the IncomeExpenseAccountTable to decide to display Tax1,Tax2,Tax3
             Session("ELIncomeExpenseAccountTableAJAX") = obj_GetDataTable.GetDataTable(WebSuite.BQENUMS.BQWS_TableName.IncomeExpenseAccount, WebSuite.BQENUMS.BQWS_Status.Active, WebSuite.BQENUMS.BQWS_CallingPage.TimeCardPage, "")
 
-
-            ' This runs after the submitted-entries setup, so a visit from InvoiceDetails always
-            ' opens in View By Project.
-            If Page.Request.UrlReferrer IsNot Nothing AndAlso Page.Request.UrlReferrer.ToString.Contains("InvoiceDetails.aspx") Then
-                ViewState("CalledFromInvoiceDetails") = True
-                cmbViewBy.SelectedIndex = 1
-            End If
 
             ' Runs only after the View By selection and all lookup tables are set, because the
             ' refresh reads them.
