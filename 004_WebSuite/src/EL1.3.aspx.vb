@@ -120,6 +120,7 @@ Partial Public Class EL1
             End If
         Else
             lsOrderBy = e.SortExpression.ToString & " ASC"
+            Session("EL_LastSortOrder") = "ASC"
         End If
         Session("EL_OrderByEL") = "ORDER BY " & lsOrderBy
 
