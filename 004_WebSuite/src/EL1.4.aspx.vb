@@ -272,7 +272,8 @@ Partial Public Class EL1
     End Sub
     ''' <summary>
     ''' Returns False only in view 0 or 2 when the project is flagged to use budget employees only,
-    ''' has a budget, the employee has no direct budget row, and the budget has no group row. Every
+    ''' has a budget, the employee has no direct budget row, and the employee is in none of the
+    ''' budget's groups. Every
     ''' other case returns True.
     ''' </summary>
     Private Function ff_CheckBudgetedEmpsOnly(ByVal pProjectID As String, ByVal pEmployeeID As String) As Boolean
@@ -309,11 +310,12 @@ Partial Public Class EL1
                     l_readerExpLookup.Close()
 
 
-                    ' This query is not filtered by employee. Any group row in the budget lets the
-                    ' check pass.
+                    ' This query checks whether the employee belongs to one of the budget's
+                    ' groups.
                     ls_strParmDefnQuery = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail "
                     ls_strParmDefnQuery += "ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE "
-                    ls_strParmDefnQuery += "((BudgetExpense.BudgetID = '" & Replace(ls_BudgetID, "'", "''") & "'));"
+                    ls_strParmDefnQuery += "((BudgetExpense.BudgetID = '" & Replace(ls_BudgetID, "'", "''") & "') AND "
+                    ls_strParmDefnQuery += "(EmployeeGroupDetail.EmployeeID = '" & Replace(pEmployeeID, "'", "''") & "'));"
 
                     l_cmdExpLookup.CommandText = ls_strParmDefnQuery
                     l_readerExpLookup = l_cmdExpLookup.ExecuteReader()
