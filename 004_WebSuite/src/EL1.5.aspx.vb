@@ -329,7 +329,7 @@ Partial Public Class EL1
         Else
             'CHECK TIME AND EXPENSE SETUP IN THE BG PROJECTGROUP TABLE, RETURN DEFAULT MEMO
             l_sTmpFieldVal = "SELECT ExpDescription FROM Expense WHERE ExpID = '" & fp_SqlText(l_sExpenseID) & "';"
-            l_sELDescription = gf_ExecuteQueryScalar(l_sTmpFieldVal, Session("CnGlobal"))
+            l_sELDescription = fp_SqlText(gf_ExecuteQueryScalar(l_sTmpFieldVal, Session("CnGlobal")))
 
         End If
 
@@ -854,7 +854,7 @@ Partial Public Class EL1
         l_wsWorkDesc = gf_ExecuteQueryScalar("SELECT FSExpID FROM Project WHERE ProjectID='" & fp_SqlText(l_sProjectID) & "';", Session("cnGlobal"))
         l_sContractMsg = String.Empty
         Dim l_sForeignCostRate As String = ""
-        If hdnActualMU.Value.Trim() = "" Then
+        If hdnActualForeignCost.Value.Trim() = "" Then
             l_sForeignCostRate = txtCost.Text.Trim()
         Else
             l_sForeignCostRate = hdnActualForeignCost.Value.Trim()
@@ -1135,6 +1135,7 @@ Partial Public Class EL1
                     rsLoad.Close()
                 End If
             Else ' COMMENT NOT HAS ROWS
+                rsLoad.Close()
                 'not work site ammount has been setup
                 'set the timeammt to 0
                 If l_sForeignCostRate = "" Or l_sForeignCostRate = "0" Then
@@ -1513,7 +1514,7 @@ Partial Public Class EL1
 
                     End If
                     If l_TempString <> "MM/DD/YYYY" Then
-                        l_sSqlIns = l_sSqlIns & "DatePaid = '" & l_TempString & "', "
+                        l_sSqlIns = l_sSqlIns & "DatePaid = '" & MakeUSDATE(CDate(l_TempString), False) & "', "
                     End If
                 End If
             End If
