@@ -54,7 +54,7 @@ Partial Public Class EL1
         ViewState("gi_ELShowCustom_2") = True
         ViewState("gi_ELShowCustom_3") = True
         Session("Module_AllowToUse_EL_Only") = True
-        ViewState("gi_AllowToUse_SEL_Only") = True
+        Session("Module_AllowToUse_SEL_Only") = True
         ViewState("gi_ELEditCurrencyMultiplier") = True
         Session("giEL_ApplyPConEC") = True
         Session("giEL_SelfEditingOnly") = False
@@ -99,7 +99,7 @@ Partial Public Class EL1
             If lb_Security(2) = 0 Then Session("giELAllowDelete") = False
             If lb_Security(3) = 0 Then Session("giELAllowAddNew") = False
             If lb_Security(4) = 0 Then Session("giELReadAllEmpData") = False
-            If lb_Security(5) = 0 Then Session("giELPostWhenEmpIsMgr") = False
+            If lb_Security(5) = 0 Then Session("giELPostWhenEmpIsMgr") = False Else Session("giELPostWhenEmpIsMgr") = True
 
             If lb_Security(6) = 0 Then Session("giELAllowPost") = False
             If lb_Security(7) = 0 Then Session("giELAccesBillCol") = False
@@ -400,7 +400,7 @@ Partial Public Class EL1
                 lstExpenseAccount.Style.Add("display", "none")
             Else
                 txtExpenseAccount.Style.Add("display", "block")
-                txtIncomeAccount.Style.Add("visibility", "visible")
+                txtExpenseAccount.Style.Add("visibility", "visible")
                 lblExpenseAccount.Style.Add("display", "block")
                 lstExpenseAccount.Style.Add("display", "block")
             End If
