@@ -96,7 +96,7 @@ Partial Public Class EL1
             ' are shown, lsSelectTo stays empty and the user always goes to SubmitForm.
             If Session("gi_ELShowSubmitoptionswhensubmitingExpense") = False Then
                 lsSelectTo = gf_ExecuteQueryScalar("SELECT SubmitTo FROM Employee WHERE EmployeeID = '" & lsEmpID.Replace("'", "''") & "';", Session("cnGlobal"))
-                If lsSelectTo <> "" And lsSelectTo <> "0" Then
+                If lsSelectTo <> "" Then
                     Select Case lsSelectTo
                         Case "1"
                             lsSelectTo = "CM"
