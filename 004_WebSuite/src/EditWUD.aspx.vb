@@ -572,9 +572,9 @@ Public Class EditWUD
                     ' IDs compare as text, so "E10" lies between "E1" and "E9". The ends are
                     ' swapped when From is greater than To, and both ends are included.
                     If vTo > vFrom Then
-                        dvBRTimeEntryData.RowFilter = "EmployeeID >='" & vFrom & "' AND EmployeeID <='" & vTo & "'"
+                        dvBRTimeEntryData.RowFilter = "EmployeeID >='" & Replace(vFrom, "'", "''") & "' AND EmployeeID <='" & Replace(vTo, "'", "''") & "'"
                     Else
-                        dvBRTimeEntryData.RowFilter = "EmployeeID <='" & vFrom & "' AND EmployeeID >='" & vTo & "'"
+                        dvBRTimeEntryData.RowFilter = "EmployeeID <='" & Replace(vFrom, "'", "''") & "' AND EmployeeID >='" & Replace(vTo, "'", "''") & "'"
                     End If
                     dvBRTimeEntryData.Sort = "EmployeeID"
                 Case 1
@@ -602,9 +602,9 @@ Public Class EditWUD
                     dvBRTimeEntryData.Sort = "EmployeeID"
                 Case 2
                     If vTo > vFrom Then
-                        dvBRTimeEntryData.RowFilter = "ActivityID >='" & vFrom & "' AND ActivityID <='" & vTo & "'"
+                        dvBRTimeEntryData.RowFilter = "ActivityID >='" & Replace(vFrom, "'", "''") & "' AND ActivityID <='" & Replace(vTo, "'", "''") & "'"
                     Else
-                        dvBRTimeEntryData.RowFilter = "ActivityID <='" & vFrom & "' AND ActivityID >='" & vTo & "'"
+                        dvBRTimeEntryData.RowFilter = "ActivityID <='" & Replace(vFrom, "'", "''") & "' AND ActivityID >='" & Replace(vTo, "'", "''") & "'"
                     End If
                     dvBRTimeEntryData.Sort = "ActivityID"
                 Case 3
@@ -632,7 +632,7 @@ Public Class EditWUD
             dvBRTimeEntryData.RowStateFilter = DataViewRowState.CurrentRows
 
             If Not dvBRTimeEntryData Is Nothing AndAlso dvBRTimeEntryData.RowFilter.Count > 0 Then
-                grdWUD.PageSize = dvBRTimeEntryData.RowFilter.Count
+                grdWUD.PageSize = Math.Max(dvBRTimeEntryData.Count, 1)
 
                 grdWUD.DataSource = dvBRTimeEntryData
                 grdWUD.DataBind()
@@ -752,7 +752,7 @@ Public Class EditWUD
                 gf_ExecuteQuery(CType(Session("CnGlobal"), OleDb.OleDbConnection), "UPDATE TimeEntry SET WUD=" & gf_ConvertNumToUSDecimal(CStr(vAmount)) & ", LastUpdated=" & vCurrDateTime & " WHERE TEID IN (" & sId.ToString & ")")
             End If
         Catch ex As Exception
-
+            Alert.Show("The Write-Up / Write-Down could not be saved.", "alert")
         Finally
             If vTotAmount IsNot Nothing Then
                 vTotAmount.Dispose()
