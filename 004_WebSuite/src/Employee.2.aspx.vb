@@ -41,6 +41,7 @@ Partial Class Employee_EmployeeView
             End If
 
         Catch ex As Exception
+            Throw
 
         Finally
             cmdQuery.Dispose()
