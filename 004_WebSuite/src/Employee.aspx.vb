@@ -1,4 +1,5 @@
 Imports System.Data.OleDb
+Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Drawing
@@ -284,7 +285,7 @@ Partial Class Employee_Employee
             End While
         Catch excep As Exception
         Finally
-            reader.Close()
+            If reader IsNot Nothing Then reader.Close()
             reader = Nothing
             pCustomcode.Dispose()
             pCustomcode = Nothing
@@ -416,6 +417,7 @@ Partial Class Employee_Employee
             fp_BindGrid(gridEmp, dt)
 
         Catch excep As Exception
+            Alert.Show(excep.Message, "alert")
         Finally
             ls_strSQL = Nothing
             ls_order = Nothing
@@ -470,8 +472,8 @@ Partial Class Employee_Employee
         ListItemType.EditItem Or e.Item.ItemType = ListItemType.SelectedItem Or e.Item.ItemType = ListItemType.AlternatingItem Then
             'Do not add onclick handle in edit mode               
             If e.Item.Cells(1).Text.Replace("&nbsp;", "").Trim() <> "" Then
-                e.Item.Attributes.Add("onclick", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), WebControls.Image).ClientID & "','" & e.Item.Cells(1).Text & "',event,false);")
-                e.Item.Attributes.Add("onmouseover", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), WebControls.Image).ClientID & "','" & e.Item.Cells(1).Text & "',event,true);")
+                e.Item.Attributes.Add("onclick", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), WebControls.Image).ClientID & "','" & HttpUtility.JavaScriptStringEncode(Server.HtmlDecode(e.Item.Cells(1).Text)) & "',event,false);")
+                e.Item.Attributes.Add("onmouseover", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), WebControls.Image).ClientID & "','" & HttpUtility.JavaScriptStringEncode(Server.HtmlDecode(e.Item.Cells(1).Text)) & "',event,true);")
                 e.Item.Style.Item("cursor") = "hand"
                 e.Item.ToolTip = "Click to select multiple rows or use CTRL+hover to select rows in a sequence"
             Else
@@ -541,6 +543,8 @@ Partial Class Employee_Employee
                 dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), CType(Session("fs_EmpsSQL"), String), CType(gridEmp.CurrentPageIndex, Short), CType(ddRows.SelectedValue, Short), CType(Session("MaximumRecords"), Integer), False)
                 fp_RefreshGrid(dt, False, gridEmp.CurrentPageIndex)
                 gridEmp.SelectedIndex = -1
+            Else
+                Exit Sub
             End If
             'now delete from webusers table so that user is deleted from the webusers table.
             pSqlTeam = "DELETE FROM WebUsers WHERE EmployeeID = ? AND ProductID = ?"
@@ -566,6 +570,7 @@ Partial Class Employee_Employee
             End Try
 
         Catch excep As Exception
+            Alert.Show(excep.Message, "alert")
         Finally
             intResult = Nothing
         End Try
@@ -621,8 +626,8 @@ Partial Class Employee_Employee
             Session("fs_EmpWhere") = ""
         End If
 
-        Dim ls_sql As String = "SELECT COUNT(EmployeeID) FROM Employee WHERE (Status = 'Active' OR Status = 'Inactive')" _
-                & CType(Session("fs_EmpWhere"), String)
+        Dim ls_sql As String = "SELECT COUNT(*) FROM (" & CType(Session("fs_EmpSelect"), String) _
+                & CType(Session("fs_EmpWhere"), String) & ") AS EmpCount"
         pCustomcode = New OleDbCommand(ls_sql, CType(Session("cnGlobal"), OleDbConnection))
         Try
             If Not IsDBNull(pCustomcode.ExecuteScalar()) Then
@@ -633,12 +638,15 @@ Partial Class Employee_Employee
                     Session("fs_EmpsSQL") = CType(Session("fs_EmpSelect"), String) + CType(Session("fs_EmpOrderBy"), String) & ";"
                     gridEmp.CurrentPageIndex = 0
                     dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), CType(Session("fs_EmpsSQL"), String), 0, CType(ddRows.SelectedValue, Short), CType(Session("MaximumRecords"), Integer), False)
+                    Session("EmployeeVirtualCount") = CInt(gf_ExecuteQueryScalar("SELECT COUNT(*) FROM (" & CType(Session("fs_EmpSelect"), String) & ") AS EmpCount;", CType(Session("cnGlobal"), OleDbConnection), "0"))
                     fp_RefreshGrid(dt, False, 0)
                     gridEmp.SelectedIndex = -1
                     txtFind.Text = ""
+                    Session("fs_EmpWhere") = ""
                     Exit Sub
                 End If
                 gridEmp.VirtualItemCount = vcount
+                Session("EmployeeVirtualCount") = vcount
                 Session("fs_EmpsSQL") = CType(Session("fs_EmpSelect"), String) + CType(Session("fs_EmpWhere"), String) + CType(Session("fs_EmpOrderBy"), String) & ";"
                 gridEmp.CurrentPageIndex = 0
                 dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), CType(Session("fs_EmpsSQL"), String), 0, CType(ddRows.SelectedValue, Short), CType(Session("MaximumRecords"), Integer), False)
@@ -657,6 +665,7 @@ Partial Class Employee_Employee
             pCustomcode.Dispose()
             pCustomcode = Nothing
         Catch excep As Exception
+            Alert.Show(excep.Message, "alert")
         End Try
     End Sub
 
