@@ -100,7 +100,8 @@ Partial Public Class EmployeeClone
             End If
 
         Catch ex As Exception
-
+            Alert.Show("Unable to verify that the " & Session("gs_Employee_CusLabels_0") & " ID is unique. Please try again.", "alert")
+            vResult = True
         Finally
             oCmd.Dispose()
             oCmd = Nothing
@@ -213,9 +214,8 @@ Partial Public Class EmployeeClone
     Sub control_Attributes()
 
         imgList.Attributes.Add("onclick", "javascript:var Nwnd= window.open('../TimeExpense/frmList.aspx?txtBx=1&ReqObj=0&CRul=True&reqtextbxName=txtEmpClone&flts=False','List_Form','status=0,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0')")
-        txtCloneID.Attributes.Add("onblur", "javascript:CleanString(this)")
         txtCloneID.Attributes.Add("onkeypress", "javascript:return AlphaNumericMemoOnly(event)")
-        txtCloneID.Attributes.Add("onblur", "javascript:gf_HideListBox('lstMatch',this.id,'EmployeeClone.aspx',' |. ')")
+        txtCloneID.Attributes.Add("onblur", "javascript:CleanString(this);gf_HideListBox('lstMatch',this.id,'EmployeeClone.aspx',' |. ')")
         cmbCancel.Attributes.Add("onclick", "javascript:window.close()")
         lnkCancel.Attributes.Add("onclick", "javascript:window.close()")
 
@@ -293,7 +293,7 @@ Partial Public Class EmployeeClone
             objCmd = Nothing
         Catch exp As Exception
             strErrMsg = exp.Message & vbCrLf & "(" & exp.StackTrace & ")" & vbCrLf
-            ff_setSecuritySettings = 1
+            iResult = 1
         Finally
             If (Not (oRs Is Nothing)) Then
                 oRs.Close()
@@ -316,7 +316,7 @@ Partial Public Class EmployeeClone
 
         ls_SecurityType = gf_ExecuteQueryScalar(ls_strSQL, DirectCast(Session("cnGlobal"), OleDbConnection))
         If ls_SecurityType = "" Then
-            Exit Sub
+            ls_SecurityType = "Default"
         End If
 
         Dim strAdminMask As String
@@ -338,6 +338,7 @@ Partial Public Class EmployeeClone
                     ls_strSQL = "Insert into SecurityTable(ModuleID,EmployeeID,Settings) values(0,'" & Replace(txtCloneID.Text, "'", "''") & "','" & Replace(tempEmpId, "'", "''") & "')"
                     gf_ExecuteQuery(DirectCast(Session("cnGlobal"), OleDbConnection), ls_strSQL)
                 Catch ex As Exception
+                    Alert.Show("Security settings could not be copied to the new " & Session("gs_Employee_CusLabels_0") & ".", "alert")
                 End Try
 
 
@@ -363,7 +364,7 @@ Partial Public Class EmployeeClone
                         strAdminMask = strAMask(0) & "|"
                     End If
 
-                    ls_strSQL = "SELECT ModuleID, Settings From EmpSecurityTemplate Where SettingName='" & Replace(ls_SecurityType, "'", "''") & "';"
+                    ls_strSQL = "SELECT ModuleID, Settings From EmpSecurityTemplate Where SettingName='" & Replace(ls_SecurityType, "'", "''") & "' ORDER BY ModuleID;"
                     adpTemplate = New OleDbDataAdapter(ls_strSQL, DirectCast(Session("cnGlobal"), OleDbConnection))
                     adpTemplate.Fill(dt)
                     For j = 0 To dt.Rows.Count - 1
@@ -381,13 +382,15 @@ Partial Public Class EmployeeClone
                             tempSettings = dt.Rows(j).Item(1) & ""
                         End If
 
-                        ff_setSecuritySettings(CInt(dt.Rows(j).Item(0)), EmpID, tempSettings, tempErr)
+                        If ff_setSecuritySettings(CInt(dt.Rows(j).Item(0)), EmpID, tempSettings, tempErr) <> 0 Then
+                            Throw New Exception(tempErr)
+                        End If
                     Next j
 
                 Catch ex As Exception
-
+                    Alert.Show("Security settings could not be applied to the new " & Session("gs_Employee_CusLabels_0") & ".", "alert")
                 Finally
-                    adpTemplate.Dispose()
+                    If Not adpTemplate Is Nothing Then adpTemplate.Dispose()
                     adpTemplate = Nothing
                     dt.Dispose()
                     dt = Nothing
