@@ -246,7 +246,7 @@ Partial Public Class Employee_EmployeeView
             Me.lblBilledHrs.Text = FormatNumber(CDec(BilledHrs), gs_DecimalPlacesForAmounts)
             Me.lblBilledAmt.Text = FormatCurrency(CDec(BilledAmount), gs_DecimalPlacesForAmounts)
             If TotalBillableHrs <> 0 Then
-                Me.lblRealizationRate.Text = FormatCurrency((CDec(BilledAmount) / CDec(TotalHrs)), gs_DecimalPlacesForAmounts)
+                Me.lblRealizationRate.Text = FormatCurrency((CDec(BilledAmount) / CDec(TotalBillableHrs)), gs_DecimalPlacesForAmounts)
             Else
                 Me.lblRealizationRate.Text = "-"
             End If
