@@ -233,8 +233,8 @@ Partial Class Employee_EmployeeView
         lnkClone.Enabled = Session("AllowAddNew_Emp")
 
         'Since you are probably able to add new for the whole company if you can see the rest of the company then hide the clone button
-        cmdClone.Enabled = Session("AllowReadUpdateDeleteAll_Emp")
-        lnkClone.Enabled = Session("AllowReadUpdateDeleteAll_Emp")
+        cmdClone.Enabled = cmdClone.Enabled And Session("AllowReadUpdateDeleteAll_Emp")
+        lnkClone.Enabled = lnkClone.Enabled And Session("AllowReadUpdateDeleteAll_Emp")
 
         'Group
         cmdGroup.Enabled = Session("AllowGroupToUse_Emp")
@@ -466,11 +466,10 @@ Partial Class Employee_EmployeeView
         End If
         If Session("gs_Employee_CusLabels_13") & "" <> "" Then
             lblEmpSS.Text = Session("gs_Employee_CusLabels_13") & ":"
-            ' These currency labels are set only inside this branch. The default "SSN" makes it
-            ' run unless the stored caption is an empty string.
-            Label54.Text = "Amount " + gs_decCurrSym
-            Label58.Text = "Margin " + gs_decCurrSym
         End If
+        ' These currency labels are set whatever the SSN caption is.
+        Label54.Text = "Amount " + gs_decCurrSym
+        Label58.Text = "Margin " + gs_decCurrSym
 
 
     End Sub
