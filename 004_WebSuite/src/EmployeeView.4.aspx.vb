@@ -21,8 +21,8 @@ Partial Public Class Employee_EmployeeView : Inherits System.Web.UI.Page
     ''' Saves the page as a new Employee row, then logs it, updates groups and security, and
     ''' optionally adds a web-user seat. Blank required fields and reserved IDs return False. The
     ''' project-other and reserved-login checks use Exit Function, which also returns False. Once
-    ''' the insert block is reached, the function returns True even if that block throws, because
-    ''' the Catch hands the exception to gp_ExceptionHandler and execution falls through.
+    ''' the insert block is reached, the function returns True unless that block throws, in which
+    ''' case the Catch hands the exception to gp_ExceptionHandler and returns False.
     ''' </summary>
     Function fp_SaveRecord() As Boolean
         Dim ls_sql As String = ""
@@ -522,6 +522,7 @@ Partial Public Class Employee_EmployeeView : Inherits System.Web.UI.Page
             Session("NewECloneID") = Session("txtEmpID")
         Catch exp As Exception
             mdlGProc.gp_ExceptionHandler(exp)
+            Return False
         Finally
             '   Garbage Collection.
             ls_sql = Nothing
