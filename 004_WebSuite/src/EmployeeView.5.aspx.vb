@@ -106,7 +106,7 @@ Partial Public Class Employee_EmployeeView
             If Session("txtOverHeadMult") = "0" Then
                 Session("txtOverHeadMult") = "1"
             End If
-            ls_SQL &= "OverheadFactor =   " & gf_ConvertNumToUSDecimal(Math.Abs(CDbl(IIf(txtOverHeadMult.Text.Trim().Equals(String.Empty), 1, txtOverHeadMult.Text.Trim())))) & ", "
+            ls_SQL &= "OverheadFactor =   " & gf_ConvertNumToUSDecimal(Math.Abs(CDbl(IIf(txtOverHeadMult.Text.Trim().Equals(String.Empty) OrElse CDbl(txtOverHeadMult.Text.Trim()) = 0, 1, txtOverHeadMult.Text.Trim())))) & ", "
             ls_SQL &= gf_AppendSQLUpdateString("EPPayPeriod", gf_CleanString(txtEmpPayPeriod.Text), "String", "JET") & ","
             ls_SQL &= "EPSalary = " & gf_ConvertNumToUSDecimal(Math.Abs(CDbl(IIf(txtEmpPayAmt.Text.Trim().Equals(String.Empty), 0, txtEmpPayAmt.Text.Trim())))) & ", "
             ls_SQL &= "EmpAutoDeposit = " & CInt(chkEmpAutoDep.Checked) & ", "
@@ -175,7 +175,7 @@ Partial Public Class Employee_EmployeeView
 
             ls_SQL &= gf_AppendSQLUpdateString("EPFedStatus", ddEmpFedStatus.SelectedItem.Value, "String", "JET") & ","
             ls_SQL &= gf_AppendSQLUpdateString("EPFedAllow", txtEmpFedAllow.Text, "String", "JET") & ","
-            ls_SQL &= "EPFedExtra = " & gf_ConvertNumToUSDecimal(Math.Abs(CDbl(txtEmpFedExtra.Text))) & ", "
+            ls_SQL &= "EPFedExtra = " & gf_ConvertNumToUSDecimal(Math.Abs(CDbl(IIf(txtEmpFedExtra.Text.Trim().Equals(String.Empty), 0, txtEmpFedExtra.Text.Trim())))) & ", "
             ls_SQL &= "EPDeferred = " & CInt(chkEmpDeffered.Checked) & ", "
             ls_SQL &= "EPFuta = " & CInt(chkEmpFuta.Checked) & ", "
             ls_SQL &= "EPFedTax = " & CInt(chkEmpIncTax.Checked) & ", "
@@ -185,7 +185,7 @@ Partial Public Class Employee_EmployeeView
 
             ls_SQL &= gf_AppendSQLUpdateString("EPStateStatus", ddEmpStateStatus.SelectedItem.Value, "String", "JET") & ","
             ls_SQL &= gf_AppendSQLUpdateString("EPStateAllow", txtEmpStateAllow.Text, "String", "JET") & ","
-            ls_SQL &= "EPStateExtra = " & gf_ConvertNumToUSDecimal(Math.Abs(CDbl(txtEmpStateExtra.Text))) & ", "
+            ls_SQL &= "EPStateExtra = " & gf_ConvertNumToUSDecimal(Math.Abs(CDbl(IIf(txtEmpStateExtra.Text.Trim().Equals(String.Empty), 0, txtEmpStateExtra.Text.Trim())))) & ", "
             ls_SQL &= gf_AppendSQLUpdateString("EPStateDI", gf_CleanString(txtEmpStateDI.Text), "String", "JET") & ","
             ls_SQL &= gf_AppendSQLUpdateString("EPStatesUI", gf_CleanString(txtStateUnemp.Text), "String", "JET") & ","
             ls_SQL &= gf_AppendSQLUpdateString("EPStateW2ID", gf_CleanString(txtEmpStateW2.Text), "String", "JET") & ","
@@ -336,7 +336,8 @@ Partial Public Class Employee_EmployeeView
                     If hdnFSDirectMulti.Value = "true" Then
 
                         If Me.ViewState("SFSUpdateSecurity") = True Then
-                            gf_ExecuteQuery(Session("cnGlobal"), "UPDATE FeeScheduleDetail SET FSCostRate=" & CDec(txtEmpCR.Text) & ", FSBillRate=FSDirectMulti*" & CDec(txtEmpCR.Text) & " WHERE EmployeeID='" & Me.txtEmpID.Text.Trim.Replace("'", "''") & "' AND FSDirectMulti IS NOT NULL")
+                            Dim ls_CostRate As String = gf_ConvertNumToUSDecimal(Math.Abs(CDbl(IIf(txtEmpCR.Text.Trim().Equals(String.Empty), Session("Decimal_Places"), txtEmpCR.Text.Trim()))))
+                            gf_ExecuteQuery(Session("cnGlobal"), "UPDATE FeeScheduleDetail SET FSCostRate=" & ls_CostRate & ", FSBillRate=FSDirectMulti*" & ls_CostRate & " WHERE EmployeeID='" & Me.txtEmpID.Text.Trim.Replace("'", "''") & "' AND FSDirectMulti IS NOT NULL")
                             hdnFSDirectMulti.Value = "false"
                         End If
                     End If
