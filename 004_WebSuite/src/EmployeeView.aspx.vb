@@ -360,9 +360,9 @@ Partial Class Employee_EmployeeView
         Next
 
         ddEmpRole.DataSource = ldt_Security
-        ddEmpRole.DataBind()
         ddEmpRole.DataTextField = "EmpRole"
         ddEmpRole.DataValueField = "EmpRoleIndex"
+        ddEmpRole.DataBind()
         ldt_Security = Nothing
 
         'Fill Frequency drop down
@@ -385,9 +385,9 @@ Partial Class Employee_EmployeeView
         Next
 
         ddCTFreq.DataSource = ldt_Security
-        ddCTFreq.DataBind()
         ddCTFreq.DataTextField = "Frequency"
         ddCTFreq.DataValueField = "No"
+        ddCTFreq.DataBind()
         ldt_Security = Nothing
     End Sub
 
