@@ -57,16 +57,17 @@ Partial Class Employee_EmployeeView
             cmdTasks.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../ToDo/TasksNew.aspx?EntryType=" + CStr(0) + "&pLinkedrecordID=" + Server.UrlEncode(CStr(Session("txtEmpID"))) + "','TasksNew','status=0,top=230,left=212,toolbar=0,height=600,scrollbars=0,resizable=0, width=795');Nwnd.focus();return false;")
         End If
 
-        ' This is a late-bound compare, so a missing session value counts as False. Only lnkClone
-        ' is gated here; cmdClone gets the pop-up below in every case.
+        ' This is a late-bound compare, so a missing session value counts as False. Both lnkClone
+        ' and cmdClone are gated here.
         If Session("AllowAddNew_Emp") = True Then
             ' The clone window is opened under the name EmployeeClone, so a second click reuses
             ' it.
             lnkClone.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Employee/EmployeeClone.aspx','EmployeeClone','status=0,top=300,left=250,toolbar=0,height=185,scrollbars=0,resizable=0, width=362');Nwnd.focus();return false;")
+            cmdClone.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Employee/EmployeeClone.aspx','EmployeeClone','status=0,top=300,left=250,toolbar=0,height=185,scrollbars=0,resizable=0, width=362');Nwnd.focus();return false;")
         Else
             lnkClone.Attributes.Remove("onclick")
+            cmdClone.Attributes.Remove("onclick")
         End If
-        cmdClone.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Employee/EmployeeClone.aspx','EmployeeClone','status=0,top=300,left=250,toolbar=0,height=185,scrollbars=0,resizable=0, width=362');Nwnd.focus();return false;")
 
         ' The digit-only filter is set first as the default. A mask applied by
         ' gf_SetMaskAttributes may replace it.
