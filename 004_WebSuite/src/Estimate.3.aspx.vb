@@ -40,6 +40,9 @@ Partial Public Class Estimate
                     If txtMiscAmt.Text = "" Then
                         txtMiscAmt.Text = 0
                     End If
+                    If gf_ValidateCustomFields(TxtOther1, TxtOther2, TxtOther3, ViewState("Other1TypeEstimateActivity"), ViewState("Other2TypeEstimateActivity"), ViewState("Other3TypeEstimateActivity"), Page, False) = False Then
+                        Exit Sub
+                    End If
                     sSql = "UPDATE Budget SET BudgetGroupDesc=?," & _
                     "EmployeeID =?," & _
                     "Status=?," & _
@@ -55,6 +58,8 @@ Partial Public Class Estimate
                         cmd.Parameters.AddWithValue("@BudgetID", ddEstimateId.SelectedValue)
                         cmd.ExecuteNonQuery()
                     Catch excpt As Exception
+                        Page.ClientScript.RegisterClientScriptBlock(GetType(Estimate), "Alert message", "<script language = javascript> alert('" & excpt.Message.Replace("'", "").Replace(vbCr, " ").Replace(vbLf, " ") & "');</script>")
+                        Exit Sub
 
                     Finally
                         If Not cmd Is Nothing Then
@@ -63,9 +68,6 @@ Partial Public Class Estimate
                         End If
                     End Try
 
-                    If gf_ValidateCustomFields(TxtOther1, TxtOther2, TxtOther3, ViewState("Other1TypeEstimateActivity"), ViewState("Other2TypeEstimateActivity"), ViewState("Other3TypeEstimateActivity"), Page, False) = False Then
-                        Exit Sub
-                    End If
                     lstranguid = System.Guid.NewGuid.ToString()
                     Try
                         If txtDone.Text.Trim = "" Then
@@ -87,6 +89,8 @@ Partial Public Class Estimate
                         cmd.ExecuteNonQuery()
                         WriteToEventLogFile(Session("gs_UserID").ToString(), "Estimate", "New", ddEstimateId.SelectedValue)
                     Catch excpt As Exception
+                        Page.ClientScript.RegisterClientScriptBlock(GetType(Estimate), "Alert message", "<script language = javascript> alert('" & excpt.Message.Replace("'", "").Replace(vbCr, " ").Replace(vbLf, " ") & "');</script>")
+                        Exit Sub
 
                     Finally
                         If Not cmd Is Nothing Then
@@ -152,6 +156,8 @@ Partial Public Class Estimate
                     cmd.ExecuteNonQuery()
                     WriteToEventLogFile(Session("gs_UserID").ToString(), "Estimate", "New", ddEstimateId.SelectedValue)
                 Catch excpt As Exception
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(Estimate), "Alert message", "<script language = javascript> alert('" & excpt.Message.Replace("'", "").Replace(vbCr, " ").Replace(vbLf, " ") & "');</script>")
+                    Exit Sub
 
                 Finally
                     If Not cmd Is Nothing Then
@@ -275,7 +281,7 @@ Partial Public Class Estimate
             txtTotal.Text = FormatCurrency(totalLab + CDbl(txtMiscAmt.Text) + totalExp, Session("No_Decimals"))
 
         Catch excep As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Estimate), "Alert Message", "<script language=Javascript> alert('" & excep.Message.Replace("'", "").Replace(vbCr, " ").Replace(vbLf, " ") & "'); </script>")
 
         Finally
             If Not cmd Is Nothing Then
@@ -300,24 +306,28 @@ Partial Public Class Estimate
         ViewState("selctd_estimateId") = ddEstimateId.SelectedItem.Text.Trim
         Try
 
+            sSql = "Delete from BudgetActivity where BudgetID=?"
+            cmd = New OleDbCommand(sSql, CType(Session("cnGlobal"), OleDbConnection))
+            cmd.Parameters.AddWithValue("@BudgetID", iID)
+            cmd.ExecuteNonQuery()
+
+            sSql = "Delete from BudgetExpense where BudgetID=?"
+            cmd = New OleDbCommand(sSql, CType(Session("cnGlobal"), OleDbConnection))
+            cmd.Parameters.AddWithValue("@BudgetID", iID)
+            cmd.ExecuteNonQuery()
+
+            ' delete the link frm projects table 
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "Update Project set EstimateID=NULL WHERE EstimateID='" & iID.Replace("'", "''") & "'")
+
             sSql = "Delete from budget where BudgetID=?"
             cmd = New OleDbCommand(sSql, CType(Session("cnGlobal"), OleDbConnection))
             cmd.Parameters.AddWithValue("@BudgetID", iID)
             cmd.ExecuteNonQuery()
             fp_FillCombos()
 
-            sSql = "Delete from BudgetActivity where BudgetID=?"
-            cmd = New OleDbCommand(sSql, CType(Session("cnGlobal"), OleDbConnection))
-            cmd.Parameters.AddWithValue("@BudgetID", iID)
-            cmd.ExecuteNonQuery()
             gridService.CurrentPageIndex = 0
             gridService.SelectedIndex = -1
             fp_FillServiceGrid()
-
-            sSql = "Delete from BudgetExpense where BudgetID=?"
-            cmd = New OleDbCommand(sSql, CType(Session("cnGlobal"), OleDbConnection))
-            cmd.Parameters.AddWithValue("@BudgetID", iID)
-            cmd.ExecuteNonQuery()
             GridExpense.CurrentPageIndex = 0
             GridExpense.SelectedIndex = -1
             fp_FillExpenseGrid()
@@ -325,8 +335,6 @@ Partial Public Class Estimate
             txtDesc.Text = ""
             fp_SelectEstimateDetails()
 
-            ' delete the link frm projects table 
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "Update Project set EstimateID=NULL WHERE EstimateID='" & iID.Replace("'", "''") & "'")
             gf_GetLinkFilesCount(14, ViewState("selctd_estimateId"), iFlag)
 
             If (iFlag > 0) Then
@@ -335,7 +343,7 @@ Partial Public Class Estimate
             End If
 
         Catch excep As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Estimate), "Alert Message", "<script language=Javascript> alert('" & excep.Message.Replace("'", "").Replace(vbCr, " ").Replace(vbLf, " ") & "'); </script>")
         Finally
             If Not cmd Is Nothing Then
                 cmd.Dispose()
@@ -403,6 +411,7 @@ Partial Public Class Estimate
             End If
         Else
             lsSortBy = e.SortExpression.ToString() & " ASC"
+            Session("EstGridExp_LastSortOrder") = "ASC"
         End If
 
         Session("fs_EstExpOrderBy") = " ORDER BY " & lsSortBy
@@ -428,6 +437,7 @@ Partial Public Class Estimate
             End If
         Else
             lsSortBy = e.SortExpression.ToString() & " ASC"
+            Session("EstGridServ_LastSortOrder") = "ASC"
         End If
 
         Session("fs_EstServOrderBy") = " ORDER BY " & lsSortBy
