@@ -126,10 +126,11 @@ Partial Public Class Estimate
             ' The three custom fields are inherited from the same Activity row, with their types
             ' taken from the activity keys in ViewState. Quotes are doubled so the code stays
             ' inside the SQL string literal.
-            gp_HandleInheritedCustomValuesAndTypes("SELECT Activity.Other1,Activity.Other2,Activity.Other3 FROM Activity WHERE ActivityID = '" & txtact.Text.Replace("'", "''") & "';", TxtOther1, ViewState("Other1TypeEstimateActivity"), TxtOther2, ViewState("Other2TypeEstimateActivity"), TxtOther3, ViewState("Other3TypeEstimateActivity"), "Activity Code")
+            gp_HandleInheritedCustomValuesAndTypes("SELECT Activity.Other1,Activity.Other2,Activity.Other3 FROM Activity WHERE ActivityID = '" & txtact.Text.Trim.Replace("'", "''") & "';", TxtOther1, ViewState("Other1TypeEstimateActivity"), TxtOther2, ViewState("Other2TypeEstimateActivity"), TxtOther3, ViewState("Other3TypeEstimateActivity"), "Activity Code")
             ' Focus moves to hours, the first value normally changed after picking a code.
             txtHrs.Focus()
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Estimate), "Activity Lookup Error", "<script language=Javascript>alert('Unable to load the activity code.'); </script>")
         Finally
             ' The reader is Nothing when the failure happened before ExecuteReader, so it is only
             ' closed when it exists.
@@ -201,7 +202,7 @@ Partial Public Class Estimate
                 dt3 = 0
             End If
             ' Custom fields come from the Expense row and use the expense type keys in ViewState.
-            gp_HandleInheritedCustomValuesAndTypes("SELECT Expense.Other1,Expense.Other2,Expense.Other3 FROM Expense WHERE ExpID = '" & txtExp.Text.Replace("'", "''") & "';", TxtOther1, ViewState("Other1TypeEstimateExpense"), TxtOther2, ViewState("Other2TypeEstimateExpense"), TxtOther3, ViewState("Other3TypeEstimateExpense"), "Expense Code")
+            gp_HandleInheritedCustomValuesAndTypes("SELECT Expense.Other1,Expense.Other2,Expense.Other3 FROM Expense WHERE ExpID = '" & txtExp.Text.Trim.Replace("'", "''") & "';", TxtOther1, ViewState("Other1TypeEstimateExpense"), TxtOther2, ViewState("Other2TypeEstimateExpense"), TxtOther3, ViewState("Other3TypeEstimateExpense"), "Expense Code")
             txtUnit.Focus()
         Catch ex As Exception
         Finally
@@ -313,7 +314,7 @@ Partial Public Class Estimate
             lnkNew.Attributes.Add("href", "JavaScript:var Nwnd= window.open('../Estimate/NewEstimate.aspx?CreatedBy=" & Server.UrlEncode(txtcreatedby.Text.Trim) & "','AddNewEstimate','status=0,top=300,left=250,toolbar=0,height=208,scrollbars=0,resizable=0, width=456');Nwnd.focus();")
             cmdNew.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Estimate/NewEstimate.aspx?CreatedBy=" & Server.UrlEncode(txtcreatedby.Text.Trim) & "','AddNewEstimate','status=0,top=300,left=250,toolbar=0,height=208,scrollbars=0,resizable=0, width=456');Nwnd.focus();return false;")
         Else
-            lnkNew.Attributes.Remove("href)")
+            lnkNew.Attributes.Remove("href")
             cmdNew.Attributes.Remove("onclick")
         End If
 
