@@ -158,10 +158,17 @@ Partial Public Class Estimate
                 End If
             End If
         Catch ex As Exception
+            Label1.Visible = True
+
+            Label1.Text = "There was a problem processing this report." & Session("s_FileNameEst") & "<BR><BR>"
+
+            Label1.Text = Label1.Text & ex.Message & "<BR><BR>" & ex.StackTrace & "<BR><BR>" & ex.Source
+
+            Return False
         End Try
 
-        ' The outer Catch swallows errors from logon setup, so this still runs after a failed
-        ' logon. A failed load has already returned False.
+        ' Errors from path lookup, rights query or logon setup show a message and return False
+        ' above. A failed load has already returned False.
         s_ReportFilters = crReportDocument.RecordSelectionFormula.ToString
 
         If s_ReportFilters <> "" And s_ReportGroups <> "" Then
@@ -352,7 +359,7 @@ Partial Public Class Estimate
         End If
 
         '-------------------------------------------------------
-        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Estimate), "Alert Message", "<script language=Javascript>OpenEmail_Estimate('ListEmail','" & parent_found & "','Estimate Details',0);</script>")
+        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Estimate), "Alert Message", "<script language=Javascript>OpenEmail_Estimate('ListEmail','" & HttpUtility.JavaScriptStringEncode(parent_found) & "','Estimate Details',0);</script>")
         Return True
 
     End Function
