@@ -67,8 +67,8 @@ Partial Public Class Estimate
             Sel_Formula = Sel_Formula.Replace(")And ", ") AND ")
             Sel_Formula = Sel_Formula.Replace(" or ", " OR ")
             Sel_Formula = Sel_Formula.Replace(" Or ", " OR ")
-            Sel_Formula = Sel_Formula.Replace(")or ", ") AND ")
-            Sel_Formula = Sel_Formula.Replace(")Or ", ") AND ")
+            Sel_Formula = Sel_Formula.Replace(")or ", ") OR ")
+            Sel_Formula = Sel_Formula.Replace(")Or ", ") OR ")
             Sel_Formula = Sel_Formula.Replace(" in ", " IN ")
             Sel_Formula = Sel_Formula.Replace(" In ", " IN ")
             Sel_Formula = Sel_Formula.Replace(")in ", " IN ")
@@ -210,7 +210,8 @@ Partial Public Class Estimate
                     ' K - 1 is never negative here, because a non-empty formula starts with "("
                     ' and not with an operator.
                     If Sel_Formula.Substring(K - 1, 1) <> " " Then
-                        Sel_Formula.Insert(K, " ")
+                        Sel_Formula = Sel_Formula.Insert(K, " ")
+                        K = K + 1
                     End If
                     ' The space after the operator is needed because values are cut 3 characters
                     ' after ">=" or "<=".
@@ -266,7 +267,7 @@ Partial Public Class Estimate
                         If DeptFilter(I).IndexOf(" AND ") - DeptFilter(I).IndexOf(" DATE ") - 6 > 0 Then
                             D_From = CDate(DeptFilter(I).Substring(DeptFilter(I).IndexOf(" DATE ") + 6, DeptFilter(I).IndexOf(" AND ") - DeptFilter(I).IndexOf(" DATE ") - 6))
                         End If
-                        If DeptFilter(I).Length - DeptFilter(I).IndexOf(" <= DATE ") - 9 <> 0 Then
+                        If DeptFilter(I).IndexOf(" <= DATE ") >= 0 AndAlso DeptFilter(I).Length - DeptFilter(I).IndexOf(" <= DATE ") - 9 <> 0 Then
                             D_To = CDate(DeptFilter(I).Substring(DeptFilter(I).IndexOf(" <= DATE ") + 9, DeptFilter(I).Length - DeptFilter(I).IndexOf(" <= DATE ") - 9))
                         End If
                         DeptFilter1(K) = CStr(D_From)
@@ -277,7 +278,7 @@ Partial Public Class Estimate
                         If DeptFilter(I).IndexOf(" AND ") - DeptFilter(I).IndexOf(">=") - 3 > 0 Then
                             DeptFilter1(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf(">=") + 3, DeptFilter(I).IndexOf(" AND ") - DeptFilter(I).IndexOf(">=") - 3)
                         End If
-                        If DeptFilter(I).Length - DeptFilter(I).IndexOf("<=") - 3 > 0 Then
+                        If DeptFilter(I).IndexOf("<=") >= 0 AndAlso DeptFilter(I).Length - DeptFilter(I).IndexOf("<=") - 3 > 0 Then
                             DeptFilter2(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf("<=") + 3, DeptFilter(I).Length - DeptFilter(I).IndexOf("<=") - 3)
                         End If
                     End If
