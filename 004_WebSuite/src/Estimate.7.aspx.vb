@@ -107,11 +107,11 @@ Partial Public Class Estimate
                 Case "TransactionInvNum".ToUpper : fp_MakeEasyFieldName = "Invoice Number"
                 Case "PayID".ToUpper : fp_MakeEasyFieldName = "Transaction Pay ID"
                 Case "ParentProjectID".ToUpper : fp_MakeEasyFieldName = "Parent Project ID"
-                ' The digit comes from the last character of FilterName. For example, "EmpOther3"
+                ' The digit comes from the last non-space character of FilterName. For example, "EmpOther3"
                 ' gives "Employee Other 3".
-                Case "EmpOther1".ToUpper, "EmpOther2".ToUpper, "EmpOther3".ToUpper, "EmpOther4".ToUpper, "EmpOther5".ToUpper : fp_MakeEasyFieldName = "Employee Other " + FilterName.Substring(FilterName.Length - 1, 1)
-                Case "ClientOther1".ToUpper, "ClientOther2".ToUpper, "ClientOther3".ToUpper, "ClientOther4".ToUpper, "ClientOther5".ToUpper : fp_MakeEasyFieldName = "Client Other " + FilterName.Substring(FilterName.Length - 1, 1)
-                Case "ProjectOther1".ToUpper, "ProjectOther2".ToUpper, "ProjectOther3".ToUpper, "ProjectOther4".ToUpper, "ProjectOther5".ToUpper, "ProjectOther6".ToUpper, "ProjectOther7".ToUpper : fp_MakeEasyFieldName = "Project Other " + FilterName.Substring(FilterName.Length - 1, 1)
+                Case "EmpOther1".ToUpper, "EmpOther2".ToUpper, "EmpOther3".ToUpper, "EmpOther4".ToUpper, "EmpOther5".ToUpper : fp_MakeEasyFieldName = "Employee Other " + FilterName.Trim.Substring(FilterName.Trim.Length - 1, 1)
+                Case "ClientOther1".ToUpper, "ClientOther2".ToUpper, "ClientOther3".ToUpper, "ClientOther4".ToUpper, "ClientOther5".ToUpper : fp_MakeEasyFieldName = "Client Other " + FilterName.Trim.Substring(FilterName.Trim.Length - 1, 1)
+                Case "ProjectOther1".ToUpper, "ProjectOther2".ToUpper, "ProjectOther3".ToUpper, "ProjectOther4".ToUpper, "ProjectOther5".ToUpper, "ProjectOther6".ToUpper, "ProjectOther7".ToUpper : fp_MakeEasyFieldName = "Project Other " + FilterName.Trim.Substring(FilterName.Trim.Length - 1, 1)
                 Case "PayMethod".ToUpper : fp_MakeEasyFieldName = "Payment Method"
                 Case "IsInActive".ToUpper
                     ' This is the only branch that upper-cases TableName before comparing. Any
