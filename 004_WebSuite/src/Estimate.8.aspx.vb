@@ -68,7 +68,7 @@ Partial Public Class Estimate
                 .Item("Tag with column collation when possible") = "0"
                 .Item("Use Encryption for Data") = "0"
             End With
-            With m_oSCConnectionInfos.Item(0).Attributes
+            With m_oSCConnectionInfos.Item(m_i).Attributes
                 If fs_ArchiveConnectString = "" Then
                     .Item("QE_DatabaseName") = Session("gs_InitialCatalog")
                 Else
