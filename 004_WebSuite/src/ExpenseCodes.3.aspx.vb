@@ -104,6 +104,10 @@ Partial Public Class ExpenseCodes
                 r_CountSQL += " ON Expense.ExpID = EC.ControlID "
             End If
 
+            If Session("ExpenseStatus") = 0 Then
+                r_CountSQL += " WHERE IsInActive=0 "
+            End If
+
             o_SQLCmd_Count = New OleDbCommand(r_CountSQL, CType(Session("cnGlobal"), OleDbConnection))
             ' A DBNull count falls back to 1, not 0. ExecuteScalar runs once for the test and
             ' again for the value.
