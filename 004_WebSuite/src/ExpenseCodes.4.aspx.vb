@@ -101,6 +101,7 @@ Partial Public Class ExpenseCodes
             End Select
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
