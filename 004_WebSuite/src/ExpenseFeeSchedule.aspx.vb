@@ -6,7 +6,6 @@ Imports System.Math
 Partial Public Class ExpenseFeeSchedule
     Inherits System.Web.UI.Page
 
-    Private Shared num As Short
 
 #Region " Web Form Designer Generated Code "
 
@@ -94,7 +93,7 @@ Partial Public Class ExpenseFeeSchedule
 
             HideControls("Hide Edit Panel")
             If Request.QueryString("FSExpID") IsNot Nothing Then
-                If Request.QueryString("FSExpID") <> "" Then
+                If Request.QueryString("FSExpID") <> "" AndAlso ddScheduleID.Items.FindByValue(Request.QueryString("FSExpID")) IsNot Nothing Then
                     ddScheduleID.SelectedValue = Request.QueryString("FSExpID")
                     ddScheduleID_SelectedIndexChanged(Nothing, Nothing)
                 End If
@@ -974,6 +973,7 @@ Partial Public Class ExpenseFeeSchedule
         Dim objDRNewRecord As DataRow
         Dim bi_Temp As Integer
         Try
+            If Not Session("b_AllowAddNew") = True Then Exit Sub
 
             fp_showDropdowns(False)
 
@@ -1130,6 +1130,7 @@ Partial Public Class ExpenseFeeSchedule
             'to load with blank text
             fp_AddNewMode()
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ExpenseFeeSchedule), "Message", "<script language=Javascript> alert('The record could not be saved. Please check the entered values.'); </script>")
         End Try
     End Sub
 
@@ -1363,7 +1364,7 @@ Partial Public Class ExpenseFeeSchedule
                     Exit Function
                 End If
 
-                If grdExpenseFeeSchedule.SelectedItem.Cells(14).Text < ddPriorityNum.SelectedValue Then
+                If CInt(grdExpenseFeeSchedule.SelectedItem.Cells(14).Text.Trim) < CInt(ddPriorityNum.SelectedValue) Then
 
                     'swap the records between CurrentPriorityNo and NewPriorityNo
                     l_CurrentPriority = grdExpenseFeeSchedule.SelectedItem.Cells(14).Text.Trim
@@ -1430,7 +1431,7 @@ Partial Public Class ExpenseFeeSchedule
 
 
             'delete the record there by that way warning dialog show easy
-            CType(Session("dt_ExpScheduleDetails"), DataTable).Rows(grdExpenseFeeSchedule.SelectedIndex).Delete()
+            CType(Session("dt_ExpScheduleDetails"), DataTable).Select("FSCounter='" & grdExpenseFeeSchedule.SelectedItem.Cells(12).Text.Trim & "'")(0).Delete()
 
             CType(Session("da_ExpScheduleDetails"), OleDbDataAdapter).Update(CType(Session("dt_ExpScheduleDetails"), DataTable))
 
@@ -1848,7 +1849,9 @@ Partial Public Class ExpenseFeeSchedule
             Call fp_setButtonCaption(e.SortExpression)        'for Find button caption
 
             Dim l_SortString As String
-            If num Mod 2 = 0 Then
+            Dim l_SortNum As Integer = 0
+            If ViewState("SortNum") IsNot Nothing Then l_SortNum = CInt(ViewState("SortNum"))
+            If l_SortNum Mod 2 = 0 Then
                 l_dv.Sort = e.SortExpression + " ASC"
                 l_SortString = e.SortExpression + " ASC"
             Else
@@ -1856,7 +1859,7 @@ Partial Public Class ExpenseFeeSchedule
                 l_SortString = e.SortExpression + " DESC"
             End If
 
-            num = num + 1
+            ViewState("SortNum") = l_SortNum + 1
 
             grdExpenseFeeSchedule.DataSource = l_dv
             grdExpenseFeeSchedule.DataBind()
@@ -2245,13 +2248,13 @@ Partial Public Class ExpenseFeeSchedule
         fp_clearControls()
 
         'set appropriate fields active
-        If Session("b_AllowUpdate") = True Then
+        If Session("b_AllowAddNew") = True Then
             cmdSave.Enabled = True
         Else
             cmdSave.Enabled = False
         End If
 
-        If Session("b_AllowUpdate") = True Then
+        If Session("b_AllowAddNew") = True Then
             lnkSave.Enabled = True
         Else
             lnkSave.Enabled = False
@@ -2283,9 +2286,9 @@ Partial Public Class ExpenseFeeSchedule
                     'else set assign attributes as these events atend item active status
                     cmdAssign.Enabled = ViewState("b_AllowAssign")
                     LnkAssign.Enabled = ViewState("b_AllowAssign")
-                    cmdAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=EFS&SchdlID=" & ddScheduleID.SelectedItem.Text & "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
+                    cmdAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=EFS&SchdlID=" & Server.UrlEncode(ddScheduleID.SelectedItem.Text) & "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
                     If cmdAssign.Enabled = True Then
-                        LnkAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=EFS&SchdlID=" & ddScheduleID.SelectedItem.Text & "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
+                        LnkAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=EFS&SchdlID=" & Server.UrlEncode(ddScheduleID.SelectedItem.Text) & "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
                     End If
                     cmdAssign.ToolTip = "Assign Expense Fee Schedule"
                 Else
@@ -2460,7 +2463,7 @@ Partial Public Class ExpenseFeeSchedule
         Dim l_TDBSQL As String
 
         l_TDBSQL = "SELECT DISTINCT PriorityNumber FROM "
-        l_TDBSQL = l_TDBSQL + "FeeScheduleDetailExp ORDER BY PriorityNumber ASC"
+        l_TDBSQL = l_TDBSQL + "FeeScheduleDetailExp WHERE FSExpID='" & ddScheduleID.SelectedValue.Replace("'", "''") & "' ORDER BY PriorityNumber ASC"
 
         ddPriorityNum.DataSource = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), l_TDBSQL)
         ddPriorityNum.DataTextField = "PriorityNumber"
