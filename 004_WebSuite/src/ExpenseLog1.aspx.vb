@@ -92,7 +92,7 @@ Partial Public Class EL1 : Inherits System.Web.UI.Page : Implements ICallbackEve
         End If
 
         ' - if there is no input yet
-        If Me.Page.Request.UrlReferrer.ToString.Contains("InvoiceDetails.aspx") = False Then
+        If Me.Page.Request.UrlReferrer Is Nothing OrElse Me.Page.Request.UrlReferrer.ToString.Contains("InvoiceDetails.aspx") = False Then
             If txtEmpProj.Text = String.Empty Then
                 gridEL.Visible = False
                 gridEL.Style.Add("display", "none") '#3918
@@ -235,6 +235,10 @@ Partial Public Class EL1 : Inherits System.Web.UI.Page : Implements ICallbackEve
 
         Dim s_SQL As String = ""
         Dim sCount As String
+        Dim sFrom As String = "ExpenseLog "
+        If Not (Request.QueryString("ShowExpenseEntryDetails") = "") Then
+            sFrom = "ExpenseLog INNER JOIN TransactionTable ON ExpenseLog.TransactionID=TransactionTable.TransactionID "
+        End If
 
         ' -- Show Totals (per page)
         If Session("DoNotShowTotalsSys") = False Then
@@ -247,7 +251,7 @@ Partial Public Class EL1 : Inherits System.Web.UI.Page : Implements ICallbackEve
             Dim sUnitsCount As String = ""
 
             ' -- Billable Amount
-            s_SQL = "SELECT SUM(ELChgAmt)  as Amount FROM ExpenseLog " & Session("EL_Where") & Session("gs_EmpFilter") & " "
+            s_SQL = "SELECT SUM(ELChgAmt)  as Amount FROM " & sFrom & Session("EL_Where") & Session("gs_EmpFilter") & " "
             s_SQL += "AND (ELBillable = -1);"
             sCount = gf_ExecuteQueryScalar(s_SQL, Session("cnGlobal"))
             If sCount = "0" Or sCount = "" Then
@@ -257,7 +261,7 @@ Partial Public Class EL1 : Inherits System.Web.UI.Page : Implements ICallbackEve
             End If
 
             ' -- Non Billable Amount
-            s_SQL = "SELECT SUM(ELChgAmt)  as Amount FROM ExpenseLog " & Session("EL_Where") & Session("gs_EmpFilter") & " "
+            s_SQL = "SELECT SUM(ELChgAmt)  as Amount FROM " & sFrom & Session("EL_Where") & Session("gs_EmpFilter") & " "
             s_SQL += "AND (ELBillable = 0);"
             sCount = gf_ExecuteQueryScalar(s_SQL, Session("cnGlobal"))
             If sCount = "0" Or sCount = "" Then
@@ -267,7 +271,7 @@ Partial Public Class EL1 : Inherits System.Web.UI.Page : Implements ICallbackEve
             End If
 
             ' -- Cost Amount
-            s_SQL = "SELECT SUM (ELCost*ELUnits) FROM ExpenseLog " & Session("EL_Where") & Session("gs_EmpFilter") & ";"
+            s_SQL = "SELECT SUM (ELCost*ELUnits) FROM " & sFrom & Session("EL_Where") & Session("gs_EmpFilter") & ";"
             sCount = gf_ExecuteQueryScalar(s_SQL, Session("cnGlobal"))
             If sCount = "0" Or sCount = "" Then
                 lblTotalCostAmt.Text = FormatCurrency("0", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalDigits)
@@ -277,7 +281,7 @@ Partial Public Class EL1 : Inherits System.Web.UI.Page : Implements ICallbackEve
 
             ' -- UNITS TOTAL
             ' Total units
-            sCount = gf_ExecuteQueryScalar("SELECT SUM(ELUnits) FROM ExpenseLog " & Session("EL_Where") & Session("gs_EmpFilter") & ";", Session("cnGlobal"))
+            sCount = gf_ExecuteQueryScalar("SELECT SUM(ELUnits) FROM " & sFrom & Session("EL_Where") & Session("gs_EmpFilter") & ";", Session("cnGlobal"))
             If sCount = "" Then
                 sCount = "0"
             End If
@@ -285,7 +289,7 @@ Partial Public Class EL1 : Inherits System.Web.UI.Page : Implements ICallbackEve
             lblTotalUnits.Text = FormatNumber(sCount, Session("DecimalPlacesForUnits"))
 
             ' Billable Units
-            s_SQL = "SELECT SUM(ELUnits) FROM ExpenseLog " & Session("EL_Where") & Session("gs_EmpFilter") & " "
+            s_SQL = "SELECT SUM(ELUnits) FROM " & sFrom & Session("EL_Where") & Session("gs_EmpFilter") & " "
             s_SQL += "AND (ELBillable = -1);"
             sUnitsCount = gf_ExecuteQueryScalar(s_SQL, Session("cnGlobal"))
             If sUnitsCount = "" Then
@@ -304,7 +308,7 @@ Partial Public Class EL1 : Inherits System.Web.UI.Page : Implements ICallbackEve
             End If
 
             ' Non-billable Units
-            s_SQL = "SELECT SUM(ELUnits) FROM ExpenseLog " & Session("EL_Where") & Session("gs_EmpFilter") & " "
+            s_SQL = "SELECT SUM(ELUnits) FROM " & sFrom & Session("EL_Where") & Session("gs_EmpFilter") & " "
             s_SQL += "AND (ELBillable = 0);"
             sUnitsCount = gf_ExecuteQueryScalar(s_SQL, Session("cnGlobal"))
             If sUnitsCount = "0" Or sUnitsCount = "" Then
