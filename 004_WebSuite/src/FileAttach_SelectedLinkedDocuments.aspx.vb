@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Collections.Generic
 Imports System.Web.UI.WebControls
 
 Public Class FileAttach_SelectedLinkedDocuments
@@ -64,14 +65,14 @@ Public Class FileAttach_SelectedLinkedDocuments
         'SECTION 1: Put in projects
         Try
             sSQL = " SELECT ExistingLinkedFiles.*, Project.ProjectID as ProjectID, 0 as Sel"
-            sSQL = sSQL & " FROM (Project INNER JOIN TransactionTable ON Project.ProjectID = TransactionTable.ProjectID) INNER JOIN (SELECT LinkedFiles.*"
+            sSQL = sSQL & " FROM Project INNER JOIN (SELECT LinkedFiles.*"
             ' The LEFT JOIN keeps only files whose FileURL is not yet linked to this invoice
             ' (EntryType 9). The match is by FileURL, not by LinkedFileID.
             sSQL = sSQL & " FROM LinkedFiles LEFT JOIN (SELECT * FROM LinkedFiles WHERE EntryType=9 AND LinkedRecordID =" & gf_AppendSQLInsertString(ViewState("IR_InvNum").ToString, "String", Session("gs_DataProvider")) & ") AS LF_Invs ON LinkedFiles.FileURL=LF_Invs.FileURL"
             sSQL = sSQL & " WHERE LF_Invs.LinkedFileID IS NULL) AS ExistingLinkedFiles ON Project.ProjectID = ExistingLinkedFiles.LinkedRecordID"
             ' Single quotes are doubled so the invoice number can sit inside a quoted SQL literal.
             ' Only transactions with no PayID are included in this section.
-            sSQL += " WHERE (((TransactionTable.TransactionInvNum)='" & Replace(CStr(ViewState("IR_InvNum")), "'", "''") & "') AND ((TransactionTable.PayID) Is Null)) ORDER BY Project.ProjectID;"
+            sSQL += " WHERE Project.ProjectID IN (SELECT TransactionTable.ProjectID FROM TransactionTable WHERE (TransactionTable.TransactionInvNum='" & Replace(CStr(ViewState("IR_InvNum")), "'", "''") & "') AND (TransactionTable.PayID Is Null)) ORDER BY Project.ProjectID;"
 
             rsTemp = gf_GetDataTable2(CType(Session("cnGlobal"), Data.OleDb.OleDbConnection), sSQL)
 
@@ -106,7 +107,7 @@ Public Class FileAttach_SelectedLinkedDocuments
                         strTree = strTree.Substring(0, 25) & ".."
                     End If
 
-                    Dim strDesc As String = Path.GetFileName(rsTemp.Rows(lA).Item("Description"))
+                    Dim strDesc As String = Convert.ToString(rsTemp.Rows(lA).Item("Description"))
                     If strDesc.Length > 55 Then
                         strDesc = strDesc.Substring(0, 55) & ".."
                     End If
@@ -128,11 +129,12 @@ Public Class FileAttach_SelectedLinkedDocuments
                     sParent = rsTemp.Rows(lA).Item("ProjectID")
                     lCount = lCount + 1
                 Next
+                tnParent.Text = Server.HtmlEncode(sParent) & " [" & lCount & " item(s)]"
                 tnParent.Expanded = True
             End If
             rsTemp = Nothing
         Catch ex As Exception
-
+            Alert.Show("Project files could not be loaded.", "alert")
         End Try
 
         'SECTION 2: Time Entry
@@ -168,7 +170,7 @@ Public Class FileAttach_SelectedLinkedDocuments
                         strTree = strTree.Substring(0, 25) & ".."
                     End If
 
-                    Dim strDesc As String = Path.GetFileName(rsTemp.Rows(lA).Item("Description"))
+                    Dim strDesc As String = Convert.ToString(rsTemp.Rows(lA).Item("Description"))
                     If strDesc.Length > 55 Then
                         strDesc = strDesc.Substring(0, 55) & ".."
                     End If
@@ -187,7 +189,7 @@ Public Class FileAttach_SelectedLinkedDocuments
             End If
             rsTemp = Nothing
         Catch ex As Exception
-
+            Alert.Show("Time entry files could not be loaded.", "alert")
         End Try
 
         'SECTION 3: Expense Entry
@@ -222,7 +224,7 @@ Public Class FileAttach_SelectedLinkedDocuments
                         strTree = strTree.Substring(0, 25) & ".."
                     End If
 
-                    Dim strDesc As String = Path.GetFileName(rsTemp.Rows(lA).Item("Description"))
+                    Dim strDesc As String = Convert.ToString(rsTemp.Rows(lA).Item("Description"))
                     If strDesc.Length > 55 Then
                         strDesc = strDesc.Substring(0, 55) & ".."
                     End If
@@ -243,7 +245,7 @@ Public Class FileAttach_SelectedLinkedDocuments
 
             TreeView1.ExpandAll()
         Catch ex As Exception
-
+            Alert.Show("Expense entry files could not be loaded.", "alert")
         End Try
 
     End Sub
@@ -272,6 +274,7 @@ Public Class FileAttach_SelectedLinkedDocuments
             oDAdapter.InsertCommand = oCbl.GetInsertCommand()
 
             Dim dRow As DataRow
+            Dim lstAdded As New List(Of String)
             For Each tnParent As TreeNode In TreeView1.Nodes
                 For Each tnChild As TreeNode In tnParent.ChildNodes
                     If tnChild.Checked = True Then
@@ -289,15 +292,18 @@ Public Class FileAttach_SelectedLinkedDocuments
                             ' LastUpdated is stored as UTC.
                             dRow.Item("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now())
                             oSet.Tables(0).Rows.Add(dRow)
-                            ' The log entry is written as each row is queued, before Update runs.
-                            WriteToEventLogFile(Session("gs_UserID").ToString, "Attachments", "New", Path.GetFileName(sP(0)))
+                            ' The log entries are written once Update has run.
+                            lstAdded.Add(sP(0))
                         End If
                     End If
                 Next
             Next
             oDAdapter.Update(oSet)
+            For Each sFile As String In lstAdded
+                WriteToEventLogFile(Session("gs_UserID").ToString, "Attachments", "New", Path.GetFileName(sFile))
+            Next
         Catch ex As Exception
-
+            Alert.Show("The selected files could not be linked to the invoice.", "alert")
         End Try
 
         ' The tree is rebuilt after saving; files now linked to the invoice match the FileURL
