@@ -122,7 +122,7 @@ Public Class FilterPaeProjectBI
 
         If IsSession Then
             If Not Session.Item("FilterPageList") = "" Then
-                If Session("FilterPageList").IndexOf(PageNumber) >= 0 Then
+                If (";" & Session("FilterPageList") & ";").IndexOf(";" & PageNumber & ";") >= 0 Then
                     blnIsPageChanged = False
                 Else
                     blnIsPageChanged = True
@@ -145,7 +145,7 @@ Public Class FilterPaeProjectBI
             For row = 0 To rowsInGrid - 1
                 iStr = gridProject.Items(row).Cells(1).Text & ""
                 If Not iStr = "" Then
-                    If Not SessionValue.IndexOf(iStr) < 0 Then
+                    If Not SessionValue.IndexOf("'" & iStr & "'") < 0 Then
                         If row < 8 Then
                             ControlName = 0 & (row + 2)
                             objCtrlChk = Me.FindControl("gridProject$ctl" & ControlName & "$chkProj")
@@ -175,12 +175,14 @@ Public Class FilterPaeProjectBI
         Dim SelectedSessionValue As String
         Dim rowsInGrid As Integer
         Dim ControlName As String
+        Dim PageIDs As String = String.Empty
 
         Try
             SelectedSessionValue = String.Empty
             ControlName = String.Empty
             rowsInGrid = gridProject.Items.Count
             For row = 0 To rowsInGrid - 1
+                PageIDs += "'" & gridProject.Items(row).Cells(1).Text & "',"
                 If row < 8 Then
                     ControlName = 0 & (row + 2)
                     cbox = Me.FindControl("gridProject$ctl" & ControlName & "$chkProj")
@@ -202,9 +204,10 @@ Public Class FilterPaeProjectBI
                 PageNumber = gridProject.CurrentPageIndex
             End If
             Session.Item("ProjFilter_" & PageNumber) = SelectedSessionValue
+            Session.Item("ProjPageIDs_" & PageNumber) = PageIDs
 
             If Not Session.Item("FilterPageList") = "" Then
-                If Session("FilterPageList").IndexOf(PageNumber) >= 0 Then
+                If (";" & Session("FilterPageList") & ";").IndexOf(";" & PageNumber & ";") >= 0 Then
                 Else
                     Session.Item("FilterPageList") += ";" & PageNumber
                 End If
@@ -220,13 +223,22 @@ Public Class FilterPaeProjectBI
                 specificFilterPageArr = Split(Session.Item("FilterPageList"), ";")
                 For indx = 0 To UBound(specificFilterPageArr)
                     If Not SessionValue Is Nothing Then
-                        If Not Session.Item("ProjFilter_" & specificFilterPageArr(indx)) Is Nothing Then
+                        If Session.Item("ProjFilter_" & specificFilterPageArr(indx)) & "" <> "" Then
                             SessionValue += (Session.Item("ProjFilter_" & specificFilterPageArr(indx)) & ",")
                         End If
                     Else
                         If Not Session.Item("ProjFilter_" & specificFilterPageArr(indx)) Is Nothing Then
                             SessionValue += Session.Item("ProjFilter_" & specificFilterPageArr(indx))
                         End If
+                    End If
+                Next
+                Dim VisitedIDs As String = String.Empty
+                For indx = 0 To UBound(specificFilterPageArr)
+                    VisitedIDs += Session.Item("ProjPageIDs_" & specificFilterPageArr(indx)) & ""
+                Next
+                For Each StoredID As String In Split(gf_GetSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "PROJ_FILTERS", "", True, UCase(Session("gs_UserID"))), ",")
+                    If StoredID <> "" AndAlso VisitedIDs.IndexOf(StoredID) < 0 Then
+                        SessionValue += StoredID & ","
                     End If
                 Next
                 SessionValue = SessionValue.TrimEnd(",")
@@ -260,7 +272,11 @@ Public Class FilterPaeProjectBI
             sSQL += "INNER JOIN (SELECT ControlID FROM EmployeeControl WHERE  ControlType = 1 AND EmployeeControl.EmployeeID = '" & Replace(Session("gs_UserID"), "'", "''") & "') EC "
             sSQL += "ON Project.ProjectID = EC.ControlID "
         End If
-        sSQL += "WHERE ProjectStatus = 'Active' ORDER BY ProjectID;"
+        If ViewState("ProjSortExpression") Is Nothing Then
+            sSQL += "WHERE ProjectStatus = 'Active' ORDER BY ProjectID;"
+        Else
+            sSQL += "WHERE ProjectStatus = 'Active' ORDER BY " & ViewState("ProjSortExpression") & ";"
+        End If
         dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sSQL, e.NewPageIndex, 100, CInt(Session.Item("MaximumRecords")), False)
         BindGrid(gridProject, dt)
         gridProject.SelectedIndex = -1
@@ -282,7 +298,9 @@ Public Class FilterPaeProjectBI
             End If
         Else
             strSortExpression = e.SortExpression.ToString & " ASC"
+            Session.Item("fs_LastSortOrder") = "ASC"
         End If
+        ViewState("ProjSortExpression") = strSortExpression
 
         Session.Item("fs_LastSortField") = e.SortExpression.ToString
         dt = New DataTable
@@ -378,7 +396,7 @@ Public Class FilterPaeProjectBI
 
             End If
         Catch ex As Exception
-
+            Session("giProject_SkipEmployeeControl") = False
         End Try
     End Sub
 End Class
