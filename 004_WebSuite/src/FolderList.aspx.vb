@@ -144,7 +144,7 @@ Public Class FolderList
 
             If Session("pSelMode") = "File" Then
                 If Session("pIsAbsolutePath") = False Then
-                    strFull = Session("pRootFolder") & "\" & e.Node.Value
+                    strFull = Session("pRootFolder") & "\" & e.Node.ValuePath.Substring(tv.Nodes(0).Value.Length + 1).Replace(tv.PathSeparator, "\")
                 Else
                     strFull = e.Node.ValuePath
                     strFull = strFull.Replace("/", IO.Path.DirectorySeparatorChar)
