@@ -25,6 +25,7 @@ Public Class GetSummary
 
         '--------------------- Weekly
         ldDateFrom = DateAdd("d", -1 * Weekday(ldDateFrom) + gf_ConvertWeekDayToNumber(gf_GetSettings(HttpContext.Current.Session("cnGlobal"), "WEEK_WEEKBEGINDAY", System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), False, "")), ldDateFrom)
+        If ldDateFrom > Now.Date Then ldDateFrom = ldDateFrom.AddDays(-7)
         ldDateTo = ldDateFrom.AddDays(6)
 
         lsHTML = lsHTML & "<tr><td >Weekly</td><td align='center'>" & ff_GetQuickSummaryData(ldDateFrom, ldDateTo, Request("path"), " TEBillStatus='P'", "TimeSummary") & "</td><td align='center'>" & ff_GetQuickSummaryData(ldDateFrom, ldDateTo, Request("path"), " TEBillStatus='N'", "TimeSummary") & "</td>"
