@@ -41,6 +41,7 @@ Partial Public Class GlobalSettings
 			itxtMaxRecords.Text = Session("MaximumRecords")
 		Else
 			Session("MaximumRecords") = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MAX_RECORDS", "1000", False, "")
+			itxtMaxRecords.Text = Session("MaximumRecords")
 		End If
 		If Session("LastInvNum") IsNot Nothing Then
 			itxtLastPrintInvoice.Text = Session("LastInvNum").ToString()
@@ -48,6 +49,7 @@ Partial Public Class GlobalSettings
 			' The seed uses the same braced form as the VB_LASTVBNUM and PO_LASTPONUM defaults
 			' below.
 			Session("LastInvNum") = "{1000}"
+			itxtLastPrintInvoice.Text = Session("LastInvNum").ToString()
 		End If
 		' Entry date limits are counts of days, and absent settings default to 365 in both
 		' directions for time and expense entries.
