@@ -236,7 +236,11 @@ Partial Public Class GlobalSettings
         Dim p_LinkFilepath As String
         Dim l_iTemp As Integer
         Try
-            lst_logpath = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "LogPath", Session("gs_SettingPath"))
+            Try
+                lst_logpath = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "LogPath", Session("gs_SettingPath"))
+            Catch
+                lst_logpath = ""
+            End Try
             txtLogPath.Text = lst_logpath
 
             If txtLogPath.Text = "" Then
@@ -246,7 +250,11 @@ Partial Public Class GlobalSettings
             End If
 
 
-            chkLogPath.Checked = CType(TimeLockRegLic.ff_GetSettings("APPSETTINGS", "LogEvents", Session("gs_SettingPath")), Boolean)
+            Try
+                chkLogPath.Checked = CType(TimeLockRegLic.ff_GetSettings("APPSETTINGS", "LogEvents", Session("gs_SettingPath")), Boolean)
+            Catch
+                chkLogPath.Checked = False
+            End Try
 
 
             Dim p_RootFolder As String = ""
@@ -263,7 +271,11 @@ Partial Public Class GlobalSettings
             End If
 
             cmdBrowseLogPath.Attributes.Add("onClick", "javascript:var Nwnd= window.open('../folderlist.aspx?frm=GlobalSettings&txtBox=txtLogPath&RootFolder=" & p_RootFolder & "&FileType=mdb&SelMode=Folder&IsAbsolutePath=True','List_Form','status=0,top=20,left=70,toolbar=0,width=580,height=600,scrollbars=1,resizable=1');Nwnd.focus();")
-            txtLinkFilePath.Text = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "FileAttachmentPath", Session("gs_SettingPath"))
+            Try
+                txtLinkFilePath.Text = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "FileAttachmentPath", Session("gs_SettingPath"))
+            Catch
+                txtLinkFilePath.Text = ""
+            End Try
 
             If txtLinkFilePath.Text = "" Then
                 txtLinkFilePath.Text = Server.MapPath(".")
