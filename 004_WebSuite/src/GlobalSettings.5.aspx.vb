@@ -148,6 +148,10 @@ Partial Public Class GlobalSettings
         If Trim(txtInterestRate.Text) = "" And Trim(txtIntrestDays.Text) = "" Then
             Alert.Show("Both Interest Rate and Grace days cannot be blank", "alert")
         Else
+            If Trim(txtIntrestDays.Text) <> "" And Not IsNumeric(Trim(txtIntrestDays.Text)) Then
+                Alert.Show("Grace days must be a valid number", "alert")
+                Exit Sub
+            End If
             Dim lnFlag As Integer = 1
             If Trim(txtInterestRate.Text.Trim) <> "" And Trim(txtIntrestDays.Text.Trim) = "" Then
                 lnFlag = 2
@@ -215,6 +219,7 @@ Partial Public Class GlobalSettings
             gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lcSQL2)
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(GlobalSettings), "Alert Message", "<script language=Javascript>gf_DisplayUpdateAddMessage('Taxes applied successfully.','MID') </script>")
         Catch ex As Exception
+            Alert.Show("Taxes could not be applied. Please check the values and try again.", "alert")
 
         End Try
 
@@ -412,6 +417,7 @@ Partial Public Class GlobalSettings
 
         Catch ex As Exception
             fp_SetSpecificSecurity = False
+            Alert.Show("Security could not be updated. Please try again.", "alert")
         End Try
     End Function
 
