@@ -16,7 +16,7 @@ Partial Public Class GlobalSettings
     End Sub
    
     ''' <summary>
-    ''' Any failure leaves the four lists unbound, and nothing is reported to the user.
+    ''' Any failure leaves the four lists unbound, and an alert is shown to the user.
     ''' </summary>
     Sub fp_populateActivity()
         Dim l_Cmd As String
@@ -58,6 +58,7 @@ Partial Public Class GlobalSettings
             ddCompTime.DataBind()
 
         Catch ex As Exception
+            Alert.Show("Activity codes could not be loaded.", "alert")
         End Try
 
     End Sub
@@ -376,6 +377,9 @@ Partial Public Class GlobalSettings
             ' fp_SendEmail always ends by returning a display message. Failures become the
             ' exception text.
             fp_SendEmail = ex.Message
+        Finally
+            myMail.Dispose()
+            mySmtpMail.Dispose()
         End Try
 
     End Function
