@@ -263,9 +263,12 @@ Partial Public Class Groups
 
     Protected Sub cmdOk_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdOk.Click
         If txtGrpID.Text.Trim <> "" Then
+            Session("New GrpCreated") = "False"
             Me.fp_ChkAndSaveRec()
 
-            Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
+            If Session("New GrpCreated") = "True" Then
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
+            End If
         ElseIf txtGrpID.Text.Trim = "" Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "Alert Message", "<script language=Javascript> alert('Blank " & _
              "GroupID can not be saved.' ); </script>")
@@ -347,7 +350,11 @@ Partial Public Class Groups
             DetailDataTable.Rows.InsertAt(DetailDataRow, DetailDataTable.Rows.Count)
             Session.Item(ViewState("GroupDataTableSessionName")) = DetailDataTable
             If chkBasedOn.Checked Then
-                Me.fp_CloneGroup()
+                Try
+                    Me.fp_CloneGroup()
+                Catch ex As Exception
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "Clone Message", "<script language=Javascript> alert('Group was saved but its members could not be copied.' ); </script>")
+                End Try
             End If
             Me.fp_PopulateDD(Session("GSQLQ"))
             'Eventlog code 
@@ -359,6 +366,7 @@ Partial Public Class Groups
             Session("CGID") = ""
             Session("CGNAME") = ""
             Session("CGIsInActive") = ""
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "Save Message", "<script language=Javascript> alert('Group could not be saved.' ); </script>")
 
         End Try
     End Sub
@@ -377,6 +385,7 @@ Partial Public Class Groups
                 Return False
             End If
         Catch ex As Exception
+            Throw
         Finally
             CmdOLEDB.Dispose()
         End Try
@@ -415,9 +424,12 @@ Partial Public Class Groups
 
     Protected Sub lnkOk_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkOk.Click
         If txtGrpID.Text.Trim <> "" Then
+            Session("New GrpCreated") = "False"
             Me.fp_ChkAndSaveRec()
 
-            Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
+            If Session("New GrpCreated") = "True" Then
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
+            End If
         ElseIf txtGrpID.Text.Trim = "" Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(Groups), "Alert Message", "<script language=Javascript> alert('Blank " & _
              "GroupID can not be saved.' ); </script>")
