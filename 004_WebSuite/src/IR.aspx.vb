@@ -92,7 +92,7 @@ Partial Public Class InvReview
             Exit Try
 
         Catch Exp As Exception
-            Exit Try
+            Alert.Show(Exp.Message, "alert")
         End Try
 
     End Sub
@@ -108,7 +108,7 @@ Partial Public Class InvReview
         txtdate = row.FindControl("txtInvoiceDate")
         If pldr(0).Item("TransactionInvSendBill") & "" <> "B" Then
             If Session("gs_ClosingDate").ToString <> "" Then
-                If CDate(txtdate.Text) <= CDate(Session("gs_ClosingDate")) Then
+                If CDate(txtdate.Text) <= CDate(Session("gs_ClosingDate")) OrElse dt_Changedate <= CDate(Session("gs_ClosingDate")) Then
                     Exit Sub
                 End If
             End If
@@ -146,7 +146,7 @@ Partial Public Class InvReview
         If lb_Post = True AndAlso Session("AllowToPostInvoices_IR") = False Then Exit Sub
 
         ls_TransactionInvNo = CType(row.FindControl("txtInvoiceNo"), TextBox).Text
-        If ls_TransactionInvNo.Substring(0, 1) = "<" Then
+        If ls_TransactionInvNo = "" OrElse ls_TransactionInvNo.Substring(0, 1) = "<" Then
             Exit Sub
         End If
         If Not lb_Post Then
@@ -285,6 +285,7 @@ Partial Public Class InvReview
             End If
             gf_ExecuteQuery(Session("cnGlobal"), strQuery)
         Catch ex As Exception
+            Alert.Show(ex.Message, "alert")
         End Try
 
     End Sub
@@ -313,6 +314,7 @@ Partial Public Class InvReview
 
             gf_ExecuteQuery(Session("cnGlobal"), ls_strsql)
         Catch ex As Exception
+            Alert.Show(ex.Message, "alert")
         End Try
     End Sub
     Private Sub fp_SetPrintedFlagsandRetreiveFormula()
