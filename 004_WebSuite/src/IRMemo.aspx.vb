@@ -72,7 +72,11 @@ Partial Class IRMemo
                 Dim sSQL As String
 
                 sSQL = "SELECT TransactionTable.TransactionMemo, TransactionTable.TransactionMemo2 From TransactionTable WHERE "
-                sSQL = sSQL & "TransactionTable.TransactionID IN ('" & Session("IR_TransID").ToString & "');"
+                If Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
+                    sSQL = sSQL & "TransactionTable.TransactionID IN ('" & Session("IR_TransID").ToString & "');"
+                Else
+                    sSQL = sSQL & "TransactionTable.TransactionID IN ({guid {" & Session("IR_TransID").ToString & "}});"
+                End If
                 ' A voided invoice is read from TransactionArchive by renaming every table
                 ' reference in the query. Both save controls call fp_UpdateMemo, so both are
                 ' disabled to keep the memo read-only.
@@ -242,6 +246,8 @@ Partial Class IRMemo
                 Page.ClientScript.RegisterClientScriptBlock(GetType(IRMemo), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Memo Saved Successfully','MID'); </script>")
 
             Catch ex As Exception
+                lblTop.Text = "An Error Occurred while saving Memo. Error Details: " & ex.Message
+                lblTop.ForeColor = System.Drawing.Color.Red
 
             Finally
                 If cmd IsNot Nothing Then
@@ -293,7 +299,7 @@ Partial Class IRMemo
                     txtMemo.Text = CRTF2Text(sVal)
 
                 Catch ex As Exception
-                    txtMemo.Text = CRTF2Text(sVal)
+                    txtMemo.Text = dt.Rows(0)("TransactionMemo") & ""
                 End Try
                 Try
                     sVal = dt.Rows(0)("TransactionMemo2") & ""
