@@ -513,7 +513,7 @@ Partial Public Class InvReview
                         Dim sbProjIDs As StringBuilder = New StringBuilder
                         ' Lists every project on the joint invoice from its unpaid rows (PayID
                         ' null), joined with " | ", for example "P1 | P2".
-                        Dim cmdProjIDs As OleDbCommand = New OleDbCommand("SELECT ProjectID FROM TransactionTable WHERE PayID IS NULL AND TransactionInvNum = ?;", Session("cnGlobal"))
+                        Dim cmdProjIDs As OleDbCommand = New OleDbCommand("SELECT ProjectID FROM " & ls_TableName & " WHERE PayID IS NULL AND TransactionInvNum = ?;", Session("cnGlobal"))
                         cmdProjIDs.Parameters.AddWithValue("?", drInvHeader("TransactionInvNum") & "")
                         Dim drProjIDs As OleDbDataReader = cmdProjIDs.ExecuteReader(CommandBehavior.SequentialAccess)
                         While drProjIDs.Read()
@@ -618,8 +618,8 @@ Partial Public Class InvReview
 
             End While
             ' This stays in effect for the rest of the method. Errors after this point, including
-            ' the whole archive pass, are skipped line by line and never reach Errorhandler.
-            On Error Resume Next
+            ' the whole archive pass, go to Errorhandler.
+            On Error GoTo Errorhandler
             If Not drInvHeader Is Nothing Then
                 If Not drInvHeader.IsClosed Then drInvHeader.Close()
             End If
@@ -651,11 +651,16 @@ Partial Public Class InvReview
 
         Loop
         Exit Sub
-' Closes the reader and returns without a message. The grid is not rebound.
+' Closes the reader, rebinds the grid to the current table and shows a message.
 Errorhandler:
         If Not drInvHeader Is Nothing Then
             If Not drInvHeader.IsClosed Then drInvHeader.Close()
         End If
+        gridIR.CurrentPageIndex = 0 : gridIR.SelectedIndex = -1
+        BindGrid(gridIR, CType(Session("dtIR"), DataTable))
+        fp_FillInvNoGridColumn()
+        fp_ApplyColorCode()
+        Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Retrieve Error", "<script language=Javascript> alert('The invoices could not be retrieved. Please check the filter values and try again.'); </script>")
         drInvHeader = Nothing
         cnInvHeader = Nothing
     End Sub
