@@ -279,7 +279,7 @@ Partial Public Class InvReview
 
         ' The header texts are joined with "|" for the column chooser.
         strAllString = gridIR.Columns(0).HeaderText.ToString & "|"
-        strAllString = gridIR.Columns(2).HeaderText.ToString & "|"
+        strAllString += gridIR.Columns(2).HeaderText.ToString & "|"
         strAllString += gridIR.Columns(3).HeaderText.ToString & "|"
         strAllString += gridIR.Columns(4).HeaderText.ToString & "|"
         strAllString += gridIR.Columns(6).HeaderText.ToString & "|"
@@ -322,7 +322,7 @@ Partial Public Class InvReview
 
         takenIDLinked = takenID
 
-        str = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & takenIDLinked
+        str = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(takenIDLinked))
         str += "&Type=" & 9 & "'"
         ' The attach window opens only when an invoice number was found.
         If takenIDLinked <> "" Then
@@ -387,7 +387,7 @@ Partial Public Class InvReview
                         gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
 
                         'Write to the Event Log file
-                        WriteToEventLogFile(Session("gs_UserID").ToString, "Invoice Review", "Modify", txtInvNo.Text.Trim)
+                        WriteToEventLogFile(Session("gs_UserID").ToString, "Invoice Review", "Modify", DirectCast(gridIR.Items.Item(i).FindControl("txtInvoiceNo"), TextBox).Text.Trim)
 
                         ' The workflow entry uses the session row that matches this grid row, not
                         ' the row selected in the grid.
@@ -400,7 +400,7 @@ Partial Public Class InvReview
             ' This message is shown even when no row was checked.
             Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language=Javascript> alert('Invoices approved successfully.'); </script>")
         Catch excep As Exception
-
+            Alert.Show(excep.Message.ToString, "alert")
         End Try
 
     End Sub
@@ -551,7 +551,7 @@ Partial Public Class InvReview
         If gridIR.SelectedIndex <> -1 Then
             ' fs_InvoiceNo and lsTransID must already be in ViewState for the selected row, or the
             ' window opens with empty values.
-            LinkInvoiceDetails.Attributes.Add("href", "JavaScript:" & "var Nwnd= window.open('../Billing/InvoiceDetails.aspx?InvoiceNo=" & ViewState("fs_InvoiceNo") & "&LinkedRecordID=" & ViewState("lsTransID") & "','InvoiceDetails','status=0,top=230,left=212,toolbar=0,height=850,scrollbars=0,resizable=0, width=920');Nwnd.focus();")
+            LinkInvoiceDetails.Attributes.Add("href", "JavaScript:" & "var Nwnd= window.open('../Billing/InvoiceDetails.aspx?InvoiceNo=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(CStr(ViewState("fs_InvoiceNo")))) & "&LinkedRecordID=" & ViewState("lsTransID") & "','InvoiceDetails','status=0,top=230,left=212,toolbar=0,height=850,scrollbars=0,resizable=0, width=920');Nwnd.focus();")
 
         Else
             LinkInvoiceDetails.Attributes.Remove("href")
@@ -560,8 +560,11 @@ Partial Public Class InvReview
 
     Protected Sub cmdMemorize_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdMemorize.Click
 
-        ' IR_TransID and IR_InvNum come from the current selection. With SelectedIndex -1, the
-        ' Items lookup on Cells(6) throws.
+        ' IR_TransID and IR_InvNum come from the current selection, so a row must be selected.
+        If gridIR.SelectedIndex < 0 Then
+            Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language=Javascript> alert('No invoice selected'); </script>")
+            Exit Sub
+        End If
         Dim substr As String = "TransactionID=" & Session("IR_TransID")
         substr += "&TransactionInvNum=" & Session("IR_InvNum")
         substr += "&TransactionInvBillAmt=" & gridIR.Items(gridIR.SelectedIndex).Cells(6).Text
@@ -571,6 +574,10 @@ Partial Public Class InvReview
 
     Protected Sub lnkMemorize_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkMemorize.Click
 
+        If gridIR.SelectedIndex < 0 Then
+            Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language=Javascript> alert('No invoice selected'); </script>")
+            Exit Sub
+        End If
         Dim substr As String = "TransactionID=" & Session("IR_TransID")
         substr += "&TransactionInvNum=" & Session("IR_InvNum")
         substr += "&TransactionInvBillAmt=" & gridIR.Items(gridIR.SelectedIndex).Cells(6).Text
