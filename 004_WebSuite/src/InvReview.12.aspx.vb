@@ -296,7 +296,7 @@ Partial Public Class InvReview
                                     If ls_voidinv = "" Then
                                         ls_voidinv = "{TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID})"
                                     Else
-                                        ls_voidinv = ls_archiveinv & " or ({TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID}))"
+                                        ls_voidinv = ls_voidinv & " or ({TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID}))"
                                     End If
                                 Else
                                     Select Case ls_VoidType
@@ -304,25 +304,25 @@ Partial Public Class InvReview
                                             If ls_fixedar = "" Then
                                                 ls_fixedar = "{TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID})"
                                             Else
-                                                ls_fixedar = ls_archiveinv & " or ({TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID}))"
+                                                ls_fixedar = ls_fixedar & " or ({TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID}))"
                                             End If
                                         Case "JOINT"
                                             If ls_JointInv = "" Then
                                                 ls_JointInv = "{TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID})"
                                             Else
-                                                ls_JointInv = ls_archiveinv & " or ({TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID}))"
+                                                ls_JointInv = ls_JointInv & " or ({TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID}))"
                                             End If
                                         Case "Hourly"
                                             If ls_hourlyar = "" Then
                                                 ls_hourlyar = "{TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID})"
                                             Else
-                                                ls_hourlyar = ls_archiveinv & " or ({TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID}))"
+                                                ls_hourlyar = ls_hourlyar & " or ({TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID}))"
                                             End If
                                         Case "Cost + Percentage", "Cost + Fixed Fee"
                                             If ls_costplusinv = "" Then
                                                 ls_costplusinv = "{TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID})"
                                             Else
-                                                ls_costplusinv = ls_archiveinv & " or ({TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID}))"
+                                                ls_costplusinv = ls_costplusinv & " or ({TransactionArchive.TransactionInvNum} = '" & ls_InvPrinted & "' AND IsNull({TransactionArchive.PayID}))"
                                             End If
                                         Case Else
                                             If ls_archiveinv = "" Then
