@@ -81,13 +81,6 @@ Partial Public Class InvReview
 
         chkShowLateFeeInv.Text = chkShowLateFeeInv.Text.Replace("Late Fee", Me.ViewState("Company_CL_LateFee"))
 
-        lblLateFeeUpTo.Text = lblLateFeeUpTo.Text.Replace("Late Fee", Me.ViewState("Company_CL_LateFee"))
-
-        lnkCalLateFee.Text = lnkCalLateFee.Text.Replace("Late Fee", Me.ViewState("Company_CL_LateFee"))
-        lnkCalLateFee.ToolTip = lnkCalLateFee.ToolTip.Replace("Late Fee", Me.ViewState("Company_CL_LateFee"))
-
-        chkShowLateFeeInv.Text = chkShowLateFeeInv.Text.Replace("Late Fee", Me.ViewState("Company_CL_LateFee"))
-
         ' Clears any row selection before rebinding.
         gridIR.SelectedIndex = -1
         gridIR.DataBind()
