@@ -159,7 +159,7 @@ Partial Public Class InvReview
         Dim TransactionID As String = ""
         If Session("AllowtoReverseInvs_IR") = False Then
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language=Javascript> alert('You don\'t have " + Session("gs_MyProductName") + " Permission to Reverse Invoice(s).'); </script>")
-        ElseIf gridIR.Items.Count < 0 Then
+        ElseIf gridIR.Items.Count <= 0 Then
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Alert Message", "<script language=Javascript> alert('Nothing selected.'); </script>")
         Else
 
@@ -264,9 +264,9 @@ Partial Public Class InvReview
                 str = str & temptext & paidMsg
             End If
 
-            ' isReversed holds the result of the last selected invoice only, so the success alert
-            ' depends on that row, while counter counts every success.
-            If isReversed Then
+            ' counter counts every success, so the success alert shows when any invoice was
+            ' reversed.
+            If counter > 0 Then
                 If str = "" Then
                     If lnkReverse.Text.Trim <> "Reverse" Then
                         Alert.Show(counter & " Selected Invoice(s) were Voided  Successfully!", "alert")
@@ -298,6 +298,18 @@ Partial Public Class InvReview
             cnt.Text = value
         End If
     End Sub
+    Private Function ff_IsGridRowVoid(ByVal TransactionID As String) As Boolean
+        Dim Idx As Integer
+        Dim Rows() As DataRow
+        Dim dtInv As DataTable = Session("dtIR")
+        For Idx = 0 To gridIR.Items.Count - 1
+            Rows = dtInv.Select("Row=" & gridIR.Items(Idx).Cells(27).Text)
+            If Rows.Length > 0 AndAlso (Rows(0).Item("TransactionID") & "").Trim = (TransactionID & "").Trim Then
+                Return CType(gridIR.Items(Idx).FindControl("chkIsVoid"), CheckBox).Checked
+            End If
+        Next
+        Return False
+    End Function
 #Region " Reverse Invoice - BEGIN "
     Private Function ff_Reverse(ByVal CheckPayment As Integer, ByVal InvNum As String, ByVal TransactionID As String, ByVal Joint As Boolean, ByVal IsManualInv As Boolean, ByVal ProjectID As String) As Boolean
         Dim TempInvNum As String = String.Empty
@@ -357,8 +369,13 @@ Partial Public Class InvReview
 
         Dim IsVoid As Boolean = False
         If Not Joint Then
-            ConstraintClause = " (TransactionID = '{" & (TransactionID & "").Trim & "}')"
-            WhereClause = " WHERE (TransactionTable.TransactionID = '{" & (TransactionID & "").Trim & "}') "
+            If Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
+                ConstraintClause = " (TransactionID = '{" & (TransactionID & "").Trim & "}')"
+                WhereClause = " WHERE (TransactionTable.TransactionID = '{" & (TransactionID & "").Trim & "}') "
+            Else
+                ConstraintClause = " (TransactionID = {guid {" & (TransactionID & "").Trim & "}})"
+                WhereClause = " WHERE (TransactionTable.TransactionID = {guid {" & (TransactionID & "").Trim & "}}) "
+            End If
             transID = TransactionID.Trim()
             transID = transID.Replace("{", "")
             transID = transID.Replace("}", "")
@@ -406,9 +423,8 @@ Partial Public Class InvReview
 
         Dim isVoidInvoices As Boolean = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "FRMINVREV_VOIDINVOICES", "0", False, ""))
         If (isVoidInvoices) Then
-            ' The void state is read from the grid's SelectedItem, not from the row passed in. If
-            ' no item is selected the call fails and CatchErr returns False.
-            Dim isAlreadyVoid As Boolean = CType(gridIR.SelectedItem.FindControl("chkIsVoid"), CheckBox).Checked
+            ' The void state is read from the grid row of the transaction passed in.
+            Dim isAlreadyVoid As Boolean = ff_IsGridRowVoid(TransactionID)
 
             If (isAlreadyVoid = False) Then
                 ' Before the delete below, the invoice rows matching WhereClause are copied and
@@ -431,7 +447,7 @@ Partial Public Class InvReview
         ' The Replace also rewrites the qualified column names in WhereClause, so the archive
         ' delete keeps the same filter. On this path time, expense, schedule and recurring rows
         ' are not released.
-        If (CType(gridIR.SelectedItem.FindControl("chkIsVoid"), CheckBox).Checked = True) Then
+        If (ff_IsGridRowVoid(TransactionID) = True) Then
             SelectStr = SelectStr.Replace("TransactionTable", "TransactionArchive")
             cmdReverse.CommandText = SelectStr
             cmdReverse.ExecuteNonQuery()
@@ -547,9 +563,11 @@ Partial Public Class InvReview
         ' numbering (-1), and this invoice is the project's latest number, e.g. "P-" & "42" & "" =
         ' "P-42".
         If Not isVoidInvoices AndAlso dtLatest.Rows.Count > 0 AndAlso dtLatest.Rows(0)("UseCustomInvNum") = -1 AndAlso InvNum.Trim = (dtLatest.Rows(0)("InvPrefix").ToString.Trim & dtLatest.Rows(0)("InvNum").ToString.Trim & dtLatest.Rows(0)("InvPostFix").ToString.Trim) Then
-            ' CLng drops leading zeros before stepping back one, so a stored InvNum of "0042" is
-            ' written back as "41".
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "UPDATE Project SET InvNum = '" & CLng(dtLatest.Rows(0)("InvNum")) - 1L & "' WHERE ProjectID = '" & Replace(ProjectID.Trim, "'", "''") & "';")
+            ' CLng drops leading zeros before stepping back one, so a zero-padded InvNum is padded
+            ' back to its width, e.g. "0042" is written back as "0041".
+            Dim prevInvNum As String = (CLng(dtLatest.Rows(0)("InvNum")) - 1L).ToString()
+            If dtLatest.Rows(0)("InvNum").ToString.Trim.StartsWith("0") Then prevInvNum = prevInvNum.PadLeft(dtLatest.Rows(0)("InvNum").ToString.Trim.Length, "0"c)
+            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), "UPDATE Project SET InvNum = '" & prevInvNum & "' WHERE ProjectID = '" & Replace(ProjectID.Trim, "'", "''") & "';")
         Else
             ' Braces are stripped and case is ignored when matching the session's last invoice
             ' number.
@@ -560,7 +578,7 @@ Partial Public Class InvReview
         End If
 
         IsDone = True
-        WriteToEventLogFile(Session("gs_UserID").ToString, "Invoice Review", IIf(lnkReverse.Text = "Void", "Voided", "Reverse"), txtInvNo.Text.Trim)
+        WriteToEventLogFile(Session("gs_UserID").ToString, "Invoice Review", IIf(lnkReverse.Text = "Void", "Voided", "Reverse"), InvNum.Trim)
 
         cmdReverse = Nothing
         Return IsDone
