@@ -72,6 +72,7 @@ Partial Public Class InvReview
                     lbln_Expense = False
                 End If
                 liPosted = 0
+                lblnPosted = False
                 If Not lbln_Expense Then
                     If Not lbln_JointInvoice Then
                         ' A single invoice is posted by its own TransactionID in braces; a joint
@@ -306,7 +307,7 @@ Partial Public Class InvReview
                     End If
                     lnkWorkFlow.Attributes.Add("href",
                                                 "javascript:var Nwnd= window.open('../Workflow/frmWorkflow.aspx?pFromScreen=" _
-                                                & "fromTEScreen&pTEID=" & Session("IR_InvNum").ToString _
+                                                & "fromTEScreen&pTEID=" & System.Web.HttpUtility.JavaScriptStringEncode(Session("IR_InvNum").ToString) _
                                                 & "','Workflow','status=0,top=200,left=50,toolbar=0,width=955,height=740,scrollbars=1,resizable=0');Nwnd.focus();")
                     ' These early exits skip the workflow link set at the end of the method, so
                     ' the manual and joint branches set that link themselves.
@@ -315,7 +316,7 @@ Partial Public Class InvReview
                     Session("IR_ProjectInvoiceFile") = gf_GetSettings(Session("cnGlobal"), "REPORTS_JOINTINV", "", False, "") & ""
                     lnkWorkFlow.Attributes.Add("href",
                                                 "javascript:var Nwnd= window.open('../Workflow/frmWorkflow.aspx?pFromScreen=" _
-                                                & "fromTEScreen&pTEID=" & Session("IR_InvNum").ToString _
+                                                & "fromTEScreen&pTEID=" & System.Web.HttpUtility.JavaScriptStringEncode(Session("IR_InvNum").ToString) _
                                                 & "','Workflow','status=0,top=200,left=50,toolbar=0,width=955,height=740,scrollbars=1,resizable=0');Nwnd.focus();")
                     Exit Sub
                 Else
@@ -342,7 +343,7 @@ Partial Public Class InvReview
         If Session("IR_InvNum") <> "" Then
             lnkWorkFlow.Attributes.Add("href",
                                         "javascript:var Nwnd= window.open('../Workflow/frmWorkflow.aspx?pFromScreen=" _
-                                        & "fromTEScreen&pTEID=" & Session("IR_InvNum").ToString _
+                                        & "fromTEScreen&pTEID=" & System.Web.HttpUtility.JavaScriptStringEncode(Session("IR_InvNum").ToString) _
                                         & "','Workflow','status=0,top=200,left=50,toolbar=0,width=955,height=740,scrollbars=1,resizable=0');Nwnd.focus();")
         End If
     End Sub
