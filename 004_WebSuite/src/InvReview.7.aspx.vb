@@ -68,11 +68,12 @@ Partial Public Class InvReview
                 End If
             Loop Until UsingProject = False
             If ProjTable.Rows.Count > 0 Then
-                mdlGProc.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), "UPDATE Project SET InvNum = '" & invNum & "' WHERE ProjectID = '" & ProjectID.Trim.Replace("'", "''") & "';")
+                mdlGProc.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), "UPDATE Project SET InvNum = '" & MidStr & invNum & "' WHERE ProjectID = '" & ProjectID.Trim.Replace("'", "''") & "';")
             End If
             ProjTable.Dispose()
             da.Dispose()
         Catch ex As Exception
+            Throw
         End Try
         Return PostFix.Trim
     End Function
@@ -228,7 +229,7 @@ Partial Public Class InvReview
             ' release data rows and exit
             '-----------------------------------------------------------------------------------------
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(InvReview), "Error Message", "<script language=Javascript> alert('" & HttpUtility.JavaScriptStringEncode("Invoice could not be updated: " & ex.Message) & "'); </script>")
         Finally
             dtt.Dispose()
             SingleRowCollection = Nothing
@@ -270,7 +271,7 @@ Partial Public Class InvReview
                 mdlGProc.gf_ExecuteQueryScalar(MySQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
             End If
         Catch exp As Exception
-
+            Throw
         End Try
 
     End Sub
