@@ -64,8 +64,8 @@ Partial Public Class InvReview
 
   Private Sub gridIR_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridIR.PageIndexChanged
 
-    ' With Resume Next, a failing step is skipped and the remaining steps still run.
-    On Error Resume Next
+    ' A failing step stops the remaining steps and the error is reported.
+    Try
 
     gridIR.CurrentPageIndex = e.NewPageIndex
     ' SelectedIndex is a position within the page. It is cleared so that an index from the old
@@ -75,6 +75,9 @@ Partial Public Class InvReview
     fp_FillInvNoGridColumn()
     gridIR.SelectedIndex = -1
     fp_ApplyColorCode()
+    Catch ex As Exception
+      gp_ExceptionHandler(ex)
+    End Try
 
   End Sub
 
@@ -119,8 +122,8 @@ Partial Public Class InvReview
 
           ' The popup writes the chosen template back using the textbox and hidden field ids
           ' passed here. The query keys must stay spelled exactly as the popup page reads them.
-          ' Only the file name is URL-encoded.
-          CType(e.Item.FindControl("cmdBrowseInvTemplate"), System.Web.UI.WebControls.ImageButton).Attributes.Add("onclick", "javascript:window.open('InvoiceTemplate.aspx?pInvoiceFolder=" & strInvFolder & "&pInvoiceFile=" & HttpUtility.UrlEncode(strInvFile) & "&pTextBox=" & CType(e.Item.FindControl("txtInvoiceTemplate"), System.Web.UI.WebControls.TextBox).ClientID & "&pHdn_ChkTemplateCahnge=" & Hdn_CheckTemplateChange.ClientID & "','InvoiceTempalte1','width=1000px,height=795px,status=0,top=0,left=0,toolbar=0,scrollbars=1,resizable=1');js_TrapTemplateChange('" & CType(e.Item.FindControl("txtInvoiceTemplate"), System.Web.UI.WebControls.TextBox).ClientID & "');return false;")
+          ' The folder and the file name are URL-encoded.
+          CType(e.Item.FindControl("cmdBrowseInvTemplate"), System.Web.UI.WebControls.ImageButton).Attributes.Add("onclick", "javascript:window.open('InvoiceTemplate.aspx?pInvoiceFolder=" & HttpUtility.UrlEncode(strInvFolder) & "&pInvoiceFile=" & HttpUtility.UrlEncode(strInvFile) & "&pTextBox=" & CType(e.Item.FindControl("txtInvoiceTemplate"), System.Web.UI.WebControls.TextBox).ClientID & "&pHdn_ChkTemplateCahnge=" & Hdn_CheckTemplateChange.ClientID & "','InvoiceTempalte1','width=1000px,height=795px,status=0,top=0,left=0,toolbar=0,scrollbars=1,resizable=1');js_TrapTemplateChange('" & CType(e.Item.FindControl("txtInvoiceTemplate"), System.Web.UI.WebControls.TextBox).ClientID & "');return false;")
 
           ' Empty cells render as "&nbsp;", so it is stripped before the test. Overdue values
           ' show with no decimals, e.g. "1234.6" becomes "1,235".
@@ -343,7 +346,7 @@ Partial Public Class InvReview
       fp_ApplyColorCode()
 
     Catch ex As Exception
-
+      gp_ExceptionHandler(ex)
     Finally
       dvSort.Dispose()
     End Try
