@@ -91,12 +91,12 @@ Partial Class Billing_InvoiceDetails
                 Else
                     Me.chkPosted.Checked = False
                 End If
-                If vDesRow(0).Item("LastPrintedOn") <> "" Then
+                If vDesRow(0).Item("LastPrintedOn") & "" <> "" Then
                     Me.chkPrinted.Checked = True
                 Else
                     Me.chkPrinted.Checked = False
                 End If
-                If vDesRow(0).Item("LastEmailedOn") <> "" Then
+                If vDesRow(0).Item("LastEmailedOn") & "" <> "" Then
                     Me.chkEmailed.Checked = True
                 Else
                     Me.chkEmailed.Checked = False
@@ -107,7 +107,7 @@ Partial Class Billing_InvoiceDetails
             If Me.lblProject.SelectedItem.Text = "JOINT INV" Then
                 strSQL = "SELECT DISTINCT TransactionTable.ProjectID AS ID, Project.ProjectName AS NAME "
                 strSQL = strSQL & " FROM TransactionTable INNER JOIN Project ON TransactionTable.ProjectID = Project.ProjectID WHERE "
-                strSQL = strSQL & "TransactionTable.TransactionInvNum  ='" & Me.lblInvNum.Text.Trim & "';"
+                strSQL = strSQL & "TransactionTable.TransactionInvNum  ='" & Me.lblInvNum.Text.Trim.Replace("'", "''") & "';"
 
                 Me.lblProject.DataSource = mdlGProc.gf_GetDataTable(Session("cnGlobal"), strSQL, 0, 0, 100, True)
                 Me.lblProject.DataTextField = "NAME"
@@ -137,25 +137,25 @@ Partial Class Billing_InvoiceDetails
 
             fp_FillProjectRelatedlabels()
 
-            strSQL = "SELECT sum(calcAmtBilledtoDate), sum(calcAmtPaidtoDate) FROM TransactionTable WHERE TransactionInvNum='" & vDesRow(0).Item("Inv#") & "';"
+            strSQL = "SELECT sum(calcAmtBilledtoDate), sum(calcAmtPaidtoDate) FROM TransactionTable WHERE TransactionInvNum='" & vDesRow(0).Item("Inv#").ToString.Replace("'", "''") & "';"
             dtrResults = Nothing
             dtrResults = gf_GetDataRows(strSQL)
             Me.lblPreBal.Text = (dtrResults(0)(0) - dtrResults(0)(1))
             Me.lblPreBal.Text = FormatCurrency(Me.lblPreBal.Text, gs_DecimalPlaces)
 
-            strSQL = "SELECT sum(ServiceTaxAmt) FROM TransactionTable WHERE TransactionInvNum='" & vDesRow(0).Item("Inv#") & "';"
+            strSQL = "SELECT sum(ServiceTaxAmt) FROM TransactionTable WHERE TransactionInvNum='" & vDesRow(0).Item("Inv#").ToString.Replace("'", "''") & "';"
             dtrResults = Nothing
             dtrResults = gf_GetDataRows(strSQL)
             Me.lblServiceTax.Text = (dtrResults(0)(0) & "")
             Me.lblServiceTax.Text = FormatCurrency(Me.lblServiceTax.Text, gs_DecimalPlaces)
 
-            strSQL = "SELECT sum(ExpTaxAmt) FROM TransactionTable WHERE TransactionInvNum='" & vDesRow(0).Item("Inv#") & "';"
+            strSQL = "SELECT sum(ExpTaxAmt) FROM TransactionTable WHERE TransactionInvNum='" & vDesRow(0).Item("Inv#").ToString.Replace("'", "''") & "';"
             dtrResults = Nothing
             dtrResults = gf_GetDataRows(strSQL)
             Me.lblExpTax.Text = (dtrResults(0)(0) & "")
             Me.lblExpTax.Text = FormatCurrency(Me.lblExpTax.Text, gs_DecimalPlaces)
 
-            strSQL = "SELECT sum(TransactionPayAmtApplied) FROM TransactionTable WHERE TransactionInvNum = '" & vDesRow(0).Item("Inv#") & "';"
+            strSQL = "SELECT sum(TransactionPayAmtApplied) FROM TransactionTable WHERE TransactionInvNum = '" & vDesRow(0).Item("Inv#").ToString.Replace("'", "''") & "';"
             dtrResults = Nothing
             dtrResults = gf_GetDataRows(strSQL)
             Me.lblPayRec.Text = IIf(dtrResults(0)(0).ToString = "", "0", (dtrResults(0)(0)))
@@ -163,7 +163,7 @@ Partial Class Billing_InvoiceDetails
 
             strSQL = "SELECT Sum(TransactionPayAmtApplied)"
             strSQL = strSQL & " FROM TransactionTable INNER JOIN Payment ON TransactionTable.PayID = Payment.PayID"
-            strSQL = strSQL & " WHERE (((TransactionTable.TransactionInvNum)='" & vDesRow(0).Item("Inv#") & "') AND ((Payment.PayMethod)='A'));"
+            strSQL = strSQL & " WHERE (((TransactionTable.TransactionInvNum)='" & vDesRow(0).Item("Inv#").ToString.Replace("'", "''") & "') AND ((Payment.PayMethod)='A'));"
             dtrResults = Nothing
             dtrResults = gf_GetDataRows(strSQL)
             Me.lblRetainerUsed.Text = IIf(dtrResults(0)(0).ToString = "", "0", (dtrResults(0)(0)))
@@ -171,13 +171,13 @@ Partial Class Billing_InvoiceDetails
 
             strSQL = "SELECT Sum(TransactionPayAmtApplied)"
             strSQL = strSQL & " FROM TransactionTable INNER JOIN Payment ON TransactionTable.PayID = Payment.PayID"
-            strSQL = strSQL & " WHERE (((TransactionTable.TransactionInvNum)='" & vDesRow(0).Item("Inv#") & "') AND ((Payment.PayMethod)='3'));"
+            strSQL = strSQL & " WHERE (((TransactionTable.TransactionInvNum)='" & vDesRow(0).Item("Inv#").ToString.Replace("'", "''") & "') AND ((Payment.PayMethod)='3'));"
             dtrResults = Nothing
             dtrResults = gf_GetDataRows(strSQL)
             Me.lblCreditPay.Text = IIf(dtrResults(0)(0).ToString = "", "0", (dtrResults(0)(0)))
             Me.lblCreditPay.Text = FormatCurrency(Me.lblCreditPay.Text, gs_DecimalPlaces)
 
-            strSQL = "SELECT sum(TransactionInvDiscount) FROM TransactionTable WHERE TransactionInvNum = '" & vDesRow(0).Item("Inv#") & "';"
+            strSQL = "SELECT sum(TransactionInvDiscount) FROM TransactionTable WHERE TransactionInvNum = '" & vDesRow(0).Item("Inv#").ToString.Replace("'", "''") & "';"
             dtrResults = Nothing
             dtrResults = gf_GetDataRows(strSQL)
             Me.lblDiscount.Text = IIf(dtrResults(0)(0).ToString = "", "0", (dtrResults(0)(0)))
@@ -191,7 +191,7 @@ Partial Class Billing_InvoiceDetails
             End If
 
         Catch ex As Exception
-
+            Call mdlGProc.gp_ExceptionHandler(ex)
         Finally
 
         End Try
@@ -247,7 +247,7 @@ Partial Class Billing_InvoiceDetails
             Case Else
                 'All other files do not require a GUID. It is a time record ID
                 'The same as Employee ID - Long Integer for example.
-                strSQL = strSQL & "AND (LinkedRecordID = '" & pLinkedRecordID & "') "
+                strSQL = strSQL & "AND (LinkedRecordID = '" & pLinkedRecordID.Replace("'", "''") & "') "
         End Select
 
         'Check User Level SECURITY - Sorry It must be done like this. To many variables to fill a grid
@@ -407,7 +407,7 @@ Partial Class Billing_InvoiceDetails
                 Alert.Show("No time records are available for the selected Invoice.", "alert")
             Else
                 Session("InvoiceDetailsURLPart1") = "../TimeExpense/TC1_AJAX.aspx?ShowTimeEntryDetails="
-                Response.Redirect(Session("InvoiceDetailsURLPart1") & Server.UrlEncode(Proj) & "&DateFrom=" & DateFrom & "&DateTo=" & Dateto & "&InvoiceNo=" & InvoiceNo & " ")
+                Response.Redirect(Session("InvoiceDetailsURLPart1") & Server.UrlEncode(Proj) & "&DateFrom=" & Server.UrlEncode(CStr(DateFrom)) & "&DateTo=" & Server.UrlEncode(CStr(Dateto)) & "&InvoiceNo=" & Server.UrlEncode(InvoiceNo) & " ")
             End If
         End If
 
@@ -438,7 +438,7 @@ Partial Class Billing_InvoiceDetails
                 Alert.Show("No Expense records are available for the selected Invoice.", "alert")
             Else
                 Session("InvoiceDetailsURLPart1") = "../TimeExpense/EL1.aspx?ShowExpenseEntryDetails="
-                Response.Redirect(Session("InvoiceDetailsURLPart1") & Server.UrlEncode(Proj) & "&DateFrom=" & DateFrom & "&DateTo=" & Dateto & "&InvoiceNo=" & InvoiceNo & " ")
+                Response.Redirect(Session("InvoiceDetailsURLPart1") & Server.UrlEncode(Proj) & "&DateFrom=" & Server.UrlEncode(CStr(DateFrom)) & "&DateTo=" & Server.UrlEncode(CStr(Dateto)) & "&InvoiceNo=" & Server.UrlEncode(InvoiceNo) & " ")
             End If
         End If
 
