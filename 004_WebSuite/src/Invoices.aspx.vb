@@ -184,14 +184,16 @@ Partial Public Class br
                                 strMethod = rs3(0).Item("PayMethod") & ""
                                 If strMethod = "" Then strMethod = "5"
                                 strPayDate = rs3(0).Item("PayDate")
+                            Else
+                                strMethod = "5"
                             End If
                         End If
                         ' With <=, a later row with the same pay date replaces the earlier one as
                         ' the last payment.
-                        If CDate(strLastPayDate) <= CDate(strPayDate) Then
+                        If rs3 IsNot Nothing AndAlso rs3.Length > 0 AndAlso CDate(strLastPayDate) <= CDate(strPayDate) Then
                             strLastPayDate = strPayDate
                             thisPayID = dtTrans.Rows(I).Item("PayID")
-                            amtLastBillPay = dtTrans.Rows(I).Item("TransactionPayAmtApplied")
+                            If IsDBNull(dtTrans.Rows(I).Item("TransactionPayAmtApplied")) Then amtLastBillPay = 0.0 Else amtLastBillPay = dtTrans.Rows(I).Item("TransactionPayAmtApplied")
                         End If
 
 
@@ -225,11 +227,11 @@ Partial Public Class br
             strSQL = strSQL & "((TimeEntry.TEBillStatus)='P'));"
             myCmd.CommandText = strSQL
 
-            If Not IsDBNull(myCmd.ExecuteScalar) Then intAmtBillable = myCmd.ExecuteScalar
+            If Not IsDBNull(myCmd.ExecuteScalar) Then dblAmtBillable = CDbl(myCmd.ExecuteScalar)
 
             TotalHours = 0.0
             If Not IsDBNull(intAmtBillable) Then
-                TotalHours = intAmtBillable
+                TotalHours = dblAmtBillable
             Else
                 TotalHours = 0.0
             End If
@@ -251,8 +253,7 @@ Partial Public Class br
             myCmd.CommandText = strSQL
 
             If Not IsDBNull(myCmd.ExecuteScalar) Then
-                intAmtBillable = FormatNumber(myCmd.ExecuteScalar, gs_DecimalPlacesForAmounts)
-                dblAmtBillable = intAmtBillable
+                dblAmtBillable = CDbl(FormatNumber(myCmd.ExecuteScalar, gs_DecimalPlacesForAmounts, , , TriState.False))
             Else
                 dblAmtBillable = 0.0
             End If
@@ -263,10 +264,10 @@ Partial Public Class br
             strSQL = strSQL & "From ExpenseLog "
             strSQL = strSQL & "WHERE (((ExpenseLog.TransactionID)= '" & transaction.ToString & "') AND "
             strSQL = strSQL & "((ExpenseLog.ElBilled)='P'));"
+            myCmd.CommandText = strSQL
 
             If Not IsDBNull(myCmd.ExecuteScalar) Then
-                intAmtBillable = myCmd.ExecuteScalar
-                dblAmtBillable += intAmtBillable
+                dblAmtBillable += CDbl(myCmd.ExecuteScalar)
             End If
 
             rs = rsTrans2.Select("TransactionID = '" & transaction.ToString & "'")
@@ -293,7 +294,7 @@ Partial Public Class br
             End If
 
         Catch Exc As Exception
-
+            Throw
         Finally
             rs3 = Nothing
             rs = Nothing
@@ -343,6 +344,7 @@ Partial Public Class br
                 intMid = (strInv(x).Length - 1) / 2
 
                 ' Look from the mid-point to either edge for a change.
+                intStart = -1
                 For intBack = intMid To 0 Step -1
                     intChar = Asc(strInv(x).Substring(intBack, 1))
                     If intChar < 48 Or intChar > 57 Then
@@ -430,7 +432,7 @@ Partial Public Class br
             ' The arrays are read up to index 2000. The first blank ProjectID ends the list.
             For i = 0 To 2000
                 If Trim(fs_ProjID(i)) = "" Then Exit For
-                strSQL = "UPDATE PROJECT SET PercentComplete = " & Convert.ToDouble(fs_PercentComplete(i)) & " WHERE "
+                strSQL = "UPDATE PROJECT SET PercentComplete = " & Convert.ToDouble(fs_PercentComplete(i)).ToString(System.Globalization.CultureInfo.InvariantCulture) & " WHERE "
                 strSQL = strSQL & "ProjectID = ?;"
 
                 With myCmd
@@ -443,6 +445,7 @@ Partial Public Class br
                 End With
             Next i
         Catch exc As Exception
+            Throw
         End Try
 
     End Sub
