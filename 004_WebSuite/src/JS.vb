@@ -21,7 +21,7 @@ Public Class JS
         ' as "not confirmed".
         scriptStr.Append("<INPUT type=hidden value='0' name='" + hiddenField_name + "'>")
         scriptStr.Append("<script language=javascript>")
-        scriptStr.Append(" if(confirm( """ & pMessage & """ ))")
+        scriptStr.Append(" if(confirm( """ & lMsg.Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n") & """ ))")
         scriptStr.Append(" { ")
         ' The field is reached as a property of the first form. The name must be a valid script
         ' identifier, and the field must sit inside that form for the server to read '1' on the
@@ -47,7 +47,7 @@ Public Class JS
         Dim page As System.Web.UI.Page
 
         scriptStr.Append("<script language=javascript>")
-        scriptStr.Append(" if(confirm( """ & pMessage & """ ))")
+        scriptStr.Append(" if(confirm( """ & lMsg.Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n") & """ ))")
         scriptStr.Append(" { ")
         scriptStr.Append(actionScript + "; }")
         scriptStr.Append(" else { ")
@@ -92,8 +92,8 @@ Public Class JS
         theModal = ""
         theModal = "dialogHeight:" + pHeight + "px;"
         theModal = theModal & "dialogWidth:" + pWidth + "px;"
-        theModal = theModal & "dialogTop:"" + calcTop + ""px;"
-        theModal = theModal & "dialogLeft:"" + calcLeft + ""px;"
+        theModal = theModal & "dialogTop:' + calcTop + 'px;"
+        theModal = theModal & "dialogLeft:' + calcLeft + 'px;"
 
         Dim otherBrowsers As String
         otherBrowsers = ""
