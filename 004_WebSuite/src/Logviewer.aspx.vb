@@ -14,7 +14,6 @@ Public Class Logviewer
 
     Dim fs_MaxRecords As Integer
     Private sortfield As String = "DateTime"
-    Private Shared toggle As Boolean
 
 #Region " Web Form Designer Generated Code "
 
@@ -123,11 +122,11 @@ Public Class Logviewer
             Dim gridview As DataView = LogTable.DefaultView
 
             If sortfield <> "" Then
-                ' toggle is Shared, so the application holds one value for all users. Each sort
-                ' click flips it, and the new direction applies to every later bind. sortfield is
-                ' reset to "DateTime" on each request, so only a sort postback uses another
+                ' The direction is kept in the page's view state, so each user has their own. Each
+                ' sort click flips it, and the new direction applies to every later bind. sortfield
+                ' is reset to "DateTime" on each request, so only a sort postback uses another
                 ' column.
-                If toggle Then
+                If CType(ViewState("SortToggle"), Boolean) Then
                     gridview.Sort = sortfield & " ASC"
                 Else
                     gridview.Sort = sortfield & " DESC"
@@ -485,9 +484,26 @@ Public Class Logviewer
 
         Try
 
-            ' Month, Week and Day read only the file for the From month and year. When that file
-            ' is missing the table stays empty and the grid is hidden.
-            If Me.cmbPeriod.Text.Trim = "Month" Or Me.cmbPeriod.Text.Trim = "Week" Or Me.cmbPeriod.Text.Trim = "Day" Then
+            ' Month and Day read only the file for the From month and year. Week reads the files
+            ' for the months of its first and last day. When no file exists the table stays
+            ' empty and the grid is hidden.
+            If Me.cmbPeriod.Text.Trim = "Week" Then
+                lp_weekSettings()
+                For Each wkDate As Date In New Date() {weekdayStart, weekdayEnd}
+                    If wkDate <> weekdayStart AndAlso wkDate.Month = weekdayStart.Month AndAlso wkDate.Year = weekdayStart.Year Then
+                        Exit For
+                    End If
+                    LogFilename = path & Filename & "_Log_WS2012_" & wkDate.Month.ToString & wkDate.Year.ToString & ".txt"
+                    If IO.File.Exists(LogFilename) = True Then
+                        sr = New StreamReader(LogFilename, System.Text.Encoding.Default)
+                        DataLines &= sr.ReadToEnd
+                        sr.Close()
+                    End If
+                Next
+                If DataLines.Trim = "" Then
+                    Exit Sub
+                End If
+            ElseIf Me.cmbPeriod.Text.Trim = "Month" Or Me.cmbPeriod.Text.Trim = "Day" Then
                 LogFilename = path & Filename & "_Log_WS2012_" & Me.ddFromMonth.Text & Me.ddFromYear.Text & ".txt"
                 If IO.File.Exists(LogFilename) = False Then
                     Exit Sub
@@ -681,7 +697,7 @@ Public Class Logviewer
                 ' The week bounds come from the From date, not from the entry, and are recomputed
                 ' for every line.
                 lp_weekSettings()
-                If MyDataArray(I) >= weekdayStart And MyDataArray(I) <= weekdayEnd Then
+                If MyDataArray(I) >= weekdayStart And MyDataArray(I) < DateAdd(DateInterval.Day, 1, weekdayEnd) Then
                     Call lp_addToDataTable(MyDataArray, I)
                 End If
             Case "Day"
@@ -702,11 +718,11 @@ Public Class Logviewer
                 ' three day-first patterns built above it is "31" then "12"; otherwise it is "12"
                 ' then "31". "01", "01" reads the same either way.
                 If (DateTimeFormatInfo.CurrentInfo.ShortDatePattern = MDYEnglishDate) Or (DateTimeFormatInfo.CurrentInfo.ShortDatePattern = DMYEnglishDate) Or (DateTimeFormatInfo.CurrentInfo.ShortDatePattern = YMDEnglishDate) Then
-                    If (MyDataArray(I) >= CDate("01" & sdateSeparator & "01" & sdateSeparator & ddFromYear.Text)) And (MyDataArray(I) <= CDate("31" & sdateSeparator & "12" & sdateSeparator & ddFromYear.Text)) Then
+                    If (MyDataArray(I) >= CDate("01" & sdateSeparator & "01" & sdateSeparator & ddFromYear.Text)) And (MyDataArray(I) < DateAdd(DateInterval.Day, 1, CDate("31" & sdateSeparator & "12" & sdateSeparator & ddFromYear.Text))) Then
                         Call lp_addToDataTable(MyDataArray, I)
                     End If
                 Else
-                    If (MyDataArray(I) >= CDate("01" & sdateSeparator & "01" & sdateSeparator & ddFromYear.Text)) And (MyDataArray(I) <= CDate("12" & sdateSeparator & "31" & sdateSeparator & ddFromYear.Text)) Then
+                    If (MyDataArray(I) >= CDate("01" & sdateSeparator & "01" & sdateSeparator & ddFromYear.Text)) And (MyDataArray(I) < DateAdd(DateInterval.Day, 1, CDate("12" & sdateSeparator & "31" & sdateSeparator & ddFromYear.Text))) Then
                         Call lp_addToDataTable(MyDataArray, I)
                     End If
                 End If
@@ -740,13 +756,7 @@ Public Class Logviewer
         ' back 3 days. A start day of "2" adds one more day.
         weekdayStart = DateAdd("d", -Weekday(lsWeekDay, FirstDayOfWeek.Sunday) + weekStartMethod, lsWeekDay)
 
-        Select Case defaultStartDay
-            Case "2"
-                weekStartMethod = 0
-            Case Else
-                weekStartMethod = 1
-        End Select
-        weekdayEnd = DateAdd(DateInterval.Day, Weekday(lsWeekDay, FirstDayOfWeek.Sunday) - weekStartMethod, lsWeekDay)
+        weekdayEnd = DateAdd(DateInterval.Day, 6, weekdayStart)
     End Sub
     Private Sub lp_addToDataTable(ByRef myDataArray As Object, ByRef i As Integer)
         Dim dr As DataRow
@@ -761,6 +771,7 @@ Public Class Logviewer
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Employee", CType(Session("gs_Employee_CusLabels_0"), String))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Vendor", CType(Session("VNDRCustonLabel"), String))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Project", CType(Session("gs_Project_CusLabels_0"), String))
+        myDataArray(i + 2) = Replace(myDataArray(i + 2), "Client Contact", CType(Session("ClientCon_CustomLabel"), String))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Client", CType(Session("Client_CustomLabel"), String))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Time Entry", CType(Session("TECustomLabel"), String))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Expense Log", CType(Session("ELCustomLabel"), String))
@@ -768,7 +779,6 @@ Public Class Logviewer
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Estimate", CType(Session("Estimate_CustomLabel"), String))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Activity", CType(Session("Activity_CustomLabel"), String))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Expense", CType(Session("EC_CustomLabel"), String))
-        myDataArray(i + 2) = Replace(myDataArray(i + 2), "Client Contact", CType(Session("ClientCon_CustomLabel"), String))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Company", CType(Session("CompanyCustomLabel"), String))
         myDataArray(i + 2) = Replace(myDataArray(i + 2), "Purchase Order", CType(Session("PurchaseOrder_CustomLabel"), String))
         dr.Item("ModuleType") = myDataArray(i + 2)
@@ -913,7 +923,7 @@ Public Class Logviewer
 
         ' SortExpression goes straight into DataView.Sort, so it must name a LogTable column.
         sortfield = e.SortExpression
-        toggle = Not toggle
+        ViewState("SortToggle") = Not CType(ViewState("SortToggle"), Boolean)
         fp_PopulateGrid()
 
     End Sub
@@ -1016,9 +1026,16 @@ Public Class Logviewer
 
                         ' A line is dropped when its first field parses to exactly the timestamp
                         ' of the selected row, so every entry with that date and time is removed
-                        ' together. Every other line is written back as five trimmed fields, each
-                        ' followed by the delimiter.
-                        If CType(MyDataArray3(J).Trim, DateTime) <> myDate Then
+                        ' together. Every other dated line is written back as five trimmed fields,
+                        ' each followed by the delimiter; a line without a date is kept as it was.
+                        If Not IsDate(MyDataArray3(J).Trim) Then
+                            If CType(MyDataArray2(I), String).Trim <> "" Then
+                                Try
+                                    MyFileStreamWriter.WriteLine(CType(MyDataArray2(I), String).TrimEnd(ControlChars.Cr))
+                                Catch ex As Exception
+                                End Try
+                            End If
+                        ElseIf CType(MyDataArray3(J).Trim, DateTime) <> myDate Then
                             'Rebuild file
                             MyData = MyDataArray3(J).Trim & "~ö~" & MyDataArray3(J + 1).Trim & "~ö~" & MyDataArray3(J + 2).Trim & "~ö~" & MyDataArray3(J + 3).Trim & "~ö~" & MyDataArray3(J + 4).Trim & "~ö~"
                             Try
