@@ -207,6 +207,7 @@ Partial Public Class ManualInvoice
                 fs_getSelProjectDetail()
             End With
         Catch ex As Exception
+            Throw
         Finally
             rowNew = Nothing
             rowsTrans = Nothing
@@ -343,6 +344,7 @@ Partial Public Class ManualInvoice
             cmdSQL.Parameters.AddWithValue("ProjectID", txtProjectID.Text.Trim)
             cmdSQL.ExecuteNonQuery()
         Catch ex As Exception
+            Throw
         Finally
             cmdSQL.Dispose()
         End Try
@@ -396,6 +398,7 @@ Partial Public Class ManualInvoice
                 .ExecuteNonQuery()
             End With
         Catch ex As Exception
+            Throw
         Finally
             cmdSQL.Dispose()
         End Try
