@@ -90,9 +90,9 @@ Partial Public Class ManualInvoice
                     If Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
                         ls_SQLString = "SELECT MAX(TEDate) as pTEDate, TEBill as pTEBill, SUM(TEHours*WUD) as pTEHours, MAX(TEDescription) as pTEDescription,ActivityID as pActivityID, "  ' select all time entries for the project that are not yet billed
                         ls_SQLString = ls_SQLString & "CASE WHEN SUM(TEHours)=0 THEN 0 ELSE (SUM(TEBillRate*TEHours)/SUM(TEHours)) END as pTEBillRate, "
-                        ls_SQLString = ls_SQLString & "CASE WHEN SUM(TEHours)=0 THEN 0 ELSE (SUM(TETax1*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) END as pTETax1, "
-                        ls_SQLString = ls_SQLString & "CASE WHEN SUM(TEHours)=0 THEN 0 ELSE (SUM(TETax2*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) END as pTETax2, "
-                        ls_SQLString = ls_SQLString & "CASE WHEN SUM(TEHours)=0 THEN 0 ELSE (SUM(TETax3*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) END as pTETax3, "
+                        ls_SQLString = ls_SQLString & "CASE WHEN SUM(TEHours*TEBillRate)=0 THEN 0 ELSE (SUM(TETax1*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) END as pTETax1, "
+                        ls_SQLString = ls_SQLString & "CASE WHEN SUM(TEHours*TEBillRate)=0 THEN 0 ELSE (SUM(TETax2*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) END as pTETax2, "
+                        ls_SQLString = ls_SQLString & "CASE WHEN SUM(TEHours*TEBillRate)=0 THEN 0 ELSE (SUM(TETax3*TEHours*TEBillRate)/SUM(TEHours*TEBillRate)) END as pTETax3, "
                         ls_SQLString = ls_SQLString & "1 as pWUD "
 
                         ls_SQLString = ls_SQLString & ",MAX(TimeEntry.IncomeAccountID) as IncomeAccountID,MAX(TimeEntry.ExpenseAccountID) As ExpenseAccountID "
@@ -100,9 +100,9 @@ Partial Public Class ManualInvoice
                     Else ' Access SQL
                         ls_SQLString = "SELECT MAX(TEDate) as pTEDate, TEBill as pTEBill, SUM(TEHours*WUD) as pTEHours, MAX(TEDescription) as pTEDescription,ActivityID as pActivityID, "
                         ls_SQLString = ls_SQLString & "IIF(SUM(TEHours)=0, 0, (SUM(TEBillRate*TEHours)/SUM(TEHours))) as pTEBillRate, "
-                        ls_SQLString = ls_SQLString & "IIF(SUM(TEHours)=0, 0, (SUM(TETax1*TEHours*TEBillRate)/SUM(TEHours*TEBillRate))) as pTETax1, "
-                        ls_SQLString = ls_SQLString & "IIF(SUM(TEHours)=0, 0, (SUM(TETax2*TEHours*TEBillRate)/SUM(TEHours*TEBillRate))) as pTETax2, "
-                        ls_SQLString = ls_SQLString & "IIF(SUM(TEHours)=0, 0, (SUM(TETax3*TEHours*TEBillRate)/SUM(TEHours*TEBillRate))) as pTETax3, "
+                        ls_SQLString = ls_SQLString & "IIF(SUM(TEHours*TEBillRate)=0, 0, (SUM(TETax1*TEHours*TEBillRate)/SUM(TEHours*TEBillRate))) as pTETax1, "
+                        ls_SQLString = ls_SQLString & "IIF(SUM(TEHours*TEBillRate)=0, 0, (SUM(TETax2*TEHours*TEBillRate)/SUM(TEHours*TEBillRate))) as pTETax2, "
+                        ls_SQLString = ls_SQLString & "IIF(SUM(TEHours*TEBillRate)=0, 0, (SUM(TETax3*TEHours*TEBillRate)/SUM(TEHours*TEBillRate))) as pTETax3, "
                         ls_SQLString = ls_SQLString & "1 as pWUD "
 
                         ls_SQLString = ls_SQLString & ",MAX(TimeEntry.IncomeAccountID) as IncomeAccountID,MAX(TimeEntry.ExpenseAccountID) As ExpenseAccountID "
@@ -114,7 +114,7 @@ Partial Public Class ManualInvoice
                     If Session("gs_DataProvider").ToString.Trim.ToUpper = "SQL" Then
                         ls_SQLString = ls_SQLString & "COALESCE(TETax1, 0) + COALESCE(TETax2, 0) + COALESCE(TETax3, 0)"
                     Else
-                        ls_SQLString = ls_SQLString & "IIF(TETax1 = NULL ,0,TETax1) + IIF(TETax2 = NULL ,0,TETax2) + IIF(TETax3 = NULL ,0,TETax3)"
+                        ls_SQLString = ls_SQLString & "IIF(TETax1 IS NULL ,0,TETax1) + IIF(TETax2 IS NULL ,0,TETax2) + IIF(TETax3 IS NULL ,0,TETax3)"
                     End If
                     ls_SQLString = ls_SQLString & ")/100))*WUD) AS pChargeAmount "
                     ls_SQLString = ls_SQLString & "FROM TimeEntry " _
@@ -226,7 +226,7 @@ Partial Public Class ManualInvoice
                         ld_TEAmountSum = ld_TEAmountSum * loDr("pWUD")
                         If chkGroupbyItem.Checked Then
                             'Tax% = (SUM(Chargeable amount)-Actual Time amount)/Actual Time amount
-                            ls_TaxPercentAdvTE = ((loDr("pChargeAmount") - ld_TEAmountSum) / ld_TEAmountSum) * 100
+                            If ld_TEAmountSum = 0 Then ls_TaxPercentAdvTE = 0 Else ls_TaxPercentAdvTE = ((loDr("pChargeAmount") - ld_TEAmountSum) / ld_TEAmountSum) * 100
                         Else
                             ls_TaxPercentAdvTE = 0
                             If loDr("pTETax1").ToString <> "" Then ls_TaxPercentAdvTE = ls_TaxPercentAdvTE + loDr("pTETax1")
