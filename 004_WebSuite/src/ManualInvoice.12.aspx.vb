@@ -16,12 +16,54 @@ Imports System.Data.SqlClient
 
 Partial Public Class ManualInvoice
     Inherits System.Web.UI.Page
-    Private Shared fi_CurrTEProcessed As Integer
-    Private Shared fi_CurrExpProcessed As Integer
-    Private Shared fs_CurrClientID As String
-    Private Shared fs_CurrCliConID As String
-    Private Shared fb_TEDetailsClicked As Boolean
-    Private Shared fb_DeleteJournalEntries As Boolean
+    Private Property fi_CurrTEProcessed() As Integer
+        Get
+            Return CInt(Session("ManInv_CurrTEProcessed"))
+        End Get
+        Set(ByVal value As Integer)
+            Session("ManInv_CurrTEProcessed") = value
+        End Set
+    End Property
+    Private Property fi_CurrExpProcessed() As Integer
+        Get
+            Return CInt(Session("ManInv_CurrExpProcessed"))
+        End Get
+        Set(ByVal value As Integer)
+            Session("ManInv_CurrExpProcessed") = value
+        End Set
+    End Property
+    Private Property fs_CurrClientID() As String
+        Get
+            Return CStr(Session("ManInv_CurrClientID"))
+        End Get
+        Set(ByVal value As String)
+            Session("ManInv_CurrClientID") = value
+        End Set
+    End Property
+    Private Property fs_CurrCliConID() As String
+        Get
+            Return CStr(Session("ManInv_CurrCliConID"))
+        End Get
+        Set(ByVal value As String)
+            Session("ManInv_CurrCliConID") = value
+        End Set
+    End Property
+    Private Property fb_TEDetailsClicked() As Boolean
+        Get
+            Return CBool(Session("ManInv_TEDetailsClicked"))
+        End Get
+        Set(ByVal value As Boolean)
+            Session("ManInv_TEDetailsClicked") = value
+        End Set
+    End Property
+    Private Property fb_DeleteJournalEntries() As Boolean
+        Get
+            Return CBool(Session("ManInv_DeleteJournalEntries"))
+        End Get
+        Set(ByVal value As Boolean)
+            Session("ManInv_DeleteJournalEntries") = value
+        End Set
+    End Property
 
     Private Sub fp_PopupateGridEL(Optional ByVal lb_FromBS As Boolean = False)
         Dim ls_MIDesc, ls_ExpSQL, ls_dtFrom, ls_dtTo, ls_ManInvItemID As String
@@ -61,7 +103,11 @@ Partial Public Class ManualInvoice
                 ls_ExpSQL = ls_ExpSQL & " ORDER BY ELDate;"
             Else
                 ls_ExpSQL = "SELECT MAX(ELDate) as pELDate,MAX(ELDescription) as pELDescription, ExpID as pExpID,SUM(ELUnits) as pELUnits, "
-                ls_ExpSQL += "(SUM(ELCost*ELUnits*(1+ELMarkup/100))/(SUM(ELUnits*(1+ELMarkup/100)))) as pELCost, "
+                If Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
+                    ls_ExpSQL += "(SUM(ELCost*ELUnits*(1+ELMarkup/100))/CASE WHEN SUM(ELUnits*(1+ELMarkup/100))=0 THEN 1 Else SUM(ELUnits*(1+ELMarkup/100)) END) as pELCost, "
+                Else
+                    ls_ExpSQL += "(SUM(ELCost*ELUnits*(1+ELMarkup/100))/IIF(SUM(ELUnits*(1+ELMarkup/100))=0,1,SUM(ELUnits*(1+ELMarkup/100)))) as pELCost, "
+                End If
 
                 If Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
                     ls_ExpSQL += "(SUM(ELCost*ELUnits*ELMarkup)/CASE WHEN SUM(ELCost*ELUnits)=0 THEN 1 Else SUM(ELCost*ELUnits) END) as pELMarkup, "
@@ -181,7 +227,11 @@ Partial Public Class ManualInvoice
                         ldbl_ELAmt = CDbl(ldbl_ELAmt * (1 + (cmdExecuteReader.Item("pELMarkup") / 100)))
                     End If
                     If chkGroupbyItem.Checked Then
-                        ldbl_ELTaxPercent = CDbl((cmdExecuteReader.Item("pELChgAmt") - ldbl_ELAmt) / (ldbl_ELAmt) * 100)
+                        If ldbl_ELAmt = 0 Then
+                            ldbl_ELTaxPercent = 0
+                        Else
+                            ldbl_ELTaxPercent = CDbl((cmdExecuteReader.Item("pELChgAmt") - ldbl_ELAmt) / (ldbl_ELAmt) * 100)
+                        End If
                     Else
                         ldbl_ELTaxPercent = 0
                         If (cmdExecuteReader.Item("pElTax1").ToString <> "") Then
@@ -252,6 +302,7 @@ Partial Public Class ManualInvoice
             fi_RowNum = li_RowNum
             fi_LastRowNum = fi_RowNum
         Catch ex As Exception
+            Alert.Show("The expense entries could not be loaded for the selected date range.", "alert")
         Finally
             If Not (cmdExecuteReader Is Nothing) Then
                 cmdExecuteReader.Close()
@@ -331,6 +382,7 @@ Partial Public Class ManualInvoice
             End If
             lblsubtotal.Focus() 'To set focus at the end of page
         Catch ex As Exception
+            Alert.Show("The invoice could not be filled for the selected date range.", "alert")
         Finally
         End Try
     End Sub
@@ -352,7 +404,7 @@ Partial Public Class ManualInvoice
                 fp_TimeEntriesExist = False
             End If
         Catch Exp As Exception
-            'Do nothing
+            Alert.Show("The time entries for the selected project could not be checked.", "alert")
         End Try
     End Function
     Private Function fp_ExpenseEntriesExist() As Boolean
@@ -374,7 +426,7 @@ Partial Public Class ManualInvoice
                 fp_ExpenseEntriesExist = False
             End If
         Catch Exp As Exception
-            'Do nothing
+            Alert.Show("The expense entries for the selected project could not be checked.", "alert")
         End Try
     End Function
     Private Sub fp_TD_Click()
