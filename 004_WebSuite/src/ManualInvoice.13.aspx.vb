@@ -95,7 +95,7 @@ Partial Public Class ManualInvoice
 
             End If
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "ProcessErrorMsg", "<script language=Javascript> alert('The invoice could not be processed. Please check the invoice details and try again.')</script>")
         End Try
     End Sub
 
@@ -151,9 +151,7 @@ Partial Public Class ManualInvoice
 
             If fb_DeleteJournalEntries Then
                 strQuery = "UPDATE ProjectJournal SET LinkID='" & Replace(txtInv.Text, "'", "''") & "' WHERE LinkID='ManInv{}'"
-                If gf_ExecuteQuery(Session("cnGlobal"), strQuery) > 0 Then
-                    WriteToEventLogFile(Session("gs_UserID").ToString(), "Manual Invoice", "Bill", txtProjectID.Text)
-                End If
+                gf_ExecuteQuery(Session("cnGlobal"), strQuery)
             End If
             lb_Return = True
 
@@ -240,6 +238,7 @@ Partial Public Class ManualInvoice
             objCommand.Dispose()
             Exit Try
         Catch ex As Exception
+            lb_return = False
             Exit Try
         Finally
             ' Make sure the command is disposed of...
