@@ -528,6 +528,7 @@ SkipBlankEntry:
             ' PayAmt stays 0 when no payment was taken.
             Call fp_CalcInvTotals(l_TransID, ProjectID, l_dsTransaction.Tables("TransactionTable"), PayAmt)
         Catch ex As Exception
+            Throw
         Finally
             l_cmdToExecute.Dispose()
             l_cmdblInvMI.Dispose()
