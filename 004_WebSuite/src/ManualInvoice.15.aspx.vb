@@ -106,7 +106,7 @@ Partial Public Class ManualInvoice
         Dim daTrans As OleDb.OleDbDataAdapter = Nothing
         Dim dbCmd As New OleDb.OleDbCommand
         Dim lvDataRow(), dr() As DataRow
-        Dim lv_HoursWorked As Long
+        Dim lv_HoursWorked As Double
 
         Dim lk_PayID As Guid
         Dim lv_Guid As Guid
@@ -254,7 +254,7 @@ Partial Public Class ManualInvoice
                             If CDate(l_date2) < (rsTrans.Tables("Trans").Rows(lv_index)("InvoiceDate")) Or (l_date2 = CStr(rsTrans.Tables("Trans").Rows(lv_index)("InvoiceDate")) And UCase(lstrInvNum) <= UCase(rsTrans.Tables("Trans").Rows(lv_index)("TransactionInvNum"))) Then
                                 lstrInvNum = .Rows(lv_index)("TransactionInvNum")
                                 l_date2 = .Rows(lv_index)("InvoiceDate")
-                                v_Money = CStr(.Rows(lv_index)("TransactionInvBillAmt")) & ""
+                                v_Money = CStr(.Rows(lv_index)("TransactionInvBillAmt") & "")
                                 If v_Money = "" Then v_Money = "0"
                                 v_LastBillAmt = CDbl(v_Money)
                                 v_LastBillDate = l_date2
@@ -336,7 +336,7 @@ Partial Public Class ManualInvoice
 
             dbCmd.CommandText = sSQL
             ' Sum over no matching rows returns NULL, hence the check. The result goes into a
-            ' Long, so fractional hours round half to even: 7.5 becomes 8 and 6.5 becomes 6.
+            ' Double, so fractional hours are kept.
             If Not IsDBNull(dbCmd.ExecuteScalar()) Then
                 lv_HoursWorked = dbCmd.ExecuteScalar()
             End If
@@ -358,8 +358,8 @@ Partial Public Class ManualInvoice
 
             dbCmd.CommandText = sSQL
             If Not IsDBNull(dbCmd.ExecuteScalar()) Then
-                ' The result is held in a Long before it is stored, so the billable amount is
-                ' rounded to whole units: 1234.56 becomes 1235.
+                ' The result is held in a Double before it is stored, so the billable amount
+                ' keeps its cents.
                 lv_HoursWorked = dbCmd.ExecuteScalar()
                 v_AmtBillToDate = lv_HoursWorked
             Else
@@ -373,6 +373,7 @@ Partial Public Class ManualInvoice
             sSQL = sSQL & "WHERE (((ExpenseLog.TransactionID)= '" & transaction.ToString & "') AND "
             sSQL = sSQL & "((ExpenseLog.ElBilled)='P'));"
 
+            dbCmd.CommandText = sSQL
             If Not IsDBNull(dbCmd.ExecuteScalar()) Then
                 lv_HoursWorked = dbCmd.ExecuteScalar()
                 v_AmtBillToDate = v_AmtBillToDate + lv_HoursWorked
