@@ -101,6 +101,7 @@ Partial Public Class ManualInvoice
             End If
 
         Catch ex As Exception
+            Alert.Show(ex.Message, "alert")
         End Try
 
     End Sub
@@ -381,7 +382,7 @@ L0:
             f_dtManInv.Clear()
             dr = f_dtManInv.NewRow()
             dr.Item("Description") = "Services"
-            If ldr_BS(0).Item("BSDInclExp") = "0" Then
+            If ls_inclexp = 0 Then
                 dr.Item("ExpFlag") = False
                 ' fb_ExpFlag must already hold an element at index 0.
                 fb_ExpFlag(0) = False
@@ -436,6 +437,7 @@ L0:
             Call fs_getSelProjectDetail()
             Call fp_PopulateManualInvoiceGrid(0, False)
         Catch ex As Exception
+            Alert.Show(ex.Message, "alert")
         Finally
             dr = Nothing
         End Try
@@ -450,11 +452,10 @@ L0:
             fp_GeneralSave(True)
             ' btnYes passes True and btnNo passes False to ff_process, after the same save.
             If ff_process(True) = True Then
-                Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language=Javascript> alert('Invoice was Successfully Processed.'); </script>")
-                Response.Redirect("ManualInvoice.aspx")
+                Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language=Javascript> alert('Invoice was Successfully Processed.'); window.location='ManualInvoice.aspx'; </script>")
             End If
         End If
-        ' This is reached when processing fails or no project is entered. It re-enables the page
+        ' This is reached after processing, or when no project is entered. It re-enables the page
         ' and hides the confirmation panel.
         Call DiablePageControls(True)
     End Sub
@@ -466,8 +467,7 @@ L0:
         Else
             fp_GeneralSave(True)
             If ff_process(False) = True Then
-                Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language=Javascript> alert('Invoice was Successfully Processed.'); </script>")
-                Response.Redirect("ManualInvoice.aspx")
+                Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "Alert Message", "<script language=Javascript> alert('Invoice was Successfully Processed.'); window.location='ManualInvoice.aspx'; </script>")
             End If
         End If
 
