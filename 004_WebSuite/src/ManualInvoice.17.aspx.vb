@@ -146,9 +146,11 @@ Partial Public Class ManualInvoice
                         f_dtManInv.Rows(i)("ManInvItemType") = fs_ItemType.Item(i) & ""
 
                         f_dtManInv.Rows(i)("Amount") = fs_MIAmt.Item(i)
-                        ' A blank percent leaves the table's existing value in place.
+                        ' A blank percent clears the table's stored value.
                         If fs_PercentComplete.Item(i) & "" <> "" Then
                             f_dtManInv.Rows(i)("PercentComplete") = CDbl(fs_PercentComplete.Item(i) & "")
+                        Else
+                            f_dtManInv.Rows(i)("PercentComplete") = DBNull.Value
                         End If
                         f_dtManInv.Rows(i)("Taxpercent") = fd_MITax.Item(i)
                         f_dtManInv.Rows(i)("TaxAmt") = fd_MITaxAmt.Item(i)
@@ -172,7 +174,8 @@ Partial Public Class ManualInvoice
                         Session("MInvmyTable") = f_dtManInv
 
                     Catch ex As Exception
-                        ' Ignore, if value is not present
+                        ' Pass the error on to the caller
+                        Throw
                     End Try
 
                 Next
@@ -181,7 +184,7 @@ Partial Public Class ManualInvoice
 
                 ' No inner Try here, unlike the edit branch: any exception in a row (a missing
                 ' control, an out-of-range list index, a bad conversion) reaches the outer Catch
-                ' and silently skips every later row too.
+                ' and skips every later row too, then is passed on to the caller.
                 For i = 0 To grdManualInv.Items.Count - 1
                     'Handle empty row
                     If CType(grdManualInv.Items(i).FindControl("txtNewDescription"), TextBox).Text = "" Then
@@ -364,7 +367,7 @@ Partial Public Class ManualInvoice
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
