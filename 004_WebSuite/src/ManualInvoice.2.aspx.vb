@@ -47,6 +47,7 @@ Partial Public Class ManualInvoice
             ViewState("AccountIDs") = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLExpense, 0, 10, Session("MaximumRecords"), True)
 
         Catch ExcMess
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "AccountLoadError", "<script language=Javascript> alert('The account list could not be loaded.') </script>")
 
         End Try
     End Sub
@@ -144,6 +145,7 @@ Partial Public Class ManualInvoice
                 ' Cached per session. fp_CreateDataStructure resets this entry to force a reload.
                 Session("MInvdtBudget") = dtBudget
             Catch ex As Exception
+                Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "BudgetLoadError", "<script language=Javascript> alert('The budget list could not be loaded.') </script>")
             End Try
         Else
             With ddBudget
@@ -224,6 +226,7 @@ Partial Public Class ManualInvoice
                 lb_Check = True
                 Session("MInvdtProject") = dtProject
             Catch ex As Exception
+                Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "ProjectLoadError", "<script language=Javascript> alert('The project list could not be loaded.') </script>")
             End Try
         End If
 
