@@ -316,10 +316,9 @@ Partial Public Class ManualInvoice
         If Session("MInvdtEstimate") Is Nothing Then
             Try
                 Dim ls_SQL As String
-                ' AND binds tighter than OR, so this reads as status IS NULL OR (status = 'Active'
-                ' AND isEstimate = -1). Rows with no status are listed whatever their isEstimate
-                ' value.
-                ls_SQL = "SELECT BudgetID,BudgetGroupDesc FROM Budget WHERE (status IS NULL OR " & "status = 'Active' AND isEstimate = -1) ORDER BY BudgetID;"
+                ' The status test is grouped, so only budgets marked as estimates are listed,
+                ' whether their status is empty or 'Active'.
+                ls_SQL = "SELECT BudgetID,BudgetGroupDesc FROM Budget WHERE (status IS NULL OR " & "status = 'Active') AND isEstimate = -1 ORDER BY BudgetID;"
                 With cmdCombo
                     .Connection = Session("cnGlobal")
                     .CommandType = CommandType.Text
