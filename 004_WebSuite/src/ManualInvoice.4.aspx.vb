@@ -135,7 +135,10 @@ Partial Public Class ManualInvoice
                 ltestRow.Item("PercentComplete") = CDbl(dtrBudActivity.Item("PercentComplete") & "")
             End If
             ' Sum of the three tax percents, e.g. 5 + 3 + 0 = 8.
-            ld_TotalAmt = CDbl(dtrBudActivity.Item("BATax1_Rate")) + CDbl(dtrBudActivity.Item("BATax2_Rate")) + CDbl(dtrBudActivity.Item("BATax3_Rate"))
+            ld_TotalAmt = 0
+            If Not IsDBNull(dtrBudActivity.Item("BATax1_Rate")) Then ld_TotalAmt += CDbl(dtrBudActivity.Item("BATax1_Rate"))
+            If Not IsDBNull(dtrBudActivity.Item("BATax2_Rate")) Then ld_TotalAmt += CDbl(dtrBudActivity.Item("BATax2_Rate"))
+            If Not IsDBNull(dtrBudActivity.Item("BATax3_Rate")) Then ld_TotalAmt += CDbl(dtrBudActivity.Item("BATax3_Rate"))
             fd_MITax(i) = ld_TotalAmt
             ltestRow.Item("Taxpercent") = ld_TotalAmt
             fd_MITaxAmt(i) = ld_T_Amt * (ld_TotalAmt / 100)
@@ -220,8 +223,8 @@ Partial Public Class ManualInvoice
 
                     TaxAmt += ln_InvRetainerAmt
                     ' Effective rate after adding the project tax, e.g. 14.74 / 110 * 100 = 13.4.
-                    ' A zero amount gives NaN or Infinity, not an exception.
-                    Taxrate = TaxAmt / pdecExpenseAmount * 100
+                    ' A zero amount keeps the item tax rate.
+                    If pdecExpenseAmount <> 0 Then Taxrate = TaxAmt / pdecExpenseAmount * 100
 
                     'added for percentcomplete amount changes
                     ld_TotalAmt = (pdecExpenseAmount + TaxAmt) * (CDbl(Budexp.Item("PercentComplete")) / 100)
@@ -270,7 +273,7 @@ Partial Public Class ManualInvoice
                     End If
 
                     TaxAmt += ln_InvRetainerAmt
-                    Taxrate = TaxAmt / pdecExpenseAmount * 100
+                    If pdecExpenseAmount <> 0 Then Taxrate = TaxAmt / pdecExpenseAmount * 100
                     TotalAmt = pdecExpenseAmount + TaxAmt
                     pdecExpenseAmount = FormatNumber(pdecExpenseAmount)
                     TotalAmt = FormatNumber(TotalAmt)
