@@ -15,9 +15,9 @@ Partial Public Class ManualInvoice
 
 	'------------------------------------------------------------------------------------------------------------------------------------
 	Private Sub fp_CreateInvFromEstimate(ByVal pstrEstimateID As String)
-		' Any runtime error from here on is skipped and the next statement runs, so a failed query
-		' or a missing session table leaves the grid partly filled instead of stopping the load.
-		On Error Resume Next
+		' Runtime errors are not skipped here, so a failed query or a missing session table
+		' stops the load instead of leaving the grid partly filled.
+		On Error GoTo 0
 		Dim datareaderItems As System.Data.OleDb.OleDbDataReader
         Dim mintCounter As Integer
         Dim mintCounter2 As Integer
@@ -120,7 +120,7 @@ Partial Public Class ManualInvoice
 			fd_MITaxAmt.Item(mintCounter) = 0
 			fb_ExpFlag.Item(mintCounter) = False
 			fb_Memo.Item(mintCounter) = ""
-			fs_ItemID.Item(mintCounter) = datareaderItems.Item("ActivityID") & "'"
+			fs_ItemID.Item(mintCounter) = datareaderItems.Item("ActivityID") & ""
 			fs_ItemType.Item(mintCounter) = "1"
 
 
@@ -272,6 +272,8 @@ Partial Public Class ManualInvoice
 
             fb_ExpFlag.Item(mintCounter) = True
             fb_Memo.Item(mintCounter) = ""
+            fs_ItemID.Item(mintCounter) = datareaderItems.Item("ExpID") & ""
+            fs_ItemType.Item(mintCounter) = "0"
 
             drMI = f_dtManInv.NewRow
             drMI.Item("Description") = datareaderItems.Item("BEDescription") & ""
@@ -304,10 +306,10 @@ Partial Public Class ManualInvoice
             ' Only billed transactions count: those with an invoice number other than '0' and no
             ' PayID.
             mstrSQLQuery = "SELECT SUM(TransactionInvBillAmt) FROM TransactionTable WHERE ProjectID = '" & Replace(txtProjectID.Text.Trim, "'", "''") & "' AND PayID IS NULL AND TransactionInvNum <> '0' ;"
-            mdblAmountBilled = gf_ExecuteQueryScalar(mstrSQLQuery, Session("cnGlobal"))
+            mdblAmountBilled = gf_ExecuteQueryScalar(mstrSQLQuery, Session("cnGlobal"), "0")
 
             mstrSQLQuery = "SELECT SUM(InvRetainerAmtApplied) FROM TransactionTable WHERE ProjectID = '" & Replace(txtProjectID.Text.Trim, "'", "''") & "' AND PayID IS NULL AND TransactionInvNum <> '0' ;"
-            mdblAmountRetainer = gf_ExecuteQueryScalar(mstrSQLQuery, Session("cnGlobal"))
+            mdblAmountRetainer = gf_ExecuteQueryScalar(mstrSQLQuery, Session("cnGlobal"), "0")
 
             ' The retainer applied is added to the billed sum and the result is negated. Billed
             ' 1000 plus retainer 200 gives a line of -1200.
@@ -324,19 +326,19 @@ Partial Public Class ManualInvoice
                 drMI4.Item("Amount") = CStr(mdblLessAmountBilled)
                 fs_MIAmt.Item(mintCounter) = FormatCurrency(CStr(mdblLessAmountBilled), , , , )
             Else
-                ' A zero amount is stored as formatted currency text in the row but as "0" in the
+                ' A zero amount is stored as 0 in the row and as "0" in the
                 ' list. A non-zero amount is stored as plain number text in the row and as
                 ' currency text in the list.
-                drMI4.Item("Amount") = FormatCurrency("0", gs_DecimalPlacesForAmounts, , , )
+                drMI4.Item("Amount") = 0
                 fs_MIAmt.Item(mintCounter) = "0"
             End If
-            drMI4.Item("Taxpercent") = ""
-            drMI4.Item("TaxAmt") = ""
+            drMI4.Item("Taxpercent") = DBNull.Value
+            drMI4.Item("TaxAmt") = DBNull.Value
             If mdblLessAmountBilled <> 0 Then
                 drMI4.Item("TotalAmt") = CStr(mdblLessAmountBilled)
                 fd_MITot.Item(mintCounter) = FormatCurrency(CStr(mdblLessAmountBilled), , , , )
             Else
-                drMI4.Item("TotalAmt") = FormatCurrency("0", gs_DecimalPlacesForAmounts, , , )
+                drMI4.Item("TotalAmt") = 0
                 fd_MITot.Item(mintCounter) = 0
             End If
             drMI4.Item("ArrayNum") = mintCounter
@@ -355,7 +357,7 @@ Partial Public Class ManualInvoice
         Session("MInvmyTable") = f_dtManInv
 
 		'get misc amt, grid populated at save
-		mskMisc.Text = FormatCurrency(gf_ExecuteQueryScalar("SELECT SUM(BudgetMiscAmt) FROM Budget WHERE BudgetID = '" & Replace(pstrEstimateID, "'", "''") & "';", Session("cnGlobal")), gs_DecimalPlacesForAmounts, , , )
+		mskMisc.Text = FormatCurrency(gf_ExecuteQueryScalar("SELECT SUM(BudgetMiscAmt) FROM Budget WHERE BudgetID = '" & Replace(pstrEstimateID, "'", "''") & "';", Session("cnGlobal"), "0"), gs_DecimalPlacesForAmounts, , , )
 
 		' This runs after every list entry, including Less Amount Billed, has been written.
 		fp_CalcArrayTotsLoop()
