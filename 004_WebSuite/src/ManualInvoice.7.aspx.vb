@@ -154,7 +154,7 @@ Partial Public Class ManualInvoice
                                 If lColTotPct > mskDisc.Text Then
                                     txtMET.Text = FormatNumber(LTotExp * MET / 100, gs_DecimalPlacesForAmounts)
                                 Else
-                                    txtMET.Text = FormatNumber(((lColTotPct + LTotExp) - mskDisc.Text) * MET / 100, gs_DecimalPlacesForAmounts)
+                                    txtMET.Text = FormatNumber(Math.Max(0.0, ((lColTotPct + LTotExp) - mskDisc.Text)) * MET / 100, gs_DecimalPlacesForAmounts)
                                 End If
                             Else
 
@@ -167,7 +167,7 @@ Partial Public Class ManualInvoice
                                 If lColTotPct + LColTotTax > mskDisc.Text Then
                                     txtMET.Text = FormatNumber((LTotExp + LTotExpTax) * MET / 100, gs_DecimalPlacesForAmounts)
                                 Else
-                                    txtMET.Text = FormatNumber(((lColTotPct + LColTotTax + LTotExp + LTotExpTax) - mskDisc.Text) * MET / 100, gs_DecimalPlacesForAmounts)
+                                    txtMET.Text = FormatNumber(Math.Max(0.0, ((lColTotPct + LColTotTax + LTotExp + LTotExpTax) - mskDisc.Text)) * MET / 100, gs_DecimalPlacesForAmounts)
                                 End If
                             Else
 
@@ -202,10 +202,6 @@ Partial Public Class ManualInvoice
                     Else
                     End If
                 Catch LExp As Exception
-                    ' If a ceiling lookup fails, both line-tax totals drop to 0 for the rest of
-                    ' this calculation.
-                    LColTotTax = 0
-                    LTotExpTax = 0
                 End Try
             End If
 
@@ -295,7 +291,7 @@ Partial Public Class ManualInvoice
                 'Get Invoice Values
                 Dim lRowToDelete() As DataRow
                 ' Retainage is set only when the project has a row in the session table.
-                lRowToDelete = CType(Session("MInvdtProject"), DataTable).Select("ProjectID = '" & Trim(txtProjectID.Text) & "'")
+                lRowToDelete = CType(Session("MInvdtProject"), DataTable).Select("ProjectID = '" & Trim(txtProjectID.Text).Replace("'", "''") & "'")
 
                 If lRowToDelete.Length > 0 Then
                     Dim lMaxRetainageStr As String
@@ -320,10 +316,10 @@ Partial Public Class ManualInvoice
                     ' Retainage is a percent of the total, so 10% of 2000 gives 200. A zero
                     ' maximum means no limit. Over the maximum, retainage is the maximum minus
                     ' what is already retained: 500 - 400 gives 100.
-                    If Decimal.Parse(lMaxRetainageStr, System.Globalization.NumberStyles.Currency) = 0 OrElse lRetainageAmount <= Decimal.Parse(lMaxRetainageStr, System.Globalization.NumberStyles.Currency) Then
+                    If Decimal.Parse(lMaxRetainageStr, System.Globalization.NumberStyles.Currency) = 0 OrElse lRetainageAmount + CType(lRetainedToDate, Decimal) <= Decimal.Parse(lMaxRetainageStr, System.Globalization.NumberStyles.Currency) Then
                         txtRetainage.Text = FormatCurrency(lRetainageAmount, gs_DecimalPlacesForAmounts)
                     Else
-                        txtRetainage.Text = FormatCurrency(CType(lMaxRetainageStr, Decimal) - CType(lRetainedToDate, Decimal), gs_DecimalPlacesForAmounts)
+                        txtRetainage.Text = FormatCurrency(Math.Max(0D, CType(lMaxRetainageStr, Decimal) - CType(lRetainedToDate, Decimal)), gs_DecimalPlacesForAmounts)
                     End If
                 End If
             End If
