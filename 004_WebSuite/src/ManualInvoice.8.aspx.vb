@@ -34,7 +34,7 @@ Partial Public Class ManualInvoice
 
             cProjectID = txtProjectID.Text.Trim
             f_dtManInv = DirectCast(Session("MInvdtProject"), DataTable)
-            oDataRows = f_dtManInv.Select("ProjectID='" & cProjectID & "'")
+            oDataRows = f_dtManInv.Select("ProjectID='" & Replace(cProjectID, "'", "''") & "'")
             ' If the project is missing from the session table, this index throws and the empty
             ' Catch leaves both retainer boxes unchanged.
             cClientID = oDataRows(0)("ClientID")
@@ -283,16 +283,17 @@ Partial Public Class ManualInvoice
                 ClientInfo = ClientInfo & rdr.Item("ClientState") & " "
                 ClientInfo = ClientInfo & rdr.Item("ClientZip") & ""
                 ClientInfo = lCName & ClientInfo
-                lblClient.Text = ClientInfo.Replace("&", "&&")
+                lblClient.Text = ClientInfo
 
             End While
         Catch ex As Exception
         Finally
-            rdr.Close()
+            If rdr IsNot Nothing Then rdr.Close()
         End Try
 
     End Sub
     Private Sub fp_NewMInvoice()
+        Dim lResetError As Exception = Nothing
         ViewState("lFocusSet") = False
         Try
             ' Clearing the cached tables makes the combo fill routines below query again rather
@@ -376,6 +377,7 @@ Partial Public Class ManualInvoice
             End If
 
         Catch ex As Exception
+            lResetError = ex
         Finally
         End Try
         ' These run after the Try block, so the buttons are hidden and focus is reset even if a
@@ -385,6 +387,7 @@ Partial Public Class ManualInvoice
         cmdProjJournal.Visible = False
         lnkProjJournal.Visible = False
         Session("gs_MIFocusID") = "txtProjectID"
+        If lResetError IsNot Nothing Then Throw lResetError
     End Sub
     Private Sub fp_ProcessTEELforN()
         Dim lCommandString As String = ""
@@ -475,6 +478,7 @@ Partial Public Class ManualInvoice
                 lb_GotInvoice = True
                 Session("MInvdtInvoice") = dtInvoice
             Catch ex As Exception
+                Throw
             End Try
         End If
         ' filter the invoice table to show those assigned as well as blank ones
@@ -508,7 +512,7 @@ Partial Public Class ManualInvoice
             ' The project ID is placed inline with quotes doubled, not passed as a parameter.
             cSQLCmd = cSQLCmd & "ProjectID = '" & Replace(ProjectID, "'", "''") & "' ORDER BY BSDBillNum"
 
-            dtBS.Clear()
+            If dtBS IsNot Nothing Then dtBS.Clear()
             dtBS = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), cSQLCmd, 0, 0, 0, True)
             ' A row with a null bill number is inserted at the top so the list starts with an
             ' empty entry.
@@ -524,6 +528,7 @@ Partial Public Class ManualInvoice
             Session("MInvdtBS") = dtBS
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
