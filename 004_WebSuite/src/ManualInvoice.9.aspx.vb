@@ -11,14 +11,14 @@ Partial Public Class ManualInvoice
     Inherits System.Web.UI.Page
 
     ''' <summary>
-    ''' Shared fields are held once per application, not per request or session.
+    ''' These fields are held per page instance, not shared across requests or sessions.
     ''' </summary>
-    Private Shared fs_CurrTaxAmt, fs_CurrTotal As String
+    Private fs_CurrTaxAmt, fs_CurrTotal As String
     ''' <summary>
     ''' Once fb_WarningDisplayed is True, the refresh confirm is not attached again while the flag
     ''' stays True.
     ''' </summary>
-    Private Shared fb_WarningDisplayed As Boolean
+    Private fb_WarningDisplayed As Boolean
 
     ''' <summary>
     ''' Clears the cached list data, repopulates the lists, restores project, invoice, filters and
