@@ -89,7 +89,7 @@ Partial Public Class ManualInvoice
                 OleDBAnnotationRow("LineNumber") = i + 1
                 ' A blank WUD is treated as 1. With multval 1.1, a blank WUD becomes 1.1 and a
                 ' WUD of 2 becomes 2.2.
-                OleDBAnnotationRow("WUD") = (multval * IIf(oleDsAnnotations.Rows(i).Item("WUD").ToString = "", 1, CDbl(oleDsAnnotations.Rows(i).Item("WUD"))))
+                OleDBAnnotationRow("WUD") = (multval * If(oleDsAnnotations.Rows(i).Item("WUD").ToString = "", 1.0, CDbl(oleDsAnnotations.Rows(i).Item("WUD"))))
 
                 i = i + 1
             Next
@@ -97,6 +97,7 @@ Partial Public Class ManualInvoice
             ViewAnnotDadapter.Dispose()
             oleDsAnnotations.Dispose()
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
