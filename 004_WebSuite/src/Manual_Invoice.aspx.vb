@@ -1,14 +1,22 @@
 Imports Crystal_Functions.Crystal_Functions
+Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Partial Public Class ManualInvoice
     Inherits System.Web.UI.Page
 
     ''' <summary>
-    ''' Shared, so one value serves every page instance in the application; it holds the prior
+    ''' Kept in the current user's session, so each user has their own value; it holds the prior
     ''' amount that is backed out of the totals.
     ''' </summary>
-    Private Shared fs_GotFocusAmt As String
+    Private Shared Property fs_GotFocusAmt As String
+        Get
+            Return CStr(HttpContext.Current.Session("fs_GotFocusAmt"))
+        End Get
+        Set(ByVal value As String)
+            HttpContext.Current.Session("fs_GotFocusAmt") = value
+        End Set
+    End Property
 
     Protected Sub txtMET_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtMET.TextChanged
 
