@@ -245,7 +245,7 @@ Partial Class Billing_MemorizedInvoicesMain
             End If
 
         Catch ex As Exception
-
+            Alert.Show("Unable to delete the record.", "alert")
         End Try
 
     End Sub
@@ -424,6 +424,7 @@ Partial Class Billing_MemorizedInvoicesMain
             gridMI.DataSource = rsTemp
             gridMI.DataBind()
         Catch ex As Exception
+            Alert.Show("Unable to load the memorized invoices.", "alert")
         End Try
     End Sub
 
@@ -613,6 +614,8 @@ Partial Class Billing_MemorizedInvoicesMain
 
             If Not txtDescription.Text = "" Then
                 sSQL = sSQL & "Description = '" & txtDescription.Text.Trim.Replace("'", "''") & "', "
+            Else
+                sSQL = sSQL & "Description = '', "
             End If
 
             'FREQUENCY
@@ -665,7 +668,7 @@ Partial Class Billing_MemorizedInvoicesMain
 
 
         Catch ex As Exception
-
+            Alert.Show("Unable to update the invoice.", "alert")
         End Try
 
     End Sub
@@ -864,7 +867,7 @@ Partial Class Billing_MemorizedInvoicesMain
                 strSQLValues = strSQLValues & "{guid {" & NEWID & "}} , "
 
                 FieldList = FieldList & "TransactionID, "
-                strSQLValues = strSQLValues & "{guid {" & Replace(Request.QueryString("TransactionID"), "'", "''") & "}} , "
+                strSQLValues = strSQLValues & "{guid {" & New Guid(Request.QueryString("TransactionID")).ToString() & "}} , "
 
                 FieldList = FieldList & "LastUpdated "
                 strSQLValues = strSQLValues & "#" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#"
@@ -886,6 +889,7 @@ Partial Class Billing_MemorizedInvoicesMain
             cmdSave.Enabled = False
             lnkSave.Enabled = False
         Catch ex As Exception
+            Alert.Show("Unable to memorize the invoice.", "alert")
         End Try
     End Sub
 
