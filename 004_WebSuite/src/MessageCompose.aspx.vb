@@ -204,8 +204,11 @@ Partial Class Message_MessageCompose
             End If
 
         Catch ex As Exception
+            Response.Write("<script language=javascript>alert('Unable to load the recipient lists.');</script>")
         Finally
-            dtTemp.Dispose()
+            If dtTemp IsNot Nothing Then
+                dtTemp.Dispose()
+            End If
             drTemp = Nothing
         End Try
 
@@ -387,9 +390,11 @@ Partial Class Message_MessageCompose
                         Page.ClientScript.RegisterClientScriptBlock(GetType(Message_MessageCompose), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Message sent successfully.'); </script>")
                     End If
 
+                    txtMessage.Text = ""
                     Return True
                 Catch ex As Exception
-
+                    Response.Write("<script language=javascript>alert('Unable to send the message.');</script>")
+                    Return False
                 Finally
                     dadMessage.Dispose()
                     dtMessage.Dispose()
@@ -398,7 +403,6 @@ Partial Class Message_MessageCompose
                     dadLinkedFiles.Dispose()
                     dsLinkedFiles.Dispose()
 
-                    txtMessage.Text = ""
                     fp_FillDropDown()
                 End Try
             End If
