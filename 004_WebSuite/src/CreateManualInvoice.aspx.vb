@@ -63,6 +63,7 @@ Public Class CreateManualInvoice
     Private fb_HasManInvServiceDetail As Boolean
     Private fb_HasManInvExpDetail As Boolean
     Private fb_IsRetainerOnlyBBF As Boolean
+    Private fb_UpdateFailed As Boolean
     ''' <summary>
     ''' Order matters: the session check and the billing permission check end the response before
     ''' any project data is read or any control is wired.
@@ -805,11 +806,16 @@ Public Class CreateManualInvoice
             Dim r_ReferenceNum As Object
             Dim r_RFNumber As Object
             gp_subGetCurMF(CStr(CType(fdr_CurrentProjectRow(0), DataRow).Item("CurrencyID") & ""), s_CurrentMultiplier, s_CurrencyDataFormat)
-            ' s_InvDate receives the new invoice number, not a date.
-            GetNewInvNumberMI(s_InvDate, s_InvoiceNumTag)
+            ' s_InvDate receives the invoice number, not a date; an existing invoice keeps its own.
+            If fb_IsExistingInv = True AndAlso fdr_TransactionInvoice.Length > 0 Then
+                s_InvDate = CStr(fdr_TransactionInvoice(0).Item("TransactionInvNum"))
+            Else
+                GetNewInvNumberMI(s_InvDate, s_InvoiceNumTag)
+            End If
             r_ReferenceNum = gf_GETReferenceNum(Trim(s_InvDate) & "")
             r_RFNumber = gf_GetRFNumber(Trim(s_InvDate) & "")
             Dim TransactionID As Guid = System.Guid.NewGuid()
+            If fb_IsExistingInv = True AndAlso fdr_TransactionInvoice.Length > 0 Then TransactionID = fdr_TransactionInvoice(0).Item("TransactionID")
             Dim g_retainerPayID As Guid = System.Guid.NewGuid()
             Dim g_TranInvPayID As Guid = System.Guid.NewGuid()
             Dim g_TranRetainerPayID As Guid = System.Guid.NewGuid()
@@ -1145,6 +1151,9 @@ Public Class CreateManualInvoice
                 Else
                     CType(ViewState("f_DataSet"), DataSet).Tables("ManInv").Rows.Add(fdr_RowForTransactionTable)
                 End If
+            ElseIf pIsUpdate = True AndAlso fb_HasOldServiceLine = True Then
+                Dim fdra_OldRows() As DataRow = CType(ViewState("f_DataSet"), DataSet).Tables("ManInv").Select("ManInvItemType = 1")
+                If fdra_OldRows.Length > 0 Then fdra_OldRows(0).Delete()
             End If
 
             If fb_HasManInvExpDetail Then
@@ -1184,10 +1193,15 @@ Public Class CreateManualInvoice
                 Else
                     CType(ViewState("f_DataSet"), DataSet).Tables("ManInv").Rows.Add(fdr_RowForTransactionTable)
                 End If
+            ElseIf pIsUpdate = True AndAlso fb_HasOldExpenseLine = True Then
+                Dim fdra_OldRows() As DataRow = CType(ViewState("f_DataSet"), DataSet).Tables("ManInv").Select("ManInvItemType = 0")
+                If fdra_OldRows.Length > 0 Then fdra_OldRows(0).Delete()
             End If
 
             ' Rows reach the database only after every edit above has succeeded.
+            fb_UpdateFailed = False
             Call fp_UpdataData(pIsUpdate)
+            If fb_UpdateFailed = True Then Exit Function
             If pIsPrintOrPreview = False Then
                 ' "\n" stays as literal text here too; the alert turns it into a line break.
                 s_MsgText = "A Opening Balance Invoice with the following details has been " & If(fb_IsExistingInv = True, "re", "") & "generated for " & CStr(Session("gs_Project_CusLabels_0")) & " ID: " & CType(fdr_CurrentProjectRow(0), DataRow).Item("ProjectID") & "\n"
@@ -1321,6 +1335,7 @@ Public Class CreateManualInvoice
             End If
         Catch excep As Exception
             Call gp_ExceptionHandler(excep)
+            fb_UpdateFailed = True
             Dim iLoop As Integer
             For iLoop = 0 To CType(ViewState("f_DataSet"), DataSet).Tables.Count - 1
                 CType(ViewState("f_DataSet"), DataSet).Tables(iLoop).RejectChanges()
