@@ -314,7 +314,8 @@ Public Class RatesForTimeEntry
                                     Dim ls_CostRate As String = ""
                                     ls_SQL = "SELECT (EmpCostRate*OverheadFactor) FROM Employee WHERE EmployeeID = '" & Replace(_EmployeeID.Trim, "'", "''") & "';"
                                     ls_CostRate = gf_ExecuteQueryScalar(ls_SQL, _connection)
-                                    If CDbl(ls_CostRate) <> 0 Then
+                                    If ls_CostRate = "" Then ls_CostRate = _EmployeeTable.Rows(0)("EmpCostRate") & ""
+                                    If ls_CostRate <> "" AndAlso CDbl(ls_CostRate) <> 0 Then
                                         _CostRate = CDbl(ls_CostRate)
                                     Else
                                         _CostRate = 0
@@ -341,7 +342,7 @@ Public Class RatesForTimeEntry
 
                     ' No bill rate on the schedule. Overtime multiplies the schedule or employee
                     ' bill rate and cost rate by FSOTMulti.
-                    If _IsOT And ls_TempOTMulti <> "" Then
+                    If _IsOT And ls_TempOTMulti <> "" And ls_TempOTMulti <> "0" Then
                         ls_EmpBillRate = .Rows(0)("FSBillRate") & ""
                         If ls_EmpBillRate = "" Then ls_EmpBillRate = EmpBillRateOf(.Rows(0))
                         _BillRate = CDec(CDbl(ls_EmpBillRate) * CDbl(.Rows(0)("FSOTMulti")))
