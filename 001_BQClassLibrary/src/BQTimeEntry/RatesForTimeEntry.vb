@@ -239,7 +239,8 @@ Public Class RatesForTimeEntry
                                 ' times overhead factor is read separately.
                                 rtnStr = "SELECT (EmpCostRate*OverheadFactor) FROM Employee WHERE EmployeeID = '" & _EmployeeID.Trim.Replace("'", "''") & "';"
                                 rtnStr = gf_ExecuteQueryScalar(rtnStr, _connection)
-                                If CDbl(rtnStr) <> 0 Then
+                                If rtnStr = "" Then rtnStr = _EmployeeTable.Rows(0).Item("EmpCostRate") & ""
+                                If rtnStr <> "" AndAlso CDbl(rtnStr) <> 0 Then
                                     _CostRate = CDbl(rtnStr)
                                 Else
                                     _CostRate = 0
@@ -267,7 +268,7 @@ Public Class RatesForTimeEntry
                 ' Overtime with a schedule multiplier but no schedule bill rate multiplies the
                 ' employee bill rate instead, and the overtime cost follows the same rules as the
                 ' branch above.
-                If _IsOT = True And ls_TempOTMulti <> "" Then
+                If _IsOT = True And ls_TempOTMulti <> "" And ls_TempOTMulti <> "0" Then
                     ls_TempRate2 = .Rows(0).Item("FSBillRate") & ""
                     If ls_TempRate2 = "" Then
                         ls_TempRate2 = EmpBillRateOf(.Rows(0))
