@@ -364,6 +364,7 @@ Partial Public Class Home
                 ' start day numbered 2 gives today minus 2 days. The default setting is
                 ' DayNames(0), which is Sunday in every culture. The Bi-Weekly row then spans
                 ' BeginOfWeek minus 7 to EndOfWeek, which is 14 days.
+                If BeginOfWeek > dNow Then BeginOfWeek = BeginOfWeek.AddDays(-7)
                 EndOfWeek = BeginOfWeek.AddDays(6)
 
                 ' WeeklySummary
@@ -437,6 +438,7 @@ Partial Public Class Home
 
                 'This week's Summary.
                 BeginOfWeek = DateAdd("d", 0 - Weekday(dNow) + gf_ConvertWeekDayToNumber(gf_GetSettings(System.Web.HttpContext.Current.Session("cnGlobal"), "WEEK_WEEKBEGINDAY", CultureInfo.CurrentCulture.DateTimeFormat.DayNames(0), False, "")), dNow)
+                If BeginOfWeek > dNow Then BeginOfWeek = BeginOfWeek.AddDays(-7)
                 EndOfWeek = BeginOfWeek.AddDays(6)
 
                 ' WeeklySummary
