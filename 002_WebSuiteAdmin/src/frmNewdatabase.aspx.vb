@@ -289,7 +289,7 @@ Partial Public Class frmNewdatabase
 
                             sb = "Web Suite encountered problem when trying to open your database.<BR><BR>"
 
-                            sb += "Database Connection String : " & HttpContext.Current.Session("gs_ConnectString") & "<BR>"
+                            sb += "Database : " & HttpUtility.HtmlEncode(ls_DBName) & "<BR>"
                             sb += "Error Message:-  " & e1.Message & "<BR>"
                             sb += "Error Stack Trace :-  " & e1.StackTrace & "<BR>"
                             sb += "Error Source :-  " & e1.Source & "<BR><BR><BR>"
