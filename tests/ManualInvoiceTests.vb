@@ -181,6 +181,23 @@ Public Class ManualInvoiceTests
         Assert.Contains("value=""$500.00"" name=""txtservicebilled""", b.Html)
     End Sub
 
+    ' Saved again with the service amount cleared and an expense amount added, the opening balance keeps just the expense line.
+    <Fact>
+    Public Sub BalanceForwardSavedAgainKeepsOnlyTheLinesNowEntered()
+        SeedProject("ZMIG1")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Project/ProjectEdit.aspx?ProjectID=ZMIG1")
+            b.Get("Billing/CreateManualInvoice.aspx?fBBFInvNum=")
+            b.Post(Nothing, "__EVENTTARGET", "lnkProcess", "txtservicebilled", "500")
+            b.Get("Billing/CreateManualInvoice.aspx?fBBFInvNum=ZMIG1-1")
+            b.Post(Nothing, "__EVENTTARGET", "lnkProcess", "txtservicebilled", "0", "txtexpensebilled", "300")
+            Assert.Equal("300.0000", host.Sql("SELECT string_agg(ManInvDetailAmt::text, '|') FROM ManInvDetail d JOIN TransactionTable t ON t.TransactionID = d.TransactionID WHERE t.ProjectID = 'ZMIG1'"))
+        Finally
+            RemoveInvoices("ZMIG1")
+        End Try
+    End Sub
+
     ' In the browser: the history, refreshed as the opening balance pop-up refreshes its opener once saved, lists the new invoice.
     <Fact>
     Public Sub BalanceForwardIsListedInTheHistoryItsPopUpRefreshes()
