@@ -94,6 +94,23 @@ Public Class SettingsAndHandlersTests
         Assert.Contains("updateWin('" & root & "/files',", System.Net.WebUtility.HtmlDecode(b.Html))
     End Sub
 
+    ' The report template picker (root given relative to the site) lists what a folder two levels down holds.
+    <Fact>
+    Public Sub TemplatePickerListsANestedFoldersFiles()
+        Dim nested = IO.Path.Combine(WebSuiteHost.Root, "004_WebSuite", "src", "Reports", "Billing", "G1 nested")
+        IO.Directory.CreateDirectory(nested)
+        IO.File.WriteAllText(IO.Path.Combine(nested, "G1 layout.rpt"), "")
+        Try
+            Dim b = host.SignIn()
+            b.Get("folderlist.aspx?frm=GlobalSettings&txtBox=txtDSFixed&RootFolder=Reports&FileType=rpt&SelMode=File&IsAbsolutePath=False")
+            b.Post(Nothing, "__EVENTTARGET", "tv", "__EVENTARGUMENT", "ec|" & Find(b, "sel\|([\d_]+)&#39;\)""[^>]*>Billing<"))
+            b.Post(Nothing, "__EVENTTARGET", "tv", "__EVENTARGUMENT", "ec|" & Find(b, "sel\|([\d_]+)&#39;\)""[^>]*>G1 nested<"))
+            Assert.Contains(">G1 layout.rpt<", b.Html)
+        Finally
+            IO.Directory.Delete(nested, True)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ChangeIdGroupPickerListsGroups()
         host.Sql("INSERT INTO ClientGroup (CGID, CGName, isInactive) VALUES ('CHG1', 'Change group', 0) ON CONFLICT DO NOTHING;")
