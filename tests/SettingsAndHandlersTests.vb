@@ -111,6 +111,22 @@ Public Class SettingsAndHandlersTests
         End Try
     End Sub
 
+    ' Deleting one log entry rewrites its month's log file; a line dated day first, and every line after it, stay.
+    <Fact>
+    Public Sub LogViewerDeleteKeepsTheOtherLinesOfTheFile()
+        Dim log = IO.Path.Combine(WebSuiteHost.Root, "run", WebSuiteHost.Port.ToString(), host.DataFile & "_Log_WS2012_" & Today.Month & Today.Year & ".txt")
+        Dim d = Today.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
+        IO.File.AppendAllText(log, d & " 01:02:03~ö~SUPERVISOR~ö~Client~ö~New~ö~G5DEL~ö~" & vbLf & "25/12/2020 01:02:04~ö~SUPERVISOR~ö~Client~ö~New~ö~G5DAYFIRST~ö~" & vbLf &
+                                   d & " 01:02:05~ö~SUPERVISOR~ö~Client~ö~New~ö~G5KEEP~ö~" & vbLf)
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/Logviewer.aspx")
+        b.Post(Nothing, "__EVENTTARGET", Regex.Match(System.Net.WebUtility.HtmlDecode(b.Html), "G5DEL</td>.*?__doPostBack\('([^']+)'").Groups(1).Value)
+        Dim kept = IO.File.ReadAllText(log)
+        Assert.DoesNotContain("G5DEL", kept)
+        Assert.Contains("G5DAYFIRST", kept)
+        Assert.Contains("G5KEEP", kept)
+    End Sub
+
     <Fact>
     Public Sub ChangeIdGroupPickerListsGroups()
         host.Sql("INSERT INTO ClientGroup (CGID, CGName, isInactive) VALUES ('CHG1', 'Change group', 0) ON CONFLICT DO NOTHING;")
