@@ -254,6 +254,30 @@ Public Class BillingReportsTests
         Assert.Equal("0", host.Sql("SELECT COUNT(*) FROM TransactionTable WHERE TransactionInvNum = '1001'"))
         Assert.Equal("N|", host.Sql("SELECT TEBillStatus || '|' || COALESCE(TransactionID::text, '') FROM TimeEntry WHERE TEID = '21111111-2222-3333-4444-555555555555'"))
     End Sub
+    ' A project on two transactions of one invoice: the invoice's picker of linked files lists each of the project's two files once.
+    <Fact>
+    Public Sub InvoiceFilePickerListsEachProjectFileOnce()
+        SeedInvoice()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectStatus, Email_Invoice) VALUES ('PG5', 'G5 survey', 'ACME', 'Hourly', 'Active', 0) ON CONFLICT DO NOTHING;
+             INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt,
+                 TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
+               VALUES ('15111111-2222-3333-4444-555555555555', 'PG5', 'ACME', 'G5001', now(), now(), 300, 300, 0, 'Y', 'Y', 0, 0, 0, 0, 'SUPERVISOR'),
+                      ('15211111-2222-3333-4444-555555555555', 'PG5', 'ACME', 'G5001', now(), now(), 200, 200, 0, 'Y', 'Y', 0, 0, 0, 0, 'SUPERVISOR');
+             INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, LastUpdated, EmployeeID)
+               VALUES ('15311111-2222-3333-4444-555555555555', 'PG5', 3, '/tmp/g5plan.txt', 'File: g5plan.txt', now(), 'SUPERVISOR'),
+                      ('15411111-2222-3333-4444-555555555555', 'PG5', 3, '/tmp/g5cost.txt', 'File: g5cost.txt', now(), 'SUPERVISOR');")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/InvReview.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+            Dim row = Text.RegularExpressions.Regex.Match(Text.RegularExpressions.Regex.Match(b.Html, "<input[^>]*value=""G5001""[^>]*>").Value, "name=""(gridIR\$ctl\d+)\$").Groups(1).Value
+            b.Post(Nothing, "__EVENTTARGET", row & "$lnkSelect")
+            b.Get("FileAttach/SelectedlinkedDocuments.aspx")
+            Assert.Contains("PG5 [2 item(s)]", b.Html)
+        Finally
+            host.Sql("DELETE FROM LinkedFiles WHERE LinkedRecordID = 'PG5'; DELETE FROM TransactionTable WHERE TransactionInvNum = 'G5001';")
+        End Try
+    End Sub
     <Fact>
     Public Sub RetainerInvoiceIsCreatedListedAndDeleted()
         Dim b = SignedInAt("Billing/RetainerHistory.aspx?pProjectID=P100")
