@@ -278,6 +278,29 @@ Public Class BillingReportsTests
             host.Sql("DELETE FROM LinkedFiles WHERE LinkedRecordID = 'PG5'; DELETE FROM TransactionTable WHERE TransactionInvNum = 'G5001';")
         End Try
     End Sub
+    ' Invoice Change with a new date before the closing date leaves an invoice of the open period where it is.
+    <Fact>
+    Public Sub InvoiceChangeMovesNoInvoiceIntoTheClosedPeriod()
+        SeedInvoice()
+        host.Sql("UPDATE Company SET ClosingDate = '2020-06-30';
+             INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt,
+                 TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
+               VALUES ('15511111-2222-3333-4444-555555555555', 'P100', 'ACME', 'G5002', now(), now(), 300, 300, 0, 'Y', 'Y', 0, 0, 0, 0, 'SUPERVISOR');")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/InvReview.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+            Dim review = b.Html, reviewUrl = b.Url
+            Dim row = Text.RegularExpressions.Regex.Match(Text.RegularExpressions.Regex.Match(review, "<input[^>]*value=""G5002""[^>]*>").Value, "name=""(gridIR\$ctl\d+)\$").Groups(1).Value
+            b.Get("Billing/InvoiceChange.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "lnkOk", "chkChangeDateTo", "on", "txt_DateTo", "01/15/2020")
+            b.Html = review : b.Url = reviewUrl
+            b.Post(Nothing, row & "$chkSelected", "on")
+            Assert.Equal("t", host.Sql("SELECT InvoiceDate::date = current_date FROM TransactionTable WHERE TransactionInvNum = 'G5002'"))
+        Finally
+            host.Sql("UPDATE Company SET ClosingDate = NULL; DELETE FROM TransactionTable WHERE TransactionInvNum = 'G5002';")
+        End Try
+    End Sub
     <Fact>
     Public Sub RetainerInvoiceIsCreatedListedAndDeleted()
         Dim b = SignedInAt("Billing/RetainerHistory.aspx?pProjectID=P100")
