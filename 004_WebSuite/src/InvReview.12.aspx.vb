@@ -528,7 +528,7 @@ Partial Public Class InvReview
                     fp_PrintBillsActual("RECURRING", ls_Recurring, "PR", hsProjectTypeInv("ls_REPORTS_RECURRINGINV"))
                 End If
                 If ls_RNTE <> "" Then
-                    fp_PrintBillsActual("RNTE", ls_RNTE, "PR", hsProjectTypeInv("ls_REPORTS_RNTEST"))
+                    fp_PrintBillsActual("RNTE", ls_RNTE, "PR", hsProjectTypeInv("ls_REPORTS_RNTEINV"))
                 End If
                 If ls_Marketing <> "" Then
                     fp_PrintBillsActual("MARKETING", ls_Marketing, "PR", hsProjectTypeInv("ls_REPORTS_MARKETINGINV"))
