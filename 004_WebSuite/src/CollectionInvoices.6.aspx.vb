@@ -186,7 +186,7 @@ Partial Public Class CollectionInvoices
                         sFile = System.IO.Path.GetFileName(CType(e.Item.FindControl("txtInvoiceTemplate"), TextBox).Text)
 
 
-                        CType(e.Item.FindControl("cmdBrowseInvTemplate"), ImageButton).Attributes.Add("onclick", "javascript:window.open('../Billing/InvoiceTemplate.aspx?pInvoiceFolder=" & sDirectory & "&pInvoiceFile=" & sFile & "&pTextBox=" & CType(e.Item.FindControl("txtInvoiceTemplate"), TextBox).ClientID & "','InvoiceTempalte1','width=920px,status=0,top=0,left=0,toolbar=0,scrollbars=1,resizable=1');return false;")
+                        CType(e.Item.FindControl("cmdBrowseInvTemplate"), ImageButton).Attributes.Add("onclick", "javascript:window.open('../Billing/InvoiceTemplate.aspx?pInvoiceFolder=" & HttpUtility.UrlEncode(sDirectory) & "&pInvoiceFile=" & HttpUtility.UrlEncode(sFile) & "&pTextBox=" & CType(e.Item.FindControl("txtInvoiceTemplate"), TextBox).ClientID & "','InvoiceTempalte1','width=920px,status=0,top=0,left=0,toolbar=0,scrollbars=1,resizable=1');return false;")
 
                     End If
 
