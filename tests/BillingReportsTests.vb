@@ -301,6 +301,45 @@ Public Class BillingReportsTests
             host.Sql("UPDATE Company SET ClosingDate = NULL; DELETE FROM TransactionTable WHERE TransactionInvNum = 'G5002';")
         End Try
     End Sub
+    ' Two invoices ticked, the last one unticked again (no row is selected then): Reverse reverses the one left ticked.
+    <Fact>
+    Public Sub ReverseTakesTheTickedInvoiceWithNoRowSelected()
+        SeedInvoice()
+        host.Sql("INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt,
+                 TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
+               VALUES (gen_random_uuid(), 'P100', 'ACME', 'G6R1', now(), now(), 300, 300, 0, 'Y', 'Y', 0, 0, 0, 0, 'SUPERVISOR')")
+        Try
+            Dim b = OpenInvoiceReview()
+            Dim row = Text.RegularExpressions.Regex.Match(b.Html, "value=""G6R1"" name=""(gridIR\$ctl\d+)\$txtInvoiceNo""").Groups(1).Value
+            Dim other = Text.RegularExpressions.Regex.Match(b.Html, "value=""1001"" name=""(gridIR\$ctl\d+)\$txtInvoiceNo""").Groups(1).Value
+            b.Post(Nothing, "__EVENTTARGET", row & "$chkSelected", row & "$chkSelected", "on")
+            b.Post(Nothing, "__EVENTTARGET", other & "$chkSelected", other & "$chkSelected", "on")
+            b.Post(Nothing, "__EVENTTARGET", "lnkReverse", other & "$chkSelected", Nothing)
+            Assert.Equal("0", host.Sql("SELECT COUNT(*) FROM TransactionTable WHERE TransactionInvNum = 'G6R1'"))
+        Finally
+            host.Sql("DELETE FROM TransactionTable WHERE TransactionInvNum = 'G6R1'")
+        End Try
+    End Sub
+    ' A draft of a project numbering its invoices G6-0042, G6-0043, ...: Process Inv numbers it G6-0043 and the project's counter keeps its zeros.
+    <Fact>
+    Public Sub ProcessedDraftKeepsTheProjectsZeroPaddedCounter()
+        SeedInvoice()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectStatus, Email_Invoice, UseCustomInvNum, InvPrefix, InvNum, InvPostFix)
+                 VALUES ('G6P', 'Padded project', 'ACME', 'Hourly', 'Active', 0, -1, 'G6-', '0042', '');
+               INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt,
+                 TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
+               VALUES (gen_random_uuid(), 'G6P', 'ACME', '<G6D>', now(), now(), 300, 300, 0, 'Y', 'Y', -1, 0, 0, 0, 'SUPERVISOR')")
+        Try
+            Dim b = SignedInAt("Billing/InvReview.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "chkDraftInv", "on")
+            Dim row = Text.RegularExpressions.Regex.Match(b.Html, "value=""&lt;G6D(?:>|&gt;)"" name=""(gridIR\$ctl\d+)\$txtInvoiceNo""").Groups(1).Value
+            b.Post(Nothing, "__EVENTTARGET", row & "$lnkSelect")
+            b.Post(Nothing, "__EVENTTARGET", "lnkMarkPrinted", row & "$chkSelected", "on")
+            Assert.Equal("G6-0043|0043", host.Sql("SELECT TransactionInvNum || '|' || (SELECT InvNum FROM Project WHERE ProjectID = 'G6P') FROM TransactionTable WHERE ProjectID = 'G6P'"))
+        Finally
+            host.Sql("DELETE FROM TransactionTable WHERE ProjectID = 'G6P'; DELETE FROM Project WHERE ProjectID = 'G6P';")
+        End Try
+    End Sub
     <Fact>
     Public Sub RetainerInvoiceIsCreatedListedAndDeleted()
         Dim b = SignedInAt("Billing/RetainerHistory.aspx?pProjectID=P100")
