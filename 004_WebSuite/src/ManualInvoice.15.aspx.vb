@@ -271,8 +271,8 @@ Partial Public Class ManualInvoice
                             v_RetAmtApplied = v_RetAmtApplied + CDbl(v_Money)
 
                             ' The Payment lookup runs only when PayID differs from the one last
-                            ' seen. Otherwise, and when no Payment row matches, the previous pay
-                            ' method and date carry over. The pay method starts as "5".
+                            ' seen; otherwise the previous pay method and date carry over. A PayID
+                            ' with no Payment row counts as method "5" and sets no last payment.
                             If lk_PayID.Equals(.Rows(lv_index)("PayID")) = False Then
                                 lk_PayID = .Rows(lv_index)("PayID")
                                 lvDataRow = rsTrans.Tables("Payment").Select("PayID = '" & lk_PayID.ToString & "'")
@@ -280,15 +280,17 @@ Partial Public Class ManualInvoice
                                     v_InvPayMethod = lvDataRow(0)("PayMethod") & ""
                                     If v_InvPayMethod = "" Then v_InvPayMethod = "5"
                                     v_InvPayDate = lvDataRow(0)("PayDate")
+                                Else
+                                    v_InvPayMethod = "5"
                                 End If
                             End If
 
                             ' This keeps the applied amount of the payment with the latest
                             ' PayDate. Because of <=, a tie goes to the later row.
-                            If CDate(v_dtmLastBillDate) <= CDate(v_InvPayDate) Then
+                            If lvDataRow IsNot Nothing AndAlso lvDataRow.Length > 0 AndAlso CDate(v_dtmLastBillDate) <= CDate(v_InvPayDate) Then
                                 v_dtmLastBillDate = v_InvPayDate
                                 lk_PayID = .Rows(lv_index)("PayID")
-                                v_LastBillPayAmt = .Rows(lv_index)("TransactionPayAmtApplied")
+                                If IsDBNull(.Rows(lv_index)("TransactionPayAmtApplied")) Then v_LastBillPayAmt = 0 Else v_LastBillPayAmt = .Rows(lv_index)("TransactionPayAmtApplied")
                             End If
                             v_Money = .Rows(lv_index)("TransactionPayAmtApplied") & ""
                             If v_Money = "" Then v_Money = "0"
