@@ -95,6 +95,29 @@ Public Class ManualInvoiceTests
         Assert.Contains("Quay survey", b.Html)
     End Sub
 
+    ' Two users at the manual invoice at once: the invoice one of them prints is stored with its own project's client.
+    <Fact>
+    Public Sub ManualInvoiceOfOneOfTwoUsersAtOnceKeepsItsClient()
+        SeedProject("ZMIG7A")
+        SeedProject("ZMIG7B")
+        host.Sql("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('ZG7CLI', 'Dock Ltd', 'Active') ON CONFLICT DO NOTHING;
+            UPDATE Project SET ClientID = 'ZG7CLI' WHERE ProjectID = 'ZMIG7B';")
+        Dim a = host.SignIn()
+        Dim b = host.SignIn()
+        a.Get("Billing/ManualInvoice.aspx")
+        a.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMIG7A")
+        b.Get("Billing/ManualInvoice.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMIG7B")
+        a.Post(Nothing, "__EVENTTARGET", "lnkAddItem", "grdManualInv$ctl02$txtNewDescription", "Quay soundings",
+               "grdManualInv$ctl02$txtNewUnits", "3", "grdManualInv$ctl02$txtNewRate", "40", "grdManualInv$ctl02$txtNewAmount", "120")
+        a.Post(Nothing, "__EVENTTARGET", "lnkPrint")
+        Try
+            Assert.Equal("ZMICLI", host.Sql("SELECT ClientID FROM TransactionTable WHERE ProjectID = 'ZMIG7A'"))
+        Finally
+            RemoveInvoices("ZMIG7A")
+        End Try
+    End Sub
+
     ' The expense log writes no write-up/down: the invoice takes the new data file's default of 1.
     <Fact>
     Public Sub ManualInvoiceLoadsAnApprovedExpenseWithItsAmount()
