@@ -118,6 +118,24 @@ Public Class ManualInvoiceTests
         End Try
     End Sub
 
+    ' Grouped by item, an activity billed at rate 0 (a holiday) is a line of 0: the other entries still fill the invoice.
+    <Fact>
+    Public Sub ManualInvoiceGroupedByItemFillsWithAnActivityAtRateZero()
+        SeedProject("ZMIG7C")
+        SeedEntries("ZMIG7C")
+        host.Sql("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, ApprovalStatus, TEPosted, TEXtraWork, TEDescription)
+              VALUES (gen_random_uuid(), 'SUPERVISOR', 'ZMIG7C', 'GEN:HOL', current_date, 8, 8, 0, 50, 1, 0, 0, 0, -1, 1, -1, 0, 'Quay holiday');")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/ManualInvoice.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMIG7C")
+            b.Post(Nothing, "__EVENTTARGET", "lnkRefreshTE", "chkGroupbyItem", "on")
+            Assert.Contains("value=""$515.00"" name=""lblTotal""", b.Html)
+        Finally
+            RemoveInvoices("ZMIG7C")
+        End Try
+    End Sub
+
     ' The expense log writes no write-up/down: the invoice takes the new data file's default of 1.
     <Fact>
     Public Sub ManualInvoiceLoadsAnApprovedExpenseWithItsAmount()
