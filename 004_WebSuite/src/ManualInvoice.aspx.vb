@@ -44,15 +44,29 @@ Partial Public Class ManualInvoice
 
     'Variables declared for Criteria transferring from timeandEl pages
     ''' <summary>
-    ''' -1 once a billing schedule line is picked: kept, as its Shared neighbours are, until Process
-    ''' associates the line with the invoice (fp_AssocBillSched).
+    ''' -1 once a billing schedule line is picked: kept in the session until Process associates the
+    ''' line with the invoice (fp_AssocBillSched).
     ''' </summary>
-    Shared fi_CurrBSProcessed As Integer
+    Private Property fi_CurrBSProcessed() As Integer
+        Get
+            Return CInt(Session("ManInv_CurrBSProcessed"))
+        End Get
+        Set(ByVal value As Integer)
+            Session("ManInv_CurrBSProcessed") = value
+        End Set
+    End Property
     Shared fb_IsInvByEstimate As Boolean
     Shared fb_IsInvByBudget As Boolean
 
 
-    Shared fb_ELDetailsClicked As Boolean
+    Private Property fb_ELDetailsClicked() As Boolean
+        Get
+            Return CBool(Session("ManInv_ELDetailsClicked"))
+        End Get
+        Set(ByVal value As Boolean)
+            Session("ManInv_ELDetailsClicked") = value
+        End Set
+    End Property
 
     ''' <summary>
     ''' Held as Double while MET, MST and the fixed-fee amounts are Decimal. Arithmetic mixing them
