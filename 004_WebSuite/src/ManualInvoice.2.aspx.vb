@@ -119,9 +119,8 @@ Partial Public Class ManualInvoice
 
         If Session("MInvdtBudget") Is Nothing Then
             Try
-                ' AND binds tighter than OR, so a budget with a null status is kept whatever its
-                ' isEstimate value.
-                lstr_SQL = "SELECT BudgetID FROM Budget WHERE (status IS NULL OR status = 'Active' and isEstimate = 0) ORDER BY BudgetID;"
+                ' The status test is grouped, so only budgets not marked as estimates are listed.
+                lstr_SQL = "SELECT BudgetID FROM Budget WHERE (status IS NULL OR status = 'Active') and isEstimate = 0 ORDER BY BudgetID;"
                 With lo_Cmd
                     .Connection = Session("cnGlobal")
                     .CommandType = CommandType.Text
