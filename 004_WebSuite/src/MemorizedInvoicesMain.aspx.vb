@@ -413,7 +413,7 @@ Partial Class Billing_MemorizedInvoicesMain
                 rsBillTable = gf_GetDataTable2(Session("cnGlobal"), "SELECT ProjectID, ProjectConAmt, ClientID FROM Project;")
 
                 For Each objRowProject In rsBillTable.Rows
-                    For Each objRow In rsTemp.Select("ProjID='" & objRowProject("ProjectID").ToString & "'")
+                    For Each objRow In rsTemp.Select("ProjID='" & objRowProject("ProjectID").ToString.Replace("'", "''") & "'")
 
                         objRow("InvBillAmt") = objRowProject("ProjectConAmt")
                         objRow("ClientID") = objRowProject("ClientID")
