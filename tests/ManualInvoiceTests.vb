@@ -201,6 +201,42 @@ Public Class ManualInvoiceTests
         End Try
     End Sub
 
+    ' The manual invoice of a project of client "Smith & Sons", filled from a budget or (isEstimate -1) an estimate with
+    ' the activities given, sorted after the other tests' budgets and taken out again.
+    Private Function InvoiceFromBudget(projectID As String, budgetID As String, isEstimate As String, activities As String) As Browser
+        host.Sql("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('ZMIG8CLI', 'Smith & Sons', 'Active') ON CONFLICT DO NOTHING;
+            INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectStatus, Email_Invoice, NoTax, MSTNoItemTax, ExpPartofContract, UseCustomInvNum, InvPrefix, InvNum, InvPostFix)
+              VALUES ('" & projectID & "', 'Pier survey', 'ZMIG8CLI', 'Hourly', 'Active', 0, 0, 0, 0, -1, '" & projectID & "-', 0, '') ON CONFLICT DO NOTHING;
+            INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate) VALUES ('" & budgetID & "', 'Pier', 'Active', " & isEstimate & ");
+            INSERT INTO BudgetActivity (BAID, BudgetID, ActivityID, EGID, EmployeeID, BAHours, BARate, BACostRate, BADescription, BATax1_Rate, BATax2_Rate, BATax3_Rate) VALUES " & activities)
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/ManualInvoice.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", projectID)
+            Dim list = If(isEstimate = "-1", "ddEstimate", "ddBudget")
+            b.Post(Nothing, "__EVENTTARGET", list, list, budgetID)
+            Return b
+        Finally
+            host.Sql("DELETE FROM BudgetActivity WHERE BudgetID = '" & budgetID & "'; DELETE FROM Budget WHERE BudgetID = '" & budgetID & "';")
+        End Try
+    End Function
+
+    ' A budget line with no tax rates is not taxed at the rate of the line before it.
+    <Fact>
+    Public Sub BudgetLineWithoutTaxRatesIsNotTaxedOnTheManualInvoice()
+        Dim b = InvoiceFromBudget("ZMIG8B", "ZZG8-BUD", "0", "(gen_random_uuid(), 'ZZG8-BUD', 'GEN:ADMIN', 'ALL', '', 1, 100, 50, 'Taxed line', 10, 0, 0),
+            (gen_random_uuid(), 'ZZG8-BUD', 'GEN:ADMIN', 'ALL', '', 2, 100, 50, 'Untaxed line', NULL, NULL, NULL);")
+        Assert.Contains("value=""$10.00"" name=""txtServiceTaxAmt""", b.Html)
+    End Sub
+
+    ' An estimate fills the invoice with its lines, and the bill-to box shows the client's name as stored.
+    <Fact>
+    Public Sub EstimateInvoiceShowsTheEstimateTotalAndTheClientAsStored()
+        Dim b = InvoiceFromBudget("ZMIG8E", "ZZG8-EST", "-1", "(gen_random_uuid(), 'ZZG8-EST', 'GEN:ADMIN', 'ALL', '', 10, 100, 50, 'Estimated survey', NULL, NULL, NULL);")
+        Assert.Contains("value=""$1,000.00"" name=""lblTotal""", b.Html)
+        Assert.Contains("value=""Smith &amp; Sons", b.Html)
+    End Sub
+
     <Fact>
     Public Sub BalanceForwardEnteredFromProjectHistoryCountsInItsTotal()
         SeedProject("ZMI2")
