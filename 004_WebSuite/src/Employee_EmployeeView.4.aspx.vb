@@ -443,7 +443,7 @@ Partial Class Employee_EmployeeView
                     btnEmpRate.Attributes.Remove("onclick")
                     ' Value 1 goes with the general panel and 2 with the rate panel, so this keeps
                     ' PanelToShow matching the panel shown.
-                    strScript = "<script language=Javascript>showGeneralPanel();document.getElementById('PanelToShow').value=1;return false; </script>"
+                    strScript = "<script language=Javascript>showGeneralPanel();document.getElementById('PanelToShow').value=1; </script>"
                     Me.Page.ClientScript.RegisterStartupScript(GetType(Employee_EmployeeView), "ShowGenTab", strScript)
 
                 End If
