@@ -107,7 +107,7 @@ Partial Public Class Vendor_VendorEdit
             If (Session("txtOverHeadMult") = "0") Then
                 Session("txtOverHeadMult") = "1"
             End If
-            sSQLCmd += "OverheadFactor = " & gf_ConvertNumToUSDecimal(System.Math.Abs(CDbl(IIf(txtOverHeadMult.Text.Trim.Equals(String.Empty), 0.0, txtOverHeadMult.Text.Trim())))) & ", "
+            sSQLCmd += "OverheadFactor = " & gf_ConvertNumToUSDecimal(System.Math.Abs(CDbl(IIf(txtOverHeadMult.Text.Trim.Equals(String.Empty) OrElse CDbl(txtOverHeadMult.Text.Trim()) = 0, 1, txtOverHeadMult.Text.Trim())))) & ", "
             'START: MAY2011
 
             If (ddHireMonth.SelectedValue = "MM") Or (ddHireDay.SelectedValue) = "DD" Or (ddHireYear.SelectedValue = "YYYY") Then
@@ -208,8 +208,8 @@ Partial Public Class Vendor_VendorEdit
 
             If hdnPreviousCostRateValue.Value <> "" AndAlso (hdnPreviousCostRateValue.Value <> txtEmpCR.Text.Trim AndAlso hdnFSDirectMulti.Value = "true" AndAlso ViewState("SFSUpdateSecurity") = True) Then
                 Using lFeeScheduleCommand As New OleDbCommand("UPDATE FeeScheduleDetail SET FSCostRate=?, FSBillRate=FSDirectMulti*? WHERE EmployeeID=? AND FSDirectMulti IS NOT NULL", Session("cnGlobal"))
-                    lFeeScheduleCommand.Parameters.AddWithValue("@FSCostRate", CDec(txtEmpCR.Text))
-                    lFeeScheduleCommand.Parameters.AddWithValue("@FSBillRate", CDec(txtEmpCR.Text))
+                    lFeeScheduleCommand.Parameters.AddWithValue("@FSCostRate", CDec(IIf(txtEmpCR.Text.Trim.Equals(String.Empty), Session("Decimal_Places"), txtEmpCR.Text.Trim)))
+                    lFeeScheduleCommand.Parameters.AddWithValue("@FSBillRate", CDec(IIf(txtEmpCR.Text.Trim.Equals(String.Empty), Session("Decimal_Places"), txtEmpCR.Text.Trim)))
                     lFeeScheduleCommand.Parameters.AddWithValue("@EmployeeID", txtEmpID.Text.Trim)
                     lFeeScheduleCommand.ExecuteNonQuery()
                 End Using
