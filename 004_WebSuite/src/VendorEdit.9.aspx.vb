@@ -419,8 +419,8 @@ ExitRoutine:
 
     ''' <summary>
     ''' Counts rows matching either the upper-cased or the as-entered session ID, so "v1" is
-    ''' reported as a duplicate when "V1" exists. If the query throws, the Catch swallows it and the
-    ''' function returns False, so the save goes on.
+    ''' reported as a duplicate when "V1" exists. If the query throws, the Catch passes it on, so
+    ''' the save stops.
     ''' </summary>
     Private Function ff_IsDuplicateEmployeeID(ByVal NewEmpID As String) As Boolean
 
@@ -447,8 +447,7 @@ ExitRoutine:
             End If
 
         Catch ex As Exception
-
-            'no code is required for catch, as this control is only for alert purpose 
+            Throw
 
         Finally
 
