@@ -299,7 +299,7 @@ Partial Public Class Employee_EmployeeView
 
         Catch ex As Exception
             strErrMsg = ex.Message & vbCrLf & "(" & ex.StackTrace & ")" & vbCrLf
-            ff_setSecuritySettings = 1
+            lintRecordCount = 1
         Finally
             If Not lreader_Settings Is Nothing Then
                 lreader_Settings.Close()
