@@ -1383,7 +1383,7 @@ Partial Class Vendor_Vendor
             dbConnect = Nothing
         Catch ex As Exception
             strErrMsg = ex.Message & vbCrLf & "(" & ex.StackTrace & ")" & vbCrLf
-            ff_setSecuritySettings = 1
+            li_Result = 1
         Finally
             If DR_Result IsNot Nothing Then DR_Result.Close()
             If dbConnect IsNot Nothing Then dbConnect.Dispose()
