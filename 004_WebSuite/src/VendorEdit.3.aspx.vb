@@ -218,9 +218,9 @@ Partial Public Class Vendor_VendorEdit
         Next
 
         ddEmpRole.DataSource = dt
-        ddEmpRole.DataBind()
         ddEmpRole.DataTextField = "VenRole"
         ddEmpRole.DataValueField = "VenRoleIndex"
+        ddEmpRole.DataBind()
         dt = Nothing
     End Sub
 
