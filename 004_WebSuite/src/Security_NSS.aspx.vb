@@ -364,9 +364,9 @@ Public Class NSS
             ds.Rows.InsertAt(dr, 0)
 
             cmdTemplate.DataSource = ds
-            cmdTemplate.DataBind()
             cmdTemplate.DataTextField = "myText"
             cmdTemplate.DataValueField = "myText"
+            cmdTemplate.DataBind()
 
         Catch ex As Exception
 
