@@ -154,6 +154,34 @@ Public Class ClientsAndEmployeesTests
         Assert.DoesNotContain("EmployeeID=T25B", b.Html)
     End Sub
 
+    ' A search that finds nothing, then a click on a column heading: the list comes back whole, not filtered by the failed search.
+    <Fact>
+    Public Sub EmployeeListSortedAfterAnEmptySearchShowsTheList()
+        Dim b = NewEmployee(host.SignIn(), "G3S")
+        b.Get("Employee/Employee.aspx")
+        b.Post("cmdFind", "txtFind", "NOSUCHG3")
+        b.Post(Nothing, "__EVENTTARGET", Regex.Match(b.Html, "javascript:__doPostBack\(&#39;(gridEmp\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Last Name<").Groups(1).Value)
+        Assert.Contains("EmployeeID=", b.Html)
+    End Sub
+
+    ' Extra withholding cleared and an overhead multiplier of 0 on an existing employee: the update is saved, with the multiplier 1.
+    <Fact>
+    Public Sub EmployeeUpdatedWithBlankWithholdingAndZeroOverheadIsSaved()
+        Dim b = NewEmployee(host.SignIn(), "G3W")
+        b.Post("cmdSave", "txtEmpFedExtra", "", "txtOverHeadMult", "0", "txtEmpTitle", "Clerk")
+        Assert.Equal("Clerk|1", host.Sql("SELECT EmpTitle || '|' || OverheadFactor::float FROM Employee WHERE EmployeeID = 'G3W'"))
+    End Sub
+
+    ' An employee with no security type cloned: the clone gets the default security rows.
+    <Fact>
+    Public Sub CloneOfAnEmployeeWithoutSecurityTypeGetsDefaultSecurity()
+        Dim b = NewEmployee(host.SignIn(), "G3C")
+        host.Sql("UPDATE Employee SET EmpNSS = NULL WHERE EmployeeID = 'G3C'")
+        b.Get("Employee/EmployeeClone.aspx")
+        b.Post("cmbSave", "txtEmpClone", "G3C", "txtCloneID", "G3D")
+        Assert.NotEqual("0", host.Sql("SELECT COUNT(*) FROM SecurityTable WHERE EmployeeID = 'G3D'"))
+    End Sub
+
     <Fact>
     Public Sub EmployeeEditorSavesRatesAndClonesAnEmployee()
         Dim b = NewEmployee(host.SignIn(), "T26A")
