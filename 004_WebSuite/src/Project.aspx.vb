@@ -517,8 +517,8 @@ Partial Public Class Project
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.EditItem Or e.Item.ItemType = ListItemType.SelectedItem Or e.Item.ItemType = ListItemType.AlternatingItem Then
             If e.Item.Cells(2).Text.Replace("&nbsp;", "").Trim <> "" Then
 
-                e.Item.Attributes.Add("onclick", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), System.Web.UI.WebControls.Image).ClientID & "','" & e.Item.Cells(2).Text & "',event,false);")
-                e.Item.Attributes.Add("onmouseover", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), System.Web.UI.WebControls.Image).ClientID & "','" & e.Item.Cells(2).Text & "',event,true);")
+                e.Item.Attributes.Add("onclick", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), System.Web.UI.WebControls.Image).ClientID & "','" & System.Web.HttpUtility.JavaScriptStringEncode(e.Item.Cells(2).Text) & "',event,false);")
+                e.Item.Attributes.Add("onmouseover", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), System.Web.UI.WebControls.Image).ClientID & "','" & System.Web.HttpUtility.JavaScriptStringEncode(e.Item.Cells(2).Text) & "',event,true);")
                 e.Item.Style("cursor") = "hand"
                 e.Item.ToolTip = "Click to select multiple rows or use CTRL+hover to select rows in a sequence"
                 e.Item.Cells(2).Attributes.Add("onclick", "javascript:window.location.href='ProjectEdit.aspx?RowIndexForSelection=" & CType(Me.gridProject.PageSize * gridProject.CurrentPageIndex + e.Item.ItemIndex + 1, String) & "&ProjectID=" + System.Web.HttpUtility.UrlEncode(e.Item.Cells(2).Text.ToString()) & "&CurrentPageNo=" & gridProject.CurrentPageIndex & "&pRowindex=" & e.Item.ItemIndex & "&ProjectLevel=1';")
