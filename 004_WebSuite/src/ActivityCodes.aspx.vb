@@ -1076,9 +1076,9 @@ Public Class ActivityCodes
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.EditItem Or e.Item.ItemType = ListItemType.SelectedItem Or e.Item.ItemType = ListItemType.AlternatingItem Then
             'To Select (Highlight) Rows
             e.Item.Attributes.Add("onclick", "javascript:SaveSelectedIds('" & _
-                       (CType(e.Item.FindControl("imgDeleteButton"), WebControls.Image)).ClientID & "','" & e.Item.Cells(1).Text & "',event,false);")
+                       (CType(e.Item.FindControl("imgDeleteButton"), WebControls.Image)).ClientID & "','" & System.Web.HttpUtility.JavaScriptStringEncode(e.Item.Cells(1).Text) & "',event,false);")
             e.Item.Attributes.Add("onmouseover", "javascript:SaveSelectedIds('" & _
-                        (CType(e.Item.FindControl("imgDeleteButton"), WebControls.Image)).ClientID & "','" & e.Item.Cells(1).Text & "',event,true);")
+                        (CType(e.Item.FindControl("imgDeleteButton"), WebControls.Image)).ClientID & "','" & System.Web.HttpUtility.JavaScriptStringEncode(e.Item.Cells(1).Text) & "',event,true);")
             e.Item.Style("cursor") = "hand" 'To display hand cursor on mouse over (on supported browsers)
             e.Item.ToolTip = "Click to select multiple rows or use CTRL+hover to select rows in a sequence"
 
