@@ -654,7 +654,7 @@ Public Class ActivityCodes
         Catch ex As Exception
 
         Finally
-            oReader.Close()
+            If oReader IsNot Nothing Then oReader.Close()
             oReader = Nothing
             lcmdIDField.Dispose()
             lcmdIDField = Nothing
