@@ -585,7 +585,7 @@ Partial Public Class Client_ClientContact
 
             Finally
 
-                drCustomLabel.Close()
+                If drCustomLabel IsNot Nothing Then drCustomLabel.Close()
                 drCustomLabel = Nothing
                 cmdCustomLabel.Dispose()
                 cmdCustomLabel = Nothing
