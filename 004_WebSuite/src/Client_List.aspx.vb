@@ -383,7 +383,7 @@ Public Class Client
             End While
         Catch ex As Exception
         Finally
-            rdrDataReader.Close()
+            If rdrDataReader IsNot Nothing Then rdrDataReader.Close()
             rdrDataReader = Nothing
             cmd.Dispose()
             cmd = Nothing
