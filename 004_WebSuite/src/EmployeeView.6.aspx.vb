@@ -337,7 +337,7 @@ Partial Public Class Employee_EmployeeView
 
         Catch ex As Exception
         Finally
-            lreader_Settings.Close()
+            If lreader_Settings IsNot Nothing Then lreader_Settings.Close()
             lreader_Settings = Nothing
             lcmd_command.Dispose()
             lcmd_command = Nothing
@@ -366,7 +366,7 @@ Partial Public Class Employee_EmployeeView
             End While
         Catch ex As Exception
         Finally
-            lreader_Settings.Close()
+            If lreader_Settings IsNot Nothing Then lreader_Settings.Close()
             lreader_Settings = Nothing
             lcmd_command.Dispose()
             lcmd_command = Nothing
@@ -411,7 +411,7 @@ Partial Public Class Employee_EmployeeView
             End While
         Catch ex As Exception
         Finally
-            lreader_Settings.Close()
+            If lreader_Settings IsNot Nothing Then lreader_Settings.Close()
             lreader_Settings = Nothing
             lcmd_command.Dispose()
             lcmd_command = Nothing
