@@ -324,7 +324,7 @@ Partial Public Class Project
         Catch FSErrException As Exception
         Finally
 
-            dtrCLD_Proj.Close()
+            If dtrCLD_Proj IsNot Nothing Then dtrCLD_Proj.Close()
             dtrCLD_Proj = Nothing
 
             cmdCusLabelProject.Dispose()
