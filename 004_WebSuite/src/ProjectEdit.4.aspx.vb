@@ -172,7 +172,7 @@ Partial Public Class Project_ProjectEdit
         Catch ex As Exception
 
         Finally
-            oDR.Close()
+            If oDR IsNot Nothing Then oDR.Close()
             oDR = Nothing
             oCmd.Dispose()
             oCmd = Nothing
