@@ -273,7 +273,7 @@ Partial Public Class TC1_AJAX
             End While
         Catch ex As Exception
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             dr = Nothing
             cmd.Dispose()
             cmd = Nothing
