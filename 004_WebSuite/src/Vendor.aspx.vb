@@ -341,7 +341,7 @@ Partial Class Vendor_Vendor
         Catch ex As Exception
 
         Finally
-            dr_row.Close()
+            If dr_row IsNot Nothing Then dr_row.Close()
             dr_row = Nothing
             dbCommand.Dispose()
             dbCommand = Nothing
