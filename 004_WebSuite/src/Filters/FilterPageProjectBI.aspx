@@ -15,7 +15,7 @@
         <asp:LinkButton id="LinkReturn" runat="server" />
         <asp:LinkButton id="lnkSaveProjFilters" runat="server" />
         <asp:ImageButton id="cmdSaveProjFilters" runat="server" />
-        <asp:DataGrid id="gridProject" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowSorting="True">
+        <asp:DataGrid id="gridProject" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" PageSize="100" AllowSorting="True">
             <Columns>
                 <asp:TemplateColumn><HeaderTemplate><asp:CheckBox id="chkHeader" runat="server" /></HeaderTemplate><ItemTemplate><asp:CheckBox id="chkProj" runat="server" /></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="ProjectID" HeaderText="ID" SortExpression="ProjectID" />
