@@ -83,7 +83,7 @@ Partial Public Class Report_View
 
             End With
 
-            With crConnectionInfos.Item(0).Attributes
+            With crConnectionInfos.Item(il_idx).Attributes
                 If fs_ArchiveConnectString = "" Then
                     .Item("QE_DatabaseName") = Session("gs_InitialCatalog")
                 Else
