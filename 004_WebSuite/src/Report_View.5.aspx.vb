@@ -140,13 +140,13 @@ Partial Public Class Report_View
                 Case "ParentProjectID".ToUpper()
                     xTemp = "Parent Project ID"
                 Case "EmpOther1".ToUpper(), "EmpOther2".ToUpper(), "EmpOther3".ToUpper(), "EmpOther4".ToUpper(), "EmpOther5".ToUpper()
-                    ' The last character of the name is the number. For example, "EmpOther3" gives
+                    ' The last non-space character of the name is the number. For example, "EmpOther3" gives
                     ' "Employee Other 3".
-                    xTemp = "Employee Other " & FilterName.Substring(FilterName.Length - 1, 1)
+                    xTemp = "Employee Other " & FilterName.Trim.Substring(FilterName.Trim.Length - 1, 1)
                 Case "ClientOther1".ToUpper(), "ClientOther2".ToUpper(), "ClientOther3".ToUpper(), "ClientOther4".ToUpper(), "ClientOther5".ToUpper()
-                    xTemp = "Client Other " & FilterName.Substring(FilterName.Length - 1, 1)
+                    xTemp = "Client Other " & FilterName.Trim.Substring(FilterName.Trim.Length - 1, 1)
                 Case "ProjectOther1".ToUpper(), "ProjectOther2".ToUpper(), "ProjectOther3".ToUpper(), "ProjectOther4".ToUpper(), "ProjectOther5".ToUpper(), "ProjectOther6".ToUpper(), "ProjectOther7".ToUpper()
-                    xTemp = "Project Other " & FilterName.Substring(FilterName.Length - 1, 1)
+                    xTemp = "Project Other " & FilterName.Trim.Substring(FilterName.Trim.Length - 1, 1)
                 Case "PayMethod".ToUpper()
                     xTemp = "Payment Method"
                 Case "IsInActive".ToUpper()
