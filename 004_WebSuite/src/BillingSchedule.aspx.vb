@@ -1158,6 +1158,7 @@ Partial Public Class Billing_BillingSchedule
                 End If
             Else
                 strSort = e.SortExpression.ToString & " ASC"
+                Session("LastSortOrder_BS") = "ASC"
             End If
             Session("LastSortField_BS") = e.SortExpression.ToString
 
