@@ -839,6 +839,7 @@ Partial Public Class Client_ClientContact
                 End If
             Else
                 SortExpression = e.SortExpression.ToString & " ASC"
+                Session("fs_ClieConLastSortOrder") = "ASC"
             End If
             Session("ClieConSortField") = e.SortExpression.ToString
             'Setting the Search Textbox Text functionality
