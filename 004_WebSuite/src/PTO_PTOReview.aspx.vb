@@ -789,6 +789,7 @@ Partial Public Class PTO_PTOReview
             End If
         Else
             ls_sort_Ord = e.SortExpression.ToString & " ASC"
+            Me.ViewState("fs_LastSortOrder_PTO") = "ASC"
         End If
         Me.ViewState("fs_LastSortField_PTO") = e.SortExpression.ToString
         ls_sort_Ord = " ORDER BY " + ls_sort_Ord + ";"
