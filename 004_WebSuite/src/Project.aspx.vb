@@ -593,6 +593,7 @@ Partial Public Class Project
             End If
         Else
             strSortOrder = e.SortExpression.ToString() & " ASC"
+            Session("pfs_LastSortOrder") = "ASC"
         End If
 
         Session("ProjectSortField") = e.SortExpression.ToString()
