@@ -289,6 +289,7 @@ Partial Public Class Project_Assign
                 End If
             Else
                 pstrSortOrder = e.SortExpression.ToString + " ASC"
+                Session.Item("fs_AssignFSLastSortOrder") = "ASC"
             End If
             Session.Item("AssignFSSortField") = e.SortExpression.ToString
 
