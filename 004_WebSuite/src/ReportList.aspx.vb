@@ -671,6 +671,7 @@ Public Class ReportList
                 End If
             Else
                 OrderBy = e.SortExpression.ToString() & " ASC"
+                Session.Item("fs_ReportListLastSortOrder") = "ASC"
             End If
 
             Session.Item("fs_ReportListOrderBy") = " ORDER BY " & OrderBy
