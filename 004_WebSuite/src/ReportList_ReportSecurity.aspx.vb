@@ -110,6 +110,7 @@ Partial Class ReportList_ReportSecurity
             Else
                 '-- New column so default to ASC
                 fs_Temp = e.SortExpression.ToString & " ASC"
+                Session("fs_LastSortOrder_RepSecurity") = "ASC"
             End If
             '-- Store the last field sorted on
             Session("SortField_RepSecurity") = e.SortExpression.ToString
