@@ -159,6 +159,7 @@ Partial Public Class Reviewer
                 End If
             Else
                 l_SortString = e.SortExpression.ToString & " ASC"
+                ViewState("Reviewer_LastSortOrder") = "ASC"
             End If
 
             ViewState("ReviewerOrderBy") = " ORDER BY " & l_SortString
