@@ -1115,6 +1115,7 @@ Partial Class Vendor_Vendor
             End If
         Else
             ls_Temp = e.SortExpression.ToString() & " ASC"
+            Session("fs_EmpLastSortOrder") = "ASC"
         End If
         Session("EmpSortField") = e.SortExpression.ToString()
         ls_SortField = Session("EmpSortField")
