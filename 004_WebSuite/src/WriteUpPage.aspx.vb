@@ -500,6 +500,7 @@ Partial Public Class WriteUpPage
                 End If
             Else
                 lvSort = e.SortExpression.ToString & " ASC"
+                Session("WUDLastSortOrder") = "ASC"
             End If
             lvDataView = New DataView(CType(Session("BR_WUDTimeEntries"), DataTable))
             lvDataView.Sort = lvSort
