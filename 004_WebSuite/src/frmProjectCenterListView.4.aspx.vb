@@ -24,6 +24,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
             End If
         Else
             ls_SortOrder = e.SortExpression.ToString() & " ASC"
+            Session("projectcenterlist_LastSortOrder") = "ASC"
         End If
         Session("ProjectSortField") = e.SortExpression.ToString()
         ' The search box prompt follows the sort column. Any column not listed gets the generic
