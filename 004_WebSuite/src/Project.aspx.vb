@@ -198,6 +198,7 @@ Partial Public Class Project
             End If 'end of -If gb_SecurityOn = TRUE Then
 
         Catch myException As Exception
+            Session("giProject_SkipEmployeeControl") = False
         End Try
     End Sub
 
