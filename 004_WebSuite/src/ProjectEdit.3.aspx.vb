@@ -104,6 +104,7 @@ Partial Public Class Project_ProjectEdit
                 If strAccFlags(16) = 0 Then Session("Show_CostRelatedInfo") = False
             End If
         Catch ex As Exception
+            Session("giProject_SkipEmployeeControl") = False
         End Try
     End Sub
 #End Region
