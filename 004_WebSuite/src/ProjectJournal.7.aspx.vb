@@ -288,6 +288,7 @@ Partial Public Class ProjectJournal
                 End If
             End If
         Catch ex As Exception
+            Session("giProject_SkipEmployeeControl") = False
         End Try
     End Sub
 
