@@ -223,6 +223,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
                 End If
             End If
         Catch ex As Exception
+            Session("giProject_SkipEmployeeControl") = False
         End Try
     End Sub
     Private Sub fp_ImplementProjectSecurity()
