@@ -1475,6 +1475,7 @@ Partial Class ProjectCenter_frmprojcenterJournal
             End If
 
         Catch ex As Exception
+            Session("giProject_SkipEmployeeControl") = False
         End Try
     End Sub
     Protected Sub cmdLinkFile_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdLinkFile.Click
