@@ -48,6 +48,20 @@ Public Class EstimateTests
         Assert.DoesNotContain("value=""ES-1""", b.Html)
     End Sub
 
+    ' A line the data file refuses (its hours left blank) is not taken as saved: the error is shown and Save stays on.
+    <Fact>
+    Public Sub EstimateLineThatFailsToSaveSaysSo()
+        host.Sql("INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate) VALUES ('ES-G4', 'Failed line', 'Active', -1)")
+        Dim b = host.SignIn()
+        b.Get("Estimate/Estimate.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddEstimateId", "ddEstimateId", "ES-G4")
+        b.Post(Nothing, "__EVENTTARGET", "lnkAddNewAct")
+        b.Post(Nothing, "__EVENTTARGET", "txtact", "txtact", "GEN:VAC")
+        b.Post("cmdSave", "txtHrs", "", "txtRate", "100")
+        Assert.Contains("alert('", b.Html)
+        Assert.DoesNotContain("disabled", Regex.Match(b.Html, "<input[^>]*name=""cmdSave""[^>]*>").Value)
+    End Sub
+
     ' An activity typed in the browser brings its defaults when its box is left; the hours and rate typed over them are kept.
     <Fact>
     Public Sub EstimateLineTypedInTheBrowserKeepsItsHoursAndRate()
