@@ -158,6 +158,36 @@ Public Class SettingsAndHandlersTests
         End Try
     End Sub
 
+    ' A saved project that the ID of another holds (0G4P12 holds 0G4P1) ticks only its own box, so saving again keeps 0G4P1 out.
+    <Fact>
+    Public Sub ProjectFilterTicksOnlyTheSavedProjects()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('0G4P1', 'One', 'Active'), ('0G4P12', 'Twelve', 'Active') ON CONFLICT DO NOTHING;
+                  INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_SUPERVISOR_PROJ_FILTERS', '''0G4P12''') ON CONFLICT (ParamName) DO UPDATE SET ParamValue = EXCLUDED.ParamValue")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Filters/FilterPageProjectBI.aspx")
+            b.Post("cmdSaveProjFilters")
+            Assert.Equal("'0G4P12'", host.Sql("SELECT ParamValue FROM BQSTable WHERE ParamName = 'BQWS2009_SUPERVISOR_PROJ_FILTERS'"))
+        Finally
+            host.Sql("DELETE FROM BQSTable WHERE ParamName = 'BQWS2009_SUPERVISOR_PROJ_FILTERS'; DELETE FROM Project WHERE ProjectID LIKE '0G4P%'")
+        End Try
+    End Sub
+
+    ' Saving on the first page of 100, none ticked there, keeps as it was the project ticked on the second, which was not opened.
+    <Fact>
+    Public Sub ProjectFilterSavedOnOnePageKeepsTheOthers()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) SELECT '0G4Q' || lpad(i::text, 3, '0'), 'Paged', 'Active' FROM generate_series(1, 101) i ON CONFLICT DO NOTHING;
+                  INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_SUPERVISOR_PROJ_FILTERS', '''0G4Q101''') ON CONFLICT (ParamName) DO UPDATE SET ParamValue = EXCLUDED.ParamValue")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Filters/FilterPageProjectBI.aspx")
+            b.Post("cmdSaveProjFilters")
+            Assert.Equal("'0G4Q101'", host.Sql("SELECT ParamValue FROM BQSTable WHERE ParamName = 'BQWS2009_SUPERVISOR_PROJ_FILTERS'"))
+        Finally
+            host.Sql("DELETE FROM BQSTable WHERE ParamName = 'BQWS2009_SUPERVISOR_PROJ_FILTERS'; DELETE FROM Project WHERE ProjectID LIKE '0G4Q%'")
+        End Try
+    End Sub
+
     ' The project editor's employee filter pop-up: the employee ticked and saved there, once Return has closed it, is
     ' the only one of the two that the editor's manager box offers with Filters on.
     <Fact>
