@@ -217,12 +217,13 @@ Partial Public Class TimeExpense_SimpleTE
                 lds_EmpCheck = lcmd_EmpCheck.ExecuteReader()
 
                 ' The reader is closed before the same command runs again. The second query looks
-                ' for group-based budget rows, and any row it returns lets the entry through.
+                ' for the employee in the budget's groups, and any row it returns lets the entry through.
                 If Not lds_EmpCheck.Read() Then
                     lds_EmpCheck.Close()
                     ls_EmpQuery = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetActivity INNER JOIN EmployeeGroupDetail "
                     ls_EmpQuery = ls_EmpQuery & "ON BudgetActivity.EGID = EmployeeGroupDetail.EGID WHERE "
-                    ls_EmpQuery = ls_EmpQuery & "((BudgetActivity.BudgetID = '" & Replace(ls_BudgetID, "'", "''") & "'));"
+                    ls_EmpQuery = ls_EmpQuery & "((BudgetActivity.BudgetID = '" & Replace(ls_BudgetID, "'", "''") & "') AND "
+                    ls_EmpQuery = ls_EmpQuery & "(EmployeeGroupDetail.EmployeeID = '" & Replace(lo_TimeEntry.EmployeeID, "'", "''") & "'));"
 
                     lcmd_EmpCheck.CommandText = ls_EmpQuery
 
