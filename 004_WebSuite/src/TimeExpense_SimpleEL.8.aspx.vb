@@ -352,7 +352,8 @@ Partial Public Class TimeExpense_SimpleEL
 
                         lsBudgetSQL = "SELECT EmployeeGroupDetail.EmployeeID FROM BudgetExpense INNER JOIN EmployeeGroupDetail "
                         lsBudgetSQL = lsBudgetSQL & "ON BudgetExpense.EGID = EmployeeGroupDetail.EGID WHERE "
-                        lsBudgetSQL = lsBudgetSQL & "((BudgetExpense.BudgetID = '" & Replace(lsBudgetID, "'", "''") & "'));"
+                        lsBudgetSQL = lsBudgetSQL & "((BudgetExpense.BudgetID = '" & Replace(lsBudgetID, "'", "''") & "') AND "
+                        lsBudgetSQL = lsBudgetSQL & "(EmployeeGroupDetail.EmployeeID = '" & Replace(.EmployeeID, "'", "''") & "'));"
                         lcmd.CommandText = lsBudgetSQL
                         lreader = lcmd.ExecuteReader
 
