@@ -15,7 +15,7 @@ Partial Public Class TC1_AJAX
 
         gridTE.PageSize = ddRows.SelectedValue
 
-        If Not Page.Request.UrlReferrer.ToString.Contains("InvoiceDetails.aspx") Then
+        If Page.Request.UrlReferrer Is Nothing OrElse Not Page.Request.UrlReferrer.ToString.Contains("InvoiceDetails.aspx") Then
             If txtEmpProj.Text.Trim.Equals(String.Empty) Then
                 gridTE.Visible = False
                 txtMsg.Visible = True
@@ -232,8 +232,10 @@ Partial Public Class TC1_AJAX
         Dim sSQLTotals As String
         Dim sTotals As String
         Dim sBillableY As String
+        Dim sFrom As String = "TimeEntry "
+        If Request.QueryString("ShowTimeEntryDetails") <> "" Then sFrom = "TimeEntry INNER JOIN TransactionTable ON TimeEntry.TransactionID=TransactionTable.TransactionID "
         If Session("DoNotShowTotalsSys") = False Then
-            sSQLTotals = gf_ExecuteQueryScalar("SELECT SUM(aHours) FROM TimeEntry " & Session("TCSV_Where") & Session("gs_EmpFilter") & ";", Session("cnGlobal"))
+            sSQLTotals = gf_ExecuteQueryScalar("SELECT SUM(aHours) FROM " & sFrom & Session("TCSV_Where") & Session("gs_EmpFilter") & ";", Session("cnGlobal"))
             If sSQLTotals = "" Then
                 sSQLTotals = "0"
             End If
@@ -242,7 +244,7 @@ Partial Public Class TC1_AJAX
             lblTotHrs.Text = "Total Hours = " & FormatNumber(sSQLTotals, CInt(Session("No_Decimals")))
 
             sBillableY = ""
-            sBillableY = "SELECT SUM(aHours) FROM TimeEntry " & Session("TCSV_Where") & Session("gs_EmpFilter") & " "
+            sBillableY = "SELECT SUM(aHours) FROM " & sFrom & Session("TCSV_Where") & Session("gs_EmpFilter") & " "
             sBillableY += "AND (TEBill = -1);"
 
             sTotals = gf_ExecuteQueryScalar(sBillableY, Session("cnGlobal"))
@@ -262,7 +264,7 @@ Partial Public Class TC1_AJAX
                 lblBillableHours.Text = "Billable Hours = " & sTotals
             End If
 
-            sBillableY = "SELECT SUM(aHours) FROM TimeEntry " & Session("TCSV_Where") & Session("gs_EmpFilter") & " "
+            sBillableY = "SELECT SUM(aHours) FROM " & sFrom & Session("TCSV_Where") & Session("gs_EmpFilter") & " "
             sBillableY += "AND (TEBill = 0);"
 
             sTotals = gf_ExecuteQueryScalar(sBillableY, Session("cnGlobal"))
