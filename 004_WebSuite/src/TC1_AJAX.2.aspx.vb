@@ -358,7 +358,7 @@ Partial Public Class TC1_AJAX
                 End If
 
                 ' Arriving from InvoiceDetails.aspx forces the project view before the refresh.
-                If Me.Page.Request.UrlReferrer.ToString().Contains("InvoiceDetails.aspx") Then
+                If Me.Page.Request.UrlReferrer IsNot Nothing AndAlso Me.Page.Request.UrlReferrer.ToString().Contains("InvoiceDetails.aspx") Then
                     ViewState("CalledFromInvoiceDetails") = True
                     cmbViewBy.SelectedIndex = 1
                 End If
