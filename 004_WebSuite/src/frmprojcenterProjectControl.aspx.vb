@@ -75,7 +75,7 @@ Public Class ProjectCenter_frmprojcenterProjectControl
         ' On return from the reassignment page, a startup script asks the parent frame to select
         ' the tab matching the remembered view. The page must be hosted in a frame whose parent
         ' defines pageLoadfromTabs.
-        If (Me.Page.Request.UrlReferrer.ToString().Contains("Re-AssignEmployee.aspx")) Then
+        If Me.Page.Request.UrlReferrer IsNot Nothing AndAlso Me.Page.Request.UrlReferrer.ToString().Contains("Re-AssignEmployee.aspx") Then
             If (Session("ViewBYAssign") = Session("gs_Project_CusLabels_0")) Then
                 Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Change tab", "<script language=Javascript>parent.pageLoadfromTabs(null, 'ts_management', 'Project Control', 'tab_projectcontrol');</script>")
             Else
