@@ -141,7 +141,7 @@ Partial Public Class ServiceFeeSchedule
 
                 If Request.QueryString("FSID") IsNot Nothing Then
 
-                    If Request.QueryString("FSID") <> "" Then
+                    If Request.QueryString("FSID") <> "" AndAlso FSID.Items.FindByValue(Request.QueryString("FSID")) IsNot Nothing Then
 
                         FSID.SelectedValue = Request.QueryString("FSID")
                         FSID_SelectedIndexChanged(Nothing, Nothing)
@@ -2177,8 +2177,8 @@ Partial Public Class ServiceFeeSchedule
                 If ff_CheckInActiveScheduleID() = False Then
                     cmdAssign.Enabled = ViewState.Item("SFS_Assign")
                     LnkAssign.Enabled = ViewState.Item("SFS_Assign")
-                    cmdAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=SFS&SchdlID=" & FSID.SelectedItem.Text & "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
-                    If cmdAssign.Enabled = True Then LnkAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=SFS&SchdlID=" & FSID.SelectedItem.Text & "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
+                    cmdAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=SFS&SchdlID=" & Server.UrlEncode(FSID.SelectedItem.Text) & "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
+                    If cmdAssign.Enabled = True Then LnkAssign.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/Assign.aspx?VWBY=SFS&SchdlID=" & Server.UrlEncode(FSID.SelectedItem.Text) & "','Assign','status=0,top=70,left=70,toolbar=0,height=410,scrollbars=1,resizable=1,width=840');Nwnd.focus();return false;")
                     cmdAssign.ToolTip = "Assign Service Fee Schedule"
                 Else
                     cmdAssign.Attributes.Remove("onclick")
