@@ -76,7 +76,7 @@ Partial Public Class TC1_AJAX
         ' empty, and the user is sent to choose it.
         If Session("gi_ShowSubmitOptionsWhenSubmittingTime") = False Then
             sSubmitToList = gf_ExecuteQueryScalar("SELECT SubmitTo FROM Employee WHERE EmployeeID = '" & Replace(sSubmitEmp, "'", "''") & "';", Session("cnGlobal"))
-            If sSubmitToList <> "" And sSubmitToList <> "0" Then
+            If sSubmitToList <> "" Then
                 Select Case sSubmitToList
                     Case "1"
                         sSubmitToList = "CM"
