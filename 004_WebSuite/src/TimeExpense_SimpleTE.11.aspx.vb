@@ -83,7 +83,7 @@ Partial Public Class TimeExpense_SimpleTE
         If Session("gi_ShowSubmitOptionsWhenSubmittingTime") = False Then
 
             p_strEmpManager = gf_ExecuteQueryScalar("SELECT SubmitTo FROM Employee WHERE EmployeeID = '" & Replace(l_strEmployeeID, "'", "''") & "';", Session("cnGlobal"))
-            If p_strEmpManager <> "" And p_strEmpManager <> "0" Then
+            If p_strEmpManager <> "" Then
                 Select Case p_strEmpManager
                     Case "1"
                         p_strEmpManager = "CM"
