@@ -278,4 +278,17 @@ Public Class PurchasingAndCodesTests
         b.Get("FeeSchedule/ExpenseFeeSchedule.aspx?FSExpID=TEFS")
         Assert.Matches("(?s)<td>TV9</td>.*?<td>PX:MAT</td>.*?0\.65", b.Html)
     End Sub
+
+    ' Sorted by cost, the grid no longer follows the schedule's stored order: Delete takes the row it is clicked on.
+    <Fact>
+    Public Sub ExpenseFeeScheduleDeletesTheRowClickedInASortedGrid()
+        host.Sql("INSERT INTO FeeScheduleExp (FSExpID, FSName, Status) VALUES ('TEFSG2', 'Sorted G2', 'Active');" &
+                 "INSERT INTO FeeScheduleDetailExp (FSCounter, FSExpID, EmployeeID, ExpID, ExpCost, PriorityNumber) VALUES " &
+                 "(gen_random_uuid(), 'TEFSG2', 'G2A', 'PX:MAT', 2, 1), (gen_random_uuid(), 'TEFSG2', 'G2B', 'PX:MAT', 1, 2);")
+        Dim b = host.SignIn()
+        b.Get("FeeSchedule/ExpenseFeeSchedule.aspx?FSExpID=TEFSG2")
+        Click(b, Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">ExpCost<").Groups(1).Value)
+        b.Post(RowControl(b, "grdExpenseFeeSchedule", "imgDeleteButton"))
+        Assert.Equal("G2A", host.Sql("SELECT string_agg(EmployeeID, '|') FROM FeeScheduleDetailExp WHERE FSExpID = 'TEFSG2'"))
+    End Sub
 End Class
