@@ -18,6 +18,8 @@ Public Class TimeExpenseTests
                  "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, DefaultGroupID) VALUES ('TE:DES', 'TE', 'DES', 'Design', -1, 'ALL');" &
                  "INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, DefaultGroupID) VALUES ('TE:MIL', 'TE', 'MIL', 'Mileage', -1, 0.5, 'ALL');" &
                  "INSERT INTO Expense (ExpID, ExpCode, ExpSub, ExpDescription, ExpBillable, ExpCost, ExpMarkup, Tax1_Rate, PurchaseTaxRate, Reimbursable, DefaultGroupID) VALUES ('TE:HOT', 'TE', 'HOT', 'Hotel', -1, 20, 20, 10, 25, -1, 'ALL');" &
+                 "INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectConType, BudgetID, Use_EmpfromBudgetOnly) VALUES ('TEPG2', 'TEC1', 'Budget staff', 'Active', 'Hourly', 'BG2', -1);" &
+                 "INSERT INTO BudgetExpense (BEID, BudgetID, EGID) VALUES (gen_random_uuid(), 'BG2', 'EGG2'); INSERT INTO EmployeeGroupDetail (EGDetailID, EGID, EmployeeID) VALUES (gen_random_uuid(), 'EGG2', 'G2OTHER');" &
                  "DO $$ DECLARE t text; c text; BEGIN FOR t, c IN SELECT table_name, column_name FROM information_schema.columns " &
                  "WHERE table_name IN ('client', 'project', 'activity', 'expense') AND data_type IN ('smallint', 'integer', 'numeric', 'double precision') LOOP " &
                  "EXECUTE format('UPDATE %I SET %I = 0 WHERE %I IS NULL', t, c, c); END LOOP; END $$;")
@@ -118,6 +120,16 @@ Public Class TimeExpenseTests
         b.Post(Nothing, "__EVENTTARGET", Row(b, "gridEL", "Site trip") & "$ctl00")
         b.Post("cmdDelete")
         Assert.Equal(0, RowCount(b, "Site trip"))
+    End Sub
+
+    ' A project open only to its budget's staff takes no entry from an employee in none of the budget's groups.
+    <Fact>
+    Public Sub ExpenseLogRefusesAnEmployeeOutsideTheBudgetGroups()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/EL1.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "TEPG2", "txtExpense", "TE:MIL", "txtUnits", "10", "txtCost", "0.5", "txtForeignCost", "0.5", "txtELDescription", "Unbudgeted trip")
+        Assert.Equal("0", host.Sql("SELECT COUNT(*) FROM ExpenseLog WHERE ELDescription = 'Unbudgeted trip'"))
     End Sub
 
     ''' <summary>A new entry in the browser of the expense log (or the screen of the frame's tab given), for SUPERVISOR and project TEP1.</summary>
