@@ -688,6 +688,7 @@ Partial Class Employee_Employee
             End If
         Else
             ls_SortDir = e.SortExpression.ToString + " ASC"
+            Session("fs_EmpLastSortOrder") = "ASC"
         End If
 
         Session("EmpSortField") = e.SortExpression.ToString
