@@ -11,8 +11,8 @@ Partial Public Class ExpenseCodes
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.EditItem Or e.Item.ItemType = ListItemType.SelectedItem Or e.Item.ItemType = ListItemType.AlternatingItem Then
             ' Cells(1) holds the record key passed to SaveSelectedIds. The last argument is false
             ' for a click and true for a hover.
-            e.Item.Attributes.Add("onclick", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), System.Web.UI.WebControls.Image).ClientID & "','" & e.Item.Cells(1).Text & "',event,false);")
-            e.Item.Attributes.Add("onmouseover", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), System.Web.UI.WebControls.Image).ClientID & "','" & e.Item.Cells(1).Text & "',event,true);")
+            e.Item.Attributes.Add("onclick", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), System.Web.UI.WebControls.Image).ClientID & "','" & System.Web.HttpUtility.JavaScriptStringEncode(e.Item.Cells(1).Text) & "',event,false);")
+            e.Item.Attributes.Add("onmouseover", "javascript:SaveSelectedIds('" & CType(e.Item.FindControl("imgDeleteButton"), System.Web.UI.WebControls.Image).ClientID & "','" & System.Web.HttpUtility.JavaScriptStringEncode(e.Item.Cells(1).Text) & "',event,true);")
             e.Item.Style("cursor") = "hand"
             e.Item.ToolTip = "Click to select multiple rows or use CTRL+hover to select rows in a sequence"
 
