@@ -221,12 +221,13 @@ Public Class ManualInvoiceTests
         End Try
     End Function
 
-    ' A budget line with no tax rates is not taxed at the rate of the line before it.
+    ' A budget line with no tax rates is not taxed at the rate of the line before it; the total counts the tax.
     <Fact>
     Public Sub BudgetLineWithoutTaxRatesIsNotTaxedOnTheManualInvoice()
         Dim b = InvoiceFromBudget("ZMIG8B", "ZZG8-BUD", "0", "(gen_random_uuid(), 'ZZG8-BUD', 'GEN:ADMIN', 'ALL', '', 1, 100, 50, 'Taxed line', 10, 0, 0),
             (gen_random_uuid(), 'ZZG8-BUD', 'GEN:ADMIN', 'ALL', '', 2, 100, 50, 'Untaxed line', NULL, NULL, NULL);")
         Assert.Contains("value=""$10.00"" name=""txtServiceTaxAmt""", b.Html)
+        Assert.Contains("value=""$310.00"" name=""lblTotal""", b.Html)
     End Sub
 
     ' An estimate fills the invoice with its lines, and the bill-to box shows the client's name as stored.

@@ -316,7 +316,7 @@ Partial Public Class ManualInvoice
             dc_Subtotal = 0
         End If
 
-        If lblTax.Text <> "" Then
+        If lblTaxTot.Text <> "" Then
             dc_TaxTot = FormatNumber(CDec(lblTaxTot.Text), gs_DecimalPlacesForAmounts, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
         Else
             dc_TaxTot = 0
