@@ -586,7 +586,7 @@ Partial Public Class br
                     If dsNew2.Tables!PTE.Rows.Count > 0 Then
                         '-----------------Service Info------------
                         '---I did strange things with the join so that I could use a "where all columns are null or zero condition"
-                        drBill2 = dsNew2.Tables!PTE.Select("ProjectID = '" & strProjId & "'")
+                        drBill2 = dsNew2.Tables!PTE.Select("ProjectID = '" & strProjId.Replace("'", "''") & "'")
                         If drBill2.Length > 0 Then
                             NewProject2 = True    'NEw Project Found
                             intVCount = intVCount + 1    'Instantly increments Row determining variable
@@ -640,7 +640,7 @@ Partial Public Class br
 
                     '<---------------------Expense Info----------------->
                     If dsNew2.Tables!PEL.Rows.Count <> 0 Then
-                        drBill2 = dsNew2.Tables!PEL.Select("ProjectID = '" & strProjId & "'")
+                        drBill2 = dsNew2.Tables!PEL.Select("ProjectID = '" & strProjId.Replace("'", "''") & "'")
                         If drBill2.Length > 0 Then
                             If Not NewProject2 Then
                                 intVCount = intVCount + 1
@@ -678,7 +678,7 @@ Partial Public Class br
                     If dsNew2.Tables!VTE.Rows.Count > 0 Then
                         'REV024------------------
                         '---I did strange things with the join so that I could use a "where all columns are null or zero condition"
-                        drBill2 = dsNew2.Tables!VTE.Select("ProjectID = '" & strProjId & "'")
+                        drBill2 = dsNew2.Tables!VTE.Select("ProjectID = '" & strProjId.Replace("'", "''") & "'")
                         If drBill2.Length > 0 Then
                             If Not IsDBNull(drBill2(0)!VenAmtBillable) Then
                                 If Not IsDBNull(drBill2(0)!VenServiceAmt) Then
@@ -697,7 +697,7 @@ Partial Public Class br
 
                     '<-------------------Vendor Expense Amount-------------->
                     If dsNew2.Tables!VEL.Rows.Count <> 0 Then
-                        drBill2 = dsNew2.Tables!VEL.Select("ProjectID = '" & strProjId & "'")
+                        drBill2 = dsNew2.Tables!VEL.Select("ProjectID = '" & strProjId.Replace("'", "''") & "'")
                         If drBill2.Length > 0 Then
                             If Not IsDBNull(drBill2(0)!VenExp) Then
                                 If Not IsDBNull(drBill2(0)!VenExpAmt) Then
@@ -775,7 +775,7 @@ Partial Public Class br
                     fs_WUD(intVCount) = "1"
 
                     If dsNew2.Tables!Pay.Rows.Count <> 0 Then
-                        drBill2 = dsNew2.Tables!Pay.Select("ProjectID = '" & strProjId & "'")
+                        drBill2 = dsNew2.Tables!Pay.Select("ProjectID = '" & strProjId.Replace("'", "''") & "'")
                         If drBill2.Length > 0 Then
                             If Not IsDBNull(drBill2(0)!RetPayAmt) Then
                                 fs_RetPaid(intVCount) = CStr(drBill2(0)!RetPayAmt)
@@ -788,7 +788,7 @@ Partial Public Class br
                     End If
 
                     If dsNew2.Tables!Transac.Rows.Count <> 0 Then
-                        drBill2 = dsNew2.Tables!Transac.Select("ProjectID = '" & strProjId & "'")
+                        drBill2 = dsNew2.Tables!Transac.Select("ProjectID = '" & strProjId.Replace("'", "''") & "'")
                         If drBill2.Length > 0 Then
                             ' Change Start  20110609
                             If Not IsDBNull(drBill2(0)!RetAmtApplied) Then
@@ -1209,7 +1209,7 @@ Partial Public Class br
                     strCommand2 = "SELECT FixedFee FROM Project WHERE ProjectID = '" & fs_ProjID(intVCount) & "'"
                     fs_ProjectFixedFee(intVCount) = gf_ExecuteQueryScalar(strCommand2, CType(Session("cnGlobal"), OleDbConnection))
                     If dsNew2.Tables!PTran.Rows.Count <> 0 Then
-                        drBill2 = dsNew2.Tables!PTran.Select("ProjID = '" & strProjId & "'")
+                        drBill2 = dsNew2.Tables!PTran.Select("ProjID = '" & strProjId.Replace("'", "''") & "'")
                         If drBill2.Length > 0 Then
                             If Not IsDBNull(drBill2(0)!FixedFeeToDate) Then
                                 fs_fixedFeeToDate(intVCount) = drBill2(0)!FixedFeeToDate
@@ -1231,7 +1231,7 @@ Partial Public Class br
                 fs_MaxRetainageAmt(intVCount) = gf_ExecuteQueryScalar(strCommand2, CType(Session("cnGlobal"), OleDbConnection))
 
                 If dsNew2.Tables!PTran.Rows.Count <> 0 Then
-                    drBill2 = dsNew2.Tables!PTran.Select("ProjID = '" & strProjId & "'")
+                    drBill2 = dsNew2.Tables!PTran.Select("ProjID = '" & strProjId.Replace("'", "''") & "'")
                     If drBill2.Length > 0 Then
                         If Not IsDBNull(drBill2(0)!RetainageAmountToDate) Then
                             fs_retainageTillDate(intVCount) = drBill2(0)!RetainageAmountToDate
