@@ -343,7 +343,7 @@ Partial Public Class ProjectHistory
 
             grdProjectHistory.DataSource = Nothing
             fp_MakeGridColumns(_dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder"))
-            _dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder").DefaultView.RowFilter = "ProjectID='" & Session("ProjectID").ToString.Trim & "'"
+            _dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder").DefaultView.RowFilter = "ProjectID='" & Session("ProjectID").ToString.Trim.Replace("'", "''") & "'"
             Session("TotAmt") = 0
 
             If Not _dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder") Is Nothing Then
@@ -362,7 +362,7 @@ Partial Public Class ProjectHistory
                     End If
                     fb_toggle = Not fb_toggle
                 End If
-                dv.RowFilter = "ProjectID='" & Session("ProjectID").ToString.Trim & "'"
+                dv.RowFilter = "ProjectID='" & Session("ProjectID").ToString.Trim.Replace("'", "''") & "'"
                 grdProjectHistory.DataSource = dv
                 grdProjectHistory.DataBind()
             End If
@@ -372,7 +372,7 @@ Partial Public Class ProjectHistory
 
             grdProjectHistory.DataSource = Nothing
             fp_MakeGridColumns(_dsVendorBillsAndPruchaseOrder.Tables("VendorBills"))
-            _dsVendorBillsAndPruchaseOrder.Tables("VendorBills").DefaultView.RowFilter = "ProjectID='" & Session("ProjectID").ToString.Trim & "'"
+            _dsVendorBillsAndPruchaseOrder.Tables("VendorBills").DefaultView.RowFilter = "ProjectID='" & Session("ProjectID").ToString.Trim.Replace("'", "''") & "'"
             Session("TotAmt") = 0
 
             If Not _dsVendorBillsAndPruchaseOrder.Tables("VendorBills") Is Nothing Then
@@ -391,7 +391,7 @@ Partial Public Class ProjectHistory
                     End If
                     fb_toggle = Not fb_toggle
                 End If
-                dv.RowFilter = "ProjectID='" & Session("ProjectID").ToString.Trim & "'"
+                dv.RowFilter = "ProjectID='" & Session("ProjectID").ToString.Trim.Replace("'", "''") & "'"
                 grdProjectHistory.DataSource = dv
                 grdProjectHistory.DataBind()
             End If
@@ -495,7 +495,7 @@ Partial Public Class ProjectHistory
             dr_New("Units") = 0
             dr_New("Amount") = 0
 
-            For Each dr_PODetail As DataRow In _dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder").Select("ProjectID='" & dr_NoDup("ProjectID").ToString & "' AND PONumber='" & dr_NoDup("PONumber").ToString + "'")
+            For Each dr_PODetail As DataRow In _dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder").Select("ProjectID='" & dr_NoDup("ProjectID").ToString.Replace("'", "''") & "' AND PONumber='" & dr_NoDup("PONumber").ToString.Replace("'", "''") + "'")
 
                 ' The lines are summed. For example, lines of 5 units with 2 received and 3 units
                 ' with 3 received give 8 units and 5 received, which is Partially Received.
