@@ -347,7 +347,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
             GetVendorBillsAndPurchaseOrders()
             grdProjectHistory.DataSource = Nothing
             fp_MakeGridColumns(_dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder"))
-            _dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder").DefaultView.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim & "'"
+            _dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder").DefaultView.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim.Replace("'", "''") & "'"
             Session("TotAmt_projcenter") = 0
             If Not _dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder") Is Nothing Then
                 Dim nvx As New DataView(_dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder"))
@@ -364,7 +364,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
                 End If
                 ' The rows are already limited to the project by the queries. The filter compares
                 ' against the trimmed session ID.
-                nvx.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim & "'"
+                nvx.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim.Replace("'", "''") & "'"
                 grdProjectHistory.DataSource = nvx
                 grdProjectHistory.DataBind()
             End If
@@ -373,7 +373,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
             GetVendorBillsAndPurchaseOrders()
             grdProjectHistory.DataSource = Nothing
             fp_MakeGridColumns(_dsVendorBillsAndPruchaseOrder.Tables("VendorBills"))
-            _dsVendorBillsAndPruchaseOrder.Tables("VendorBills").DefaultView.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim & "'"
+            _dsVendorBillsAndPruchaseOrder.Tables("VendorBills").DefaultView.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim.Replace("'", "''") & "'"
             Session("TotAmt_projcenter") = 0
             If Not _dsVendorBillsAndPruchaseOrder.Tables("VendorBills") Is Nothing Then
                 Dim nvx As New DataView(_dsVendorBillsAndPruchaseOrder.Tables("VendorBills"))
@@ -388,7 +388,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
                     fb_toggle = Not fb_toggle
 
                 End If
-                nvx.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim & "'"
+                nvx.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim.Replace("'", "''") & "'"
                 grdProjectHistory.DataSource = nvx
                 grdProjectHistory.DataBind()
             End If
@@ -499,7 +499,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
             lav_nr_received_h("UR") = 0
             lav_nr_received_h("Units") = 0
             lav_nr_received_h("Amount") = 0
-            For Each lav_dr In _dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder").Select("ProjectID='" & lav_dr_h("ProjectID").ToString & "' AND PONumber='" & lav_dr_h("PONumber").ToString & "'")
+            For Each lav_dr In _dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder").Select("ProjectID='" & lav_dr_h("ProjectID").ToString.Replace("'", "''") & "' AND PONumber='" & lav_dr_h("PONumber").ToString.Replace("'", "''") & "'")
 
 
                 lav_nr_received_h("Units") = lav_nr_received_h("Units") + Decimal.Parse(lav_dr("Units").ToString)
@@ -822,7 +822,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
             GetVendorBillsAndPurchaseOrders()
             grdProjectHistory.DataSource = Nothing
             fp_MakeGridColumns(_dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder"))
-            _dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder").DefaultView.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim & "'"
+            _dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder").DefaultView.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim.Replace("'", "''") & "'"
             Session("TotAmt_projcenter") = 0
             If Not _dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder") Is Nothing Then
                 Dim nvx As New DataView(_dsVendorBillsAndPruchaseOrder.Tables("PurchaseOrder"))
@@ -837,7 +837,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
                     fb_toggle = Not fb_toggle
 
                 End If
-                nvx.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim & "'"
+                nvx.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim.Replace("'", "''") & "'"
                 grdProjectHistory.DataSource = nvx
                 grdProjectHistory.DataBind()
             End If
@@ -846,7 +846,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
             GetVendorBillsAndPurchaseOrders()
             grdProjectHistory.DataSource = Nothing
             fp_MakeGridColumns(_dsVendorBillsAndPruchaseOrder.Tables("VendorBills"))
-            _dsVendorBillsAndPruchaseOrder.Tables("VendorBills").DefaultView.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim & "'"
+            _dsVendorBillsAndPruchaseOrder.Tables("VendorBills").DefaultView.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim.Replace("'", "''") & "'"
             Session("TotAmt_projcenter") = 0
             If Not _dsVendorBillsAndPruchaseOrder.Tables("VendorBills") Is Nothing Then
                 Dim nvx As New DataView(_dsVendorBillsAndPruchaseOrder.Tables("VendorBills"))
@@ -861,7 +861,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
                     fb_toggle = Not fb_toggle
 
                 End If
-                nvx.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim & "'"
+                nvx.RowFilter = "ProjectID='" & Session("ProjectID_projcenter").ToString.Trim.Replace("'", "''") & "'"
                 grdProjectHistory.DataSource = nvx
                 grdProjectHistory.DataBind()
             End If
