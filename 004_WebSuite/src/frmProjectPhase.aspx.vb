@@ -50,7 +50,7 @@ Partial Public Class Project_frmProjectPhase
         fp_DefaultValue()
         ' The parent row comes from the ProjectID in session. If no row matches, drproj(0) throws
         ' here and the page does not load.
-        Dim drproj() As DataRow = dsProjectPhase.Tables("ProjectPhase").Select("ProjectID ='" & Session.Item("ProjectID").ToString.Trim & "'")
+        Dim drproj() As DataRow = dsProjectPhase.Tables("ProjectPhase").Select("ProjectID ='" & Session.Item("ProjectID").ToString.Trim.Replace("'", "''") & "'")
         drProjectPhase = drproj(0)
         ' A fresh detached row is made on each request. It joins the table only at 683, during a
         ' save.
