@@ -315,7 +315,7 @@ Partial Class TimeExpense_SimpleEL
                                     rowNew("ELDescription") = dtTable.Rows(liCount).Item("MaxofELDescription") & ""
 
                                     If IsExpenseIDValid(rowNew("ExpID")) = True And IsProjectIDValid(rowNew("ProjectID")) = True Then
-                                        drArray = dtNew.Select("ProjectID = '" & rowNew("ProjectID") & "' AND ExpID = '" & rowNew("ExpID") & "' AND ELDescription = '" & mdlGProc.gf_CleanString(rowNew("ELDescription")) & "'")
+                                        drArray = dtNew.Select("ProjectID = '" & mdlGProc.gf_CleanString(rowNew("ProjectID")) & "' AND ExpID = '" & mdlGProc.gf_CleanString(rowNew("ExpID")) & "' AND ELDescription = '" & mdlGProc.gf_CleanString(rowNew("ELDescription")) & "'")
 
                                         If drArray.Length = 0 Then
                                             dtNew.Rows.Add(rowNew)
