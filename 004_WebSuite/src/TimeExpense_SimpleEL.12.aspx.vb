@@ -270,7 +270,7 @@ Partial Public Class TimeExpense_SimpleEL
         Dim rows() As DataRow
 
         Try
-            rows = CType(Session("ELSTProjectTableAJAX"), DataTable).Select("ID LIKE '" & pProjID & "%'")
+            rows = CType(Session("ELSTProjectTableAJAX"), DataTable).Select("ID LIKE '" & Replace(pProjID, "'", "''") & "%'")
             If Not rows Is Nothing AndAlso rows.Length > 0 Then
                 Return True
             Else
