@@ -334,10 +334,8 @@ Partial Public Class TimeExpense_SimpleTE
 
                                         If IsActivityIDValid(dtchildrow("ActivityID")) And IsProjectIDValid(dtchildrow("ProjectID")) Then
 
-                                            ' Recent groups already on the sheet are skipped. Only
-                                            ' TEDescription goes through gf_CleanString before it
-                                            ' is quoted into the filter.
-                                            lr_FoundRows = f_dtNew.Select("ProjectID = '" & dtchildrow("ProjectID") & "' AND ActivityID = '" & dtchildrow("ActivityID") & "' AND TEDescription = '" & gf_CleanString(dtchildrow("TEDescription")) & "'")
+                                            ' Recent groups already on the sheet are skipped.
+                                            lr_FoundRows = f_dtNew.Select("ProjectID = '" & gf_CleanString(dtchildrow("ProjectID")) & "' AND ActivityID = '" & gf_CleanString(dtchildrow("ActivityID")) & "' AND TEDescription = '" & gf_CleanString(dtchildrow("TEDescription")) & "'")
                                             If lr_FoundRows.Length = 0 Then
                                                 f_dtNew.Rows.Add(dtchildrow)
                                                 li_templateRowCount = li_templateRowCount - dt_TimeSimple.Rows.Count - 1
