@@ -331,7 +331,7 @@ Partial Public Class TimeExpense_SimpleTE
             Dim ls_ProjectControlOff As String
 
 
-            ls_ProjectControlOff = lo_TimeEntry.ProjectTable.Select("ProjectID='" & pProject & "'")(0).Item("ProjectControlOff") & ""
+            ls_ProjectControlOff = lo_TimeEntry.ProjectTable.Select("ProjectID='" & Replace(pProject, "'", "''") & "'")(0).Item("ProjectControlOff") & ""
 
             ' Unless the employee control is skipped, billability comes from EmployeeControl for
             ' the logged-in user (gs_UserID), not for pEmployee. Otherwise ProjectControl is used,
