@@ -191,7 +191,7 @@ Public Class Project
                         If dtHigh IsNot Nothing And dtHigh.Rows.Count > 0 Then
                             For Each drLow In dtProjectLow.Rows
                                 Dim strProjID As String = drLow("ProjectID")
-                                Dim dr() As DataRow = dtHigh.Select("ProjectID ='" & strProjID & "'")
+                                Dim dr() As DataRow = dtHigh.Select("ProjectID ='" & Replace(strProjID, "'", "''") & "'")
                                 If (dr IsNot Nothing) AndAlso (dr.Length > 0) Then
                                     drHigh = dr(0)
                                     drHigh("IsTEProj") = 1
@@ -225,7 +225,7 @@ Public Class Project
                         If dtHigh IsNot Nothing And dtHigh.Rows.Count > 0 Then
                             For Each drLow In dtProjectLow.Rows
                                 Dim strProjID As String = drLow("ProjectID")
-                                Dim dr() As DataRow = dtHigh.Select("ProjectID ='" & strProjID & "'")
+                                Dim dr() As DataRow = dtHigh.Select("ProjectID ='" & Replace(strProjID, "'", "''") & "'")
                                 If (dr IsNot Nothing) AndAlso (dr.Length > 0) Then
                                     drHigh = dr(0)
                                     drHigh("IsELProj") = 1
