@@ -1567,7 +1567,7 @@ Namespace BQExpenseLog
                             ls_TotalBill = ls_TotalBill
                     End Select
                 End If
-                ldr_Projects = lds_Exp.Tables("Proj").Select("ProjectID = '" & _ProjectID & "'")
+                ldr_Projects = lds_Exp.Tables("Proj").Select("ProjectID = '" & Replace(_ProjectID, "'", "''") & "'")
                 If ldr_Projects.Length > 0 Then
                     ldr_Projects(0).BeginEdit()
                     ldr_Projects(0)("calc_TotNonReimbExpCost") = ls_NonReimbEXPTotal
