@@ -82,6 +82,19 @@ Public Class ProjectsTests
     End Sub
 
     <Fact>
+    Public Sub PhaseIsAddedToAProjectWhoseIdHasAnApostrophe()
+        Dim b = WithProject("G9O'Brien")
+        Try
+            b.Get("Project/frmProjectPhase.aspx")
+            b.Post("cmdSave", "txtProjPhase", "PH1", "txtProjName", "First phase", "cmbContractType", "Hourly")
+            Assert.Equal("First phase", Field(b, "G9O'Brien:PH1", "txtName", 2))
+        Finally
+            ' The project list counts each project's phases by a query that such an ID breaks.
+            host.Sql("DELETE FROM Project WHERE ProjectID LIKE 'G9O''Brien:%'; DELETE FROM ProjectGroupDetail WHERE ProjectID LIKE 'G9O''Brien:%'; DELETE FROM Client WHERE ClientID = 'CG9O''Brien';")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DuplicateIdAndProjectWithPhasesAreRefused()
         Dim b = WithProject("DUP1", "First")
         b = WithProject("DUP1", "Second")
