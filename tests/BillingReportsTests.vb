@@ -254,6 +254,92 @@ Public Class BillingReportsTests
         Assert.Equal("0", host.Sql("SELECT COUNT(*) FROM TransactionTable WHERE TransactionInvNum = '1001'"))
         Assert.Equal("N|", host.Sql("SELECT TEBillStatus || '|' || COALESCE(TransactionID::text, '') FROM TimeEntry WHERE TEID = '21111111-2222-3333-4444-555555555555'"))
     End Sub
+    ' A project on two transactions of one invoice: the invoice's picker of linked files lists each of the project's two files once.
+    <Fact>
+    Public Sub InvoiceFilePickerListsEachProjectFileOnce()
+        SeedInvoice()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectStatus, Email_Invoice) VALUES ('PG5', 'G5 survey', 'ACME', 'Hourly', 'Active', 0) ON CONFLICT DO NOTHING;
+             INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt,
+                 TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
+               VALUES ('15111111-2222-3333-4444-555555555555', 'PG5', 'ACME', 'G5001', now(), now(), 300, 300, 0, 'Y', 'Y', 0, 0, 0, 0, 'SUPERVISOR'),
+                      ('15211111-2222-3333-4444-555555555555', 'PG5', 'ACME', 'G5001', now(), now(), 200, 200, 0, 'Y', 'Y', 0, 0, 0, 0, 'SUPERVISOR');
+             INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, LastUpdated, EmployeeID)
+               VALUES ('15311111-2222-3333-4444-555555555555', 'PG5', 3, '/tmp/g5plan.txt', 'File: g5plan.txt', now(), 'SUPERVISOR'),
+                      ('15411111-2222-3333-4444-555555555555', 'PG5', 3, '/tmp/g5cost.txt', 'File: g5cost.txt', now(), 'SUPERVISOR');")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/InvReview.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+            Dim row = Text.RegularExpressions.Regex.Match(Text.RegularExpressions.Regex.Match(b.Html, "<input[^>]*value=""G5001""[^>]*>").Value, "name=""(gridIR\$ctl\d+)\$").Groups(1).Value
+            b.Post(Nothing, "__EVENTTARGET", row & "$lnkSelect")
+            b.Get("FileAttach/SelectedlinkedDocuments.aspx")
+            Assert.Contains("PG5 [2 item(s)]", b.Html)
+        Finally
+            host.Sql("DELETE FROM LinkedFiles WHERE LinkedRecordID = 'PG5'; DELETE FROM TransactionTable WHERE TransactionInvNum = 'G5001';")
+        End Try
+    End Sub
+    ' Invoice Change with a new date before the closing date leaves an invoice of the open period where it is.
+    <Fact>
+    Public Sub InvoiceChangeMovesNoInvoiceIntoTheClosedPeriod()
+        SeedInvoice()
+        host.Sql("UPDATE Company SET ClosingDate = '2020-06-30';
+             INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt,
+                 TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
+               VALUES ('15511111-2222-3333-4444-555555555555', 'P100', 'ACME', 'G5002', now(), now(), 300, 300, 0, 'Y', 'Y', 0, 0, 0, 0, 'SUPERVISOR');")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/InvReview.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "lnkRefresh")
+            Dim review = b.Html, reviewUrl = b.Url
+            Dim row = Text.RegularExpressions.Regex.Match(Text.RegularExpressions.Regex.Match(review, "<input[^>]*value=""G5002""[^>]*>").Value, "name=""(gridIR\$ctl\d+)\$").Groups(1).Value
+            b.Get("Billing/InvoiceChange.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "lnkOk", "chkChangeDateTo", "on", "txt_DateTo", "01/15/2020")
+            b.Html = review : b.Url = reviewUrl
+            b.Post(Nothing, row & "$chkSelected", "on")
+            Assert.Equal("t", host.Sql("SELECT InvoiceDate::date = current_date FROM TransactionTable WHERE TransactionInvNum = 'G5002'"))
+        Finally
+            host.Sql("UPDATE Company SET ClosingDate = NULL; DELETE FROM TransactionTable WHERE TransactionInvNum = 'G5002';")
+        End Try
+    End Sub
+    ' Two invoices ticked, the last one unticked again (no row is selected then): Reverse reverses the one left ticked.
+    <Fact>
+    Public Sub ReverseTakesTheTickedInvoiceWithNoRowSelected()
+        SeedInvoice()
+        host.Sql("INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt,
+                 TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
+               VALUES (gen_random_uuid(), 'P100', 'ACME', 'G6R1', now(), now(), 300, 300, 0, 'Y', 'Y', 0, 0, 0, 0, 'SUPERVISOR')")
+        Try
+            Dim b = OpenInvoiceReview()
+            Dim row = Text.RegularExpressions.Regex.Match(b.Html, "value=""G6R1"" name=""(gridIR\$ctl\d+)\$txtInvoiceNo""").Groups(1).Value
+            Dim other = Text.RegularExpressions.Regex.Match(b.Html, "value=""1001"" name=""(gridIR\$ctl\d+)\$txtInvoiceNo""").Groups(1).Value
+            b.Post(Nothing, "__EVENTTARGET", row & "$chkSelected", row & "$chkSelected", "on")
+            b.Post(Nothing, "__EVENTTARGET", other & "$chkSelected", other & "$chkSelected", "on")
+            b.Post(Nothing, "__EVENTTARGET", "lnkReverse", other & "$chkSelected", Nothing)
+            Assert.Equal("0", host.Sql("SELECT COUNT(*) FROM TransactionTable WHERE TransactionInvNum = 'G6R1'"))
+        Finally
+            host.Sql("DELETE FROM TransactionTable WHERE TransactionInvNum = 'G6R1'")
+        End Try
+    End Sub
+    ' A draft of a project numbering its invoices G6-0042, G6-0043, ...: Process Inv numbers it G6-0043 and the project's counter keeps its zeros.
+    <Fact>
+    Public Sub ProcessedDraftKeepsTheProjectsZeroPaddedCounter()
+        SeedInvoice()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectStatus, Email_Invoice, UseCustomInvNum, InvPrefix, InvNum, InvPostFix)
+                 VALUES ('G6P', 'Padded project', 'ACME', 'Hourly', 'Active', 0, -1, 'G6-', '0042', '');
+               INSERT INTO TransactionTable (TransactionID, ProjectID, ClientID, TransactionInvNum, InvoiceDate, TransactionDate, TransactionInvBillAmt, ServiceAmt, ExpAmt,
+                 TransactionInvSendBillFlag, InvSendStatementFlag, IsDraft, IsLateFeeInvoice, TransactionJointInv, TransactionManInv, EmployeeID)
+               VALUES (gen_random_uuid(), 'G6P', 'ACME', '<G6D>', now(), now(), 300, 300, 0, 'Y', 'Y', -1, 0, 0, 0, 'SUPERVISOR')")
+        Try
+            Dim b = SignedInAt("Billing/InvReview.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "lnkRefresh", "chkDraftInv", "on")
+            Dim row = Text.RegularExpressions.Regex.Match(b.Html, "value=""&lt;G6D(?:>|&gt;)"" name=""(gridIR\$ctl\d+)\$txtInvoiceNo""").Groups(1).Value
+            b.Post(Nothing, "__EVENTTARGET", row & "$lnkSelect")
+            b.Post(Nothing, "__EVENTTARGET", "lnkMarkPrinted", row & "$chkSelected", "on")
+            Assert.Equal("G6-0043|0043", host.Sql("SELECT TransactionInvNum || '|' || (SELECT InvNum FROM Project WHERE ProjectID = 'G6P') FROM TransactionTable WHERE ProjectID = 'G6P'"))
+        Finally
+            host.Sql("DELETE FROM TransactionTable WHERE ProjectID = 'G6P'; DELETE FROM Project WHERE ProjectID = 'G6P';")
+        End Try
+    End Sub
     <Fact>
     Public Sub RetainerInvoiceIsCreatedListedAndDeleted()
         Dim b = SignedInAt("Billing/RetainerHistory.aspx?pProjectID=P100")

@@ -95,6 +95,47 @@ Public Class ManualInvoiceTests
         Assert.Contains("Quay survey", b.Html)
     End Sub
 
+    ' Two users at the manual invoice at once: the invoice one of them prints is stored with its own project's client.
+    <Fact>
+    Public Sub ManualInvoiceOfOneOfTwoUsersAtOnceKeepsItsClient()
+        SeedProject("ZMIG7A")
+        SeedProject("ZMIG7B")
+        host.Sql("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('ZG7CLI', 'Dock Ltd', 'Active') ON CONFLICT DO NOTHING;
+            UPDATE Project SET ClientID = 'ZG7CLI' WHERE ProjectID = 'ZMIG7B';")
+        Dim a = host.SignIn()
+        Dim b = host.SignIn()
+        a.Get("Billing/ManualInvoice.aspx")
+        a.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMIG7A")
+        b.Get("Billing/ManualInvoice.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMIG7B")
+        a.Post(Nothing, "__EVENTTARGET", "lnkAddItem", "grdManualInv$ctl02$txtNewDescription", "Quay soundings",
+               "grdManualInv$ctl02$txtNewUnits", "3", "grdManualInv$ctl02$txtNewRate", "40", "grdManualInv$ctl02$txtNewAmount", "120")
+        a.Post(Nothing, "__EVENTTARGET", "lnkPrint")
+        Try
+            Assert.Equal("ZMICLI", host.Sql("SELECT ClientID FROM TransactionTable WHERE ProjectID = 'ZMIG7A'"))
+        Finally
+            RemoveInvoices("ZMIG7A")
+        End Try
+    End Sub
+
+    ' Grouped by item, an activity billed at rate 0 (a holiday) is a line of 0: the other entries still fill the invoice.
+    <Fact>
+    Public Sub ManualInvoiceGroupedByItemFillsWithAnActivityAtRateZero()
+        SeedProject("ZMIG7C")
+        SeedEntries("ZMIG7C")
+        host.Sql("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, ApprovalStatus, TEPosted, TEXtraWork, TEDescription)
+              VALUES (gen_random_uuid(), 'SUPERVISOR', 'ZMIG7C', 'GEN:HOL', current_date, 8, 8, 0, 50, 1, 0, 0, 0, -1, 1, -1, 0, 'Quay holiday');")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/ManualInvoice.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMIG7C")
+            b.Post(Nothing, "__EVENTTARGET", "lnkRefreshTE", "chkGroupbyItem", "on")
+            Assert.Contains("value=""$515.00"" name=""lblTotal""", b.Html)
+        Finally
+            RemoveInvoices("ZMIG7C")
+        End Try
+    End Sub
+
     ' The expense log writes no write-up/down: the invoice takes the new data file's default of 1.
     <Fact>
     Public Sub ManualInvoiceLoadsAnApprovedExpenseWithItsAmount()
@@ -160,6 +201,43 @@ Public Class ManualInvoiceTests
         End Try
     End Sub
 
+    ' The manual invoice of a project of client "Smith & Sons", filled from a budget or (isEstimate -1) an estimate with
+    ' the activities given, sorted after the other tests' budgets and taken out again.
+    Private Function InvoiceFromBudget(projectID As String, budgetID As String, isEstimate As String, activities As String) As Browser
+        host.Sql("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('ZMIG8CLI', 'Smith & Sons', 'Active') ON CONFLICT DO NOTHING;
+            INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectStatus, Email_Invoice, NoTax, MSTNoItemTax, ExpPartofContract, UseCustomInvNum, InvPrefix, InvNum, InvPostFix)
+              VALUES ('" & projectID & "', 'Pier survey', 'ZMIG8CLI', 'Hourly', 'Active', 0, 0, 0, 0, -1, '" & projectID & "-', 0, '') ON CONFLICT DO NOTHING;
+            INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate) VALUES ('" & budgetID & "', 'Pier', 'Active', " & isEstimate & ");
+            INSERT INTO BudgetActivity (BAID, BudgetID, ActivityID, EGID, EmployeeID, BAHours, BARate, BACostRate, BADescription, BATax1_Rate, BATax2_Rate, BATax3_Rate) VALUES " & activities)
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/ManualInvoice.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", projectID)
+            Dim list = If(isEstimate = "-1", "ddEstimate", "ddBudget")
+            b.Post(Nothing, "__EVENTTARGET", list, list, budgetID)
+            Return b
+        Finally
+            host.Sql("DELETE FROM BudgetActivity WHERE BudgetID = '" & budgetID & "'; DELETE FROM Budget WHERE BudgetID = '" & budgetID & "';")
+        End Try
+    End Function
+
+    ' A budget line with no tax rates is not taxed at the rate of the line before it; the total counts the tax.
+    <Fact>
+    Public Sub BudgetLineWithoutTaxRatesIsNotTaxedOnTheManualInvoice()
+        Dim b = InvoiceFromBudget("ZMIG8B", "ZZG8-BUD", "0", "(gen_random_uuid(), 'ZZG8-BUD', 'GEN:ADMIN', 'ALL', '', 1, 100, 50, 'Taxed line', 10, 0, 0),
+            (gen_random_uuid(), 'ZZG8-BUD', 'GEN:ADMIN', 'ALL', '', 2, 100, 50, 'Untaxed line', NULL, NULL, NULL);")
+        Assert.Contains("value=""$10.00"" name=""txtServiceTaxAmt""", b.Html)
+        Assert.Contains("value=""$310.00"" name=""lblTotal""", b.Html)
+    End Sub
+
+    ' An estimate fills the invoice with its lines, and the bill-to box shows the client's name as stored.
+    <Fact>
+    Public Sub EstimateInvoiceShowsTheEstimateTotalAndTheClientAsStored()
+        Dim b = InvoiceFromBudget("ZMIG8E", "ZZG8-EST", "-1", "(gen_random_uuid(), 'ZZG8-EST', 'GEN:ADMIN', 'ALL', '', 10, 100, 50, 'Estimated survey', NULL, NULL, NULL);")
+        Assert.Contains("value=""$1,000.00"" name=""lblTotal""", b.Html)
+        Assert.Contains("value=""Smith &amp; Sons", b.Html)
+    End Sub
+
     <Fact>
     Public Sub BalanceForwardEnteredFromProjectHistoryCountsInItsTotal()
         SeedProject("ZMI2")
@@ -179,6 +257,23 @@ Public Class ManualInvoiceTests
         RemoveInvoices("ZMI2")
         Assert.Contains("Total: $300.00", history)
         Assert.Contains("value=""$500.00"" name=""txtservicebilled""", b.Html)
+    End Sub
+
+    ' Saved again with the service amount cleared and an expense amount added, the opening balance keeps just the expense line.
+    <Fact>
+    Public Sub BalanceForwardSavedAgainKeepsOnlyTheLinesNowEntered()
+        SeedProject("ZMIG1")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Project/ProjectEdit.aspx?ProjectID=ZMIG1")
+            b.Get("Billing/CreateManualInvoice.aspx?fBBFInvNum=")
+            b.Post(Nothing, "__EVENTTARGET", "lnkProcess", "txtservicebilled", "500")
+            b.Get("Billing/CreateManualInvoice.aspx?fBBFInvNum=ZMIG1-1")
+            b.Post(Nothing, "__EVENTTARGET", "lnkProcess", "txtservicebilled", "0", "txtexpensebilled", "300")
+            Assert.Equal("300.0000", host.Sql("SELECT string_agg(ManInvDetailAmt::text, '|') FROM ManInvDetail d JOIN TransactionTable t ON t.TransactionID = d.TransactionID WHERE t.ProjectID = 'ZMIG1'"))
+        Finally
+            RemoveInvoices("ZMIG1")
+        End Try
     End Sub
 
     ' In the browser: the history, refreshed as the opening balance pop-up refreshes its opener once saved, lists the new invoice.

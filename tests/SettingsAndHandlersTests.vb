@@ -94,6 +94,39 @@ Public Class SettingsAndHandlersTests
         Assert.Contains("updateWin('" & root & "/files',", System.Net.WebUtility.HtmlDecode(b.Html))
     End Sub
 
+    ' The report template picker (root given relative to the site) lists what a folder two levels down holds.
+    <Fact>
+    Public Sub TemplatePickerListsANestedFoldersFiles()
+        Dim nested = IO.Path.Combine(WebSuiteHost.Root, "004_WebSuite", "src", "Reports", "Billing", "G1 nested")
+        IO.Directory.CreateDirectory(nested)
+        IO.File.WriteAllText(IO.Path.Combine(nested, "G1 layout.rpt"), "")
+        Try
+            Dim b = host.SignIn()
+            b.Get("folderlist.aspx?frm=GlobalSettings&txtBox=txtDSFixed&RootFolder=Reports&FileType=rpt&SelMode=File&IsAbsolutePath=False")
+            b.Post(Nothing, "__EVENTTARGET", "tv", "__EVENTARGUMENT", "ec|" & Find(b, "sel\|([\d_]+)&#39;\)""[^>]*>Billing<"))
+            b.Post(Nothing, "__EVENTTARGET", "tv", "__EVENTARGUMENT", "ec|" & Find(b, "sel\|([\d_]+)&#39;\)""[^>]*>G1 nested<"))
+            Assert.Contains(">G1 layout.rpt<", b.Html)
+        Finally
+            IO.Directory.Delete(nested, True)
+        End Try
+    End Sub
+
+    ' Deleting one log entry rewrites its month's log file; a line dated day first, and every line after it, stay.
+    <Fact>
+    Public Sub LogViewerDeleteKeepsTheOtherLinesOfTheFile()
+        Dim log = IO.Path.Combine(WebSuiteHost.Root, "run", WebSuiteHost.Port.ToString(), host.DataFile & "_Log_WS2012_" & Today.Month & Today.Year & ".txt")
+        Dim d = Today.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
+        IO.File.AppendAllText(log, d & " 01:02:03~ö~SUPERVISOR~ö~Client~ö~New~ö~G5DEL~ö~" & vbLf & "25/12/2020 01:02:04~ö~SUPERVISOR~ö~Client~ö~New~ö~G5DAYFIRST~ö~" & vbLf &
+                                   d & " 01:02:05~ö~SUPERVISOR~ö~Client~ö~New~ö~G5KEEP~ö~" & vbLf)
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/Logviewer.aspx")
+        b.Post(Nothing, "__EVENTTARGET", Regex.Match(System.Net.WebUtility.HtmlDecode(b.Html), "G5DEL</td>.*?__doPostBack\('([^']+)'").Groups(1).Value)
+        Dim kept = IO.File.ReadAllText(log)
+        Assert.DoesNotContain("G5DEL", kept)
+        Assert.Contains("G5DAYFIRST", kept)
+        Assert.Contains("G5KEEP", kept)
+    End Sub
+
     <Fact>
     Public Sub ChangeIdGroupPickerListsGroups()
         host.Sql("INSERT INTO ClientGroup (CGID, CGName, isInactive) VALUES ('CHG1', 'Change group', 0) ON CONFLICT DO NOTHING;")
@@ -122,6 +155,36 @@ Public Class SettingsAndHandlersTests
             b.Get("Filters/FilterPageProjectBI.aspx")
             b.Post("cmdSaveProjFilters", kept, Nothing)
             host.Sql("DELETE FROM Project WHERE ProjectID LIKE 'A39P%'")
+        End Try
+    End Sub
+
+    ' A saved project that the ID of another holds (0G4P12 holds 0G4P1) ticks only its own box, so saving again keeps 0G4P1 out.
+    <Fact>
+    Public Sub ProjectFilterTicksOnlyTheSavedProjects()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('0G4P1', 'One', 'Active'), ('0G4P12', 'Twelve', 'Active') ON CONFLICT DO NOTHING;
+                  INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_SUPERVISOR_PROJ_FILTERS', '''0G4P12''') ON CONFLICT (ParamName) DO UPDATE SET ParamValue = EXCLUDED.ParamValue")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Filters/FilterPageProjectBI.aspx")
+            b.Post("cmdSaveProjFilters")
+            Assert.Equal("'0G4P12'", host.Sql("SELECT ParamValue FROM BQSTable WHERE ParamName = 'BQWS2009_SUPERVISOR_PROJ_FILTERS'"))
+        Finally
+            host.Sql("DELETE FROM BQSTable WHERE ParamName = 'BQWS2009_SUPERVISOR_PROJ_FILTERS'; DELETE FROM Project WHERE ProjectID LIKE '0G4P%'")
+        End Try
+    End Sub
+
+    ' Saving on the first page of 100, none ticked there, keeps as it was the project ticked on the second, which was not opened.
+    <Fact>
+    Public Sub ProjectFilterSavedOnOnePageKeepsTheOthers()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) SELECT '0G4Q' || lpad(i::text, 3, '0'), 'Paged', 'Active' FROM generate_series(1, 101) i ON CONFLICT DO NOTHING;
+                  INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_SUPERVISOR_PROJ_FILTERS', '''0G4Q101''') ON CONFLICT (ParamName) DO UPDATE SET ParamValue = EXCLUDED.ParamValue")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Filters/FilterPageProjectBI.aspx")
+            b.Post("cmdSaveProjFilters")
+            Assert.Equal("'0G4Q101'", host.Sql("SELECT ParamValue FROM BQSTable WHERE ParamName = 'BQWS2009_SUPERVISOR_PROJ_FILTERS'"))
+        Finally
+            host.Sql("DELETE FROM BQSTable WHERE ParamName = 'BQWS2009_SUPERVISOR_PROJ_FILTERS'; DELETE FROM Project WHERE ProjectID LIKE '0G4Q%'")
         End Try
     End Sub
 
@@ -207,6 +270,7 @@ Public Class SettingsAndHandlersTests
     Public Sub ChangeIDRenamesAClientEverywhere()
         Dim b = ClientsAndEmployeesTests.NewClient(host.SignIn(), "T34", "Epsilon Co")
         host.Sql("INSERT INTO ToDoTable (ToDoID, EntryType, LinkedRecordID, Subject) VALUES ('5f57a1e0-0000-4000-8000-000000000034', 2, 'T34', 'Call the client')")
+        host.Sql("DELETE FROM BQUsers WHERE EmployeeID <> 'SUPERVISOR'") ' an ID changes only with every other user logged off
         b.Get("ApplicationSettings/ChangeID.aspx")
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtOldID", "T34", "txtNewID", "T34R")
         Assert.Contains("ID has been changed successfully", b.Html)
@@ -218,7 +282,8 @@ Public Class SettingsAndHandlersTests
     <Fact>
     Public Sub ChangeIDMovesAVendorsTasksToTheNewID()
         host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, EmpFName, Status, IsSub) VALUES ('T57V', 'Vance', 'Val', 'Active', -1) ON CONFLICT DO NOTHING;
-                  INSERT INTO ToDoTable (ToDoID, EntryType, LinkedRecordID, Subject) VALUES ('5f57a1e0-0000-4000-8000-000000000057', 1, 'T57V', 'Call the vendor') ON CONFLICT DO NOTHING")
+                  INSERT INTO ToDoTable (ToDoID, EntryType, LinkedRecordID, Subject) VALUES ('5f57a1e0-0000-4000-8000-000000000057', 1, 'T57V', 'Call the vendor') ON CONFLICT DO NOTHING;
+                  DELETE FROM BQUsers WHERE EmployeeID <> 'SUPERVISOR'")
         Dim b = host.SignIn()
         b.Get("ApplicationSettings/ChangeID.aspx")
         b.Post(Nothing, "__EVENTTARGET", "SelectIDtoChange$7", "SelectIDtoChange", "Vendor")

@@ -585,7 +585,7 @@ Partial Public Class Client_ClientContact
 
             Finally
 
-                drCustomLabel.Close()
+                If drCustomLabel IsNot Nothing Then drCustomLabel.Close()
                 drCustomLabel = Nothing
                 cmdCustomLabel.Dispose()
                 cmdCustomLabel = Nothing
@@ -839,6 +839,7 @@ Partial Public Class Client_ClientContact
                 End If
             Else
                 SortExpression = e.SortExpression.ToString & " ASC"
+                Session("fs_ClieConLastSortOrder") = "ASC"
             End If
             Session("ClieConSortField") = e.SortExpression.ToString
             'Setting the Search Textbox Text functionality

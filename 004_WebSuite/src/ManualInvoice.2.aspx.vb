@@ -47,6 +47,7 @@ Partial Public Class ManualInvoice
             ViewState("AccountIDs") = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSQLExpense, 0, 10, Session("MaximumRecords"), True)
 
         Catch ExcMess
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "AccountLoadError", "<script language=Javascript> alert('The account list could not be loaded.') </script>")
 
         End Try
     End Sub
@@ -118,9 +119,8 @@ Partial Public Class ManualInvoice
 
         If Session("MInvdtBudget") Is Nothing Then
             Try
-                ' AND binds tighter than OR, so a budget with a null status is kept whatever its
-                ' isEstimate value.
-                lstr_SQL = "SELECT BudgetID FROM Budget WHERE (status IS NULL OR status = 'Active' and isEstimate = 0) ORDER BY BudgetID;"
+                ' The status test is grouped, so only budgets not marked as estimates are listed.
+                lstr_SQL = "SELECT BudgetID FROM Budget WHERE (status IS NULL OR status = 'Active') and isEstimate = 0 ORDER BY BudgetID;"
                 With lo_Cmd
                     .Connection = Session("cnGlobal")
                     .CommandType = CommandType.Text
@@ -144,6 +144,7 @@ Partial Public Class ManualInvoice
                 ' Cached per session. fp_CreateDataStructure resets this entry to force a reload.
                 Session("MInvdtBudget") = dtBudget
             Catch ex As Exception
+                Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "BudgetLoadError", "<script language=Javascript> alert('The budget list could not be loaded.') </script>")
             End Try
         Else
             With ddBudget
@@ -224,6 +225,7 @@ Partial Public Class ManualInvoice
                 lb_Check = True
                 Session("MInvdtProject") = dtProject
             Catch ex As Exception
+                Page.ClientScript.RegisterClientScriptBlock(GetType(ManualInvoice), "ProjectLoadError", "<script language=Javascript> alert('The project list could not be loaded.') </script>")
             End Try
         End If
 

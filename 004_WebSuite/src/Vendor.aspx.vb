@@ -341,7 +341,7 @@ Partial Class Vendor_Vendor
         Catch ex As Exception
 
         Finally
-            dr_row.Close()
+            If dr_row IsNot Nothing Then dr_row.Close()
             dr_row = Nothing
             dbCommand.Dispose()
             dbCommand = Nothing
@@ -1115,6 +1115,7 @@ Partial Class Vendor_Vendor
             End If
         Else
             ls_Temp = e.SortExpression.ToString() & " ASC"
+            Session("fs_EmpLastSortOrder") = "ASC"
         End If
         Session("EmpSortField") = e.SortExpression.ToString()
         ls_SortField = Session("EmpSortField")
@@ -1383,7 +1384,7 @@ Partial Class Vendor_Vendor
             dbConnect = Nothing
         Catch ex As Exception
             strErrMsg = ex.Message & vbCrLf & "(" & ex.StackTrace & ")" & vbCrLf
-            ff_setSecuritySettings = 1
+            li_Result = 1
         Finally
             If DR_Result IsNot Nothing Then DR_Result.Close()
             If dbConnect IsNot Nothing Then dbConnect.Dispose()
