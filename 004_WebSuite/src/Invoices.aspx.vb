@@ -84,7 +84,6 @@ Partial Public Class br
         Dim strInvDate As String
         Dim strSQL As String
         Dim myCmd As New OleDbCommand
-        Dim intAmtBillable As Long
         Dim dblAmtBillable As Double
         Dim strNumFormat As String
         Dim strPayDate As String
@@ -229,12 +228,7 @@ Partial Public Class br
 
             If Not IsDBNull(myCmd.ExecuteScalar) Then dblAmtBillable = CDbl(myCmd.ExecuteScalar)
 
-            TotalHours = 0.0
-            If Not IsDBNull(intAmtBillable) Then
-                TotalHours = dblAmtBillable
-            Else
-                TotalHours = 0.0
-            End If
+            TotalHours = dblAmtBillable
 
             ' On SQL Server each entry's amount is rounded to 2 places before summing. Other
             ' providers format each entry with the session number format instead.
