@@ -1,5 +1,4 @@
 Imports System.Data.OleDb
-Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Drawing

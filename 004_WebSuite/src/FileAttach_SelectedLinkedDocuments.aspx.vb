@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Collections.Generic
 Imports System.Web.UI.WebControls
 
 Public Class FileAttach_SelectedLinkedDocuments

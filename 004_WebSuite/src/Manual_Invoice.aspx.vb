@@ -1,5 +1,4 @@
 Imports Crystal_Functions.Crystal_Functions
-Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Partial Public Class ManualInvoice
