@@ -33,10 +33,10 @@ Partial Public Class Message_MessageView
     Protected Sub cmdLinkFile_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdLinkFile.Click
         Dim lsScript As String
 
-        lsScript = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & Request("MessageID")
+        lsScript = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(Request("MessageID")))
         lsScript = lsScript & "&Type=" & FileAttachmentEntryType.Messaging & "'"
 
-        If ID <> "" Then
+        If Request("MessageID") <> "" Then
             ClientScript.RegisterClientScriptBlock(GetType(Message_MessageView), "MyWin", _
                                               (lsScript & _
                                                ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>"))
@@ -46,8 +46,20 @@ Partial Public Class Message_MessageView
         If Request("MessageID") = Nothing Then
             Exit Sub
         End If
+        If Session("giMS_AllowDelete") = False Then
+            Exit Sub
+        End If
+        Using lcmd_Owner As New OleDbCommand("SELECT count(*) FROM MessageTable WHERE MessageID = ? AND (MessageTo = ? OR MessageFrom = ?)", Session("cnGlobal"))
+            lcmd_Owner.Parameters.Add("@MessageID", OleDbType.Guid).Value = New Guid(CStr(Request("MessageID")))
+            lcmd_Owner.Parameters.AddWithValue("@MessageTo", CStr(Session("gs_UserID")))
+            lcmd_Owner.Parameters.AddWithValue("@MessageFrom", CStr(Session("gs_UserID")))
+            If CInt(lcmd_Owner.ExecuteScalar()) = 0 Then
+                Exit Sub
+            End If
+        End Using
         If Me.ViewState("DeleteStatus") <> "0" Then
             gf_ExecuteQuery(Session("cnGlobal"), "DELETE FROM MessageTable WHERE MessageID IN('" & Replace(Request("MessageID"), "'", "''") & "')")
+            gp_DeleteAttachedFiles(Request("MessageID"), "Messaging", FileAttachmentEntryType.Messaging)
         Else
             If Request.QueryString("DeleteStatus") IsNot Nothing Then
                 gf_ExecuteQuery(Session("cnGlobal"), "UPDATE MessageTable SET DeleteStatus=" & Val(Request.QueryString("DeleteStatus")) & " WHERE MessageID =" & gf_AppendSQLInsertString(Request.QueryString("MessageID"), "GUID", CStr(Session("gs_DataProvider"))))
@@ -56,15 +68,15 @@ Partial Public Class Message_MessageView
             End If
 
         End If
-        gp_DeleteAttachedFiles(Request("MessageID"), "Messaging", FileAttachmentEntryType.Messaging)
 
         Response.Redirect("MessageList.aspx")
     End Sub
 
     Private Sub fp_getMessage()
+        Dim ldr As OleDbDataReader = Nothing
+        Dim ls_MessageTo As String = ""
         Try
             Dim cmd As OleDbCommand = Nothing
-            Dim ldr As OleDbDataReader = Nothing
             Dim ls_Sql As String = ""
             Dim lg_MessageId As Guid
 
@@ -77,8 +89,11 @@ Partial Public Class Message_MessageView
             Else
                 ls_Sql = "SELECT * FROM MessageTable WHERE (MessageID = {guid {" & fs_MessageId & "}})"
             End If
+            ls_Sql &= " AND (MessageTo = ? OR MessageFrom = ?)"
 
             cmd = New OleDbCommand(ls_Sql, HttpContext.Current.Session("cnGlobal"))
+            cmd.Parameters.AddWithValue("@MessageTo", CStr(Session("gs_UserID")))
+            cmd.Parameters.AddWithValue("@MessageFrom", CStr(Session("gs_UserID")))
             ldr = cmd.ExecuteReader()
 
             If ldr.HasRows Then
@@ -87,8 +102,12 @@ Partial Public Class Message_MessageView
                 txtMessage.Text = "From : " & ldr("MessageFrom")
                 txtMessage.Text += Environment.NewLine & "To : " & ldr("MessageTo")
                 Me.ViewState("DeleteStatus") = ldr("DeleteStatus")
+                Dim ls_HasLinkedFiles As String = ldr("HasLinkedFiles").ToString
+                Dim ls_Details As String = Environment.NewLine & "Date : " & ldr("MessageDate") & Environment.NewLine & Environment.NewLine & ldr("Message")
+                ls_MessageTo = ldr("MessageTo").ToString
+                ldr.Close()
 
-                If (ldr("HasLinkedFiles").ToString = "") Or (ldr("HasLinkedFiles").ToString = "0") Then
+                If (ls_HasLinkedFiles = "") Or (ls_HasLinkedFiles = "0") Then
                     txtMessage.Text += Environment.NewLine & "Link Files : 0"
                     lnkLinkFile.ToolTip = "(0) Link Files"
                     cmdLinkFile.ToolTip = "(0) Link Files"
@@ -104,13 +123,13 @@ Partial Public Class Message_MessageView
                     lnkLinkFile.ToolTip = "(" & TotalCount & ") Link Files"
                     cmdLinkFile.ToolTip = "(" & TotalCount & ") Link Files"
                 End If
-                txtMessage.Text += Environment.NewLine & "Date : " & ldr("MessageDate")
-                txtMessage.Text += Environment.NewLine & Environment.NewLine & ldr("Message")
+                txtMessage.Text += ls_Details
 
             End If
+            If Not ldr.IsClosed Then ldr.Close()
             cmd.Dispose()
 
-            If Session("gs_UserID").ToString.ToUpper = ldr("MessageTo").ToString.ToUpper Then
+            If Session("gs_UserID").ToString.ToUpper = ls_MessageTo.ToUpper Then
                 Dim ls_strSql As String
 
                 If Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
@@ -129,6 +148,7 @@ Partial Public Class Message_MessageView
 
         Catch ex As Exception
         Finally
+            If ldr IsNot Nothing AndAlso Not ldr.IsClosed Then ldr.Close()
         End Try
     End Sub
     Private Sub fp_ImplementSecurities()
@@ -191,10 +211,10 @@ Partial Public Class Message_MessageView
     Protected Sub lnkLinkFile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkLinkFile.Click
         Dim lsScript As String
 
-        lsScript = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & Request("MessageID")
+        lsScript = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(Request("MessageID")))
         lsScript = lsScript & "&Type=" & FileAttachmentEntryType.Messaging & "'"
 
-        If ID <> "" Then
+        If Request("MessageID") <> "" Then
             ClientScript.RegisterClientScriptBlock(GetType(Message_MessageView), "MyWin", _
                                               (lsScript & _
                                                ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus();</script>"))
