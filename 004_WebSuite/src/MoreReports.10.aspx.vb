@@ -12,6 +12,8 @@ Imports System.IO
 Partial Public Class MoreReports
     Inherits System.Web.UI.Page
 
+    Private mvb_SaveFailed As Boolean = False
+
     ''' <summary>
     ''' Non-JET providers go through Use_in_proc_RAS. JET reports get one shared ConnectionInfo on
     ''' every table before verification. Exceptions from either branch end here, and the caller gets
@@ -68,7 +70,12 @@ Partial Public Class MoreReports
 
         ' The panel closes only after fp_savenew returns. Validation failures return earlier with
         ' focus on the name box.
+        mvb_SaveFailed = False
         Call fp_savenew()
+        If mvb_SaveFailed Then
+            txtMemorizeReportName.Focus()
+            Exit Sub
+        End If
         pnlMemorizeReport.Visible = False
         Panelmorereports.Enabled = True
         Panel3.Enabled = True
@@ -424,7 +431,7 @@ Partial Public Class MoreReports
 
             Else
                 If Session("Mode") = "HOST" Then
-                    If (tv.SelectedNode.Parent.Value = "Custom Reports" OrElse tv.SelectedNode.Parent.Value = "Custom") Then
+                    If tv.SelectedNode IsNot Nothing AndAlso (tv.SelectedNode.Parent.Value = "Custom Reports" OrElse tv.SelectedNode.Parent.Value = "Custom") Then
 
                         ldr_Row.Item("IsSystemFilter") = 0
                     Else ' memorizing the doc.
@@ -499,17 +506,19 @@ Partial Public Class MoreReports
 
             lsd_Data.Tables("Qry").Rows.Add(ldr_Row)
             Try
-                ' The memorized tree is refreshed only after a successful insert. Any exception is
-                ' discarded, so the caller still closes the panel.
+                ' The memorized tree is refreshed only after a successful insert. On an exception
+                ' the user is told and the caller keeps the panel open.
                 If lsd_Data.HasChanges(DataRowState.Added) Then
                     lsd_Adapter.Update(lsd_Data.Tables("Qry"))
                     'Bug 1278
                     fp_FillMemorizedReportTree()
                 End If
             Catch ex As Exception
+                Alert.Show("The report could not be memorized. Please try again.", "alert")
+                mvb_SaveFailed = True
+                Exit Sub
             End Try
-            ' The mode is cleared after every attempt with a non-empty name, whether or not the
-            ' insert succeeded.
+            ' The mode is cleared after every attempt with a non-empty name that did not fail.
             ViewState("SaveMemorizedReport") = Nothing
         End If
 
