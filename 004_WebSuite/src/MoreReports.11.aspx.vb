@@ -243,7 +243,7 @@ Partial Public Class MoreReports
                     lobjDataAdapter.Update(lds_Query.Tables("Qry"))
                 End If
             Catch ex As Exception
-
+                Alert.Show("The report could not be saved. Please try again.", "alert")
             End Try
         End If
 
@@ -308,7 +308,7 @@ Partial Public Class MoreReports
                     lstr_ReportName = tvMemorized.SelectedNode.Value.Substring(tvMemorized.SelectedNode.Value.IndexOf("\") + 1, tvMemorized.SelectedNode.Value.Length - (tvMemorized.SelectedNode.Value.IndexOf("\") + 1))
                     lrow_Report = gf_GetDataRows("SELECT ReportID, Description FROM ReportList WHERE ReportFileName='" & lstr_ReportName.Replace("'", "''") & "';")
 
-                    If lrow_Report.Count > 0 Then
+                    If lrow_Report IsNot Nothing AndAlso lrow_Report.Count > 0 Then
                         pReportID = lrow_Report(0)(0).ToString & ""
                         txtReportDescription.Text = lrow_Report(0)(1) & ""
                     End If
@@ -318,7 +318,7 @@ Partial Public Class MoreReports
                     End If
                     lrow_Report = gf_GetDataRows("SELECT ReportID, Description FROM ReportList WHERE ReportID=" & gf_AppendSQLInsertString(tvFavorites.SelectedNode.Value.Split("\")(0), "GUID", Session("gs_DataProvider")) & ";")
 
-                    If lrow_Report.Count > 0 Then
+                    If lrow_Report IsNot Nothing AndAlso lrow_Report.Count > 0 Then
                         pReportID = lrow_Report(0)(0).ToString & ""
                         txtReportDescription.Text = lrow_Report(0)(1) & ""
                     End If
@@ -339,7 +339,7 @@ Partial Public Class MoreReports
                                                     Session("cnGlobal"))
 
 
-            If lobj_ExecScalar <> "" AndAlso lobj_ExecScalar > 0 Then
+            If lobj_ExecScalar IsNot Nothing AndAlso lobj_ExecScalar.ToString <> "" AndAlso CInt(lobj_ExecScalar) > 0 Then
                 cmdFavorite.ImageUrl = "~/imagescss/icons_Small/award_star_add.png"
                 ViewState("IsSelectedFavorite") = True
                 cmdFavorite.ToolTip = "Remove report from Favorite list"
@@ -462,7 +462,7 @@ Partial Public Class MoreReports
         lstrWhere = tvMemorized.SelectedNode.Value
         lsqlDeleteQuery = ""
         If lstrWhere.Contains(".rpt") = True Then
-            lsqlDeleteQuery = "QueryName='" & gf_CleanString(tvMemorized.SelectedNode.Text) & "';"
+            lsqlDeleteQuery = "QueryID=" & gf_AppendSQLInsertString(lstrWhere.Split("\")(0), "GUID", Session("gs_DataProvider")) & ";"
         Else
             lsqlDeleteQuery = "MemorizedGroup='" & gf_CleanString(tvMemorized.SelectedNode.Text) & "';"
         End If
