@@ -226,7 +226,9 @@ Partial Public Class MoreReports
             DataList1.DataBind()
 
         Catch ex As Exception
-
+            DataList1.DataSource = Nothing
+            DataList1.DataBind()
+            Me.Page.ClientScript.RegisterStartupScript(GetType(MoreReports), "SimilarReportsError", "alert('Similar reports could not be loaded.');", True)
         End Try
 
     End Sub
