@@ -262,10 +262,10 @@ Partial Public Class MoreReports
 
             'Max 100 records
             If gf_ExecuteQueryScalar("SELECT COUNT(*) FROM Query WHERE IsSystemFilter=" & intParentQueryId & " AND EmployeeID='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "';", Session("cnGlobal"), "") > 100 Then
-                ' When this user's count for this filter kind passes 100, every row carrying the
-                ' ReportID of their oldest entry by CreatedOn is deleted in one step. Only one
+                ' When this user's count for this filter kind passes 100, their rows of this kind
+                ' carrying the ReportID of their oldest entry by CreatedOn are deleted in one step. Only one
                 ' ReportID goes per save, so the 101st save trims back to 100.
-                Dim strQuery As String = "DELETE T FROM Query T WHERE ReportID IN ( SELECT TOP 1 ReportID FROM Query WHERE IsSystemFilter=" & intParentQueryId & " AND EmployeeID='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' ORDER BY CreatedOn );"
+                Dim strQuery As String = "DELETE T FROM Query T WHERE T.IsSystemFilter=" & intParentQueryId & " AND T.EmployeeID='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' AND T.ReportID IN ( SELECT TOP 1 ReportID FROM Query WHERE IsSystemFilter=" & intParentQueryId & " AND EmployeeID='" & Replace(CStr(Session("gs_UserID")), "'", "''") & "' ORDER BY CreatedOn );"
 
                 gf_ExecuteQuery(Session("cnGlobal"), strQuery)
             End If
