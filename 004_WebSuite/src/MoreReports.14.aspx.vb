@@ -109,6 +109,9 @@ Partial Public Class MoreReports
             fp_BuildSimilarReports(ls_ReportFileName)
 
         Catch ex As Exception
+            Session.Item("LastSelectedReport") = Nothing
+            lblReportName.Text = ""
+            Alert.Show("The selected report could not be loaded. Please try again.", "alert")
 
         End Try
     End Sub
