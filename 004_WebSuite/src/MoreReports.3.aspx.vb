@@ -69,7 +69,7 @@ Partial Public Class MoreReports
                     Me.MaintainScrollPositionOnPostBack = False
                     Response.Write(gs_SecurityPermissionMessage)
                     ' Response.End ends the request by raising ThreadAbortException, so the outer
-                    ' Catch still runs and sets fb_SkipEmployeeControl to True before the
+                    ' Catch still runs and sets fb_SkipEmployeeControl to False before the
                     ' exception propagates.
                     Response.End()
                 End If
@@ -98,7 +98,11 @@ Partial Public Class MoreReports
             End Try
 
         Catch ex As Exception
-            Session("fb_SkipEmployeeControl") = True
+            Session("AllowToUse_MoreReport") = False
+            Session("AllowUpdate_MoreReport") = False
+            Session("AllowDelete_MoreReport") = False
+            Session("AllowAddNew_MoreReport") = False
+            Session("fb_SkipEmployeeControl") = False
         End Try
     End Sub
     Private Sub fp_subFillReportGrps(ByVal strReportDir As String)
