@@ -65,7 +65,7 @@ LastLine:
                 Catch ex As Exception
                     ' For example, "/Custom/12/Sales.rpt" becomes "/Custom Reports/12/Sales.rpt",
                     ' and the label drops the "12/" folder to show "/Custom Reports/Sales.rpt".
-                    ls_Report = ls_Report.Replace("Custom", "Custom Reports")
+                    ls_Report = ls_Report.Replace("/Custom/", "/Custom Reports/")
 
                     lblBQOnline_reportName.Text = ls_Report.Remove(ls_Report.LastIndexOf(Session("DBID") & "" & "/")) & tv.SelectedNode.Value
                 End Try
@@ -186,7 +186,7 @@ SkipTheRest:
     Protected Sub tv_TreeNodePopulate(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.TreeNodeEventArgs) Handles tv.TreeNodePopulate
         '------------------------------------------------------------------------
         gs_ReportDir = Session("ReportsPath")
-        ' Any exception ends population silently, and children added before it stay in the tree.
+        ' Any exception ends population with an alert, and children added before it stay in the tree.
         Try
             If chkLegacyView.Checked Then
                 Dim lo_ParentNode As New TreeNode
@@ -211,7 +211,7 @@ SkipTheRest:
                         lo_ChildNode.Value = Path.GetFileName(dir)
                         ' fdt_SavedFilers must already be in ViewState. If it is not, the error
                         ' ends population through the outer Catch.
-                        If CType(ViewState("fdt_SavedFilers"), DataTable).Select("QueryReport='" & Path.GetFileName(dir) & "'").Length > 0 Then lo_ChildNode.Text = "<b>" & Path.GetFileName(dir) & "</b>" Else lo_ChildNode.Text = Path.GetFileName(dir)
+                        If CType(ViewState("fdt_SavedFilers"), DataTable).Select("QueryReport='" & Path.GetFileName(dir).Replace("'", "''") & "'").Length > 0 Then lo_ChildNode.Text = "<b>" & Path.GetFileName(dir) & "</b>" Else lo_ChildNode.Text = Path.GetFileName(dir)
                         ' TEMPLATE.RPT is never shown.
                         If lo_ChildNode.Value.ToUpper = "TEMPLATE.RPT" Then Continue For
                         'this is a leaf node.....
@@ -254,7 +254,7 @@ SkipTheRest:
 
 
         Catch ex As Exception
-
+            Alert.Show("The report list could not be loaded.", "alert")
         End Try
     End Sub
 
