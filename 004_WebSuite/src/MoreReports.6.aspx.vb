@@ -337,7 +337,7 @@ Partial Class MoreReports
                     ' is an inner join, rows whose ParentProjectID matches no project are dropped.
                     ' DISTINCT collapses children that share a parent into one row.
                     lSQL = "Select DISTINCT ParentProjectID AS [Parent Project ID],Q.ProjectName AS Name" & ",0 As Sel, " & pComboOrder & " as ComboOrder, " & m_index & " as CustomValues, " & m_isNumericValue & " as IsNumericValue "
-                    lSQL = lSQL & " FROM Project INNER JOIN (Select ProjectID,ProjectName FROM Project ) AS Q ON Project.ParentProjectID=Q.ProjectID WHERE ProjectIsPhase IS NOT NULL OR ProjectIsPhase = 0 ;"
+                    lSQL = lSQL & " FROM Project INNER JOIN (Select ProjectID,ProjectName FROM Project ) AS Q ON Project.ParentProjectID=Q.ProjectID WHERE ProjectIsPhase IS NULL OR ProjectIsPhase = 0 ;"
 
                 Case "Fee Schedule ID", (CStr(Session("gs_Project_CusLabels_0") & " Fee Schedule"))
                     lSQL = "SELECT FSID AS [Fee Schedule ID], FSName AS Name" & ",0 As Sel, " & pComboOrder & " as ComboOrder, " & m_index & " as CustomValues, " & m_isNumericValue & " as IsNumericValue "
@@ -1050,6 +1050,7 @@ Partial Class MoreReports
                         lSQL = lSQL & " WHEN  10 THEN 'CCCREDIT' "
                         lSQL = lSQL & "WHEN 11 THEN 'Discount' "
                         lSQL = lSQL & "WHEN 12 THEN   'Invoice' "
+                        lSQL = lSQL & "WHEN 13 THEN 'ITEMRCPT' "
                         lSQL = lSQL & "WHEN 14 THEN 'LIABCHK' "
                         lSQL = lSQL & "WHEN 15 THEN   'PAYCHK' "
                         lSQL = lSQL & "WHEN 16 THEN  'Payment'  "
