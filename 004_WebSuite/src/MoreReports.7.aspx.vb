@@ -105,8 +105,8 @@ Partial Public Class MoreReports
         Dim blnClearLowerCombos As Boolean
         Dim blnLabelLookup As Boolean
         Dim dt As DataTable
-        Dim txtFrom As DropDownList
-        Dim txtTo As DropDownList
+        Dim txtFrom As WebControl
+        Dim txtTo As WebControl
 
         ' Takes the row number from the last character of the button ID, so button IDs must end in
         ' a single digit 1 to 6. Row n reads its field from cmbField(n+2), for example row 1 from
@@ -259,7 +259,7 @@ Partial Public Class MoreReports
                 ' An empty field name means nothing to query, so the grid is left unbound.
                 If strComboFieldName = "" Then Exit Sub
                 ' Elements 2 and 3 come back as text and convert implicitly to Boolean. Text that
-                ' does not convert throws, and the empty Catch below then leaves the grid unbound.
+                ' does not convert throws, and the Catch below then hides the grid and tells the user.
                 arrSQLParts = fp_SetSQL(strComboFieldName, strNextCombo)
                 strComboExTable = arrSQLParts(0) 'Combo SQL
                 strDataTableName = arrSQLParts(1) 'DataTable Name
@@ -280,13 +280,13 @@ Partial Public Class MoreReports
                         txtFrom = cmbFrom6
                         txtTo = cmbTo6
                     Case "CMBFIELD7"
-                        txtFrom = cmbFrom6
-                        txtTo = cmbTo6
+                        txtFrom = TxtFrom5
+                        txtTo = TxtTo5
                     Case "CMBFIELD8"
-                        txtFrom = cmbFrom6
-                        txtTo = cmbTo6
+                        txtFrom = TxtFrom6
+                        txtTo = TxtTo6
                 End Select
-                ' Picking discrete items turns off the From/To range lists for the row.
+                ' Picking discrete items turns off the From/To range boxes for the row.
                 txtFrom.Enabled = False
                 txtTo.Enabled = False
                 Dim strComboFieldNameOnlyOnce As String = "NA"
@@ -323,6 +323,9 @@ Partial Public Class MoreReports
                 ' The index counts the columns declared in markup as well as those added above.
                 If blnClearLowerCombos = True Then gridSI.Columns(2).Visible = False
             Catch
+                pnlgrid.Style.Add("display", "none")
+                Session("CurrentCombo") = Nothing
+                Alert.Show("The items could not be loaded.", "alert")
             End Try
         End If
     End Sub
@@ -362,15 +365,15 @@ Partial Public Class MoreReports
         Select Case Sender
             Case "btnSelectItems1"
                 If Session("ds_Filters") IsNot Nothing Then
-                    ' Grid item i is written to table row i, so the grid rows must match the
-                    ' table's order starting at row 0. The tick box is control 1 of the first
-                    ' cell.
+                    ' Grid item i is written to the table row at the current page's offset plus
+                    ' i, so the grid rows must match the table's order. The tick box is control 1
+                    ' of the first cell.
                     For i = 0 To gridSI.Items.Count - 1
                         intChecked = CType(gridSI.Items.Item(i).Cells(0).Controls(1), System.Web.UI.WebControls.CheckBox).Checked
                         ' A missing table or row is passed over silently, leaving Sel unchanged
                         ' for that item.
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem1").Rows(i)("Sel") = intChecked
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem1").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i)("Sel") = intChecked
                         Catch ex As Exception
                         End Try
                     Next
@@ -397,7 +400,7 @@ Partial Public Class MoreReports
                     For i = 0 To gridSI.Items.Count - 1
                         intChecked = CType(gridSI.Items.Item(i).Cells(0).Controls(1), System.Web.UI.WebControls.CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem2").Rows(i)("Sel") = intChecked
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem2").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i)("Sel") = intChecked
                         Catch ex As Exception
                         End Try
                     Next
@@ -418,7 +421,7 @@ Partial Public Class MoreReports
                     For i = 0 To gridSI.Items.Count - 1
                         intChecked = CType(gridSI.Items.Item(i).Cells(0).Controls(1), System.Web.UI.WebControls.CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem3").Rows(i)("Sel") = intChecked
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem3").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i)("Sel") = intChecked
                         Catch ex As Exception
                         End Try
                     Next
@@ -439,7 +442,7 @@ Partial Public Class MoreReports
                     For i = 0 To gridSI.Items.Count - 1
                         intChecked = CType(gridSI.Items.Item(i).Cells(0).Controls(1), System.Web.UI.WebControls.CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem4").Rows(i)("Sel") = intChecked
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem4").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i)("Sel") = intChecked
                         Catch ex As Exception
                         End Try
                     Next
@@ -460,7 +463,7 @@ Partial Public Class MoreReports
                     For i = 0 To gridSI.Items.Count - 1
                         intChecked = CType(gridSI.Items.Item(i).Cells(0).Controls(1), System.Web.UI.WebControls.CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem5").Rows(i)("Sel") = intChecked
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem5").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i)("Sel") = intChecked
                         Catch ex As Exception
                         End Try
                     Next
@@ -481,7 +484,7 @@ Partial Public Class MoreReports
                     For i = 0 To gridSI.Items.Count - 1
                         intChecked = CType(gridSI.Items.Item(i).Cells(0).Controls(1), System.Web.UI.WebControls.CheckBox).Checked
                         Try
-                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem6").Rows(i)("Sel") = intChecked
+                            CType(Session("ds_Filters"), DataSet).Tables("_SelectItem6").Rows(gridSI.CurrentPageIndex * gridSI.PageSize + i)("Sel") = intChecked
                         Catch ex As Exception
                         End Try
                     Next
