@@ -886,9 +886,9 @@ Partial Public Class MoreReports
                             Dim loRegroupItem2 As ListItem = New ListItem
 
                             loRegroupItem1.Text = Session.Item("gs_Employee_CusLabels_0") & " Group"
-                            loRegroupItem1.Value = "{EmployeeGroup.XGID}" & "^" & cmbField3.Items(liRow).ToString
+                            loRegroupItem1.Value = "{EmployeeGroup.EGID}" & "^" & cmbField3.Items(liRow).ToString
                             loRegroupItem2.Text = Session.Item("gs_Employee_CusLabels_0") & " Group"
-                            loRegroupItem2.Value = "{EmployeeGroup.XGID}" & "^" & cmbField3.Items(liRow).ToString
+                            loRegroupItem2.Value = "{EmployeeGroup.EGID}" & "^" & cmbField3.Items(liRow).ToString
                             cmbField7.Items.Add(loRegroupItem1)
                             cmbField8.Items.Add(loRegroupItem2)
                             li1512SetupsEmployee = True
