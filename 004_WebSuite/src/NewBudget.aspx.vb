@@ -146,26 +146,32 @@ Public Partial Class NewBudget
 
             Try
                 drBudgets = cmdCmd.ExecuteReader
-                If drBudgets.HasRows Then
+                Dim tSrc As New DataTable
+                tSrc.Load(drBudgets)
+                drBudgets.Close()
+                If tSrc.Rows.Count > 0 Then
                     ' One new Budget row is inserted for each row matching the source ID. If none
                     ' match, nothing is inserted.
-                    While drBudgets.Read
+                    For Each rSrc As DataRow In tSrc.Rows
                         sSql = "insert into Budget(BudgetID,BudgetGroupDesc,Status,EmployeeID,FSID,FSExpID,LastUpdated) values(?,?,'Active',?,?,?," & strLastUpdated & ")"
                         cmd = New OleDbCommand(sSql, Session("cnGlobal"))
                         cmd.Parameters.AddWithValue("?", txtNewID.Text)
                         cmd.Parameters.AddWithValue("?", txtNewDesc.Text)
-                        cmd.Parameters.AddWithValue("?", drBudgets.Item("EmployeeID") & "")
-                        cmd.Parameters.AddWithValue("?", drBudgets.Item("FSID") & "")
-                        cmd.Parameters.AddWithValue("?", drBudgets.Item("FSExpID") & "")
+                        cmd.Parameters.AddWithValue("?", rSrc.Item("EmployeeID") & "")
+                        cmd.Parameters.AddWithValue("?", rSrc.Item("FSID") & "")
+                        cmd.Parameters.AddWithValue("?", rSrc.Item("FSExpID") & "")
                         cmd.ExecuteNonQuery()
 
-                    End While
+                    Next
                 End If
 
             Catch ex As Exception
+                Page.ClientScript.RegisterClientScriptBlock(GetType(NewBudget), "Alert Message", "<script language=Javascript> alert('Status: The " & Session("Budget_CustomLabel") & " could not be saved.') </script>")
+                cmdCmd.Dispose() : cmdCmd = Nothing
+                Exit Sub
             Finally
-                drBudgets.Close() : drBudgets = Nothing
-                cmd.Dispose() : cmd = Nothing
+                If drBudgets IsNot Nothing Then drBudgets.Close() : drBudgets = Nothing
+                If cmd IsNot Nothing Then cmd.Dispose() : cmd = Nothing
             End Try
 
         Else
@@ -202,7 +208,7 @@ Public Partial Class NewBudget
             Page.ClientScript.RegisterClientScriptBlock(GetType(NewBudget), "MyWin", "<script language=Javascript>window.close(); try{window.opener.RefreshOpener()}catch(e){window.close();};</script>")
             Session("NewBudgetID") = txtNewID.Text.Trim
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(NewBudget), "Alert Message", "<script language=Javascript> alert('Status: The " & Session("Budget_CustomLabel") & " activities and expenses could not be fully copied.') </script>")
         Finally
             cmdCmd.Dispose() : cmdCmd = Nothing
             ' Runs whether or not saving succeeded, so the form is always cleared.
