@@ -86,7 +86,7 @@ Public Class AddNewEFS
             Session("dt_ExpSchedule") = dt_get
             Session("da_ExpSchedule") = da_get
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -194,7 +194,7 @@ Public Class AddNewEFS
             Next
             CType(Session("da_ExpScheduleDetails"), OleDbDataAdapter).Update(CType(Session("dt_ExpScheduleDetails"), DataTable))
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
