@@ -127,14 +127,15 @@ Partial Class NewEstimate
 
             Session("NewEstimateID") = txtID.Text.Trim
 
-        Catch ex As Exception
-        Finally
-            cmd.Dispose()
-            cmd = Nothing
             txtID.Text = ""
             txtDesc.Text = ""
             chkBasedOn.Checked = False
             ddBasedOn.SelectedValue = ""
+        Catch ex As Exception
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(NewEstimate), "Alert Message", "<script language=Javascript> alert('Status: Unable to save " & Session("Estimate_CustomLabel") & ". Please check the " & Session("Estimate_CustomLabel") & " and try again.') </script>")
+        Finally
+            cmd.Dispose()
+            cmd = Nothing
         End Try
     End Sub
 
