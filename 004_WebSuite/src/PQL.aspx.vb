@@ -60,13 +60,13 @@ Partial Public Class Report_View
 
         Try
 
-            If Session("gb_SecurityOn") = False Or Session("gs_UserID").ToString.ToUpper = "SUPERVISOR" Then
+            If Session("gb_SecurityOn") = False OrElse Session("gs_UserID").ToString.ToUpper = "SUPERVISOR" Then
                 Return True
             End If
 
             Dim lstrReportName As String = pObjReport.FileName.Substring(pObjReport.FileName.LastIndexOf("\") + 1)
             Dim lstrSQL_RepName As String = "SELECT ReportName FROM ReportList WHERE ReportFileName='" & lstrReportName.Replace("'", "''") & "';"
-            Dim lstrRepName As String = gf_ExecuteQueryScalar(lstrSQL_RepName, CType(Session("cnGlobal"), OleDb.OleDbConnection))
+            Dim lstrRepName As String = gf_ExecuteQueryScalar(lstrSQL_RepName, CType(Session("cnGlobal"), OleDb.OleDbConnection)) & ""
             Dim lstrSQL_Count As String = "SELECT Count(*) FROM ReportList WHERE ReportFileName='" & lstrReportName.Trim.Replace("'", "''") & "' AND ReportName='" & lstrRepName.Trim.Replace("'", "''") & "';"
             Dim lintRepCount As Integer = gf_ExecuteQueryScalar(lstrSQL_Count, CType(Session("cnGlobal"), OleDb.OleDbConnection))
 
@@ -111,7 +111,7 @@ Partial Public Class Report_View
             End If
 
         Catch ex As Exception
-            Return True
+            Return False
         End Try
 
     End Function
@@ -258,7 +258,7 @@ Partial Public Class Report_View
             End If
 
         Catch ex As Exception
-            Return True
+            Return False
         End Try
 
     End Function
@@ -370,7 +370,7 @@ Partial Public Class Report_View
             Return True
 
         Catch ex As Exception
-            Return True
+            Return False
         End Try
 
     End Function
@@ -385,7 +385,7 @@ Partial Public Class Report_View
             Return ldt
 
         Catch ex As Exception
-
+            Throw
         Finally
             objOleDbDataAdapter.Dispose()
         End Try
@@ -406,7 +406,7 @@ Partial Public Class Report_View
             CType(HttpContext.Current.Session("crReportDocument"), CrystalDecisions.CrystalReports.Engine.ReportDocument).Close()
             CType(HttpContext.Current.Session("crReportDocument"), CrystalDecisions.CrystalReports.Engine.ReportDocument).Dispose()
             Session("crReportDocument") = Nothing
-        Else
+        ElseIf Session("currentReport") IsNot Nothing Then
             CType(HttpContext.Current.Session("currentReport"), CrystalDecisions.CrystalReports.Engine.ReportDocument).Close()
             CType(HttpContext.Current.Session("currentReport"), CrystalDecisions.CrystalReports.Engine.ReportDocument).Dispose()
             Session("currentReport") = Nothing
