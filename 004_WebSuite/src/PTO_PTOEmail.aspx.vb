@@ -56,7 +56,7 @@ Partial Class PTO_PTOEmail
                 cnGlobal = Session("cnGlobal")
                 ResultFROM = gf_GetSettings(cnGlobal, "smtpOutGoingEmailAdd", "", False, "")
             End If
-            Dim res As String = gf_SendEmail(txtTo.Text, "", ResultFROM, "Approver:- " & Request.QueryString("to").Replace("$$", "&") & " has a Personal Time off request waiting for approval", txtAreaBody.Value)
+            Dim res As String = gf_SendEmail(txtTo.Text, "", ResultFROM, "Approver:- " & If(Request.QueryString("to"), "").Replace("$$", "&") & " has a Personal Time off request waiting for approval", txtAreaBody.Value)
             Page.ClientScript.RegisterClientScriptBlock(GetType(PTO_PTOEmail), "Alert Message", "<script language=Javascript>  LogoutNavigator(true); </script>")
             Exit Sub
         End If
