@@ -64,8 +64,8 @@ Public Class Pastespecial
     ''' </summary>
     Private Sub fp_PasteSpecialGetEmployeeVendorTable()
         Dim objEmployeeVendorDetailsAJAX As AJAXEngine.GetDataTables
-        ' Clearing this first means the table is built with no current employee. Every rebuild
-        ' also drops an employee already typed.
+        ' Clearing this first means the table is built with no current employee. The project
+        ' box's change handler puts back an employee typed in the same postback.
         txt_PasteEmpID.Text = String.Empty
 
         ' Only a JET provider maps to Access. Any other value is treated as SQL Server.
@@ -268,7 +268,9 @@ Public Class Pastespecial
 
 #Region " Change handler for employee project "
     Private Sub txt_PasteProjID_TextChanged(sender As Object, e As EventArgs) Handles txt_PasteProjID.TextChanged
+        Dim strEmpID As String = txt_PasteEmpID.Text
         fp_PasteSpecialGetEmployeeVendorTable()
+        txt_PasteEmpID.Text = strEmpID
     End Sub
 #End Region
 
