@@ -231,9 +231,9 @@ Public Class PaymentDisbursement
                         IIf(ViewState("UrlReferrer").ToString.ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails).AcceptChanges()
                     End If
                 Else
-                    ' A row from another invoice moves the start to just after it, so grid item 0
-                    ' lines up with the next matching row.
-                    pCurrentPage = i + 1
+                    ' A row from another invoice moves the start to just after it plus the page
+                    ' offset, so grid item 0 lines up with the first matching row on this page.
+                    pCurrentPage = i + 1 + gridDetails.PageSize * gridDetails.CurrentPageIndex
                 End If
             Next
             If (IIf(ViewState("UrlReferrer").ToString.Contains("Payment.aspx"), Payment.fdt_PayDetails, CreditMemo.fdt_PayDetails)) IsNot Nothing Then
@@ -274,6 +274,7 @@ Public Class PaymentDisbursement
 
     Private Sub gridDetails_PageIndexChanged(source As Object, e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridDetails.PageIndexChanged
         gridDetails.CurrentPageIndex = e.NewPageIndex
+        fp_ResetViewstates()
         fp_BindGrid("", "", False)
     End Sub
 
@@ -287,6 +288,7 @@ Public Class PaymentDisbursement
     Private Sub ddRows_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ddRows.SelectedIndexChanged
         fp_ResetViewstates()
         gf_WriteSettings(Session("cnGlobal"), "NUMBER_OF_ROWS_PAYMENT_DISBURSEMENT", ddRows.SelectedIndex, True, UCase(Session("gs_UserID")))
+        gridDetails.CurrentPageIndex = 0
         fp_BindGrid("", "", False)
     End Sub
 
