@@ -88,10 +88,11 @@ Partial Public Class Project_ProjectEdit
         If Session("AllowAddNew_Proj") = True Then
             ' Clone opens its window only when the user may add projects.
             lnkClone.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/ProjectClone.aspx','ProjectClone','status=0,top=300,left=200,toolbar=0,height=250,scrollbars=0,resizable=0, width=455');Nwnd.focus();return false;")
+            cmdClone.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/ProjectClone.aspx','ProjectClone','status=0,top=300,left=200,toolbar=0,height=250,scrollbars=0,resizable=0, width=455');Nwnd.focus();return false;")
         ElseIf Session("AllowAddNew_Proj") = False Then
             lnkClone.Attributes.Remove("onclick")
+            cmdClone.Attributes.Remove("onclick")
         End If
-        cmdClone.Attributes.Add("onclick", "JavaScript:var Nwnd= window.open('../Project/ProjectClone.aspx','ProjectClone','status=0,top=300,left=200,toolbar=0,height=250,scrollbars=0,resizable=0, width=455');Nwnd.focus();return false;")
         ' The zip mask is looked up on every call and kept in Session("Pro_Zip"). If no mask can
         ' be applied, key presses fall back to the checkPhoneFax filter.
         Session("Pro_Zip") = mdlGProc.gf_chkMask("Project", "Zip")
