@@ -27,6 +27,7 @@ Partial Public Class ProjectAddNewClient
                 Return False
             End If
         Catch ex As Exception
+            Throw
         Finally
             dbCmd.Dispose()
         End Try
@@ -166,7 +167,11 @@ Partial Public Class ProjectAddNewClient
                 dbCmd.Parameters.AddWithValue("@EmployeeID", txtMangr.Text.Trim)
             End If
 
-            dbCmd.ExecuteNonQuery()
+            Try
+                dbCmd.ExecuteNonQuery()
+            Finally
+                dbCmd.Dispose()
+            End Try
 
             Dim SQLStr As String = String.Empty
             Dim cgdguid As Guid
@@ -179,8 +184,11 @@ Partial Public Class ProjectAddNewClient
             cmd1.Parameters.AddWithValue("@CGDetailID", cgdguid.ToString)
             cmd1.Parameters.AddWithValue("@ClientID", txtCliID.Text.Trim.ToString)
 
-            cmd1.ExecuteNonQuery()
-            cmd1.Dispose()
+            Try
+                cmd1.ExecuteNonQuery()
+            Finally
+                cmd1.Dispose()
+            End Try
             WriteToEventLogFile(System.Web.HttpContext.Current.Session("gs_UserID").ToString, "Client", "New", Me.txtCliID.Text.Trim)
 
             txtCliID.Text = ""
@@ -303,6 +311,18 @@ Partial Public Class ProjectAddNewClient
             End If
 
         Catch ex As Exception
+            Session("AllowToUse_Client") = False
+            Session("AllowUpdate_Client") = False
+            Session("AllowDelete_Client") = False
+            Session("AllowAddNew_Client") = False
+            '
+            Session("AllowGroupToUse_Client") = False
+            Session("AllowGroupUpdate_Client") = False
+            Session("AllowGroupDelete_Client") = False
+            '
+            Session("AllowAccessToAccTab_Client") = False
+            Session("AllowAutoAddProject") = False
+            Session("AllowClientHistory") = False
         End Try
     End Sub
 End Class
