@@ -166,9 +166,11 @@ Partial Class ProjectCenter_Re_AssignEmployee
             End If
             lstrsql = lstrsql & " WHERE EmployeeID = '" & Replace(cmbEmpToReassign.Text.Trim(), "'", "''") & "';"
 
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lstrsql)
+            If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lstrsql) = -1 Then Throw New ApplicationException(lstrsql)
             WriteToEventLogFile(Session("gs_UserID").ToString(), CType(Session("gs_Employee_CusLabels_0"), String), CType(Session("gs_Employee_CusLabels_0") & "Re-Assign updated", String), cmbReassignWith.Text.Trim() & " for " & cmbEmpToReassign.Text.Trim() & Date.Now)
         Catch exc As Exception
+            Alert.Show("The " & Session("gs_Employee_CusLabels_0") & " could not be re-assigned.", "alert")
+            Exit Sub
         End Try
         Try
             lstrsql = "UPDATE ProjectControl SET ControlID = '" & Replace(cmbReassignWith.Text, "'", "''") & "',"
@@ -179,9 +181,11 @@ Partial Class ProjectCenter_Re_AssignEmployee
             End If
             lstrsql = lstrsql & " WHERE ControlID = '" & Replace(cmbEmpToReassign.Text.Trim(), "'", "''") & "';"
 
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lstrsql)
+            If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lstrsql) = -1 Then Throw New ApplicationException(lstrsql)
             WriteToEventLogFile(Session("gs_UserID").ToString(), CType(Session("gs_Employee_CusLabels_0"), String), CType(Session("gs_Employee_CusLabels_0") & "Re-Assign updated", String), cmbReassignWith.Text.Trim() & " for " & cmbEmpToReassign.Text.Trim() & Date.Now)
         Catch exc As Exception
+            Alert.Show("The " & Session("gs_Employee_CusLabels_0") & " could not be re-assigned.", "alert")
+            Exit Sub
         End Try
 
         ' To delete exactly repeated rows.
@@ -194,13 +198,15 @@ Partial Class ProjectCenter_Re_AssignEmployee
         ldtbProject = gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), lstrsql, 1, 10, Session("MaximumRecords"), True)
         If ldtbProject.Rows.Count > 0 Then
             For lintCount = 0 To (ldtbProject.Rows.Count - 1)
-                lstrsql = "SELECT EmployeeControlID FROM  EmployeeControl WHERE EmployeeID ='" & ldtbProject.Rows(lintCount).Item("EmployeeID").ToString().Replace("'", "''") & "' AND ControlType = " & ldtbProject.Rows(lintCount).Item("ControlType") & " AND ControlID = '" & ldtbProject.Rows(lintCount).Item("ControlID").ToString().Replace("'", "''") & "'"
-                lstrEmpContrldtIDTBl = gf_ExecuteQueryScalar(lstrsql, CType(Session("cnGlobal"), OleDb.OleDbConnection)).ToString()
-                lstrsql = "DELETE FROM EmployeeControl WHERE EmployeeControlID ='" & lstrEmpContrldtIDTBl.Replace("'", "''") & "'"
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), lstrsql)
-                If lstrEmpContrldtIDTBl <> "" Then
-                    gp_ChangeIDHistoryAddRecord(1, "EmployeeControl", lstrEmpContrldtIDTBl, lstrEmpContrldtIDTBl, HttpContext.Current.Session("gs_UserID").ToString())
-                End If
+                For lintDup As Integer = 2 To CInt(ldtbProject.Rows(lintCount).Item(0))
+                    lstrsql = "SELECT EmployeeControlID FROM  EmployeeControl WHERE EmployeeID ='" & ldtbProject.Rows(lintCount).Item("EmployeeID").ToString().Replace("'", "''") & "' AND ControlType = " & ldtbProject.Rows(lintCount).Item("ControlType") & " AND ControlID = '" & ldtbProject.Rows(lintCount).Item("ControlID").ToString().Replace("'", "''") & "'"
+                    lstrEmpContrldtIDTBl = gf_ExecuteQueryScalar(lstrsql, CType(Session("cnGlobal"), OleDb.OleDbConnection)).ToString()
+                    lstrsql = "DELETE FROM EmployeeControl WHERE EmployeeControlID ='" & lstrEmpContrldtIDTBl.Replace("'", "''") & "'"
+                    gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), lstrsql)
+                    If lstrEmpContrldtIDTBl <> "" Then
+                        gp_ChangeIDHistoryAddRecord(1, "EmployeeControl", lstrEmpContrldtIDTBl, lstrEmpContrldtIDTBl, HttpContext.Current.Session("gs_UserID").ToString())
+                    End If
+                Next
             Next
         End If
         'Changed Query to SQL Suggested Clause
@@ -232,9 +238,11 @@ Partial Class ProjectCenter_Re_AssignEmployee
             End If
             lstrsql = lstrsql & " WHERE IsEmployeeGroup = 0 AND EmployeeID = '" & Replace(cmbEmpToReassign.Text, "'", "''") & "';"
 
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lstrsql)
+            If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), lstrsql) = -1 Then Throw New ApplicationException(lstrsql)
             WriteToEventLogFile(Session("gs_UserID").ToString(), CType(Session("gs_Employee_CusLabels_0"), String), CType(Session("gs_Employee_CusLabels_0") & "Re-Assign updated", String), cmbReassignWith.Text.Trim() & " for " & cmbEmpToReassign.Text.Trim() & Date.Now)
         Catch exc As Exception
+            Alert.Show("The " & Session("gs_Employee_CusLabels_0") & " could not be re-assigned.", "alert")
+            Exit Sub
         End Try
 
         Page.ClientScript.RegisterClientScriptBlock(GetType(Global.WebSuite.Project_Re_AssignEmployee), "Confirmation Message", _
