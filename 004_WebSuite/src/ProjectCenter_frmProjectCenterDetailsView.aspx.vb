@@ -33,11 +33,11 @@ Partial Class ProjectCenter_frmProjectCenterDetailsView
             txtRulesPanelFlag.Style.Add("visibility", "hidden")
             txtpnl.Text = Request.Params("pnltoshow")
             ' The trimmed ID is the one every tab link and the data load use.
-            hdnprojid.Value = Request.Params("ProjectID").ToString.Trim
+            hdnprojid.Value = (Request.Params("ProjectID") & "").Trim
             Session("pfs_LastSortOrder") = "ASC"
             ' Reset and load happen together, so values from an earlier project are cleared before
             ' the new one fills the fields.
-            fp_ProcessControlData(True, True, Request.Params("ProjectID").ToString.Trim)
+            fp_ProcessControlData(True, True, (Request.Params("ProjectID") & "").Trim)
             fp_RefreshProjectTotals()
             fp_ControlAttributes()
             fp_GetProjectCustomLabel()
@@ -196,6 +196,7 @@ Partial Class ProjectCenter_frmProjectCenterDetailsView
                 Catch ex As Exception
                 Finally
                     ' Runs whether the read succeeded or not, so the command is always disposed.
+                    If odr IsNot Nothing Then odr.Close()
                     oCmd.Dispose()
                     oCmd = Nothing
                     strSQL = Nothing
@@ -216,6 +217,7 @@ Partial Class ProjectCenter_frmProjectCenterDetailsView
             If Not Session("TempTableProjectID") Is Nothing Then
                 If ViewState("rowIndex") >= 0 Then
                     fp_ProcessControlData(True, True, CType(Session("TempTableProjectID"), DataTable).Rows(ViewState("rowIndex"))(0).ToString())
+                    ViewState("RowIndexForSelection") = CInt(ViewState("RowIndexForSelection")) - 1
                     ' Previous is disabled on the first row so it cannot be clicked past the
                     ' start.
                     If ViewState("rowIndex") = 0 Then
@@ -228,11 +230,11 @@ Partial Class ProjectCenter_frmProjectCenterDetailsView
                     ViewState("rowIndex") = 0
                 End If
             End If
-            ViewState("RowIndexForSelection") = CInt(ViewState("RowIndexForSelection")) - 1
         Catch ex As Exception
 
         End Try
         fp_RefreshProjectTotals()
+        fp_ControlAttributes()
         fp_OverviewComparionChart(False)
 
         Dim Cumulate As Boolean
@@ -258,6 +260,7 @@ Partial Class ProjectCenter_frmProjectCenterDetailsView
                         Exit Sub
                     End If
                     fp_ProcessControlData(True, True, CType(Session("TempTableProjectID"), DataTable).Rows(ViewState("rowIndex"))(0).ToString())
+                    ViewState("RowIndexForSelection") = CInt(ViewState("RowIndexForSelection")) + 1
                     ' With 5 rows (indexes 0–4), reaching index 4 disables Next.
                     If ViewState("rowIndex") >= CType(Session("TempTableProjectID"), DataTable).Rows.Count - 1 Then
                         lnkNext.Enabled = False
@@ -269,11 +272,11 @@ Partial Class ProjectCenter_frmProjectCenterDetailsView
                     ViewState("rowIndex") = ViewState("rowIndex") - 1
                 End If
             End If
-            ViewState("RowIndexForSelection") = CInt(ViewState("RowIndexForSelection")) + 1
         Catch ex As Exception
 
         End Try
         fp_RefreshProjectTotals()
+        fp_ControlAttributes()
         fp_OverviewComparionChart(False)
         Dim Cumulate As Boolean
         Cumulate = fp_GetchildProjects()
