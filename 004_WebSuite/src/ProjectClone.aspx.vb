@@ -123,6 +123,12 @@ Public Class ProjectClone
             txtCloneID.Text = txtCloneCode.Text & ":" & txtClonePhase.Text
 
             Dim Ls_ProjID As String = txtProjClone.Text
+            If Session("giProject_SkipEmployeeControl") = False And Session("gb_SecurityOn") = True And Session("gs_UserID").ToUpper <> "SUPERVISOR" Then
+                If CInt(gf_ExecuteQueryScalar("SELECT COUNT(ControlID) FROM EmployeeControl WHERE ControlType = 1 AND EmployeeID = '" & ff_EscapeSql(Session("gs_UserID")) & "' AND ControlID = '" & ff_EscapeSql(Trim(Ls_ProjID)) & "'", Session("cnGlobal"))) <= 0 Then
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectClone), "Alert Message", "<script language=Javascript> alert('The selected project is not available.') </script>")
+                    Exit Sub
+                End If
+            End If
             Session("ProjectID") = Ls_ProjID
             'check if clone id is duplicate
             If Trim(txtCloneCode.Text) = "" Then
@@ -349,8 +355,10 @@ Public Class ProjectClone
                 ln_DR = cmd.ExecuteReader()
                 While ln_DR.Read()
 
-                    drt.Add(ln_DR.Item("ProjectID"))
-                    strClause.Append("'" & ff_EscapeSql(ln_DR.Item("ProjectID")) & "',")
+                    If Not drt.Contains(ln_DR.Item("ProjectID")) Then
+                        drt.Add(ln_DR.Item("ProjectID"))
+                        strClause.Append("'" & ff_EscapeSql(ln_DR.Item("ProjectID")) & "',")
+                    End If
 
                     strsql = " SELECT ProjectID from Project WHERE ParentProjectID = '" & ff_EscapeSql(ln_DR.Item("ProjectID")) & "';"
                     cmd.CommandText = strsql
@@ -360,15 +368,17 @@ Public Class ProjectClone
                     If ln_DR_Child.HasRows Then
 
                         While ln_DR_Child.Read()
-                            drt.Add(ln_DR_Child.Item("ProjectID"))
-                            strClause.Append("'" & ff_EscapeSql(ln_DR_Child.Item("ProjectID")) & "',")
+                            If Not drt.Contains(ln_DR_Child.Item("ProjectID")) Then
+                                drt.Add(ln_DR_Child.Item("ProjectID"))
+                                strClause.Append("'" & ff_EscapeSql(ln_DR_Child.Item("ProjectID")) & "',")
+                            End If
                         End While
                     End If
+                    ln_DR_Child.Close()
 
                 End While
-                j = 1
+                j += 1
                 ln_DR.Close()
-                drt.Clear()
 
             End While
             If strClause.Length <> 0 Then
@@ -420,7 +430,7 @@ Public Class ProjectClone
                 If ldt_subNodes.Rows(i).Item("ProjectPhase") IsNot System.DBNull.Value Then
                     LsPhase = ldt_subNodes.Rows(i).Item("ProjectPhase")
                 Else
-                    LsPhase = ldt_subNodes.Rows(i).Item("ProjectID").ToString.Substring(0, ldt_subNodes.Rows(i).Item("ProjectID").ToString.LastIndexOf(":"))
+                    LsPhase = ldt_subNodes.Rows(i).Item("ProjectID").ToString.Substring(ldt_subNodes.Rows(i).Item("ProjectID").ToString.LastIndexOf(":") + 1)
                     If (LsPhase.Length > 10) Then
                         LsPhase = LsPhase.Substring(0, 10)
                     End If
@@ -465,7 +475,9 @@ Public Class ProjectClone
 
         'phase is added first then is phase only is cloned then project control lines are cloned.
         If strParentProjID <> "" Then
-            Call fp_ClonePhase(strProjectID, strNewCode, strNewPhase, Desc, -1, strParentProjID)
+            If Not fp_ClonePhase(strProjectID, strNewCode, strNewPhase, Desc, -1, strParentProjID) Then
+                Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectClone), "Alert Message", "<script language=Javascript> alert('Status: Error occurred while cloning') </script>")
+            End If
 
             If ProjectControlMesgStatus.Value = "1" Then
                 fp_CloneProjectControl(strProjectID, strNewCode + ":" + strNewPhase)
@@ -582,7 +594,7 @@ Public Class ProjectClone
 
             'update the Proj Table in other groups incase this is a group company
             Try
-                Call gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), Session("ProjectID").ToString, "Project", Session("gs_DataProvider"), "")
+                Call gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), Ls_ProjID, "Project", Session("gs_DataProvider"), "")
             Catch ex As Exception
 
             End Try
@@ -630,6 +642,7 @@ Public Class ProjectClone
                 Next iCount
             End If
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectClone), "Alert Message", "<script language=Javascript> alert('Status: Error occurred while cloning') </script>")
         Finally
             l_dt = Nothing
             l_str = ""
