@@ -180,9 +180,9 @@ Partial Public Class Project_ProjectEdit
                 ' OLE DB parameters are positional. The "?" is filled by the first parameter
                 ' added, and the name "@ProjectID" is not matched against the SQL text.
                 ls_MasterSQL = "SELECT * FROM Project WHERE ProjectID = ?;"
-                ' Any exception in this block is caught and dropped, so loading stops at the
-                ' failing field. Fields not yet reached keep what they held, which is the
-                ' reset defaults when pDoReset was also true.
+                ' Any exception in this block stops loading at the failing field and is
+                ' shown to the user. Fields not yet reached keep what they held, which
+                ' is the reset defaults when pDoReset was also true.
                 Try
                     ' ASP.NET session keys ignore case, so "CnGlobal" here and "cnGlobal"
                     ' elsewhere refer to the same connection.
@@ -238,7 +238,7 @@ Partial Public Class Project_ProjectEdit
                         txtOther4.Text = lo_DataReader("ProjectOther4") & ""
                         txtClientAjax.Text = lo_DataReader("ClientID") & ""
                         Session("pClientID") = txtClientAjax.Text
-                        If lo_DataReader("ProjectConType") <> "" Then
+                        If lo_DataReader("ProjectConType") & "" <> "" Then
                             gf_HandleMissingComboItem(cmbContractType, CStr(lo_DataReader("ProjectConType")))
                             ' This is set only for a non-empty type. Otherwise the key keeps
                             ' whatever an earlier load stored, because the reset does not
@@ -285,36 +285,33 @@ Partial Public Class Project_ProjectEdit
 
                         txtMangr.Text = lo_DataReader("EmployeeID") & ""
 
-                        If lo_DataReader("ProjectStatus") <> "" Then gf_HandleMissingComboItem(cmbStatus, CStr(lo_DataReader("ProjectStatus")))
-                        hiddenProjPhase.Value = CType(lo_DataReader("ProjectStatus"), String)
+                        If lo_DataReader("ProjectStatus") & "" <> "" Then gf_HandleMissingComboItem(cmbStatus, CStr(lo_DataReader("ProjectStatus")))
+                        hiddenProjPhase.Value = lo_DataReader("ProjectStatus") & ""
                         txtProjPercentComplete.Text = lo_DataReader("PercentComplete") & ""
 
                         txtPONumber.Text = lo_DataReader("ProjectPONum") & ""
                         ' A "Main" status checks the cumulative box. The same status decides
                         ' at the end of the row whether the address list is bound.
-                        If lo_DataReader("ProjectStatus") = "Main" Then
+                        If lo_DataReader("ProjectStatus") & "" = "Main" Then
                             chkCumulativeData.Checked = True
                         Else
                             chkCumulativeData.Checked = False
                         End If
-                        ' The column is turned into text and then into Boolean. "True",
-                        ' "False" and numeric text convert. A NULL becomes "", which does not
-                        ' convert, and the exception ends the load here, so every later field
-                        ' keeps its earlier value. The same holds for the next four lines and
-                        ' for NoTax below.
-                        chkMSTExcServiceTax.Checked = lo_DataReader("MSTNoItemTax") & ""
-                        chkMETExcExpenseTax.Checked = lo_DataReader("METNoItemTax") & ""
-                        chkExpensePartOfContract.Checked = lo_DataReader("ExpPartofContract") & ""
-                        chkCustInvoiceNo.Checked = lo_DataReader("UseCustomInvNum") & ""
-                        ChkPCOff.Checked = lo_DataReader("ProjectControlOff") & ""
+                        ' The column is converted to Boolean. "True", "False" and numeric
+                        ' text convert. A NULL leaves the box unchecked. The same holds for
+                        ' the next four lines and for NoTax below.
+                        chkMSTExcServiceTax.Checked = Not IsDBNull(lo_DataReader("MSTNoItemTax")) AndAlso CBool(lo_DataReader("MSTNoItemTax"))
+                        chkMETExcExpenseTax.Checked = Not IsDBNull(lo_DataReader("METNoItemTax")) AndAlso CBool(lo_DataReader("METNoItemTax"))
+                        chkExpensePartOfContract.Checked = Not IsDBNull(lo_DataReader("ExpPartofContract")) AndAlso CBool(lo_DataReader("ExpPartofContract"))
+                        chkCustInvoiceNo.Checked = Not IsDBNull(lo_DataReader("UseCustomInvNum")) AndAlso CBool(lo_DataReader("UseCustomInvNum"))
+                        ChkPCOff.Checked = Not IsDBNull(lo_DataReader("ProjectControlOff")) AndAlso CBool(lo_DataReader("ProjectControlOff"))
 
                         txtLastInvNo.Text = lo_DataReader("InvNum") & ""
                         txtLastInvNoPrefix.Text = lo_DataReader("InvPrefix") & ""
                         txtLastInvNoSuffix.Text = lo_DataReader("InvPostFix") & ""
                         txtRetainage.Text = lo_DataReader("RetainagePercent") & ""
-                        ' A NULL becomes "", which FormatCurrency cannot convert to a number,
-                        ' and the exception ends the load.
-                        txtRetainageMaxAmt.Text = FormatCurrency(lo_DataReader("MaxRetainageAmt") & "", gs_DecimalPlacesForAmounts)
+                        ' A NULL shows an empty box.
+                        If (lo_DataReader("MaxRetainageAmt") & "") <> "" Then txtRetainageMaxAmt.Text = FormatCurrency(lo_DataReader("MaxRetainageAmt") & "", gs_DecimalPlacesForAmounts) Else txtRetainageMaxAmt.Text = ""
                         ' An empty value leaves txtMinRetainer as it was. The reset above does
                         ' not set this box.
                         If (lo_DataReader("MinimumRetainer") & "") <> "" Then
@@ -434,14 +431,14 @@ Partial Public Class Project_ProjectEdit
                             Else
                                 ls_MasterSQL = "Select Name from TermsTable where TermID = {" & lo_DataReader("TermID").ToString & "}"
                             End If
-                            lo_Cmd = New OleDbCommand(ls_MasterSQL, CType(Session("cnGlobal"), OleDbConnection))
-                            Dim lo_CommandResult As String
-                            ' The term's Name, not its ID, is selected, so ddProjectTerm items
-                            ' must use term names as values. If no TermsTable row matches,
-                            ' ExecuteScalar returns Nothing, and calling ToString on it ends
-                            ' the load.
-                            lo_CommandResult = CType(lo_Cmd.ExecuteScalar, String)
-                            ddProjectTerm.SelectedValue = lo_CommandResult.ToString
+                            Using lo_LookupCmd As New OleDbCommand(ls_MasterSQL, CType(Session("cnGlobal"), OleDbConnection))
+                                Dim lo_CommandResult As String
+                                ' The term's Name, not its ID, is selected, so ddProjectTerm items
+                                ' must use term names as values. If no TermsTable row matches,
+                                ' ExecuteScalar returns Nothing, and the empty value is selected.
+                                lo_CommandResult = CType(lo_LookupCmd.ExecuteScalar, String)
+                                ddProjectTerm.SelectedValue = lo_CommandResult & ""
+                            End Using
                         Else
                             ddProjectTerm.SelectedValue = ""
                         End If
@@ -453,12 +450,13 @@ Partial Public Class Project_ProjectEdit
                             Else
                                 ls_MasterSQL = "Select Country  from CurrencyMultiplier  where CurrencyID = {" & lo_DataReader("CurrencyID").ToString & "}"
                             End If
-                            lo_Cmd = New OleDbCommand(ls_MasterSQL, CType(Session("cnGlobal"), OleDbConnection))
-                            Dim lo_CommandResult As String
-                            ' Same rule as for the term: the currency's Country text is
-                            ' selected, and no matching row ends the load.
-                            lo_CommandResult = CType(lo_Cmd.ExecuteScalar, String)
-                            ddProjectCurrency.SelectedValue = lo_CommandResult.ToString
+                            Using lo_LookupCmd As New OleDbCommand(ls_MasterSQL, CType(Session("cnGlobal"), OleDbConnection))
+                                Dim lo_CommandResult As String
+                                ' Same rule as for the term: the currency's Country text is
+                                ' selected, and no matching row selects the empty value.
+                                lo_CommandResult = CType(lo_LookupCmd.ExecuteScalar, String)
+                                ddProjectCurrency.SelectedValue = lo_CommandResult & ""
+                            End Using
                         Else
                             ddProjectCurrency.SelectedValue = ""
                         End If
@@ -700,7 +698,7 @@ Partial Public Class Project_ProjectEdit
                             chkCtrlUnits.Checked = False
                         End If
 
-                        chkTaxExempted.Checked = lo_DataReader("NoTax") & ""
+                        chkTaxExempted.Checked = Not IsDBNull(lo_DataReader("NoTax")) AndAlso CBool(lo_DataReader("NoTax"))
                         ' This is set to "0" on every row read. The ChkSameasClient box itself
                         ' is not changed by the load.
                         Session("CheckSameAsClient") = "0"
@@ -709,7 +707,7 @@ Partial Public Class Project_ProjectEdit
                         ' FSExpID, FSID2, service tax, expense tax, interest rate, interest
                         ' days, each one only when not NULL. For any other status the list is
                         ' emptied instead.
-                        If lo_DataReader("ProjectStatus") = "Main" Then
+                        If lo_DataReader("ProjectStatus") & "" = "Main" Then
                             ddHddAddLst.DataSource = FSChildNodes
                             ddHddAddLst.DataBind()
                         Else
@@ -720,7 +718,9 @@ Partial Public Class Project_ProjectEdit
                     lo_DataReader.Close()
                     lo_DataReader = Nothing
                 Catch lo_Excep As Exception
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> alert('Error! Ocurred while loading data.' ); </script>")
                 Finally
+                    If lo_DataReader IsNot Nothing Then lo_DataReader.Close()
                     lo_Cmd.Dispose()
                     lo_Cmd = Nothing
                     ls_MasterSQL = Nothing
