@@ -168,7 +168,7 @@ Partial Public Class Project_ProjectEdit
             lnkAssign.Attributes.Add("onclick", "Javascript:window.location='../Project/ProjectControl.aspx?pSViewBY=pPC&pReturnFrom=pProject';" & "return false;")
         End If
         txtRetainage.Attributes.Add("onkeyup", "javascript:IsNumeric2(txtRetainage)")
-        txtRetainageMaxAmt.Attributes.Add("onkeyup", "javascript:IsNumeric2(txtRetainage)")
+        txtRetainageMaxAmt.Attributes.Add("onkeyup", "javascript:IsNumeric2(this)")
         txtFixedFee.Attributes.Add("onkeyup", "javascript:IsNumeric2(this)")
         txtFixedFeePercentage.Attributes.Add("onkeyup", "javascript:IsNumeric2(this)")
         ' The number passed to chkProAddrsss tells it which field changed. 0 to 5 are the address
