@@ -348,13 +348,13 @@ Partial Class Project_ProjectEdit
             ls_Sql = ls_Sql & "WHERE (((TransactionTable.ProjectID)IN(" & ls_AllChildProjects & ") "
             ls_Sql = ls_Sql & ")AND ((Payment.PayMethod)='A') "
             ls_Sql = ls_Sql & "AND ((TransactionTable.InvRetainerAmtApplied)<>0)) "
-            ls_Sql = ls_Sql & "GROUP BY TransactionTable.ProjectID;"
+            ls_Sql = ls_Sql & ";"
 
             ' The command from the retainer query is reused with new text. It carries no
             ' parameters, so none need clearing.
             lcmd_command.CommandText = ls_Sql
-            ' If no group matches, ExecuteScalar returns Nothing rather than DBNull. Assigning
-            ' that to the Double leaves 0.
+            ' When nothing matches, Sum gives NULL, so the IsDBNull check leaves the value
+            ' at 0.
             If Not IsDBNull(lcmd_command.ExecuteScalar) Then
                 ls_RetAmtUsedToPayPrjCost = lcmd_command.ExecuteScalar
             End If
@@ -476,7 +476,7 @@ Partial Class Project_ProjectEdit
             lblTotLbrBillAmt.Text = FormatCurrency(CDec(ls_TotalLaborBillAmt), CType(Session("Decimal_Places"), Integer))
             lblNonReimbExpCost.Text = FormatCurrency(CDec(ls_TotalNonReimbExpCost), CType(Session("Decimal_Places"), Integer))
             lblReimbExpCost.Text = FormatCurrency(CDec(ls_TotalReimbExpCost), CType(Session("Decimal_Places"), Integer))
-            ' This label is recomputed further down from the expense cost labels.
+            ' This label is recomputed further down from the expense cost totals.
             lblTotExpCostAmt.Text = FormatCurrency(CDec(ls_TotalExpCostAmt), CType(Session("Decimal_Places"), Integer))
             ' This label is recomputed further down from the label text.
             lblTotalCost.Text = FormatCurrency(CDec(ls_TotalCost), CType(Session("Decimal_Places"), Integer))
@@ -628,10 +628,9 @@ Partial Class Project_ProjectEdit
             lblExpenseAmtBilledToDt.Text = FormatCurrency(ls_FinExpBilled, CType(Session("Decimal_Places"), Integer), TriState.True, TriState.True, TriState.True)
             ' Sum Service and Expense Total Amounts
             lblTotAmtBillable.Text = FormatCurrency(CDec(ls_TotalServiceBilled) + CDec(ls_FinExpBilled), CType(Session("Decimal_Places"), Integer), TriState.True, TriState.True, TriState.True)
-            ' This reads back label text. lblNonReimbExpCost was replaced above with the
-            ' current project's figure, so the total mixes that with the reimbursable cost of
-            ' the cumulative set.
-            lblTotExpCostAmt.Text = FormatCurrency(CDec(lblNonReimbExpCost.Text) + CDec(lblReimbExpCost.Text), CType(Session("Decimal_Places"), Integer))
+            ' This uses the same non-reimbursable and reimbursable cost figures as the labour
+            ' totals, so both come from the same set of projects.
+            lblTotExpCostAmt.Text = FormatCurrency(CDec(ls_TotalNonReimbExpCost) + CDec(ls_TotalReimbExpCost), CType(Session("Decimal_Places"), Integer))
 
             'Set total Cost amount
             ls_ExpCost = CDbl(lblTotExpCostAmt.Text)
@@ -670,7 +669,7 @@ Partial Class Project_ProjectEdit
             ls_Sql = "SELECT Sum(ELChgAmt) AS qResult "
             ls_Sql = ls_Sql & "From ExpenseLog "
             ls_Sql = ls_Sql & "WHERE (ExpenseLog.ProjectID =" & ls_ProjectIDSql & ") "
-            ls_Sql = ls_Sql & "AND (ELBilled IS NULL OR ELBilled = 'N' OR TEBillStatus = 'L') "
+            ls_Sql = ls_Sql & "AND (ELBilled IS NULL OR ELBilled = 'N' OR ELBilled = 'L') "
             ls_Sql = ls_Sql & "AND (ELBillable = -1) "
             ls_Sql = ls_Sql & "AND (ELXtra <> -1);"
             Dim ls_BilledAmtExp As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), True)
@@ -680,7 +679,7 @@ Partial Class Project_ProjectEdit
             ls_Sql = "SELECT Sum(ELChgAmt) AS qResult "
             ls_Sql = ls_Sql & "From ExpenseLog "
             ls_Sql = ls_Sql & "WHERE (ExpenseLog.ProjectID =" & ls_ProjectIDSql & ") "
-            ls_Sql = ls_Sql & "AND (ELBilled IS NULL OR ELBilled = 'N' OR TEBillStatus = 'L') "
+            ls_Sql = ls_Sql & "AND (ELBilled IS NULL OR ELBilled = 'N' OR ELBilled = 'L') "
             ls_Sql = ls_Sql & "AND (ELBillable = -1) "
             ls_Sql = ls_Sql & "AND (ELXtra = -1);"
             Dim ls_BilledAmtExtraExp As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), True)
