@@ -197,6 +197,7 @@ Partial Public Class ProjectJournal
             gridProjectList.DataBind()
 
         Catch lExc As Exception
+            Throw
         Finally
 
         End Try
