@@ -145,19 +145,19 @@ Partial Class ProjectJournal
             Case 3, 7   'EMPLOYEE GROUP
                 StrTemp += "EmployeeID IN(SELECT EmployeeID FROM EmployeeGroupDetail WHERE EGID='" & txtProjectID.Text.Trim.Replace("'", "''") & "')) "
             Case 4      'Project ID
-                StrTemp += "ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "'"
+                StrTemp += "(ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "'"
                 If chkShowChildProjectNotes.Checked = True Then
                     ' Matches projects one, two and three levels below the given project; the last
-                    ' ")" closes this IN, the next one closes the outer project subquery.
+                    ' ")" closes this IN, the next two close the ProjectID group and the outer project subquery.
                     StrTemp += " OR  ProjectID IN( "
                     StrTemp += "Select ProjectID  FROM Project  WHERE ParentProjectID  IN(SELECT ProjectID   FROM Project  WHERE ParentProjectID IN (SELECT projectid "
                     StrTemp += "FROM Project   WHERE project.[ParentProjectID]='" & txtProjectID.Text.Trim.Replace("'", "''") & "')) "
                     StrTemp += " OR  ParentProjectID IN (SELECT ProjectID  FROM Project"
                     StrTemp += " WHERE project.[ParentProjectID]='" & txtProjectID.Text.Trim.Replace("'", "''") & "') "
                     StrTemp += " OR  ParentProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "') "
-                    StrTemp += ")"
+                    StrTemp += "))"
                 Else
-                    StrTemp += ") "
+                    StrTemp += ")) "
                 End If
             Case 5      'Project Group 
                 StrTemp += "ProjectID IN(SELECT ProjectID FROM ProjectGroupDetail WHERE PGID='" & txtProjectID.Text.Trim.Replace("'", "''") & "')) "
@@ -277,6 +277,7 @@ Partial Class ProjectJournal
         cmdtemp = New OleDbCommand(strsql, Session("CnGlobal"))
         rstemp = cmdtemp.ExecuteReader
 
+        Try
         ' Only the first matching row is loaded.
         If rstemp.HasRows Then
             rstemp.Read()
@@ -305,6 +306,9 @@ Partial Class ProjectJournal
             fb_isNew = True
             fb_isNewUpdate = False
         End If
+        Finally
+            rstemp.Close()
+        End Try
     End Sub
 
     Private Sub fp_GetProjectJournalSecurity(ByVal UID As String)
