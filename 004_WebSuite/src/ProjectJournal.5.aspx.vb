@@ -159,7 +159,7 @@ Partial Public Class ProjectJournal
             grdProjectJournal.DataSource = dv
             grdProjectJournal.DataBind()
         Catch ex As Exception
-
+            Alert.Show("Error Occurred while trying to load data", "alert")
         Finally
             SQL = Nothing
             ls_filter = Nothing
@@ -264,7 +264,7 @@ Partial Public Class ProjectJournal
             lnkNewLinkFile.Enabled = False
             cmdSave.Enabled = Session("AllowAddNew_ProjectJournal")
             lnkSave.Enabled = Session("AllowAddNew_ProjectJournal") 'Mantis 2159
-            If ddViewBy.SelectedValue.ToUpper = "PROJECT" Then
+            If ddViewBy.SelectedIndex = 4 Then
                 txtProjID.Text = txtProjectID.Text.Trim
             End If
 
