@@ -87,6 +87,7 @@ Partial Class Project_ProjectJournalCategory
             End If
 
         Catch ex As Exception
+            Alert.Show("The entry could not be deleted.", "alert")
         End Try
     End Sub
 
@@ -171,13 +172,16 @@ Partial Class Project_ProjectJournalCategory
                         lsControlType = lsControlType & "#" & MakeUSDATE(CDate(TimeZone.CurrentTimeZone.ToUniversalTime(Now())), True) & "#)"
                     End If
 
-                    gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lsControlType)
+                    If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lsControlType) < 0 Then
+                        Throw New ApplicationException("The entry could not be saved.")
+                    End If
 
                     gridJournalCategory.EditItemIndex = -1
                     fp_FillGridJournal(gridJournalCategory.CurrentPageIndex, ViewState("OrderBy"))
                     WriteToEventLogFile(Session("gs_UserID").ToString, "Journal Category List", "New", gf_CleanString(lsDescription))
                     Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectJournalCategory), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Entry saved successfully.','MID'); </script>")
                 Catch ex As Exception
+                    Alert.Show("The entry could not be saved.", "alert")
 
                 End Try
             Else
@@ -191,6 +195,7 @@ Partial Class Project_ProjectJournalCategory
             fp_FillGridJournal(e.NewPageIndex, ViewState("OrderBy"))
             gridJournalCategory.SelectedIndex = -1
         Catch ex As Exception
+            Alert.Show("The page could not be loaded.", "alert")
         End Try
     End Sub
     Protected Sub gridJournalCategory_SortCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles gridJournalCategory.SortCommand
@@ -250,7 +255,9 @@ Partial Class Project_ProjectJournalCategory
                     lsControlType = lsControlType & " WHERE (JTypeID = '{" & lsJTypeID & "}')"
                 End If
 
-                gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lsControlType)
+                If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lsControlType) < 0 Then
+                    Throw New ApplicationException("The entry could not be updated.")
+                End If
 
 
                 gridJournalCategory.EditItemIndex = -1
@@ -260,6 +267,7 @@ Partial Class Project_ProjectJournalCategory
                 WriteToEventLogFile(Session("gs_UserID").ToString, "Journal Category List", "Modify", gf_CleanString(lsDescription))
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectJournalCategory), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Data Updated successfully.'); </script>")
             Catch ex As Exception
+                Alert.Show("The entry could not be updated.", "alert")
 
             End Try
         Else
@@ -332,8 +340,8 @@ Partial Class Project_ProjectJournalCategory
         End If
 
         If Session("giPJG_AllowUpdate") = False Then
-            cmdNew.Enabled = False
-            lnkNew.Enabled = False
+            cmdNew.Enabled = CType(Session("giPJG_AllowAdd"), Boolean)
+            lnkNew.Enabled = CType(Session("giPJG_AllowAdd"), Boolean)
             gridJournalCategory.Columns(5).Visible = False
         End If
         If Session("giPJG_AllowPrint") = False Then
