@@ -528,7 +528,7 @@ Partial Public Class Project_Assign
             Dim pstrSelect As String
             Dim CNT As Integer
             Dim pstrOrderBy As String
-            Dim cmd_Count As New OleDbCommand(CStr(IIf(ChckActiveProject.Checked, "Select COUNT(*) FROM project where ProjectStatus = 'Active'", fp_ScheduleID_Count(True, False))), CType(Session.Item("cnGlobal"), OleDbConnection))
+            Dim cmd_Count As New OleDbCommand(CStr(IIf(Not chkShowAssigned.Checked AndAlso fp_GroupCountSQL() <> "", fp_GroupCountSQL(), IIf(ChckActiveProject.Checked, "Select COUNT(*) FROM project where ProjectStatus = 'Active'", fp_ScheduleID_Count(True, False)))), CType(Session.Item("cnGlobal"), OleDbConnection))
             If Not IsDBNull(cmd_Count.ExecuteScalar) Then
                 CNT = CInt(cmd_Count.ExecuteScalar)
             Else
@@ -570,9 +570,9 @@ Partial Public Class Project_Assign
                     pstrSelect = pstrSelect & " INNER JOIN  ClientGroupDetail ON  ClientGroupDetail.ClientID = Project.ClientID   WHERE ClientGroupDetail.CGID = '" & txtCG.Text.Trim.Replace("'", "''") & "'"
 
                 End If
-                If ChckActiveProject.Checked And chkProjectGrp.Checked = False And chkClientGrp.Checked = False Then
+                If ChckActiveProject.Checked And Not ((chkProjectGrp.Checked AndAlso txtPG.Text.Trim <> "") Or (chkClientGrp.Checked AndAlso txtCG.Text.Trim <> "")) Then
                     pstrSelect = pstrSelect & " WHERE Project.ProjectStatus = 'Active'"
-                ElseIf chkClientGrp.Checked = True Or chkProjectGrp.Checked = True Then
+                ElseIf ChckActiveProject.Checked Then
 
                     pstrSelect = pstrSelect & " AND Project.ProjectStatus = 'Active'"
                 End If
@@ -594,6 +594,7 @@ Partial Public Class Project_Assign
 
                 fp_UpdateDtableFields(dtProjects)
             Catch
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_Assign), "Alert Message", "<script language=Javascript> alert('The data could not be loaded. Please try again.'); </script>")
             Finally
                 pstrOrderBy = Nothing
                 pstrSelect = Nothing
@@ -722,6 +723,7 @@ Partial Public Class Project_Assign
                 End If
             End If
         Catch
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_Assign), "Save Message", "<script language=Javascript> alert('The changes could not be saved. Please try again.'); </script>")
         End Try
         Try
             If selectedPIDS.Length > 0 Then
@@ -750,7 +752,11 @@ Partial Public Class Project_Assign
 
             End If
         Catch
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_Assign), "Save Message", "<script language=Javascript> alert('The changes could not be saved. Please try again.'); </script>")
         Finally
+            If NotAllowed Then
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_Assign), "Permission Message", "<script language=Javascript> alert('You do not have permission to make some of these changes.'); </script>")
+            End If
             cmd = Nothing
         End Try
     End Sub
@@ -827,6 +833,23 @@ Partial Public Class Project_Assign
 
     End Sub
 
+    Private Function fp_GroupCountSQL() As String
+        Dim pstrCount As String = ""
+        If chkProjectGrp.Checked = True AndAlso txtPG.Text.Trim <> "" Then
+            pstrCount = "SELECT COUNT(*) FROM Project INNER JOIN ProjectGroupDetail ON Project.ProjectID = ProjectGroupDetail.ProjectID  WHERE ProjectGroupDetail.PGID = '" & txtPG.Text.Trim.Replace("'", "''") & "'"
+        ElseIf chkClientGrp.Checked = True AndAlso txtCG.Text.Trim <> "" Then
+            pstrCount = "SELECT COUNT(*) FROM Project INNER JOIN  ClientGroupDetail ON  ClientGroupDetail.ClientID = Project.ClientID   WHERE ClientGroupDetail.CGID = '" & txtCG.Text.Trim.Replace("'", "''") & "'"
+        End If
+        If pstrCount <> "" AndAlso ChckActiveProject.Checked Then pstrCount &= " AND Project.ProjectStatus = 'Active'"
+        Return pstrCount
+    End Function
+
+    Private Function fp_SearchWhere(ByVal AfterWhere As Boolean) As String
+        Dim pstrWhere As String = CStr(Session.Item("fs_AssignFSWhere"))
+        If AfterWhere AndAlso pstrWhere.StartsWith(" WHERE ") Then Return " AND " & pstrWhere.Substring(7)
+        Return pstrWhere
+    End Function
+
 
     Protected Sub chkShowAssigned_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkShowAssigned.CheckedChanged
         If chkShowAssigned.Checked Then
@@ -841,15 +864,15 @@ Partial Public Class Project_Assign
     Private Function fp_GetPartOfSearchString() As String
         Select Case cmbViewBy.SelectedIndex
             Case 0
-                Return (IIf(chkShowAssigned.Checked, " AND FSID='" & txtAssignFS.Text.Replace("'", "''") & "'" & Session.Item("fs_AssignFSWhere"), Session.Item("fs_AssignFSWhere")))
+                Return (IIf(chkShowAssigned.Checked, " WHERE FSID='" & txtAssignFS.Text.Replace("'", "''") & "'" & fp_SearchWhere(True), Session.Item("fs_AssignFSWhere")))
 
             Case 1
-                Return (IIf(chkShowAssigned.Checked, " AND FSExpID='" & txtAssignFS.Text.Replace("'", "''") & "'" & Session.Item("fs_AssignFSWhere"), Session.Item("fs_AssignFSWhere")))
+                Return (IIf(chkShowAssigned.Checked, " WHERE FSExpID='" & txtAssignFS.Text.Replace("'", "''") & "'" & fp_SearchWhere(True), Session.Item("fs_AssignFSWhere")))
 
             Case 2
-                Return (IIf(chkShowAssigned.Checked, " AND BudgetID='" & txtAssignFS.Text.Replace("'", "''") & "'" & Session.Item("fs_AssignFSWhere"), Session.Item("fs_AssignFSWhere")))
+                Return (IIf(chkShowAssigned.Checked, " WHERE BudgetID='" & txtAssignFS.Text.Replace("'", "''") & "'" & fp_SearchWhere(True), Session.Item("fs_AssignFSWhere")))
             Case 3
-                Return (IIf(chkShowAssigned.Checked, " AND EstimateID='" & txtAssignFS.Text.Replace("'", "''") & "'" & Session.Item("fs_AssignFSWhere"), Session.Item("fs_AssignFSWhere")))
+                Return (IIf(chkShowAssigned.Checked, " WHERE EstimateID='" & txtAssignFS.Text.Replace("'", "''") & "'" & fp_SearchWhere(True), Session.Item("fs_AssignFSWhere")))
             Case Else
                 Return 0
         End Select
@@ -897,10 +920,10 @@ Partial Public Class Project_Assign
                 End If
                 gridAssignFS.VirtualItemCount = RowCNT
                 If Session.Item("fs_AssignFSSelect").ToString.Contains("ProjectSTatus = 'Active'") Or Session.Item("fs_AssignFSSelect").ToString.Contains("Project.ProjectStatus = 'Active'") Then
-                    Session.Item("fs_AssignFS_SQL") = Session.Item("fs_AssignFSSelect").ToString.Replace(" WHERE Project.ProjectStatus = 'Active'", " ") & Session.Item("fs_AssignFSWhere") & Session.Item("fs_projOrderBy") & ";"
+                    Session.Item("fs_AssignFS_SQL") = Session.Item("fs_AssignFSSelect").ToString.Replace(" WHERE Project.ProjectStatus = 'Active'", " ") & fp_SearchWhere(Session.Item("fs_AssignFSSelect").ToString.Replace(" WHERE Project.ProjectStatus = 'Active'", " ").ToUpper.Contains(" WHERE ")) & Session.Item("fs_projOrderBy") & ";"
 
                 Else
-                    Session.Item("fs_AssignFS_SQL") = Session.Item("fs_AssignFSSelect") & Session.Item("fs_AssignFSWhere") & Session.Item("fs_projOrderBy") & ";"
+                    Session.Item("fs_AssignFS_SQL") = Session.Item("fs_AssignFSSelect") & fp_SearchWhere(Session.Item("fs_AssignFSSelect").ToString.ToUpper.Contains(" WHERE ")) & Session.Item("fs_projOrderBy") & ";"
                 End If
 
                 gridAssignFS.CurrentPageIndex = 0
