@@ -9,8 +9,9 @@ Partial Public Class Project_ProjectEdit
     Private Function ff_IsPartialEntry() As Boolean
         If Trim(txtContractAmt.Text) = "" Then txtContractAmt.Text = FormatCurrency(0, gs_DecimalPlacesForAmounts)
         Dim sTemp As String = ""
-        sTemp = CDec(gf_ConvertUSNumToGlobalDecimal(txtContractAmt.Text))
+        sTemp = gf_ConvertUSNumToGlobalDecimal(txtContractAmt.Text)
         If IsNumeric(sTemp) = True Then
+            sTemp = CDec(sTemp)
             txtContractAmt.Text = FormatCurrency(sTemp, gs_DecimalPlacesForAmounts)
         Else
             txtContractAmt.Text = FormatCurrency(0, gs_DecimalPlacesForAmounts)
@@ -133,8 +134,13 @@ Partial Public Class Project_ProjectEdit
                     sLookupSql = "Select Name from TermsTable where TermID = {" & dt.Rows(0).Item("TermID").ToString & "}"
                 End If
                 oReader = New Data.OleDb.OleDbCommand(sLookupSql, Session("cnGlobal"))
-                sfullname = oReader.ExecuteScalar()
-                ddProjectTerm.SelectedValue = sfullname.ToString
+                Using oReader
+                    Dim oTermName As Object = oReader.ExecuteScalar()
+                    If oTermName IsNot Nothing AndAlso Not IsDBNull(oTermName) Then
+                        sfullname = oTermName.ToString
+                        ddProjectTerm.SelectedValue = sfullname.ToString
+                    End If
+                End Using
             End If
 
             'fill Currency
