@@ -89,6 +89,7 @@ Partial Public Class Project_ProjectEdit
 
             End If
         Catch exApp As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> alert('Error! Ocurred while saving data.' ); </script>")
         End Try
 
     End Sub
@@ -164,6 +165,7 @@ Partial Public Class Project_ProjectEdit
                     cmdLabour.ExecuteNonQuery()
                 End Using
             Catch ex As Exception
+                Throw
             End Try
 
 
@@ -180,6 +182,7 @@ Partial Public Class Project_ProjectEdit
                 End If
 
             Catch ex As Exception
+                Throw
             Finally
                 da.Dispose()
                 dt.Dispose()
@@ -256,7 +259,7 @@ Partial Public Class Project_ProjectEdit
         If UCase(Session("gs_DataProvider")) = "JET" Then
             strSQL = strSQL & " {guid {" & strNewID & "}},"
         Else
-            strSQL = strSQL & " '{" & strNewID & "},"
+            strSQL = strSQL & " '{" & strNewID & "}',"
         End If
         ' ProjectID
         strSQL = strSQL & Session("ProjectID").ToString.Trim & ","
@@ -309,22 +312,25 @@ Partial Public Class Project_ProjectEdit
         End If
 
         Try
-            Dim cmd As OleDbCommand = fp_CreateCommand(strSQL, Session("ProjectID").ToString)
-            cmd.ExecuteNonQuery()
-            cmd.Dispose()
+            Using cmd As OleDbCommand = fp_CreateCommand(strSQL, Session("ProjectID").ToString)
+                cmd.ExecuteNonQuery()
+            End Using
         Catch exp As Exception
+            Throw
         End Try
     End Sub
 
     Private Sub fp_UpdatedClientID()
         Dim strSQL As String
         Dim oleCom As OleDbCommand
+        Dim oleTrans As System.Data.Common.DbTransaction = CType(Session("cnGlobal"), OleDbConnection).BeginTransaction()
 
         Try
             ' Update to the TransactionTable Table.
             strSQL = "UPDATE TransactionTable SET TransactionTable.ClientID = ? "
             strSQL = strSQL + ("WHERE TransactionTable.ProjectID = ?;")
             oleCom = New OleDbCommand(strSQL, CType(Session("cnGlobal"), OleDbConnection))
+            oleCom.Transaction = oleTrans
             oleCom.Parameters.AddWithValue("@ClientID", txtClientAjax.Text)
             oleCom.Parameters.AddWithValue("@ProjectID", Session("ProjectID").ToString)
             oleCom.ExecuteNonQuery()
@@ -332,6 +338,7 @@ Partial Public Class Project_ProjectEdit
             strSQL = "UPDATE Project SET Project.CliConID = ?,Project.ClientID=? "
             strSQL = strSQL + ("WHERE Project.ProjectID = ?;")
             oleCom = New OleDbCommand(strSQL, CType(Session("cnGlobal"), OleDbConnection))
+            oleCom.Transaction = oleTrans
             oleCom.Parameters.AddWithValue("@CliConID", txtClientAjax.Text)
             oleCom.Parameters.AddWithValue("@ClientID", txtClientAjax.Text)
             oleCom.Parameters.AddWithValue("@ProjectID", Session("ProjectID").ToString)
@@ -342,11 +349,16 @@ Partial Public Class Project_ProjectEdit
             strSQL = strSQL & "(SELECT TransactionTable.PayID FROM TransactionTable WHERE "
             strSQL = strSQL + ("TransactionTable.ProjectID = ?);")
             oleCom = New OleDbCommand(strSQL, CType(Session("cnGlobal"), OleDbConnection))
+            oleCom.Transaction = oleTrans
             oleCom.Parameters.AddWithValue("@ClientID", txtClientAjax.Text)
             oleCom.Parameters.AddWithValue("@ProjectID", Session("ProjectID").ToString)
             oleCom.ExecuteNonQuery()
+            oleTrans.Commit()
         Catch ex As Exception
+            oleTrans.Rollback()
+            Throw
         Finally
+            oleTrans.Dispose()
         End Try
 
     End Sub
