@@ -96,11 +96,11 @@ Partial Class PurchaseOrder_PurchaseOrder
         End If
 
         Try
-            ' On failure the exception is swallowed. Session keeps whatever project table it held
-            ' before.
+            ' On failure the session project table is cleared.
             dt = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), lsTemp, 1, 10, Session("MaximumRecords"), True)
             Session("cProjectTableAjaxForPoDetails") = dt
         Catch ex As Exception
+            Session("cProjectTableAjaxForPoDetails") = Nothing
         Finally
             dt = Nothing
         End Try
@@ -240,7 +240,7 @@ Partial Class PurchaseOrder_PurchaseOrder
                 Session("POIDTableAjax") = Dt1
 
             Catch ex As Exception
-
+                Session("POIDTableAjax") = Nothing
                 Exit Sub
             End Try
         Finally
@@ -393,7 +393,7 @@ Partial Class PurchaseOrder_PurchaseOrder
             ' On error the grid is blanked, but fields already filled keep their values.
             GridPODetail.DataSource = ""
             GridPODetail.DataBind()
-            Exit Sub
+            Throw
         Finally
             If Not dr Is Nothing Then
                 dr.Close() : dr = Nothing
