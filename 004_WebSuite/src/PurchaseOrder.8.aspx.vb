@@ -84,8 +84,11 @@ Partial Class PurchaseOrder_PurchaseOrder
                         ' E.g. "PO0045" has its first digit at 3, giving PO{45}.
                         lsLeft = Left(lsCurrentChar, liPOSITION_OF_FIRST_CURLY_BRACE - 1)
                         lsRight = Right(lsCurrentChar, Len(Trim(pLastPONum)) - liPOSITION_OF_FIRST_CURLY_BRACE + 1)
-                        lsRight = Val(lsRight)
-                        pLastPONum = lsLeft & "{" & lsRight & "}"
+                        liLastCurlyPosition = 1
+                        Do While liLastCurlyPosition <= Len(lsRight) AndAlso Mid(lsRight, liLastCurlyPosition, 1) Like "[0-9]"
+                            liLastCurlyPosition += 1
+                        Loop
+                        pLastPONum = lsLeft & "{" & Val(Left(lsRight, liLastCurlyPosition - 1)) & "}" & Mid(lsRight, liLastCurlyPosition)
                 End Select
             End If
             pLastPONum = Trim(pLastPONum) 'This will never be Nothing
