@@ -27,13 +27,14 @@ Partial Public Class PurchaseOrder_PurchaseOrder
             ' number: TxtBxAjxListPON while it reads "Create New PO", TxtPONOAjx otherwise.
             lCmdCount.Parameters.AddWithValue("@PONumber", IIf(Me.LnkBtnViewPO.Text = "Create New PO", Me.TxtBxAjxListPON.Text, Me.TxtPONOAjx.Text))
             Dim lintTotalFound As Integer = 0
-            ' Any error in the count is caught and ignored, leaving the total at 0, so the page
-            ' then behaves as for a PO with no received items and removes the warning handler.
+            ' Any error in the count is caught and the total is set to 1, so the page then
+            ' behaves as for a PO with received items and keeps the warning handler.
             Try
                 If Not IsDBNull(lCmdCount.ExecuteScalar()) Then
                     lintTotalFound = CInt(lCmdCount.ExecuteScalar())
                 End If
             Catch ex As Exception
+                lintTotalFound = 1
             Finally
                 ' Only the command is disposed; the shared session connection is not closed here.
                 lCmdCount.Dispose()
@@ -235,7 +236,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
         Try
             If cmbShipTo.SelectedIndex = 0 And txtShipToAjx.Text.Trim <> "" Then
                 If UCase(Session("gs_DataProvider")) = "JET" Then
-                    lsSql = "Select Client.ClientStreet & " & _
+                    lsSql = "Select IIF(ISNULL(Client.ClientStreet),'',Client.ClientStreet & ' ') & " & _
                     "IIF(ISNULL(Client.ClientStreet2),'',Client.ClientStreet2 & ' ') & " & _
                     "IIF(ISNULL(Client.ClientCity),'',Client.ClientCity & ' ')  &  " & _
                      "IIF(ISNULL(Client.ClientState),'',Client.ClientState & ' ') &  " & _
@@ -261,7 +262,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
 
             If cmbShipTo.SelectedIndex = 1 And txtShipToAjx.Text.Trim <> "" Then
                 If UCase(Session("gs_DataProvider")) = "JET" Then
-                    lsSql = "Select ClientContact.CliConCompany & " & _
+                    lsSql = "Select IIF(ISNULL(ClientContact.CliConCompany),'',ClientContact.CliConCompany & ' ') & " & _
                     "IIF(ISNULL(ClientContact.CliConStreet),'',ClientContact.CliConStreet & ' ') & " & _
                     "IIF(ISNULL(ClientContact.CliConStreet2),'',ClientContact.CliConStreet2 & ' ') & " & _
                     "IIF(ISNULL(ClientContact.CliConCity),'',ClientContact.CliConCity & ' ')  &  " & _
@@ -326,7 +327,8 @@ Partial Public Class PurchaseOrder_PurchaseOrder
             End If
 
         Catch ex As Exception
-
+            txtShipAddress.Text = ""
+            txtProjectIDajxForPoDet.Text = ""
         End Try
         ' This runs even when an error above was caught, so the panel is always refreshed.
         FP_SET_DETAILSPANEL()
