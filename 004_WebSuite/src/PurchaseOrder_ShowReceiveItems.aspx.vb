@@ -227,7 +227,7 @@ Public Class PurchaseOrder_ShowReceiveItems
             gridShowReceiveItems.CurrentPageIndex = e.NewPageIndex()
             fp_BindGridRI(gridShowReceiveItems.CurrentPageIndex)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -245,7 +245,7 @@ Public Class PurchaseOrder_ShowReceiveItems
             fp_BindGridRI(gridShowReceiveItems.CurrentPageIndex)
             gf_WriteSettings(Session("cnGlobal"), "ReciveItems_LastSortOrder", ViewState("ls_LastSortOderField"), True, Session("gs_UserID"))
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -266,7 +266,7 @@ Public Class PurchaseOrder_ShowReceiveItems
             gf_WriteSettings(Session("cnGlobal"), "NUMBER_OF_ROWS_PO", ddRows.SelectedIndex, True, UCase(Session("gs_UserID")))
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
