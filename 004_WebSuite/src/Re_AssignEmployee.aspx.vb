@@ -181,9 +181,11 @@ Partial Public Class Project_Re_AssignEmployee
                     strSqlQuery &= " LastUpdated = '" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "' "
                 End If
                 strSqlQuery &= " WHERE EmployeeID = '" & cmbEmpToReassign.Text.Replace("'", "''") & "';"
-                gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSqlQuery)
+                If gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSqlQuery) = -1 Then Throw New ApplicationException(strSqlQuery)
                 WriteToEventLogFile(Session("gs_UserID").ToString(), Session("gs_Employee_CusLabels_0"), Session("gs_Employee_CusLabels_0") & "Re-Assign updated", cmbReassignWith.Text.Trim() & " for " & cmbEmpToReassign.Text.Trim() & Date.Now)
             Catch exp As Exception
+                Alert.Show(Session("gs_Employee_CusLabels_0") & " Re-Assign could not be completed.", "alert")
+                Exit Sub
             End Try
 
             Try
@@ -195,16 +197,18 @@ Partial Public Class Project_Re_AssignEmployee
                     strSqlQuery &= " LastUpdated = '" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "' "
                 End If
                 strSqlQuery &= " WHERE ControlID = '" & cmbEmpToReassign.Text.Replace("'", "''") & "';"
-                gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSqlQuery)
+                If gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSqlQuery) = -1 Then Throw New ApplicationException(strSqlQuery)
                 WriteToEventLogFile(Session("gs_UserID").ToString(), Session("gs_Employee_CusLabels_0"), Session("gs_Employee_CusLabels_0") & "Re-Assign updated", cmbReassignWith.Text.Trim() & " for " & cmbEmpToReassign.Text.Trim() & Date.Now)
             Catch exp As Exception
+                Alert.Show(Session("gs_Employee_CusLabels_0") & " Re-Assign could not be completed.", "alert")
+                Exit Sub
             End Try
 
             strSqlQuery = "SELECT COUNT(*), EmployeeID, ControlType, ControlID FROM EmployeeControl GROUP BY EmployeeID, ControlType, ControlID HAVING COUNT(*) > 1;"
             dtEmployeeReassignList = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), strSqlQuery, 1, 10, Session("MaximumRecords"), True)
             If dtEmployeeReassignList.Rows.Count > 0 Then
                 For intTraverse = 0 To dtEmployeeReassignList.Rows.Count - 1
-                    strSqlQuery = ("SELECT EmployeeControlID FROM  EmployeeControl" & " WHERE EmployeeID ='" & dtEmployeeReassignList.Rows(intTraverse)("EmployeeID") & "'" & " AND ControlType = " & dtEmployeeReassignList.Rows(intTraverse)("ControlType") & " AND ControlID = '" & dtEmployeeReassignList.Rows(intTraverse)("ControlID") & "';")
+                    strSqlQuery = ("SELECT EmployeeControlID FROM  EmployeeControl" & " WHERE EmployeeID ='" & dtEmployeeReassignList.Rows(intTraverse)("EmployeeID").ToString().Replace("'", "''") & "'" & " AND ControlType = " & dtEmployeeReassignList.Rows(intTraverse)("ControlType") & " AND ControlID = '" & dtEmployeeReassignList.Rows(intTraverse)("ControlID").ToString().Replace("'", "''") & "';")
 
                     str = gf_ExecuteQueryScalar(strSqlQuery, Session("cnGlobal")).ToString
 
@@ -220,7 +224,7 @@ Partial Public Class Project_Re_AssignEmployee
             dtEmployeeReassignList = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), strSqlQuery, 1, 10, Session("MaximumRecords"), True)
             If dtEmployeeReassignList.Rows.Count > 0 Then
                 For intTraverse = 0 To dtEmployeeReassignList.Rows.Count - 1
-                    strSqlQuery = ("SELECT ProjectControlID FROM  ProjectControl" & " WHERE ProjectID ='" & dtEmployeeReassignList.Rows(intTraverse)("ProjectID") & "'" & " AND ControlType = " & dtEmployeeReassignList.Rows(intTraverse)("ControlType") & " AND ControlID = '" & dtEmployeeReassignList.Rows(intTraverse)("ControlID") & "';")
+                    strSqlQuery = ("SELECT ProjectControlID FROM  ProjectControl" & " WHERE ProjectID ='" & dtEmployeeReassignList.Rows(intTraverse)("ProjectID").ToString().Replace("'", "''") & "'" & " AND ControlType = " & dtEmployeeReassignList.Rows(intTraverse)("ControlType") & " AND ControlID = '" & dtEmployeeReassignList.Rows(intTraverse)("ControlID").ToString().Replace("'", "''") & "';")
 
                     str = gf_ExecuteQueryScalar(strSqlQuery, Session("cnGlobal")).ToString
 
@@ -242,10 +246,11 @@ Partial Public Class Project_Re_AssignEmployee
                     strSqlQuery &= " LastUpdated = '" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now()), True) & "' "
                 End If
                 strSqlQuery &= " WHERE IsEmployeeGroup = 0 AND EmployeeID = '" & cmbEmpToReassign.Text.Replace("'", "''") & "';"
-                gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSqlQuery)
+                If gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSqlQuery) = -1 Then Throw New ApplicationException(strSqlQuery)
                 WriteToEventLogFile(Session("gs_UserID").ToString(), Session("gs_Employee_CusLabels_0"), Session("gs_Employee_CusLabels_0") & "Re-Assign updated", cmbReassignWith.Text.Trim() & " for " & cmbEmpToReassign.Text.Trim() & Date.Now)
             Catch exp As Exception
-
+                Alert.Show(Session("gs_Employee_CusLabels_0") & " Re-Assign could not be completed.", "alert")
+                Exit Sub
             End Try
 
             Page.ClientScript.RegisterClientScriptBlock(GetType(Project_Re_AssignEmployee), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('" & Session("gs_Employee_CusLabels_0") & " Re-Assigned Successfully!','MID'); </script>")
