@@ -158,15 +158,15 @@ Partial Public Class CollectionInvoices
                 Session("IR_ProjectInvoiceFile") = CType(gridIR.SelectedItem.FindControl("txtInvoiceTemplate"), TextBox).Text + ""
             End If
 
-            ' The script is registered before the template is chosen, so the journal frame still
-            ' opens if a later step throws and the catch swallows it. The invoice number is
+            ' The script is registered before the template is chosen; if a later step throws, the
+            ' catch passes the error on so the page fails. The invoice number is
             ' URL-encoded and then script-encoded, so it fits both the query string and the
             ' single-quoted script literal.
             Page.ClientScript.RegisterClientScriptBlock(GetType(CollectionInvoices), "Alert Message", "<script language=Javascript>" & "parent.document.getElementById('f2').src='Collection_Journal.aspx?pInvNum=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(CStr(Session("IR_InvNum")))) & "&jProjectID=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(gridIR.SelectedItem.Cells(4).Text)) & "';</script>")
 
             ' This session value and the manual and joint flags hold cell text, and comparing them
             ' with True converts that text to Boolean. Any text other than "True" or "False"
-            ' throws, and the catch then ends the method with the template left unset.
+            ' throws, and the catch then passes the error on with the template left unset.
             If Session("IsLateFeeInvoice") = True Then
                 Session("IR_ProjectInvoiceType") = "Standard"
             End If
@@ -199,7 +199,7 @@ Partial Public Class CollectionInvoices
                 End If
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
