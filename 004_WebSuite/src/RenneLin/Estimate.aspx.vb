@@ -51,7 +51,7 @@ Partial Public Class Estimate
                     cmd.Parameters.AddWithValue("@EmployeeID", txtcreatedby.Text.Trim)
                     cmd.Parameters.AddWithValue("@Status", ddStatus.SelectedValue)
                     cmd.Parameters.AddWithValue("@IsLocked", intLocked)
-                    cmd.Parameters.AddWithValue("@BudgetMiscAmt", fp_ToUSNumber(txtMiscAmt.Text))
+                    cmd.Parameters.AddWithValue("@BudgetMiscAmt", fp_ToUSNumber(txtMiscAmt.Text.Replace("$", "")))
                     cmd.Parameters.AddWithValue("@BudgetID", ddEstimateId.SelectedValue)
                     cmd.ExecuteNonQuery()
                 End If
@@ -184,6 +184,8 @@ Partial Public Class Estimate
                 Session("EstimateMode") = ""
 
             Catch exp As Exception
+                sError = "The estimate could not be saved."
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Estimate), "Alert message", "<script language = javascript> alert('" & sError & "');</script>")
             End Try
         Finally
             ' cmd holds the last command created. It is disposed and cleared on every exit path,
