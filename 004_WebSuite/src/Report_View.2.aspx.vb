@@ -191,6 +191,10 @@ Partial Public Class Report_View
                 ' is never added to ReportObjects.
                 If Not gp_CheckEmployeeControl(CType(Session("currentReport"), ReportDocument)) Then
                     fp_HandleRASAPIFilterLimit_Access()
+                    If Session("gs_DataProvider_Original") = "SQL" Then
+                        Session("gs_DataProvider_Original") = ""
+                        Session("gs_DataProvider") = "SQL"
+                    End If
                     Exit Sub
                 End If
             Else
@@ -264,7 +268,7 @@ Partial Public Class Report_View
             cmbExportType.Items.Add(New ListItem("PDF", "0"))
             cmbExportType.Items.Add(New ListItem("Excel", "1"))
             cmbExportType.Items.Add(New ListItem("Word", "2"))
-            ListEmail.Attributes.Add("onchange", "JavaScript:OpenEmail('ListEmail','" & strDisplay & "','" & strRptName & "','" & strFileName & "');")
+            ListEmail.Attributes.Add("onchange", "JavaScript:OpenEmail('ListEmail','" & strDisplay.Replace("\", "\\").Replace("'", "\'") & "','" & strRptName.Replace("\", "\\").Replace("'", "\'") & "','" & strFileName.Replace("\", "\\").Replace("'", "\'") & "');")
             ListEmail.Attributes.Add("onblur", "JavaScript:HideObject('ListEmail');")
             cmdEmail.Attributes.Add("onclick", "JavaScript:ShowObject('ListEmail');return false")
 
