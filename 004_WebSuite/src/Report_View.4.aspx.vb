@@ -65,8 +65,8 @@ Partial Public Class Report_View
             Sel_Formula = Sel_Formula.Replace(")And ", ") AND ")
             Sel_Formula = Sel_Formula.Replace(" or ", " OR ")
             Sel_Formula = Sel_Formula.Replace(" Or ", " OR ")
-            Sel_Formula = Sel_Formula.Replace(")or ", ") AND ")
-            Sel_Formula = Sel_Formula.Replace(")Or ", ") AND ")
+            Sel_Formula = Sel_Formula.Replace(")or ", ") OR ")
+            Sel_Formula = Sel_Formula.Replace(")Or ", ") OR ")
             Sel_Formula = Sel_Formula.Replace(" in ", " IN ")
             Sel_Formula = Sel_Formula.Replace(" In ", " IN ")
             Sel_Formula = Sel_Formula.Replace(")in ", " IN ")
@@ -291,7 +291,7 @@ Partial Public Class Report_View
                             Dim DT_FromDate As Date = Formula_Parts(y).Substring(Formula_Parts(y).IndexOf(" DATE ") + 6, ((Formula_Parts(y).IndexOf(" AND ") - Formula_Parts(y).IndexOf(" DATE ") - 6)))
                             DT_FromDate1 = DT_FromDate
                         End If
-                        If (Formula_Parts(y).Length - Formula_Parts(y).IndexOf(" <= DATE ") - 9) <> 0 Then
+                        If Formula_Parts(y).Contains(" <= DATE ") AndAlso (Formula_Parts(y).Length - Formula_Parts(y).IndexOf(" <= DATE ") - 9) <> 0 Then
                             Dim DT_ToDate As Date = Formula_Parts(y).Substring(Formula_Parts(y).IndexOf(" <= DATE ") + 9, ((Formula_Parts(y).Length - Formula_Parts(y).IndexOf(" <= DATE ") - 9)))
                             DT_ToDate1 = DT_ToDate
                         End If
@@ -301,7 +301,8 @@ Partial Public Class Report_View
                         ToVal(x) = DT_ToDate1
                     Else
                         If (Formula_Parts(y).IndexOf(" AND ") - Formula_Parts(y).IndexOf(">=") - 3) > 0 Then FromVal(x) = Formula_Parts(y).Substring(Formula_Parts(y).IndexOf(">=") + 3, (Formula_Parts(y).IndexOf(" AND ") - Formula_Parts(y).IndexOf(">=") - 3))
-                        If (Formula_Parts(y).Length - Formula_Parts(y).IndexOf("<=") - 3) > 0 Then ToVal(x) = Formula_Parts(y).Substring(Formula_Parts(y).IndexOf("<=") + 3, ((Formula_Parts(y).Length - Formula_Parts(y).IndexOf("<=") - 3)))
+                        If Not Formula_Parts(y).Contains(" AND ") AndAlso (Formula_Parts(y).Length - Formula_Parts(y).IndexOf(">=") - 3) > 0 Then FromVal(x) = Formula_Parts(y).Substring(Formula_Parts(y).IndexOf(">=") + 3)
+                        If Formula_Parts(y).Contains("<=") AndAlso (Formula_Parts(y).Length - Formula_Parts(y).IndexOf("<=") - 3) > 0 Then ToVal(x) = Formula_Parts(y).Substring(Formula_Parts(y).IndexOf("<=") + 3, ((Formula_Parts(y).Length - Formula_Parts(y).IndexOf("<=") - 3)))
                     End If
                 ElseIf (Formula_Parts(y).Contains("<")) Then
                     If (Formula_Parts(y).Contains(" DATE ")) Then
@@ -312,9 +313,9 @@ Partial Public Class Report_View
                         End If
                         FromVal(x) = DT_FromDate1
                         ToVal(x) = DT_ToDate1
-                    Else : If ((Formula_Parts(y).Length - Formula_Parts(y).IndexOf("<") - 3) > 0) Then
+                    Else : If ((Formula_Parts(y).Length - Formula_Parts(y).IndexOf("<") - If(Formula_Parts(y).Contains("<="), 3, 2)) > 0) Then
                             FromVal(x) = " --- "
-                            ToVal(x) = Formula_Parts(y).Substring(Formula_Parts(y).IndexOf("<") + 3, ((Formula_Parts(y).Length) - Formula_Parts(y).IndexOf("<")) - 3)
+                            ToVal(x) = Formula_Parts(y).Substring(Formula_Parts(y).IndexOf("<") + If(Formula_Parts(y).Contains("<="), 3, 2), ((Formula_Parts(y).Length) - Formula_Parts(y).IndexOf("<")) - If(Formula_Parts(y).Contains("<="), 3, 2))
                         End If
                     End If
                 ElseIf (Formula_Parts(y).Contains("=")) Then
@@ -338,7 +339,8 @@ Partial Public Class Report_View
                         ToVal(x) = DT_ToDate1
                     Else
                         If ((Formula_Parts(y).IndexOf(" TO ")) - (Formula_Parts(y).IndexOf(" IN ")) - 4) > 0 Then FromVal(x) = Formula_Parts(y).Substring(Formula_Parts(y).IndexOf(" IN ") + 4, (((Formula_Parts(y).IndexOf(" TO ")) - (Formula_Parts(y).IndexOf(" IN ")) - 4)))
-                        If ((Formula_Parts(y).Length - Formula_Parts(y).IndexOf(" TO ") - 4)) > 0 Then ToVal(x) = Formula_Parts(y).Substring(Formula_Parts(y).IndexOf(" TO ") + 4, ((Formula_Parts(y).Length - Formula_Parts(y).IndexOf(" TO ")) - 4))
+                        If Not Formula_Parts(y).Contains(" TO ") AndAlso (Formula_Parts(y).Length - Formula_Parts(y).IndexOf(" IN ") - 4) > 0 Then FromVal(x) = Formula_Parts(y).Substring(Formula_Parts(y).IndexOf(" IN ") + 4)
+                        If Formula_Parts(y).Contains(" TO ") AndAlso ((Formula_Parts(y).Length - Formula_Parts(y).IndexOf(" TO ") - 4)) > 0 Then ToVal(x) = Formula_Parts(y).Substring(Formula_Parts(y).IndexOf(" TO ") + 4, ((Formula_Parts(y).Length - Formula_Parts(y).IndexOf(" TO ")) - 4))
                     End If
                 End If
                 ' Values compared against a "{?PARAM" prompt are shown as written. All other
