@@ -333,13 +333,16 @@ Partial Public Class Report_View
             Dim xIndex As String = lblReportIndex.Text
             Dim xReportDocument As New CrystalDecisions.CrystalReports.Engine.ReportDocument
             Dim xReportCollection As New ArrayList
-            ' This replaces the new ArrayList. If the session list is gone, the Item call below
-            ' throws and the Catch ends the method with no alert. The alert only shows when the
-            ' stored entry itself is Nothing.
+            ' This replaces the new ArrayList. If the session list is gone, no report is attached
+            ' and the alert below shows, as it also does when the stored entry itself is Nothing.
             xReportCollection = Session("ReportObjects")
             ' The label text is turned into the list index, so it must hold a number within the
             ' list's range. Any other text throws and is swallowed here.
-            xReportDocument = xReportCollection.Item(xIndex)
+            If xReportCollection Is Nothing Then
+                xReportDocument = Nothing
+            Else
+                xReportDocument = xReportCollection.Item(xIndex)
+            End If
             CrystalReportViewer1.ReportSource = xReportDocument
             If CrystalReportViewer1.ReportSource Is Nothing Then
                 Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Report_View), "Alert Message", "<script language=Javascript> alert('Your session was expired. Please reopen your Report/Invoice.' ); </script>")
