@@ -329,6 +329,9 @@ Partial Public Class Reports
                     LabelTo1.Enabled = True
                     lnkList1a.Enabled = True
                     lnkList1b.Enabled = True
+                Else
+                    Session("OtherFilter1a") = Nothing
+                    Session("OtherFilter1b") = Nothing
                 End If
             Else
                 Session("OtherFilter1a") = Nothing
@@ -356,6 +359,9 @@ Partial Public Class Reports
                     LabelTo2.Enabled = True
                     lnkList2a.Enabled = True
                     lnkList2b.Enabled = True
+                Else
+                    Session("OtherFilter2a") = Nothing
+                    Session("OtherFilter2b") = Nothing
                 End If
             Else
                 Session("OtherFilter2a") = Nothing
@@ -383,6 +389,9 @@ Partial Public Class Reports
                     LabelTo3.Enabled = True
                     lnkList3a.Enabled = True
                     lnkList3b.Enabled = True
+                Else
+                    Session("OtherFilter3a") = Nothing
+                    Session("OtherFilter3b") = Nothing
                 End If
             Else
                 Session("OtherFilter3a") = Nothing
