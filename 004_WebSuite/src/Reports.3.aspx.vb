@@ -64,8 +64,8 @@ Partial Class MoreReports
             Dim TextString1 As String
             Dim STRparam As String
 
-            ' This is set to empty first so that every early exit, the Case Else and any caught
-            ' exception return "" rather than a partial condition.
+            ' This is set to empty first so that every early exit and the Case Else
+            ' return "" rather than a partial condition.
             ff_CheckFilterStringParam = ""
             ReturnString = ""
 
@@ -165,6 +165,7 @@ Partial Class MoreReports
 
             ff_CheckFilterStringParam = ReturnString
         Catch ex As Exception
+            Throw
         End Try
 NextTry:
     End Function
