@@ -230,7 +230,7 @@ Partial Public Class MoreReports
                 ' then appends the bare file name. For example, "...\Custom Reports\42\Sales.rpt"
                 ' with DBID 42 becomes "...\Custom Reports\Sales.rpt". If the file was not found,
                 ' LastIndexOf gives -1 and only the file name remains.
-                Dim tmpName As String = lblBQOnline_reportName.Text.Remove(lblBQOnline_reportName.Text.LastIndexOf("\" & Session("DBID") & "") + 1) & lar_Split(1)
+                Dim tmpName As String = lblBQOnline_reportName.Text.Remove(lblBQOnline_reportName.Text.LastIndexOf("\" & Session("DBID") & "") + 1) & lar_Split(lar_Split.Length - 1)
                 lblReportName.Visible = False
                 lblBQOnline_reportName.Visible = True
                 lblBQOnline_reportName.Text = tmpName.Replace(Session("gs_CustomReportsPath"), "")
@@ -395,7 +395,7 @@ Partial Public Class MoreReports
                 lvs_FieldName = cmbField7.SelectedItem.Text
                 lvs_FieldValue = cmbField7.ID
                 lvs_CurrentFilter = "_SelectItem5"
-                OptRange4.Checked = False
+                OptRange5.Checked = False
                 TxtFrom5.Enabled = False
                 TxtTo5.Enabled = False
                 ImgListFrom5.Enabled = False
@@ -590,7 +590,7 @@ Partial Public Class MoreReports
             fp_FillFavoriteReportTree()
 
         Catch ex As Exception
-
+            Alert.Show("Please select a Report before marking it as a favorite", "alert")
         End Try
 
 
