@@ -186,6 +186,8 @@ Partial Class Reports
                         project_ReportItems()
                     Case "payment_ReportItems"
                         payment_ReportItems()
+                    Case "Analysis_ReportItems"
+                        fp_AnalysisReportItems()
                 End Select
                 lstreports.SelectedValue = Session("Report_Name")
             Else
