@@ -371,6 +371,11 @@ Chk1:
                 ' plain "." decimal, e.g. "1,250.50" becomes "1250.50". Non-numeric text throws
                 ' FormatException.
                 ls_ToText = Decimal.Parse(ls_ToText, NumberStyles.Number, CultureInfo.InvariantCulture).ToString(CultureInfo.InvariantCulture)
+                If Decimal.Parse(ls_FromText, CultureInfo.InvariantCulture) > Decimal.Parse(ls_ToText, CultureInfo.InvariantCulture) Then
+                    Temp_3 = ls_ToText
+                    ls_ToText = ls_FromText
+                    ls_FromText = Temp_3
+                End If
                 ' ls_FilterString is always "" at this point, so the "(" is always opened and
                 ' matches the ")" added below.
                 If ls_FilterString = "" Then ls_FilterString = ls_FilterString & "("
@@ -462,6 +467,7 @@ SkipIt:
         End If
 
         lo_Report = New CrystalDecisions.CrystalReports.Engine.ReportDocument
+        Try
         lo_Report.Load(ReportFile)
 
         lo_ReportClientDocument = lo_Report.ReportClientDocument
@@ -485,6 +491,7 @@ ReCheck:
 
         Dim crCount As Short
         crCount = lo_Tables.FindByAlias(strTable)
+        If crCount = -1 Then Return False
         lo_Table = (lo_Tables(crCount))
         'at this point have to explicitly assign the fields collection to a fields object. unable to call the find method from DataFields
         crFields = lo_Table.DataFields
@@ -508,9 +515,11 @@ NotFound:
         End If
         ' The report is released on both the found and not-found paths. The synced-name exit never
         ' loads one.
+        Finally
         lo_Report.Dispose()
         lo_Report.Close()
         lo_Report = Nothing
+        End Try
 
 SkipIt:
 
