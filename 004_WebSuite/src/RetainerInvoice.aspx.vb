@@ -629,6 +629,7 @@ Partial Public Class Billing_RetainerInvoice
 
         Dim i As Integer
 
+        Try
         If ddRetainerInvoiceFor.SelectedIndex = 0 Then
             fp_saveRetainerHistory(txtProjectID.Text.Trim, HiddenFieldClientID.Value)
 
@@ -651,6 +652,10 @@ Partial Public Class Billing_RetainerInvoice
             Next
 
         End If
+        Catch ex As Exception
+            Alert.Show("The retainer invoice could not be saved.", "alert")
+            Exit Sub
+        End Try
 
         gf_WriteSettings(CType(Session("cnGlobal"), OleDb.OleDbConnection), "RETAINER_INV_NUMBER", CStr(Me.ViewState("ls_RetainerNumber")), False, "")
         WriteToEventLogFile(Session("gs_UserID").ToString(), "Retainer History", "New", txtProjectID.Text.Trim & " Amount = " & txtRetainerAmount.Text.Trim)
@@ -768,6 +773,9 @@ Partial Public Class Billing_RetainerInvoice
         Dim ls_Clients As String
         Dim x As Integer
 
+        pProjectArray = New String() {}
+        pClientArray = New String() {}
+
         Try
             dsList = New DataSet
             ls_sql = ""
@@ -801,8 +809,10 @@ Partial Public Class Billing_RetainerInvoice
                 ls_Clients = ls_Clients.Trim.Substring(0, ls_Clients.Trim.Length - 1)
             End If
 
-            pProjectArray = Split(ls_Projects, ",")
-            pClientArray = Split(ls_Clients, ",")
+            If ls_Projects <> "" Then
+                pProjectArray = Split(ls_Projects, ",")
+                pClientArray = Split(ls_Clients, ",")
+            End If
 
         Catch ex As Exception
         End Try
@@ -845,8 +855,11 @@ Partial Public Class Billing_RetainerInvoice
                 ls_sql = ls_sql & "'" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "')"
             End If
 
-            gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_sql)
+            If gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_sql) <= 0 Then
+                Throw New ApplicationException("Retainer invoice could not be saved.")
+            End If
         Catch ex As Exception
+            Throw
         End Try
         
     End Sub
