@@ -163,9 +163,10 @@ Partial Class Reviewer
         grid.DataSource = pTable
 
         If grid IsNot Nothing Then
-            ' Items still holds the previous binding because DataBind has not run yet. A page left
-            ' with at most one row steps back one page, but never below page 0.
-            If grid.Items.Count <= 1 AndAlso (grid.CurrentPageIndex <= grid.PageCount And grid.CurrentPageIndex > 0) Then
+            ' Items still holds the previous binding because DataBind has not run yet, so the new
+            ' table (the rows of the current page only) is checked. A page left with no rows steps
+            ' back one page, but never below page 0.
+            If pTable IsNot Nothing AndAlso grid.CurrentPageIndex > 0 AndAlso pTable.Rows.Count = 0 Then
                 grid.CurrentPageIndex -= 1
             End If
         End If
