@@ -144,6 +144,7 @@ Partial Public Class Reviewer
                 End If
             End If
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Me.GetType(), "FillFromToError", "alert('The From/To list could not be loaded.');", True)
         End Try
     End Sub
 
