@@ -260,8 +260,10 @@ Partial Public Class Reviewer
 
         'check if super visor then give access to every thing
         If Session("gs_UserID").ToUpper = "SUPERVISOR" Then
-            ' The supervisor keeps the defaults, which leave giELAllowAdjustDate and
-            ' giELPostWhenEmpIsMgr at False.
+            ' The supervisor keeps the defaults and is also granted giELAllowAdjustDate and
+            ' giELPostWhenEmpIsMgr.
+            Session("giELAllowAdjustDate") = True
+            Session("giELPostWhenEmpIsMgr") = True
             Exit Function
         End If
 
@@ -301,7 +303,7 @@ Partial Public Class Reviewer
             If arr_settings(2) = 0 Then Session("giELAllowDelete") = False
             If arr_settings(3) = 0 Then Session("giELAllowAddNew") = False
             If arr_settings(4) = 0 Then Session("giELReadAllEmpData") = False
-            If arr_settings(5) = 0 Then Session("giELPostWhenEmpIsMgr") = False
+            Session("giELPostWhenEmpIsMgr") = (arr_settings(5) <> 0)
             If arr_settings(6) = 0 Then Session("giELAllowPost") = False
             If arr_settings(7) = 0 Then Session("giELAccesBillCol") = False
             If arr_settings(9) = 0 Then Session("giELAllowRemb") = False
