@@ -40,7 +40,7 @@ Partial Public Class Reviewer
                     SqlWhere = ff_getTEQuery() & " UNION ALL " & ff_getELQuery()
                 End If
             ElseIf Session("TEAllowRead") = False Then
-                If Not (Chck_ShowTEntryOnly.Checked = True) Then
+                If Not (Chck_ShowTEntryOnly.Checked = True) And Session("ELAllowRead") = True Then
                     SqlWhere = ff_getELQuery()
                 End If
             ElseIf Session("ELAllowRead") = False Then
@@ -59,7 +59,7 @@ Partial Public Class Reviewer
                 f_DT = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), SqlWhere)
                 fp_calculateTotals(f_DT)
                 VirtualCount = f_DT.Rows.Count
-                If Not IsNothing(VirtualCount) Or VirtualCount < 1 Then
+                If VirtualCount >= 1 Then
                     Session("VirtualItemCount") = VirtualCount
                 Else
                     Session("VirtualItemCount") = 1
@@ -108,7 +108,7 @@ Partial Public Class Reviewer
             fp_AssignTotals(grdReviewer.PageCount, grdReviewer.CurrentPageIndex)
 
         Catch ex As Exception
-
+            ClientScript.RegisterStartupScript(Me.GetType(), "ReviewerGridError", "alert('Unable to load the reviewer grid.');", True)
         End Try
     End Sub
 
