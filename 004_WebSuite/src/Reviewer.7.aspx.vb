@@ -255,7 +255,7 @@ Partial Public Class Reviewer
                 Case Session("gs_Employee_CusLabels_0") & " Groups"
                     If Me.cmbFrom.Text = "" Or Me.cmbTo.Text = "" Then
                         sSQLEmp = "SELECT EmployeeID " _
-                        & " FROM Employee"
+                        & " FROM Employee where isSub=0"
 
                     Else
                         ' Only the text before the first " |. " is used as the group ID. For
