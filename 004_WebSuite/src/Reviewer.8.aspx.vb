@@ -21,6 +21,7 @@ Partial Class Reviewer
         Dim ApprovalType As ApprovalTypes
         Dim strSQLVTOContainer, strBillQuery, strPayrollQuery, strExQuery As String
         Dim strApprovalStres As String
+        Dim lbFailed As Boolean = False
         Try
 
             strApprovalStres = String.Empty
@@ -152,12 +153,13 @@ Partial Class Reviewer
             If Not String.IsNullOrEmpty(strExQuery) Then strExQuery = Mid(strExQuery, 1, strExQuery.LastIndexOf(",")) + " )"
             If Not String.IsNullOrEmpty(strPayrollQuery) Then strPayrollQuery = Mid(strPayrollQuery, 1, strPayrollQuery.LastIndexOf(",")) + " )"
             'execute the sqlString 
-            gf_ExecuteQuery(Session("cnGlobal"), strSQLVTOContainer)
-            gf_ExecuteQuery(Session("cnGlobal"), strBillQuery)
-            gf_ExecuteQuery(Session("cnGlobal"), strExQuery)
-            gf_ExecuteQuery(Session("cnGlobal"), strPayrollQuery)
+            ' gf_ExecuteQuery catches its own errors and returns -1, as it does for an empty batch.
+            For Each strBatch As String In New String() {strSQLVTOContainer, strBillQuery, strExQuery, strPayrollQuery}
+                If Not String.IsNullOrEmpty(strBatch) AndAlso gf_ExecuteQuery(Session("cnGlobal"), strBatch) = -1 Then lbFailed = True
+            Next
         Catch ex As Exception
         End Try
         fp_PopulateTEReviewerGrid(grdReviewer.CurrentPageIndex, True)
+        If lbFailed Then ClientScript.RegisterStartupScript(Me.GetType(), "ApproveError", "alert('Some approvals could not be saved.');", True)
     End Sub
 End Class
