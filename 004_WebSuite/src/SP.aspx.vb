@@ -564,7 +564,8 @@ Partial Class ExpenseCodes
                 Return False
             End If
         Catch EX As Exception
-            'do nothing
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ExpenseCodes), "Alert Message", "<script language=Javascript> alert(' Error! Ocurred while saving data.' ); </script>")
+            Return True
         Finally
             cmDB.Dispose()
             cmDB = Nothing
