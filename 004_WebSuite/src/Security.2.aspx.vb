@@ -52,6 +52,10 @@ Partial Public Class Security
             lsPass = txtPassword.Text.Trim()
             lsRePass = txtReType.Text.Trim()
 
+            If Session("PwdChanged") <> Nothing AndAlso Session("gs_UserID").ToString() = "SUPERVISOR" AndAlso lsPass <> lsRePass Then
+                Throw New ApplicationException("Password and retype password do not match.")
+            End If
+
             ViewState("lsChangedSettingsrightgrd") = ""
 
             lsSettingString = String.Empty
@@ -151,6 +155,7 @@ Partial Public Class Security
                         lsReturnMessage = "0" & Chr(254) & lsSettingString & Chr(254) & "Custom"
                     End If
                 Catch
+                    Throw
                 End Try
             Else
                 'Building the update command
@@ -183,6 +188,7 @@ Partial Public Class Security
 
                 End If
             Catch ex As Exception
+                Throw
             Finally
 
             End Try
@@ -473,6 +479,7 @@ Partial Public Class Security
 
                 ocmd.ExecuteNonQuery()
             Catch ex As Exception
+                Throw
             End Try
 
             If lbAuditTrail = True Then
