@@ -131,9 +131,9 @@ Partial Public Class Security
                 fs_pSettings = fs_DataViewString
 
                 ' Modules beyond the end of the grid are padded as on ("1|") until the new
-                ' string is as long as the stored one. Each pass adds two characters.
+                ' string is at least as long as the stored one. Each pass adds two characters.
                 If fs_pSettings.Length < fs_Settings.Length Then  ' shd show, as the grid ends, all else on
-                    While fs_pSettings.Length <> fs_Settings.Length
+                    While fs_pSettings.Length < fs_Settings.Length
                         fs_pSettings = fs_pSettings & "1|"
                     End While
                 End If
@@ -175,7 +175,7 @@ Partial Public Class Security
     End Sub
     Private Sub fp_SaveTemplate()
         Dim odbcCmd As New OleDbCommand
-        Dim dbTempRs As OleDbDataReader
+        Dim dbTempRs As OleDbDataReader = Nothing
         Dim cnSecurity As New OleDbConnection
         Dim ls_SQL As String
         Dim ls_GetSettingString As String
@@ -212,9 +212,9 @@ Partial Public Class Security
             End While
             adapter.Update(dtTable)
         Catch objException As Exception
-            ' Do Nothing
+            Throw
         Finally
-
+            If dbTempRs IsNot Nothing Then dbTempRs.Close()
         End Try
         ' Runs after the insert, so module 0 and the selected module are then rewritten from
         ' what is on screen.
@@ -379,7 +379,7 @@ Partial Public Class Security
 
             End If
         Catch ex As Exception
-
+            Session("AllowUpdate_Sec") = False
         End Try
 
         ' Save and Reset follow the update right.
