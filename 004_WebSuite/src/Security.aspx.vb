@@ -304,8 +304,8 @@ Partial Public Class Security
                         ' pModID is 0.
                         pSettingValue = "1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|"
                     Else
-                        If pSettingValue.Length < 34 Then
-                            Do While pSettingValue.Length < 34
+                        If pSettingValue.Length < 36 Then
+                            Do While pSettingValue.Length < 36
                                 pSettingValue += "1|"
                             Loop
                         End If
@@ -476,10 +476,9 @@ Partial Public Class Security
                         ";05. Allow Self Only;6. Allow Change Password [Password Tab]"
 
                     If txtEmployee.Text.Trim.ToUpper = "SUPERVISOR" Then
-                        ' The fourth entry is 0. When pModID is not 0 it is read for "Allow Turn
-                        ' Security on/off", so that right shows off even for the supervisor. The
+                        ' Every entry is 1, so the supervisor has every security right. The
                         ' string has seven entries for six captions.
-                        pSettingValue = "1|1|1|0|1|1|1|"
+                        pSettingValue = "1|1|1|1|1|1|1|"
                     Else
                         ' 14 = seven entries against six captions.
                         If pSettingValue.Length < 14 Then
