@@ -78,7 +78,7 @@ Public Class NSS
     Private Sub fp_SaveTemp()
         Dim SQLCmd As String
         Dim sqlCmd2 As New OleDbCommand
-        Dim dr As OleDbDataReader
+        Dim dr As OleDbDataReader = Nothing
 
         Dim dt2 As DataTable
         Dim da3 As OleDbDataAdapter
@@ -123,6 +123,7 @@ Public Class NSS
                 End If
 
             End While
+            dr.Close()
             da3.Update(dt2)
             fp_PopulateNSSCombo()
             Me.cmdTemplate.SelectedValue = txtTemplate.Text.Trim
@@ -132,9 +133,9 @@ Public Class NSS
                 Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Security), "Call AJAX Function", "<script language=Javascript> window.opener.UpdateEmployeeSecurity('SAVE_TEMPLATE','" & HttpUtility.JavaScriptStringEncode(txtTemplate.Text.Trim) & "'); </script>")
             End If
         Catch ex As Exception
-
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(NSS), "Alert Message", "<script language=Javascript> alert('" & HttpUtility.JavaScriptStringEncode(ex.Message) & "'); </script>")
         Finally
-
+            If dr IsNot Nothing Then dr.Close()
 
         End Try
     End Sub
@@ -162,7 +163,7 @@ Public Class NSS
         If f_user.ToString.ToUpper = "SUPERVISOR" Then
             Me.MaintainScrollPositionOnPostBack = False
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(NSS), "Alert Message", "<script language=Javascript> alert('Cannot Change Security for SUPERVISOR.'); </script>")
-            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(NSS), "Alert Message", "<script language=Javascript> LogoutNavigator(); </script>")
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(NSS), "Logout Navigator", "<script language=Javascript> LogoutNavigator(); </script>")
         Else
             Dim cm As New OleDbCommand
             Dim dt As New DataTable
@@ -219,9 +220,10 @@ Public Class NSS
                 cm.Parameters.AddWithValue("@EmployeeID", f_user)
                 cm.ExecuteNonQuery()
             Catch ex As Exception
-
+                Me.Page.ClientScript.RegisterClientScriptBlock(GetType(NSS), "Alert Message", "<script language=Javascript> alert('" & HttpUtility.JavaScriptStringEncode(ex.Message) & "'); </script>")
+                Exit Sub
             Finally
-                da.Dispose()
+                If da IsNot Nothing Then da.Dispose()
                 da = Nothing
                 dt.Dispose()
                 dt = Nothing
@@ -294,7 +296,7 @@ Public Class NSS
                 ls_EmployeeSecurity = cm.ExecuteScalar & ""
 
                 If ls_EmployeeSecurity.Trim = "" Then
-                    ls_EmployeeSecurity = DoEncrypt(f_user) & "|"
+                    ls_EmployeeSecurity = DoEncrypt(dr(0).ToString) & "|"
                 Else
                     s_SplitUser = Split(ls_EmployeeSecurity, "|")
                     ls_EmployeeSecurity = s_SplitUser(0) & "|"
@@ -336,7 +338,7 @@ Public Class NSS
             fp_PopulateNSSCombo()
 
         Catch ex As Exception
-
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(NSS), "Alert Message", "<script language=Javascript> alert('" & HttpUtility.JavaScriptStringEncode(ex.Message) & "'); </script>")
         Finally
             da = Nothing
             dt.Dispose()
