@@ -218,10 +218,6 @@ Partial Public Class TimeExpense_SimpleEL
             System.Web.HttpContext.Current.Session("PreviousELIDCol") = 0
             System.Web.HttpContext.Current.Session("PreviousRow") = 0
 
-            ' From here to the end of this sub, on this path only, a runtime error moves on to the
-            ' next statement instead of stopping the page load.
-            On Error Resume Next
-
             If CType(Session("SessionExpired"), String) = "False" Then
 
                 If txtEmpProj.Text <> "" Then
@@ -236,6 +232,10 @@ Partial Public Class TimeExpense_SimpleEL
 
             End If
 
+
+            ' During the focus lookup below only, a runtime error moves on to the next statement
+            ' instead of stopping the page load.
+            On Error Resume Next
 
             ' The focus IDs below point at the first data row. The GridView renders that row as
             ' ctl02 because the header row takes ctl01.
@@ -254,6 +254,8 @@ Partial Public Class TimeExpense_SimpleEL
                 Session("gs_STFocusID") = ""
 
             End If
+
+            On Error GoTo 0
 
             gp_SetDDmonthDDdayLocation(ddMonth, ddDay)
 
