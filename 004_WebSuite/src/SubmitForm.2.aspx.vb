@@ -190,7 +190,7 @@ Partial Public Class SubmitForm
                 ' enables the list; 1 is client manager, 2 project manager, 3 employee manager,
                 ' and any other value leaves no option checked.
                 Select Case strSubmitTo
-                    Case 0, ""
+                    Case "", 0
                         rbSubmitTo.Checked = True
                         cmbEmp.Enabled = True
                     Case 1
