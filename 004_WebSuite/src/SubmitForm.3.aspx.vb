@@ -56,7 +56,7 @@ Partial Public Class SubmitForm
                     If rbUnSubmit.Checked Then
                         ' Withdrawing works only from a null status or from 1. Other statuses are
                         ' left as they are.
-                        If IsDBNull(lo_Rows(0)("ApprovalStatus")) Or lo_Rows(0)("ApprovalStatus") = 1 Then
+                        If IsDBNull(lo_Rows(0)("ApprovalStatus")) OrElse lo_Rows(0)("ApprovalStatus") = 1 Then
                             lo_Rows(0).BeginEdit()
                             lo_Rows(0)("ApprovalStatus") = 0
                             ls_NotifyEmpID = CStr(lo_Rows(0)("EmployeeID"))
@@ -291,7 +291,7 @@ Partial Public Class SubmitForm
                 If lo_Rows IsNot Nothing AndAlso lo_Rows.Length > 0 Then
                     If lo_Rows(0)("TEPosted") = 0 Then
                         If rbUnSubmit.Checked Then
-                            If IsDBNull(lo_Rows(0)("ApprovalStatus")) Or lo_Rows(0)("ApprovalStatus") = 1 Then
+                            If IsDBNull(lo_Rows(0)("ApprovalStatus")) OrElse lo_Rows(0)("ApprovalStatus") = 1 Then
                                 lo_Rows(0).BeginEdit()
                                 lo_Rows(0)("ApprovalStatus") = 0
                                 ls_NotifyEmpID = lo_Rows(0)("EmployeeID") & ""
