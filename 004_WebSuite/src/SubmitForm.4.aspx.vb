@@ -209,6 +209,8 @@ Partial Public Class SubmitForm
                         ' never see DBNull.
                         drIR(0).Item("ApprovalStatus") = 0
                     End If
+                Else
+                    Continue For
                 End If
                 '  If ever submitted before or changed
                 If drIR(0).item("ApprovalStatus") <> 2 Then
@@ -341,7 +343,7 @@ Partial Public Class SubmitForm
             End If
 
         Catch e As Exception
-
+            Throw
         End Try
 
     End Sub
