@@ -9,7 +9,7 @@ Partial Public Class SubmitForm
 
     ''' <summary>
     ''' Returns "" on success or when there is no recipient, and the error text when sending fails.
-    ''' Any exception outside the inner send block yields Nothing.
+    ''' Any exception outside the inner send block yields its message.
     ''' </summary>
     Friend Function fp_SendEmail(pToAddress As String, pCCAddress As String, pFromAddress As String, _
                                  pSubject As String, pMessage As String, ByVal conn As OleDbConnection) As String
@@ -78,7 +78,7 @@ Partial Public Class SubmitForm
                     'Read SMTP Port Number from Global Settings 0 = exceptions occurred
                     strPort = mdlGProc.gf_GetSettings(Session("cnGlobal"), "SMTPPORTNO", , , "")
                     If strPort <> "" Then
-                        ' CInt throws on a non-numeric port, which the outer Catch swallows. An
+                        ' CInt throws on a non-numeric port, which the outer Catch returns as text. An
                         ' empty setting keeps the SmtpClient default port.
                         SmtpMailer.Port = CInt(strPort)
                         strPort = strPort
@@ -141,7 +141,7 @@ Partial Public Class SubmitForm
                                 End If
 
                                 ' If the port setting was empty, CInt("") throws here and the
-                                ' outer Catch ends the function with Nothing.
+                                ' outer Catch ends the function with the error text.
                                 SmtpMailer.Credentials.GetCredential(strMailServer, CInt(strPort), "NTLM")
                             Case Else
                                 Dim strMailPWDecrypt As String
@@ -215,7 +215,10 @@ Partial Public Class SubmitForm
                 Return ex.Message
             End Try
         Catch ex As Exception
-
+            Return ex.Message
+        Finally
+            MailMsg.Dispose()
+            SmtpMailer.Dispose()
         End Try
     End Function
 
@@ -276,7 +279,7 @@ Partial Public Class SubmitForm
 
         ' The key is the signed-in user id upper-cased plus a suffix. 1 means email, 2 means
         ' message, and 3, the default "0" or any other value means both.
-        strSettingValue = mdlGProc.gf_GetSettings(Session("cnGlobal"), Session("gs_UserID").ToString.ToUpper & "_SEND_BQMESSAGES_FOR_NOTIFICATIONS", "0")
+        strSettingValue = mdlGProc.gf_GetSettings(Session("cnGlobal"), UCase(CStr(Session("gs_UserID"))) & "_SEND_BQMESSAGES_FOR_NOTIFICATIONS", "0")
 
         If strSettingValue = "1" Then
             strNotifyMethod = "Email"
