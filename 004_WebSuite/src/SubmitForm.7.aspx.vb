@@ -27,7 +27,7 @@ Partial Public Class SubmitForm
         End If
 
         ' Any exception, such as a missing or non-numeric pEntryType in CDbl, ends the method
-        ' through the empty Catch, and the page shows no error.
+        ' and is passed on to the caller.
         Try
             ' this cannot Forward , if entry is already, Approved
             lsSql = "SELECT Count(*) FROM WorkFlow "
@@ -158,6 +158,7 @@ Partial Public Class SubmitForm
             End If
 
         Catch ex As Exception
+            Throw
         Finally
 
         End Try
