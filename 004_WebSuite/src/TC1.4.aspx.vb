@@ -166,6 +166,9 @@ Partial Public Class TC1_AJAX
         Catch ex As Exception
             ' Any failure leaves the page out of copy mode.
             ViewState("CopyEntriesClicked") = "False"
+            LnkPaste.Text = "Copy"
+            cmdPaste.ImageUrl = "~/imagescss/icons_Small/page_copy.png"
+            LnkPaste.ToolTip = "The selected record(s) could not be copied: " & ex.Message
         End Try
 
     End Sub
