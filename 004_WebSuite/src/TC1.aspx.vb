@@ -188,11 +188,11 @@ Partial Public Class TC1_AJAX
                             di_row(0)("ApprovedBy") = s_SubmitToEM
                         End If
                     End If
-                End If
 
-                ' LastUpdated is stored as UTC, converted from the server's local time.
-                di_row(0)("LastUpdated") = CType(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), DateTime)
-                di_row(0).EndEdit()
+                    ' LastUpdated is stored as UTC, converted from the server's local time.
+                    di_row(0)("LastUpdated") = CType(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), DateTime)
+                    di_row(0).EndEdit()
+                End If
             Else
                 sFinalMessage = "Some of the Entries were skipped because they were already Approved"
             End If
@@ -411,10 +411,12 @@ Partial Public Class TC1_AJAX
             arrtxt(0) = Session("Other1TypeAct").ToString
             arrtxt(1) = Session("Other2TypeAct").ToString
             arrtxt(2) = Session("Other3TypeAct").ToString
-            ' A failed custom-field check only moves focus to the first custom field. The save
-            ' still continues.
+            ' A failed custom-field check moves focus to the first custom field. The save
+            ' does not continue.
             If Not fp_ValidateActivity_CustomFields(arr, arrtxt) Then
                 txtOther1.Focus()
+                fp_Save = False
+                Exit Function
             End If
         End With
 
@@ -445,6 +447,8 @@ Partial Public Class TC1_AJAX
                     lnkWorkFlow.Visible = True
                     cmdWorkFlow.Visible = True
                 End If
+
+                Return True
             End If
         Else
             If saveTimeEntry() = False Then
@@ -529,32 +533,34 @@ Partial Public Class TC1_AJAX
         End If
 
         'Setup to search the FeeSchedule Detail/EmployeeGroupDetail/ActivityGroupDetail Info for a matching Min Hours value
-        s_FindExpression = "FSID = " & "'" & Trim(pFSID) & "'"
+        s_FindExpression = "FSID = " & "'" & Replace(Trim(pFSID), "'", "''") & "'"
         'EMP ID
         If pEmpID <> "" Then
             ' EGEmployeeID and AGActivityID are never set on the same row. So when both an
             ' employee and an activity are given, a row matched through the employee group must
             ' name the activity in ActivityID. A row matched through the activity group must name
             ' the employee in EmployeeID.
-            s_FindExpression = s_FindExpression & " AND " & "((EmployeeID = " & "'" & Trim(pEmpID) & "')" &
-                " OR (EGEmployeeID = " & "'" & Trim(pEmpID) & "'))"
+            s_FindExpression = s_FindExpression & " AND " & "((EmployeeID = " & "'" & Replace(Trim(pEmpID), "'", "''") & "')" &
+                " OR (EGEmployeeID = " & "'" & Replace(Trim(pEmpID), "'", "''") & "'))"
         End If
 
         'EMP GROUP ID
         If pEmpGroup <> "" Then
-            s_FindExpression = s_FindExpression & " AND " & "EGID = " & "'" & Trim(pEmpGroup) & "'"
+            s_FindExpression = s_FindExpression & " AND " & "EGID = " & "'" & Replace(Trim(pEmpGroup), "'", "''") & "'"
         End If
 
         'ACT ID
         If pActID <> "" Then
-            s_FindExpression = s_FindExpression & " AND " & "((ActivityID = " & "'" & Trim(pActID) & "')" &
-                " OR (AGActivityID = " & "'" & Trim(pActID) & "'))"
+            s_FindExpression = s_FindExpression & " AND " & "((ActivityID = " & "'" & Replace(Trim(pActID), "'", "''") & "')" &
+                " OR (AGActivityID = " & "'" & Replace(Trim(pActID), "'", "''") & "'))"
         End If
 
         'ACT GROUP ID
         If pActivityGroup <> "" Then
-            s_FindExpression = s_FindExpression & " AND " & "AGID = " & "'" & Trim(pActivityGroup) & "'"
+            s_FindExpression = s_FindExpression & " AND " & "AGID = " & "'" & Replace(Trim(pActivityGroup), "'", "''") & "'"
         End If
+
+        If dv_FeeSchedDetail Is Nothing Then Return s_Return
 
         dv_FeeSchedDetail.RowFilter = s_FindExpression
 
