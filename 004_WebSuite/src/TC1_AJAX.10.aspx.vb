@@ -283,13 +283,15 @@ Partial Public Class TC1_AJAX
         grid.DataSource = Nothing
         grid.DataSource = pTable
         ' Items.Count still counts the rows from the previous binding here, because DataBind has
-        ' not run yet. A page holding at most one row steps back one page, so that removing the
-        ' last row of the last page does not leave the grid on an empty page.
-        If Not grid Is Nothing AndAlso grid.Items.Count <= 1 AndAlso (grid.CurrentPageIndex <= grid.PageCount And grid.CurrentPageIndex > 0) Then
+        ' not run yet. A page holding at most one row steps back one page when the new table no
+        ' longer reaches the current page, so that removing the last row of the last page does not
+        ' leave the grid on an empty page.
+        If Not grid Is Nothing AndAlso grid.Items.Count <= 1 AndAlso (grid.CurrentPageIndex <= grid.PageCount And grid.CurrentPageIndex > 0) AndAlso (pTable Is Nothing OrElse pTable.Rows.Count <= grid.CurrentPageIndex * grid.PageSize) Then
             grid.CurrentPageIndex = grid.CurrentPageIndex - 1
         End If
-        ' An empty table, or Nothing, skips DataBind, so the grid keeps the items it already had.
-        If (Not pTable Is Nothing AndAlso pTable.Rows.Count <> 0) Then
+        ' Nothing skips DataBind, so the grid keeps the items it already had. An empty table is
+        ' bound so that the grid shows no rows.
+        If (Not pTable Is Nothing) Then
             grid.DataBind()
         End If
     End Sub
@@ -393,6 +395,10 @@ Partial Public Class TC1_AJAX
                 If txtaHours.Text.Trim <> "" Then
                     ' Only txtaHours is parsed for the zero check. When it is hidden, it holds the
                     ' value copied from txtTEHours above.
+                    If Not IsNumeric(txtaHours.Text.Trim) Or Not IsNumeric(txtTEHours.Text.Trim) Then
+                        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "Alert Message", "<script language=Javascript> alert('Please enter valid hours.'); </script>")
+                        Exit Sub
+                    End If
                     lsStartTimeHours = CType(txtaHours.Text.Trim, Double)
                 End If
 
