@@ -352,9 +352,9 @@ Partial Public Class TC1_AJAX
         Session("ReturnURL") = "TimeExpense/TC1_AJAX.aspx"
         If cmbViewBy.SelectedIndex = 0 Or cmbViewBy.SelectedIndex = 2 Then
             fp_SaveDisplaySettings()
-            Session("TcWVEmpVenTableAJAX") = Nothing
-            Session("TcWVEmployeeTableAJAX") = Nothing
-            Session("TcWVVendorTableAJAX") = Nothing
+            Session("TcSVEmpVenTableAJAX") = Nothing
+            Session("TcSVEmployeeTableAJAX") = Nothing
+            Session("TcSVVendorTableAJAX") = Nothing
             Response.Redirect("../Filters/FilterPageEmployee.aspx", True)
         Else
             fp_SaveDisplaySettings()
