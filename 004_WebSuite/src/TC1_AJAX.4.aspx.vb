@@ -188,7 +188,6 @@ Partial Public Class TC1_AJAX
 
         ImgCover.Visible = False
 
-        txtEmpProj2.Text = String.Empty
         txtActivity.Text = String.Empty
 
         txtTEDescription.Text = ""
@@ -305,6 +304,8 @@ Partial Public Class TC1_AJAX
         If chkSetStartTime.Checked = True Then
             setStartTimeCombo()
         End If
+
+        txtEmpProj2.Text = String.Empty
 
     End Sub
 
