@@ -36,6 +36,7 @@ Partial Public Class TC1_AJAX
 
         If fp_ValidateActivity_CustomFields(l_Val, l_CustomFieldLabel) = False Then
             Me.txtOther1.Focus()
+            Return False
         End If
 
         li_ClosingDateOffetDiff = DateDiff(DateInterval.Day, CDate(strDate), CDate(Now.ToShortDateString), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, Microsoft.VisualBasic.FirstWeekOfYear.Jan1)
