@@ -28,7 +28,7 @@ Partial Public Class TimeExpense_SimpleTE
 
         ' An empty user ID or the SUPERVISOR account (matched case-insensitively) skips the
         ' employee lock.
-        If Session("gs_UserID") <> "" And Not Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR" Then
+        If Session("gs_UserID") <> "" AndAlso Not Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR" Then
             ' Managers allowed to work on employees may choose anyone. All other users are pinned
             ' to their own ID in a read-only box.
             If Session("giTERUDNUrTEs") = False Then
@@ -50,7 +50,7 @@ Partial Public Class TimeExpense_SimpleTE
         STR_EmpID = System.Web.HttpUtility.JavaScriptStringEncode(txtEmpProj.Text)
         STR_ProjID = ""
 
-        If Session("gs_UserID") <> "" And Not Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR" Then
+        If Session("gs_UserID") <> "" AndAlso Not Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR" Then
 
             ' Doubling quotes keeps the ID a single SQL literal. An isSub of "0" selects view 0
             ' and any other value selects view 1. No row leaves the current view unchanged.
