@@ -45,6 +45,7 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks
 
         gp_AddGlobalClientVar(Me.Page)
 
+        fs_MaxRecords = gf_GetSettings(Session("cnGlobal"), "MAX_RECORDS", Session("MaximumRecords"), False)
         If Not Page.IsPostBack Then
             '' Getting and applying Security that are related to the 'Todo Tasks' Grid-Menu
             fp_GetToDoSecurity()
@@ -57,7 +58,6 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks
 
             fp_PopulateCombos(1, "Active", False)
             fp_ControlAttributes()
-            fs_MaxRecords = gf_GetSettings(Session("cnGlobal"), "MAX_RECORDS", Session("MaximumRecords"), False)
             fp_getDetailsInGrid()
             HideControls("Hide Edit Panel")
             HideControls("First Load")
@@ -497,7 +497,7 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks
             lsSQL = lsSQL & ";"
 
             ''= Set Virtual item count. If the last item deleted in a page we again need 1 page before that
-            losData = gf_ExecuteQueryScalar("SELECT COUNT(ToDoID) FROM ToDoTable ", Session("cnGlobal"))
+            losData = gf_ExecuteQueryScalar("SELECT COUNT(ToDoID)" & lsSQL.Substring("SELECT *".Length), Session("cnGlobal"))
 
             If losData <> "" Then
                 gridToDoLists.VirtualItemCount = losData
@@ -521,6 +521,8 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks
             End If
 
         Catch ex As Exception
+            txtMsg.Style.Add("display", "none")
+            Alert.Show("Unable to load the task list.", "alert")
         Finally
 
 
@@ -629,7 +631,8 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks
                         HideControls("Hide Grid")
 
                     Catch ex As Exception
-
+                        fp_NewTask()
+                        Alert.Show("Unable to load the selected task.", "alert")
                     Finally
                         cmd.Dispose()
                         cmd = Nothing
@@ -661,6 +664,11 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks
         Dim lsTextBoxID As Int32
         Dim lsReturnValue As Int32
 
+        If Current.Session("giToDo_AllowRead") = False Then
+            Current.Session("TasksGetExisting") = Nothing
+            Return
+        End If
+
         If UCase(Current.Session("gs_DataProvider")) = "SQL" Then
             lsSql = "SELECT ToDoID, CONVERT(VARCHAR(40),ToDoTable.ToDoID) + ' |. '  + coalesce(Subject,'')  + ' | '  + CASE Priority WHEN 0 THEN 'High'  WHEN 1 THEN 'Medium' ELSE 'Low'  End  + ' | '  + coalesce(OwnerID,'')  + ' | '  + coalesce(AssignedTo,'') as ID FROM ToDoTable"
 
@@ -681,6 +689,9 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks
             Case "PROJECTS"
                 lsSql = lsSql & " WHERE EntryType=3"
         End Select
+        If Current.Session("giToDo_AllowRUDForAllEmpData") = False Then
+            lsSql = lsSql & IIf(lsSql.Contains(" WHERE "), " AND", " WHERE") & " (OwnerID = '" & Current.Session("gs_UserID").ToString.Replace("'", "''") & "' OR AssignedTo = '" & Current.Session("gs_UserID").ToString.Replace("'", "''") & "')"
+        End If
         lsSql = lsSql + " Order by Priority;"
         lsTextBoxID = 2 'Project
         lsReturnValue = 1 'Project
@@ -711,6 +722,15 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks
                 obj = New ToDoLists(Current.Session("cnGlobal"), DataBaseType.SQL)
             Else
                 obj = New ToDoLists(Current.Session("cnGlobal"), DataBaseType.MSAccess)
+            End If
+        End If
+
+        If Current.Session("giToDo_AllowDelete") = False Then
+            Return
+        End If
+        If Current.Session("giToDo_AllowRUDForAllEmpData") = False Then
+            If Val(gf_ExecuteQueryScalar("SELECT COUNT(ToDoID) FROM ToDoTable WHERE ToDoID = '" & args.Trim().Replace("'", "''") & "' AND (OwnerID = '" & Current.Session("gs_UserID").ToString.Replace("'", "''") & "' OR AssignedTo = '" & Current.Session("gs_UserID").ToString.Replace("'", "''") & "');", Current.Session("cnGlobal"))) = 0 Then
+                Return
             End If
         End If
 
@@ -821,7 +841,7 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks
 #Region "Toolbar Events"
     Private Sub fp_Return()
         HideControls("Hide Edit Panel")
-        Response.Redirect("Tasks.aspx")
+        Response.Redirect("Tasks.aspx" & Request.Url.Query)
     End Sub
 
     Protected Sub cmdReturn_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdReturn.Click
