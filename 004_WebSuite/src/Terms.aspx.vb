@@ -116,7 +116,7 @@ Public Class Terms
         Else
             BindGrid(" where [Name] like '%" & txtFind.Text.Replace("'", "''") & "%' order by Name")
         End If
-        If (gridTerm.Visible = False) Then
+        If (gridTerm.Items.Count = 0) Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> window.status='Term seems not to be in the list' ;alert('Term seems not to be in the list'); </script>")
             BindGrid()
         End If
@@ -192,7 +192,7 @@ Public Class Terms
             gridTerm.DataSource = table
             gridTerm.DataBind()
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Grid Error", "<script language=Javascript> alert('Unable to load the list.') ; </script>")
         Finally
         End Try
     End Sub
@@ -305,7 +305,8 @@ Public Class Terms
             odataadp.Update(odt)
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> alert('Unable to save the data.') ; </script>")
+            Exit Sub
         End Try
 
         Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> window.status='Data Saved Successfully.' ; </script>")
@@ -325,7 +326,8 @@ Public Class Terms
                 Return True
             End If
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> alert('Unable to check the term name.') ; </script>")
+            Return True
         End Try
 
     End Function
@@ -346,6 +348,10 @@ Public Class Terms
             End If
             If Not IsNumeric(numDays) Then
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> alert('Please enter valid number.') ; </script>")
+                Exit Sub
+            End If
+            If CDbl(numDays) > 365 Or CDbl(numDays) < 0 Then
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> alert('Value should  be between 0 to 365') ; </script>")
                 Exit Sub
             End If
             sb.Append("UPDATE TermsTable SET ")
@@ -371,13 +377,14 @@ Public Class Terms
             Session("TermID") = ""
             Session("TermName") = ""
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> alert('Unable to update the data.') ; </script>")
         End Try
 
     End Sub
     'FUNCTION TO DELETE TERMS
     Private Sub fp_termDelete()
         Dim lstrSQL As String = ""
+        Dim lstrTermName As String = ""
         Try
             If UCase(Session("gs_DataProvider")) = "SQL" Then
                 'Formulate query to delete row from the table
@@ -386,16 +393,17 @@ Public Class Terms
                 'In case of Access database need to delete row from the table
                 lstrSQL = "DELETE FROM TermsTable WHERE TermID ={guid {" & Session("TermID") & "}}"
             End If
+            lstrTermName = Convert.ToString(gf_ExecuteQueryScalar("SELECT [Name] FROM TermsTable" & lstrSQL.Substring(lstrSQL.IndexOf(" WHERE ")), Session("cnGlobal")))
             'Execute query
             If gf_ExecuteQuery(Session("cnGlobal"), lstrSQL) > 0 Then
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Terms), "Alert Message", "<script language=Javascript> window.status='Data Deleted Successfully.' ; </script>")
+                WriteToEventLogFile(Session("gs_UserID").ToString, “Terms”, "Delete", lstrTermName)
                 gridTerm.EditItemIndex = -1
                 gridTerm.ShowFooter = Session("giTR_AllowAddNew")
                 BindGrid()
             End If
         Catch ex As Exception
         End Try
-        WriteToEventLogFile(Session("gs_UserID").ToString, “Terms”, "Delete", Session("TermName"))
         'Clear Session Variables
         Session("TermID") = ""
         fp_clearTextBoxes()
