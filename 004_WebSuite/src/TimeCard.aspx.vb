@@ -190,7 +190,7 @@ Partial Public Class TC1_AJAX
 
         ' With no matching row, MAX yields DBNull. The & "" then gives "" and Val("") gives 0, so
         ' no memo is required.
-        l_ReqMemo = Val(lo_TimeEntry.ProjectTable.Compute("MAX(TEMemoRequired)", "ProjectID='" & ls_EmpProj2 & "'") & "")
+        l_ReqMemo = Val(lo_TimeEntry.ProjectTable.Compute("MAX(TEMemoRequired)", "ProjectID='" & ls_EmpProj2.Replace("'", "''") & "'") & "")
 
         If l_ReqMemo <> 0 Then
             If txtTEMemo.Text.Trim = "" Then
