@@ -64,7 +64,7 @@ Partial Public Class TimeExpense_SimpleEL
         If pCost <> "" Then
             pCost = mdlGProc.gf_ConvertUSNumToGlobalDecimal(pCost)
         Else
-            pCost = "1"
+            pCost = ""
         End If
 
         liDays_ = DateDiff(DateInterval.Day, CDate(pDate), CDate(Now.ToShortDateString))
@@ -99,7 +99,7 @@ Partial Public Class TimeExpense_SimpleEL
 
         '****************************************************************************************
 
-        If Session("AllowNegTE") = False And (CDbl(pUnits) < 0 Or CDbl(pCost) < 0) Then
+        If Session("AllowNegTE") = False And (CDbl(pUnits) < 0 Or (pCost <> "" AndAlso CDbl(pCost) < 0)) Then
             Return False
         ElseIf rtnMessage <> "" Then
             Return False
