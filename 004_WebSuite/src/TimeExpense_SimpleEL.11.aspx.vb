@@ -202,10 +202,10 @@ Partial Public Class TimeExpense_SimpleEL
                         dtrSELIDs(0)("ApprovalStatus") = 1
                         dtrSELIDs(0)("ApprovedBy") = strApprovedBy
                     End If
+                    ' Stored as UTC, converted from the server's local time.
+                    dtrSELIDs(0)("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now)
+                    dtrSELIDs(0).EndEdit()
                 End If
-                ' Stored as UTC, converted from the server's local time.
-                dtrSELIDs(0)("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now)
-                dtrSELIDs(0).EndEdit()
             End If
             dtrSELIDs = Nothing
         Next
