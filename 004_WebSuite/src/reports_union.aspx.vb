@@ -465,7 +465,7 @@ Partial Public Class MoreReports
             ' row per parent, however many children point at it.
             SQL = "Select DISTINCT ParentProjectID + ' |. ' + Q.ProjectName AS ID "
             SQL &= " FROM Project INNER JOIN (Select ProjectID,ProjectName FROM Project ) AS Q ON " & _
-            "Project.ParentProjectID=Q.ProjectID WHERE ProjectIsPhase IS NOT NULL OR ProjectIsPhase = 0 ;"
+            "Project.ParentProjectID=Q.ProjectID WHERE ProjectIsPhase IS NULL OR ProjectIsPhase = 0 ;"
             ValueField = "ParentProjectID" 'TPTaskManagerChanges
             TextField = "ProjectName" 'TPTaskManagerChanges
 
