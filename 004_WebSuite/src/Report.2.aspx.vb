@@ -484,7 +484,7 @@ Partial Public Class MoreReports
                 If cmbField3.Items(intA).ToString.Contains(Session("gs_Employee_CusLabels_0") & " ID") = True AndAlso EmployeeGroup = False Then
                     Dim groupField As New System.Web.UI.WebControls.ListItem
                     groupField.Text = Session("gs_Employee_CusLabels_0") & " Group"
-                    groupField.Value = "{EmployeeGroup.XGID}" & "^" & cmbField3.Items(intA).ToString
+                    groupField.Value = "{EmployeeGroup.EGID}" & "^" & cmbField3.Items(intA).ToString
                     cmbField7.Items.Add(groupField)
                     cmbField8.Items.Add(groupField)
                     EmployeeGroup = True
