@@ -310,6 +310,42 @@ Public Class SettingsAndHandlersTests
         Assert.Contains("1 Selected", b.Html)
     End Sub
 
+    ' Deleting from the inbox only hides the message there; the sender still has it and its linked file.
+    <Fact>
+    Public Sub MessageDeletedFromTheInboxKeepsItsLinkedFile()
+        Const id = "61000000-0000-4000-8000-000000000002"
+        host.Sql("INSERT INTO MessageTable (MessageID, MessageDate, MessageFrom, MessageTo, MessageAction, MessageReaded, DeleteStatus, HasLinkedFiles, Message)
+                  VALUES ('" & id & "', now(), 'G1S', 'SUPERVISOR', 1, 0, 0, 1, 'G1 drawings');
+                  INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, LastUpdated, EmployeeID)
+                  VALUES ('61000000-0000-4000-8000-000000000003', '" & id & "', 16, '/tmp/g1drawing.txt', 'File: g1drawing.txt', now(), 'G1S')")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Message/MessageView.aspx?MessageID=" & id)
+            b.Post("cmdDelete")
+            Assert.Equal("2", host.Sql("SELECT DeleteStatus FROM MessageTable WHERE MessageID = '" & id & "'"))
+            Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM LinkedFiles WHERE LinkedRecordID = '" & id & "'"))
+        Finally
+            host.Sql("DELETE FROM MessageTable WHERE MessageID = '" & id & "'; DELETE FROM LinkedFiles WHERE LinkedFileID = '61000000-0000-4000-8000-000000000003'")
+        End Try
+    End Sub
+
+    ' A message between two other users is neither shown to nor deleted by a third.
+    <Fact>
+    Public Sub MessageBetweenOtherUsersIsNeitherShownNorDeleted()
+        Const id = "61000000-0000-4000-8000-000000000004"
+        host.Sql("INSERT INTO MessageTable (MessageID, MessageDate, MessageFrom, MessageTo, MessageAction, MessageReaded, DeleteStatus, Message)
+                  VALUES ('" & id & "', now(), 'G1S', 'G1R', 1, 0, 0, 'G1 salary review')")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Message/MessageView.aspx?MessageID=" & id)
+            Assert.DoesNotContain("G1 salary review", b.Html)
+            b.Post("cmdDelete")
+            Assert.Equal("0", host.Sql("SELECT DeleteStatus FROM MessageTable WHERE MessageID = '" & id & "'"))
+        Finally
+            host.Sql("DELETE FROM MessageTable WHERE MessageID = '" & id & "'")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub TaskIsAddedAndListedForItsRecord()
         Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T30E")
