@@ -339,13 +339,13 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
 
             Catch Excep As Exception
                 ' Failures while building or opening the report go to the shared handler. Anything
-                ' thrown earlier in the method is caught by the outer Try and ignored.
+                ' thrown earlier in the method is caught by the outer Try and passed to the same handler.
                 gp_ExceptionHandler(Excep)
             Finally
             End Try
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex)
         End Try
 
     End Sub
