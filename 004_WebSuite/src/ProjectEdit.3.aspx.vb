@@ -134,9 +134,9 @@ Partial Public Class Project_ProjectEdit
         lnkClone.Enabled = CBool(Session("AllowAddNew_Proj"))
         'cmdGroup Group Action
         If Session("AllowGroupToUse_Proj") = True Then
-            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript document.getElementById('cmdGroup').disabled = false> </script>")
+            Me.Page.ClientScript.RegisterStartupScript(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> document.getElementById('cmdGroup').disabled = false; </script>")
         Else
-            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript document.getElementById('cmdGroup').disabled = true> </script>")
+            Me.Page.ClientScript.RegisterStartupScript(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> document.getElementById('cmdGroup').disabled = true; </script>")
         End If
         cmdGroup.Enabled = CBool(Session("AllowGroupToUse_Proj"))
         lnkGroup.Enabled = CBool(Session("AllowGroupToUse_Proj"))
