@@ -258,9 +258,9 @@ Partial Public Class Project_ProjectEdit
         If Session("AllowGroupToUse_Proj") = True Then
             ' Both branches register under the same type and key, so only one block is added per
             ' request. The server-side Enabled settings below also control the controls.
-            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript document.getElementById('cmdGroup').disabled = false> </script>")
+            Me.Page.ClientScript.RegisterStartupScript(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> document.getElementById('cmdGroup').disabled = false; </script>")
         Else
-            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript document.getElementById('cmdGroup').disabled = true> </script>")
+            Me.Page.ClientScript.RegisterStartupScript(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> document.getElementById('cmdGroup').disabled = true; </script>")
         End If
         cmdGroup.Enabled = Session("AllowGroupToUse_Proj")
         lnkGroup.Enabled = Session("AllowGroupToUse_Proj")

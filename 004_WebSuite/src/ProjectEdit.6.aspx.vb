@@ -50,9 +50,9 @@ Partial Public Class Project_ProjectEdit
             ' Both branches use the same type and key. ClientScriptManager emits only the first
             ' block registered under a given type and key in a request, so a second registration
             ' in the same request is dropped.
-            Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript document.getElementById('cmdGroup').disabled = false> </script>")
+            Page.ClientScript.RegisterStartupScript(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> document.getElementById('cmdGroup').disabled = false; </script>")
         Else
-            Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript document.getElementById('cmdGroup').disabled =true> </script>")
+            Page.ClientScript.RegisterStartupScript(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> document.getElementById('cmdGroup').disabled = true; </script>")
         End If
         cmdGroup.Enabled = Session("AllowGroupToUse_Proj")
         lnkGroup.Enabled = Session("AllowGroupToUse_Proj")
