@@ -54,7 +54,7 @@ Partial Public Class Project_ProjectEdit
                 ' The match ignores case but not spaces, so the database value must be spelled
                 ' exactly like these cases, for example "STATE LABEL". Rows with other names are
                 ' ignored.
-                Select Case CStr(oDR.Item("cFieldName")).ToUpper
+                Select Case (oDR.Item("cFieldName") & "").ToUpper
                     Case "OTHER1"
                         If Not IsDBNull(oDR.Item("cFieldCaption")) Then
                             Session("gs_Project_CusLabels_1") = oDR.Item("cFieldCaption")
@@ -170,7 +170,7 @@ Partial Public Class Project_ProjectEdit
             chkUseEmpfromBudg.Text = Session("Budget_CustomLabel") & "ed " & Session("gs_Employee_CusLabels_0") & " Only"
 
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex)
         Finally
             If oDR IsNot Nothing Then oDR.Close()
             oDR = Nothing
