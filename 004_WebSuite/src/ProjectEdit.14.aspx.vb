@@ -14,6 +14,7 @@ Partial Public Class Project_ProjectEdit
 
 #Region "Page Vars"
     '=========== SHARED VARS
+    Private Shared ReadOnly mo_RetainerInvLock As New Object()
 
 #End Region
 
@@ -42,10 +43,11 @@ Partial Public Class Project_ProjectEdit
         Try
             dt = gf_GetDataTable(DirectCast(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), ls_select, 0, 100, Session("MaximumRecords"), False)
 
-            ' The table is kept in session as ProjGroupData; if the load throws, the empty Catch
-            ' leaves any earlier value in place.
+            ' The table is kept in session as ProjGroupData; if the load throws, the Catch reports
+            ' the error and leaves any earlier value in place.
             Session("ProjGroupData") = dt '  store table in session variable
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         Finally
         End Try
     End Sub
@@ -65,8 +67,8 @@ Partial Public Class Project_ProjectEdit
         '---------------------------------------------------------------
         '   9/16/11 - Created
         '---------------------------------------------------------------
-        Dim ls_Params As String = "TransactionID=" & Guid.NewGuid.ToString & "&TransactionInvNum=" & lblID.Text &
-                                  "&TransactionInvBillAmt=" & txtContractAmt.Text & "&CalledFrom=Project&pName=" & txtName.Text.Trim
+        Dim ls_Params As String = "TransactionID=" & Guid.NewGuid.ToString & "&TransactionInvNum=" & Server.UrlEncode(lblID.Text) &
+                                  "&TransactionInvBillAmt=" & Server.UrlEncode(txtContractAmt.Text) & "&CalledFrom=Project&pName=" & Server.UrlEncode(txtName.Text.Trim)
         ' Each click sends a new GUID as TransactionID, the project ID as TransactionInvNum and
         ' the contract amount as TransactionInvBillAmt.
         Response.Redirect("../Billing/MemorizedInvoicesMain.aspx?" & ls_Params)
@@ -96,8 +98,8 @@ Partial Public Class Project_ProjectEdit
             ' ProjectID. Equal lower and upper bounds make each range an exact match, and quotes
             ' are doubled for the literal.
             ls_where = "SELECT COUNT(*) FROM PROJECT WHERE Project.ParentProjectID='" & Replace(lblID.Text, "'", "''") & "'"
-            ' If the count cannot be parsed, control goes to the empty Catch and no report is
-            ' shown, but the history save below still runs.
+            ' If the count cannot be parsed, control goes to the Catch, which reports the error
+            ' and skips the history save below.
             If Integer.Parse(gf_ExecuteQueryScalar(ls_where, Session("cnGlobal"))) > 0 Then
                 ls_where = "({Project.ParentProjectID} >= '" & Replace(lblID.Text, "'", "''") & "' AND" &
                 " {Project.ParentProjectID} <= '" & Replace(lblID.Text, "'", "''") & "')"
@@ -144,11 +146,12 @@ Partial Public Class Project_ProjectEdit
 
             End If
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex)
+            Exit Sub
         End Try
 
-        ' This runs outside the Try, so history is saved whenever the confirm field holds "True",
-        ' whether or not the report was produced. Each save draws a new invoice number.
+        ' This runs only when the report step did not throw; history is then saved whenever the
+        ' confirm field holds "True". Each save draws a new invoice number.
         If hiddenconfirmRetainerInvoice.Value = "True" Then
             fp_saveRetainerHistory(lblID.Text.Trim, txtClientAjax.Text.Trim)
         End If
@@ -217,7 +220,8 @@ Partial Public Class Project_ProjectEdit
 
             End If
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex)
+            Exit Sub
         End Try
 
         If hiddenconfirmRetainerInvoice.Value = "True" Then
@@ -291,7 +295,8 @@ Partial Public Class Project_ProjectEdit
 
             End If
         Catch ex As Exception
-
+            gp_ExceptionHandler(ex)
+            Exit Sub
         End Try
 
         If hiddenconfirmRetainerInvoice.Value = "True" Then
@@ -378,6 +383,7 @@ Partial Public Class Project_ProjectEdit
         '   4.24.15 - Converted from ML to VB.net
         '************************************************************************
         Dim ls_query As String = ""
+        SyncLock mo_RetainerInvLock
         Try
             '.... Build query
             ls_query = "INSERT INTO RetainerHistory (ProjectID, ClientID, "
@@ -412,6 +418,7 @@ Partial Public Class Project_ProjectEdit
         Catch ex As Exception
             gp_ExceptionHandler(ex)
         End Try
+        End SyncLock
 
     End Sub
 
