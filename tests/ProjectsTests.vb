@@ -416,4 +416,12 @@ Public Class ProjectsTests
             c.WaitFor("var f = document.getElementById('ifProjectHistory'); return f.src.indexOf('frmprojcenterJournal.aspx?projID=TAB43') >= 0 && f.contentDocument.readyState == 'complete'")
         End Using
     End Sub
+
+    ' A changed contract amount is noted in the project's journal.
+    <Fact>
+    Public Sub ContractAmountChangeIsNotedInTheJournal()
+        Dim b = WithProject("G3JRN", "Journal")
+        b.Post("cmdSave", "cmbContractType", "Fixed", "txtContractAmt", "5000", "hdnContractAmountChanged", "True")
+        Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM ProjectJournal WHERE ProjectID = 'G3JRN:' AND JType = 4"))
+    End Sub
 End Class
