@@ -71,7 +71,7 @@ Partial Public Class ProjectJournal
                 ls_sql &= "EmployeeID IN(SELECT EmployeeID FROM EmployeeGroupDetail WHERE EGID='" & txtProjectID.Text.Trim.Replace("'", "''") & "')) "
          
             ElseIf ddViewBy.SelectedIndex = 4 Then
-                ls_sql &= "ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "' "
+                ls_sql &= "(ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "' "
                 If chkShowChildProjectNotes.Checked Then
                     ls_sql &= " OR  ProjectID IN( "
                     ls_sql &= "Select ProjectID  FROM Project " _
@@ -83,9 +83,9 @@ Partial Public Class ProjectJournal
                                   & " WHERE project.[ParentProjectID]='" & Me.txtProjectID.Text.Trim.Replace("'", "''") & "') "
 
                     ls_sql &= " OR  ParentProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "') "
-                    ls_sql &= ")"
+                    ls_sql &= "))"
                 Else
-                    ls_sql &= ") "
+                    ls_sql &= ")) "
                 End If
             ElseIf ddViewBy.SelectedIndex = 5 Then
                 ls_sql &= "ProjectID IN(SELECT ProjectID FROM ProjectGroupDetail WHERE PGID='" & txtProjectID.Text.Trim.Replace("'", "''") & "')) "

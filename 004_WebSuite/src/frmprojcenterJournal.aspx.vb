@@ -447,7 +447,7 @@ Partial Class ProjectCenter_frmprojcenterJournal
         ElseIf ddViewBy.SelectedIndex = 3 Or ddViewBy.SelectedIndex = 7 Then
             strSQL = strSQL & "EmployeeID IN(SELECT EmployeeID FROM EmployeeGroupDetail WHERE EGID='" & txtProjectID.Text.Trim.Replace("'", "''") & "')) "
         ElseIf ddViewBy.SelectedIndex = 4 Then
-            strSQL = strSQL & "ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "'"
+            strSQL = strSQL & "(ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "'"
             If chkShowChildProjectNotes.Checked Then
                 strSQL = strSQL & " OR  ProjectID IN( "
                 strSQL = strSQL & "Select ProjectID  FROM Project  WHERE ParentProjectID  IN(SELECT ProjectID   FROM Project  WHERE ParentProjectID IN (SELECT projectid "
@@ -455,9 +455,9 @@ Partial Class ProjectCenter_frmprojcenterJournal
                 strSQL = strSQL & " OR  ParentProjectID IN (SELECT ProjectID  FROM Project"
                 strSQL = strSQL & " WHERE project.[ParentProjectID]='" & txtProjectID.Text.Trim.Replace("'", "''") & "') "
                 strSQL = strSQL & " OR  ParentProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "') "
-                strSQL = strSQL & ")"
+                strSQL = strSQL & "))"
             Else
-                strSQL = strSQL & ") "
+                strSQL = strSQL & ")) "
             End If
         ElseIf ddViewBy.SelectedIndex = 5 Then
             strSQL = strSQL & "ProjectID IN(SELECT ProjectID FROM ProjectGroupDetail WHERE PGID='" & txtProjectID.Text.Trim.Replace("'", "''") & "')) "
@@ -726,7 +726,7 @@ Partial Class ProjectCenter_frmprojcenterJournal
             ElseIf ddViewBy.SelectedIndex = 3 Or ddViewBy.SelectedIndex = 7 Then
                 ls = ls & "EmployeeID IN(SELECT EmployeeID FROM EmployeeGroupDetail WHERE EGID='" & txtProjectID.Text.Trim.Replace("'", "''") & "')) "
             ElseIf ddViewBy.SelectedIndex = 4 Then
-                ls = ls & "ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "' "
+                ls = ls & "(ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "' "
                 If chkShowChildProjectNotes.Checked Then
                     ls = ls & " OR  ProjectID IN( "
                     ls = ls & "Select ProjectID  FROM Project  WHERE ParentProjectID  IN(SELECT ProjectID   FROM Project  WHERE ParentProjectID IN (SELECT projectid "
@@ -734,9 +734,9 @@ Partial Class ProjectCenter_frmprojcenterJournal
                     ls = ls & " OR  ParentProjectID IN (SELECT ProjectID  FROM Project"
                     ls = ls & " WHERE project.[ParentProjectID]='" & txtProjectID.Text.Trim.Replace("'", "''") & "') "
                     ls = ls & " OR  ParentProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "') "
-                    ls = ls & ")"
+                    ls = ls & "))"
                 Else
-                    ls = ls & ") "
+                    ls = ls & ")) "
                 End If
             ElseIf ddViewBy.SelectedIndex = 5 Then
                 ls = ls & "ProjectID IN(SELECT ProjectID FROM ProjectGroupDetail WHERE PGID='" & txtProjectID.Text.Trim.Replace("'", "''") & "')) "
