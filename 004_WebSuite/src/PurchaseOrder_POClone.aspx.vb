@@ -121,7 +121,7 @@ Public Class PurchaseOrder_POClone
         Dim storedSql As String = ""
         If cmbShipTo.SelectedIndex = 0 And txtShipToAjx.Text.Trim <> "" Then
             If UCase(Session("gs_DataProvider")) = "JET" Then
-                storedSql = "Select Client.ClientStreet & IIF(ISNULL(Client.ClientStreet2),'',Client.ClientStreet2 & ' ') & IIF(ISNULL(Client.ClientCity),'',Client.ClientCity & ' ')  &  IIF(ISNULL(Client.ClientState),'',Client.ClientState & ' ') &  IIF(ISNULL(Client.ClientZip),'',Client.ClientZip)"
+                storedSql = "Select IIF(ISNULL(Client.ClientStreet),'',Client.ClientStreet & ' ') & IIF(ISNULL(Client.ClientStreet2),'',Client.ClientStreet2 & ' ') & IIF(ISNULL(Client.ClientCity),'',Client.ClientCity & ' ')  &  IIF(ISNULL(Client.ClientState),'',Client.ClientState & ' ') &  IIF(ISNULL(Client.ClientZip),'',Client.ClientZip)"
                 storedSql += " FROM Client WHERE Client.ClientID='" & ff_SqlText(txtShipToAjx.Text.Trim) & "';"
             Else
                 storedSql = "SELECT CASE WHEN Client.ClientStreet IS NULL THEN '' ELSE Client.ClientStreet + ' ' END  "
@@ -135,7 +135,7 @@ Public Class PurchaseOrder_POClone
         End If
         If cmbShipTo.SelectedIndex = 1 And txtShipToAjx.Text.Trim <> "" Then
             If UCase(Session("gs_DataProvider")) = "JET" Then
-                storedSql = "Select ClientContact.CliConCompany & IIF(ISNULL(ClientContact.CliConStreet),'',ClientContact.CliConStreet & ' ') & IIF(ISNULL(ClientContact.CliConStreet2),'',ClientContact.CliConStreet2 & ' ') & IIF(ISNULL(ClientContact.CliConCity),'',ClientContact.CliConCity & ' ')  &  IIF(ISNULL(ClientContact.CliConState),'',ClientContact.CliConState & ' ') &  IIF(ISNULL(ClientContact.CliConZip),'',ClientContact.CliConZip)"
+                storedSql = "Select IIF(ISNULL(ClientContact.CliConCompany),'',ClientContact.CliConCompany & ' ') & IIF(ISNULL(ClientContact.CliConStreet),'',ClientContact.CliConStreet & ' ') & IIF(ISNULL(ClientContact.CliConStreet2),'',ClientContact.CliConStreet2 & ' ') & IIF(ISNULL(ClientContact.CliConCity),'',ClientContact.CliConCity & ' ')  &  IIF(ISNULL(ClientContact.CliConState),'',ClientContact.CliConState & ' ') &  IIF(ISNULL(ClientContact.CliConZip),'',ClientContact.CliConZip)"
                 storedSql += " FROM ClientContact WHERE ClientContact.CliConID='" & ff_SqlText(txtShipToAjx.Text.Trim) & "';"
             Else
                 storedSql = "SELECT CASE WHEN ClientContact.CliConCompany IS NULL THEN '' ELSE ClientContact.CliConCompany + ' ' END  "
@@ -150,7 +150,7 @@ Public Class PurchaseOrder_POClone
         End If
         If cmbShipTo.SelectedIndex = 2 And txtShipToAjx.Text.Trim <> "" Then
             If UCase(Session("gs_DataProvider")) = "JET" Then
-                storedSql = "Select Project.ProjectStreet & IIF(ISNULL(Project.ProjectStreet2),'',Project.ProjectStreet2 & ' ') & IIF(ISNULL(Project.ProjectCity),'',Project.ProjectCity & ' ')  &  IIF(ISNULL(Project.ProjectState),'',Project.ProjectState & ' ') &  IIF(ISNULL(Project.ProjectZip),'',Project.ProjectZip)"
+                storedSql = "Select IIF(ISNULL(Project.ProjectStreet),'',Project.ProjectStreet & ' ') & IIF(ISNULL(Project.ProjectStreet2),'',Project.ProjectStreet2 & ' ') & IIF(ISNULL(Project.ProjectCity),'',Project.ProjectCity & ' ')  &  IIF(ISNULL(Project.ProjectState),'',Project.ProjectState & ' ') &  IIF(ISNULL(Project.ProjectZip),'',Project.ProjectZip)"
                 storedSql += " FROM Project WHERE Project.ProjectID='" & ff_SqlText(txtShipToAjx.Text.Trim) & "';"
             Else
                 storedSql = "SELECT CASE WHEN Project.ProjectStreet IS NULL THEN '' ELSE Project.ProjectStreet + ' ' END  "

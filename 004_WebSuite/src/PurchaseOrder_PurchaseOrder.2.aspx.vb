@@ -289,7 +289,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
             End If
             If cmbShipTo.SelectedIndex = 2 And txtShipToAjx.Text.Trim <> "" Then
                 If UCase(Session("gs_DataProvider")) = "JET" Then
-                    lsSql = "Select Project.ProjectStreet & " & _
+                    lsSql = "Select IIF(ISNULL(Project.ProjectStreet),'',Project.ProjectStreet & ' ') & " & _
                    "IIF(ISNULL(Project.ProjectStreet2),'',Project.ProjectStreet2 & ' ') & " & _
                     "IIF(ISNULL(Project.ProjectCity),'',Project.ProjectCity & ' ')  &  " & _
                     "IIF(ISNULL(Project.ProjectState),'',Project.ProjectState & ' ') &  " & _
