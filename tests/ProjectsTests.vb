@@ -198,6 +198,23 @@ Public Class ProjectsTests
         End Using
     End Sub
 
+    ' With child notes ticked, the journal by project lists an active phase's note but not an inactive phase's.
+    <Fact>
+    Public Sub JournalWithChildNotesLeavesOutInactivePhases()
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('CG4J');
+                  INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ParentProjectID) VALUES ('G4J', 'CG4J', 'Main', 'Main', NULL),
+                   ('G4J:A', 'CG4J', 'Open phase', 'Active', 'G4J'), ('G4J:I', 'CG4J', 'Closed phase', 'Inactive', 'G4J');
+                  INSERT INTO ProjectJournal (JournalID, EmployeeID, JDate, JType, LastUpdated, LinkID, Notes, ProjectID, Status) VALUES
+                   (gen_random_uuid(), 'SUPERVISOR', current_date, 4, now(), '', 'Open phase note', 'G4J:A', -1),
+                   (gen_random_uuid(), 'SUPERVISOR', current_date, 4, now(), '', 'Closed phase note', 'G4J:I', -1)")
+        Dim b = host.SignIn()
+        b.Get("Project/ProjectJournal.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddViewBy", "ddViewBy", "Project")
+        b.Post("cmdRefresh", "txtProjectID", "G4J", "ddPeriod", "All", "chkShowChildProjectNotes", "on")
+        Assert.Contains(">Open phase note</td>", b.Html)
+        Assert.DoesNotContain(">Closed phase note</td>", b.Html)
+    End Sub
+
     <Fact>
     Public Sub JournalCategoryIsAdded()
         Dim b = host.SignIn()

@@ -43,6 +43,21 @@ Public Class PurchasingAndCodesTests
         Return b
     End Function
 
+    ' A last PO number with text after its digits gives a new number that keeps that text.
+    <Fact>
+    Public Sub NewPONumberKeepsTheTextAfterItsDigits()
+        Dim old = host.Sql("SELECT ParamValue FROM BQSTable WHERE ParamName = 'BQWS2009_PO_LASTPONUM'")
+        host.Sql("DELETE FROM BQSTable WHERE ParamName = 'BQWS2009_PO_LASTPONUM'; INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_PO_LASTPONUM', 'PO45-A')")
+        Try
+            Dim b = host.SignIn()
+            b.Get("PurchaseOrder/PurchaseOrder.aspx")
+            Click(b, "LnkNewRecord")
+            Assert.Equal("PO46-A", Regex.Match(b.Html, "value=""([^""]*)"" name=""TxtPONOAjx""").Groups(1).Value)
+        Finally
+            host.Sql("UPDATE BQSTable SET ParamValue = NULLIF('" & old & "', '') WHERE ParamName = 'BQWS2009_PO_LASTPONUM'")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub VendorListAddsFindsAndDeletesAVendor()
         Dim b = NewVendor(host.SignIn(), "TV1")
