@@ -308,8 +308,7 @@ Partial Public Class Report_View
 
     ''' <summary>
     ''' Returns an empty string for empty input, and the path when the file exists as given or under
-    ''' a Reports or Invoices subfolder. When the file is found nowhere, it returns an error message
-    ''' text rather than a path.
+    ''' a Reports or Invoices subfolder. When the file is found nowhere, it returns an empty string.
     ''' </summary>
     Private Function CheckFileExists(ByVal pReportFileWithPath As String) As String
 
@@ -345,7 +344,7 @@ Partial Public Class Report_View
                         ls_ErrMsg = ls_ErrMsg & ls_ReportFileWithPath & vbLf & vbLf
                         ls_ErrMsg = ls_ErrMsg & " Please make sure the Project or Global settings are pointing" & vbLf
                         ls_ErrMsg = ls_ErrMsg & " to the correct file." & vbLf & vbLf
-                        Return (ls_ErrMsg)
+                        Return ("")
 
                     End If
                 End If
