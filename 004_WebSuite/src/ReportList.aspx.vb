@@ -191,6 +191,8 @@ Public Class ReportList
             End If
 
         Catch ex As Exception
+            'display the error
+            Label3.Text = ex.Message.ToString()
         End Try
 
 
@@ -449,7 +451,7 @@ Public Class ReportList
     End Function
 
 
-    Private Function ff_IsDuplicate() As Boolean
+    Private Function ff_IsDuplicate(Optional ByVal pExceptID As String = "") As Boolean
         Try
             Dim fileName As String
             If Textbox1.Text <> "" Then
@@ -464,7 +466,15 @@ Public Class ReportList
                 Dim ss As String = "SELECT COUNT(*) FROM ReportList WHERE ReportFileName='" & fileName.Replace("'", "''") & "'"
 
                 Dim count As String
-                count = gf_ExecuteQueryScalar(ss, CType(Session("cnGlobal"), OleDbConnection))
+                If pExceptID = "" Then
+                    count = gf_ExecuteQueryScalar(ss, CType(Session("cnGlobal"), OleDbConnection))
+                Else
+                    'an update does not count the record itself
+                    Using cmd As New OleDbCommand(ss & " AND ReportID <> ?", CType(Session("cnGlobal"), OleDbConnection))
+                        cmd.Parameters.Add("@ReportID", OleDbType.Guid).Value = New Guid(pExceptID)
+                        count = CStr(cmd.ExecuteScalar())
+                    End Using
+                End If
 
                 If count <> "0" Then
                     Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ReportList), "Alert", "<script language=Javascript> alert('Either the Uploaded file Alraedy exists or\n" & _
@@ -532,6 +542,8 @@ Public Class ReportList
             fp_ClickNew()
 
         Catch ex As Exception
+            'display the error
+            Label3.Text = ex.Message.ToString()
         Finally
             da.Dispose()
             da = Nothing
@@ -572,12 +584,13 @@ Public Class ReportList
             Exit Sub
         End If
 
-        If ff_IsDuplicate() Then
+        If ff_IsDuplicate(If(gridReportList.SelectedIndex >= 0, gridReportList.SelectedItem.Cells(1).Text, "")) Then
             Exit Sub
         End If
 
         'can do an update now.
         Dim ss As String
+        Dim cmd As System.Data.OleDb.OleDbCommand = Nothing
         Try
 
             ss = "UPDATE ReportList SET "
@@ -588,7 +601,7 @@ Public Class ReportList
             ss = ss & "LastUpdated= '" & MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "'"
             ss = ss & " WHERE ReportID =  {guid {" & gridReportList.SelectedItem.Cells(1).Text & "}};"
 
-            Dim cmd As New System.Data.OleDb.OleDbCommand(ss, Session("cnGlobal"))
+            cmd = New System.Data.OleDb.OleDbCommand(ss, Session("cnGlobal"))
             cmd.Parameters.AddWithValue("@ReportName", gf_CleanString(txtReportName.Text))
             cmd.Parameters.AddWithValue("@ReportFileName", gf_CleanString(IIf(Textbox1.Text = "", txtReportFile.Text, Textbox1.Text.Trim)))
             cmd.Parameters.AddWithValue("@ReportGroup", gf_CleanString(txtGroupName.Text))
@@ -605,7 +618,10 @@ Public Class ReportList
             cmd = Nothing
 
         Catch ex As Exception
+            'display the error
+            Label3.Text = ex.Message.ToString()
         Finally
+            If cmd IsNot Nothing Then cmd.Dispose()
             ss = Nothing
         End Try
 
