@@ -36,6 +36,7 @@ Partial Class ReportList_ReportSecurity
                 txtEmpID.Text = Request.QueryString("VWBY").Trim
                 fp_PopulateGrid(gridReportSecurity.CurrentPageIndex, False)
             Else
+                Call fp_SetControlAttributes()
                 Exit Sub
             End If
 
@@ -68,7 +69,7 @@ Partial Class ReportList_ReportSecurity
     End Sub
 
     Protected Sub gridReportSecurity_ItemDataBound(ByVal sender As System.Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridReportSecurity.ItemDataBound
-        If txtEmpID.Text.Trim = "SUPERVISOR" Then
+        If txtEmpID.Text.Trim = "SUPERVISOR" AndAlso e.Item.Cells.Count > 4 Then
             e.Item.Cells(4).Enabled = False
         End If
         Select Case e.Item.ItemType
@@ -86,7 +87,7 @@ Partial Class ReportList_ReportSecurity
             dt = gf_GetDataTable(Session("cnGlobal"), Session("fs_AssignFS_RepSecurity"), e.NewPageIndex, ddRows.SelectedValue, Session("MaximumRecords"), False)
             fp_UpdateDtableFields(dt)
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ReportList_ReportSecurity), "Load Error", "<script language=Javascript> alert('Unable to load the report list.'); </script>")
         End Try
     End Sub
 
@@ -123,6 +124,7 @@ Partial Class ReportList_ReportSecurity
             fs_SQL = fs_SQL & txtEmpID.Text.Trim.Replace("'", "''") & "') "
 
             Session("fs_OrderBy_RepSecurity") = "ORDER BY " & fs_Temp
+            Session("fs_AssignFS_RepSecurity") = fs_SQL & " " & Session("fs_OrderBy_RepSecurity")
 
             Session("fs_sSQL_RepSecurity") = fs_SQL
             Session("fs_sSQL_RepSecurity") = Session("fs_sSQL_RepSecurity") & " " & Session("fs_OrderBy_RepSecurity") & ";"
@@ -225,11 +227,13 @@ Partial Class ReportList_ReportSecurity
                 DT = gf_GetDataTable(Session("cnGlobal"), Session("fs_AssignFS_RepSecurity"), PageNumber, ddRows.SelectedValue, Session("MaximumRecords"), False)
                 fp_UpdateDtableFields(DT)
             Catch ex As Exception
+                Page.ClientScript.RegisterClientScriptBlock(GetType(ReportList_ReportSecurity), "Load Error", "<script language=Javascript> alert('Unable to load the report list.'); </script>")
             Finally
                 fs_SQL = Nothing
                 fs_NumOfRows = 0
             End Try
         Catch
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ReportList_ReportSecurity), "Load Error", "<script language=Javascript> alert('Unable to load the report list.'); </script>")
         End Try
     End Sub
 
@@ -297,6 +301,7 @@ Partial Class ReportList_ReportSecurity
                 End If
             Next i
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ReportList_ReportSecurity), "Save Error", "<script language=Javascript> alert('Unable to save the report security settings.'); </script>")
         End Try
     End Sub
 
