@@ -327,7 +327,7 @@ Partial Public Class MoreReports
                 Page.ClientScript.RegisterClientScriptBlock(GetType(MoreReports), "Alert Message", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode(ls_Msg) & "' ); </script>")
             End If
         Else
-            Page.ClientScript.RegisterClientScriptBlock(GetType(MoreReports), "MyWin", "<script language=Javascript> var RptWnd=window.open('" & lsRef & "','" & ls_RptName & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
+            Page.ClientScript.RegisterClientScriptBlock(GetType(MoreReports), "MyWin", "<script language=Javascript> var RptWnd=window.open('" & lsRef & "','" & System.Web.HttpUtility.JavaScriptStringEncode(ls_RptName) & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
         End If
 
     End Sub
