@@ -277,6 +277,8 @@ Partial Public Class Estimate
                         ' is "9"; each starts 3 characters after its operator.
                         If DeptFilter(I).IndexOf(" AND ") - DeptFilter(I).IndexOf(">=") - 3 > 0 Then
                             DeptFilter1(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf(">=") + 3, DeptFilter(I).IndexOf(" AND ") - DeptFilter(I).IndexOf(">=") - 3)
+                        ElseIf DeptFilter(I).IndexOf(" AND ") < 0 AndAlso DeptFilter(I).Length - DeptFilter(I).IndexOf(">=") - 3 > 0 Then
+                            DeptFilter1(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf(">=") + 3)
                         End If
                         If DeptFilter(I).IndexOf("<=") >= 0 AndAlso DeptFilter(I).Length - DeptFilter(I).IndexOf("<=") - 3 > 0 Then
                             DeptFilter2(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf("<=") + 3, DeptFilter(I).Length - DeptFilter(I).IndexOf("<=") - 3)
