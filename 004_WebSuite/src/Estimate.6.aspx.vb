@@ -294,10 +294,12 @@ Partial Public Class Estimate
                         DeptFilter1(K) = CStr(D_From)
                         DeptFilter2(K) = CStr(D_To)
                     Else
-                        If DeptFilter(I).Length - DeptFilter(I).IndexOf("<") - 3 > 0 Then
+                        ' "<=" plus a space is 3 characters, a lone "<" plus a space is 2.
+                        Dim li_Op As Integer = If(DeptFilter(I).Contains("<="), 3, 2)
+                        If DeptFilter(I).Length - DeptFilter(I).IndexOf("<") - li_Op > 0 Then
                             ' A non-date upper bound on its own shows " --- " as its from value.
                             DeptFilter1(K) = " --- "
-                            DeptFilter2(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf("<") + 3, DeptFilter(I).Length - DeptFilter(I).IndexOf("<") - 3)
+                            DeptFilter2(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf("<") + li_Op, DeptFilter(I).Length - DeptFilter(I).IndexOf("<") - li_Op)
                         End If
                     End If
                 ElseIf DeptFilter(I).Contains("=") Then
