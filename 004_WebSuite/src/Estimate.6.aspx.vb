@@ -324,8 +324,10 @@ Partial Public Class Estimate
                         ' "{T.Q} IN 1 TO 5" gives from "1" and to "5".
                         If DeptFilter(I).IndexOf(" TO ") - DeptFilter(I).IndexOf(" IN ") - 4 > 0 Then
                             DeptFilter1(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf(" IN ") + 4, DeptFilter(I).IndexOf(" TO ") - DeptFilter(I).IndexOf(" IN ") - 4)
+                        ElseIf DeptFilter(I).IndexOf(" TO ") < 0 AndAlso DeptFilter(I).Length - DeptFilter(I).IndexOf(" IN ") - 4 > 0 Then
+                            DeptFilter1(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf(" IN ") + 4)
                         End If
-                        If DeptFilter(I).Length - DeptFilter(I).IndexOf(" TO ") - 4 > 0 Then
+                        If DeptFilter(I).IndexOf(" TO ") >= 0 AndAlso DeptFilter(I).Length - DeptFilter(I).IndexOf(" TO ") - 4 > 0 Then
                             DeptFilter2(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf(" TO ") + 4, DeptFilter(I).Length - DeptFilter(I).IndexOf(" TO ") - 4)
                         End If
                     End If
