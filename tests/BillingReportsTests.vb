@@ -136,6 +136,17 @@ Public Class BillingReportsTests
         Assert.Equal("JSMITH", host.Sql("SELECT ReportControl.EmployeeID FROM ReportControl INNER JOIN ReportList ON ReportControl.ReportID = ReportList.ReportID WHERE ReportFileName = 'Project Profit.rpt'"))
     End Sub
 
+    ' An entry updated with its own file name typed again is no duplicate: the new name is saved.
+    <Fact>
+    Public Sub ACatalogueEntryUpdatedWithItsOwnFileNameIsSaved()
+        Dim b = host.SignIn()
+        b.Get("ReportCenter/ReportList.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtReportName", "G5 Margins", "txtGroupName", "Projects", "Textbox1", "G5 Margins.rpt")
+        b.Post(Nothing, "__EVENTTARGET", "gridReportList$ctl02$ctl00")
+        b.Post(Nothing, "__EVENTTARGET", "lnkUpdate", "txtReportName", "G5 Margin Summary", "Textbox1", "G5 Margins.rpt")
+        Assert.Equal("G5 Margin Summary", host.Sql("SELECT ReportName FROM ReportList WHERE ReportFileName = 'G5 Margins.rpt'"))
+    End Sub
+
     <Fact>
     Public Sub ReportCenterOpensACatalogueReportInTheViewerAndMemorizesIt()
         ' A new data file's catalogue: the report's placeholder file ships under the reports folder.

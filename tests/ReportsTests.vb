@@ -37,4 +37,14 @@ Public Class ReportsTests
         Assert.Contains("<h2>Project List.rpt</h2>", b.Html)
         Assert.Contains("{Project.ProjectID} in &#39;P100&#39; to &#39;P200&#39;", b.Html)
     End Sub
+
+    ' The chooser opened again on the analysis area lists the analysis reports.
+    <Fact>
+    Public Sub TheChooserReopenedOnTheAnalysisAreaListsItsReports()
+        Dim b = host.SignIn()
+        b.Get("ReportCenter/Reports.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "LinkButtonAnalysis")
+        b.Get("ReportCenter/Reports.aspx")
+        Assert.Contains(">Gross Margins</option>", b.Html)
+    End Sub
 End Class
