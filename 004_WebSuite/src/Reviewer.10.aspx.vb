@@ -305,6 +305,7 @@ Partial Public Class Reviewer
             End Try
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         End Try
 
     End Sub
