@@ -72,13 +72,17 @@ Partial Public Class Reviewer
                         CType(e.Item.FindControl("LblChrgAmount"), Label).Text = FormatCurrency(CType(e.Item.FindControl("LblChrgAmount"), Label).Text, gs_DecimalPlacesForAmounts)
                     End If
                     CType(e.Item.FindControl("lblCostAmount"), Label).Text = FormatCurrency(CType(e.Item.FindControl("lblCostAmount"), Label).Text, gs_DecimalPlacesForAmounts)
+                Catch ex As Exception
+                    'Rather than halt execution if the above fails, simply use the raw string
+                End Try
 
-                    totHrs += gf_ConvertNumToUSDecimal(CDbl(CType(e.Item.FindControl("lblHrs"), Label).Text))
-                    totCostRate += gf_ConvertNumToUSDecimal(CDbl(CType(e.Item.FindControl("LblCostRate"), Label).Text))
-                    totBillRate += gf_ConvertNumToUSDecimal(CDbl(CType(e.Item.FindControl("LblBillRate"), Label).Text))
-                    totCHargeAmnt += gf_ConvertNumToUSDecimal(CDbl(CType(e.Item.FindControl("LblChrgAmount"), Label).Text))
-                    totCostAmnt += gf_ConvertNumToUSDecimal(CDbl(CType(e.Item.FindControl("LblCostAmount"), Label).Text))
-                    totwud += gf_ConvertNumToUSDecimal(CDbl(CType(e.Item.FindControl("Lblwud"), Label).Text))
+                Try
+                    totHrs += gf_ConvertNumToUSDecimal(fp_NumOrZero(CType(e.Item.FindControl("lblHrs"), Label).Text))
+                    totCostRate += gf_ConvertNumToUSDecimal(fp_NumOrZero(CType(e.Item.FindControl("LblCostRate"), Label).Text))
+                    totBillRate += gf_ConvertNumToUSDecimal(fp_NumOrZero(CType(e.Item.FindControl("LblBillRate"), Label).Text))
+                    totCHargeAmnt += gf_ConvertNumToUSDecimal(fp_NumOrZero(CType(e.Item.FindControl("LblChrgAmount"), Label).Text))
+                    totCostAmnt += gf_ConvertNumToUSDecimal(fp_NumOrZero(CType(e.Item.FindControl("LblCostAmount"), Label).Text))
+                    totwud += gf_ConvertNumToUSDecimal(fp_NumOrZero(CType(e.Item.FindControl("Lblwud"), Label).Text))
 
                     'Check Billed Status of this TE
                     With e
@@ -195,5 +199,10 @@ Partial Public Class Reviewer
         fp_PopulateTEReviewerGrid(0, False)
 
     End Sub
+
+    Private Function fp_NumOrZero(ByVal s As String) As Double
+        If IsNumeric(s) Then Return CDbl(s)
+        Return 0
+    End Function
 
 End Class
