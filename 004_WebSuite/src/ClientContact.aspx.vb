@@ -1347,7 +1347,8 @@ Private Sub fp_ProcessSessionVariables(ByVal pDoReset As Boolean, Optional ByVal
             Return (False)
 
         Catch ex As System.Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Client_ClientContact), "Alert Message", "<script language=Javascript> alert('Error! Ocurred while saving data.' ); </script>")
+            Return (True)
 
         Finally
             cmdDupContactID.Dispose()
