@@ -337,7 +337,7 @@ Partial Public Class PTO_PTOReview
                     End If
                 Case 3
                     If txtFrom.Text.Trim() = "" Or txtTo.Text.Trim() = "" Then
-                        ls_sql = "SELECT EmployeeID  FROM Employee"
+                        ls_sql = "SELECT EmployeeID  FROM Employee where isSub=0"
                     Else
                         ls_sql = "SELECT Distinct Employee.EmployeeID FROM Employee LEFT JOIN employeeGroupDetail ON  employeeGroupDetail.EmployeeID=Employee.EmployeeID  WHERE EGID between '" & txtFrom.Text.Trim().Replace("'", "''") & "' AND '" & txtTo.Text.Trim().Replace("'", "''") & "' AND Employee.IsSub=0"
                     End If
