@@ -303,7 +303,7 @@ Partial Public Class Security
                 fs_pSettings = fs_DataViewString
 
                 If fs_pSettings.Length < fs_Settings.Length Then
-                    While fs_pSettings.Length <> fs_Settings.Length
+                    While fs_pSettings.Length < fs_Settings.Length
                         fs_pSettings &= "1|"
                     End While
                 End If
@@ -408,7 +408,7 @@ Partial Public Class Security
                 fs_pSettings = fs_DataViewString
 
                 If fs_pSettings.Length < fs_Settings.Length Then
-                    While fs_pSettings.Length <> fs_Settings.Length
+                    While fs_pSettings.Length < fs_Settings.Length
                         fs_pSettings &= "1|"
 
                     End While
