@@ -49,4 +49,26 @@ Public Class SecurityTests
         ' Module 0's settings: password|security bit|module 1|...: module 5 is off.
         Assert.Equal("0", host.Sql("SELECT Settings FROM SecurityTable WHERE ModuleID = 0 AND EmployeeID = 'T30S'").Split("|"c)(6))
     End Sub
+
+    <Fact>
+    Public Sub SupervisorIsShownEveryRightOfTheSecurityModule()
+        Dim b = host.SignIn()
+        b.Get("Employee/Security.aspx?EmpID=SUPERVISOR")
+        b.Post(Nothing, "__EVENTTARGET", "GrdModule$ctl28$ctl00")
+        ' The fourth right of the Security module: Allow Turn Security on/off.
+        Assert.Matches("grdAccessName\$ctl05\$CheckBox2""[^>]*checked", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub DeletingAProfileKeepsItsEmployeesOwnPassword()
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "G6P")
+        ClientsAndEmployeesTests.NewEmployee(b, "G6Q")
+        b.Get("Employee/Security.aspx?EmpID=G6P")
+        b.Get("Security/NSS.aspx")
+        b.Post("btnSave", "txtTemplate", "G6 Gone")
+        host.Sql("UPDATE Employee SET EmpNSS = 'G6 Gone' WHERE EmployeeID = 'G6Q'; UPDATE SecurityTable SET Settings = '' WHERE ModuleID = 0 AND EmployeeID = 'G6Q'")
+        b.Get("Security/NSS.aspx")
+        b.Post("btnDel", "cmdTemplate", "G6 Gone")
+        Assert.EndsWith("/wbFrmMain.aspx", host.SignIn("G6Q", "G6Q").Url)
+    End Sub
 End Class
