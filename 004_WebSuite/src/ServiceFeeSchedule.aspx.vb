@@ -5,10 +5,10 @@ Partial Public Class ServiceFeeSchedule
     Private con As New OleDb.OleDbConnection
 
     'Declare variables for security rights
-    Private Shared b_AllowRead, b_AllowUpdate, b_AllowDeleteSFS As Boolean
-    Private Shared b_AllowDeleteSFS_Row, b_AllowAddNew As Boolean
-    Private Shared b_AllowPrint As Boolean
-    Private Shared b_AllowAssign As Boolean
+    Private b_AllowRead, b_AllowUpdate, b_AllowDeleteSFS As Boolean
+    Private b_AllowDeleteSFS_Row, b_AllowAddNew As Boolean
+    Private b_AllowPrint As Boolean
+    Private b_AllowAssign As Boolean
 
     Protected UserResponse As String
 
@@ -841,7 +841,7 @@ Partial Public Class ServiceFeeSchedule
     End Sub
 
     Private Sub lnkDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkDelete.Click
-        fp_DeleteRecord()
+        fp_DeleteRecord(Session.Item("FSCounter"))
     End Sub
     Private Sub UpdatePage()
         Dim intIndex As String
@@ -1217,6 +1217,7 @@ Partial Public Class ServiceFeeSchedule
             End If
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ServiceFeeSchedule), "Alert Message", "<script language=Javascript> alert('Search Error' ); </script>")
         End Try
     End Sub
     Private Sub CheckFindMode()
@@ -1399,7 +1400,7 @@ Partial Public Class ServiceFeeSchedule
         fp_UpdateRecord()
     End Sub
     Private Sub cmdDelete_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdDelete.Click
-        fp_DeleteRecord()
+        fp_DeleteRecord(Session.Item("FSCounter"))
     End Sub
 
     Private Sub cmdDeleteSFS_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdDeleteSFS.Click
@@ -2258,7 +2259,7 @@ Partial Public Class ServiceFeeSchedule
         If FSID.SelectedIndex <> -1 Then
 
             Dim ls_key As String = FSID.SelectedItem.Text
-            Dim ls_Script As String = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & ls_key
+            Dim ls_Script As String = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(ls_key))
             ls_Script = ls_Script & "&Type=" & FileAttachmentEntryType.ServiceFeeSchedule & "'"
             If ls_key <> "" Then
                 ClientScript.RegisterClientScriptBlock(GetType(ServiceFeeSchedule), "MyWin", ls_Script & ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")
