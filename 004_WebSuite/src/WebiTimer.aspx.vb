@@ -859,7 +859,7 @@ Partial Public Class WebiTimer
     End Sub
 
     Protected Sub Page_PreRender(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.PreRender
-        If Session("gs_UserID") <> "" And Not Session("gs_UserID").ToString.ToUpper.Equals("SUPERVISOR") Then
+        If Session("gs_UserID") <> "" AndAlso Not Session("gs_UserID").ToString.ToUpper.Equals("SUPERVISOR") Then
             If Session("giTimerEmpData") = False Then
                 txtempproj2.Text = Session("gs_UserID")
                 txtempproj2.ReadOnly = True
@@ -884,7 +884,7 @@ Partial Public Class WebiTimer
     End Sub
 
     Private Sub fp_LogTime()
-        If Session("gs_UserID") <> "" And Not Session("gs_UserID").ToString.ToUpper.Equals("SUPERVISOR") Then
+        If Session("gs_UserID") <> "" AndAlso Not Session("gs_UserID").ToString.ToUpper.Equals("SUPERVISOR") Then
             If Session("giTimerEmpData") = False Then
                 txtempproj2.Text = Session("gs_UserID")
             End If

@@ -18,7 +18,7 @@ Partial Public Class EL1
         End If
         ' Neither an empty user ID nor the SUPERVISOR account, in any letter case, gets the
         ' own-entries lock below.
-        If Session("gs_UserID") <> "" And Not (Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR") Then
+        If Session("gs_UserID") <> "" AndAlso Not (Session("gs_UserID").ToString().ToUpper() = "SUPERVISOR") Then
             If Session("giELReadAllEmpData") = False Then
                 If Session("gi_ELAllow_RUD_EmpMNGR") <> True Then
                     If cmbViewBy.SelectedIndex = 0 Or cmbViewBy.SelectedIndex = 2 Then

@@ -27,7 +27,7 @@ Partial Class TC1_AJAX
 
         ' A blank user ID or the SUPERVISOR login skips the own-entry locking and the
         ' project-control refresh.
-        If Session("gs_UserID") <> "" And Not Session("gs_UserID").ToString.ToUpper = "SUPERVISOR" Then
+        If Session("gs_UserID") <> "" AndAlso Not Session("gs_UserID").ToString.ToUpper = "SUPERVISOR" Then
             If Session("giTERUDNUrTEs") = False Then
                 ' An empty branch by intent: managers allowed to edit others' entries keep
                 ' both boxes editable.
