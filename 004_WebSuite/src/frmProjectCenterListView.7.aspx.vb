@@ -424,7 +424,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
             strSQL = strSQL & ";"
 
             Dim dooResult As Object
-            dooResult = gf_ExecuteQueryScalar("SELECT COUNT(ToDoID) FROM ToDoTable ", Session.Item("cnGlobal"))
+            dooResult = gf_ExecuteQueryScalar("SELECT COUNT(ToDoID)" & strSQL.Substring("SELECT *".Length), Session.Item("cnGlobal"))
             If dooResult <> "" Then
                 gridToDoLists.VirtualItemCount = dooResult
             Else
