@@ -546,6 +546,10 @@ Public Class ToDo_TasksNew
         Dim dtData As DataTable = Nothing, drAddNew As DataRow = Nothing
         dtData = New DataTable
         Dim lstrSql As String = ""
+        If Web.HttpContext.Current.Session("giToDo_AllowRead") = False Then
+            Web.HttpContext.Current.Session("TasksGetExisting") = Nothing
+            Return
+        End If
         If UCase(Web.HttpContext.Current.Session("gs_DataProvider")) = "SQL" Then
             lstrSql = _
              "SELECT ToDoID, CONVERT(VARCHAR(40),ToDoTable.ToDoID) + ' |. '  + coalesce(Subject,'') " &
@@ -579,6 +583,9 @@ Public Class ToDo_TasksNew
                 lstrSql += " WHERE EntryType=3"
 
         End Select
+        If Web.HttpContext.Current.Session("giToDo_AllowRUDForAllEmpData") = False Then
+            lstrSql += IIf(lstrSql.Contains(" WHERE "), " AND", " WHERE") & " (OwnerID = '" & Web.HttpContext.Current.Session("gs_UserID").ToString.Replace("'", "''") & "' OR AssignedTo = '" & Web.HttpContext.Current.Session("gs_UserID").ToString.Replace("'", "''") & "')"
+        End If
 
         lstrSql += " ORDER BY Priority;"
         Dim Ordinal As Integer, intCallingObject As Integer

@@ -683,6 +683,11 @@ Partial Public Class ToDo_frmTasks
 
         Dim strSQLQuery As String = ""
 
+        If HttpContext.Current.Session("giToDo_AllowRead") = False Then
+            HttpContext.Current.Session("TasksGetExisting") = Nothing
+            Return
+        End If
+
         If UCase(CType(HttpContext.Current.Session("gs_DataProvider"), String)) = "SQL" Then
             strSQLQuery = "SELECT ToDoID, CONVERT(VARCHAR(40),ToDoTable.ToDoID) + ' |. '  + coalesce(Subject,'')  + ' | '  + CASE Priority WHEN 0 THEN 'High'  WHEN 1 THEN 'Medium' ELSE 'Low'  End  + ' | '  + coalesce(OwnerID,'')  + ' | '  + coalesce(AssignedTo,'') as ID FROM ToDoTable"
         Else
@@ -701,6 +706,9 @@ Partial Public Class ToDo_frmTasks
             Case "PROJECTS"
                 strSQLQuery = strSQLQuery & " WHERE EntryType=3" 'enTables.Project
         End Select
+        If HttpContext.Current.Session("giToDo_AllowRUDForAllEmpData") = False Then
+            strSQLQuery = strSQLQuery & IIf(strSQLQuery.Contains(" WHERE "), " AND", " WHERE") & " (OwnerID = '" & HttpContext.Current.Session("gs_UserID").ToString.Replace("'", "''") & "' OR AssignedTo = '" & HttpContext.Current.Session("gs_UserID").ToString.Replace("'", "''") & "')"
+        End If
 
         strSQLQuery = strSQLQuery & " Order by Priority;"
 
