@@ -747,6 +747,15 @@ Partial Public Class ToDo_frmTasks
             End If
         End If
 
+        If HttpContext.Current.Session("giToDo_AllowDelete") = False Then
+            Return
+        End If
+        If HttpContext.Current.Session("giToDo_AllowRUDForAllEmpData") = False Then
+            If Val(gf_ExecuteQueryScalar("SELECT COUNT(ToDoID) FROM ToDoTable WHERE ToDoID = '" & args.Trim().Replace("'", "''") & "' AND (OwnerID = '" & HttpContext.Current.Session("gs_UserID").ToString.Replace("'", "''") & "' OR AssignedTo = '" & HttpContext.Current.Session("gs_UserID").ToString.Replace("'", "''") & "');", HttpContext.Current.Session("cnGlobal"))) = 0 Then
+                Return
+            End If
+        End If
+
         llRowsUpdated = obj.DeleteEntry(args.Trim())
 
     End Sub
