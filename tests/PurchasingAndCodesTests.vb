@@ -306,4 +306,23 @@ Public Class PurchasingAndCodesTests
         b.Post(RowControl(b, "grdExpenseFeeSchedule", "imgDeleteButton"))
         Assert.Equal("G2A", host.Sql("SELECT string_agg(EmployeeID, '|') FROM FeeScheduleDetailExp WHERE FSExpID = 'TEFSG2'"))
     End Sub
+
+    ' Delete in the edit panel removes the row chosen with Edit.
+    <Fact>
+    Public Sub ServiceFeeScheduleRowIsDeletedFromItsEditPanel()
+        Dim b = NewVendor(host.SignIn(), "G7V")
+        b.Get("FeeSchedule/AddNewSFS.aspx")
+        b.Post("ImgAddFeeSch", "txtSFSID", "G7SFS", "txtSFSDesc", "G7 rates")
+        b.Get("FeeSchedule/ServiceFeeSchedule.aspx")
+        Click(b, "FSID", "FSID", "G7SFS")
+        b.Post("cmdNew")
+        Click(b, "txtEmp", "txtEmp", "G7V")
+        Click(b, "txtActivity", "txtActivity", "PA:SRV")
+        b.Post("cmdSave", "txtNewBillRate", "77", "txtNewCostRate", "33")
+        b.Get("FeeSchedule/ServiceFeeSchedule.aspx")
+        Click(b, "FSID", "FSID", "G7SFS")
+        Click(b, Regex.Match(b.Html, "(?s)(SFSGrid\$ctl\d+\$lnkSelect)(?:(?!</tr>).)*<td>G7V</td>").Groups(1).Value)
+        b.Post("cmdDelete")
+        Assert.Equal("0", host.Sql("SELECT COUNT(*) FROM FeeScheduleDetail WHERE FSID = 'G7SFS'"))
+    End Sub
 End Class

@@ -501,4 +501,16 @@ Public Class SettingsAndHandlersTests
         Assert.Contains("<u>Time Summary</u>", html)
         Assert.Contains("<td>Month</td>", html)
     End Sub
+
+    <Fact>
+    Public Sub TermEditedToMoreThanAYearOfGraceDaysIsNotSaved()
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/Terms.aspx")
+        Dim row = Find(b, "name=""(gridTerm\$ctl\d+)\$txtNewName""")
+        b.Post(Nothing, "__EVENTTARGET", row & "$lnkInsert", row & "$txtNewName", "G7 Net 30", row & "$txtNewDays", "30")
+        b.Post(Nothing, "__EVENTTARGET", Find(b, ">G7 Net 30<[\s\S]*?__doPostBack\(&#39;(gridTerm\$ctl\d+\$ctl\d+)&#39;"))
+        Dim edit = Find(b, "name=""(gridTerm\$ctl\d+)\$txtEditDays""")
+        b.Post(Nothing, "__EVENTTARGET", Find(b, "(gridTerm\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Update"), edit & "$txtEditDays", "400")
+        Assert.Equal("30", host.Sql("SELECT GraceDays FROM TermsTable WHERE Name = 'G7 Net 30'"))
+    End Sub
 End Class

@@ -60,4 +60,28 @@ Public Class SubmitTests
         Assert.Equal("0", host.Sql("SELECT ApprovalStatus FROM TimeEntry WHERE TEID = '" & teid & "'"))
         Assert.Equal("not yet", host.Sql("SELECT Notes FROM WorkFlow WHERE LinkedRecordID = '" & teid & "' AND WorkFlowAction = 0"))
     End Sub
+
+    ' A never-submitted entry (no approval status) in the selection does not stop the submitted one from being withdrawn.
+    <Fact>
+    Public Sub WithdrawingASubmittedEntryTogetherWithANeverSubmittedOneWithdrawsIt()
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('G7C');" &
+                 "INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ProjectConType, EmployeeID) VALUES ('G7P', 'G7C', 'Withdraw', 'Active', 'Hourly', 'SUPERVISOR');" &
+                 "INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, ActivityBillable, DefaultGroupID) VALUES ('G7:DES', 'G7', 'DES', 'Design', -1, 'ALL');" &
+                 "DO $$ DECLARE t text; c text; BEGIN FOR t, c IN SELECT table_name, column_name FROM information_schema.columns " &
+                 "WHERE table_name IN ('client', 'project', 'activity') AND data_type IN ('smallint', 'integer', 'numeric', 'double precision') LOOP " &
+                 "EXECUTE format('UPDATE %I SET %I = 0 WHERE %I IS NULL', t, c, c); END LOOP; END $$;")
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        For Each d In {"G7 sent", "G7 draft"}
+            b.Post("cmdNew")
+            b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "G7P", "txtActivity", "G7:DES", "txtaHours", "1", "txtTEDescription", d)
+        Next
+        host.Sql("UPDATE TimeEntry SET ApprovalStatus = 1, ApprovedBy = 'SUPERVISOR' WHERE TEDescription = 'G7 sent';" &
+                 "UPDATE TimeEntry SET ApprovalStatus = NULL WHERE TEDescription = 'G7 draft'")
+        b.Post("cmdRefresh")
+        Dim rows = {"G7 draft", "G7 sent"}.Select(Function(d) Regex.Match(Regex.Match(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*" & d).Value, "gridTE\$ctl\d+").Value & "$chkSelected").ToArray()
+        b.Post(Nothing, "__EVENTTARGET", "lnkSubmit", rows(0), "on", rows(1), "on")
+        b.Post(Nothing, "__EVENTTARGET", "lnkOK", "grpSubmit", "rbUnSubmit")
+        Assert.Equal("0", host.Sql("SELECT ApprovalStatus FROM TimeEntry WHERE TEDescription = 'G7 sent'"))
+    End Sub
 End Class

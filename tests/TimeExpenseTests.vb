@@ -419,4 +419,21 @@ Public Class TimeExpenseTests
             Assert.Empty(c.Errors())
         End Using
     End Sub
+
+    ' With zero-hour entries allowed and the saved entry kept on screen, the save counts as done like any other:
+    ' the entry is open for Update (not left for a second Save).
+    <Fact>
+    Public Sub SheetViewEntrySavedWithZeroHourEntriesAllowedIsOpenForUpdate()
+        host.Sql("DELETE FROM BQSTable WHERE ParamName IN ('BQWS2009_FRMTIMECARD_ALLOW_ZEROHOUR_ENTRY', 'BQWS2009_SUPERVISOR_RETURN_NEW_MODE_TE');" &
+                 "INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_FRMTIMECARD_ALLOW_ZEROHOUR_ENTRY', '-1'), ('BQWS2009_SUPERVISOR_RETURN_NEW_MODE_TE', 'False')")
+        Try
+            Dim b = host.SignIn()
+            b.Get("TimeExpense/TC1_AJAX.aspx")
+            b.Post("cmdNew")
+            b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "TEP1", "txtActivity", "TE:DES", "txtaHours", "2", "txtTEDescription", "G7 zero hours allowed")
+            Assert.Matches("<input[^>]*name=""cmdUpdate""(?![^>]*disabled)[^>]*>", b.Html)
+        Finally
+            host.Sql("DELETE FROM BQSTable WHERE ParamName IN ('BQWS2009_FRMTIMECARD_ALLOW_ZEROHOUR_ENTRY', 'BQWS2009_SUPERVISOR_RETURN_NEW_MODE_TE')")
+        End Try
+    End Sub
 End Class
