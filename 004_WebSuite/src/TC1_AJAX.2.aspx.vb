@@ -279,7 +279,7 @@ Partial Public Class TC1_AJAX
             If CStr(Session("SessionExpired")) = "False" Then
                 ' On Error Resume Next stays in force for the rest of Page_Load, so any statement
                 ' below that raises an error is skipped and the next one runs. This includes a
-                ' date that is missing from a dropdown and the referrer check.
+                ' date that is missing from a dropdown.
                 On Error Resume Next
                 ddMonth2.SelectedValue = Month(Now)
                 ddDay2.SelectedValue = Microsoft.VisualBasic.DateAndTime.Day(Now)
