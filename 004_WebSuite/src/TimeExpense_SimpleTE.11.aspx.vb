@@ -198,9 +198,9 @@ Partial Public Class TimeExpense_SimpleTE
                         l_drTE(0)("ApprovalStatus") = 1
                         l_drTE(0)("ApprovedBy") = l_strApprovalEmployeeID
                     End If
+                    l_drTE(0)("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now())
+                    l_drTE(0).EndEdit()
                 End If
-                l_drTE(0)("LastUpdated") = TimeZone.CurrentTimeZone.ToUniversalTime(Now())
-                l_drTE(0).EndEdit()
             Else
                 lstr_Message = "Some of the Entries were skipped because they were already Approved"
             End If
