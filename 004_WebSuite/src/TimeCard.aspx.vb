@@ -102,8 +102,11 @@ Partial Public Class TC1_AJAX
                 txtaHours.Text = txtaHours.Text.Replace(".", ",")
             End If
         End If
-        ' The text is converted to a number for the comparison, so non-numeric text raises a
-        ' conversion error here rather than showing this alert.
+        ' Hours that are not a number are refused before the comparison converts them.
+        If Not IsNumeric(txtaHours.Text.Trim) Or Not IsNumeric(txtTEHours.Text.Trim) Then
+            Page.ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "Alert Message", "<script language=Javascript> alert('Please enter valid hours.'); </script>")
+            Return (False)
+        End If
         If Session("AllowNegTE") = False And (txtaHours.Text.Trim < 0 Or txtTEHours.Text.Trim < 0) Then
             Page.ClientScript.RegisterClientScriptBlock(GetType(TC1_AJAX), "Alert Message", "<script language=Javascript> alert('Negative Time Entry is not allowed.'); </script>")
             Return (False)
