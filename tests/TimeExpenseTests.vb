@@ -74,6 +74,17 @@ Public Class TimeExpenseTests
         Assert.Equal(1, RowCount(b, "Sheet rework"))
     End Sub
 
+    ' A time entry for a project whose ID holds an apostrophe is saved like any other.
+    <Fact>
+    Public Sub TimeEntryForAProjectIdWithAnApostropheIsSaved()
+        host.Sql("CREATE TEMP TABLE g8 AS SELECT * FROM Project WHERE ProjectID = 'TEP1'; UPDATE g8 SET ProjectID = 'O''NEILG8'; INSERT INTO Project SELECT * FROM g8; DROP TABLE g8;")
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "O'NEILG8", "txtActivity", "TE:DES", "txtaHours", "3", "txtTEDescription", "Quay survey")
+        Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM TimeEntry WHERE ProjectID = 'O''NEILG8'"))
+    End Sub
+
     ' An extra-work entry (2 h at cost 40) is booked into the project's extra labor cost, and its delete takes it out again.
     <Fact>
     Public Sub ExtraWorkEntryIsBookedAndBackedOutOfTheProjectTotals()
