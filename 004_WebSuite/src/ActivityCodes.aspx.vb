@@ -2086,7 +2086,7 @@ Public Class ActivityCodes
         Else
             strFile = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & IIf(Request.QueryString("ActivityID") Is Nothing, gridActivity.SelectedItem.Cells(1).Text.Trim, Request.QueryString("ActivityID"))
             strFile += "&Type=" & CStr(19) & "'"
-            If ID <> "" Then ' this is just to make sure the proper PK value is passed before launching screen.
+            If CStr(IIf(Request.QueryString("ActivityID") Is Nothing, gridActivity.SelectedItem.Cells(1).Text.Trim, Request.QueryString("ActivityID"))) <> "" Then ' this is just to make sure the proper PK value is passed before launching screen.
                 Me.ClientScript.RegisterClientScriptBlock(GetType(ActivityCodes), "MyWin", strFile & ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")
             End If
         End If

@@ -135,7 +135,7 @@ Partial Public Class ExpenseCodes
             ' The selected row's key from Cells(1) goes into the attachment window URL.
             strHref = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & gridExp.SelectedItem.Cells(1).Text.Trim
             strHref = strHref & "&Type=" & 20 & "'"
-            If ID <> "" Then
+            If gridExp.SelectedItem.Cells(1).Text.Trim <> "" Then
                 ' The fixed key "MyWin" means only one such script block is registered per
                 ' request.
                 Page.ClientScript.RegisterClientScriptBlock(GetType(ExpenseCodes), "MyWin", strHref & ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")

@@ -134,7 +134,7 @@ Partial Class Message_MessageCompose
         End If
         Dim ls_window As String = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & Me.ViewState("Temp_MessageID").ToString
         ls_window &= "&Type=" & CStr(16) & "'"
-        If ID <> "" Then 'If the ID has been assigned.
+        If Me.ViewState("Temp_MessageID").ToString <> "" Then 'If the ID has been assigned.
             ClientScript.RegisterClientScriptBlock(GetType(Message_MessageCompose), "MyWin", ls_window + ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus();</script>")
         End If
     End Sub

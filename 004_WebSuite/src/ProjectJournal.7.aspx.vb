@@ -307,7 +307,7 @@ Partial Public Class ProjectJournal
             'Following code moded for 3276
             ls_FileAttach = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & grdProjectJournal.SelectedItem.Cells(1).Text
             ls_FileAttach = ls_FileAttach & "&Type=" & 17 & "'"
-            If ID <> "" Then
+            If grdProjectJournal.SelectedItem.Cells(1).Text <> "" Then
                 ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "MyWin", ls_FileAttach & ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")
             End If
         Else
@@ -346,7 +346,7 @@ Partial Public Class ProjectJournal
             'Modified for issue 3276
             ls_FileAttach = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & ViewState("fo_NewlyAddedUpdatedID").ToString
             ls_FileAttach = ls_FileAttach & "&Type=" & 17 & "'"
-            If ID <> "" Then
+            If ViewState("fo_NewlyAddedUpdatedID").ToString <> "" Then
                 ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "MyWin", ls_FileAttach & ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")
             End If
         Else

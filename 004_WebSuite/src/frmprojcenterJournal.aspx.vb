@@ -1491,7 +1491,7 @@ Partial Class ProjectCenter_frmprojcenterJournal
             str = ""
             str = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & grdProjectJournal.SelectedItem.Cells(1).Text
             str += "&Type=" & 17 & "'"   'type 17 = project journal
-            If ID <> "" Then
+            If grdProjectJournal.SelectedItem.Cells(1).Text <> "" Then
                 Me.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "MyWin", str + ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")
             End If
         Else
@@ -1529,7 +1529,7 @@ Partial Class ProjectCenter_frmprojcenterJournal
             ls_temp = ""
             ls_temp = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & Me.ViewState("fo_NewlyAddedUpdatedID").ToString
             ls_temp += "&Type=" & 17 & "'"   'type 17 = project journal
-            If ID <> "" Then
+            If Me.ViewState("fo_NewlyAddedUpdatedID").ToString <> "" Then
                 Me.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "MyWin", ls_temp + ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")
             End If
         Else
