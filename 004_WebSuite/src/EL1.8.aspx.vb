@@ -137,7 +137,7 @@ Partial Public Class EL1
             ' found and is reported as skipped.
             sql += Session("EL_Where")
 
-            Dim da As New OleDbDataAdapter(sql, CStr(Session("cnGlobal")))
+            Dim da As New OleDbDataAdapter(sql, CType(Session("cnGlobal"), OleDbConnection))
             ' The command builder generates the UPDATE used by da.Update from this single-table
             ' SELECT. It needs the selected columns to include a key.
             Dim cb As New OleDbCommandBuilder(da)

@@ -62,7 +62,7 @@ Partial Public Class MoreReports
             ' The WHERE 1 = 2 clause returns no rows but still supplies the schema that the
             ' command builder needs to generate the INSERT.
             strSQL = "SELECT * FROM Query WHERE 1 = 2 ;"
-            da_Grid = New OleDb.OleDbDataAdapter(strSQL, CStr(Session("cnGlobal")))
+            da_Grid = New OleDb.OleDbDataAdapter(strSQL, CType(Session("cnGlobal"), OleDb.OleDbConnection))
             Query = New OleDb.OleDbCommandBuilder(da_Grid)
 
             da_Grid.Fill(ds_Grid, "Qry")
