@@ -219,13 +219,15 @@ Partial Class ProjectCenter_Re_AssignEmployee
         ldtbProject = gf_GetDataTable(CType(Session("CnGlobal"), OleDb.OleDbConnection), lstrsql, 1, 10, Session("MaximumRecords"), True)
         If ldtbProject.Rows.Count > 0 Then
             For lintCount = 0 To (ldtbProject.Rows.Count - 1)
-                lstrsql = "SELECT ProjectControlID FROM  ProjectControl WHERE ProjectID ='" & ldtbProject.Rows(lintCount).Item("ProjectID").ToString().Replace("'", "''") & "' AND ControlType = " & ldtbProject.Rows(lintCount).Item("ControlType") & " AND ControlID = '" & ldtbProject.Rows(lintCount).Item("ControlID").ToString().Replace("'", "''") & "';"
-                lstrProjctContrldtIDTBl = gf_ExecuteQueryScalar(lstrsql, CType(Session("cnGlobal"), OleDb.OleDbConnection)).ToString()
-                lstrsql = "DELETE FROM ProjectControl WHERE ProjectControlID ='" & lstrProjctContrldtIDTBl.Replace("'", "''") & "';"
-                gf_ExecuteQuery(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), lstrsql)
-                If lstrProjctContrldtIDTBl <> "" Then
-                    gp_ChangeIDHistoryAddRecord(1, "ProjectControl", lstrProjctContrldtIDTBl, lstrProjctContrldtIDTBl, HttpContext.Current.Session("gs_UserID").ToString())
-                End If
+                For lintDup As Integer = 2 To CInt(ldtbProject.Rows(lintCount).Item(0))
+                    lstrsql = "SELECT ProjectControlID FROM  ProjectControl WHERE ProjectID ='" & ldtbProject.Rows(lintCount).Item("ProjectID").ToString().Replace("'", "''") & "' AND ControlType = " & ldtbProject.Rows(lintCount).Item("ControlType") & " AND ControlID = '" & ldtbProject.Rows(lintCount).Item("ControlID").ToString().Replace("'", "''") & "';"
+                    lstrProjctContrldtIDTBl = gf_ExecuteQueryScalar(lstrsql, CType(Session("cnGlobal"), OleDb.OleDbConnection)).ToString()
+                    lstrsql = "DELETE FROM ProjectControl WHERE ProjectControlID ='" & lstrProjctContrldtIDTBl.Replace("'", "''") & "';"
+                    gf_ExecuteQuery(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), lstrsql)
+                    If lstrProjctContrldtIDTBl <> "" Then
+                        gp_ChangeIDHistoryAddRecord(1, "ProjectControl", lstrProjctContrldtIDTBl, lstrProjctContrldtIDTBl, HttpContext.Current.Session("gs_UserID").ToString())
+                    End If
+                Next
             Next
         End If
 

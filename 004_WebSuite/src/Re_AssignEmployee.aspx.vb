@@ -208,15 +208,17 @@ Partial Public Class Project_Re_AssignEmployee
             dtEmployeeReassignList = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), strSqlQuery, 1, 10, Session("MaximumRecords"), True)
             If dtEmployeeReassignList.Rows.Count > 0 Then
                 For intTraverse = 0 To dtEmployeeReassignList.Rows.Count - 1
-                    strSqlQuery = ("SELECT EmployeeControlID FROM  EmployeeControl" & " WHERE EmployeeID ='" & dtEmployeeReassignList.Rows(intTraverse)("EmployeeID").ToString().Replace("'", "''") & "'" & " AND ControlType = " & dtEmployeeReassignList.Rows(intTraverse)("ControlType") & " AND ControlID = '" & dtEmployeeReassignList.Rows(intTraverse)("ControlID").ToString().Replace("'", "''") & "';")
+                    For intDup As Integer = 2 To CInt(dtEmployeeReassignList.Rows(intTraverse)(0))
+                        strSqlQuery = ("SELECT EmployeeControlID FROM  EmployeeControl" & " WHERE EmployeeID ='" & dtEmployeeReassignList.Rows(intTraverse)("EmployeeID").ToString().Replace("'", "''") & "'" & " AND ControlType = " & dtEmployeeReassignList.Rows(intTraverse)("ControlType") & " AND ControlID = '" & dtEmployeeReassignList.Rows(intTraverse)("ControlID").ToString().Replace("'", "''") & "';")
 
-                    str = gf_ExecuteQueryScalar(strSqlQuery, Session("cnGlobal")).ToString
+                        str = gf_ExecuteQueryScalar(strSqlQuery, Session("cnGlobal")).ToString
 
-                    strSqlQuery = "DELETE FROM EmployeeControl WHERE EmployeeControlID ='" & str & "';"
+                        strSqlQuery = "DELETE FROM EmployeeControl WHERE EmployeeControlID ='" & str & "';"
 
-                    If (gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSqlQuery) > 0 AndAlso str <> "") Then
-                        gp_ChangeIDHistoryAddRecord(1, "EmployeeControl", str, str, System.Web.HttpContext.Current.Session("gs_UserID").ToString)
-                    End If
+                        If (gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSqlQuery) > 0 AndAlso str <> "") Then
+                            gp_ChangeIDHistoryAddRecord(1, "EmployeeControl", str, str, System.Web.HttpContext.Current.Session("gs_UserID").ToString)
+                        End If
+                    Next
                 Next
             End If
 
@@ -224,15 +226,17 @@ Partial Public Class Project_Re_AssignEmployee
             dtEmployeeReassignList = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), strSqlQuery, 1, 10, Session("MaximumRecords"), True)
             If dtEmployeeReassignList.Rows.Count > 0 Then
                 For intTraverse = 0 To dtEmployeeReassignList.Rows.Count - 1
-                    strSqlQuery = ("SELECT ProjectControlID FROM  ProjectControl" & " WHERE ProjectID ='" & dtEmployeeReassignList.Rows(intTraverse)("ProjectID").ToString().Replace("'", "''") & "'" & " AND ControlType = " & dtEmployeeReassignList.Rows(intTraverse)("ControlType") & " AND ControlID = '" & dtEmployeeReassignList.Rows(intTraverse)("ControlID").ToString().Replace("'", "''") & "';")
+                    For intDup As Integer = 2 To CInt(dtEmployeeReassignList.Rows(intTraverse)(0))
+                        strSqlQuery = ("SELECT ProjectControlID FROM  ProjectControl" & " WHERE ProjectID ='" & dtEmployeeReassignList.Rows(intTraverse)("ProjectID").ToString().Replace("'", "''") & "'" & " AND ControlType = " & dtEmployeeReassignList.Rows(intTraverse)("ControlType") & " AND ControlID = '" & dtEmployeeReassignList.Rows(intTraverse)("ControlID").ToString().Replace("'", "''") & "';")
 
-                    str = gf_ExecuteQueryScalar(strSqlQuery, Session("cnGlobal")).ToString
+                        str = gf_ExecuteQueryScalar(strSqlQuery, Session("cnGlobal")).ToString
 
-                    strSqlQuery = "DELETE FROM ProjectControl WHERE ProjectControlID ='" & str & "';"
+                        strSqlQuery = "DELETE FROM ProjectControl WHERE ProjectControlID ='" & str & "';"
 
-                    If (gf_ExecuteQuery(Session("cnGlobal"), strSqlQuery) > 0 AndAlso str <> "") Then
-                        gp_ChangeIDHistoryAddRecord(1, "ProjectControl", str, str, System.Web.HttpContext.Current.Session("gs_UserID").ToString)
-                    End If
+                        If (gf_ExecuteQuery(Session("cnGlobal"), strSqlQuery) > 0 AndAlso str <> "") Then
+                            gp_ChangeIDHistoryAddRecord(1, "ProjectControl", str, str, System.Web.HttpContext.Current.Session("gs_UserID").ToString)
+                        End If
+                    Next
                 Next
 
             End If
