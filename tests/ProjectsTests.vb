@@ -421,6 +421,21 @@ Public Class ProjectsTests
         Assert.Equal("0.0000", host.Sql("SELECT PercentComplete FROM Project WHERE ProjectID = 'PCU1:'"))
     End Sub
 
+    ' Next shows the following project of the list, and the Journal tab then opens that project's journal.
+    <Fact>
+    Public Sub ProjectCenterDetailsNextPointsTheTabsAtTheProjectShown()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectIsPhase) VALUES ('NXG2A', 'First of G2', 'Active', 0), ('NXG2B', 'Second of G2', 'Active', 0)")
+        Dim b = host.SignIn()
+        b.Get("ProjectCenter/frmProjectCenterListView.aspx")
+        b.Post("cmdFind", "txtFind", "NXG2")
+        Dim first = Regex.Match(b.Html, "ProjectID=(NXG2A&amp;CurrentPageNo=\d+&amp;pRowindex=\d+)").Groups(1).Value
+        b.Get("ProjectCenter/frmProjectCenterDetailsView.aspx?ProjectID=" & first.Replace("&amp;", "&"))
+        b.Post(Nothing, "__EVENTTARGET", "lnkNext")
+        Dim shown = Regex.Match(b.Html, "lbl_id"">[^<]*ID:([^<]*)<").Groups(1).Value
+        Assert.NotEqual("NXG2A", shown)
+        Assert.Contains("frmprojcenterJournal.aspx?projID=" & Uri.EscapeDataString(shown) & "&#39;", b.Html)
+    End Sub
+
     ' The details' five tabs show their captions, and a click on the Journal tab opens the project's journal beside them.
     <Fact>
     Public Sub ProjectCenterDetailsTabsShowAndOpen()
