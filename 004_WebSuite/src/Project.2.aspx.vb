@@ -243,7 +243,7 @@ Partial Public Class Project_ProjectEdit
         cmdClone.Enabled = False
         lnkClone.Enabled = False
         lnkClone.Attributes.Remove("onclick")
-        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript document.getElementById('cmdGroup').disabled =true ></script>")
+        Me.Page.ClientScript.RegisterStartupScript(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> document.getElementById('cmdGroup').disabled = true; </script>")
         cmdGroup.Enabled = False
         lnkGroup.Enabled = False
         cmdNew.Enabled = CBool(Session("AllowAddNew_Proj"))
