@@ -252,7 +252,7 @@ Partial Class ProjectCenter_frmProjectCenterListView
                 e.Item.ItemType = ListItemType.AlternatingItem Then
             Dim ldRows() As DataRow
             If fdt_ProjectFlags IsNot Nothing Then
-                ldRows = fdt_ProjectFlags.Select("ID='" & e.Item.Cells(2).Text & "'")
+                ldRows = fdt_ProjectFlags.Select("ID='" & e.Item.Cells(2).Text.Replace("'", "''") & "'")
                 If ldRows.Length > 0 Then
                     If Not IsDBNull(ldRows(0)("Profit")) Then
                         If ldRows(0)("Profit") >= 0 Then

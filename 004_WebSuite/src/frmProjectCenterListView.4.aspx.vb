@@ -128,7 +128,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
        e.Item.ItemType = ListItemType.AlternatingItem Then
 
             ' Rows are matched on the text of cell 1 against the ID column.
-            Dim tr As DataRow() = fdt_ProjectFlags.Select("ID='" & e.Item.Cells(1).Text & "'")
+            Dim tr As DataRow() = fdt_ProjectFlags.Select("ID='" & e.Item.Cells(1).Text.Replace("'", "''") & "'")
             If tr.Length > 0 Then
                 If IsDBNull(tr(0).Item("Profit")) = False Then
                     If tr(0).Item("Profit") >= 0 Then
@@ -155,7 +155,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
         If e.Item.ItemType = ListItemType.Item Or _
            e.Item.ItemType = ListItemType.EditItem Or _
            e.Item.ItemType = ListItemType.AlternatingItem Then
-            Dim tr As DataRow() = fdt_ProjectFlags.Select("ID='" & e.Item.Cells(1).Text & "'")
+            Dim tr As DataRow() = fdt_ProjectFlags.Select("ID='" & e.Item.Cells(1).Text.Replace("'", "''") & "'")
             If tr.Length > 0 Then
                 If IsDBNull(tr(0).Item("Profit")) = False Then
                     If tr(0).Item("Profit") >= 0 Then
@@ -180,7 +180,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
         If e.Item.ItemType = ListItemType.Item Or _
                e.Item.ItemType = ListItemType.EditItem Or _
                e.Item.ItemType = ListItemType.AlternatingItem Then
-            Dim tr As DataRow() = fdt_ProjectFlags.Select("ID='" & e.Item.Cells(1).Text & "'")
+            Dim tr As DataRow() = fdt_ProjectFlags.Select("ID='" & e.Item.Cells(1).Text.Replace("'", "''") & "'")
             If tr.Length > 0 Then
                 If IsDBNull(tr(0).Item("Profit")) = False Then
                     If tr(0).Item("Profit") >= 0 Then
