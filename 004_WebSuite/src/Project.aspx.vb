@@ -546,7 +546,7 @@ Partial Public Class Project
             End If
 
             'check if project Phase is available for current code then display plus(+) sign button
-            FSProjectChildCount = gf_ExecuteQueryScalar("SELECT Count(ProjectID) FROM Project WHERE ParentProjectID = '" + Trim(e.Item.Cells(2).Text) + "' AND ProjectIsPhase = -1;", CType(Session("cnGlobal"), OleDbConnection))
+            FSProjectChildCount = gf_ExecuteQueryScalar("SELECT Count(ProjectID) FROM Project WHERE ParentProjectID = '" + Trim(e.Item.Cells(2).Text).Replace("'", "''") + "' AND ProjectIsPhase = -1;", CType(Session("cnGlobal"), OleDbConnection))
             If CInt(FSProjectChildCount) > 0 Then
                 CType(e.Item.FindControl("ImageP"), ImageButton).ImageUrl = "~/images/treeLineImages/tplus.gif"
             End If
@@ -1361,7 +1361,7 @@ Partial Public Class Project
 
             For projCount = 0 To grdObj.Items.Count - 1
                 If grdObj.Items.Count > 0 Then
-                    FSChildCount = gf_ExecuteQueryScalar("SELECT Count(ProjectID) FROM Project WHERE ParentProjectID = '" + Trim(grdObj.Items(projCount).Cells(2).Text) + "' AND ProjectIsPhase = -1;", CType(Session("cnGlobal"), OleDbConnection))
+                    FSChildCount = gf_ExecuteQueryScalar("SELECT Count(ProjectID) FROM Project WHERE ParentProjectID = '" + Trim(grdObj.Items(projCount).Cells(2).Text).Replace("'", "''") + "' AND ProjectIsPhase = -1;", CType(Session("cnGlobal"), OleDbConnection))
                     If CInt(FSChildCount) > 0 Then
                         CType(grdObj.Items(projCount).FindControl("ImageP"), ImageButton).ImageUrl = "~/images/treeLineImages/tplus.gif"
                         If CType(gridProject.Items(projCount).FindControl("projGridChild1"), DataGrid).Items.Count > 0 AndAlso CType(gridProject.Items(projCount).FindControl("projGridChild1"), DataGrid).Items.Count < projCount Then
@@ -1389,7 +1389,7 @@ Partial Public Class Project
 
                         If CType(grdObj.Items(projCount).FindControl("projGridChild2"), DataGrid) IsNot Nothing Then
                             If projCount < CType(grdObj.Items(projCount).FindControl("projGridChild2"), DataGrid).Items.Count Then
-                                FSChildCount = gf_ExecuteQueryScalar("SELECT Count(ProjectID) FROM Project WHERE ParentProjectID = '" + Trim(CType(grdObj.Items(projCount).FindControl("projGridChild2"), DataGrid).Items(projCount).Cells(2).Text) + "' AND ProjectIsPhase = -1;", CType(Session("cnGlobal"), OleDbConnection))
+                                FSChildCount = gf_ExecuteQueryScalar("SELECT Count(ProjectID) FROM Project WHERE ParentProjectID = '" + Trim(CType(grdObj.Items(projCount).FindControl("projGridChild2"), DataGrid).Items(projCount).Cells(2).Text).Replace("'", "''") + "' AND ProjectIsPhase = -1;", CType(Session("cnGlobal"), OleDbConnection))
                                 If CInt(FSChildCount) > 0 Then
                                     If CType(grdObj.Items(projCount).FindControl("projGridChild2"), DataGrid).Items(projCount).FindControl("projGridChild3") IsNot Nothing Then
                                         If CType(CType(grdObj.Items(projCount).FindControl("projGridChild2"), DataGrid).Items(projCount).FindControl("ImageP"), ImageButton).ImageUrl = "~/images/treeLineImages/tplus.gif" Then
