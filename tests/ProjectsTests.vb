@@ -198,6 +198,23 @@ Public Class ProjectsTests
         End Using
     End Sub
 
+    ' With child notes ticked, the journal by project lists an active phase's note but not an inactive phase's.
+    <Fact>
+    Public Sub JournalWithChildNotesLeavesOutInactivePhases()
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('CG4J');
+                  INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus, ParentProjectID) VALUES ('G4J', 'CG4J', 'Main', 'Main', NULL),
+                   ('G4J:A', 'CG4J', 'Open phase', 'Active', 'G4J'), ('G4J:I', 'CG4J', 'Closed phase', 'Inactive', 'G4J');
+                  INSERT INTO ProjectJournal (JournalID, EmployeeID, JDate, JType, LastUpdated, LinkID, Notes, ProjectID, Status) VALUES
+                   (gen_random_uuid(), 'SUPERVISOR', current_date, 4, now(), '', 'Open phase note', 'G4J:A', -1),
+                   (gen_random_uuid(), 'SUPERVISOR', current_date, 4, now(), '', 'Closed phase note', 'G4J:I', -1)")
+        Dim b = host.SignIn()
+        b.Get("Project/ProjectJournal.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddViewBy", "ddViewBy", "Project")
+        b.Post("cmdRefresh", "txtProjectID", "G4J", "ddPeriod", "All", "chkShowChildProjectNotes", "on")
+        Assert.Contains(">Open phase note</td>", b.Html)
+        Assert.DoesNotContain(">Closed phase note</td>", b.Html)
+    End Sub
+
     <Fact>
     Public Sub JournalCategoryIsAdded()
         Dim b = host.SignIn()
@@ -404,6 +421,21 @@ Public Class ProjectsTests
         Assert.Equal("0.0000", host.Sql("SELECT PercentComplete FROM Project WHERE ProjectID = 'PCU1:'"))
     End Sub
 
+    ' Next shows the following project of the list, and the Journal tab then opens that project's journal.
+    <Fact>
+    Public Sub ProjectCenterDetailsNextPointsTheTabsAtTheProjectShown()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus, ProjectIsPhase) VALUES ('NXG2A', 'First of G2', 'Active', 0), ('NXG2B', 'Second of G2', 'Active', 0)")
+        Dim b = host.SignIn()
+        b.Get("ProjectCenter/frmProjectCenterListView.aspx")
+        b.Post("cmdFind", "txtFind", "NXG2")
+        Dim first = Regex.Match(b.Html, "ProjectID=(NXG2A&amp;CurrentPageNo=\d+&amp;pRowindex=\d+)").Groups(1).Value
+        b.Get("ProjectCenter/frmProjectCenterDetailsView.aspx?ProjectID=" & first.Replace("&amp;", "&"))
+        b.Post(Nothing, "__EVENTTARGET", "lnkNext")
+        Dim shown = Regex.Match(b.Html, "lbl_id"">[^<]*ID:([^<]*)<").Groups(1).Value
+        Assert.NotEqual("NXG2A", shown)
+        Assert.Contains("frmprojcenterJournal.aspx?projID=" & Uri.EscapeDataString(shown) & "&#39;", b.Html)
+    End Sub
+
     ' The details' five tabs show their captions, and a click on the Journal tab opens the project's journal beside them.
     <Fact>
     Public Sub ProjectCenterDetailsTabsShowAndOpen()
@@ -415,5 +447,13 @@ Public Class ProjectsTests
             c.Click("#btnJournal")
             c.WaitFor("var f = document.getElementById('ifProjectHistory'); return f.src.indexOf('frmprojcenterJournal.aspx?projID=TAB43') >= 0 && f.contentDocument.readyState == 'complete'")
         End Using
+    End Sub
+
+    ' A changed contract amount is noted in the project's journal.
+    <Fact>
+    Public Sub ContractAmountChangeIsNotedInTheJournal()
+        Dim b = WithProject("G3JRN", "Journal")
+        b.Post("cmdSave", "cmbContractType", "Fixed", "txtContractAmt", "5000", "hdnContractAmountChanged", "True")
+        Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM ProjectJournal WHERE ProjectID = 'G3JRN:' AND JType = 4"))
     End Sub
 End Class

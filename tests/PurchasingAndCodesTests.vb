@@ -43,6 +43,21 @@ Public Class PurchasingAndCodesTests
         Return b
     End Function
 
+    ' A last PO number with text after its digits gives a new number that keeps that text.
+    <Fact>
+    Public Sub NewPONumberKeepsTheTextAfterItsDigits()
+        Dim old = host.Sql("SELECT ParamValue FROM BQSTable WHERE ParamName = 'BQWS2009_PO_LASTPONUM'")
+        host.Sql("DELETE FROM BQSTable WHERE ParamName = 'BQWS2009_PO_LASTPONUM'; INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_PO_LASTPONUM', 'PO45-A')")
+        Try
+            Dim b = host.SignIn()
+            b.Get("PurchaseOrder/PurchaseOrder.aspx")
+            Click(b, "LnkNewRecord")
+            Assert.Equal("PO46-A", Regex.Match(b.Html, "value=""([^""]*)"" name=""TxtPONOAjx""").Groups(1).Value)
+        Finally
+            host.Sql("UPDATE BQSTable SET ParamValue = NULLIF('" & old & "', '') WHERE ParamName = 'BQWS2009_PO_LASTPONUM'")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub VendorListAddsFindsAndDeletesAVendor()
         Dim b = NewVendor(host.SignIn(), "TV1")
@@ -290,5 +305,24 @@ Public Class PurchasingAndCodesTests
         Click(b, Regex.Match(b.Html, "__doPostBack\(&#39;([^&]+)&#39;,&#39;&#39;\)"">ExpCost<").Groups(1).Value)
         b.Post(RowControl(b, "grdExpenseFeeSchedule", "imgDeleteButton"))
         Assert.Equal("G2A", host.Sql("SELECT string_agg(EmployeeID, '|') FROM FeeScheduleDetailExp WHERE FSExpID = 'TEFSG2'"))
+    End Sub
+
+    ' Delete in the edit panel removes the row chosen with Edit.
+    <Fact>
+    Public Sub ServiceFeeScheduleRowIsDeletedFromItsEditPanel()
+        Dim b = NewVendor(host.SignIn(), "G7V")
+        b.Get("FeeSchedule/AddNewSFS.aspx")
+        b.Post("ImgAddFeeSch", "txtSFSID", "G7SFS", "txtSFSDesc", "G7 rates")
+        b.Get("FeeSchedule/ServiceFeeSchedule.aspx")
+        Click(b, "FSID", "FSID", "G7SFS")
+        b.Post("cmdNew")
+        Click(b, "txtEmp", "txtEmp", "G7V")
+        Click(b, "txtActivity", "txtActivity", "PA:SRV")
+        b.Post("cmdSave", "txtNewBillRate", "77", "txtNewCostRate", "33")
+        b.Get("FeeSchedule/ServiceFeeSchedule.aspx")
+        Click(b, "FSID", "FSID", "G7SFS")
+        Click(b, Regex.Match(b.Html, "(?s)(SFSGrid\$ctl\d+\$lnkSelect)(?:(?!</tr>).)*<td>G7V</td>").Groups(1).Value)
+        b.Post("cmdDelete")
+        Assert.Equal("0", host.Sql("SELECT COUNT(*) FROM FeeScheduleDetail WHERE FSID = 'G7SFS'"))
     End Sub
 End Class

@@ -74,6 +74,17 @@ Public Class TimeExpenseTests
         Assert.Equal(1, RowCount(b, "Sheet rework"))
     End Sub
 
+    ' A time entry for a project whose ID holds an apostrophe is saved like any other.
+    <Fact>
+    Public Sub TimeEntryForAProjectIdWithAnApostropheIsSaved()
+        host.Sql("CREATE TEMP TABLE g8 AS SELECT * FROM Project WHERE ProjectID = 'TEP1'; UPDATE g8 SET ProjectID = 'O''NEILG8'; INSERT INTO Project SELECT * FROM g8; DROP TABLE g8;")
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "O'NEILG8", "txtActivity", "TE:DES", "txtaHours", "3", "txtTEDescription", "Quay survey")
+        Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM TimeEntry WHERE ProjectID = 'O''NEILG8'"))
+    End Sub
+
     ' An extra-work entry (2 h at cost 40) is booked into the project's extra labor cost, and its delete takes it out again.
     <Fact>
     Public Sub ExtraWorkEntryIsBookedAndBackedOutOfTheProjectTotals()
@@ -418,5 +429,22 @@ Public Class TimeExpenseTests
             c.WaitFor("try { var d = Nwnd.document; return d.readyState == 'complete' && d.getElementById('ddEstimateId').value == 'ES-CB' && d.body.innerText.indexOf('Converted design') >= 0 } catch (e) { return false }")
             Assert.Empty(c.Errors())
         End Using
+    End Sub
+
+    ' With zero-hour entries allowed and the saved entry kept on screen, the save counts as done like any other:
+    ' the entry is open for Update (not left for a second Save).
+    <Fact>
+    Public Sub SheetViewEntrySavedWithZeroHourEntriesAllowedIsOpenForUpdate()
+        host.Sql("DELETE FROM BQSTable WHERE ParamName IN ('BQWS2009_FRMTIMECARD_ALLOW_ZEROHOUR_ENTRY', 'BQWS2009_SUPERVISOR_RETURN_NEW_MODE_TE');" &
+                 "INSERT INTO BQSTable (ParamName, ParamValue) VALUES ('BQWS2009_FRMTIMECARD_ALLOW_ZEROHOUR_ENTRY', '-1'), ('BQWS2009_SUPERVISOR_RETURN_NEW_MODE_TE', 'False')")
+        Try
+            Dim b = host.SignIn()
+            b.Get("TimeExpense/TC1_AJAX.aspx")
+            b.Post("cmdNew")
+            b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "TEP1", "txtActivity", "TE:DES", "txtaHours", "2", "txtTEDescription", "G7 zero hours allowed")
+            Assert.Matches("<input[^>]*name=""cmdUpdate""(?![^>]*disabled)[^>]*>", b.Html)
+        Finally
+            host.Sql("DELETE FROM BQSTable WHERE ParamName IN ('BQWS2009_FRMTIMECARD_ALLOW_ZEROHOUR_ENTRY', 'BQWS2009_SUPERVISOR_RETURN_NEW_MODE_TE')")
+        End Try
     End Sub
 End Class

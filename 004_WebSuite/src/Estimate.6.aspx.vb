@@ -277,6 +277,8 @@ Partial Public Class Estimate
                         ' is "9"; each starts 3 characters after its operator.
                         If DeptFilter(I).IndexOf(" AND ") - DeptFilter(I).IndexOf(">=") - 3 > 0 Then
                             DeptFilter1(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf(">=") + 3, DeptFilter(I).IndexOf(" AND ") - DeptFilter(I).IndexOf(">=") - 3)
+                        ElseIf DeptFilter(I).IndexOf(" AND ") < 0 AndAlso DeptFilter(I).Length - DeptFilter(I).IndexOf(">=") - 3 > 0 Then
+                            DeptFilter1(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf(">=") + 3)
                         End If
                         If DeptFilter(I).IndexOf("<=") >= 0 AndAlso DeptFilter(I).Length - DeptFilter(I).IndexOf("<=") - 3 > 0 Then
                             DeptFilter2(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf("<=") + 3, DeptFilter(I).Length - DeptFilter(I).IndexOf("<=") - 3)
@@ -292,10 +294,12 @@ Partial Public Class Estimate
                         DeptFilter1(K) = CStr(D_From)
                         DeptFilter2(K) = CStr(D_To)
                     Else
-                        If DeptFilter(I).Length - DeptFilter(I).IndexOf("<") - 3 > 0 Then
+                        ' "<=" plus a space is 3 characters, a lone "<" plus a space is 2.
+                        Dim li_Op As Integer = If(DeptFilter(I).Contains("<="), 3, 2)
+                        If DeptFilter(I).Length - DeptFilter(I).IndexOf("<") - li_Op > 0 Then
                             ' A non-date upper bound on its own shows " --- " as its from value.
                             DeptFilter1(K) = " --- "
-                            DeptFilter2(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf("<") + 3, DeptFilter(I).Length - DeptFilter(I).IndexOf("<") - 3)
+                            DeptFilter2(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf("<") + li_Op, DeptFilter(I).Length - DeptFilter(I).IndexOf("<") - li_Op)
                         End If
                     End If
                 ElseIf DeptFilter(I).Contains("=") Then
@@ -320,8 +324,10 @@ Partial Public Class Estimate
                         ' "{T.Q} IN 1 TO 5" gives from "1" and to "5".
                         If DeptFilter(I).IndexOf(" TO ") - DeptFilter(I).IndexOf(" IN ") - 4 > 0 Then
                             DeptFilter1(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf(" IN ") + 4, DeptFilter(I).IndexOf(" TO ") - DeptFilter(I).IndexOf(" IN ") - 4)
+                        ElseIf DeptFilter(I).IndexOf(" TO ") < 0 AndAlso DeptFilter(I).Length - DeptFilter(I).IndexOf(" IN ") - 4 > 0 Then
+                            DeptFilter1(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf(" IN ") + 4)
                         End If
-                        If DeptFilter(I).Length - DeptFilter(I).IndexOf(" TO ") - 4 > 0 Then
+                        If DeptFilter(I).IndexOf(" TO ") >= 0 AndAlso DeptFilter(I).Length - DeptFilter(I).IndexOf(" TO ") - 4 > 0 Then
                             DeptFilter2(K) = DeptFilter(I).Substring(DeptFilter(I).IndexOf(" TO ") + 4, DeptFilter(I).Length - DeptFilter(I).IndexOf(" TO ") - 4)
                         End If
                     End If

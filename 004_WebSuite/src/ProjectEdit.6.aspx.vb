@@ -50,9 +50,9 @@ Partial Public Class Project_ProjectEdit
             ' Both branches use the same type and key. ClientScriptManager emits only the first
             ' block registered under a given type and key in a request, so a second registration
             ' in the same request is dropped.
-            Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript document.getElementById('cmdGroup').disabled = false> </script>")
+            Page.ClientScript.RegisterStartupScript(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> document.getElementById('cmdGroup').disabled = false; </script>")
         Else
-            Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript document.getElementById('cmdGroup').disabled =true> </script>")
+            Page.ClientScript.RegisterStartupScript(GetType(Project_ProjectEdit), "Alert Message", "<script language=Javascript> document.getElementById('cmdGroup').disabled = true; </script>")
         End If
         cmdGroup.Enabled = Session("AllowGroupToUse_Proj")
         lnkGroup.Enabled = Session("AllowGroupToUse_Proj")
@@ -168,7 +168,7 @@ Partial Public Class Project_ProjectEdit
             lnkAssign.Attributes.Add("onclick", "Javascript:window.location='../Project/ProjectControl.aspx?pSViewBY=pPC&pReturnFrom=pProject';" & "return false;")
         End If
         txtRetainage.Attributes.Add("onkeyup", "javascript:IsNumeric2(txtRetainage)")
-        txtRetainageMaxAmt.Attributes.Add("onkeyup", "javascript:IsNumeric2(txtRetainage)")
+        txtRetainageMaxAmt.Attributes.Add("onkeyup", "javascript:IsNumeric2(this)")
         txtFixedFee.Attributes.Add("onkeyup", "javascript:IsNumeric2(this)")
         txtFixedFeePercentage.Attributes.Add("onkeyup", "javascript:IsNumeric2(this)")
         ' The number passed to chkProAddrsss tells it which field changed. 0 to 5 are the address
