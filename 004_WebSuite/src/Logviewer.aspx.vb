@@ -489,17 +489,10 @@ Public Class Logviewer
             ' empty and the grid is hidden.
             If Me.cmbPeriod.Text.Trim = "Week" Then
                 lp_weekSettings()
-                For Each wkDate As Date In New Date() {weekdayStart, weekdayEnd}
-                    If wkDate <> weekdayStart AndAlso wkDate.Month = weekdayStart.Month AndAlso wkDate.Year = weekdayStart.Year Then
-                        Exit For
-                    End If
-                    LogFilename = path & Filename & "_Log_WS2012_" & wkDate.Month.ToString & wkDate.Year.ToString & ".txt"
-                    If IO.File.Exists(LogFilename) = True Then
-                        sr = New StreamReader(LogFilename, System.Text.Encoding.Default)
-                        DataLines &= sr.ReadToEnd
-                        sr.Close()
-                    End If
-                Next
+                DataLines &= fs_ReadMonthLog(path & Filename, weekdayStart.Month.ToString, weekdayStart.Year.ToString)
+                If weekdayEnd.Month <> weekdayStart.Month Then
+                    DataLines &= fs_ReadMonthLog(path & Filename, weekdayEnd.Month.ToString, weekdayEnd.Year.ToString)
+                End If
                 If DataLines.Trim = "" Then
                     Exit Sub
                 End If
@@ -510,6 +503,7 @@ Public Class Logviewer
                 End If
                 sr = New StreamReader(LogFilename, System.Text.Encoding.Default)
                 DataLines = sr.ReadToEnd()
+                sr.Close()
             ElseIf Me.cmbPeriod.Text.Trim = "Custom" Then
                 Dim diff As Integer
                 diff = DateDiff(DateInterval.Month, CType(gf_ConvertDateToString(ddFromDay.Text, ddFromMonth.Text, ddFromYear.Text), Date), CType(gf_ConvertDateToString(ddToDay.Text, ddToMonth.Text, ddToYear.Text), Date))
@@ -528,14 +522,8 @@ Public Class Logviewer
                     End If
                     ' Months are not zero-padded and the year has four digits, so month 1 of 2024
                     ' gives "12024" and month 11 gives "112024". The names never collide.
-                    LogFilename = path & Filename & "_Log_WS2012_" & mCurrent.ToString & yCurrent.ToString & ".txt"
+                    DataLines &= fs_ReadMonthLog(path & Filename, mCurrent.ToString, yCurrent.ToString)
                     mCurrent = mCurrent + 1
-                    If IO.File.Exists(LogFilename) = False Then
-                        Continue For
-                    End If
-                    sr = New StreamReader(LogFilename, System.Text.Encoding.Default)
-                    DataLines &= sr.ReadToEnd
-                    sr.Close()
                 Next
                 If DataLines.Trim = "" Then
                     Exit Sub
@@ -544,18 +532,12 @@ Public Class Logviewer
                 ' Any other period (Year) reads all twelve monthly files of the From year and
                 ' joins them.
                 For i As Integer = 1 To 12
-                    LogFilename = path & Filename & "_Log_WS2012_" & CType(i, String) & Me.ddFromYear.Text & ".txt"
-                    If IO.File.Exists(LogFilename) = True Then
-                        sr = New StreamReader(LogFilename, System.Text.Encoding.Default)
-                        DataLines &= sr.ReadToEnd
-                        sr.Close()
-                    End If
+                    DataLines &= fs_ReadMonthLog(path & Filename, CType(i, String), Me.ddFromYear.Text)
                 Next
                 If DataLines.Trim = "" Then
                     Exit Sub
                 End If
             End If
-            sr.Close()
             If DataLines.Trim <> "" Then
                 Dim MyDataArray As Object
                 MyDataArray = DataLines
@@ -729,6 +711,19 @@ Public Class Logviewer
         End Select
 
     End Sub
+    ''' <summary>
+    ''' The text of one month's log file, named from the prefix (log folder and data file name), the
+    ''' month and the four-digit year, or "" when that file is missing.
+    ''' </summary>
+    Private Function fs_ReadMonthLog(ByVal ls_Prefix As String, ByVal ls_Month As String, ByVal ls_Year As String) As String
+        Dim ls_File As String = ls_Prefix & "_Log_WS2012_" & ls_Month & ls_Year & ".txt"
+        If IO.File.Exists(ls_File) = False Then
+            Return ""
+        End If
+        Using lsr As New StreamReader(ls_File, System.Text.Encoding.Default)
+            Return lsr.ReadToEnd
+        End Using
+    End Function
     Private Sub lp_weekSettings()
         Dim fs_WeekDayStart As String
         Dim weekStartMethod As Integer = 1
