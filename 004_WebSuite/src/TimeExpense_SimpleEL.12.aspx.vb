@@ -115,12 +115,13 @@ Partial Public Class TimeExpense_SimpleEL
         intCount1 = dtNew.Rows.Count - intCount
 
         'Loop through and remove all of the blank rows
-        For i As Integer = 0 To intCount1 - 1
-            dtNew.Rows.Remove(dtNew.Rows(i + intCount))
-            intCount = intCount - 1
-            dr = dtNew.NewRow
-            dtNew.Rows.Add(dr)
-            'Now add the new blank row
+        For i As Integer = dtNew.Rows.Count - 1 To 0 Step -1
+            If dtNew.Rows(i)("RowTotal").ToString() = "" Then
+                dtNew.Rows.Remove(dtNew.Rows(i))
+                dr = dtNew.NewRow
+                dtNew.Rows.Add(dr)
+                'Now add the new blank row
+            End If
         Next
 
         Me.gridELSimple.DataSource = dtNew
