@@ -9,7 +9,6 @@ Partial Public Class TimeExpense_SimpleEL
         Dim lRowNumber As Integer = pRowNumber
         Dim lColumnNumber As Integer = pColumnNumber
         Dim lMemoAlert As Boolean = False
-        pUnsavedCopiedExpenseEntry = True
 
         Dim lMemoValuePresent As Boolean = False
         Dim lELMemoRequired As String
