@@ -275,6 +275,8 @@ Partial Public Class TimeExpense_SimpleEL
                                             Continue For
                                         End If
                                     Catch ex As Exception
+                                        ls_SaveStatus = "failed"
+                                        Alert.Show("Some expense entries could not be deleted.", "DeleteAlert")
                                     End Try
                                 End If
 
@@ -310,6 +312,8 @@ Partial Public Class TimeExpense_SimpleEL
                                                     Alert.Show(ls_Message, "InsertAlert")
                                                 End If
                                             Catch ex As Exception
+                                                ls_SaveStatus = "failed"
+                                                Alert.Show("Some expense entries could not be saved.", "InsertAlert")
                                             End Try
                                         Else
                                             Alert.Show("Your security settings do not allow to add new expense entries.", "InsertAlert")
@@ -339,6 +343,9 @@ Partial Public Class TimeExpense_SimpleEL
                                                     ls_AmountValue = CDec(ls_OldAmount) / CDec(ls_OldHours)
                                                 End If
                                             Catch ex As Exception
+                                                ls_SaveStatus = "failed"
+                                                Alert.Show("Some expense entries could not be updated because of invalid units or amounts.", "UpdateAlert")
+                                                Continue For
                                             End Try
 
                                             Try
@@ -348,6 +355,8 @@ Partial Public Class TimeExpense_SimpleEL
                                                     Alert.Show(ls_Message, "UpdateAlert")
                                                 End If
                                             Catch ex As Exception
+                                                ls_SaveStatus = "failed"
+                                                Alert.Show("Some expense entries could not be updated.", "UpdateAlert")
                                             End Try
                                         Else
                                             Alert.Show("Your security settings do not allow to update existing expense entries.", "UpdateAlert")
