@@ -104,7 +104,7 @@ Partial Public Class TimeExpense_SimpleEL
                 LnkEmpProjFilters.Visible = False
                 cmbViewBy.Enabled = False
             End If
-            If bSecurityTokens(5) = False Then Session("giELPostWhenEmpIsMgr") = False
+            If bSecurityTokens(5) = False Then Session("giELPostWhenEmpIsMgr") = False Else Session("giELPostWhenEmpIsMgr") = True
             If bSecurityTokens(6) = False Then Session("giELAllowPost") = False
             If bSecurityTokens(7) = False Then Session("giELAccesBillCol") = False
             If bSecurityTokens(9) = False Then Session("giELAllowRemb") = False
