@@ -11,6 +11,7 @@ Partial Public Class TimeExpense_SimpleEL
         Dim ls_ELPostFlag As String
 
         Dim l_Disable As Boolean
+        Dim l_ProjectLocked As Boolean = False
 
         l_Disable = False
 
@@ -136,9 +137,9 @@ Partial Public Class TimeExpense_SimpleEL
 
                     rowView = CType(e.Row.DataItem, DataRowView)
 
-                    If Session("giELAllowDelete") = False OrElse Session("giELAllowUpdate") = True Then
+                    If Session("giELAllowDelete") = True AndAlso Session("giELAllowUpdate") = True Then
 
-                    ElseIf Session("giELAllowDelete") = True OrElse Session("giELAllowUpdate") = False Then
+                    ElseIf Session("giELAllowDelete") = True AndAlso Session("giELAllowUpdate") = True Then
 
                     Else
                         If (Session("giELAllowDelete") = False Or Session("giELAllowUpdate") = False) Then
@@ -175,6 +176,7 @@ Partial Public Class TimeExpense_SimpleEL
                             DirectCast(e.Row.FindControl("A" & i), TextBox).Attributes.Add("onfocus", "javascript:SimpleELOnFocus(this,'L');")
                             DirectCast(e.Row.FindControl("txtProjectID"), TextBox).ReadOnly = True
                             DirectCast(e.Row.FindControl("txtProjectName"), TextBox).ReadOnly = True
+                            l_ProjectLocked = True
                         ElseIf Session("gi_ELAllowBilledEdit") = False And (ls_ELBilled = "B" Or ls_ELBilled = "P") Then
                             l_Disable = True
                             DirectCast(e.Row.FindControl("H" & i), TextBox).Attributes.Add("onfocus", "javascript:SimpleELOnFocus(this,'P');")
@@ -185,7 +187,7 @@ Partial Public Class TimeExpense_SimpleEL
                         Else
                             ' Project boxes are reopened only outside the two restricted modes, so
                             ' this does not undo the lock set at the top of the row.
-                            If ViewState("DCAA_Compliant") = False AndAlso Session("giEL_SelfEditingOnly") = False Then
+                            If ViewState("DCAA_Compliant") = False AndAlso Session("giEL_SelfEditingOnly") = False AndAlso Not l_ProjectLocked Then
                                 DirectCast(e.Row.FindControl("txtProjectID"), TextBox).ReadOnly = False
                                 DirectCast(e.Row.FindControl("txtProjectName"), TextBox).ReadOnly = False
                             End If
@@ -231,8 +233,8 @@ Partial Public Class TimeExpense_SimpleEL
                     End If
 
                     ' In these modes the result here replaces the earlier lock decision for this
-                    ' day. For the user's own entries that are not billed-locked, the day ends up
-                    ' editable.
+                    ' day. For the user's own entries that are not billed-locked, locked-status or
+                    ' posted, the day ends up editable.
                     If ViewState("DCAA_Compliant") = True OrElse Session("giEL_SelfEditingOnly") = True Then
                         If (Not (Session("gs_UserID").ToString.ToUpper = txtEmpProj.Text.Trim.ToUpper)) And (Not (txtEmpProj.Text.Trim.ToUpper = "")) Then
                             l_Disable = True
@@ -243,7 +245,7 @@ Partial Public Class TimeExpense_SimpleEL
                             cmdAttachFiles.Enabled = False
                             lnkAttachFiles.Enabled = False
                         Else
-                            l_Disable = False
+                            l_Disable = (ls_ELBilled = "L") OrElse (Session("gi_ELAllowPostedEdit") = False AndAlso CStr(rowView.Row(("ELPosted" & i)) & "") = "-1")
                         End If
                     End If
 
