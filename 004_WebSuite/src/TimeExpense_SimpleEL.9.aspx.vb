@@ -20,7 +20,7 @@ Partial Public Class TimeExpense_SimpleEL
 
         ' Non-supervisor users without read-all rights are restricted. Managers may pick another
         ' employee, and everyone else is fixed to their own ID.
-        If Session("gs_UserID") <> "" And (Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR") AndAlso Session("giELReadAllEmpData") = False Then
+        If Session("gs_UserID") <> "" AndAlso (Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR") AndAlso Session("giELReadAllEmpData") = False Then
             If Session("gi_ELAllow_RUD_EmpMNGR") = True Then
                 txtEmpProj.Enabled = True
             Else
@@ -37,7 +37,7 @@ Partial Public Class TimeExpense_SimpleEL
 
         lsProject = ""
         ''LOGIN RESTRICTIONS
-        If Session("gs_UserID") <> "" And (Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR") Then
+        If Session("gs_UserID") <> "" AndAlso (Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR") Then
             ' Single quotes in the ID are doubled so an ID containing an apostrophe stays inside
             ' the SQL string literal.
             lsSQL = "SELECT isSub FROM Employee WHERE EmployeeID='" & txtEmpProj.Text.Replace("'", "''") & "';"
