@@ -192,7 +192,7 @@ Partial Public Class TimeExpense_SimpleTE
         End If
         If Session("gi_TEAllowDescriptionEdit") = True Then
             lo_TimeEntry.Description = pTEDescription
-        ElseIf Not lo_TimeEntry.ActivityTable Is Nothing And lo_TimeEntry.ActivityTable.Rows.Count > 0 Then
+        ElseIf Not lo_TimeEntry.ActivityTable Is Nothing AndAlso lo_TimeEntry.ActivityTable.Rows.Count > 0 Then
             lo_TimeEntry.Description = CType(lo_TimeEntry.ActivityTable.Rows(0)("ActivityDescription"), String)
         End If
 
@@ -273,7 +273,7 @@ Partial Public Class TimeExpense_SimpleTE
         End If
 
         'Check that time entry is after close date
-        If CType(pDate, Date) > Session("gs_ClosingDate") Then
+        If Session("gs_ClosingDate") Is Nothing OrElse Session("gs_ClosingDate").ToString.Trim = "" OrElse CType(pDate, Date) > CType(Session("gs_ClosingDate"), Date) Then
             Return lo_TimeEntry.UpdateTimeEntry(lastHours)
         Else
             ' No Return follows on this path, so the function yields False and the entry is not
