@@ -139,13 +139,12 @@ Partial Class TimeExpense_SimpleTE
         llFullRow = f_dtNew.Compute("COUNT(RowTotal)", "RowTotal > " & ls_RowCriteria)
         llRows = f_dtNew.Rows.Count - llFullRow
 
-        ' This assumes rows with hours come first. Each pass removes the row at the original
-        ' first-blank index and appends a fresh empty row, so the row count stays the same. For
-        ' example, with 5 rows and 2 full, index 2 is removed three times and three new rows are
-        ' added.
-        For llLoop = 0 To llRows - 1
-            f_dtNew.Rows.Remove(f_dtNew.Rows(llLoop + llFullRow))
-            llFullRow = llFullRow - 1
+        ' Each pass removes one blank row, wherever it sits, and appends a fresh empty row, so the
+        ' row count stays the same. For example, with 5 rows and 2 full, the three blank rows are
+        ' removed and three new rows are added.
+        Dim lr_Blank() As DataRow = f_dtNew.Select("RowTotal IS NULL OR NOT (RowTotal > " & ls_RowCriteria & ")")
+        For llLoop = 0 To lr_Blank.Length - 1
+            f_dtNew.Rows.Remove(lr_Blank(llLoop))
             newRow = f_dtNew.NewRow()
             f_dtNew.Rows.Add(newRow)
         Next llLoop
