@@ -192,9 +192,6 @@ Partial Public Class TimeExpense_SimpleTE
             Session("PreviousTEIDCol") = 0
             Session("PreviousRow") = 0
 
-            ' From here to the end of Page_Load, runtime errors are skipped instead of raised,
-            ' including the last-row lookup below when the grid has no rows.
-            On Error Resume Next
             If Session("SessionExpired") = "False" Then
                 If txtEmpProj.Text <> "" Then
                     Call fp_Refresh(False)
@@ -204,6 +201,9 @@ Partial Public Class TimeExpense_SimpleTE
                 End If
             End If
 
+            ' Runtime errors in the focus lookup below are skipped instead of raised, including
+            ' the last-row lookup when the grid has no rows.
+            On Error Resume Next
             ' ctl02 is the client ID prefix of the first data row. Focus goes to the ID or the
             ' name box depending on the match mode.
             If CType(gridTESimple.Rows(gridTESimple.Rows.Count - 1).FindControl("txtProjectID"), TextBox).Text = "" And _
@@ -216,6 +216,7 @@ Partial Public Class TimeExpense_SimpleTE
             Else
                 Session("gs_STFocusID") = ""
             End If
+            On Error GoTo 0
 
             Call gp_SetDDmonthDDdayLocation(ddMonth, ddDay)
 
