@@ -343,7 +343,7 @@ Partial Public Class TimeExpense_SimpleTE
                                         End If
                                     Next
                                 Else
-                                    For li_Cnt = 1 To li_templateRowCount
+                                    For li_Cnt = li_RowCount + 1 To li_templateRowCount
                                         'ADD EMPTY ROWS
                                         lr_tempDR = f_dtNew.NewRow
                                         f_dtNew.Rows.Add(lr_tempDR)
@@ -391,8 +391,8 @@ Partial Public Class TimeExpense_SimpleTE
 
                             dt_TimeSimpleTemplate.BeginLoadData()
                             dt_TimeSimpleTemplate = gf_GetDataTable(CType(Session("cnGlobal"), System.Data.OleDb.OleDbConnection), SQLstmt, 0, 1000, Session("MaximumRecords"), True)
-                            dt_TimeSimpleTemplate.EndLoadData()
                             If Not dt_TimeSimpleTemplate Is Nothing Then
+                                dt_TimeSimpleTemplate.EndLoadData()
                                 For li_Cnt = 0 To dt_TimeSimpleTemplate.Rows.Count - 1
                                     If IsActivityIDValid(dt_TimeSimpleTemplate.Rows(li_Cnt)("MaxofActivityID")) And IsProjectIDValid(dt_TimeSimpleTemplate.Rows(li_Cnt)("MaxofProjectID")) Then
                                         dtchildrow = f_dtNew.NewRow
