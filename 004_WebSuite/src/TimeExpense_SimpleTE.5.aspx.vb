@@ -61,9 +61,8 @@ Partial Public Class TimeExpense_SimpleTE
             l_strHours = CType(gridTESimple.Rows(l_RowNumber).FindControl("H" & CStr(l_ColumnNumber)), TextBox).Text
             Dim l_IsMemoRequiredLocal As Boolean = False
             If l_RowNumber > f_dtNew.Rows.Count - 1 Then 'when it is unsaved copied time entry
-                ' And binds tighter than Or. A True pUnsavedCopiedTimeEntry alone therefore
-                ' triggers the activity memo check, even with a memo entered or no hours.
-                If pUnsavedCopiedTimeEntry = True Or l_strTEMemoRequired <> "0" And l_strMemo = "" And l_strHours <> "" Then
+                ' The activity memo check runs only when no memo is entered and hours are present.
+                If (pUnsavedCopiedTimeEntry = True Or l_strTEMemoRequired <> "0") And l_strMemo = "" And l_strHours <> "" Then
                     If l_ActivityMemoFetched = False Then
                         l_strActivityMemo = gf_ExecuteQueryScalar("SELECT AC_Memo FROM Activity WHERE ActivityID = '" & Replace(l_strActivityID, "'", "''") & "';", CType(Session("cnGlobal"), OleDbConnection))
                         l_ActivityMemoFetched = True
@@ -141,9 +140,9 @@ Partial Public Class TimeExpense_SimpleTE
                         ' Empty cells keep their current highlight.
                         GoTo skip
                     End If
-                    ' The zero test compares the converted text with "0" exactly and takes
+                    ' The zero test compares the converted value with zero and takes
                     ' precedence over the negative test, so a cell is flagged once at most.
-                    If l_blnAllowZeroHourEntry = False And l_strValue = "0" Then
+                    If l_blnAllowZeroHourEntry = False And CDbl(l_strValue) = 0 Then
                         CType(gridTESimple.Rows(i).FindControl("H" & CStr(l_No)), TextBox).BackColor = Drawing.Color.Yellow
                         l_Error = True
                     ElseIf l_blnAllowNegativeHourEntry = False And CDbl(l_strValue) < 0 Then
