@@ -345,14 +345,16 @@ Partial Public Class TimeExpense_SimpleTE
                                             Try
                                                 ' Cleared hours on a cell with a TE ID are deleted
                                                 ' in pass 1, and the cell is not considered further
-                                                ' in this pass. Delete errors are swallowed.
+                                                ' in this pass. A delete error shows a message and
+                                                ' marks the save as failed.
                                                 If lco_Hours = "" And lco_pk <> "" Then
                                                     fp_Delete(lco_pk)
                                                     Continue For
                                                 End If
 
                                             Catch ex As Exception
-
+                                                ls_UpdateCriteria = "failed"
+                                                Alert.Show("Some of your cleared time entries could not be deleted.", "DeleteAlert")
                                             End Try
                                         End If
 
@@ -375,6 +377,8 @@ Partial Public Class TimeExpense_SimpleTE
                                                             End If
                                                         End If
                                                     Catch ex As Exception
+                                                        ls_UpdateCriteria = "failed"
+                                                        Alert.Show("Some of your time entries could not be saved.", "InsertAlert")
                                                     End Try
 
                                                 Else
@@ -407,6 +411,8 @@ Partial Public Class TimeExpense_SimpleTE
                                                             End If
                                                         End If
                                                     Catch ex As Exception
+                                                        ls_UpdateCriteria = "failed"
+                                                        Alert.Show("Some of your time entries could not be updated.", "UpdateAlert")
                                                     End Try
 
                                                 Else
