@@ -326,7 +326,7 @@ Partial Public Class TimeExpense_SimpleTE
 
         'Grid sort order
         sValue = mdlGProc.gf_GetSettings(Session("cnGlobal"), "TCWV_GRD_SORTFLD", _
-            "ASC", True, Session(""))
+            "ASC", True, lsUID)
         Session("TCWV_GridSortOrder") = sValue
 
         'Sort projects by descending 
