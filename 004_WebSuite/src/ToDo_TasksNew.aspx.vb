@@ -170,6 +170,7 @@ Public Class ToDo_TasksNew
 
                     End While
                 Catch ex As Exception
+                    Alert.Show("Unable to load the selected task.", "alert")
                 Finally
                     lcmdCommand.Dispose()
                     lcmdCommand = Nothing
@@ -342,6 +343,7 @@ Public Class ToDo_TasksNew
                         "status=0,top=20,left=70,toolbar=0," & _
                         "width=530,height=620,scrollbars=1,resizable=0');Nwnd.focus();")
         Catch ex As Exception
+            Alert.Show("Unable to load the Assigned To list.", "alert")
         End Try
     End Sub
     Private Sub fp_ControlAttributes()
@@ -406,6 +408,8 @@ Public Class ToDo_TasksNew
             objToDo.EntryType = ViewState("EntryType")
             objToDo.LinkedRecordID = ViewState("PLinkedRecordID")
 
+        Else
+            objToDo.EntryType = cmbEntryType.SelectedValue
         End If
         objToDo.Subject = txtSubject.Text
         If dtpStartDate.Text = "" Then
@@ -453,10 +457,15 @@ Public Class ToDo_TasksNew
                 ' Send Email and Msg if needed
                 fp_SendNotificationsAndEmails()
                 lstrMsg = "Entry saved successfully."
+                ViewState("SavedToDoID") = hdnIsExistingGUID.Value
             End If
 
         Else
             ' Save existing record
+            If Not hdnIsExistingGUID.Value.Equals(ViewState("SavedToDoID")) Then
+                Alert.Show("The entry could not be updated.", "alert")
+                Exit Sub
+            End If
             lblnSaved = objToDo.SaveRecord(hdnIsExistingGUID.Value)
             If lblnSaved = True Then
                 lstrMsg = "Entry updated successfully."
