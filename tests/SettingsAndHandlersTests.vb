@@ -355,6 +355,15 @@ Public Class SettingsAndHandlersTests
         Assert.Contains("Review timesheet", b.Html)
     End Sub
 
+    ' A general task keeps the entry type picked on the form.
+    <Fact>
+    Public Sub GeneralTaskIsSavedWithTheChosenEntryType()
+        Dim b = host.SignIn()
+        b.Get("ToDo/TasksNew.aspx?EntryType=17")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "cmbEntryType", "3", "txtSubject", "G5 general task", "txtAssignedTo", "SUPERVISOR")
+        Assert.Equal("3", host.Sql("SELECT EntryType FROM ToDoTable WHERE Subject = 'G5 general task'"))
+    End Sub
+
     <Fact>
     Public Sub LinkedFileIsUploadedListedDownloadedAndDeleted()
         Dim b = host.SignIn()
