@@ -26,13 +26,13 @@ Partial Public Class ToDo_frmTasks
             Response.End()
         End If
         gp_AddGlobalClientVar(Page)
+        fs_MaxRecords = gf_GetSettings(Session("cnGlobal"), "MAX_RECORDS", Session("MaximumRecords"), False, "")
         If Page.IsPostBack = False Then
             fp_GetToDoSecurity()
             fp_ImplementToDoSecurities()
             currentDateString.Value = CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower
             currentDateString.Value = currentDateString.Value.Replace("yyyy", "yy")
             fp_PopulateCombos()
-            fs_MaxRecords = gf_GetSettings(Session("cnGlobal"), "MAX_RECORDS", Session("MaximumRecords"), False, "")
             fp_GetToDoSettings()
             fp_FillModuleData()
             fp_getDetailsInGrid(ddViewBy.SelectedItem.Value)
@@ -434,7 +434,7 @@ Partial Public Class ToDo_frmTasks
 
             imgList.Attributes.Add("onclick", "javascript:" & "var Nwnd= window.open('../TimeExpense/frmList.aspx?txtBx=" & f_ModuleTableGuid & "&ReqObj=" & f_ModuleID & "&reqtextbxName=txtAssignedTo&flts=True&ShowSupervisor=True','List_Form','status=0,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');Nwnd.focus();")
         Catch ex As Exception
-
+            Alert.Show(ex.Message, "alert")
         End Try
     End Sub
 
@@ -548,7 +548,7 @@ Partial Public Class ToDo_frmTasks
             End If
             Session("SelectQuery") = mvarStrSQLQuery
 
-            mvObj = gf_ExecuteQueryScalar("SELECT COUNT(ToDoID) FROM ToDoTable ", Session("cnGlobal"))
+            mvObj = gf_ExecuteQueryScalar(mvarStrSQLQuery.Replace("SELECT * FROM ToDoTable ", "SELECT COUNT(ToDoID) FROM ToDoTable "), Session("cnGlobal"))
             If mvObj <> "" Then
                 gridToDoLists.VirtualItemCount = mvObj
             Else
@@ -567,6 +567,7 @@ Partial Public Class ToDo_frmTasks
                 txtMsg.Style.Add("display", "none")
             End If
         Catch ex As Exception
+            Alert.Show(ex.Message, "alert")
         Finally
             If gridToDoLists.Items.Count > 0 Then
                 gridToDoLists.Visible = True
@@ -617,7 +618,11 @@ Partial Public Class ToDo_frmTasks
                 sql = String.Empty
                 mtxt = String.Empty
                 If pID <> "" Then
-                    sql = "SELECT * FROM ToDoTable WHERE ToDoID = '" & pID.Replace("'", "''") & "';"
+                    If UCase(CType(Session("gs_DataProvider"), String)) = "SQL" Then
+                        sql = "SELECT * FROM ToDoTable WHERE ToDoID = '" & pID.Replace("'", "''") & "';"
+                    Else
+                        sql = "SELECT * FROM ToDoTable WHERE ToDoID = {guid {" & pID.Replace("'", "''") & "}};"
+                    End If
                     ocmd = New OleDbCommand(sql, Session("cnGlobal"))
                     Try
                         ors = ocmd.ExecuteReader
@@ -658,6 +663,7 @@ Partial Public Class ToDo_frmTasks
                         Call fp_PopulateCombos(cmbPriority.SelectedValue, cmbStatus.SelectedValue, True)
                         Me.HideControls("Hide Grid")
                     Catch ex As Exception
+                        Alert.Show(ex.Message, "alert")
                     Finally
                         ocmd.Dispose()
                         ocmd = Nothing
@@ -739,6 +745,7 @@ Partial Public Class ToDo_frmTasks
     Public Shared Sub fp_DeleteTask(ByVal args As String)
         Dim obj As BQWS_ToDoLists.ToDoLists = Nothing
         Dim llRowsUpdated As Boolean
+        If HttpContext.Current.Session("ID") <> HttpContext.Current.Session.SessionID Then Exit Sub
         If obj Is Nothing Then
             If HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
                 obj = New BQWS_ToDoLists.ToDoLists(HttpContext.Current.Session("cnGlobal"), BQWS_ToDoLists.DataBaseType.SQL)
