@@ -417,7 +417,7 @@ Public Class UserManagement
                                 "(CASE WHEN WebUsers.ProductID = '" & Session("ProdCode") & _
                                 "' THEN - 1 ELSE 0 END) AS IsWebSuiteUser " & _
                                 "FROM WebUsers RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID " & _
-                                "WHERE (WebUsers.ProductID='" & Session("ProdCode") & "' OR WebUsers.ProductID IS NULL) ORDER BY Employee.EmployeeID "
+                                "AND WebUsers.ProductID='" & Session("ProdCode") & "' ORDER BY Employee.EmployeeID "
             Else
                 strTempquery = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, Employee.LoginID, " & _
                                 "iif(WebUsers.ProductID='" & Session("ProdCode") & "',true,false) AS IsWebSuiteUser " & _
@@ -497,9 +497,9 @@ Public Class UserManagement
                 strSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, Employee.LoginID, " & _
                          "(CASE WHEN WebUsers.ProductID = '" & Session("ProdCode") & "' THEN - 1 " & _
                          "ELSE 0 END) AS IsWebSuiteUser FROM WebUsers " & _
-                         "RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID WHERE " & _
+                         "RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID AND " & _
                          " (WebUsers.ProductID='" & Session("ProdCode") & _
-                         "' OR WebUsers.Misc1 IS NULL) AND Employee.IsSub = -1 " & strSortBy
+                         "') WHERE Employee.IsSub = -1 " & strSortBy
             Else
                 strSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, Employee.LoginID, " & _
                        "iif(WebUsers.ProductID='" & Session("ProdCode") & "',true,false) " & _
@@ -531,9 +531,9 @@ Public Class UserManagement
                 strSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, Employee.LoginID, " & _
                          "(CASE WHEN WebUsers.ProductID = '" & Session("ProdCode") & "' THEN - 1 " & _
                          "ELSE 0 END) AS IsWebSuiteUser FROM WebUsers " & _
-                         "RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID WHERE " & _
+                         "RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID AND " & _
                          " (WebUsers.ProductID='" & Session("ProdCode") & _
-                         "' OR WebUsers.ProductID IS NULL) " & strSortBy
+                         "') " & strSortBy
 
             Else
                 strSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, Employee.LoginID, " & _
@@ -700,7 +700,7 @@ Public Class UserManagement
             WriteToEventLogFile(Session("gs_UserID").ToString(), "Settings", "Modify", "Password Change")
 
         Catch ex As Exception
-
+            Alert.Show("Password could not be changed. Please try again.", "alert")
         End Try
 
 
