@@ -116,6 +116,7 @@ Partial Public Class frmVendorBills
             End If
             Return iType
         Catch exp As Exception
+            Return -1
         End Try
     End Function
 
@@ -257,6 +258,7 @@ Partial Public Class frmVendorBills
 
 
         Catch exp As Exception
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('Unable to determine the billable status of the selected item. Please check the billable setting before saving.'); </script>")
         End Try
     End Function
 
@@ -373,6 +375,7 @@ Partial Public Class frmVendorBills
             End If
         Catch ex As Exception
             blnSuccess = False
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('Unable to read the status of this Vendor Bill. The bill was not submitted.'); </script>")
         Finally
             If rsTmp IsNot Nothing Then
                 rsTmp.Close()
