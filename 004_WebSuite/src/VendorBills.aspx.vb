@@ -102,11 +102,12 @@ Partial Public Class frmVendorBills
                         ls_UpdateQuery = ls_UpdateQuery & "EmployeeID = '" & txtVendorID.Text.Replace("'", "''") & "', "
                         ls_UpdateQuery = ls_UpdateQuery & "TEDescription = '" & gf_CleanString(TxtDescription.Text) & "', "
                         ls_UpdateQuery = ls_UpdateQuery & "ActivityID = '" & gf_CleanString(txtActivity.Text) & "', "
-                        If Not txtrate.Text = 0 And Not txtrate.Text = "Infinity" Then
+                        ls_UpdateQuery = ls_UpdateQuery & "TEDate = " & ls_VBdate & ", "
+                        If IsNumeric(txtrate.Text) AndAlso Not txtrate.Text = "Infinity" AndAlso Not txtrate.Text = 0 Then
                             If IsNumeric(CDec(txtrate.Text)) Then
                                 ls_UpdateQuery = ls_UpdateQuery & "TECostRate = " & gf_ConvertNumToUSDecimal(CDec(txtrate.Text)) & ", "
                             End If
-                        ElseIf txtrate.Text = 0 Or txtrate.Text = "" Then
+                        ElseIf txtrate.Text.Trim = "" OrElse (IsNumeric(txtrate.Text) AndAlso txtrate.Text = 0) Then
                             ls_UpdateQuery = ls_UpdateQuery & "TECostRate = 0 , "
                         End If
                         ls_ActivityID = gridVendorBills.SelectedItem.Cells(4).Text.Trim.Substring(0, gridVendorBills.SelectedItem.Cells(4).Text.Trim.IndexOf("|.")).Trim
@@ -205,17 +206,18 @@ Partial Public Class frmVendorBills
                         ls_UpdateQuery = ls_UpdateQuery & "EmployeeID = '" & txtVendorID.Text.Replace("'", "''") & "', "
                         ls_UpdateQuery = ls_UpdateQuery & "TEDescription = '" & gf_CleanString(TxtDescription.Text) & "', "
                         ls_UpdateQuery = ls_UpdateQuery & "ActivityID = '" & gf_CleanString(txtActivity.Text) & "', "
-                        If Not txtrate.Text = 0 And Not txtrate.Text = "Infinity" Then
+                        ls_UpdateQuery = ls_UpdateQuery & "TEDate = " & ls_VBdate & ", "
+                        If IsNumeric(txtrate.Text) AndAlso Not txtrate.Text = "Infinity" AndAlso Not txtrate.Text = 0 Then
                             If IsNumeric(CDec(txtrate.Text)) Then
                                 ls_UpdateQuery = ls_UpdateQuery & "TECostRate = " & gf_ConvertNumToUSDecimal(CDec(txtrate.Text)) & ", "
                             End If
-                        ElseIf txtrate.Text = 0 Or txtrate.Text = "" Then
+                        ElseIf txtrate.Text.Trim = "" OrElse (IsNumeric(txtrate.Text) AndAlso txtrate.Text = 0) Then
                             ls_UpdateQuery = ls_UpdateQuery & "TECostRate = 0 , "
                         End If
                         ls_ActivityID = gridVendorBills.SelectedItem.Cells(4).Text.Trim.Substring(0, gridVendorBills.SelectedItem.Cells(4).Text.Trim.IndexOf("|.")).Trim
 
                         ls_UpdateQuery += "TEBill = " & IIf(chkBillable.Checked, -1, 0) & ", "
-                        ls_AcctCashID = gf_ExecuteQueryScalar("select aHours from TimeEntry WHERE TEID ='" & Session("ls_GridGuid").ToString & "';", Session("cnGlobal"))
+                        ls_AcctCashID = gf_ExecuteQueryScalar("select aHours from TimeEntry WHERE TEID =" & Session("ls_GridGuid").ToString & ";", Session("cnGlobal"))
                         If ls_AcctCashID <> "" Then
                             If ls_AcctCashID = gridVendorBills.SelectedItem.Cells(6).Text Then
                                 ls_UpdateQuery = ls_UpdateQuery & "aHours = '" & gf_ConvertNumToUSDecimal(gf_CleanString(txtUnits.Text)) & "', "
@@ -240,6 +242,7 @@ Partial Public Class frmVendorBills
                             ls_UpdateQuery = ls_UpdateQuery & "TEMemo = '" & gf_CleanString(txtNewMemo.Text) & "', "
                             ls_UpdateQuery = ls_UpdateQuery & "TEMemoExists ='-1',"
                         Else
+                            ls_UpdateQuery = ls_UpdateQuery & "TEMemo = '', "
                             ls_UpdateQuery = ls_UpdateQuery & "TEMemoExists ='0',"
                         End If
                         lb_reccommon = fp_getRatesfromSFS(txtProj.Text, txtVendorID.Text, _
@@ -304,11 +307,12 @@ Partial Public Class frmVendorBills
                     If Session("giVB_AllowUpdate") = False Then
                         Exit Sub
                     Else
-                        gf_ExecuteQuery(Session("cnGlobal"), ls_UpdateQuery)
+                        If gf_ExecuteQuery(Session("cnGlobal"), ls_UpdateQuery) = -1 Then Throw New Exception("The entry was not updated.")
                         Exit Sub
                     End If
 
                 Catch ex As Exception
+                    Throw
                 End Try
             Else
                 ar_TE("TEID") = Guid.NewGuid
@@ -359,7 +363,7 @@ Partial Public Class frmVendorBills
                 ar_TE("TEBillStatus") = "N"
 
                 ls_Status = gf_ExecuteQueryScalar("select AutoApproveTime from employee WHERE employeeID='" & txtVendorID.Text.Replace("'", "''") & "' and Employee.IsSub=-1 AND Employee.Status='Active';", Session("cnGlobal"))
-                If ls_Status <> "0" Then
+                If ls_Status <> "0" AndAlso ls_Status <> "" Then
                     ar_TE("ApprovalStatus") = 2
                     ar_TE("ApprovedBy") = Session("gs_UserID")
                     ar_TE("TEPosted") = -1
@@ -433,6 +437,7 @@ Partial Public Class frmVendorBills
             Call HideControls("Hide Edit Panel")
 
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Me.GetType(), "VBSaveError", "alert('The entry could not be saved.');", True)
         Finally
         End Try
 
