@@ -62,18 +62,20 @@ Partial Public Class Vendor_VendorEdit
                 Else
                     lstrResult = ldt.Rows(lnRow).Item(1) & ""
                 End If
-                ff_setSecuritySettings(ldt.Rows(lnRow).Item(0), Session("txtEmpID").ToString, lstrResult, lsErrorString)
+                If ff_setSecuritySettings(ldt.Rows(lnRow).Item(0), Session("txtEmpID").ToString, lstrResult, lsErrorString) <> 0 Then
+                    Throw New Exception(lsErrorString)
+                End If
             Next
         Catch loEx As Exception
-
+            Throw
         Finally
-            loDataAdapter.Dispose()
+            If loDataAdapter IsNot Nothing Then loDataAdapter.Dispose()
             loDataAdapter = Nothing
 
             ldt.Dispose()
             ldt = Nothing
 
-            lcmdTemp.Dispose()
+            If lcmdTemp IsNot Nothing Then lcmdTemp.Dispose()
             lcmdTemp = Nothing
 
             ' This runs in Finally, so the chosen template is recorded even when the save failed.
@@ -153,6 +155,7 @@ Partial Public Class Vendor_VendorEdit
                     strErrMsg = e.Message & vbNewLine & "(" & e.StackTrace & ")" & vbNewLine
                 End Try
             End If
+            cmdUpdateTemp.Dispose()
             cmdUpdateTemp = Nothing
         Catch e As Exception
             strErrMsg = e.Message & vbNewLine & "(" & e.StackTrace & ")" & vbNewLine
