@@ -60,16 +60,14 @@ Partial Public Class Vendor_VendorEdit
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_VendorEdit), "Alert Message", "<script language=Javascript> alert('Please select a record before converting it to Employee.'); </script>")
             Else
                 'Conditions to be satisfied before a vebdor as converted into an employee.
-                lsSQL = "SELECT EmpFName FROM Employee WHERE EmployeeID = '" & Replace(CStr(Session("txtEmpID")), "'", "''") & "';"
-                ' The name checks read the stored Employee row for Session("txtEmpID"). The bill
-                ' and order checks use the text box. An empty result from any name check stops
+                ' The name checks read the name text boxes, whose values are written below. The bill
+                ' and order checks use the text box. An empty name stops
                 ' conversion before anything is written.
-                If gf_ExecuteQueryScalar(lsSQL, CType(Session("cnGlobal"), OleDbConnection)) = "" Then
+                If txtEmpFName.Text = "" Then
                     Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_VendorEdit), "Alert Message", "<script language=Javascript> alert('First Name and Last Name are required for conversion.'); </script>")
                     Exit Sub
                 End If
-                lsSQL = "SELECT EmpLName FROM Employee  WHERE EmployeeID = '" & Replace(CStr(Session("txtEmpID")), "'", "''") & "';"
-                If gf_ExecuteQueryScalar(lsSQL, CType(Session("cnGlobal"), OleDbConnection)) = "" Then
+                If txtEmpLName.Text = "" Then
                     Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_VendorEdit), "Alert Message", "<script language=Javascript> alert('First Name and Last Name are required for conversion.'); </script>")
                     Exit Sub
                 End If
@@ -87,6 +85,12 @@ Partial Public Class Vendor_VendorEdit
                     Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_VendorEdit), "Alert Message", "<script language=Javascript> alert('" & HttpUtility.JavaScriptStringEncode(txtEmpID.Text.Trim()) & " cannot be converted to Employee because " & HttpUtility.JavaScriptStringEncode(txtEmpID.Text.Trim()) & " has some purchase orders associated.'); </script>")
                     Exit Sub
                 End If
+
+                'Converting vendor into employee
+                lsSQL = "Update Employee set IsSub = 0,EmpFName='" & Replace(txtEmpFName.Text, "'", "''") & "',EmpLName='" & Replace(txtEmpLName.Text, "'", "''") & "',DefaultGroupID='ALL' "
+                lsSQL += " WHERE EmployeeID = '" & Replace(CStr(Session("txtEmpID")), "'", "''") & "';"
+                lsCmd = New OleDbCommand(lsSQL, CType(Session("cnGlobal"), OleDbConnection))
+                lsCmd.ExecuteNonQuery()
 
                 ' Moves files attached from this page (the same Type 5 that lnkAttachFiles opens
                 ' with) to entry type 6. A failure here is ignored, and conversion continues.
@@ -108,15 +112,6 @@ Partial Public Class Vendor_VendorEdit
                 Catch ex As Exception
                 End Try
 
-                'Converting vendor into employee
-                lsSQL = "Update Employee set IsSub = 0,EmpFName='" & Replace(txtEmpFName.Text, "'", "''") & "',EmpLName='" & Replace(txtEmpLName.Text, "'", "''") & "',DefaultGroupID='ALL' "
-                lsSQL += " WHERE EmployeeID = '" & Replace(CStr(Session("txtEmpID")), "'", "''") & "';"
-                lsCmd = New OleDbCommand(lsSQL, CType(Session("cnGlobal"), OleDbConnection))
-                lsCmd.ExecuteNonQuery()
-                ' The success alert is registered before the group rows are rebuilt, so it is
-                ' already on the page whatever the next steps do.
-                Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_VendorEdit), "Alert Message", "<script language=Javascript> alert('Vendor Converted to Employee Sucessfully.'); </script>")
-
                 lsSQL = String.Empty
                 ' Old group rows must be cleared before gp_UpdateGroupTables rebuilds them from
                 ' the DefaultGroupID of 'ALL' written above.
@@ -125,8 +120,11 @@ Partial Public Class Vendor_VendorEdit
                 lsCmd.ExecuteNonQuery()
 
                 gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), Session("txtEmpID").ToString, "Employee", Session("gs_DataProvider"), "")
+                ' The success alert is registered only after the group rows are rebuilt.
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_VendorEdit), "Alert Message", "<script language=Javascript> alert('Vendor Converted to Employee Sucessfully.'); </script>")
             End If
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_VendorEdit), "Alert Message", "<script language=Javascript> alert('Vendor could not be converted to Employee.'); </script>")
         End Try
     End Sub
 
