@@ -138,13 +138,13 @@ Partial Class Vendor_VendorEdit
                         End If
                         ddEmpSecurity.Text = objDataReader.Item("EmpNSS") & ""
                         Session("ddEmpSecurity") = ddEmpSecurity.Text
-                        ddEmpRole.SelectedIndex = objDataReader.Item("EmpRole") & ""
-                        ddSubmitTo.SelectedIndex = objDataReader.Item("SubmitTo") & ""
+                        If Not IsDBNull(objDataReader.Item("EmpRole")) Then ddEmpRole.SelectedIndex = objDataReader.Item("EmpRole") & ""
+                        If Not IsDBNull(objDataReader.Item("SubmitTo")) Then ddSubmitTo.SelectedIndex = objDataReader.Item("SubmitTo") & ""
                         If Not IsDBNull(objDataReader.Item("BQUser")) Then chkEmpBQUser.Checked = CStr(CBool(objDataReader.Item("BQUser"))) & ""
-                        txtEmpBR.Text = FormatCurrency(objDataReader.Item("EmpBillRate"), gs_DecimalPlacesForRates, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & ""
-                        txtEmpBROT.Text = FormatCurrency(objDataReader.Item("EmpOTBillRate"), gs_DecimalPlacesForRates, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & ""
-                        txtEmpCR.Text = FormatCurrency(objDataReader.Item("EmpCostRate"), gs_DecimalPlacesForRates, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & ""
-                        txtEmpCROT.Text = FormatCurrency(objDataReader.Item("EmpOTCostRate"), gs_DecimalPlacesForRates, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & ""
+                        If Not IsDBNull(objDataReader.Item("EmpBillRate")) Then txtEmpBR.Text = FormatCurrency(objDataReader.Item("EmpBillRate"), gs_DecimalPlacesForRates, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & ""
+                        If Not IsDBNull(objDataReader.Item("EmpOTBillRate")) Then txtEmpBROT.Text = FormatCurrency(objDataReader.Item("EmpOTBillRate"), gs_DecimalPlacesForRates, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & ""
+                        If Not IsDBNull(objDataReader.Item("EmpCostRate")) Then txtEmpCR.Text = FormatCurrency(objDataReader.Item("EmpCostRate"), gs_DecimalPlacesForRates, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & ""
+                        If Not IsDBNull(objDataReader.Item("EmpOTCostRate")) Then txtEmpCROT.Text = FormatCurrency(objDataReader.Item("EmpOTCostRate"), gs_DecimalPlacesForRates, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault) & ""
                         txtOverHeadMult.Text = objDataReader.Item("OverheadFactor") & ""
                         If Not IsDBNull(objDataReader.Item("CurrencyID")) Then
                             ddVendorCurrency.SelectedValue = objDataReader.Item("CurrencyID").ToString
@@ -199,13 +199,13 @@ Partial Class Vendor_VendorEdit
 
                         If Not IsDBNull(objDataReader.Item("EmpNextImpDate")) Then
                             gDate = CDate(objDataReader.Item("EmpNextImpDate"))
-                            ddRemindMonth.SelectedValue = gDate.Month
-                            ddRemindDay.SelectedValue = gDate.Day
-                            ddRemindYear.SelectedValue = gDate.Year
+                            ddNxtRemindMonth.SelectedValue = gDate.Month
+                            ddNxtRemindDay.SelectedValue = gDate.Day
+                            ddNxtRemindYear.SelectedValue = gDate.Year
                         Else
-                            ddRemindMonth.SelectedValue = "MM"
-                            ddRemindDay.SelectedValue = "DD"
-                            ddRemindYear.SelectedValue = "YYYY"
+                            ddNxtRemindMonth.SelectedValue = "MM"
+                            ddNxtRemindDay.SelectedValue = "DD"
+                            ddNxtRemindYear.SelectedValue = "YYYY"
                         End If
                         txtEmpDetFName.Text = objDataReader.Item("EmpContact") & ""
                         txtEmpRelation.Text = objDataReader.Item("EmpContactRelation") & ""
@@ -265,7 +265,9 @@ Partial Class Vendor_VendorEdit
                     myCommand.Dispose()
                     myCommand = Nothing
                 Catch myerror As Exception
+                    Throw
                 Finally
+                    If objDataReader IsNot Nothing Then objDataReader.Close()
                     strSQLString = Nothing
                     strNotes = Nothing
                 End Try
