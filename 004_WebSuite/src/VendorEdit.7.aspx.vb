@@ -515,7 +515,7 @@ Partial Public Class Vendor_VendorEdit
         'Declare Parameters
         Dim dt As DataTable
         Dim cmdDetails As OleDbCommand
-        Dim oleDRDetails As OleDbDataReader
+        Dim oleDRDetails As OleDbDataReader = Nothing
         Dim strSQL As String
 
         Try
@@ -555,23 +555,34 @@ Partial Public Class Vendor_VendorEdit
 
                 End While
             Catch ex As Exception
-
+                Throw
+            Finally
+                If Not oleDRDetails Is Nothing Then oleDRDetails.Close()
             End Try
             dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), strSQL, 1, 10, Session("MaximumRecords"), True)
             gridVendor.DataSource = dt
             ' CountHiddenField is written only when something is selected. With no selection it
             ' keeps its earlier value.
-            If (dt.Select("Sel <> False").Length = 0) Then
+            If (lf_CountSelected(dt) = 0) Then
                 txtRemindersFor.Text = "Not Set"
             Else
-                txtRemindersFor.Text = dt.Select("Sel <> False").Length() & " " & Session("VNDRCustonLabel") & "/Groups(s) Selelcted"
-                CountHiddenField.Value = dt.Select("Sel <> False").Length()
+                txtRemindersFor.Text = lf_CountSelected(dt) & " " & Session("VNDRCustonLabel") & "/Groups(s) Selelcted"
+                CountHiddenField.Value = lf_CountSelected(dt)
             End If
             gridVendor.DataBind()
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         End Try
 
     End Sub
+
+    Private Function lf_CountSelected(ByVal dt As DataTable) As Integer
+        Dim intCount As Integer = 0
+        For Each dr As DataRow In dt.Rows
+            If CBool(dr("Sel")) Then intCount += 1
+        Next
+        Return intCount
+    End Function
 
     ''' <summary>
     ''' Lists active employees and active vendor groups with SEL fixed at 0, so nothing starts
