@@ -14,12 +14,12 @@ Partial Public Class Vendor_VendorEdit
 #Region "Summary Tab Functions"
 
     Private Sub fp_RefreshVendorTotals()
+        Dim lrdr_Temp As OleDbDataReader = Nothing
         Try
             Dim ld_StartDate As Date
             Dim ld_EndDate As Date
             Dim lb_UseDateRange As Boolean
             Dim lcmd_Temp As New OleDbCommand
-            Dim lrdr_Temp As OleDbDataReader
             '-- Project Numbers
             Dim ldbl_NumProjects As Double = 0
             Dim ldbl_UnBilledAmt As Double
@@ -173,7 +173,11 @@ Partial Public Class Vendor_VendorEdit
                         End If
                     Else
                         '-- Calculate the total # of Projects that have had at least one entry
-                        ldbl_NumProjects = gf_ExecuteQueryScalar("SELECT  COUNT(*) FROM  (SELECT DISTINCT(ProjectID) FROM TimeExpense WHERE EmployeeID='" & lstrEmpID & "')", CType(Session("cnGlobal"), OleDbConnection))
+                        Dim lstrDateFilter As String = ""
+                        If lb_UseDateRange = True Then
+                            lstrDateFilter = " AND TEDate >= #" & MakeUSDATE(ld_StartDate, False) & "# AND TEDate <=#" & MakeUSDATE(ld_EndDate, False) & "#"
+                        End If
+                        ldbl_NumProjects = gf_ExecuteQueryScalar("SELECT  COUNT(*) FROM  (SELECT DISTINCT(ProjectID) FROM TimeExpense WHERE EmployeeID='" & lstrEmpID & "'" & lstrDateFilter & ")", CType(Session("cnGlobal"), OleDbConnection))
                     End If
 
                     If .Item("VENDORBILLTIME") IsNot DBNull.Value Then
@@ -310,6 +314,10 @@ Partial Public Class Vendor_VendorEdit
             Me.lblTotalPO.Text = ldblPO
 
         Catch er As Exception
+        Finally
+            If lrdr_Temp IsNot Nothing AndAlso Not lrdr_Temp.IsClosed Then
+                lrdr_Temp.Close()
+            End If
         End Try
     End Sub
 
