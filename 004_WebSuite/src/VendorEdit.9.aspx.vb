@@ -125,6 +125,9 @@ ValidateDCR:
         txtEmpCROT.Text = 1
 
 ValidateOverheadMultiplier:
+        If Not IsNumeric(txtOverHeadMult.Text.Trim) Then
+            txtOverHeadMult.Text = 1
+        End If
 
         ' If the custom fields fail validation, the insert is skipped.
         If Not objCustomUIVendor.ValidateOtherFieldsForTypes(Page) Then
@@ -374,6 +377,7 @@ ValidateOverheadMultiplier:
                 'setting upper limit on number of paid users
                 If NoOfPaidUsers >= Session("gvi_NumOfPaidWebUsers") Then
                     Me.Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_VendorEdit), "Alert Message", "<script language=Javascript> alert('Status: You Cannot Mark Vendor as BillQuick User as You have already assigned All Paid Users. Record saved successfully'); </script>")
+                    sqlcmd1.Dispose()
                 Else
                     sqlcmd1.Dispose()
                     lsqlNoOfPaidUsers = "INSERT INTO WebUsers (EmployeeID,ProductID) VALUES (?,?);"
@@ -386,6 +390,7 @@ ValidateOverheadMultiplier:
                 End If
             End If
             Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Confirmation Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Data saved successfully','MID'); </script>")
+            fp_SaveRecord = True
 
             Session.Item("EmpMode") = "Edit"
             Session.Item("NewECloneID") = Session.Item("txtEmpID")
