@@ -190,6 +190,7 @@ Public Class Wbfrm_result
             rsSort = rsSort.DefaultView.ToTable
             gridResults.DataSource = rsSort
             gridResults.DataBind()
+            Session("dv_Find") = New DataView(rsSort)
 
         Catch ex As Exception
 
