@@ -232,7 +232,7 @@ Partial Public Class frmVendorBills
                 Else
                     sSQL = "UPDATE ExpenseLog SET "
                     sSQL = sSQL & "VendorBillID = '{" & gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & Replace(txtBillNo.Text, "'", "''") & "';", Session("cnGlobal")) & "}' "
-                    sSQL = sSQL & " WHERE ELID ={" & dt.Rows(iLoop).Item("gID").ToString() & "};"
+                    sSQL = sSQL & " WHERE ELID ='{" & dt.Rows(iLoop).Item("gID").ToString() & "}';"
                 End If
                 Try
                     Call gf_ExecuteQuery(Session("cnGlobal"), sSQL)
@@ -246,7 +246,7 @@ Partial Public Class frmVendorBills
                 Else
                     sSQL = "UPDATE TimeEntry SET "
                     sSQL = sSQL & "VendorBillID = '{" & gf_ExecuteQueryScalar("SELECT VendorBillID FROM VendorBill WHERE BillNumber='" & Replace(txtBillNo.Text, "'", "''") & "';", Session("cnGlobal")) & "}' "
-                    sSQL = sSQL & " WHERE TEID ={" & dt.Rows(iLoop).Item("gID").ToString() & "};"
+                    sSQL = sSQL & " WHERE TEID ='{" & dt.Rows(iLoop).Item("gID").ToString() & "}';"
                 End If
                 Try
                     Call gf_ExecuteQuery(Session("cnGlobal"), sSQL)
