@@ -99,7 +99,7 @@ Partial Public Class TC1_AJAX
             fbGridFillInProgress = True
             Dim ldec_bRate, ldec_cRAte As Single
             ' Paste-special rates are used only when copying to another employee. A non-numeric
-            ' rate throws into the Catch and ends the paste with no message.
+            ' rate throws into the Catch and ends the paste with an alert.
             If fbCopyAsIs = False Then
 
                 If lb_CopyTEEmployee Then
@@ -124,6 +124,7 @@ Partial Public Class TC1_AJAX
                     COpyEmpstaff_cmd = New OleDbCommand(sqlstr, Session("cnGlobal"))
                     COpyEmpstaff_cmd.Parameters.AddWithValue("@EGID", ls_CopyGroup)
                     drCopy = COpyEmpstaff_cmd.ExecuteReader()
+                    Try
                     While drCopy.Read()
                         If ls_CopyDay <> "" Then
                             ldt_TEDate = ls_CopyDay
@@ -167,7 +168,7 @@ Partial Public Class TC1_AJAX
                             ' self-editing, only rows whose target employee is the current user
                             ' are copied.
                             If Not (ViewState("DCAA_Compliant") = True Or Session("giTE_SelfEditingOnly") = True) Then
-                            ElseIf CBool(Session("gs_UserID") <> ls_TargetEmpID) Then
+                            ElseIf CBool(Session("gs_UserID") <> Trim(CStr(drCopy("EmployeeID")))) Then
                                 Continue For
                             End If
                             ' For a copy into another project, a Prevent rule on that project ends
@@ -276,7 +277,7 @@ Partial Public Class TC1_AJAX
                                     ldt_TEDate = recd_Copy.Item("TEDate")
                                     ' The day count is a string converted to Double, so a
                                     ' non-numeric value throws and the Catch ends the whole paste
-                                    ' with no alert.
+                                    ' with an alert.
                                     ldt_TEDate = ldt_TEDate.AddDays(ls_DaysForward)
                                     recd_Copy.Item("TEDate") = ldt_TEDate
                                 End If
@@ -380,9 +381,9 @@ Partial Public Class TC1_AJAX
                                     End If
 
                                     ' Here the required-memo test checks the copied row's own
-                                    ' TEmemo. A failing row gets an alert, is not added, and the
-                                    ' loop moves on.
-                                    Dim memorequired As String = gf_ExecuteQueryScalar("select MAX(TEMemoRequired) from project where ProjectID='" & gridTE.Items(li).Cells(5).Text.Trim.Replace("'", "''") & "'", Session("CnGlobal"))
+                                    ' TEmemo against its target project. A failing row gets an
+                                    ' alert, is not added, and the loop moves on.
+                                    Dim memorequired As String = gf_ExecuteQueryScalar("select MAX(TEMemoRequired) from project where ProjectID='" & recd_Copy.Item("ProjectID").ToString.Replace("'", "''") & "'", Session("CnGlobal"))
                                     If memorequired <> "0" AndAlso recd_Copy.Item("TEmemo") & "" = "" Then
                                         Alert.Show("Memo is requried field, Incomplete Entry", "alert")
                                     Else
@@ -427,9 +428,12 @@ Partial Public Class TC1_AJAX
                                 End If
                             End If
                         Next li
+                        If AllFld_CopiedCounter > 30 Then Exit While
                     End While
+                    Finally
                     drCopy.Close()
                     COpyEmpstaff_cmd.Dispose()
+                    End Try
 
 
                 End If
@@ -721,9 +725,10 @@ Partial Public Class TC1_AJAX
             Call fp_Refresh(gridTE.CurrentPageIndex)
             gridTE.SelectedIndex = -1
         Catch ex As Exception
-            ' Both paths of this test do nothing, so any error ends the paste with no alert.
+            ' Both paths of this test do nothing; any error ends the paste with an alert.
             If ex.Message = "Index was outside the bounds of the array." Then
             End If
+            Alert.Show(ex.Message, "alert")
         Finally
             ' Clearing the details stops a later paste from reusing these options. fdt_PasteTC
             ' must be refilled before the next paste.
