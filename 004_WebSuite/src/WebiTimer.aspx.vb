@@ -148,7 +148,6 @@ Partial Public Class WebiTimer
             gp_SetDDmonthDDdayLocation(ddMonth, ddDay)
             ddMonth.Focus()
             ViewState.Add("UserID", Session("gs_UserID"))
-            ViewState.Add("UserPwd", Session("gs_UserPassword"))
         End If
         'JIRA PRES-253: Added two Global settings
         fb_EvaluateTEBillableOnly = CBool(gf_GetSettings(Session("cnGlobal"), "FRMTIMECARD_EVALTEBILLABLEHRSONLY", "0", False, ""))
@@ -327,7 +326,7 @@ Partial Public Class WebiTimer
         lo_TimeEntry.ExtraWork = chkXtra.Checked
 
         If chkBillable.Enabled = False Then
-            If lo_TimeEntry.ActivityTable IsNot Nothing Then lo_TimeEntry.Billable = lo_TimeEntry.ActivityTable.Rows(0).Item("ActivityBillable")
+            If lo_TimeEntry.ActivityTable IsNot Nothing AndAlso lo_TimeEntry.ActivityTable.Rows.Count > 0 Then lo_TimeEntry.Billable = lo_TimeEntry.ActivityTable.Rows(0).Item("ActivityBillable")
         Else
             lo_TimeEntry.Billable = chkBillable.Checked
         End If
@@ -397,7 +396,7 @@ Partial Public Class WebiTimer
         MemoRequired = Val(lo_TimeEntry.ProjectTable.Compute("MAX(TEMemoRequired)", "ProjectID='" & txtempProj.Text.Replace("'", "''") & "'") & "")
         If MemoRequired Then
             If txtTEMemo.Text.Trim() = "" Then
-                If lo_TimeEntry.ActivityTable.Rows(0).Item("AC_Memo") & "" <> "" Then
+                If lo_TimeEntry.ActivityTable IsNot Nothing AndAlso lo_TimeEntry.ActivityTable.Rows.Count > 0 AndAlso lo_TimeEntry.ActivityTable.Rows(0).Item("AC_Memo") & "" <> "" Then
                     txtTEMemo.Text = CRTF2Text(lo_TimeEntry.ActivityTable.Rows(0).Item("AC_Memo").ToString)
                 Else
                     Alert.Show("Memo is a required field.", "alert")
@@ -466,7 +465,7 @@ Partial Public Class WebiTimer
         ls_ParamName = ls_ParamName.Replace("'", "''")
         ls_SQLStatement = "SELECT Count(ParamName) FROM BQSTable" & " WHERE ParamName = '" & ls_ParamName & "';"
         lcmd_Update = New OleDbCommand(ls_SQLStatement, Session("cnGlobal"))
-        On Error Resume Next
+        On Error GoTo 0
         li_count = CLng(lcmd_Update.ExecuteScalar)
         lcmd_Update.Cancel()
         Err.Clear()
@@ -497,6 +496,7 @@ Partial Public Class WebiTimer
 
         sTemp = String.Empty
 
+        sInput = Trim$(sInput)
         For x = 1 To Len(Trim$(sInput)) Step 1
             'Update the sTemp string with the cleaned data by:
             'Changing single ' to a double '' for SQL insert statement purposes
@@ -732,6 +732,9 @@ Partial Public Class WebiTimer
         ls_Mask = gf_GetSecuritySettings(23, UID, Session("cnGlobal"), True, False)
         'Convert Null entries (24s) to 1 entries
         ls_Mask = ls_Mask.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
+        If Left(ls_Mask, 1) = "|" Then
+            ls_Mask = Mid(ls_Mask, 2, ls_Mask.Length - 2)
+        End If
         For li_Cnt = 0 To Len(Trim(ls_Mask)) - 1 Step 2
             Try
                 la_TimerSecurity(li_location) = "1"
@@ -876,9 +879,9 @@ Partial Public Class WebiTimer
             End If
         End If
 
-        lstProject.Attributes.Add("onclick", "javascript:OpenCustomizedPage('frmList.aspx?frm=tmr&txtBx=2&ReqObj=0&EmpMNGR=False&TERUDNUrTEs=" & Session("giTimerEmpData") & "&cEID=" & txtempproj2.Text & "&CRul=" & True & "&cPID=" & txtempProj.Text & "&PC=" & Session("UseProjectCtrl") & "&reqtextbxName=txtempProj" & "&flts=" & chkFilters.Checked & "&SkipEmployeeControl=" & Session("giTimer_SkipEmployeeControl") & "','List_Form','status=1,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');")
-        lstEmp.Attributes.Add("onclick", "javascript:OpenCustomizedPage('frmList.aspx?frm=tmr&txtBx=2&ReqObj=1&EmpMNGR=False&TERUDNUrTEs=" & Session("giTimerEmpData") & "&cEID=" & txtempproj2.Text & "&CRul=" & True & "&cPID=" & txtempProj.Text & "&PC=" & Session("UseProjectCtrl") & "&reqtextbxName=txtempproj2&flts=" & chkFilters.Checked & "','List_Form','status=1,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');")
-        lstActivity.Attributes.Add("onclick", "javascript:OpenCustomizedPage('frmList.aspx?frm=tmr&txtBx=3&ReqObj=&EmpMNGR=False&TERUDNUrTEs=" & Session("giTimerEmpData") & "&cEID=" & txtempproj2.Text & "&CRul=" & True & "&cPID=" & txtempProj.Text & "&PC=" & Session("UseProjectCtrl") & "&reqtextbxName=txtActivity&flts=" & chkFilters.Checked & "&SkipEmployeeControl=" & Session("giTimer_SkipEmployeeControl") & "&PConEcSecurity=" & Session("giTimer_ApplyPConEC") & "','List_Form','status=1,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');")
+        lstProject.Attributes.Add("onclick", "javascript:OpenCustomizedPage('frmList.aspx?frm=tmr&txtBx=2&ReqObj=0&EmpMNGR=False&TERUDNUrTEs=" & Session("giTimerEmpData") & "&cEID=" & HttpUtility.JavaScriptStringEncode(txtempproj2.Text) & "&CRul=" & True & "&cPID=" & HttpUtility.JavaScriptStringEncode(txtempProj.Text) & "&PC=" & Session("UseProjectCtrl") & "&reqtextbxName=txtempProj" & "&flts=" & chkFilters.Checked & "&SkipEmployeeControl=" & Session("giTimer_SkipEmployeeControl") & "','List_Form','status=1,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');")
+        lstEmp.Attributes.Add("onclick", "javascript:OpenCustomizedPage('frmList.aspx?frm=tmr&txtBx=2&ReqObj=1&EmpMNGR=False&TERUDNUrTEs=" & Session("giTimerEmpData") & "&cEID=" & HttpUtility.JavaScriptStringEncode(txtempproj2.Text) & "&CRul=" & True & "&cPID=" & HttpUtility.JavaScriptStringEncode(txtempProj.Text) & "&PC=" & Session("UseProjectCtrl") & "&reqtextbxName=txtempproj2&flts=" & chkFilters.Checked & "','List_Form','status=1,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');")
+        lstActivity.Attributes.Add("onclick", "javascript:OpenCustomizedPage('frmList.aspx?frm=tmr&txtBx=3&ReqObj=&EmpMNGR=False&TERUDNUrTEs=" & Session("giTimerEmpData") & "&cEID=" & HttpUtility.JavaScriptStringEncode(txtempproj2.Text) & "&CRul=" & True & "&cPID=" & HttpUtility.JavaScriptStringEncode(txtempProj.Text) & "&PC=" & Session("UseProjectCtrl") & "&reqtextbxName=txtActivity&flts=" & chkFilters.Checked & "&SkipEmployeeControl=" & Session("giTimer_SkipEmployeeControl") & "&PConEcSecurity=" & Session("giTimer_ApplyPConEC") & "','List_Form','status=1,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');")
 
         Response.Write("<script language=Javascript>var giTimerAllowLog = " & IIf(CBool(Session("giTimerAllowLog")), "false", "true") & ";</script>")
     End Sub
