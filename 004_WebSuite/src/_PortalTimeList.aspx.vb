@@ -49,7 +49,7 @@ Partial Public Class ListHandler
                     Dim _sortOrder As String = ""
                     _sortOrder = mdlGProc.gf_GetSettings(CType(context.Session("cnGlobal"), OleDbConnection), "FrmList_GRID_SORTFLD", "ID ASC", True, context.Session("gs_UserID").ToUpper)
                     If (Not strVal = "Project" AndAlso (_sortOrder = context.Session("Client_CustomLabel") & "ID ASC" Or _sortOrder = context.Session("Client_CustomLabel") & "ID DESC")) Then
-                        _sortOrder = "ID"
+                        _sortOrder = If(_sortOrder.EndsWith("DESC"), "ID DESC", "ID ASC")
                     End If
                     context.Session("TLIST_LastSortOrder") = IIf(_sortOrder.Contains("ASC"), "ASC", "DESC")
                     dataView = lstDT.DefaultView
