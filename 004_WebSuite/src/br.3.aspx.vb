@@ -76,6 +76,7 @@ Partial Public Class br
                 ll_recsEL = .ExecuteNonQuery()
             End With
         Catch ex As Exception
+            Throw
         Finally
             l_cmCommand.Dispose()
         End Try
