@@ -222,9 +222,10 @@ PROC_ERR:
         End If
 
         Try
-        Catch ex As Exception
+            dblMSTamount = Double.Parse(FormatCurrency(dblMSTamount, mdlGProc.gs_DecimalPlacesForAmounts), System.Globalization.NumberStyles.Currency)
             fs_AmtNextDue(i) = fs_AmtNextDue(i) - fs_MainServiceTaxAmt(i) + dblMSTamount
             fs_MainServiceTaxAmt(i) = dblMSTamount
+        Catch ex As Exception
         End Try
     End Sub
 
