@@ -221,7 +221,7 @@ Partial Public Class br
                     ' column 16. Example: 2500 against 10000 gives 25.
                     lbPercentCompleteNonZero = CDbl(FormatNumber(CType(gridBR.Rows(lR).Cells(16).Text.Replace("&#160;", ""), Double), gs_BQNumberFormatInfo.NumberDecimalDigits))
                     If lbPercentCompleteNonZero > 0 Then
-                        fs_PercentCompleteValueWithoutRounding(lR) = FormatNumber((CDbl(gf_ConvertUSNumToGlobalDecimal(CType(gridBR.Rows(lR).FindControl("txtPercentComplete"), TextBox).Text.Replace(System.Globalization.RegionInfo.CurrentRegion.CurrencySymbol, ""))) / lbPercentCompleteNonZero) * 100, 10)
+                        fs_PercentCompleteValueWithoutRounding(lR) = FormatNumber((CDbl(gf_ConvertUSNumToGlobalDecimal(CType(gridBR.Rows(lR).FindControl("txtPercentComplete"), TextBox).Text.Replace(gs_decCurrSym, ""))) / lbPercentCompleteNonZero) * 100, 10)
                     Else
                         fs_PercentCompleteValueWithoutRounding(lR) = 0
                     End If
