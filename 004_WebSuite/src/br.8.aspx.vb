@@ -63,7 +63,7 @@ Partial Public Class br
 			vd_Value = FormatNumber(CType(Me.gridBR.Rows(v_index).Cells(16).Text.Replace("&#160;", ""), Double), gs_BQNumberFormatInfo.NumberDecimalDigits)
 			' A zero or negative contract value gives 0 instead of dividing by it.
 			If vd_Value > 0 Then
-				CType(gridBR.Rows(v_index).FindControl("txtPercentComplete"), TextBox).Text = FormatNumber((gf_ConvertUSNumToGlobalDecimal(CType(gridBR.Rows(v_index).FindControl("txtPercentComplete"), TextBox).Text.Replace(RegionInfo.CurrentRegion.CurrencySymbol, "")) / vd_Value) * 100, gs_BQNumberFormatInfo.NumberDecimalDigits)
+				CType(gridBR.Rows(v_index).FindControl("txtPercentComplete"), TextBox).Text = FormatNumber((gf_ConvertUSNumToGlobalDecimal(CType(gridBR.Rows(v_index).FindControl("txtPercentComplete"), TextBox).Text.Replace(gs_decCurrSym, "")) / vd_Value) * 100, gs_BQNumberFormatInfo.NumberDecimalDigits)
 			Else
 				CType(gridBR.Rows(v_index).FindControl("txtPercentComplete"), TextBox).Text = 0
 			End If
