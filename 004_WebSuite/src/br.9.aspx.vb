@@ -185,7 +185,7 @@ Partial Public Class br
 
             vHrs = e.Row.Cells(gp_GetCellIndex(gridBR, "Hrs")).Text
             ' GridView renders an empty bound cell as "&#160;".
-            vHrs = vHrs.Replace("&#160;", " ")
+            vHrs = vHrs.Replace("&#160;", "")
             If vHrs = "" Then
                 vHrs = "0"
             End If
@@ -202,7 +202,7 @@ Partial Public Class br
 
                 'lnkProjJournal
                 CType(e.Row.FindControl("lnkProjJournal"), ImageButton).Attributes.Add("onclick",
-                          "javascript:var Nwnd= window.open('../Project/ProjectJournal.aspx?jProjectID=" + Server.UrlEncode(e.Row.Cells(2).Text) + "&jLinkID=" + e.Row.Cells(32).Text + "{}&JType=1','ProjectJournal','status=0,top=200,left=50,toolbar=0,width=930,height=260,scrollbars=0,resizable=0');Nwnd.focus();return false;")
+                          "javascript:var Nwnd= window.open('../Project/ProjectJournal.aspx?jProjectID=" + Server.UrlEncode(e.Row.Cells(2).Text) + "&jLinkID=" + e.Row.Cells(32).Text + "&JType=1','ProjectJournal','status=0,top=200,left=50,toolbar=0,width=930,height=260,scrollbars=0,resizable=0');Nwnd.focus();return false;")
             Else
                 ' Without update rights the journal button stays visible but cancels its own
                 ' click.
