@@ -112,10 +112,13 @@ Public Class changePwd
 
             Dim lUpdateQuery As String = ("UPDATE SecurityTable SET Settings='" & Replace(lSettingStr, "'", "''") & "' WHERE ModuleID=0 AND EmployeeID='" & Replace(lUserId, "'", "''") & "';")
             gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), lUpdateQuery)
+            Session("gs_UserPassword") = txtNewPwd.Text
             lblStatus.Text = "Password changed successfully."
             lblStatus.ForeColor = Color.Blue
             WriteToEventLogFile(Session("gs_UserID").ToString(), "Settings", "Modify", "Password Change")
         Catch Ex As Exception
+            lblStatus.Text = "Password could not be changed. Please try again."
+            lblStatus.ForeColor = Color.Red
         End Try
     End Sub
 
