@@ -361,7 +361,7 @@ AUTOADD_DGNK:
                 f_datarow("DefaultGroupID") = "ALL"
 
                 ' If the list has no items, SelectedItem is Nothing. The exception then lands
-                ' in the empty Catch, and no project is saved. FSID and FSExpID both take this
+                ' in the Catch, and no project is saved. FSID and FSExpID both take this
                 ' same selected value.
                 If Not cmbFSExp.SelectedItem.Text = "" Then
                     f_datarow("FSID") = cmbFSExp.SelectedValue
@@ -402,20 +402,21 @@ AUTOADD_DGNK:
 
             f_dataset.Tables("DESTProject").Rows.Add(f_datarow)
 
-            ' Any failure here or above it is swallowed by the empty Catch. The user gets no
-            ' message and no row is added.
+            ' Any failure here or above it goes to the Catch, which shows the user an alert.
+            ' No row is added.
             f_dataadapter.Update(f_dataset.Tables("DESTProject"))
 
-            Call gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), Trim(Me.txtProjCode.Text) & ":" & Session("ProjPhase"), "Project", Session("gs_DataProvider"), "")
+            Call gp_UpdateGroupTables(CType(Session("cnGlobal"), OleDbConnection), f_strProjID, "Project", Session("gs_DataProvider"), "")
 
             If f_YesNoDlgValue = -1 Then ' Do the alert as we have already changed the project id
                 f_strMsg = "While automatically adding a new  " & System.Web.HttpUtility.JavaScriptStringEncode(CStr(Session("gs_Project_CusLabels_0"))) & " for the " & System.Web.HttpUtility.JavaScriptStringEncode(CStr(Session("Client_CustomLabel"))) & ", BillQuick detected\n"
                 f_strMsg += " that the Project ID you provided already exists. BillQuick has assigned a new\n"
                 f_strMsg += " " & System.Web.HttpUtility.JavaScriptStringEncode(CStr(Session("gs_Project_CusLabels_0"))) & " ID " & System.Web.HttpUtility.JavaScriptStringEncode(f_strProjID) & " to avoid duplicate IDs."
-                Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Alert Message", "<script language=Javascript> alert('" & f_strMsg & "'); </script>")
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Alert Message New ID", "<script language=Javascript> alert('" & f_strMsg & "'); </script>")
             End If
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Client_Edit), "Auto Add Error", "<script language=Javascript> alert('" & System.Web.HttpUtility.JavaScriptStringEncode("The new " & CStr(Session("gs_Project_CusLabels_0")) & " could not be added automatically. " & ex.Message) & "'); </script>")
 
         Finally
             f_dataset.Dispose()
