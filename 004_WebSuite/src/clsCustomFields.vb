@@ -345,8 +345,8 @@ Public Class clsCustomFields
     ''' <summary>
     ''' Reads UI type, field type and size for Other1 to Other7 into arrays the length of the
     ''' textbox list, then stores them in session. Index 0 holds Other1. An OtherN row beyond the
-    ''' textbox count raises an exception inside the Try. The empty Catch swallows it, and the
-    ''' fields and session keep their previous values.
+    ''' textbox count raises an exception inside the Try. The Catch rethrows it to the caller, and
+    ''' the fields and session keep their previous values.
     ''' </summary>
     Private Sub GetCustomLabelUIAndFieldTypes()
         'Fetch the UI types from the customlabel table
@@ -414,6 +414,7 @@ Public Class clsCustomFields
             HttpContext.Current.Session("_arrCustomFieldTypes") = _arrCustomFieldTypes
             HttpContext.Current.Session("_arrCustomFieldSize") = _arrCustomFieldSize
         Catch ex As Exception
+            Throw
         Finally
             If Not dr Is Nothing Then
                 dr.Close()
