@@ -221,6 +221,10 @@ Partial Class EmployeeBatchChange
                         sParams.Add(gridEmployee.Items(i).Cells(1).Text.Trim())
                     End If
                 Next
+                If sParams.Count = 0 Then
+                    Alert.Show("Please select " & Session("gs_Employee_CusLabels_0") & "(s) to be changed", "alert")
+                    Exit Sub
+                End If
                 sSql = sb.ToString.Substring(0, sb.ToString.Length - 1) + ")"
             Else
                 sb.Append("SELECT EmployeeGroupDetail.EmployeeID")
@@ -385,6 +389,7 @@ Partial Class EmployeeBatchChange
                         fp_SecuritySave(dt.Rows(i)("EmployeeID").ToString.Trim)
                         dt.Rows(i)("EmpNSS") = ddEmpSecurity.SelectedItem.Text.Trim
                     Catch exc As Exception
+                        Throw
                     End Try
                 End If
 
@@ -548,9 +553,9 @@ Partial Class EmployeeBatchChange
                     Next
 
                 Catch ex As Exception
-
+                    Throw
                 Finally
-                    ad.Dispose()
+                    If ad IsNot Nothing Then ad.Dispose()
                     ad = Nothing
                     dt.Dispose()
                     dt = Nothing
@@ -605,7 +610,7 @@ Partial Class EmployeeBatchChange
         EmpIDsStr = Request.QueryString("EIDs")
         If String.IsNullOrEmpty(EmpIDsStr) Then Exit Sub
         EmpIDsStr = EmpIDsStr.Remove(0, 1)
-        EmpIDs = EmpIDsStr.Split(CChar("_"))
+        EmpIDs = EmpIDsStr.Split(New Char() {CChar("_")}, StringSplitOptions.RemoveEmptyEntries)
         CountHiddenField.Value = EmpIDs.Length
         txtSelectEmp.Text = Convert.ToString(EmpIDs.Length) + " Selected"
         For i = 0 To EmpIDs.Length - 1
