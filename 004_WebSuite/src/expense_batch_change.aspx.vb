@@ -69,6 +69,8 @@ Public Class ExpenseCodesBatchChange
             cmbChangeExpAccID.DataValueField = "ID"
             cmbChangeExpAccID.DataBind()
         Catch l_Ex As Exception
+            gp_ExceptionHandler(l_Ex)
+            Alert.Show("An Unknown Error Occurred while loading the accounts.Please Contact Technical Support for Assistance", "alert")
 
         Finally
             dtl_ExpenseIncome = Nothing
