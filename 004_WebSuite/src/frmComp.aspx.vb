@@ -190,6 +190,7 @@ Partial Class frmComp
                 End If
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Private Sub fp_ControlAttributes()
@@ -452,7 +453,7 @@ Partial Class frmComp
 
     Private Function fp_SqlNumber(ByVal value As String) As String
         Dim number As Double
-        If Double.TryParse(value, NumberStyles.Float, CultureInfo.InvariantCulture, number) Then
+        If Double.TryParse(value, NumberStyles.Float, CultureInfo.CurrentCulture, number) OrElse Double.TryParse(value, NumberStyles.Float, CultureInfo.InvariantCulture, number) Then
             Return number.ToString(CultureInfo.InvariantCulture)
         End If
         Return "NULL"
@@ -720,6 +721,7 @@ Partial Class frmComp
             End If
 
         Catch ex As Exception
+            Alert.Show("Company data could not be saved.", "alert")
         End Try
 
     End Sub
@@ -797,6 +799,7 @@ Partial Class frmComp
                 strSQL = "UPDATE Project SET MessageOnInvoice = '" & fp_SqlText(txtMsgOnInvoice.Text) & "';"
                 gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strSQL)
             Catch ex As Exception
+                Alert.Show("Message on invoice could not be applied to clients and projects.", "alert")
             End Try
         Else
             If HiddenField1.Value = "False" Then
@@ -833,6 +836,7 @@ Partial Class frmComp
     Protected Sub btnYesToAll_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnYesToAll.Click
         Dim strSQL As String = String.Empty
         Try
+            If Session("AllowUpdate_Company") = False Then Exit Try
             strSQL = "UPDATE Client SET MessageOnInvoice = '" & fp_SqlText(txtMsgOnInvoice.Text) & "';"
             gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strSQL)
 
@@ -848,6 +852,7 @@ Partial Class frmComp
     Protected Sub btnYes_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnYes.Click
         Dim strSQL As String = String.Empty
         Try
+            If Session("AllowUpdate_Company") = False Then Exit Try
 
             strSQL = "UPDATE Client SET MessageOnInvoice = '" & fp_SqlText(txtMsgOnInvoice.Text) & "' WHERE MessageOnInvoice ='' OR MessageOnInvoice IS NULL;"
             gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), strSQL)
@@ -926,7 +931,8 @@ Partial Class frmComp
         Dim strFilePath As String = ""
         Dim p_name As String = ""
         Dim c As Integer
-        Dim img As System.Drawing.Image
+        Dim img As System.Drawing.Image = Nothing
+        Dim imgSource As System.Drawing.Image = Nothing
         Dim p_extension As String = ""
 
 
@@ -1026,6 +1032,7 @@ Partial Class frmComp
 
             End If
 
+            imgSource = img
             img = ff_ShrinkLogoImage(img, img.HorizontalResolution + p_NewWidth, img.VerticalResolution + p_NewHeight)
 
             'Create a memory stream to save the file in, 
@@ -1040,7 +1047,7 @@ Partial Class frmComp
                 img.Save(msImageFile, System.Drawing.Imaging.ImageFormat.Jpeg)
             End If
 
-            bytes = msImageFile.GetBuffer()
+            bytes = msImageFile.ToArray()
             msImageFile.Close()
             Try
                 objOleDBAdapter = New OleDbDataAdapter("SELECT * FROM Company;", CType(Session("cnGlobal"), OleDbConnection))
@@ -1058,6 +1065,8 @@ Partial Class frmComp
 
                 objOleDBAdapter.Update(objOleDBDT)
             Catch ex As Exception
+                Alert.Show("The logo could not be saved.", "alert")
+                Exit Sub
             End Try
             cmdRemove.Enabled = True
             lnkRemove.Enabled = True
@@ -1078,6 +1087,8 @@ Partial Class frmComp
             End If
             objOledbCommandBuilder = Nothing
             objRow = Nothing
+            If imgSource IsNot Nothing Then imgSource.Dispose()
+            If img IsNot Nothing Then img.Dispose()
         End Try
 
     End Sub
