@@ -25,7 +25,9 @@ Public Class frmCompanyLogo
 
                 Dim vImage As Image = Image.FromStream(vMS)
                 'convert memory stream to bitmap
-                vImage = ff_ShrinkLogoImage(Image.FromStream(vMS), 96, 96)
+                Dim vLogo As Image = ff_ShrinkLogoImage(vImage, 96, 96)
+                vImage.Dispose()
+                vLogo.Dispose()
                 Response.Buffer = True
                 Response.ContentType = "Image/JPEG"
                 Response.BinaryWrite(bytPict)
