@@ -44,6 +44,12 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
                 ' "False".
                 lchk.Attributes.Add("onclick", "javascript:return fp_setRowHdnApprovalStatus_OnCheckChange(this,'" & CStr(lchk.Checked) & "')")
 
+                ' A null rate, hours or tax leaves its label empty, which the conversions below
+                ' cannot read, so it counts as 0.
+                For Each lsLabel As String In New String() {"lblHrs", "LblCostRate", "LblBillRate", "LblChrgAmount", "LblCostAmount", "Lblwud"}
+                    If CType(e.Item.FindControl(lsLabel), Label).Text = "" Then CType(e.Item.FindControl(lsLabel), Label).Text = "0"
+                Next
+
                 If CType(e.Item.FindControl("LBLType"), Label).Text = "Time" Then
                     ' The lblHrs label holds hours for time rows and units for expense rows, so
                     ' each type adds to its own footer total. The text must convert to a number
@@ -114,6 +120,7 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
                         End If
                     End With
                 Catch ex As Exception
+                    Throw
                 End Try
 
             Case ListItemType.Footer
