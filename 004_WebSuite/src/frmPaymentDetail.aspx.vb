@@ -40,14 +40,16 @@ Partial Public Class Billing_frmPaymentDetail
             End If
         End If
 
-        If Request.Params("pPaidToday") <> Nothing Then
+        If Page.IsPostBack = False AndAlso Request.Params("pPaidToday") <> Nothing Then
             txtPayAmt.Text = Request.Params("pPaidToday").ToString()
         End If
         If Request.Params("pTotal") <> Nothing Then
             Session("slblTotal") = Request.Params("pTotal").ToString()
         End If
 
-        fp_FillUnboundCombos()
+        If Page.IsPostBack = False Then
+            fp_FillUnboundCombos()
+        End If
 
     End Sub
 
