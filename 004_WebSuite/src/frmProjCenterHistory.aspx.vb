@@ -37,8 +37,8 @@ Partial Class ProjectCenter_frmProjCenterHistory
             fp_DisplayCustomLabels()
             'radio buttion selected changed for projecth history calling functions to load the tables if required
             If lv_check = 0 Then
-                ' lv_check becomes 1 only when fp_radiobutton_indexchanged matched no option text.
-                ' In that case the invoice grid is not filled.
+                ' lv_check becomes 1 once the security checks have handled the grid, by building it
+                ' or by matching no option text. In that case the invoice grid is not filled.
                 fp_FillHistoryGrid()
             End If
 
@@ -160,7 +160,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
             ' taken as 1.
             grdProjectHistory.VirtualItemCount = fi_TotalRows
             If fi_TotalRows > 0 Then
-                ' Visibility is only ever switched on here, never off.
+                ' Visibility is switched on here; only a failed fill switches it off.
                 grdProjectHistory.Visible = True
             End If
 
@@ -245,14 +245,15 @@ Partial Class ProjectCenter_frmProjCenterHistory
                 ' default order groups them under that invoice by date.
                 dv.Sort = "Invoice, TranDate"
                 If fs_sortField <> "" Then
-                    ' fb_toggle is Shared: it survives between requests and is common to every
-                    ' user of the application. Each sort flips it for all of them.
-                    If (fb_toggle = True) Then
+                    ' The sort direction is kept in this page's view state, so each sort flips it
+                    ' only for the current user's page.
+                    Dim lb_toggle As Boolean = (ViewState("fb_toggle") IsNot Nothing AndAlso CBool(ViewState("fb_toggle")))
+                    If (lb_toggle = True) Then
                         dv.Sort = fs_sortField & " DESC "
                     Else
                         dv.Sort = fs_sortField & " ASC "
                     End If
-                    fb_toggle = Not fb_toggle
+                    ViewState("fb_toggle") = Not lb_toggle
 
                 End If
                 grdProjectHistory.DataSource = dv
@@ -261,6 +262,8 @@ Partial Class ProjectCenter_frmProjCenterHistory
 
 
         Catch ex As Exception
+            grdProjectHistory.Visible = False
+            lblTotAmt.Text = "Project history could not be loaded."
         End Try
 
     End Sub
@@ -317,8 +320,8 @@ Partial Class ProjectCenter_frmProjCenterHistory
 
     Protected Sub grdProjectHistory_PageIndexChanged(ByVal source As Object, ByVal e As DataGridPageChangedEventArgs) Handles grdProjectHistory.PageIndexChanged
         grdProjectHistory.CurrentPageIndex = e.NewPageIndex
-        ' The session total is not reset here, so each page shown adds its amounts to what earlier
-        ' pages added.
+        ' The session total is reset here, so the total shows the amounts of the page shown.
+        Session("TotAmt_projcenter") = 0
         fp_FillHistoryGrid(grdProjectHistory.CurrentPageIndex)
     End Sub
 
@@ -632,11 +635,10 @@ Partial Class ProjectCenter_frmProjCenterHistory
         '' 1. For VendorBills
         lds_VendorBills = New DataTable
 
-        ' An error on one bill ends status lookups for the remaining bills, but the table is still
-        ' added below.
-        Try
-            For Each dr As DataRow In ldt_VendorBill.Rows
-
+        ' An error on one bill leaves that bill's status empty, and lookups go on for the
+        ' remaining bills.
+        For Each dr As DataRow In ldt_VendorBill.Rows
+            Try
                 l_sql_string = "SELECT MIN(TimeExpense.TEBillStatus) AS BS_MIN,MAX( TimeExpense.TEBillStatus) AS BS_MAX "
                 l_sql_string = l_sql_string & "FROM TimeExpense WHERE VendorBillID="
                 If UCase(Session("gs_DataProvider")) = "JET" OrElse UCase(Session("gs_DataProvider")) = "SQL" Then
@@ -670,10 +672,9 @@ Partial Class ProjectCenter_frmProjCenterHistory
                     End If
                 End If
 
-            Next
-        Catch ex As Exception
-
-        End Try
+            Catch ex As Exception
+            End Try
+        Next
 
         _dsVendorBillsAndPruchaseOrder.Tables.Add(ldt_VendorBill)
 
@@ -800,6 +801,7 @@ Partial Class ProjectCenter_frmProjCenterHistory
                 ' Builds the grid for the option chosen above. Without security Page_Load fills
                 ' the invoice grid instead.
                 fp_radiobutton_indexchanged()
+                lv_check = 1
             Else
                 rblProjectHistory.SelectedIndex = 0
             End If
