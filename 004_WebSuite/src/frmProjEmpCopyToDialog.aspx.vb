@@ -113,7 +113,7 @@ Partial Class Project_frmProjEmpCopyToDialog
                     ' named Admin shows as "G1 |. Admin", and a null name gives "G1 |. ".
                     s_Query = "SELECT PGID,PGID +' |. '+ iif(isnull(PGName),'',PGName) as ID From ProjectGroup"
                 Case "Employee"
-                    s_Query = "Select EGID,EGName +' |. '+ iif(isnull(EGName),'',EGName) as ID FROM EmployeeGroup"
+                    s_Query = "Select EGID,EGID +' |. '+ iif(isnull(EGName),'',EGName) as ID FROM EmployeeGroup"
             End Select
         Else
 
@@ -166,6 +166,7 @@ Partial Class Project_frmProjEmpCopyToDialog
             ElseIf Session("ChkGroup") = "Project" Then
                 Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Alert1Message", "<script language=Javascript>alert('Please select Project/Group ID.'); </script>")
             End If
+            Exit Sub
         End If
         If 1 = 1 Then
             ' The clone object works from the connection string, while the list queries use the
@@ -315,9 +316,10 @@ Partial Class Project_frmProjEmpCopyToDialog
 
         dt_Table = _obj_DL_ProjCtrl.GetDataTable(CType(Session("cnGlobal"), OleDbConnection), s_Query, 1, 100, True)
         If Not dt_Table Is Nothing Then
-            ' With no rows the method returns before binding, so the drop-down keeps whatever
-            ' items it already had, such as the group list.
+            ' With no rows the method clears the drop-down and returns before binding, so no
+            ' earlier items, such as the group list, remain.
             If dt_Table.Rows.Count = 0 Then
+                ddProjectGroup.Items.Clear()
                 Exit Sub
             End If
         End If
@@ -366,6 +368,7 @@ Partial Class Project_frmProjEmpCopyToDialog
             ElseIf Session("ChkGroup") = "Project" Then
                 Me.Page.ClientScript.RegisterStartupScript(Me.Page.GetType(), "Alert1Message", "<script language=Javascript>alert('Please select Project/Group ID.'); </script>")
             End If
+            Exit Sub
         End If
         If 1 = 1 Then
 
