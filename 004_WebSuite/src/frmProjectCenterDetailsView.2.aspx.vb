@@ -2,6 +2,7 @@ Imports System.Data.OleDb
 Imports System.Web.UI.Page
 Imports WebSuite.mdlGProc
 Imports System.Web
+Imports System.Globalization
 
 Partial Public Class ProjectCenter_frmProjectCenterDetailsView
     Inherits System.Web.UI.Page
@@ -84,7 +85,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             myRs.Close()
             ResultRows(0)("calc_TotLaborCostWOExtra") = CDec(TECost)
             UpdStr = "UPDATE Project Set "
-            UpdStr = UpdStr & "calc_TotLaborCostWOExtra=" & TECost
+            UpdStr = UpdStr & "calc_TotLaborCostWOExtra=" & CDec(TECost).ToString(CultureInfo.InvariantCulture)
 
             'Get the extra Labor Cost and bill amt (ex: Overtime) 
             SQL = "SELECT Sum(TimeEntry.TECostRate*TimeEntry.aHours) AS qResult, "
@@ -109,13 +110,13 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             myRs.Close()
             ResultRows(0)("calc_TotLaborCostExtra") = CDec(ExtraTECost)
 
-            UpdStr = UpdStr & ",calc_TotLaborCostExtra=" & CDec(ExtraTECost)
+            UpdStr = UpdStr & ",calc_TotLaborCostExtra=" & CDec(ExtraTECost).ToString(CultureInfo.InvariantCulture)
 
             'NOW UPDATE THE CUMULATIVE TOTAL HOURS
             ResultRows(0)("Calc_Total_BHours") = CDec(TEHours)
-            UpdStr = UpdStr & ",Calc_Total_BHours=" & CDec(TEHours)
+            UpdStr = UpdStr & ",Calc_Total_BHours=" & CDec(TEHours).ToString(CultureInfo.InvariantCulture)
             ResultRows(0)("Calc_Total_AHours") = CDec(AHours)
-            UpdStr = UpdStr & ",Calc_Total_AHours=" & CDec(AHours)
+            UpdStr = UpdStr & ",Calc_Total_AHours=" & CDec(AHours).ToString(CultureInfo.InvariantCulture)
 
             'NEED TO DO ANOTHER QUERY THAT WILL GET THE SUM OF ALL TIMEENTRY.TEBillRate*(1+(TEHours/100)) (LABOR WO THE EXTRA) WHERE TEBILL = YES
             SQL = "SELECT Sum(([TEBillRate]*(1+((TETax1+TETax2+TETax3)/100)))*[TEHours]) AS qResult "
@@ -135,7 +136,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
 
             'UPDATE THE TABLE AGAIN
             ResultRows(0)("calc_TotalLaborBillAmtWOExtra") = CDec(TEBill)
-            UpdStr = UpdStr & ",calc_TotalLaborBillAmtWOExtra=" & CDec(TEBill)
+            UpdStr = UpdStr & ",calc_TotalLaborBillAmtWOExtra=" & CDec(TEBill).ToString(CultureInfo.InvariantCulture)
 
             SQL = "SELECT Sum(([TEBillRate]*(1+((TETax1+TETax2+TETax3)/100)))*[TEHours]) AS qResult "
             SQL = SQL & "From timeentry "
@@ -147,7 +148,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
                 ExtraTEBill = myCmd.ExecuteScalar()
             End If
             ResultRows(0)("calc_TotalExtraLaborBillAmt") = CDec(ExtraTEBill)
-            UpdStr = UpdStr & ",calc_TotalExtraLaborBillAmt=" & CDec(ExtraTEBill)
+            UpdStr = UpdStr & ",calc_TotalExtraLaborBillAmt=" & CDec(ExtraTEBill).ToString(CultureInfo.InvariantCulture)
 
             '*************EXPENSE DATA COSTING
             '********************************************************************************************************************
@@ -165,7 +166,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
                 ExpCost = myCmd.ExecuteScalar()
             End If
             ResultRows(0)("calc_TotNonReimbExpCost") = CDec(ExpCost)
-            UpdStr = UpdStr & ",calc_TotNonReimbExpCost=" & CDec(ExpCost)
+            UpdStr = UpdStr & ",calc_TotNonReimbExpCost=" & CDec(ExpCost).ToString(CultureInfo.InvariantCulture)
 
             SQL = "SELECT Sum(ELCost*ELUnits) AS qResult "
             SQL = SQL & "From ExpenseLog "
@@ -177,7 +178,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
                 ExtraExpCost = myCmd.ExecuteScalar()
             End If
             ResultRows(0)("calc_TotReimbExpCost") = CDec(ExtraExpCost)
-            UpdStr = UpdStr & ",calc_TotReimbExpCost=" & CDec(ExtraExpCost)
+            UpdStr = UpdStr & ",calc_TotReimbExpCost=" & CDec(ExtraExpCost).ToString(CultureInfo.InvariantCulture)
 
 
             'CALC Total Expense Cost Reimbursable
@@ -193,7 +194,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             End If
 
             ResultRows(0)("calc_TotalExpBillAmt") = CDec(ExpBill)
-            UpdStr = UpdStr & ",calc_TotalExpBillAmt=" & CDec(ExpBill)
+            UpdStr = UpdStr & ",calc_TotalExpBillAmt=" & CDec(ExpBill).ToString(CultureInfo.InvariantCulture)
 
             '**********************************************************************
             'END EXPENSE DATA CALC
@@ -237,9 +238,9 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             lblBillAmt.Text = FormatCurrency(CDec(TotalInvoiceNetAmount), Session("Decimal_Places"))
             'UPDATE THE TABLE AGAIN
             ResultRows(0)("calc_TotalAmtBilled") = CDec(TotalAmtBilled)
-            UpdStr = UpdStr & ",calc_TotalAmtBilled=" & CDec(TotalAmtBilled)
+            UpdStr = UpdStr & ",calc_TotalAmtBilled=" & CDec(TotalAmtBilled).ToString(CultureInfo.InvariantCulture)
             ResultRows(0)("calc_TotalAmtPaid") = CDec(TotalAmtPaid)
-            UpdStr = UpdStr & ",calc_TotalAmtPaid=" & CDec(TotalAmtPaid)
+            UpdStr = UpdStr & ",calc_TotalAmtPaid=" & CDec(TotalAmtPaid).ToString(CultureInfo.InvariantCulture)
             '*************RETAINER PAID
             '*****************************************************************************************************************
 
@@ -252,7 +253,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
                 RetainerPaid = myCmd.ExecuteScalar()
             End If
             ResultRows(0)("calc_RetainerPaid") = CDec(RetainerPaid)
-            UpdStr = UpdStr & ",calc_RetainerPaid=" & CDec(RetainerPaid)
+            UpdStr = UpdStr & ",calc_RetainerPaid=" & CDec(RetainerPaid).ToString(CultureInfo.InvariantCulture)
 
             'Calculate RetainerUsed
             SQL = "SELECT Sum(TransactionTable.PRA) AS RetAmtApplied "
@@ -276,7 +277,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             ' SELECT on the full project set
             SQL = SQL & ")AND ((Payment.PayMethod)='A') "
             SQL = SQL & "AND ((TransactionTable.InvRetainerAmtApplied)<>0)) "
-            SQL = SQL & "GROUP BY TransactionTable.ProjectID;"
+            SQL = SQL & ";"
 
             myCmd.CommandText = SQL
             If Not IsDBNull(myCmd.ExecuteScalar()) Then
@@ -330,27 +331,27 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             '================================================================
             TotalLaborCost = TECost + ExtraTECost
             ResultRows(0)("calc_TotalLaborCostAmt") = CDec(TotalLaborCost)
-            UpdStr = UpdStr & ",calc_TotalLaborCostAmt=" & CDec(TotalLaborCost)
+            UpdStr = UpdStr & ",calc_TotalLaborCostAmt=" & CDec(TotalLaborCost).ToString(CultureInfo.InvariantCulture)
 
             'Expense Costs - Reimbursable + Non Reimbursable
             TotalExpCost = ExpCost + ExtraExpCost
             ResultRows(0)("calc_TotalExpCostAmt") = CDec(TotalExpCost)
-            UpdStr = UpdStr & ",calc_TotalExpCostAmt=" & CDec(TotalExpCost)
+            UpdStr = UpdStr & ",calc_TotalExpCostAmt=" & CDec(TotalExpCost).ToString(CultureInfo.InvariantCulture)
 
             'Project Cost - Total Labor Cost + Total Expense Cost = Total Project Cost
             TotalCost = TotalLaborCost + TotalExpCost
             ResultRows(0)("ProjectCost") = CDec(TotalCost)
-            UpdStr = UpdStr & ",ProjectCost=" & CDec(TotalCost)
+            UpdStr = UpdStr & ",ProjectCost=" & CDec(TotalCost).ToString(CultureInfo.InvariantCulture)
 
             'calc_TotalLaborBillAmt 
             TotalLaborBill = ExtraTEBill + TEBill 'SUM of the Billed Labor and Extra Billed Labor Parts
             ResultRows(0)("calc_TotalLaborBillAmt") = CDec(TotalLaborBill)
-            UpdStr = UpdStr & ",calc_TotalLaborBillAmt=" & CDec(TotalLaborBill)
+            UpdStr = UpdStr & ",calc_TotalLaborBillAmt=" & CDec(TotalLaborBill).ToString(CultureInfo.InvariantCulture)
 
             'Project Total Billable (Earned Value) - Total Billable Labor + Total Billable Expenses - Total Project Billable Amt
             TotalAmtBillable = TotalLaborBill + ExpBill
             ResultRows(0)("calc_TotalAmtBillable") = CDec(TotalAmtBillable)
-            UpdStr = UpdStr & ",calc_TotalAmtBillable=" & CDec(TotalAmtBillable)
+            UpdStr = UpdStr & ",calc_TotalAmtBillable=" & CDec(TotalAmtBillable).ToString(CultureInfo.InvariantCulture)
 
 
             'Update the Total Amount Billable Display
@@ -581,7 +582,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             SQL = SQL & "AND ((TimeEntry.TEXtraWork)<>-1)) AND (TimeEntry.TEBill=-1);"
 
 
-            Dim TimeTotalToBeBilled As Decimal = CDec(gf_ExecuteQueryScalar(SQL, Session("cnGlobal"), True))
+            Dim TimeTotalToBeBilled As Decimal = CDec(gf_ExecuteQueryScalar(SQL, Session("cnGlobal"), "0"))
             lblServicesUnBilled.Text = FormatCurrency(TimeTotalToBeBilled, Session("Decimal_Places"), vbTrue, vbTrue, vbTrue)
 
             'Ext Services unbilled
@@ -592,7 +593,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             SQL = SQL & "AND ((TimeEntry.TEXtraWork)=-1)) AND (TimeEntry.TEBill=-1);"
 
 
-            Dim TimeTotalExtraToBeBilled As Decimal = CDec(gf_ExecuteQueryScalar(SQL, Session("cnGlobal"), True))
+            Dim TimeTotalExtraToBeBilled As Decimal = CDec(gf_ExecuteQueryScalar(SQL, Session("cnGlobal"), "0"))
             lblExtraServicesUnBilled.Text = FormatCurrency(TimeTotalExtraToBeBilled, Session("Decimal_Places"), vbTrue, vbTrue, vbTrue)
 
 
@@ -607,7 +608,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             SQL = SQL & "AND (ELBillable = -1) "
             SQL = SQL & "AND (ELXtra <> -1);"
 
-            Dim UNBilledNONExtraExp As Decimal = CDec(gf_ExecuteQueryScalar(SQL, Session("cnGlobal"), True))
+            Dim UNBilledNONExtraExp As Decimal = CDec(gf_ExecuteQueryScalar(SQL, Session("cnGlobal"), "0"))
             lblExpUnBilled.Text = FormatCurrency(UNBilledNONExtraExp, Session("Decimal_Places"), vbTrue, vbTrue, vbTrue)
 
             SQL = "SELECT Sum(ELChgAmt) AS qResult "
@@ -617,7 +618,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             SQL = SQL & "AND (ELBillable = -1) "
             SQL = SQL & "AND (ELXtra = -1);"
 
-            Dim UNBilledExtraExp As Decimal = CDec(gf_ExecuteQueryScalar(SQL, Session("cnGlobal"), True))
+            Dim UNBilledExtraExp As Decimal = CDec(gf_ExecuteQueryScalar(SQL, Session("cnGlobal"), "0"))
             lblExtraExpUnBilled.Text = FormatCurrency(UNBilledExtraExp, Session("Decimal_Places"), vbTrue, vbTrue, vbTrue)
             lblTotalExpUnBilled.Text = FormatCurrency(UNBilledNONExtraExp + UNBilledExtraExp, Session("Decimal_Places"), vbTrue, vbTrue, vbTrue)
 
@@ -630,7 +631,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
                 SQL = "SELECT SUM(CASE WHEN DataTbl='TE' THEN TEHours*TEBillRate ELSE  TEHours*TECostRate END) "
             End If
             SQL = SQL & "FROM TimeExpense WHERE ProjectID= '" & vProjectIDSql & "' AND TExtraWork=0;"
-            vTotalSpent = gf_ExecuteQueryScalar(SQL, Session("cnGlobal"), True)
+            vTotalSpent = gf_ExecuteQueryScalar(SQL, Session("cnGlobal"), "0")
             txtTotalSpent.Text = FormatCurrency(vTotalSpent, gs_DecimalPlacesForAmounts, vbTrue, vbTrue, vbTrue)
 
             UpdStr = UpdStr & " WHERE ProjectID='" & vProjectIDSql & "';"
@@ -638,6 +639,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
 
 
         Catch ex As Exception
+            Throw
         Finally
             vProjectIDCleaned = Nothing
             SQL = Nothing
