@@ -62,7 +62,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             Return (sb.ToString())
 
         Catch ex As Exception
-            Return (sb.ToString() = "")
+            Throw
         Finally
             If Reader IsNot Nothing Then
                 If Not Reader.IsClosed Then Reader.Close()
@@ -108,6 +108,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
 
     Private Sub fp_RefreshComparisonTotals()
         Dim lnTemp As Integer
+        Dim lsPrevComparisonType As String = lblComparisonType.Text
         Try
             ' Any text other than a budget comparison, including empty, becomes a contract
             ' comparison.
@@ -121,7 +122,8 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             lblComparisonType.Text = lblComparisonType.Text & " " & "COMPARISON"
             Me.fp_OverviewComparionChart(True)
         Catch ex As Exception
-
+            lblComparisonType.Text = lsPrevComparisonType
+            Throw
         End Try
     End Sub
 
