@@ -14,8 +14,8 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
     ''' </summary>
     Private Sub fp_OverviewComparionChart(ByRef pIsToggle As Boolean)
         Dim mIsBudgeted As Boolean
-        ' Any exception ends the method here with no message. Labels and charts set before the
-        ' failure stay as they are.
+        ' Any exception ends the method here and is written to the trace log. Labels and charts
+        ' set before the failure stay as they are.
         Try
 
             Dim mDT As Data.DataTable
@@ -487,7 +487,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             End If
 
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError("fp_OverviewComparionChart failed: " & ex.ToString())
         End Try
 
     End Sub
