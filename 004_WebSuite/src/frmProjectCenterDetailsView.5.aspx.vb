@@ -147,7 +147,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
                 cht_TimeLine.Visible = False
             End If
         Catch ex As Exception
-
+            cht_TimeLine.Visible = False
         End Try
     End Sub
 
@@ -259,14 +259,14 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             ' is silent, and any other text is shown as an alert.
             If msg <> "" Then
                 If msg <> "False" Then
-                    Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> alert('" + msg + "' ); </script>")
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> alert('" + System.Web.HttpUtility.JavaScriptStringEncode(msg) + "' ); </script>")
                 End If
             Else
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "MyWin", "<script language=Javascript> var RptWnd=window.open('../ReportCenter/Report_View.aspx','" + sWindowName + "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
             End If
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> alert('" + System.Web.HttpUtility.JavaScriptStringEncode(ex.Message) + "' ); </script>")
         Finally
         End Try
     End Sub
@@ -299,7 +299,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
                     fs_Where &= pProjectIDField & "='" & Replace(aSubProjects(i), "'", "''") & "' OR "
                 Next
                 ' The root project is always in the list, so at least one " OR " exists to remove.
-                fs_Where = fs_Where.Remove(fs_Where.LastIndexOf(" OR "))
+                fs_Where = "(" & fs_Where.Remove(fs_Where.LastIndexOf(" OR ")) & ")"
             Else
                 fs_Where &= pProjectIDField & "='" & Replace(hdnprojid.Value.Trim, "'", "''") & "'"
             End If
