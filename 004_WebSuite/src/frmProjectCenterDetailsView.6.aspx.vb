@@ -34,9 +34,9 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
             Sqlstr = "SELECT COUNT(*) FROM PROJECT WHERE Project.ParentProjectID='" & Replace(hdnprojid.Value, "'", "''") & "'"
             Count = mdlGProc.gf_ExecuteQueryScalar(Sqlstr, CType(Session("cnGlobal"), OleDb.OleDbConnection))
             If Integer.Parse(Count) > 0 Then
-                sFormula = "({Project.ParentProjectID} >= '" & hdnprojid.Value & "' AND {Project.ParentProjectID} <= '" & hdnprojid.Value & "')"
+                sFormula = "({Project.ParentProjectID} >= '" & Replace(hdnprojid.Value, "'", "''") & "' AND {Project.ParentProjectID} <= '" & Replace(hdnprojid.Value, "'", "''") & "')"
             Else
-                sFormula = "({Project.ProjectID} >= '" & hdnprojid.Value & "' AND {Project.ProjectID} <= '" & hdnprojid.Value & "')"
+                sFormula = "({Project.ProjectID} >= '" & Replace(hdnprojid.Value, "'", "''") & "' AND {Project.ProjectID} <= '" & Replace(hdnprojid.Value, "'", "''") & "')"
 
             End If
 
@@ -69,7 +69,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
 
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "MyWin", "<script language=Javascript> var RptWnd=window.open('../ReportCenter/Report_View.aspx','" & strnewTitle & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
             ElseIf strerr <> "False" Then
-                Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> alert('" & strerr & "' ); </script>")
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> alert('" & HttpUtility.JavaScriptStringEncode(strerr) & "' ); </script>")
                 Exit Sub
             Else
                 Exit Sub
@@ -78,6 +78,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
 
 
         Catch ex As System.Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(Employee_EmployeeView), "Alert Message", "<script language=Javascript> alert('" & HttpUtility.JavaScriptStringEncode(ex.Message) & "' ); </script>")
             Exit Sub
         Finally
 
@@ -113,7 +114,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
                 Call mdlGProc.WriteToEventLogFile(HttpContext.Current.Session.Item("gs_UserID").ToString, "Projectcenter", "Updated projectmemo", Trim(projID) + " ")
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
