@@ -72,6 +72,8 @@ Partial Class ProjectCenter_frmProjectCenterListView
             lscommand.Dispose()
             lscommand = Nothing
         Catch ex As Exception
+            If lscommand IsNot Nothing Then lscommand.Dispose()
+            Throw
         End Try
 
         gridProject.VirtualItemCount = li_Count
@@ -127,7 +129,7 @@ Partial Class ProjectCenter_frmProjectCenterListView
         ElseIf Session("gs_UserID").ToUpper <> "SUPERVISOR" Then
             If Session("giProject_SkipEmployeeControl") = False Then
                 If Session("AllowReadUpdateDeleteAll_Proj") = False Then
-                    lspercom += "WHERE project.EmployeeID  ='" & fp_SqlLiteralText(Session("gs_UserID")) & " '"
+                    lspercom += "WHERE project.EmployeeID  ='" & fp_SqlLiteralText(Session("gs_UserID")) & "'"
                 End If
             Else
                 lspercom += IIf(lspercom.Contains("WHERE"), " AND project.EmployeeID ='" & fp_SqlLiteralText(Session("gs_UserID")) & "'", " WHERE project.EmployeeID ='" & fp_SqlLiteralText(Session("gs_UserID")) & "'")
@@ -141,7 +143,11 @@ Partial Class ProjectCenter_frmProjectCenterListView
             lsSQL = " ORDER BY Project.LastUpdated DESC"
         End If
         Session("pfs_sSQL") = lspercom & lsSQL & ";"
-        fs_GridWhereClause = lspercom.Substring(lspercom.LastIndexOf("WHERE"))
+        If lspercom.Contains("WHERE") Then
+            fs_GridWhereClause = lspercom.Substring(lspercom.LastIndexOf("WHERE"))
+        Else
+            fs_GridWhereClause = ""
+        End If
         If fs_GridWhereClause.Contains("ORDER BY") Then
             fs_GridWhereClause = fs_GridWhereClause.Remove(fs_GridWhereClause.LastIndexOf("ORDER BY"))
             Session(" fs_GridWhereClause") = fs_GridWhereClause
@@ -185,7 +191,8 @@ Partial Class ProjectCenter_frmProjectCenterListView
             End If
 
         Catch ex As Exception
-            Exit Try
+            WriteToEventLogFile(Session("gs_UserID").ToString(), "Projectcenter", "Update percentcomplete error", ex.Message)
+            Return False
         Finally
             lscommand = Nothing
             lsSQL = Nothing
@@ -208,7 +215,7 @@ Partial Class ProjectCenter_frmProjectCenterListView
             gridProject.PageSize = ddRows.SelectedValue
             BindGrid(gridProject, pDataTable)
             'Now we have to add the projectID to the temporary table so that the right-click menu events can reference it
-            fp_CopyProjectIDToTempTable(dt)
+            fp_CopyProjectIDToTempTable(pDataTable)
             If Not pSkipRowIndexing _
                 AndAlso Request.Params("rowIndex") <> "" Then
                 ViewState("rowIndex") = Request.Params("rowIndex")
@@ -219,7 +226,11 @@ Partial Class ProjectCenter_frmProjectCenterListView
                 End If
             End If
         End If
-        fs_GridWhereClause = Session("pfs_sSQL").Substring(Session("pfs_sSQL").LastIndexOf("WHERE"))
+        If Session("pfs_sSQL").Contains("WHERE") Then
+            fs_GridWhereClause = Session("pfs_sSQL").Substring(Session("pfs_sSQL").LastIndexOf("WHERE"))
+        Else
+            fs_GridWhereClause = ""
+        End If
         If fs_GridWhereClause.Contains("ORDER BY") Then
             fs_GridWhereClause = fs_GridWhereClause.Remove(fs_GridWhereClause.LastIndexOf("ORDER BY"))
             Session(" fs_GridWhereClause") = fs_GridWhereClause
