@@ -78,6 +78,9 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
             cmd = Nothing
 
         Catch ex As Exception
+            Alert.Show("Your search could not be completed. Please try again.", "alert")
+        Finally
+            If cmd IsNot Nothing Then cmd.Dispose()
         End Try
 
     End Sub
