@@ -256,14 +256,14 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
                     childCount = gf_ExecuteQueryScalar("SELECT Count(ProjectID) FROM Project WHERE ParentProjectID = '" & Replace(Trim(grdObj.Items(index).Cells(2).Text), "'", "''") & "' AND ProjectIsPhase = -1;", Session("cnGlobal"))
                     If CInt(childCount) > 0 Then
                         DirectCast(grdObj.Items(index).FindControl("ImageP"), ImageButton).ImageUrl = "~/images/treeLineImages/tplus.gif"
-                        If (DirectCast(gridProject.Items(index).FindControl("projGridChild1"), DataGrid)).Items.Count > 0 Then
+                        If index < gridProject.Items.Count AndAlso index < (DirectCast(gridProject.Items(index).FindControl("projGridChild1"), DataGrid)).Items.Count Then
                             DirectCast(DirectCast(DirectCast(gridProject.Items(index).FindControl("projGridChild1"), DataGrid).Items(index).FindControl("projGridChild2"), DataGrid), DataGrid).Visible = False
                         End If
                         If DirectCast(grdObj.Items(index).FindControl("ImageP"), ImageButton).ImageUrl = "~/images/treeLineImages/tminus.gif" Or DirectCast(grdObj.Items(index).FindControl("ImageP"), ImageButton).ImageUrl = "~/images/treeLineImages/tplus.gif" Then
                             DirectCast(grdObj.Items(index).FindControl("ImageP"), ImageButton).Enabled = True
                         End If
                         If DirectCast(grdObj.Items(index).FindControl("ImageP"), ImageButton).ImageUrl = "~/images/treeLineImages/tplus.gif" Then
-                            If (DirectCast(gridProject.Items(index).FindControl("projGridChild1"), DataGrid)).Items.Count > 0 Then
+                            If index < gridProject.Items.Count AndAlso index < (DirectCast(gridProject.Items(index).FindControl("projGridChild1"), DataGrid)).Items.Count Then
                                 DirectCast(DirectCast(DirectCast(gridProject.Items(index).FindControl("projGridChild1"), DataGrid).Items(index).FindControl("projGridChild2"), DataGrid), DataGrid).Visible = False
                             End If
                         End If
