@@ -170,7 +170,13 @@ Partial Class ProjectCenter_frmProjectCenterListView
                 End If
 
             End If
-        Catch ex As Exception
+        Catch ex As Exception When Not TypeOf ex Is System.Threading.ThreadAbortException
+            Session("AllowToUse_ProjCenter") = False
+            Session("AllowUpdate_ProjCenter") = False
+            Session("AllowUpdate_FilterManagers") = False
+            Me.MaintainScrollPositionOnPostBack = False
+            Response.Write(gs_SecurityPermissionMessage)
+            Response.End()
         End Try
     End Sub
 
@@ -213,6 +219,7 @@ Partial Class ProjectCenter_frmProjectCenterListView
             Me.postback.Value = 1
 
         Catch
+            ClientScript.RegisterStartupScript(Me.GetType(), "ToDoSortError", "alert('Unable to load the to-do list.');", True)
         End Try
     End Sub
 
@@ -260,6 +267,7 @@ Partial Class ProjectCenter_frmProjectCenterListView
 
             End If
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Me.GetType(), "MessageGridError", "alert('Unable to load messages.');", True)
         Finally
             TempDt.Dispose()
         End Try
@@ -311,7 +319,7 @@ Partial Class ProjectCenter_frmProjectCenterListView
         Try
             gridMessage.CurrentPageIndex = e.NewPageIndex
 
-            fp_BindGrid(e.NewPageIndex)
+            fp_BindGrid(e.NewPageIndex, 15, If(Session("LastSortField_Msg") Is Nothing, " ORDER BY MessageDate DESC;", " ORDER BY " & Session("LastSortField_Msg") & " " & Session("LastSortOrder_Msg")))
 
             gridMessage.SelectedIndex = -1
 
