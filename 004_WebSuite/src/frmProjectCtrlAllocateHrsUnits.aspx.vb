@@ -355,7 +355,7 @@ Public Class ProjectCenter_frmprojCenterAllocateHrsUnits
         btnSave.Enabled = True
         lnkSave.Enabled = True
         If Not Session("gs_UserID").ToUpper = "SUPERVISOR" Then
-            objDT.CurrentProjectID = Session("gs_UserID").ToString
+            objDT.CurrentProjectID = Session("ProjIdSelecte").ToString.Trim
             objDT.CurrentUserLoggedIn = Session("gs_UserID").ToString
             If Not Session("gs_UserID").ToUpper = "SUPERVISOR" Then
                 If Session("Allocate_EmployeeControl") = "False" Then
@@ -475,15 +475,15 @@ Public Class ProjectCenter_frmprojCenterAllocateHrsUnits
                 imgLstExp.Attributes.Add("OnClick", "javascript: var win1=window.open('../TimeExpense/frmList.aspx?txtBx=4&ReqObj=&reqtextbxName=txtExpense&CRul=False&flts=False&FromPC=True&FromPC=True&cEID=" & Session("gs_UserID") & "' + '&PC='+returnPCVal(),'List_Form','status=1,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');win1.focus();return false;")
                 imgList.Attributes.Add("OnClick", "javascript: var win1=window.open('../TimeExpense/frmList.aspx?txtBx=25&ReqObj=1&reqtextbxName=txtProject&CRul=False&flts=False&FromPC=True&cEID=" & Session("gs_UserID") & "' ,'List_Form','status=1,top=20,left=70,toolbar=0,width=530,height=620,scrollbars=1,resizable=0');win1.focus();document.getElementById('hdn_doPostBackProject').value=1;")
             End If
-            If gridEmpControlData.SelectedIndex <> -1 Then
+        End If
+        If gridEmpControlData.SelectedIndex <> -1 Then
 
                 lnkDelete.Attributes.Add("onclick", "javascript:return confirm('Are you sure you want to delete the selected record?');")
                 cmddelete.Attributes.Add("onclick", "javascript:return confirm('Are you sure you want to delete the selected record?');")
 
-            Else
-                lnkDelete.Attributes.Remove("onclick")
-                cmddelete.Attributes.Remove("onclick")
-            End If
+        Else
+            lnkDelete.Attributes.Remove("onclick")
+            cmddelete.Attributes.Remove("onclick")
         End If
     End Sub
 #Region " btnUpdate Click handler "
@@ -628,7 +628,7 @@ Public Class ProjectCenter_frmprojCenterAllocateHrsUnits
             txtActivity.Text = String.Empty
             txtEmployee.Text = String.Empty
             txtControlUnits.Text = String.Empty
-            txtControlUnits.Text = String.Empty
+            txtControlHours.Text = String.Empty
             If Me.ViewState("AllowAddNew") = True Then
                 btnSave.Enabled = True
                 lnkSave.Enabled = True
