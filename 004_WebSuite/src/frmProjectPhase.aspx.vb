@@ -176,9 +176,9 @@ Partial Public Class Project_frmProjectPhase
                 txtProjName.Text = txtProjectID.Text.Trim()
             End If
 
-            ' Level 4 means the entered project already has three ancestors above it. Phases can
+            ' Level 4 means the parent project already has three ancestors above it. Phases can
             ' be added only under levels 1 to 3.
-            If fp_GetLevelOfProjct(txtProjectID.Text.Trim()) = 4 Then
+            If fp_GetLevelOfProjct(drProjectPhase("ProjectID").ToString.Trim()) = 4 Then
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Project_frmProjectPhase), "Alert Message", "<script language=Javascript> alert('Phase creation for this level is not allowed.'); </script>")
                 Exit Sub
             End If
@@ -331,6 +331,7 @@ Partial Public Class Project_frmProjectPhase
                 End If
 
             Catch ex As Exception
+                Page.ClientScript.RegisterClientScriptBlock(GetType(Project_frmProjectPhase), "Alert Message", "<script language=Javascript> alert('The phase could not be saved.'); </script>")
             End Try
         End If
     End Sub
