@@ -58,7 +58,7 @@ Partial Class Project_frmSkipEmployeeControlFor
                     Else
                         Dim Ar() As String
                         Ar = (CType(ctrNext, CheckBox).SkinID.ToString.Split((","))) 'This is how Group ID and Lite ID are saved
-                        If Session("ProjIdSelecte") <> "" Or Session("ProjIdSelecte") IsNot Nothing Then
+                        If Session("ProjIdSelecte") IsNot Nothing AndAlso Session("ProjIdSelecte") <> "" Then
                             If Not obj.fp_SetSpecificSecurity(CType(Session.Item("cnGlobal"), OleDb.OleDbConnection), Ar(0), Ar(1), CShort(If(CType(ctrNext, CheckBox).Checked = True, 0, 1)), Session("ProjIdSelecte").ToString) Then
                                 ErrFound = True
                             End If
@@ -91,7 +91,7 @@ Partial Class Project_frmSkipEmployeeControlFor
                         Dim Ar() As String
                         Ar = (CType(ctrNext, CheckBox).SkinID.ToString.Split((","))) 'This is how Group ID and Lite ID are saved
 
-                        If Session("ProjIdSelecte") <> "" Or Session("ProjIdSelecte") IsNot Nothing Then
+                        If Session("ProjIdSelecte") IsNot Nothing AndAlso Session("ProjIdSelecte") <> "" Then
                             If obj.fp_GetSpecificSecurity(CType(Session.Item("cnGlobal"), OleDb.OleDbConnection), Ar(0), Ar(1), 1, Session("ProjIdSelecte").ToString) Then
                                 CType(ctrNext, CheckBox).Checked = True
                             Else
@@ -103,6 +103,9 @@ Partial Class Project_frmSkipEmployeeControlFor
 
             Next
         Catch ex As Exception
+            Alert.Show("The settings could not be loaded.", "alert")
+            cmdSave.Enabled = False
+            lnkSave.Enabled = False
         End Try
 
 
@@ -219,7 +222,14 @@ Partial Class Project_frmSkipEmployeeControlFor
             End If
 
         Catch ex As Exception
-
+            Session.Item("AllowRead_Sec") = False
+            Session.Item("AllowUpdate_Sec") = False
+            Session.Item("AllowForSelfOnly_Sec") = True
+            If Not TypeOf ex Is System.Threading.ThreadAbortException Then
+                Me.MaintainScrollPositionOnPostBack = False
+                Response.Write(mdlGProc.gs_SecurityPermissionMessage)
+                Response.End()
+            End If
         End Try
 
     End Sub
