@@ -63,6 +63,7 @@ Partial Public Class frmVendorBills
                 ' rates. With any other value a zero rate is kept. A null rate always falls back.
                 allowzeroRates = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "GENERAL_ALLOW_ZERO_RATES_IN_SFS", "0", False, "")
 
+                Try
                 While objRdr.Read = True
 
                     If IsDBNull(objRdr("FSBillRate")) Then
@@ -90,6 +91,9 @@ Partial Public Class frmVendorBills
                     pClassification = objRdr("Classification") & ""
                     Return True
                 End While
+                Finally
+                    objRdr.Close()
+                End Try
             End If
             'Replace starts
             '@ If No fsid associated with project then
@@ -102,26 +106,34 @@ Partial Public Class frmVendorBills
             ' With ACRateSwitch set, rates come from the activity; otherwise they come from the
             ' vendor's own record. If several rows come back, the last one read wins. If none come
             ' back, billRate and CostRate keep the caller's values.
-            strSql = "select ACRateSwitch from project where ProjectID='" & Replace(txtProj.Text.Trim(), "'", "''") & "'"
+            strSql = "select ACRateSwitch from project where ProjectID='" & Replace(sProjectID, "'", "''") & "'"
             objID = gf_ExecuteQueryScalar(strSql, Session("cnGlobal"))
             If (objID <> "") And (CBool(objID)) Then
                 strSql = "Select AC_CostRate, AC_BillRate from Activity where ActivityID='" & Replace(ActivityId, "'", "''") & "'"
                 objCmd = New OleDbCommand(strSql, Session("cnGlobal"))
                 objDR = objCmd.ExecuteReader
-                While objDR.Read = True
-                    billRate = CDbl(objDR("AC_BillRate"))
-                    CostRate = CDbl(objDR("AC_CostRate"))
-                End While
+                Try
+                    While objDR.Read = True
+                        billRate = CDbl(objDR("AC_BillRate"))
+                        CostRate = CDbl(objDR("AC_CostRate"))
+                    End While
+                Finally
+                    objDR.Close()
+                End Try
             Else
                 ' Only rows with IsSub = -1 are matched, keyed by the vendor ID on the page.
                 strSql = "Select EmpCostRate, EmpBillRate from Employee where IsSub=-1 and EmployeeID='" & Replace(txtVendorID.Text.Trim, "'", "''") & "'"
 
                 objCmd = New OleDbCommand(strSql, Session("cnGlobal"))
                 objDR = objCmd.ExecuteReader
-                While objDR.Read = True
-                    billRate = CDbl(objDR("EmpBillRate"))
-                    CostRate = CDbl(objDR("EmpCostRate"))
-                End While
+                Try
+                    While objDR.Read = True
+                        billRate = CDbl(objDR("EmpBillRate"))
+                        CostRate = CDbl(objDR("EmpCostRate"))
+                    End While
+                Finally
+                    objDR.Close()
+                End Try
             End If
             'Replace ends
             Return False
@@ -147,32 +159,40 @@ Partial Public Class frmVendorBills
         Dim objID As Object
         Dim sSQL As String
 
-        sSQL = "select ACRateSwitch from project where ProjectID='" & Replace(txtProj.Text.Trim(), "'", "''") & "'"
+        sSQL = "select ACRateSwitch from project where ProjectID='" & Replace(sProjectID, "'", "''") & "'"
         objID = gf_ExecuteQueryScalar(sSQL, Session("cnGlobal"))
         If (objID <> "") And (CBool(objID)) Then
             sSQL = "Select AC_CostRate, AC_BillRate from Activity where ActivityID='" & Replace(ActivityId, "'", "''") & "'"
             objCmd = New OleDbCommand(sSQL, Session("cnGlobal"))
             objDR = objCmd.ExecuteReader
-            While objDR.Read = True
-                If (pIsBillRate) Then
-                    pRate = CDbl(objDR("AC_BillRate"))
-                Else
-                    pRate = CDbl(objDR("AC_CostRate"))
-                End If
+            Try
+                While objDR.Read = True
+                    If (pIsBillRate) Then
+                        pRate = CDbl(objDR("AC_BillRate"))
+                    Else
+                        pRate = CDbl(objDR("AC_CostRate"))
+                    End If
 
-            End While
+                End While
+            Finally
+                objDR.Close()
+            End Try
         Else
             sSQL = "Select EmpCostRate, EmpBillRate from Employee where IsSub=-1 and EmployeeID='" & Replace(txtVendorID.Text.Trim, "'", "''") & "'"
             objCmd = New OleDbCommand(sSQL, Session("cnGlobal"))
             objDR = objCmd.ExecuteReader
-            While objDR.Read = True
-                If (pIsBillRate) Then
-                    pRate = CDbl(objDR("EmpBillRate"))
-                Else
-                    pRate = CDbl(objDR("EmpCostRate"))
-                End If
+            Try
+                While objDR.Read = True
+                    If (pIsBillRate) Then
+                        pRate = CDbl(objDR("EmpBillRate"))
+                    Else
+                        pRate = CDbl(objDR("EmpCostRate"))
+                    End If
 
-            End While
+                End While
+            Finally
+                objDR.Close()
+            End Try
         End If
     End Sub
 
@@ -220,6 +240,7 @@ Partial Public Class frmVendorBills
                 objCmdR = New OleDbCommand(sSQL, Session("cnGlobal"))
                 objRdr = objCmdR.ExecuteReader
 
+                Try
                 While objRdr.Read = True
                     billRate = CDbl(objRdr("Amount"))
                     CostRate = CDbl(objRdr("ExpCost"))
@@ -231,6 +252,9 @@ Partial Public Class frmVendorBills
                     pClassification = objRdr("Classification") & ""
                     Return True
                 End While
+                Finally
+                    objRdr.Close()
+                End Try
             End If
             'If No FSID associated with project then
             'Replace starts
@@ -241,6 +265,7 @@ Partial Public Class frmVendorBills
             objCmd = New OleDbCommand(sSQL, Session("cnGlobal"))
             objDR = objCmd.ExecuteReader
 
+            Try
             While objDR.Read = True
 
                 CostRate = CDbl(objDR("ExpCost"))
@@ -250,6 +275,9 @@ Partial Public Class frmVendorBills
                 tax3 = CDbl(IIf(IsDBNull(objDR("Tax3_Rate")), 0, objDR("Tax3_Rate")))
                 'Replace ends
             End While
+            Finally
+                objDR.Close()
+            End Try
             Return False
         Catch ex As Exception
 
