@@ -206,8 +206,11 @@ Partial Public Class frmVendorBills
                     'pLastInvNum has a string of integers at the end.
                     rightOperand = Left(WorkString, (LastReturnChar - 1))
                     LeftOperand = Right(WorkString, (Len(Trim(pLastInvNum)) - LastReturnChar + 1))
-                    LeftOperand = CStr(Val(LeftOperand))
-                    pLastInvNum = rightOperand & "{" & LeftOperand & "}"
+                    Dim liDigitCount As Integer = 0
+                    Do While liDigitCount < LeftOperand.Length AndAlso LeftOperand.Chars(liDigitCount) >= "0"c AndAlso LeftOperand.Chars(liDigitCount) <= "9"c
+                        liDigitCount += 1
+                    Loop
+                    pLastInvNum = rightOperand & "{" & CStr(Val(Left(LeftOperand, liDigitCount))) & "}" & Mid(LeftOperand, liDigitCount + 1)
                 End If
             End If
             pLastInvNum = Trim(pLastInvNum)
@@ -376,8 +379,8 @@ Partial Public Class frmVendorBills
             gridShowVendorBillsOnly.DataSource = Nothing
             ' Any error while loading is caught, and the grid keeps whatever was bound before.
             gridShowVendorBillsOnly.DataSource = gf_GetDataTable2(CType(Session("cnGlobal"), OleDbConnection), lsSql)
-            gridShowVendorBillsOnly.DataBind()
             gridShowVendorBillsOnly.CurrentPageIndex = PageNumber
+            gridShowVendorBillsOnly.DataBind()
             fp_BindSubmitImages()
 
         Catch ex As Exception
