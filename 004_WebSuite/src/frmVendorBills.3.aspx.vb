@@ -125,7 +125,27 @@ Partial Public Class frmVendorBills
                 End If
 
             End If
+        Catch ex As System.Threading.ThreadAbortException
+            Throw
         Catch ex As Exception
+            If Session("gb_SecurityOn") = True Then
+                Session("giVB_AllowRead") = False
+                Session("giVB_AllowUpdate") = False
+                Session("giVB_AllowAddNew") = False
+                Session("giVB_AllowDelete") = False
+                Session("giVB_AllowPrint") = False
+                Session("giVB_AllowImport") = False
+                Session("giVB_AllowSubmit") = False
+                Session("giVB_AllowApprove") = False
+                Session("giVB_AllowEditApproved") = False
+                Session("giVB_SkipEmployeeControl") = False
+                Session("giVB_AllowPConEC") = False
+                cmdTD.Enabled = False
+                lnkTD.Enabled = False
+                Me.MaintainScrollPositionOnPostBack = False
+                Response.Write(mdlGProc.gs_SecurityPermissionMessage)
+                Response.End()
+            End If
         End Try
 
     End Function
