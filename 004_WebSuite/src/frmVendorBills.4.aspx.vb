@@ -20,7 +20,7 @@ Partial Public Class frmVendorBills
             ' SQL Server yields NULL when + meets a NULL, so each optional column is wrapped in
             ' coalesce. The other branch uses &, which treats Null as empty.
             If UCase(Session("gs_DataProvider")) = "SQL" Then
-                ls_SQL = "SELECT EmployeeID + ' |. ' + coalesce(EmpLName,'') + ' |. '  + coalesce(EmpFName,'') + ' |. ' + coalesce(EmpMI,'') + ' |. ' +  coalesce(EmpTitle,'') + coalesce(EmpCompany,'')  as ID"
+                ls_SQL = "SELECT EmployeeID + ' |. ' + coalesce(EmpLName,'') + ' |. '  + coalesce(EmpFName,'') + ' |. ' + coalesce(EmpMI,'') + ' |. ' +  coalesce(EmpTitle,'') + ' |. ' + coalesce(EmpCompany,'')  as ID"
             Else
                 ls_SQL = "SELECT EmployeeID & "" |. "" & EmpLName & "" |. ""  & EmpFName & "" |. "" & EmpMI & "" |. "" &  EmpTitle  & "" |. "" &  EmpCompany as ID"
             End If
@@ -289,12 +289,13 @@ Partial Public Class frmVendorBills
         fp_CancelVB()
 
         fp_ClearControls()
-        ' Reloads whichever bill the query returns first as the current one.
-        txtBillNo.Text = gf_ExecuteQueryScalar("select top 1 BillNumber from VendorBill ", CType(Session("cnGlobal"), OleDbConnection)).ToString()
+        ' Reloads the bill with the lowest VendorBillID as the current one.
+        txtBillNo.Text = Convert.ToString(gf_ExecuteQueryScalar("select top 1 BillNumber from VendorBill ORDER BY VendorBillID ", CType(Session("cnGlobal"), OleDbConnection)))
         ' Kept in ViewState so the shown bill number survives postbacks.
         Me.ViewState("txtBillNo") = txtBillNo.Text()
-        ls_VBID = gf_ExecuteQueryScalar("select top 1 VendorBillID from VendorBill ", CType(Session("cnGlobal"), OleDbConnection))
-        fp_VBDetails(ls_VBID)
+        ls_VBID = gf_ExecuteQueryScalar("select top 1 VendorBillID from VendorBill ORDER BY VendorBillID ", CType(Session("cnGlobal"), OleDbConnection))
+        fp_GetVendorBillIDJetSql(ls_VBID)
+        fp_VBDetails(ViewState("VendorBillGuidID"))
         li_Index = ls_VBID
         fp_fillGrid(li_Index, 0)
         fp_GetVendorBillIDJetSql(li_Index)
@@ -405,7 +406,7 @@ Partial Public Class frmVendorBills
     End Sub
 
     ''' <summary>
-    ''' Unlike cmdNew_Click, this handler does not rebuild the pick lists or expense items.
+    ''' Like cmdNew_Click, this handler rebuilds the pick lists and expense items.
     ''' </summary>
     Protected Sub lnkNew_Click(sender As Object, e As System.EventArgs) Handles lnkNew.Click
         fp_ClearControls()
@@ -418,6 +419,8 @@ Partial Public Class frmVendorBills
         fp_isAddNewMode("E")
         cmdNew.Enabled = Session("giVB_AllowAddNew")
         lnkNew.Enabled = Session("giVB_AllowAddNew")
+        fp_FillList()
+        fp_FillActExpItems()
     End Sub
 
 
