@@ -287,12 +287,12 @@ Partial Public Class frmVendorBills
             sExp = "Units*Cost"
             dc = New DataColumn("Amount", System.Type.GetType("System.Double"), sExp)
             dtb.Columns.Add(dc)
+            dtbCount.Columns.Add(New DataColumn("Amount", System.Type.GetType("System.Double"), sExp))
 
             'Sum of Amount
-            For i = 0 To dtb.Rows.Count - 1
-                ' Only the rows of the loaded page are summed, so the total reflects at most 10
-                ' lines.
-                Session("VBTotAmt") = Session("VBTotAmt") + dtb.Rows(i).Item("Amount")
+            For i = 0 To dtbCount.Rows.Count - 1
+                ' The rows of every page are summed, so the total covers all lines of the bill.
+                Session("VBTotAmt") = Session("VBTotAmt") + dtbCount.Rows(i).Item("Amount")
             Next
 
             ' The "C" format uses the currency of the current culture.
