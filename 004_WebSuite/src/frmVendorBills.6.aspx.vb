@@ -152,9 +152,11 @@ Partial Public Class frmVendorBills
                     ldblELChgAmnt = ((ldblCost * ldblUnits) / ldblPayItemRate2) * ldblMarkup
                     lbleftISExemptedTax = True
                 Else
-                    ldblTax1_Rate = ldblTax1
-                    ldblTax2_Rate = ldblTax2
-                    ldblTax3_Rate = ldblTax3
+                    If (lblnEFSActive) Then
+                        ldblTax1_Rate = ldblTax1
+                        ldblTax2_Rate = ldblTax2
+                        ldblTax3_Rate = ldblTax3
+                    End If
                     ldblTotalTax = ldblTax1_Rate + ldblTax2_Rate + ldblTax3_Rate
                     ldblTotalTax = 1 + (ldblTotalTax / 100)
                     ldblELChgAmnt = ((ldblCost * ldblUnits) / ldblPayItemRate2) * ldblMarkup * ldblTotalTax
@@ -183,6 +185,7 @@ Partial Public Class frmVendorBills
                     lstrExpId = gridVendorBills.SelectedItem.Cells(4).Text.Trim.Substring(0, gridVendorBills.SelectedItem.Cells(4).Text.Trim.IndexOf("|.")).Trim
 
                     strSQL += "ELBillable = " & IIf(chkBillable.Checked, -1, 0) & ", "
+                    strSQL = strSQL & "ELDate = " & ls_VBdate & ", "
                     strSQL = strSQL & "ELUnits = '" & mdlGProc.gf_ConvertNumToUSDecimal(mdlGProc.gf_CleanString(txtUnits.Text)) & "', "
                     strSQL += "isSub ='-1',"
                     strSQL += "VendorBillID = " & ViewState("VendorBillGuidID") & ", "
@@ -293,6 +296,7 @@ Partial Public Class frmVendorBills
                     End If
                     lstrExpId = gridVendorBills.SelectedItem.Cells(4).Text.Trim.Substring(0, gridVendorBills.SelectedItem.Cells(4).Text.Trim.IndexOf("|.")).Trim
                     strSQL += "ELBillable = " & IIf(chkBillable.Checked, -1, 0) & ", "
+                    strSQL = strSQL & "ELDate = " & ls_VBdate & ", "
                     strSQL = strSQL & "ELUnits = '" & mdlGProc.gf_ConvertNumToUSDecimal(mdlGProc.gf_CleanString(txtUnits.Text)) & "', "
                     strSQL += "isSub ='-1',"
                     strSQL += "VendorBillID = " & ViewState("VendorBillGuidID") & ", "
@@ -622,7 +626,7 @@ Partial Public Class frmVendorBills
             'now we need to hide the form.
             Call HideControls("Hide Edit Panel")
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('The record could not be saved.'); </script>")
         End Try
 
     End Sub
