@@ -29,6 +29,7 @@ Partial Public Class frmVendorBills
                 fp_getReimbStatus = -1
             End If
         Catch ex As Exception
+            Throw
 
         End Try
     End Function
@@ -66,6 +67,7 @@ Partial Public Class frmVendorBills
             If obj.Trim = "" Then obj = 0
             fp_getELMarkup = obj
         Catch ex As Exception
+            Throw
         End Try
     End Function
     Private Function fp_getOtherFields(ByVal returnField As String, ByVal tbl As String, ByVal pID As String, ByVal value As String) As String
@@ -373,6 +375,11 @@ Partial Public Class frmVendorBills
             objDataRead.Close()
             objDataRead = Nothing
         Catch ex As Exception
+            Throw
+        Finally
+            If objDataRead IsNot Nothing AndAlso Not objDataRead.IsClosed Then
+                objDataRead.Close()
+            End If
         End Try
 
     End Sub
