@@ -113,7 +113,7 @@ Partial Public Class frmVendorBills
 71:         lblAlertTextDesc.Text += "the existing " & Session("VNDRCustonLabel") & " Bill "
 
 72:         PanelAlert.Visible = True
-73:         If gridVendorBills.Items.Count = 1 Then
+73:         If gridVendorBills.Items.Count = 1 AndAlso gridVendorBills.PageCount <= 1 Then
 74:             lblAlertTextDesc.Text += "?."
 75:             chk_DeleteTEndEXP_OnVendorBillDelelete.Visible = True
             Else
@@ -195,7 +195,11 @@ Partial Public Class frmVendorBills
     Private Sub fp_DeleteWholeVB()
         Dim mDTa As DataTable
         Dim sSQLcmd As String = ""
+        ViewState("VBNumberDeletd") = Nothing
 1:      fp_DeleteVb()
+        If ViewState("VBNumberDeletd") Is Nothing Then
+            Exit Sub
+        End If
         mdlGProc.WriteToEventLogFile(Session("gs_UserID").ToString, "Vendor Bills", "Delete", txtBillNo.Text)
 2:      fp_ClearControls()
 3:      txtBillNo.Text = ""
@@ -212,6 +216,7 @@ Partial Public Class frmVendorBills
 9:          mDTa = gf_GetDataTable(CType(Session("cnGlobal"), OleDb.OleDbConnection), sSQLcmd, 1, 10, 1000, True)
 10:         Session("VendorBillsID") = mDTa
         Catch ex As Exception
+            Throw
         End Try
 11:     If mDTa.Rows.Count > 0 Then
 12:         LnkBtnViewVB.Text = "View Previous Bills"
@@ -424,7 +429,7 @@ Partial Public Class frmVendorBills
     End Sub
 
     ''' <summary>
-    ''' If the grid shows a single row, deleting it removes the whole bill through fp_DeleteVb. That
+    ''' If the grid has one page showing a single row, deleting it removes the whole bill through fp_DeleteVb. That
     ''' path is subject to the bill's closing date and giVB_AllowDelete. Items counts only the rows
     ''' on the current grid page.
     ''' </summary>
@@ -438,7 +443,7 @@ Partial Public Class frmVendorBills
             If Session("ls_GridGuid") Is Nothing Then
                 Exit Sub
             End If
-1:          If gridVendorBills.Items.Count = 1 Then
+1:          If gridVendorBills.Items.Count = 1 AndAlso gridVendorBills.PageCount <= 1 Then
 2:              If CDate(Session("ls_VbDate")) <= Session("gs_ClosingDate") Then
 3:                  Page.ClientScript.RegisterStartupScript(GetType(frmVendorBills), _
                             "Alert Message", _
@@ -450,7 +455,11 @@ Partial Public Class frmVendorBills
 4:              If Session("giVB_AllowDelete") = False Then
                     Exit Sub
                 End If
+                ViewState("VBNumberDeletd") = Nothing
 5:              fp_DeleteVb()
+                If ViewState("VBNumberDeletd") Is Nothing Then
+                    Exit Sub
+                End If
 6:              Dim guid = CStr(ViewState("VendorBillGuidID_AsString"))
 7:              fp_fillGrid(guid, gridVendorBills.CurrentPageIndex)
 8:              fp_ClearLineItem()
