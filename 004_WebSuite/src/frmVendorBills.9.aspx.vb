@@ -310,7 +310,7 @@ Partial Public Class frmVendorBills
             ' Refills the grid with this bill's lines, starting at page 0.
             fp_fillGrid(strVendorBillGUID, 0)
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Import Message", "<script language=Javascript> alert('The import could not be completed. Some lines may not have been added.'); </script>")
         End Try
     End Sub
 
@@ -349,6 +349,7 @@ Partial Public Class frmVendorBills
         ' against PurchaseOrder.VendorID.
         fp_displayRecivedItems(txtVendorID.Text)
         ' Reruns the vendor check with the PO prompt already hidden.
+        hdnCancel.Value = 1
         txtVendorID_TextChanged(Nothing, Nothing)
     End Sub
 
