@@ -176,7 +176,7 @@ Partial Public Class Workflow_frmWorkflow
                 End If
 
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
-                    ls_SQLDateClause = " Between '" & ls_startDT & "' AND '" & ls_EndDt & "'"
+                    ls_SQLDateClause = " Between '" & ls_startDT & "' AND '" & ls_EndDt & " 23:59:59'"
                 Else
                     ls_SQLDateClause = " Between #" & ls_startDT & "# AND #" & ls_EndDt & " 23:59:59#"
                 End If
@@ -602,7 +602,7 @@ Partial Public Class Workflow_frmWorkflow
 
 
         Catch Ex As Exception
-
+            System.Diagnostics.Trace.TraceError(Ex.ToString())
         End Try
     End Sub
 
