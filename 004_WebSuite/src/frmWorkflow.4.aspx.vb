@@ -133,10 +133,10 @@ Partial Public Class Workflow_frmWorkflow
             ' Finally still runs after Exit Sub, so both ByRef arguments are always assigned.
             Exit Sub
         Catch ex As Exception
-
+            Throw
         Finally
-            ' If a date fails to parse, the exception is swallowed and these receive whatever was
-            ' set so far, possibly the 1980 and 2099 defaults, not formatted by MakeUSDATE.
+            ' If a date fails to parse, the exception is passed on to the caller; these still receive
+            ' whatever was set so far, possibly the 1980 and 2099 defaults, not formatted by MakeUSDATE.
             pd_FromDate = ls_FromDate
             pd_ToDate = ls_ToDate
 
