@@ -49,8 +49,10 @@ Partial Public Class Workflow_frmWorkflow
                 l_strWorkFlowTypeList(0) = ViewState("WorkFlowType")
             End If
 
-            ReDim l_strWorkFlowTypeList(0)
-            l_strWorkFlowTypeList(0) = ViewState("WorkFlowType")
+            If l_strWorkFlowTypeList Is Nothing Then
+                ReDim l_strWorkFlowTypeList(0)
+                l_strWorkFlowTypeList(0) = ViewState("WorkFlowType")
+            End If
 
             For l_j = 0 To l_strWorkFlowTypeList.Length - 1
 
@@ -176,6 +178,7 @@ Partial Public Class Workflow_frmWorkflow
                 End If
             Next l_j
         Catch lErr
+            Throw
         Finally
             If (ViewState("RowSelected") = "" Or IsNothing(ViewState("RowSelected"))) OrElse (ViewState("LinkedRecordID") = "" Or IsNothing(ViewState("LinkedRecordID"))) Then
 
