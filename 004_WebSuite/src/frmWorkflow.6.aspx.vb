@@ -38,7 +38,7 @@ Partial Public Class Workflow_frmWorkflow
                 ls_Sql = "SELECT WorkFlowType FROM WorkFlow WHERE "
                 ls_Sql = ls_Sql + " EntryType = " & ViewState("EntryType")
                 ls_Sql = ls_Sql + " AND LinkedRecordID = '" & ViewState("LinkedRecordID") & "'"
-                ls_Sql = ls_Sql + " AND WorkFlowAction = " & enWorkFlowAction.Approved
+                ls_Sql = ls_Sql + " AND WorkFlowAction = " & enWorkFlowAction.Pending
                 ls_Sql = ls_Sql + ";"
 
                 ldt_Temp2 = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), OleDbConnection), ls_Sql)
@@ -52,8 +52,10 @@ Partial Public Class Workflow_frmWorkflow
 
 
             End If
-            ReDim lar_SelectedEmpId(0)
-            lar_SelectedEmpId(0) = ViewState("WorkFlowType")
+            If lar_SelectedEmpId Is Nothing Then
+                ReDim lar_SelectedEmpId(0)
+                lar_SelectedEmpId(0) = ViewState("WorkFlowType")
+            End If
             For ii = 0 To lar_SelectedEmpId.Length - 1
                 ls_Sql = "SELECT Count(*) FROM WorkFlow "
                 ls_Sql = ls_Sql + " INNER JOIN (SELECT WorkFlow.LinkedRecordID, Max(WorkFlow.LastUpdated) AS MaxOfLastUpdated"
@@ -174,6 +176,7 @@ Partial Public Class Workflow_frmWorkflow
             Next
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         Finally
             If (ViewState("RowSelected") = "" Or IsNothing(ViewState("RowSelected"))) OrElse (ViewState("LinkedRecordID") = "" Or IsNothing(ViewState("LinkedRecordID"))) Then
             Else
