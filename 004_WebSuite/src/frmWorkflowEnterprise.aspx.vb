@@ -209,6 +209,7 @@ Partial Public Class Workflow_frmWorkflow
             cmbTimeFrame.DataBind()
 
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
     End Sub
     ''' <summary>
