@@ -113,7 +113,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
             If gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "SHOW_A_HRS", "1", False, "") = False Then
 
                 HdnChkScrity_ShowAHours.Value = "False"
-                If Not IsNothing((Session("ProjectID_projcenter"))) OrElse Session("ProjectID_projcenter") <> "" Then
+                If Not IsNothing((Session("ProjectID_projcenter"))) AndAlso Session("ProjectID_projcenter") <> "" Then
                     txtFrom.Text = Session("ProjectID_projcenter")
                     txtTo.Text = Session("ProjectID_projcenter")
                     cmbViewBy.SelectedIndex = 5
