@@ -380,6 +380,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
             sSec = gf_GetSecuritySettings(10, UID, CType(Session("cnGlobal"), OleDb.OleDbConnection), True, False)
 
             sSec = sSec.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
+            If Left(sSec, 1) = "|" Then sSec = Mid(sSec, 2, sSec.Length - 2)
 
             For iCnt = 0 To CShort(Len(Trim(sSec)) - 1) Step 2
                 Try
