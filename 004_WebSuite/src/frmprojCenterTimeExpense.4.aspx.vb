@@ -106,7 +106,7 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
             fp_Bind_LinkFileImage()
             fp_AssignTotals(grdReviewer.PageCount, grdReviewer.CurrentPageIndex)
         Catch ex As Exception
-
+            ClientScript.RegisterStartupScript(Me.GetType(), "PopulateTEReviewerGridError", "alert('Unable to load the entries.');", True)
         End Try
 
     End Sub
@@ -161,12 +161,12 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
     Private Sub fp_calculateTotals(ByVal dt As DataTable)
         Dim lsum_ChargeAmount As Double, lsum_UnitsTimeExpense As Double, lsum_Hrs As Double, lsum_Units As Double
         For Each dr As Object In dt.Rows
-            lsum_ChargeAmount = lsum_ChargeAmount + dr(26)      'ChargeAmount
-            lsum_UnitsTimeExpense = lsum_UnitsTimeExpense + dr(33)   'CostAmount
+            If Not IsDBNull(dr(26)) Then lsum_ChargeAmount = lsum_ChargeAmount + dr(26) 'ChargeAmount
+            If Not IsDBNull(dr(33)) Then lsum_UnitsTimeExpense = lsum_UnitsTimeExpense + dr(33) 'CostAmount
             If dr(0) = "Time" Then
-                lsum_Hrs = lsum_Hrs + dr(5)                   'TE Unit
+                If Not IsDBNull(dr(5)) Then lsum_Hrs = lsum_Hrs + dr(5) 'TE Unit
             ElseIf dr(0) = "Expense" Then
-                lsum_Units = lsum_Units + dr(5)               'EL Unit  Qty
+                If Not IsDBNull(dr(5)) Then lsum_Units = lsum_Units + dr(5) 'EL Unit  Qty
             End If
         Next
         ViewState("dblsumHrs") = lsum_Hrs
@@ -358,6 +358,7 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
             ff_getTEQuery = ls_SQL
         Catch ex As Exception
             ff_getTEQuery = String.Empty
+            Throw
         End Try
     End Function
  
