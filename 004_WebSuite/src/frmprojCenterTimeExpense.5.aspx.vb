@@ -242,7 +242,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
             ' list.
             Select Case cmbViewBy.SelectedItem.Text
                 '---- Project 
-                Case Session("gs_Project_CusLabels_0") & "s"
+                Case Session("gs_Project_CusLabels_0") & "s", Session("gs_Project_CusLabels_0") & " Groups"
 
                     lb_HasRowFilter = True
                     'NOTES HERE EC is the employee control table
