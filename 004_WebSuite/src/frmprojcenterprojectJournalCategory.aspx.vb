@@ -115,7 +115,7 @@ Partial Class ProjectCenter_frmprojcenterprojectJournalCategory
             WriteToEventLogFile(Session("gs_UserID").ToString(), "Journal Category List", "Delete", CType(e.Item.FindControl("lblJournalDescription"), Label).Text)
             Call fp_FillGridJournal(gridJournalCategory.CurrentPageIndex, ViewState("OrderBy"))
         Catch ex As Exception
-            'Nothing for now.  Utilize for debug.
+            Alert.Show("The category could not be deleted.", "alert")
             Exit Sub
         End Try
     End Sub
@@ -236,6 +236,7 @@ Partial Class ProjectCenter_frmprojcenterprojectJournalCategory
                     Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectJournalCategory), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Entry saved successfully.','MID'); </script>")
 
                 Catch ex As Exception
+                    Alert.Show("The category could not be saved.", "alert")
 
 
                 End Try
@@ -260,7 +261,7 @@ Partial Class ProjectCenter_frmprojcenterprojectJournalCategory
             Call fp_FillGridJournal(e.NewPageIndex, ViewState("OrderBy"))
             gridJournalCategory.SelectedIndex = -1
         Catch ex As Exception
-            'do nothing
+            Alert.Show("The page could not be loaded.", "alert")
         End Try
     End Sub
 
@@ -341,7 +342,7 @@ Partial Class ProjectCenter_frmprojcenterprojectJournalCategory
                 Page.ClientScript.RegisterClientScriptBlock(GetType(Project_ProjectJournalCategory), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Data Updated successfully.'); </script>")
 
             Catch ex As Exception
-                'Nothing for now.  Utilize for debug.
+                Alert.Show("The category could not be updated.", "alert")
             End Try
         Else
             Alert.Show("Please enter Description.", "alert")
