@@ -25,6 +25,8 @@ Partial Public Class ChangeID
             ff_ReturnID = "Activity ID"
         ElseIf ls_Filed = "ExpID" Then
             ff_ReturnID = "Expense ID"
+        Else
+            ff_ReturnID = "." & ls_Filed & "}"
         End If
     End Function
     'Update Query Table
@@ -56,7 +58,7 @@ Partial Public Class ChangeID
                 lvd_RowContent("qFrom") = lvd_RowContent("qFrom").ToString.Replace("^" & ls_OldID & ls_Spec, "^" & ls_NewID & ls_Spec)
                 lvd_RowContent("qFrom") = lvd_RowContent("qFrom").ToString.Replace(ls_Spec & ls_OldID & ls_Spec, ls_Spec & ls_NewID & ls_Spec)
                 lvd_RowContent("qFrom") = LSet(lvd_RowContent("qFrom").ToString, Len(lvd_RowContent("qFrom").ToString) - 1)
-                lvd_RowContent("qTo") = lvd_RowContent("qTo").ToString.Replace(ls_OldID, ls_NewID)
+                If lvd_RowContent("qTo").ToString = ls_OldID Then lvd_RowContent("qTo") = ls_NewID
 
             Next
             lda_Tbl.Update(lds_DataSet.Tables("Query"))
@@ -76,7 +78,7 @@ Partial Public Class ChangeID
                 lvd_RowContent("qFrom") = lvd_RowContent("qFrom").ToString.Replace("^" & ls_OldID & ls_Spec, "^" & ls_NewID & ls_Spec)
                 lvd_RowContent("qFrom") = lvd_RowContent("qFrom").ToString.Replace(ls_Spec & ls_OldID & ls_Spec, ls_Spec & ls_NewID & ls_Spec)
                 lvd_RowContent("qFrom") = LSet(lvd_RowContent("qFrom").ToString, Len(lvd_RowContent("qFrom").ToString) - 1)
-                lvd_RowContent("qTo") = lvd_RowContent("qTo").ToString.Replace(ls_OldID, ls_NewID)
+                If lvd_RowContent("qTo").ToString = ls_OldID Then lvd_RowContent("qTo") = ls_NewID
 
             Next
             lda_Tbl.Update(lds_DataSet.Tables("Query"))
@@ -96,7 +98,7 @@ Partial Public Class ChangeID
                 lvd_RowContent("qFrom") = lvd_RowContent("qFrom").ToString.Replace("^" & ls_OldID & ls_Spec, "^" & ls_NewID & ls_Spec)
                 lvd_RowContent("qFrom") = lvd_RowContent("qFrom").ToString.Replace(ls_Spec & ls_OldID & ls_Spec, ls_Spec & ls_NewID & ls_Spec)
                 lvd_RowContent("qFrom") = LSet(lvd_RowContent("qFrom").ToString, Len(lvd_RowContent("qFrom").ToString) - 1)
-                lvd_RowContent("qTo") = lvd_RowContent("qTo").ToString.Replace(ls_OldID, ls_NewID)
+                If lvd_RowContent("qTo").ToString = ls_OldID Then lvd_RowContent("qTo") = ls_NewID
 
             Next
             lda_Tbl.Update(lds_DataSet.Tables("Query"))
@@ -116,12 +118,13 @@ Partial Public Class ChangeID
                 lvd_RowContent("qFrom") = lvd_RowContent("qFrom").ToString.Replace("^" & ls_OldID & ls_Spec, "^" & ls_NewID & ls_Spec)
                 lvd_RowContent("qFrom") = lvd_RowContent("qFrom").ToString.Replace(ls_Spec & ls_OldID & ls_Spec, ls_Spec & ls_NewID & ls_Spec)
                 lvd_RowContent("qFrom") = LSet(lvd_RowContent("qFrom").ToString, Len(lvd_RowContent("qFrom").ToString) - 1)
-                lvd_RowContent("qTo") = lvd_RowContent("qTo").ToString.Replace(ls_OldID, ls_NewID)
+                If lvd_RowContent("qTo").ToString = ls_OldID Then lvd_RowContent("qTo") = ls_NewID
 
             Next
             lda_Tbl.Update(lds_DataSet.Tables("Query"))
 
         Catch le_Exception
+            Throw
         End Try
 
     End Sub
