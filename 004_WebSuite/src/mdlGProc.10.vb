@@ -424,7 +424,7 @@ Partial Public Module mdlGProc
 
             If pValue.EndsWith(":") Then
                 lb_IsColonPresent = True
-                ls_Value = pValue.Substring(0, ls_Value.Length - 1)
+                ls_Value = pValue.Substring(0, pValue.Length - 1)
             Else
                 lb_IsColonPresent = False
                 ls_Value = pValue
