@@ -115,13 +115,13 @@ Partial Public Module mdlGProc
         If HttpContext.Current.Session("DisplayExceptions") = True Then
             ' "\n" is a literal backslash-n here, which JavaScript reads as a line break inside
             ' the alert text.
-            Dim msg As String = ex.Message.ToString & "\n\n" & ex.TargetSite.ToString
+            Dim msg As String = HttpUtility.JavaScriptStringEncode(ex.Message.ToString.Replace("'", "")) & "\n\n" & HttpUtility.JavaScriptStringEncode(ex.TargetSite.ToString.Replace("'", ""))
             ' Single quotes are removed from the message and method name because they sit inside a
             ' single-quoted JavaScript literal.
             msg = msg.Replace("'", "")
             Dim ls_stack As String = ex.StackTrace.ToString
             Dim s2() As String = ls_stack.Split("\"c)
-            msg = msg & "\n " & s2(s2.Length - 1)
+            msg = msg & "\n " & HttpUtility.JavaScriptStringEncode(s2(s2.Length - 1))
             HttpContext.Current.Response.Write("<script language=javascript> alert('" & msg & "'); </script>")
         End If
     End Sub
