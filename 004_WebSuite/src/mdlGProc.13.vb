@@ -73,7 +73,7 @@ Partial Public Module mdlGProc
             DR = Nothing
 
         Catch ex As Exception
-
+            Throw
         Finally
             If Not DR Is Nothing Then
                 DR.Close()
