@@ -27,7 +27,7 @@ Partial Public Module mdlGProc
         Dim lNoDays As Integer
         Dim lAmount As Decimal
         Dim lLastLateFeeDateString As String = ""
-        Dim lIsLateFeeInvoice As String = ""
+        Dim lIsLateFeeInvoice As String = "0"
         Dim lCurConverRate As Single
         Dim gs_Message As String = ""
 
@@ -57,7 +57,7 @@ Partial Public Module mdlGProc
                 lInvoiceNumX = lDataSet.Rows(0).Item("TransactionInvNum") & ""
                 lProjectID = lDataSet.Rows(0).Item("ProjectID") & ""
                 If Not IsDBNull(lDataSet.Rows(0).Item("IsLateFeeInvoice")) Then
-                    lIsLateFeeInvoice = lDataSet.Rows(0).Item("IsLateFeeInvoice")
+                    lIsLateFeeInvoice = CStr(CInt(lDataSet.Rows(0).Item("IsLateFeeInvoice")))
                 Else
                     lIsLateFeeInvoice = "0"
                 End If
