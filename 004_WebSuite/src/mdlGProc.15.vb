@@ -208,7 +208,9 @@ Partial Public Module mdlGProc
                                     lscreds.Password = DoDecrypt(laSQL)
                                 End If
 
-                                SmtpMail.Credentials.GetCredential(lsSMTPUSERNAME, CInt(lsPortNo), "NTLM")
+                                If lscreds.UserName <> "" Then
+                                    SmtpMail.Credentials = lscreds
+                                End If
 
                             ' Any other auth type sends the stored user name and password as
                             ' explicit credentials.
@@ -284,10 +286,14 @@ Partial Public Module mdlGProc
                 Return lsSetVal
             End Try
         Catch ex As Exception
-
+            lsSetVal = "Mail Sent Failed <br>" + lsSetVal
+            lsSetVal = lsSetVal & "<br>Change the settings under Global Settings."
+        Finally
+            SMTPMailMsg.Dispose()
+            SmtpMail.Dispose()
         End Try
-        ' After an unexpected error this returns whatever status was collected so far, which may
-        ' be empty.
+        ' After an unexpected error this returns a failure status, including any settings
+        ' message collected so far.
         Return lsSetVal
     End Function
     ''' <summary>
@@ -320,7 +326,7 @@ Partial Public Module mdlGProc
             setFldName = "GENERAL_LASTDRAFTINVNUM"
             strDraftNo = gf_GetSettings(lcnTemp, setFldName, "1000")
 
-            If strDraftNo = "" Then strDraftNo = "1000"
+            If strDraftNo = "" OrElse Not IsNumeric(strDraftNo) Then strDraftNo = "1000"
             ' The stored value is the last draft number used, so this moves one past it. With no
             ' setting, the first draft is 1001.
             strDraftNo = CStr(CInt(strDraftNo) + 1)
@@ -363,7 +369,7 @@ GetNumberNext:
         om = passedValue.IndexOf("{")
         If om >= 0 Then
             ook = passedValue.IndexOf("}", om)
-            If ook > 0 And ook > om Then
+            If ook > 0 And ook > om AndAlso IsNumeric(passedValue.Substring((om + 1), (ook - om - 1))) Then
                 PreInvoice = passedValue.Substring(0, om)
                 num = passedValue.Substring((om + 1), (ook - om - 1))
                 PostInvoice = passedValue.Substring((ook + 1))
@@ -448,7 +454,7 @@ GetNumberFinal:
             GoTo ExitPrg
         End Try
 ExitPrg:
-        Return True
+        Return sInput.ToString(System.Globalization.CultureInfo.InvariantCulture)
     End Function
     ''' <summary>
     ''' Matches on BoundField.DataField, case-sensitively. Template and other column types are never
