@@ -45,6 +45,8 @@ Partial Public Module mdlGProc
             bytSecurityBin(i) = "1"
         Next
 
+        If HttpContext.Current.Session Is Nothing OrElse HttpContext.Current.Session("gb_SecurityOn") Is Nothing Then Return False
+
         If HttpContext.Current.Session("gb_SecurityOn") = True Then
             ls_TempStr = gf_GetSecuritySettings(pModuleID, HttpContext.Current.Session("gs_UserID").ToUpper, HttpContext.Current.Session("cnGlobal"), True, False)
 
@@ -422,12 +424,13 @@ Partial Public Module mdlGProc
             End If
 
         Catch ex As Exception
+            Throw
         Finally
-            oCmdSet.Dispose()
+            If Not oCmdSet Is Nothing Then oCmdSet.Dispose()
             oCmdSet = Nothing
-            da.Dispose()
+            If Not da Is Nothing Then da.Dispose()
             da = Nothing
-            cb.Dispose()
+            If Not cb Is Nothing Then cb.Dispose()
             cb = Nothing
             ds.Dispose()
             ds = Nothing
@@ -647,7 +650,9 @@ Partial Public Module mdlGProc
             ' 271500 is R = 27 and F = 15, as given by gf_RFAlpha_Value, followed by 00 in place
             ' of the check digits.
             sRFCheckSum = pInvoiceNo & "271500"
-            dRFCheckSum = Double.Parse(sRFCheckSum) Mod 97
+            For Each cDigit As Char In sRFCheckSum
+                dRFCheckSum = (dRFCheckSum * 10 + Integer.Parse(cDigit.ToString)) Mod 97
+            Next
             ' 98 minus the remainder is always 2 to 98, and "00" pads it to two digits. For
             ' example, "123" gives 123271500 mod 97 = 20, then 98 − 20 = 78, so the result is
             ' "RF78123".
