@@ -118,6 +118,10 @@ Partial Public Module mdlGProc
                 sString = sString & "Please contact your system administrator."
 
                 Alert.Show(sString, "alert")
+                Try
+                    HttpContext.Current.Session("cnGlobal").Close()
+                Catch
+                End Try
 
                 Return False
 
@@ -169,6 +173,10 @@ Partial Public Module mdlGProc
                     Try
                         WriteToEventLogFile(HttpContext.Current.Session("gs_UserID").ToString, "Security", "Login Failed", pUserID.Trim & " tried to login but failed.")
                     Catch ex As Exception
+                    End Try
+                    Try
+                        HttpContext.Current.Session("cnGlobal").Close()
+                    Catch
                     End Try
                 End If
             End If
