@@ -90,8 +90,8 @@ Partial Public Module mdlGProc
                 SQLcny = HttpContext.Current.Session("cnGlobalHost")
                 'Use gf_GetDataTableNative function instead of gf_GetDataTable function
                 objRowData = gf_GetDataTableNative(SQLcny, strSelect, 1, 1000, 1000, True)
-                ' This only guards against Nothing. An empty table would still fail on Rows(0).
-                If Not objRowData Is Nothing Then
+                ' This guards against Nothing and against an empty table before reading Rows(0).
+                If Not objRowData Is Nothing AndAlso objRowData.Rows.Count > 0 Then
                     HttpContext.Current.Session("adEmail") = objRowData.Rows(0).Item("adEmail")
                     HttpContext.Current.Session("IsOwner") = objRowData.Rows(0).Item("IsOwner")
                 End If
@@ -138,6 +138,7 @@ Partial Public Module mdlGProc
                         Dim cnGlobal As New OleDb.OleDbConnection(HttpContext.Current.Session("gs_ConnectString"))
                         Try
                             cnGlobal.Open()
+                            CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection).Close()
                             HttpContext.Current.Session("cnGlobal") = cnGlobal
                         Catch eOleEx As OleDb.OleDbException
                             strMsg = HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
