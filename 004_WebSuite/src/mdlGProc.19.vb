@@ -137,7 +137,7 @@ Partial Public Module mdlGProc
                 " ORDER BY LastUpdated DESC) WF " &
                 "WHERE WorkFlowID = "
                 If UCase(HttpContext.Current.Session("gs_DataProvider")) = "JET" Then
-                    lsCheckSQL = lsCheckSQL & " {guid {" & psRecordID & "}}"
+                    lsCheckSQL = lsCheckSQL & " {guid {" & New Guid(psRecordID).ToString & "}}"
                 Else
                     lsCheckSQL = lsCheckSQL & " '{" & Replace(psRecordID, "'", "''") & "}'"
                 End If
@@ -150,7 +150,7 @@ Partial Public Module mdlGProc
             End If
 
             If UCase(HttpContext.Current.Session("gs_DataProvider")) = "JET" Then
-                lsSQL = lsSQL & " WorkFlowId = {guid {" & psRecordID & "}}"
+                lsSQL = lsSQL & " WorkFlowId = {guid {" & New Guid(psRecordID).ToString & "}}"
             Else
                 lsSQL = lsSQL & " WorkFlowId = '{" & Replace(psRecordID, "'", "''") & "}'"
             End If
@@ -186,7 +186,7 @@ Partial Public Module mdlGProc
         Else
             If UCase(HttpContext.Current.Session("gs_DataProvider")) = "SQL" Then
                 lsSQL = "UPDATE TimeEntry SET  TEBillStatus = CASE WHEN TEBillStatus='P' THEN 'P' ELSE 'N' END, BRID = NULL "
-                lsSQL = lsSQL & "WHERE (((BRID IS NOT NULL) "
+                lsSQL = lsSQL & "WHERE (((1=0) "
                 If HttpContext.Current.Session("BR_SessionGUID") IsNot Nothing Then
                     lsSQL = lsSQL & " OR BRID = '{" & HttpContext.Current.Session("BR_SessionGUID").ToString & "}' "
                 End If
@@ -196,7 +196,7 @@ Partial Public Module mdlGProc
                 lsSQL = lsSQL & "));"
             Else
                 lsSQL = "UPDATE TimeEntry SET TEBillStatus = IIF(TEBillStatus='P','P','N'), BRID = NULL "
-                lsSQL = lsSQL & "WHERE (((BRID IS NOT NULL) "
+                lsSQL = lsSQL & "WHERE (((1=0) "
 
                 If HttpContext.Current.Session("BR_SessionGUID") IsNot Nothing Then
                     lsSQL = lsSQL & " OR BRID = {guid {" & HttpContext.Current.Session("BR_SessionGUID").ToString & "}} "
@@ -210,7 +210,7 @@ Partial Public Module mdlGProc
 
             If UCase(HttpContext.Current.Session("gs_DataProvider")) = "SQL" Then
                 lsSQL = "UPDATE ExpenseLog SET  ELBilled = CASE WHEN ELBilled='P' THEN 'P' ELSE 'N' END, BRID = NULL "
-                lsSQL = lsSQL & "WHERE (((BRID IS NOT NULL) "
+                lsSQL = lsSQL & "WHERE (((1=0) "
                 If HttpContext.Current.Session("BR_SessionGUID") IsNot Nothing Then
                     lsSQL = lsSQL & " OR BRID = '{" & HttpContext.Current.Session("BR_SessionGUID").ToString & "}' "
                 End If
@@ -220,7 +220,7 @@ Partial Public Module mdlGProc
                 lsSQL = lsSQL & "));"
             Else
                 lsSQL = "UPDATE ExpenseLog SET ELBilled = IIF(ELBilled='P','P','N'), BRID = NULL "
-                lsSQL = lsSQL & "WHERE ( ((BRID IS NOT NULL) "
+                lsSQL = lsSQL & "WHERE ( ((1=0) "
 
                 If HttpContext.Current.Session("BR_SessionGUID") IsNot Nothing Then
                     lsSQL = lsSQL & " OR BRID = {guid {" & HttpContext.Current.Session("BR_SessionGUID").ToString & "}} "
@@ -249,14 +249,14 @@ Partial Public Module mdlGProc
         lsStartDate = gf_ConvertDateToString("01", "01", Today.Year.ToString)
         Try
             If pStoredStartDate <> "" Then
-                lsStartDate = pStoredStartDate
-                lsStartDate = gf_ConvertDateToString(CDate(lsStartDate).Day, CDate(lsStartDate).Month, Today.Year.ToString)
+                Dim ldStored As Date = CDate(pStoredStartDate)
+                lsStartDate = gf_ConvertDateToString(Math.Min(ldStored.Day, DateTime.DaysInMonth(Today.Year, ldStored.Month)), ldStored.Month, Today.Year.ToString)
                 If CDate(lsStartDate) > Today Then
                     lsStartDate = DateAdd(DateInterval.Year, -1, CDate(lsStartDate))
                 End If
             End If
         Catch ex As Exception
-
+            lsStartDate = gf_ConvertDateToString("01", "01", Today.Year.ToString)
         End Try
         Return lsStartDate
     End Function
