@@ -153,18 +153,17 @@ Partial Public Module mdlGProc
             ls_UseMisc = "1000"
         End If
 
-        gs_LastInvNum = ls_UseMisc
-
         lc_Reader.Close()
         lc_Cmd = Nothing
         lc_Reader = Nothing
 
-        If gs_LastInvNum.IndexOf("}") > 0 Then
+        If ls_UseMisc.IndexOf("}") > 0 Then
 
         Else
-            gs_LastInvNum = gp_AddCurlyBrackets(session, gs_LastInvNum)
+            ls_UseMisc = gp_AddCurlyBrackets(session, ls_UseMisc)
         End If
-        session("LastInvNum") = gs_LastInvNum
+        gs_LastInvNum = ls_UseMisc
+        session("LastInvNum") = ls_UseMisc
 
         Dim ls_Temp As String = "1000"
         ls_Temp = gf_GetSettings(session("cnGlobal"), "GENERAL_LASTDRAFTINVNUM", "1000", False, "")
@@ -231,7 +230,7 @@ Partial Public Module mdlGProc
                 End If
 
                 'AL-73897
-                If Not IsDBNull(lcReader("StopatLimit")) Then
+                If Not IsDBNull(lcReader("StopatLimit")) AndAlso lcReader("StopatLimit") <> 0 Then
                     Session("ELStopAtLimit") = True
                 Else
                     Session("ELStopAtLimit") = False
@@ -256,7 +255,7 @@ Partial Public Module mdlGProc
 
                     If ldProjectBudget < ldTotalSpent Then
                         Session("IsContractAmtOver") = True
-                        If lcReader("StopatLimit") <> 0 Then
+                        If Not IsDBNull(lcReader("StopatLimit")) AndAlso lcReader("StopatLimit") <> 0 Then
                             'If EL rule is set to no entires- used by entry screens only i.e no check for recurringentry screen
                             Session("ELStopAtLimit") = True
                             lBlockedEntryBecauseOfBudget = True
@@ -266,7 +265,7 @@ Partial Public Module mdlGProc
                                 rtnMessage = "Settings for this project prevent non-billable entries when over-budget."
                             End If
                         Else
-                            If lcReader("SkipELEVal") <> 0 Then
+                            If Not IsDBNull(lcReader("SkipELEVal")) AndAlso lcReader("SkipELEVal") <> 0 Then
                                 Session("SkipELEVal") = True
                             Else
                                 Session("SkipELEVal") = False
@@ -277,7 +276,7 @@ Partial Public Module mdlGProc
                 End If
 
                 ' now check for prevent EL 
-                If lcReader("PreventEL") = -1 Then
+                If Not IsDBNull(lcReader("PreventEL")) AndAlso lcReader("PreventEL") = -1 Then
                     rtnMessage = "You cannot record entries, because Prevent EL rule is set ON for the selected project."
                     lBlockedEntryBecauseOfBudget = True
                     Session("PreventEL") = True
@@ -433,7 +432,7 @@ Partial Public Module mdlGProc
                 End Try
 
 
-                If (CInt(ls_VerMajor) >= CInt(ls_MajorPart) And CInt(ls_VerMinor) >= CInt(ls_MinorPart) And CInt(ls_VerBuild) > CInt(ls_BuildPart)) Then
+                If CInt(ls_VerMajor) > CInt(ls_MajorPart) OrElse (CInt(ls_VerMajor) = CInt(ls_MajorPart) AndAlso (CInt(ls_VerMinor) > CInt(ls_MinorPart) OrElse (CInt(ls_VerMinor) = CInt(ls_MinorPart) AndAlso CInt(ls_VerBuild) > CInt(ls_BuildPart)))) Then
 
                     'verify if the $key=FREEUPDATE  is to be shown in messages page, else display nothing
                     If ls_MonthlyUpdate <> "1" Then
