@@ -281,6 +281,7 @@ Partial Public Module mdlGProc
 
             End Select
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
