@@ -92,7 +92,7 @@ Partial Public Module mdlGProc
                         ErrorConnString = System.Web.HttpContext.Current.Session("gs_ConnectString").ToString.Replace(System.Web.HttpContext.Current.Session("gs_saPWD").ToString, "*****")
                     End If
                     If System.Web.HttpContext.Current.Session("Password") <> "" Then
-                        ErrorConnString = System.Web.HttpContext.Current.Session("gs_ConnectString").ToString.Replace(System.Web.HttpContext.Current.Session("Password").ToString, "*****")
+                        ErrorConnString = If(ErrorConnString <> "", ErrorConnString, System.Web.HttpContext.Current.Session("gs_ConnectString").ToString).Replace(System.Web.HttpContext.Current.Session("Password").ToString, "*****")
                     End If
                 Else
                     ErrorConnString = ""
@@ -150,6 +150,7 @@ Partial Public Module mdlGProc
                         cn.Open()
                         ' The session holds the new connection only after Open succeeds, so a
                         ' failed attempt leaves the earlier session value in place.
+                        CType(System.Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection).Dispose()
                         System.Web.HttpContext.Current.Session("cnGlobal") = cn
                     Catch OExcept As OleDb.OleDbException
                         ErrorMsg = System.Web.HttpContext.Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
