@@ -158,7 +158,7 @@ Partial Class TimeExpense_SimpleEL
                     'Update the rowtotal value, add each 
 
                     rowTemp("RowTotal") = CDec(rowTemp("RowTotal")) + dtTable.Rows(intRowCnt).Item("ELUnits")
-                    rowTemp("RowTotalCost") = CDec(rowTemp("RowTotalCost")) + dtTable.Rows(intRowCnt).Item("ELCost")
+                    rowTemp("RowTotalCost") = CDec(rowTemp("RowTotalCost")) + (dtTable.Rows(intRowCnt).Item("ELCost") * dtTable.Rows(intRowCnt).Item("ELUnits"))
 
                     strColumnValue = CDate(dtTable.Rows(intRowCnt).Item("ELDate")).DayOfWeek - CInt(Session("FirstDayOfWeek")) + 1
                     If strColumnValue < 0 Then strColumnValue = strColumnValue + 7
@@ -207,7 +207,7 @@ Partial Class TimeExpense_SimpleEL
                     rowTemp("ELDescription") = dtTable.Rows(intRowCnt).Item("ELDescription") & ""
 
                     rowTemp("RowTotal") = dtTable.Rows(intRowCnt).Item("ELUnits") & ""
-                    rowTemp("RowTotalCost") = dtTable.Rows(intRowCnt).Item("ELCost") & ""
+                    rowTemp("RowTotalCost") = (dtTable.Rows(intRowCnt).Item("ELCost") * dtTable.Rows(intRowCnt).Item("ELUnits")) & ""
 
                     strColumnValue = CDate(dtTable.Rows(intRowCnt).Item("ELDate")).DayOfWeek - CInt(Session("FirstDayOfWeek")) + 1
                     If strColumnValue < 0 Then strColumnValue = strColumnValue + 7
