@@ -135,7 +135,7 @@ Partial Public Class TimeExpense_SimpleEL
                 Try
                     ' A limit of 0 turns the check off.
                     If Session("DATE_ENT_OLDER_EXP") <> 0 Then
-                        If lsDateDiff > CInt(Session("DATE_ENT_OLDER_EXP")) Then
+                        If -lsDateDiff > CInt(Session("DATE_ENT_OLDER_EXP")) Then
                             Return "You are not allowed to record more than " & Session("DATE_ENT_OLDER_EXP") & " days past."
                         End If
                     End If
