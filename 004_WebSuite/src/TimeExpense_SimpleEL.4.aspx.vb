@@ -41,10 +41,11 @@ Partial Public Class TimeExpense_SimpleEL
             lELMemoRequired = gf_ExecuteQueryScalar("SELECT ELMemoRequired FROM Project WHERE ProjectID = '" & lProjectID.Replace("'", "''") & "';", Session("cnGlobal"))
             lOldProject = lProjectID
         End If
+        If lELMemoRequired = "" Then lELMemoRequired = "0"
 
         Dim lTempColor As Color
         ' The string setting is converted to Boolean, so "0" exits here with False. A blank
-        ' project ID keeps the initial "0".
+        ' project ID keeps the initial "0", and a project ID not in the table reads as "0".
         If lELMemoRequired = False Then
             Exit Function
         End If
