@@ -321,6 +321,30 @@ Public Class TimeExpenseTests
         Assert.Equal(before, billed())
     End Sub
 
+    ' A row's cost total is its entries' cost times units, as its day cells show (2 x 15 = 30).
+    <Fact>
+    Public Sub SimpleExpenseLogRowCostTotalIsCostTimesUnits()
+        host.Sql("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDescription, ELDate, ELUnits, ELCost, ELChgAmt, ELBillable) " &
+                 "VALUES ('46a00000-0000-0000-0000-000000000061', 'SUPERVISOR', 'TEP2', 'TE:MIL', 'Row cost G1', current_date, 2, 15, 30, -1)")
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/SimpleEL.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR")
+        Dim total = Regex.Match(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*Row cost G1(?:(?!</tr>).)*RowTotalCost[^>]*>([^<]*)<").Groups(1).Value
+        Assert.Equal(30D, CDec(total))
+    End Sub
+
+    ' An entry for a project ID that is not in the project table is not saved, and the card says so.
+    <Fact>
+    Public Sub SimpleExpenseLogSaysWhenAnEntryIsNotSaved()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/SimpleEL.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR")
+        Dim r = InputRow(b, "gridELSimple", "txtProjectID", "")
+        b.Post("cmdSave", r & "$txtProjectID", "NOPROJG1", r & "$txtExpID", "TE:MIL", r & "$H3", "2", r & "$txtELDescription", "No project G1")
+        Assert.Contains("Some expense entries could not be saved.", b.Html)
+        Assert.Equal("0", host.Sql("SELECT count(*) FROM ExpenseLog WHERE ELDescription = 'No project G1'"))
+    End Sub
+
     <Fact>
     Public Sub TimerLogsTheElapsedTimeAsATimeEntry()
         Dim b = host.SignIn()
