@@ -147,7 +147,7 @@ Partial Public Class EL1
             End If
             ' SUPERVISOR and an empty user ID keep the restored text instead of being forced to
             ' their own ID.
-            If Session("gs_UserID") <> "" And (Not Session("gs_UserID").ToString.ToUpper = "SUPERVISOR") Then
+            If Session("gs_UserID") <> "" AndAlso (Not Session("gs_UserID").ToString.ToUpper = "SUPERVISOR") Then
                 If Session("giELReadAllEmpData") = False Then
                     If Session("gi_ELAllow_RUD_EmpMNGR") = True Then 'Show Submitted is not given, bcz we should get All Entries made by Him also
                     Else
