@@ -402,7 +402,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
                 If UserSec(2) = CByte(0) Then Session("giELAllowDeletePC") = False
                 If UserSec(3) = CByte(0) Then Session("giELAllowAddNewPC") = False
                 If UserSec(4) = CByte(0) Then Session("giELReadAllEmpData") = False
-                If UserSec(5) = CByte(0) Then Session("giELPostWhenEmpIsMgrPC") = False
+                If UserSec(5) = CByte(0) Then Session("giELPostWhenEmpIsMgrPC") = False Else Session("giELPostWhenEmpIsMgrPC") = True
                 If UserSec(6) = CByte(0) Then Session("giELAllowPostPC") = False
                 If UserSec(7) = CByte(0) Then Session("giELAccesBillColPC") = False
                 If UserSec(9) = CByte(0) Then Session("giELAllowRembPC") = False
