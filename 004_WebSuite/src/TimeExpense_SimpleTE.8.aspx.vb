@@ -142,9 +142,9 @@ Partial Public Class TimeExpense_SimpleTE
                 If Not e.Row.DataItem Is Nothing Then
                     lo_dvw = CType(e.Row.DataItem, DataRowView)
 
-                    If Session("giTEAllowDelete") = False OrElse Session("giTEAllowUpdate") = True Then
+                    If Session("giTEAllowDelete") = True AndAlso Session("giTEAllowUpdate") = True Then
                         GoTo ASDF
-                    ElseIf Session("giTEAllowDelete") = True OrElse Session("giTEAllowUpdate") = False Then
+                    ElseIf Session("giTEAllowDelete") = True AndAlso Session("giTEAllowUpdate") = True Then
                         GoTo ASDF
                     End If
 
