@@ -16,6 +16,7 @@ Partial Public Class TimeExpense_SimpleTE
     Private Sub gridTESimple_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles gridTESimple.RowDataBound
         Dim lps_RowTotal As Decimal
         Dim lb_AllowEdit As Boolean
+        Dim lb_ProjectLocked As Boolean = False
         lb_AllowEdit = False
 
         ' Rows without a txtProjectID box get no handlers, locks or totals.
@@ -185,13 +186,14 @@ ASDF:
                             CType(e.Row.FindControl("H" & CStr(j)), TextBox).Attributes.Add("onfocus", "javascript:SimpleTEOnFocus(this,'L');")
                             CType(e.Row.FindControl("txtProjectID"), TextBox).ReadOnly = True
                             CType(e.Row.FindControl("txtProjectName"), TextBox).ReadOnly = True
+                            lb_ProjectLocked = True
                         ElseIf Session("gi_TEAllowBilledEdit") = False And (lps_BT = "B" Or lps_BT = "P") Then
                             lb_AllowEdit = True
                             CType(e.Row.FindControl("H" & CStr(j)), TextBox).Attributes.Add("onfocus", "javascript:SimpleTEOnFocus(this,'P');")
                         ElseIf lo_dvw.Row("TEID" & CStr(j)) <> "" AndAlso Session("giTEAllowMemo") = False Then
                             CType(e.Row.FindControl("H" & CStr(j)), TextBox).Attributes.Add("onfocus", "javascript:SimpleTEOnFocus(this,'M');")
                         Else
-                            If ViewState("DCAA_Compliant") = False AndAlso Session("giTE_SelfEditingOnly") = False Then
+                            If ViewState("DCAA_Compliant") = False AndAlso Session("giTE_SelfEditingOnly") = False AndAlso Not lb_ProjectLocked Then
                                 CType(e.Row.FindControl("txtProjectID"), TextBox).ReadOnly = False
                                 CType(e.Row.FindControl("txtProjectName"), TextBox).ReadOnly = False
                             End If
