@@ -220,7 +220,8 @@ ASDF:
                     End If
 
                     ' In DCAA or self-editing mode, the result here replaces this day's lock
-                    ' decision made above. The Else branch clears it.
+                    ' decision made above. The Else branch clears it, except for a locked-status or
+                    ' posted day.
                     If ViewState("DCAA_Compliant") = True OrElse Session("giTE_SelfEditingOnly") = True Then
                         If Session("gs_UserID").ToString.ToUpper <> txtEmpProj.Text.Trim.ToUpper And txtEmpProj.Text.Trim.ToUpper <> "" Then
                             lb_AllowEdit = True
@@ -229,7 +230,7 @@ ASDF:
                             cmdAttachFiles.Enabled = False
                             lnkAttachFiles.Enabled = False
                         Else
-                            lb_AllowEdit = False
+                            lb_AllowEdit = (lps_BT = "L") OrElse (Session("gi_TEAllowPostedEdit") = False AndAlso CStr(lo_dvw.Row("TEPosted" & CStr(j)) & "") = "-1")
                         End If
                     End If
 
