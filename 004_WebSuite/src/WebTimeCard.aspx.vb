@@ -660,7 +660,7 @@ Partial Public Class TC1_AJAX
                                         End If
                                     End If
 
-                                    Dim memorequired As String = gf_ExecuteQueryScalar("select MAX(TEMemoRequired) from project where ProjectID='" & gridTE.Items(li).Cells(5).Text.Trim.Replace("'", "''") & "'", Session("CnGlobal"))
+                                    Dim memorequired As String = gf_ExecuteQueryScalar("select MAX(TEMemoRequired) from project where ProjectID='" & recd_Copy.Item("ProjectID").ToString.Replace("'", "''") & "'", Session("CnGlobal"))
                                     If memorequired <> "0" AndAlso recd_Copy.Item("TEmemo") & "" = "" Then
                                         Alert.Show("Memo is requried field, Incomplete Entry", "alert")
                                     Else
