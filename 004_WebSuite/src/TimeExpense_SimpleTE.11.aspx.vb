@@ -159,7 +159,7 @@ Partial Public Class TimeExpense_SimpleTE
                     Dim l_strApprovalEmployeeID As String = ""
                     If p_strEmpManager = "CM" Then
                         l_strApprovalEmployeeID = gf_ExecuteQueryScalar("SELECT Client.EmployeeID FROM Project LEFT JOIN Client ON Project.ClientID = Client.ClientID" & _
-                                                    " WHERE Project.ProjectID ='" & Trim(l_drTE(0)("ProjectID")) & "'", Session("cnGlobal"))
+                                                    " WHERE Project.ProjectID ='" & Replace(Trim(l_drTE(0)("ProjectID")), "'", "''") & "'", Session("cnGlobal"))
 
                         'If client manager field is blank let's get the Project Emp Manager
                         If l_strApprovalEmployeeID.Trim() = "" Then
@@ -284,7 +284,7 @@ Partial Public Class TimeExpense_SimpleTE
             Else
                 chkShowTotals.Checked = False
             End If
-            If UBound(l_strSplitValue) > 8 Then
+            If UBound(l_strSplitValue) > 9 Then
                 chkShowControlHours.Checked = l_strSplitValue(10)
             Else
                 chkShowControlHours.Checked = False
