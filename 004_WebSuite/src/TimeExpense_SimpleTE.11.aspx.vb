@@ -164,12 +164,12 @@ Partial Public Class TimeExpense_SimpleTE
                         'If client manager field is blank let's get the Project Emp Manager
                         If l_strApprovalEmployeeID.Trim() = "" Then
                             l_strApprovalEmployeeID = gf_ExecuteQueryScalar("SELECT Project.EmployeeID FROM Project" & _
-                                                        " WHERE Project.ProjectID ='" & Trim(l_drTE(0)("ProjectID")) & "'", Session("cnGlobal"))
+                                                        " WHERE Project.ProjectID ='" & Replace(Trim(l_drTE(0)("ProjectID")), "'", "''") & "'", Session("cnGlobal"))
                         End If
                     End If
                     If p_strEmpManager = "PM" Then
                         l_strApprovalEmployeeID = gf_ExecuteQueryScalar("SELECT Project.EmployeeID FROM Project" & _
-                                                    " WHERE Project.ProjectID ='" & Trim(l_drTE(0)("ProjectID")) & "'", Session("cnGlobal"))
+                                                    " WHERE Project.ProjectID ='" & Replace(Trim(l_drTE(0)("ProjectID")), "'", "''") & "'", Session("cnGlobal"))
                     End If
                     If p_strEmpManager = "EM" Then
                         If Session("gs_UserID").ToUpper <> "SUPERVISOR" Then
@@ -179,7 +179,7 @@ Partial Public Class TimeExpense_SimpleTE
 
                         If l_strApprovalEmployeeID.Trim() = "" Or Session("gs_UserID").ToUpper = "SUPERVISOR" Then
                             l_strApprovalEmployeeID = gf_ExecuteQueryScalar("SELECT Project.EmployeeID FROM Project" & _
-                                                        " WHERE Project.ProjectID ='" & Trim(l_drTE(0)("ProjectID")) & "'", Session("cnGlobal"))
+                                                        " WHERE Project.ProjectID ='" & Replace(Trim(l_drTE(0)("ProjectID")), "'", "''") & "'", Session("cnGlobal"))
                         End If
                     End If
 
