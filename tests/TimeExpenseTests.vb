@@ -74,6 +74,29 @@ Public Class TimeExpenseTests
         Assert.Equal(1, RowCount(b, "Sheet rework"))
     End Sub
 
+    ' A paste special to an employee group and into a project that requires a memo copies the entry that has a memo and
+    ' leaves out the one without (the rule of the project the copies go to, not of the one they come from).
+    <Fact>
+    Public Sub GroupPasteIntoAMemoProjectCopiesOnlyTheEntryWithAMemo()
+        host.Sql("CREATE TEMP TABLE g2 AS SELECT * FROM Project WHERE ProjectID = 'TEP1'; UPDATE g2 SET ProjectID = 'G2MEMO', TEMemoRequired = -1; INSERT INTO Project SELECT * FROM g2; DROP TABLE g2;" &
+                 "INSERT INTO EmployeeGroup (EGID, EGName) VALUES ('G2GROUP', 'Paste group'); INSERT INTO EmployeeGroupDetail (EGDetailID, EGID, EmployeeID) VALUES (gen_random_uuid(), 'G2GROUP', 'SUPERVISOR')")
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        For Each description In {"G2 with memo", "G2 without memo"}
+            b.Post("cmdNew")
+            b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "TEP1", "txtActivity", "TE:DES", "txtaHours", "2", "txtTEDescription", description)
+        Next
+        host.Sql("UPDATE TimeEntry SET TEMemo = 'Site visit' WHERE TEDescription = 'G2 with memo'")
+        b.Post("cmdRefresh")
+        Dim sheet = b.Html, sheetUrl = b.Url
+        b.Get("TimeExpense/Pastespecial.aspx")
+        ' (The boxes whose click script names "checked" are posted only as set here.)
+        b.Post("cmdOk", "chkPasteEG", "on", "txt_PasteEG", "G2GROUP", "chkPasteProjID", "on", "txt_PasteProjID", "G2MEMO", "chkPasteEmpID", Nothing, "chkDecr", Nothing, "chkIncrTE", Nothing)
+        b.Html = sheet : b.Url = sheetUrl
+        b.Post(Nothing, Row(b, "gridTE", "G2 with memo") & "$chkSelected", "on", Row(b, "gridTE", "G2 without memo") & "$chkSelected", "on")
+        Assert.Equal("G2 with memo", host.Sql("SELECT string_agg(TEDescription, ',') FROM TimeEntry WHERE ProjectID = 'G2MEMO'"))
+    End Sub
+
     ' A time entry for a project whose ID holds an apostrophe is saved like any other.
     <Fact>
     Public Sub TimeEntryForAProjectIdWithAnApostropheIsSaved()
