@@ -299,6 +299,19 @@ Public Class TimeExpenseTests
         Assert.Equal("6.0000", Value(b, InputRow(b, "gridTESimple", "txtTEDescription", "Week rework") & "$H1"))
     End Sub
 
+    ' Clear Blank Rows on a week whose zero-hour row sorts above a row with hours keeps the row with hours.
+    <Fact>
+    Public Sub SimpleTimeCardClearBlankRowsKeepsARowWithHoursBelowAZeroRow()
+        host.Sql("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDescription, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, ApprovalStatus, TEPosted) VALUES " &
+                 "(gen_random_uuid(), 'SUPERVISOR', 'TEP1', 'TE:DES', 'G2A zero', current_date, 0, 0, 0, 0, 1, 0, 0, 0, 0, 0, 0), (gen_random_uuid(), 'SUPERVISOR', 'TEP1', 'TE:DES', 'G2B hours', current_date, 4, 4, 0, 0, 1, 0, 0, 0, 0, 0, 0)")
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/SimpleTE.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR", "ddMonth", CStr(Today.Month), "ddDay", CStr(Today.Day), "ddYear", CStr(Today.Year))
+        Assert.NotEqual("", InputRow(b, "gridTESimple", "txtTEDescription", "G2B hours"))
+        b.Post(Nothing, "__EVENTTARGET", "lnkClearBlankRows")
+        Assert.NotEqual("", InputRow(b, "gridTESimple", "txtTEDescription", "G2B hours"))
+    End Sub
+
     <Fact>
     Public Sub SimpleExpenseLogSavesAWeekRow()
         Dim b = host.SignIn()
