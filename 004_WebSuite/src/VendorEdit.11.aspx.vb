@@ -28,7 +28,7 @@ Partial Public Class Vendor_VendorEdit
         Try
 
             'added to check valid LoginID
-            If txtLogin.Text.ToUpper = "SUPERVISOR" Then
+            If txtLogin.Text.Trim.ToUpper = "SUPERVISOR" Then
                 Alert.Show("This is a reserved Login Name. Please enter a different login name.", "alert")
                 txtLogin.Focus()
                 Exit Sub
