@@ -86,7 +86,7 @@ Partial Public Class Employee_EmployeeView : Inherits System.Web.UI.Page
 
         'Check Login 
         Try
-            If txtLogin.Text.ToUpper = "SUPERVISOR" Then
+            If txtLogin.Text.Trim.ToUpper = "SUPERVISOR" Then
                 Alert.Show("This is a reserved Login Name. Please enter a different login name.", "alert")
                 txtLogin.Focus()
                 Exit Function

@@ -40,7 +40,7 @@ Partial Public Class Employee_EmployeeView
 
         'Check duplicate webusers
         Try
-            If txtLogin.Text.ToUpper = "SUPERVISOR" Then
+            If txtLogin.Text.Trim.ToUpper = "SUPERVISOR" Then
                 Alert.Show("This is a reserved login name. Please enter a different login name.", "alert")
                 txtLogin.Focus()
                 Exit Sub

@@ -40,7 +40,7 @@ Partial Class Vendor_VendorEdit
 
             ' The reserved login check ignores case. Jumping to ExitRoutine leaves the function
             ' result at its default of False, and nothing is saved.
-            If txtLogin.Text.ToUpper = "SUPERVISOR" Then
+            If txtLogin.Text.Trim.ToUpper = "SUPERVISOR" Then
 
                 Alert.Show("This is a reserved Login Name. Please enter a different login name.", "alert")
                 txtLogin.Focus()
