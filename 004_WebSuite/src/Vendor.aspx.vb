@@ -14,7 +14,7 @@ Partial Class Vendor_Vendor
     ''' </summary>
     Dim dt As DataTable = New DataTable
     ''' <summary>
-    ''' This is only assigned during first-load setup in fp_GetEmployeeSettings.
+    ''' This is assigned during first-load setup in fp_GetEmployeeSettings, and again from the settings when a postback refreshes the grid.
     ''' </summary>
     Dim fs_MaxRecords As Integer
 
@@ -442,6 +442,7 @@ Partial Class Vendor_Vendor
             'Replacing the select by Virtual table select
             Session("fs_EmpsSQL") = ls_sql & ls_strORDERBYCLAUSE & ";"
 
+            If fs_MaxRecords = 0 Then fs_MaxRecords = gf_GetSettings(Session("cnGlobal"), "MAX_RECORDS", Session("MaximumRecords"), False, "")
             dt = gf_GetDataTable(Session("cnGlobal"), Session("fs_EmpsSQL"), PageNumber, ddRows.SelectedValue, fs_MaxRecords, True)
 
             fp_BindGrid(gridEmp, dt)
@@ -658,6 +659,8 @@ Partial Class Vendor_Vendor
                     dr_row = Nothing
                 Catch ex As Exception
                 Finally
+                    If dr_row IsNot Nothing Then dr_row.Close()
+                    lc_Command.Dispose()
                     ls_SQL = Nothing
                     ls_DateString = Nothing
                 End Try
@@ -1013,7 +1016,7 @@ Partial Class Vendor_Vendor
             Session("fs_EmpWhere") = ""
         End If
 
-        ls_sql = "SELECT COUNT(*) FROM Employee Where (Status = 'Active' OR Status = 'Inactive')" & Session("fs_EmpWhere")
+        ls_sql = "SELECT COUNT(*) FROM (" & Session("fs_EmpSelect") & Session("fs_EmpWhere") & ") AS EmpCount"
 
         dbCommand = New OleDb.OleDbCommand(ls_sql, Session("cnGlobal"))
 
@@ -1030,6 +1033,7 @@ Partial Class Vendor_Vendor
                     Page.ClientScript.RegisterClientScriptBlock(GetType(Vendor_Vendor), "Alert Message", _
                         "<script language=Javascript> alert('Your search did not return any data. Please enter correct search value. To display data without any search criterion, leave the search box blank and click on Find.'); </script>")
 
+                    Session("fs_EmpWhere") = ""
                     Session("fs_EmpsSQL") = Session("fs_EmpSelect") & Session("fs_EmpOrderBy") & ";"
 
                     gridEmp.CurrentPageIndex = 0
@@ -1292,7 +1296,7 @@ Partial Class Vendor_Vendor
 
             Catch ex As Exception
             Finally
-                dataAdapter.Dispose()
+                If dataAdapter IsNot Nothing Then dataAdapter.Dispose()
                 dataAdapter = Nothing
                 dtEmpSecurity.Dispose()
                 dtEmpSecurity = Nothing
@@ -1381,6 +1385,7 @@ Partial Class Vendor_Vendor
                     strErrMsg = ex2.Message & vbCrLf & "(" & ex2.StackTrace & ")" & vbCrLf
                 End Try
             End If
+            dbConnect.Dispose()
             dbConnect = Nothing
         Catch ex As Exception
             strErrMsg = ex.Message & vbCrLf & "(" & ex.StackTrace & ")" & vbCrLf
