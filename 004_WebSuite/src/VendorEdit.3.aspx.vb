@@ -164,10 +164,9 @@ Partial Public Class Vendor_VendorEdit
         End If
 
         Dim iRetVal As Short
-        ' A zero result is indistinguishable from failure here, so a configured value of 0 decimal
-        ' places ends up as 2.
+        ' A configured value of 0 decimal places is kept. Only a negative result falls back to 2.
         iRetVal = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MODULE_MISC_DECIMAL_PLACES", "2", False, "")
-        If iRetVal Then
+        If iRetVal >= 0 Then
             Session("Decimal_Places") = iRetVal
         Else
             Session("Decimal_Places") = 2
