@@ -279,9 +279,9 @@ Partial Class Employee_EmployeeView
         'To check the MODULE_MISC_DECIMAL_PLACES and store them into SESSION
         'setting no. of decimals that are shown for all fields in application.
         Dim lsngNoDec As Short
-        ' Falls back to 2 when the setting is missing; a stored 0 is also treated as 2.
+        ' Falls back to 2 when the setting is missing; a stored 0 is kept.
         lsngNoDec = gf_GetSettings(Session("cnGlobal"), "MODULE_MISC_DECIMAL_PLACES", "2")
-        If lsngNoDec <> 0 Then
+        If lsngNoDec >= 0 Then
             Session("Decimal_Places") = lsngNoDec
         Else
             Session("Decimal_Places") = 2

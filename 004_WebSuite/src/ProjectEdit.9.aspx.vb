@@ -45,10 +45,9 @@ Partial Class Project_ProjectEdit
 
         Dim lcn_Cnn As OleDbConnection
         lcn_Cnn = Session("cnGlobal")
-        ' A decimal setting of 0 falls back to 2 places for the Session value used by most
-        ' labels.
+        ' A decimal setting of 0 is kept for the Session value used by most labels.
         Dim li_DefaultDecimals As Short = gf_GetSettings(lcn_Cnn, "MODULE_MISC_DECIMAL_PLACES", "2", False, "")
-        If li_DefaultDecimals <> 0 Then
+        If li_DefaultDecimals >= 0 Then
             Session("Decimal_Places") = CType(li_DefaultDecimals, Short)
         Else
             Session("Decimal_Places") = 2

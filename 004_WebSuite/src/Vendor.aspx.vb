@@ -94,9 +94,9 @@ Partial Class Vendor_Vendor
         lnkNew.Enabled = CBool(Session("AllowAddNew_Vendor"))
 
         Dim li_Temp As Short = gf_GetSettings(Session("cnGlobal"), "MODULE_MISC_DECIMAL_PLACES", "2", False, "")
-        ' A stored value of 0 is not used and falls back to 2. For example, a setting of "4" gives
-        ' 4 decimal places, while "0" gives 2.
-        If li_Temp <> 0 Then
+        ' A stored value of 0 is kept. For example, a setting of "4" gives 4 decimal places, and "0"
+        ' gives 0.
+        If li_Temp >= 0 Then
             Session("Decimal_Places") = li_Temp
         Else
             Session("Decimal_Places") = 2

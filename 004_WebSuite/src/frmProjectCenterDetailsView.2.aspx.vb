@@ -12,7 +12,7 @@ Partial Public Class ProjectCenter_frmProjectCenterDetailsView
 
         Dim vProjectIDCleaned As String = hdnprojid.Value
         Dim curDecPlaces As Short = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "MODULE_MISC_DECIMAL_PLACES", "2", False, "")
-        If curDecPlaces <> 0 Then
+        If curDecPlaces >= 0 Then
             Session("Decimal_Places") = curDecPlaces
         Else
             Session("Decimal_Places") = 2
