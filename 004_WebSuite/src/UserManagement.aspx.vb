@@ -513,9 +513,9 @@ Public Class UserManagement
                 strSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, Employee.LoginID, " & _
                          "(CASE WHEN WebUsers.ProductID = '" & Session("ProdCode") & "' THEN - 1 " & _
                          "ELSE 0 END) AS IsWebSuiteUser FROM WebUsers " & _
-                         "RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID WHERE " & _
+                         "RIGHT JOIN Employee ON WebUsers.EmployeeID = Employee.EmployeeID AND " & _
                          " (WebUsers.ProductID='" & Session("ProdCode") & _
-                         "' OR WebUsers.ProductID IS NULL) AND Employee.IsSub <> -1 " & strSortBy
+                         "') WHERE Employee.IsSub <> -1 " & strSortBy
 
             Else
                 strSQL = "SELECT Employee.EmployeeID, Employee.EmpLName, Employee.EmpFName, Employee.LoginID, " & _
