@@ -696,6 +696,7 @@ Public Class UserManagement
             Dim strSqlStmt1 As String = "UPDATE SecurityTable SET Settings='" & Replace(strScreenPwd, "'", "''") & _
                                         "' WHERE ModuleID=0 AND EmployeeID='" & Replace(strUserID, "'", "''") & "';"
             gf_ExecuteQuery(CType(Session("cnGlobal"), OleDb.OleDbConnection), strSqlStmt1)
+            If strUserID = CStr(Session("gs_UserID")) Then Session("gs_UserPassword") = txtNewPwd.Text
             Alert.Show("Password changed successfully.", "alert")
             WriteToEventLogFile(Session("gs_UserID").ToString(), "Settings", "Modify", "Password Change")
 
