@@ -264,6 +264,21 @@ Public Class ClientsAndEmployeesTests
         End Try
     End Sub
 
+    ' An employee who is a web user only of another product stays in the list, unticked, when it is refreshed.
+    <Fact>
+    Public Sub WebUsersListKeepsAnEmployeeOfAnotherProductOnly()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('AAG3U', 'Other', 'Active', 0) ON CONFLICT DO NOTHING;
+                  INSERT INTO WebUsers (EmployeeID, ProductID) VALUES ('AAG3U', 'G3OTHER') ON CONFLICT DO NOTHING")
+        Try
+            Dim b = host.SignIn()
+            b.Get("UserManagement.aspx")
+            b.Post("ibtnRefresh", "ddRows", "100")
+            Assert.Matches("name=""igridWebUsers\$ctl\d+\$ichkWebUsers""[^<]*</td><td>AAG3U<", b.Html)
+        Finally
+            host.Sql("DELETE FROM WebUsers WHERE EmployeeID = 'AAG3U'; DELETE FROM Employee WHERE EmployeeID = 'AAG3U'")
+        End Try
+    End Sub
+
     ' Ticking "main contact" on another contact makes it the client's only main contact, and the client takes its name.
     <Fact>
     Public Sub ContactTickedAsMainBecomesTheClientsMainContact()

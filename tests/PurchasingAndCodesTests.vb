@@ -117,6 +117,16 @@ Public Class PurchasingAndCodesTests
         Assert.Contains("<td>TV4</td>", b.Html)
     End Sub
 
+    ' Convert to Employee reads the name boxes: with the first name cleared it is refused and the vendor stays as it was.
+    <Fact>
+    Public Sub VendorWithAClearedNameIsNotConvertedToAnEmployee()
+        Dim b = NewVendor(host.SignIn(), "TVG3C")
+        b.Get("Vendor/VendorEdit.aspx?EmployeeID=TVG3C")
+        Click(b, "lnkCovertToEmp", "txtEmpFName", "")
+        Assert.Contains("First Name and Last Name are required", b.Html)
+        Assert.Equal("-1|Val", host.Sql("SELECT IsSub || '|' || EmpFName FROM Employee WHERE EmployeeID = 'TVG3C'"))
+    End Sub
+
     <Fact>
     Public Sub VendorEditorRefusesADuplicateVendorID()
         Dim b = NewVendor(NewVendor(host.SignIn(), "TV30"), "TV30")
@@ -166,6 +176,15 @@ Public Class PurchasingAndCodesTests
     Public Sub VendorBillLineWithAnActivityIsTime()
         EnterBill(NewVendor(host.SignIn(), "TV46"), "TV46", "TVB46", "PA:SRV")
         Assert.Equal("PA:SRV|3.0000|0", host.Sql("SELECT string_agg(ActivityID || '|' || TEHours, ',') || '|' || (SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = 'TV46') FROM TimeEntry WHERE EmployeeID = 'TV46'"))
+    End Sub
+
+    ' A vendor that is no longer an active subcontractor has no auto-approval of its own: its bill's time waits for the project's approval.
+    <Fact>
+    Public Sub VendorBillTimeOfAnInactiveVendorWaitsForApproval()
+        NewVendor(host.SignIn(), "TVG3A")
+        host.Sql("UPDATE Employee SET Status = 'Inactive' WHERE EmployeeID = 'TVG3A'")
+        EnterBill(host.SignIn(), "TVG3A", "TVBG3A", "PA:SRV")
+        Assert.Equal("0|0", host.Sql("SELECT ApprovalStatus || '|' || TEPosted FROM TimeEntry WHERE EmployeeID = 'TVG3A'"))
     End Sub
 
     ' A new bill typed in the browser takes its first line once its vendor is chosen; after a line's Save no line box is
