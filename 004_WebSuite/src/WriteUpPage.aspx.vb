@@ -48,6 +48,7 @@ Partial Public Class WriteUpPage
             Response.End()
         End If
         If Not Page.IsPostBack Then
+            Session("WUDRowFilter") = Nothing
             fp_FillProjectInfo()
             fp_FillViewByCombo()
             fp_FloodFromToCombos()
@@ -179,7 +180,7 @@ Partial Public Class WriteUpPage
             gridTE.DataSource = lv_DataView
             gridTE.DataBind()
         Catch
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(WebSuite.WriteUpPage), "Alert Message", "<script language=Javascript> alert('Unable to filter the time entries for the selected range'); </script>")
         Finally
             lv_DataView.Dispose()
         End Try
@@ -503,6 +504,9 @@ Partial Public Class WriteUpPage
                 Session("WUDLastSortOrder") = "ASC"
             End If
             lvDataView = New DataView(CType(Session("BR_WUDTimeEntries"), DataTable))
+            If Session("WUDRowFilter") IsNot Nothing Then
+                lvDataView.RowFilter = CStr(Session("WUDRowFilter"))
+            End If
             lvDataView.Sort = lvSort
             gridTE.DataSource = lvDataView
             gridTE.DataBind()
@@ -604,7 +608,7 @@ Partial Public Class WriteUpPage
         lvDataTable = CType(Session("BR_WUDTimeEntries"), DataTable)
         Try
             If lvWUDPercent.EndsWith("%") Then
-                lvWUDPercent = txtWUDPercentage.Text.Substring(0, txtWUDPercentage.Text.Length - 1)
+                lvWUDPercent = lvWUDPercent.Substring(0, lvWUDPercent.Length - 1)
                 If Not IsNumeric(lvWUDPercent) Then
                     Page.ClientScript.RegisterClientScriptBlock(GetType(WebSuite.WriteUpPage), "Alert Message", "<script language=Javascript> alert('Write-Up / Write Down % is incorrect'); </script>")
                     Exit Sub
@@ -622,6 +626,9 @@ Partial Public Class WriteUpPage
                 Dim lvDataRow1() As DataRow
                 If Not IsNumeric(lvWUDPercent) Then
                     Page.ClientScript.RegisterClientScriptBlock(GetType(WebSuite.WriteUpPage), "Alert Message", "<script language=Javascript> alert('Write-Up / Write Down Amount is incorrect'); </script>")
+                    Exit Sub
+                ElseIf Convert.ToSingle(lvWUDPercent) < -100 Then
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(WebSuite.WriteUpPage), "Alert Message", "<script language=Javascript> alert('You cannot Write down more than 100%'); </script>")
                     Exit Sub
                 Else
                     Dim TotalServiceAmt As Decimal = Nothing
@@ -662,7 +669,8 @@ Partial Public Class WriteUpPage
                 lvAdapter.Update(lvDataTable)
             End If
         Catch ex As Exception
-            'Catch blank, even if an error occurs, display the correct data
+            'Even if an error occurs, display the correct data
+            Page.ClientScript.RegisterClientScriptBlock(GetType(WebSuite.WriteUpPage), "Alert Message", "<script language=Javascript> alert('The Write-Up / Write Down changes could not be saved'); </script>")
         Finally
             lvAdapter.Dispose()
             lvCmdBuilder.Dispose()
