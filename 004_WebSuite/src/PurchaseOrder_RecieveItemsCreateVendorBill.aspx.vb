@@ -890,8 +890,11 @@ Public Class PurchaseOrder_RecieveItemsCreateVendorBill
                     Case Else
                         lsFirst = Microsoft.VisualBasic.Left(lsLast, liDigitPos - 1)
                         lsLast = Microsoft.VisualBasic.Right(lsLast, Len(Trim(pLastInvNum)) - liDigitPos + 1)
-                        lsLast = CStr(Val(lsLast))
-                        pLastInvNum = lsFirst & "{" & lsLast & "}"
+                        liPosition = 1
+                        Do While liPosition <= Len(lsLast) AndAlso Mid(lsLast, liPosition, 1) Like "[0-9]"
+                            liPosition += 1
+                        Loop
+                        pLastInvNum = lsFirst & "{" & CStr(Val(Microsoft.VisualBasic.Left(lsLast, liPosition - 1))) & "}" & Mid(lsLast, liPosition)
                 End Select
             End If
             pLastInvNum = Trim(pLastInvNum)

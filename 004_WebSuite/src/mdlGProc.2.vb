@@ -82,8 +82,11 @@ Partial Public Module mdlGProc
                                 End If
                                 ls_Alpha = Left(ls_Alphanumeric, lv_MinRetValue - 1)
                                 ls_AlphaNum = Right(ls_Alphanumeric, Len(Trim(pLastInvNum)) - lv_MinRetValue + 1)
-                                ls_AlphaNum = Val(ls_AlphaNum)
-                                pLastInvNum = ls_Alpha & "{" & ls_AlphaNum & "}"
+                                Dim lv_DigitEnd As Short = 1
+                                Do While lv_DigitEnd <= Len(ls_AlphaNum) AndAlso Mid(ls_AlphaNum, lv_DigitEnd, 1) Like "[0-9]"
+                                    lv_DigitEnd += 1
+                                Loop
+                                pLastInvNum = ls_Alpha & "{" & Val(Left(ls_AlphaNum, lv_DigitEnd - 1)) & "}" & Mid(ls_AlphaNum, lv_DigitEnd)
                         End Select
                     End If
 
