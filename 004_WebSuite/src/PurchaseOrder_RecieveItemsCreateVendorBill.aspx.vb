@@ -148,6 +148,10 @@ Public Class PurchaseOrder_RecieveItemsCreateVendorBill
                 End If
             End If
         Catch ex As Exception
+            If Session("gb_SecurityOn") = True Then
+                ChkBxCreateVndrBill.Enabled = False
+                Session("giVBRI_SkipEmployeeControl") = False
+            End If
         End Try
     End Function
     Sub fp_showFirstRecordOnlOad()
