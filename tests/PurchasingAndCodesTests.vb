@@ -216,6 +216,32 @@ Public Class PurchasingAndCodesTests
         Assert.Equal("Nails|Screws", host.Sql("SELECT string_agg(ELDescription, '|' ORDER BY ELDescription) FROM ExpenseLog WHERE VendorBillID = (SELECT VendorBillID FROM VendorBill WHERE BillNumber = 'TVB44')"))
     End Sub
 
+    ' The grid loads ten lines a page; the bill's total counts every line.
+    <Fact>
+    Public Sub VendorBillTotalCountsLinesPastTheFirstPage()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, IsSub, Status) VALUES ('TVG4T', 'Val', 'Vend', -1, 'Active');" &
+                 "INSERT INTO VendorBill (VendorBillID, BillNumber, VendorID, BillDate, ApprovalStatus) VALUES ('4a000000-0000-0000-0000-0000000000a1', 'TVBG4T', 'TVG4T', current_date, 0);" &
+                 "INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELMarkUp, ELDescription, VendorBillID) " &
+                 "SELECT ('4b000000-0000-0000-0000-0000000000' || lpad(n::text, 2, '0'))::uuid, 'TVG4T', 'PP1', 'PX:MAT', current_date, 1, 10, 0, 'Line ' || n, '4a000000-0000-0000-0000-0000000000a1' FROM generate_series(1, 11) n")
+        Dim b = host.SignIn()
+        b.Get("VendorBills/frmVendorBills.aspx?VendorBillIDFrmOtherScreen=4a000000-0000-0000-0000-0000000000a1")
+        Assert.Contains("Total Amount: $110.00", b.Html)
+    End Sub
+
+    ' Saving an edited expense line stores the date the drop-downs hold.
+    <Fact>
+    Public Sub VendorBillLineEditStoresTheDate()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, IsSub, Status) VALUES ('TVG4D', 'Val', 'Vend', -1, 'Active');" &
+                 "INSERT INTO VendorBill (VendorBillID, BillNumber, VendorID, BillDate, ApprovalStatus) VALUES ('4a000000-0000-0000-0000-0000000000d1', 'TVBG4D', 'TVG4D', '2024-03-05', 0);" &
+                 "INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELMarkUp, ELDescription, VendorBillID) " &
+                 "VALUES ('4b000000-0000-0000-0000-0000000000d2', 'TVG4D', 'PP1', 'PX:MAT', '2024-03-05', 1, 10, 0, 'Bolt', '4a000000-0000-0000-0000-0000000000d1')")
+        Dim b = host.SignIn()
+        b.Get("VendorBills/frmVendorBills.aspx?VendorBillIDFrmOtherScreen=4a000000-0000-0000-0000-0000000000d1")
+        Click(b, RowControl(b, "gridVendorBills", "lnkSelect"))
+        b.Post("cmdSave", "ddMonth", "4", "ddday", "6", "ddYear", "2024")
+        Assert.Equal("2024-04-06", host.Sql("SELECT to_char(ELDate, 'YYYY-MM-DD') FROM ExpenseLog WHERE ELID = '4b000000-0000-0000-0000-0000000000d2'"))
+    End Sub
+
     <Fact>
     Public Sub ActivityCodesAreAddedEditedBatchChangedAndDeleted()
         Dim b = host.SignIn()
