@@ -576,7 +576,11 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks
                 Dim pNotes As String = String.Empty
 
                 If pID <> "" Then
-                    strSQL = "SELECT * FROM ToDoTable WHERE ToDoID = '" & pID.Replace("'", "''") & "';"
+                    If UCase(CType(Session("gs_DataProvider"), String)) = "SQL" Then
+                        strSQL = "SELECT * FROM ToDoTable WHERE ToDoID = '" & pID.Replace("'", "''") & "';"
+                    Else
+                        strSQL = "SELECT * FROM ToDoTable WHERE ToDoID = {guid {" & pID.Replace("'", "''") & "}};"
+                    End If
                     cmd = New OleDbCommand(strSQL, Session("cnGlobal"))
 
                     Try
@@ -729,7 +733,7 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks
             Return
         End If
         If Current.Session("giToDo_AllowRUDForAllEmpData") = False Then
-            If Val(gf_ExecuteQueryScalar("SELECT COUNT(ToDoID) FROM ToDoTable WHERE ToDoID = '" & args.Trim().Replace("'", "''") & "' AND (OwnerID = '" & Current.Session("gs_UserID").ToString.Replace("'", "''") & "' OR AssignedTo = '" & Current.Session("gs_UserID").ToString.Replace("'", "''") & "');", Current.Session("cnGlobal"))) = 0 Then
+            If Val(gf_ExecuteQueryScalar("SELECT COUNT(ToDoID) FROM ToDoTable WHERE ToDoID = " & IIf(UCase(CType(Current.Session("gs_DataProvider"), String)) = "SQL", "'" & args.Trim().Replace("'", "''") & "'", "{guid {" & args.Trim().Replace("'", "''") & "}}") & " AND (OwnerID = '" & Current.Session("gs_UserID").ToString.Replace("'", "''") & "' OR AssignedTo = '" & Current.Session("gs_UserID").ToString.Replace("'", "''") & "');", Current.Session("cnGlobal"))) = 0 Then
                 Return
             End If
         End If

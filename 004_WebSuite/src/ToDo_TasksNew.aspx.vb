@@ -127,7 +127,11 @@ Public Class ToDo_TasksNew
             lstrCloneFrm = hdnCloneFromGuid.Value
 
             If lstrCloneFrm <> "" AndAlso Guid.TryParse(lstrCloneFrm, lguidClone) Then
-                lstrSQL = "SELECT * FROM ToDoTable WHERE ToDoID = '" & lstrCloneFrm & "';"
+                If UCase(CType(Session("gs_DataProvider"), String)) = "SQL" Then
+                    lstrSQL = "SELECT * FROM ToDoTable WHERE ToDoID = '" & lstrCloneFrm & "';"
+                Else
+                    lstrSQL = "SELECT * FROM ToDoTable WHERE ToDoID = {guid {" & lstrCloneFrm & "}};"
+                End If
                 lcmdCommand = New OleDbCommand(lstrSQL, Session("cnGlobal"))
 
                 Try

@@ -758,7 +758,7 @@ Partial Public Class ToDo_frmTasks
             Return
         End If
         If HttpContext.Current.Session("giToDo_AllowRUDForAllEmpData") = False Then
-            If Val(gf_ExecuteQueryScalar("SELECT COUNT(ToDoID) FROM ToDoTable WHERE ToDoID = '" & args.Trim().Replace("'", "''") & "' AND (OwnerID = '" & HttpContext.Current.Session("gs_UserID").ToString.Replace("'", "''") & "' OR AssignedTo = '" & HttpContext.Current.Session("gs_UserID").ToString.Replace("'", "''") & "');", HttpContext.Current.Session("cnGlobal"))) = 0 Then
+            If Val(gf_ExecuteQueryScalar("SELECT COUNT(ToDoID) FROM ToDoTable WHERE ToDoID = " & IIf(UCase(CType(HttpContext.Current.Session("gs_DataProvider"), String)) = "SQL", "'" & args.Trim().Replace("'", "''") & "'", "{guid {" & args.Trim().Replace("'", "''") & "}}") & " AND (OwnerID = '" & HttpContext.Current.Session("gs_UserID").ToString.Replace("'", "''") & "' OR AssignedTo = '" & HttpContext.Current.Session("gs_UserID").ToString.Replace("'", "''") & "');", HttpContext.Current.Session("cnGlobal"))) = 0 Then
                 Return
             End If
         End If
