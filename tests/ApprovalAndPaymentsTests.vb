@@ -179,6 +179,19 @@ Public Class ApprovalAndPaymentsTests
         Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM WorkFlow WHERE LinkedRecordID = '31000000-0000-0000-0000-000000000004' AND WorkFlowAction = 4"))
     End Sub
 
+    ' An item pending in two workflow types is approved (action 2) or rejected (action 4) in both from the parent grid.
+    <Theory>
+    <InlineData("lnkApprove", 2, "51")>
+    <InlineData("lnkReject", 4, "52")>
+    Public Sub WorkflowInboxActsOnEveryPendingTypeOfTheSelectedItem(button As String, action As Integer, n As String)
+        Dim teid = "31000000-0000-0000-0000-0000000000" & n
+        host.Sql("INSERT INTO WorkFlow (WorkFlowId, ActionBy, SentTo, EntryType, EventDate, LastUpdated, LinkedRecordID, WorkFlowAction, WorkFlowType)
+               VALUES (gen_random_uuid(), 'G5DOE" & n & "', 'SUPERVISOR', 8, now(), now() - interval '1 minute', '" & teid & "', 1, 'G5 Review');")
+        Dim b = SelectWorkflowItem(teid, "G5DOE" & n)
+        b.Post(Nothing, "__EVENTTARGET", button)
+        Assert.Equal("2", host.Sql("SELECT COUNT(DISTINCT WorkFlowType) FROM WorkFlow WHERE LinkedRecordID = '" & teid & "' AND WorkFlowAction = " & action))
+    End Sub
+
     ' The reviewer grid's row of RDOE's entry (rows of one date come in no fixed order).
     Private Shared Function ReviewerRow(b As Browser) As String
         Return Text.RegularExpressions.Regex.Match(b.Html, "RDOE(?:(?!</tr>).)*name=""(grdReviewer\$ctl\d+)\$chkApproved""", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value
