@@ -142,6 +142,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
 
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         End Try
     End Sub
     Private Sub fp_CopyprofitTOTempTable(ByVal pdt As DataTable)
@@ -228,7 +229,9 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
             gp_ExceptionHandler(ex)
         Finally
 
-            da_empmgr.Dispose()
+            If Not da_empmgr Is Nothing Then
+                da_empmgr.Dispose()
+            End If
             dsetEmpMgr.Dispose()
         End Try
 
@@ -438,6 +441,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
             gridToDoLists.DataBind()
 
         Catch ex As Exception
+            gp_ExceptionHandler(ex)
         Finally
             ' This runs in Finally so the visibility is updated even when binding fails. An empty
             ' grid is hidden.
