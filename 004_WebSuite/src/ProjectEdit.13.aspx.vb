@@ -295,8 +295,7 @@ Partial Public Class Project_ProjectEdit
             sNodeIDList = strList.ToString
             Return sNodeIDList
         Catch Ex As Exception
-            sNodeIDList = (strList.ToString = "")
-            Return sNodeIDList
+            Throw
         Finally
             If dr Is Nothing = False Then
                 If dr.IsClosed = False Then
