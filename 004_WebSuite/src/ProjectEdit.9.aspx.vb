@@ -1,4 +1,5 @@
 Imports System.Data.OleDb
+Imports System.Globalization
 
 Partial Class Project_ProjectEdit
     Inherits System.Web.UI.Page
@@ -137,7 +138,7 @@ Partial Class Project_ProjectEdit
             ls_Sql1 = "UPDATE Project Set "
             ' ls_Sql1 collects the SET list for the final UPDATE. Only this first term has no
             ' leading comma, and every later term must start with ",".
-            ls_Sql1 = ls_Sql1 & "calc_TotLaborCostWOExtra=" & ls_LaborCostNoExtra
+            ls_Sql1 = ls_Sql1 & "calc_TotLaborCostWOExtra=" & CDec(ls_LaborCostNoExtra).ToString(CultureInfo.InvariantCulture)
 
             'Extra Labor Section
             ls_Sql = "SELECT Sum(TimeEntry.TECostRate*TimeEntry.aHours) AS qResult, "
@@ -166,12 +167,12 @@ Partial Class Project_ProjectEdit
 
             ldtr_PRows(0).Item("calc_TotLaborCostExtra") = CDec(ls_LaborCostExtra)
 
-            ls_Sql1 = ls_Sql1 & ",calc_TotLaborCostExtra=" & CDec(ls_LaborCostExtra)
+            ls_Sql1 = ls_Sql1 & ",calc_TotLaborCostExtra=" & CDec(ls_LaborCostExtra).ToString(CultureInfo.InvariantCulture)
             ldtr_PRows(0).Item("Calc_Total_BHours") = CDec(ls_CBHours)
-            ls_Sql1 = ls_Sql1 & ",Calc_Total_BHours=" & CDec(ls_CBHours)
+            ls_Sql1 = ls_Sql1 & ",Calc_Total_BHours=" & CDec(ls_CBHours).ToString(CultureInfo.InvariantCulture)
 
             ldtr_PRows(0).Item("Calc_Total_AHours") = CDec(ls_CAHours)
-            ls_Sql1 = ls_Sql1 & ",Calc_Total_AHours=" & CDec(ls_CAHours)
+            ls_Sql1 = ls_Sql1 & ",Calc_Total_AHours=" & CDec(ls_CAHours).ToString(CultureInfo.InvariantCulture)
 
             'Billed Labor Section, including tax
             ls_Sql = "SELECT Sum(([TEBillRate]*(1+((TETax1+TETax2+TETax3)/100)))*[TEHours]) AS qResult "
@@ -191,7 +192,7 @@ Partial Class Project_ProjectEdit
             lar_reader.Close()
 
             ldtr_PRows(0).Item("calc_TotalLaborBillAmtWOExtra") = CDec(ls_SumLaborBillAmt)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalLaborBillAmtWOExtra=" & CDec(ls_SumLaborBillAmt)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalLaborBillAmtWOExtra=" & CDec(ls_SumLaborBillAmt).ToString(CultureInfo.InvariantCulture)
 
             'Extra Billed Labor Section, including tax
             ls_Sql = "SELECT Sum(([TEBillRate]*(1+((TETax1+TETax2+TETax3)/100)))*[TEHours]) AS qResult "
@@ -205,7 +206,7 @@ Partial Class Project_ProjectEdit
             End If
 
             ldtr_PRows(0).Item("calc_TotalExtraLaborBillAmt") = CDec(ls_SumChargable)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalExtraLaborBillAmt=" & CDec(ls_SumChargable)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalExtraLaborBillAmt=" & CDec(ls_SumChargable).ToString(CultureInfo.InvariantCulture)
 
             ls_TotalNonReimbExpCost = 0
             ls_TotalReimbExpCost = 0
@@ -222,7 +223,7 @@ Partial Class Project_ProjectEdit
                 ls_TotalNonReimbExpCost = lcmd_command.ExecuteScalar
             End If
             ldtr_PRows(0).Item("calc_TotNonReimbExpCost") = CDec(ls_TotalNonReimbExpCost)
-            ls_Sql1 = ls_Sql1 & ",calc_TotNonReimbExpCost=" & CDec(ls_TotalNonReimbExpCost)
+            ls_Sql1 = ls_Sql1 & ",calc_TotNonReimbExpCost=" & CDec(ls_TotalNonReimbExpCost).ToString(CultureInfo.InvariantCulture)
 
             'reimb Expense Section
             ls_Sql = "SELECT Sum(ELCost*ELUnits) AS qResult "
@@ -236,7 +237,7 @@ Partial Class Project_ProjectEdit
             End If
 
             ldtr_PRows(0).Item("calc_TotReimbExpCost") = CDec(ls_TotalReimbExpCost)
-            ls_Sql1 = ls_Sql1 & ",calc_TotReimbExpCost=" & CDec(ls_TotalReimbExpCost)
+            ls_Sql1 = ls_Sql1 & ",calc_TotReimbExpCost=" & CDec(ls_TotalReimbExpCost).ToString(CultureInfo.InvariantCulture)
 
             'Billed Non-Reimb Exp Section
             ls_Sql = "SELECT Sum(ExpenseLog.ELChgAmt) AS qResult "
@@ -250,7 +251,7 @@ Partial Class Project_ProjectEdit
             End If
 
             ldtr_PRows(0).Item("calc_TotalExpBillAmt") = CDec(ls_SumExpBillAmt)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalExpBillAmt=" & CDec(ls_SumExpBillAmt)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalExpBillAmt=" & CDec(ls_SumExpBillAmt).ToString(CultureInfo.InvariantCulture)
 
             ls_QueryResult = ""
             ls_Chargable = 0
@@ -302,12 +303,12 @@ Partial Class Project_ProjectEdit
             lblExpenseAmtBilledToDt.Text = FormatCurrency(ls_ExpAmtBilledToDate, gs_DecimalPlacesForAmounts)
 
             ldtr_PRows(0).Item("calc_TotalAmtBilled") = CDec(ls_AmtBilled)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalAmtBilled=" & CDec(ls_AmtBilled)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalAmtBilled=" & CDec(ls_AmtBilled).ToString(CultureInfo.InvariantCulture)
 
             ' Project Amt Paid, Retainer Info
             ldtr_PRows(0).Item("calc_TotalAmtPaid") = CDec(ls_AmtPaid)
 
-            ls_Sql1 = ls_Sql1 & ",calc_TotalAmtPaid=" & CDec(ls_AmtPaid)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalAmtPaid=" & CDec(ls_AmtPaid).ToString(CultureInfo.InvariantCulture)
 
             ' To calculate Retainer Paid
             ls_Sql = "SELECT Sum(Payment.PayAmt) AS SumOfPayAmt "
@@ -321,7 +322,7 @@ Partial Class Project_ProjectEdit
             End If
             ' This is for calculating the Total Retainer Amt for the selected Project
             ldtr_PRows(0).Item("calc_RetainerPaid") = CDec(ls_RetainerPaid)
-            ls_Sql1 = ls_Sql1 & ",calc_RetainerPaid=" & CDec(ls_RetainerPaid)
+            ls_Sql1 = ls_Sql1 & ",calc_RetainerPaid=" & CDec(ls_RetainerPaid).ToString(CultureInfo.InvariantCulture)
 
             'To calculate Retainer used
             ls_Sql = "SELECT Sum(TransactionTable.PRA) AS RetAmtApplied "
@@ -421,26 +422,26 @@ Partial Class Project_ProjectEdit
             ' Total labour cost is the regular labour cost plus the extra labour cost.
             ls_TotalCostAmt = CDbl(ls_LaborCostNoExtra) + CDbl(ls_LaborCostExtra)
             ldtr_PRows(0).Item("calc_TotalLaborCostAmt") = CDec(ls_TotalCostAmt)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalLaborCostAmt=" & CDec(ls_TotalCostAmt)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalLaborCostAmt=" & CDec(ls_TotalCostAmt).ToString(CultureInfo.InvariantCulture)
 
             ls_TotalExpCostAmt = (ls_TotalNonReimbExpCost + ls_TotalReimbExpCost)
             ldtr_PRows(0).Item("calc_TotalExpCostAmt") = CDec(ls_TotalExpCostAmt)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalExpCostAmt=" & CDec(ls_TotalExpCostAmt)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalExpCostAmt=" & CDec(ls_TotalExpCostAmt).ToString(CultureInfo.InvariantCulture)
             ls_TotalCost = ls_TotalCostAmt + ls_TotalExpCostAmt
             ldtr_PRows(0).Item("ProjectCost") = CDec(ls_TotalCost)
-            ls_Sql1 = ls_Sql1 & ",ProjectCost=" & CDec(ls_TotalCost)
+            ls_Sql1 = ls_Sql1 & ",ProjectCost=" & CDec(ls_TotalCost).ToString(CultureInfo.InvariantCulture)
 
             ' Total labour billing is regular billed labour plus extra billed labour, both
             ' including tax.
             ls_TotalLaborBillAmt = ls_SumChargable + ls_SumLaborBillAmt
             ldtr_PRows(0).Item("calc_TotalLaborBillAmt") = CDec(ls_TotalLaborBillAmt)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalLaborBillAmt=" & CDec(ls_TotalLaborBillAmt)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalLaborBillAmt=" & CDec(ls_TotalLaborBillAmt).ToString(CultureInfo.InvariantCulture)
 
             ' Total billable is labour billing plus billable expense charges. The same figure
             ' is shown as earned value.
             ls_TotalAmtBillable = ls_TotalLaborBillAmt + ls_SumExpBillAmt
             ldtr_PRows(0).Item("calc_TotalAmtBillable") = CDec(ls_TotalAmtBillable)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalAmtBillable=" & CDec(ls_TotalAmtBillable)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalAmtBillable=" & CDec(ls_TotalAmtBillable).ToString(CultureInfo.InvariantCulture)
 
             lblEarnedValue.Text = FormatCurrency(CDec(ls_TotalAmtBillable), CType(Session("Decimal_Places"), Integer))
             lblTotalBillable.Text = FormatCurrency(CDec(ls_TotalAmtBillable), CType(Session("Decimal_Places"), Integer))
