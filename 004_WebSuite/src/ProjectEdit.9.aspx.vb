@@ -648,7 +648,7 @@ Partial Class Project_ProjectEdit
             ls_Sql = ls_Sql & "AND (TEBillStatus IS NULL OR TEBillStatus = 'N') "
             ' TEXtraWork <> -1 includes every non-extra value, not just 0.
             ls_Sql = ls_Sql & "AND ((TimeEntry.TEXtraWork)<>-1)) AND (TimeEntry.TEBill=-1);"
-            Dim ls_BilledAmtServices As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), True)
+            Dim ls_BilledAmtServices As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), "0")
             lblServicesUnBilled.Text = FormatCurrency(ls_BilledAmtServices, CType(Session("Decimal_Places"), Integer), TriState.True, TriState.True, TriState.True)
 
             ' Get the Un-billed billable Extra Service Amount from Time Entry, including tax
@@ -657,7 +657,7 @@ Partial Class Project_ProjectEdit
             ls_Sql = ls_Sql & "WHERE ((TimeEntry.ProjectID =" & ls_ProjectIDSql & ") "
             ls_Sql = ls_Sql & "AND (TEBillStatus IS NULL OR TEBillStatus = 'N') "
             ls_Sql = ls_Sql & "AND ((TimeEntry.TEXtraWork)=-1)) AND (TimeEntry.TEBill=-1);"
-            Dim ls_BilledAmtExtraServices As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), True)
+            Dim ls_BilledAmtExtraServices As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), "0")
             lblExtraServicesUnBilled.Text = FormatCurrency(ls_BilledAmtExtraServices, CType(Session("Decimal_Places"), Integer), TriState.True, TriState.True, TriState.True)
 
             ' Sum Total of un-billed service and Extra Service
@@ -672,7 +672,7 @@ Partial Class Project_ProjectEdit
             ls_Sql = ls_Sql & "AND (ELBilled IS NULL OR ELBilled = 'N' OR ELBilled = 'L') "
             ls_Sql = ls_Sql & "AND (ELBillable = -1) "
             ls_Sql = ls_Sql & "AND (ELXtra <> -1);"
-            Dim ls_BilledAmtExp As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), True)
+            Dim ls_BilledAmtExp As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), "0")
             lblExpUnBilled.Text = FormatCurrency(ls_BilledAmtExp, CType(Session("Decimal_Places"), Integer), TriState.True, TriState.True, TriState.True)
 
             ' Get the Un-billed billable Extra Expense Amount from Expense Log
@@ -682,7 +682,7 @@ Partial Class Project_ProjectEdit
             ls_Sql = ls_Sql & "AND (ELBilled IS NULL OR ELBilled = 'N' OR ELBilled = 'L') "
             ls_Sql = ls_Sql & "AND (ELBillable = -1) "
             ls_Sql = ls_Sql & "AND (ELXtra = -1);"
-            Dim ls_BilledAmtExtraExp As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), True)
+            Dim ls_BilledAmtExtraExp As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), "0")
             lblExtraExpUnBilled.Text = FormatCurrency(ls_BilledAmtExtraExp, CType(Session("Decimal_Places"), Integer), TriState.True, TriState.True, TriState.True)
 
             ' Sum Total of un-billed billable expenses
@@ -699,7 +699,7 @@ Partial Class Project_ProjectEdit
             End If
             ' Only rows with TExtraWork = 0 count toward the amount spent.
             ls_Sql = ls_Sql & "FROM TimeExpense WHERE ProjectID= " & ls_ProjectIDSql & " AND TExtraWork=0;"
-            Dim ls_LabSpent As Double = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), True)
+            Dim ls_LabSpent As Double = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), "0")
             txtTotalSpent.Text = FormatCurrency(ls_LabSpent, gs_DecimalPlacesForAmounts, TriState.True, TriState.True, TriState.True)
 
             ' Store Amounts in Project table
@@ -708,7 +708,7 @@ Partial Class Project_ProjectEdit
 
             fp_CopySessionVariables()
         Catch ex As Exception
-
+            Throw
         Finally
             ' Apart from closing a reader left open by an exception, these resets only clear
             ' locals.
@@ -762,8 +762,8 @@ Partial Class Project_ProjectEdit
             ls_Temp = Nothing
         End Try
 
-        ' This runs after success or a caught exception. It does not run after the early
-        ' exits, when there is no ID or no project row.
+        ' This runs after success. It does not run after an error or the early exits, when
+        ' there is no ID or no project row.
         fp_ImplementProjectSecurity()
 
     End Sub
