@@ -9,10 +9,17 @@ Partial Public Class ProjectHistory
     Dim f_ds As New DataSet
     Dim fs_sortField As String = String.Empty
     ''' <summary>
-    ''' Shared, so one value serves every request and every session in the application, not one per
-    ''' user. Each sorted fill flips it, so the next sort by anyone runs the other way.
+    ''' The sort direction, kept in the page's view state, so each sort flips it only for the
+    ''' user's own page.
     ''' </summary>
-    Shared fb_toggle As Boolean
+    Private Property fb_toggle As Boolean
+        Get
+            Return ViewState("fb_toggle") IsNot Nothing AndAlso CBool(ViewState("fb_toggle"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_toggle") = value
+        End Set
+    End Property
     Public _dsVendorBillsAndPruchaseOrder As New DataSet
     Dim fi_TotalRows As Integer
     Dim fi_SortVisited As Short = 0

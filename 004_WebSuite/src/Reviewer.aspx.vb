@@ -62,10 +62,17 @@ Partial Class Reviewer
 
     Dim fs_sortField As String = String.Empty
     ''' <summary>
-    ''' Shared, so one value lives for the whole application domain and is read and written by every
-    ''' user's requests. The instance fields around it start fresh with each page object.
+    ''' The sort direction, kept in the page's view state, so each sort flips it only for the
+    ''' user's own page.
     ''' </summary>
-    Shared fb_Toggle As Boolean
+    Private Property fb_Toggle As Boolean
+        Get
+            Return ViewState("fb_Toggle") IsNot Nothing AndAlso CBool(ViewState("fb_Toggle"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_Toggle") = value
+        End Set
+    End Property
 
     ''' <summary>
     ''' These are left as Nothing rather than String.Empty. VB's = treats Nothing and "" as equal,

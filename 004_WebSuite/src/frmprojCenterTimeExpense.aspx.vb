@@ -203,12 +203,17 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
     ''' </summary>
     Dim fs_sortField As String = String.Empty
     ''' <summary>
-    ''' Because this field is Shared, one value is held for the whole application domain rather than
-    ''' per page. Every user's request reads and writes the same flag, and building a new page
-    ''' object for a postback never resets it. Any change here is visible to all sessions until the
-    ''' application restarts.
+    ''' The sort direction, kept in the page's view state, so each sort flips it only for the
+    ''' user's own page.
     ''' </summary>
-    Shared fb_Toggle As Boolean
+    Private Property fb_Toggle As Boolean
+        Get
+            Return ViewState("fb_Toggle") IsNot Nothing AndAlso CBool(ViewState("fb_Toggle"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_Toggle") = value
+        End Set
+    End Property
     ''' <summary>
     ''' This is left uninitialised, so it holds Nothing rather than String.Empty until assigned.
     ''' Code that reads it before assignment must allow for Nothing.
