@@ -141,6 +141,18 @@ Public Class ProjectsTests
         Assert.Equal("$0.00", Value(b, "lblTotalAmtOwed"))
     End Sub
 
+    ' Opening a project's details stores its recomputed totals on the project.
+    <Fact>
+    Public Sub ProjectCenterDetailsStoreTheProjectsTotals()
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('G6TOT');
+                  INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus) VALUES ('G6TOT', 'G6TOT', 'Stored totals', 'Active');
+                  INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, TEXtraWork, TEPosted)
+                    VALUES ('36000000-0000-0000-0000-000000000006', 'SUPERVISOR', 'G6TOT', current_date, 2, 2, 100, 50, 1, 0, 0, 0, -1, 0, 0);")
+        Dim b = host.SignIn()
+        b.Get("ProjectCenter/frmProjectCenterDetailsView.aspx?ProjectID=G6TOT")
+        Assert.Equal("200.00|100.00", host.Sql("SELECT round(calc_TotalLaborBillAmt, 2) || '|' || round(ProjectCost, 2) FROM Project WHERE ProjectID = 'G6TOT'"))
+    End Sub
+
     ' In the browser, a project's ID picked in the Project Center list opens its details with its totals.
     <Fact>
     Public Sub ProjectCenterListRowOpensItsDetailsInTheBrowser()
