@@ -61,6 +61,33 @@ Public Class SettingsAndHandlersTests
         Assert.Equal("200x100", host.Sql("SELECT get_byte(CompanyLogo, 18) + 256 * get_byte(CompanyLogo, 19) || 'x' || get_byte(CompanyLogo, 22) FROM Company"))
     End Sub
 
+    ' With security on, an employee who may open but not update the company screen does not apply its invoice message to every client.
+    <Fact>
+    Public Sub CompanyMessageIsNotAppliedToAllClientsWithoutTheUpdateRight()
+        host.Sql("INSERT INTO Client (ClientID, MessageOnInvoice) VALUES ('G6MSG', 'Kept');")
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "G6CO")
+        b.Get("Employee/Security.aspx?EmpID=G6CO")
+        b.Post("btnSave")
+        ' Module 0: the company screen (slot 7 after the password) on; module 7: read, no update.
+        host.Sql("UPDATE SecurityTable SET Settings = regexp_replace(Settings, '^((?:[^|]*\|){8})[^|]*', '\11') WHERE ModuleID = 0 AND EmployeeID = 'G6CO';
+                  DELETE FROM SecurityTable WHERE ModuleID = 7 AND EmployeeID = 'G6CO';
+                  INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G6CO', 7, '1|0|');")
+        b.Get("UserManagement.aspx")
+        Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>G6CO<").Groups(1).Value
+        b.Post("ibtnSave", row & "$ichkWebUsers", "on")
+        b.Get("Employee/Security.aspx")
+        b.Post("btnSave", "chkSecurity", "on")
+        Try
+            Dim clerk = host.SignIn("G6CO", "G6CO")
+            clerk.Get("Company/frmComp.aspx")
+            Assert.Contains("btnYesToAll", clerk.Html)
+            clerk.Post("btnYesToAll", "txtMsgOnInvoice", "G6 for all")
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+        Assert.Equal("Kept", host.Sql("SELECT MessageOnInvoice FROM Client WHERE ClientID = 'G6MSG'"))
+    End Sub
+
     <Fact>
     Public Sub GroupIsCreatedFromTheClientScreen()
         Dim b = host.SignIn()
