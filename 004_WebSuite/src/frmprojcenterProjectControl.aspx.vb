@@ -231,9 +231,9 @@ Public Class ProjectCenter_frmprojcenterProjectControl
         ' the end of this block.
         If Session("ViewbyReturn") IsNot Nothing And Session("ViewbyReturn") <> "" Then
             If Session("ViewbyReturn") = Session("gs_Project_CusLabels_0") Then
-                Me.ddViewBy.Text = "Project"
+                Me.ddViewBy.Text = Session("gs_Project_CusLabels_0")
             ElseIf Session("ViewbyReturn") = Session("gs_Employee_CusLabels_0") Then
-                Me.ddViewBy.Text = "Employee"
+                Me.ddViewBy.Text = Session("gs_Employee_CusLabels_0")
                 Me.btnFromBudget.Visible = False
                 Me.lnkFromBudget.Visible = False
                 Me.imgSkipECFor.Visible = True
