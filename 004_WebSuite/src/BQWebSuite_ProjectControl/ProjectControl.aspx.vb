@@ -231,10 +231,10 @@ Partial Public Class ProjectControl
         If Not Session("ViewbyReturn") Is Nothing And Session("ViewbyReturn") <> "" Then
 
             If Session("ViewbyReturn") = Session("gs_Project_CusLabels_0") Then
-                ddViewBy.Text = "Project"
+                ddViewBy.Text = Session("gs_Project_CusLabels_0")
             ElseIf Session("ViewbyReturn") = Session("gs_Employee_CusLabels_0") Then
 
-                ddViewBy.Text = "Employee"
+                ddViewBy.Text = Session("gs_Employee_CusLabels_0")
                 btnFromBudget.Visible = False
                 lnkFromBudget.Visible = False
                 imgSkipECFor.Visible = True
