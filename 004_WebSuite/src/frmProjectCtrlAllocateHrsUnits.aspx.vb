@@ -861,7 +861,7 @@ Public Class ProjectCenter_frmprojCenterAllocateHrsUnits
             txtActivity.Text = String.Empty
             txtProject.Text = String.Empty
             txtControlUnits.Text = String.Empty
-            txtControlUnits.Text = String.Empty
+            txtControlHours.Text = String.Empty
             If Me.ViewState("AllowAddNew") = True Then
                 btnSave.Enabled = True
                 lnkSave.Enabled = True

@@ -641,7 +641,7 @@ Partial Public Class Project_AllocateHrsUnits
             txtActivity.Text = String.Empty
             txtEmployee.Text = String.Empty
             txtControlUnits.Text = String.Empty
-            txtControlUnits.Text = String.Empty
+            txtControlHours.Text = String.Empty
             If ViewState("AllowAddNew") = True Then
                 btnSave.Enabled = True
                 lnkSave.Enabled = True
@@ -693,7 +693,7 @@ Partial Public Class Project_AllocateHrsUnits
             txtActivity.Text = String.Empty
             txtProject.Text = String.Empty
             txtControlUnits.Text = String.Empty
-            txtControlUnits.Text = String.Empty
+            txtControlHours.Text = String.Empty
             If ViewState("AllowAddNew") = True Then
                 btnSave.Enabled = True
                 lnkSave.Enabled = True
