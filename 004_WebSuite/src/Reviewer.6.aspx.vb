@@ -422,6 +422,7 @@ Partial Public Class Reviewer
 
         Catch ex As Exception
             ff_getTEQuery = String.Empty
+            Throw
         End Try
     End Function
 

@@ -8,7 +8,7 @@ Partial Public Class Reviewer
 
     ''' <summary>
     ''' Builds the full expense SELECT from the page's filter controls. The WHERE part is also saved
-    ''' to Session("ELRevSqlWhere"). Any exception returns an empty string.
+    ''' to Session("ELRevSqlWhere"). Any exception goes on to the caller.
     ''' </summary>
     Private Function ff_getELQuery() As String
         Dim sReturn As String = String.Empty
@@ -137,7 +137,7 @@ Partial Public Class Reviewer
 
             Return sSQLRev
         Catch ex As Exception
-            Return String.Empty
+            Throw
         End Try
     End Function
 

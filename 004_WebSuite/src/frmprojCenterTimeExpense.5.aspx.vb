@@ -158,8 +158,9 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
 
         Catch ex As Exception
 
-            ' Callers get an empty string on any failure and must treat it as no query.
+            ' The failure goes on to the caller, whose Catch tells the user.
             ff_getELQuery = String.Empty
+            Throw
 
         End Try
     End Function
