@@ -175,12 +175,12 @@ Partial Public Class Reviewer
         Dim dblSumUnits As Double
 
         For Each oDataRow In dt.Rows()
-            dblSumChg += oDataRow(26)
-            dblSumCost += oDataRow(33)
+            If Not IsDBNull(oDataRow(26)) Then dblSumChg += oDataRow(26)
+            If Not IsDBNull(oDataRow(33)) Then dblSumCost += oDataRow(33)
             If oDataRow(0) = "Time" Then
-                dblSumHrs += oDataRow(5)
+                If Not IsDBNull(oDataRow(5)) Then dblSumHrs += oDataRow(5)
             ElseIf oDataRow(0) = "Expense" Then
-                dblSumUnits += oDataRow(5)
+                If Not IsDBNull(oDataRow(5)) Then dblSumUnits += oDataRow(5)
             End If
         Next
         Me.ViewState("dblsumHrs") = dblSumHrs
