@@ -280,8 +280,10 @@ Partial Public Class Reviewer
 
         ls_Security = ls_Security.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
 
-        ' Unlike the time card parse, no leading pipe is removed here, so reading starts at offset
-        ' 0 of the string as returned.
+        ' As in the time card parse, a leading pipe is removed along with the last character.
+        If Left(ls_Security, 1) = "|" Then
+            ls_Security = Mid$(ls_Security, 2, ls_Security.Length - 2)
+        End If
         For ai_SecurityCounter = 0 To Len(Trim(ls_Security)) - 1 Step 2
             Try
                 arr_settings(dim_i) = "1"

@@ -529,13 +529,15 @@ Partial Public Class frmVendorBills
         For i = 0 To X.Length - 1
             X(i) = "1"
         Next i
-        ' Same parsing as the time-card check, for security category 10. Here a leading pipe is
-        ' not removed, so flags are read at even positions of the string as returned.
+        ' Same parsing as the time-card check, for security category 10.
         SecString = gf_GetSecuritySettings(10, UID, Session("cnGlobal"), True, False)
 
         SecString = SecString.Replace("||", "|1|")
         SecString = SecString.Replace("||", "|1|")
         SecString = SecString.Replace("||", "|1|")
+        If Left(SecString, 1) = "|" Then
+            SecString = Mid(SecString, 2, SecString.Length - 2)
+        End If
 
         For i = 0 To Len(Trim(SecString)) - 1 Step 2
             Try
