@@ -34,4 +34,19 @@ Public Class ProjectCenterTimeExpenseTests
         Assert.Contains(">SUPERVISOR<", Row(b))
         Assert.Contains(">Y<", Row(b))
     End Sub
+
+    <Fact>
+    Public Sub TabListsAnEntryWithNoTax()
+        ' A null tax gives a null amount, which the totals added.
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('PCTG7C');
+                  INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus) VALUES ('PCTG7', 'PCTG7C', 'No tax', 'Active');
+                  INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('PCTG7E', 'Roe', 'Active', 0);
+                  INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, ApprovalStatus, TEPosted, TEDescription)
+                    VALUES ('33000000-0000-0000-0000-0000000000a7', 'PCTG7E', 'PCTG7', current_date, 2, 2, 100, 50, 1, NULL, 0, 0, -1, 1, 0, 'Untaxed G7');")
+        Dim b = host.SignIn()
+        b.Get("ProjectCenter/frmProjectCenterDetailsView.aspx?ProjectID=PCTG7")
+        b.Get("ProjectCenter/frmprojCenterTimeExpense.aspx?projID=PCTG7")
+        Assert.Contains("Untaxed G7", b.Html)
+        Assert.DoesNotContain("Unable to load the entries", b.Html)
+    End Sub
 End Class
