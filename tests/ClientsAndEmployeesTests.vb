@@ -82,6 +82,19 @@ Public Class ClientsAndEmployeesTests
     End Sub
 
     <Fact>
+    Public Sub AutoAddUnderATakenProjectIdJoinsTheNewProjectToItsGroups()
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('G7AX');
+                  INSERT INTO Project (ProjectID, ProjectCode, ClientID, ProjectName, ProjectStatus) VALUES ('G7AA:', 'G7AA', 'G7AX', 'Taken', 'Active');")
+        Dim b = host.SignIn()
+        b.Get("Client/Client.aspx")
+        b.Post("cmdNew")
+        b.Post(Nothing, "__EVENTTARGET", "chkAutoAdd", "chkAutoAdd", "on", "txtCliID", "G7AA")
+        b.Post("cmdSave", "txtCliCo", "Taken Co", "txtCliCity", "Austin", "txtProjCode", "G7AA")
+        Assert.Contains("to avoid duplicate IDs", b.Html)
+        Assert.Equal("ALL", host.Sql("SELECT PGID FROM ProjectGroupDetail WHERE ProjectID = 'G7AA:1'"))
+    End Sub
+
+    <Fact>
     Public Sub ClientOpensFromItsListRowAndSaves()
         ' The row's link hands the ID on with a blank after it ("ClientID=T13 &CurrentPageNo=0").
         Dim b = NewClient(host.SignIn(), "T13", "Epsilon Co")
