@@ -22,8 +22,8 @@ Partial Public Module mdlGProc
     ''' direct employee/item rows, then activity or expense groups, then employee groups, then both
     ''' groups together. IsExpense 0 reads TimeEntry.aHours and -1 reads ExpenseLog.ELUnits. pDate
     ''' picks which cap rows are active, and strTEELID is the entry left out of the logged total.
-    ''' Any exception is caught and ignored, so the ByRef outputs keep whatever values they held
-    ''' when it was raised.
+    ''' Any exception is passed on to the caller, so partly set ByRef outputs are never taken
+    ''' as a result.
     ''' </summary>
     Public Sub gp_CheckControlHoursUnits(ByVal session As System.Web.SessionState.HttpSessionState, ByVal strProjectID As String, ByVal strEmpVendID As String, ByVal strID As String, ByVal IsExpense As Integer, ByRef HoursUnitsAlreadyLogged As Double, ByRef ControlHoursUnits As Double, ByRef ControlHoursUnitsPresent As Boolean, ByVal strTEELID As String, ByVal pDate As String)
         'IF the ControlHoursUnitsPresent = True THEN RETURN the ControlHoursUnits and the HoursUnitsAlreadyLogged
@@ -535,6 +535,7 @@ Partial Public Module mdlGProc
             ' HoursUnitsAlreadyLogged are left as the caller passed them.
             ControlHoursUnitsPresent = False
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
