@@ -107,11 +107,11 @@ Partial Public Class br
                             fi_GroupCount = fi_GroupCount + 1
                             fs_GroupID(fi_GroupCount) = fs_Grp(fi_Line)
                             If fb_DraftInvoice = True Then                                                       '#2534 custom invoice numbers
-                                fs_Invoice = gf_AutoIncrement(gs_LastInvNum, "LastInvNum", False, "DRAFT") '#2534
+                                fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "DRAFT") '#2534
                             ElseIf dr_project("UseCustomInvNum") = -1 Then                                     '#2534 custom invoice numbers
                                 fs_Invoice = fp_GetNextInvNo(fs_ProjID(fi_Line))                               '#2534 custom invoice numbers
                             Else                                                                                 '#2534 custom invoice numbers 
-                                fs_Invoice = gf_AutoIncrement(gs_LastInvNum, "LastInvNum", False, "INV")       '#2534 custom invoice numbers
+                                fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "INV")       '#2534 custom invoice numbers
                             End If
                             fs_Invoice = fs_Invoice.Replace("{", "")
                             fs_Invoice = fs_Invoice.Replace("}", "")
@@ -125,11 +125,11 @@ Partial Public Class br
                         End If
                     Else
                         If fb_DraftInvoice = True Then
-                            fs_Invoice = gf_AutoIncrement(gs_LastInvNum, "LastInvNum", False, "DRAFT")      '#2534
+                            fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "DRAFT")      '#2534
                         ElseIf dr_project("UseCustomInvNum") = -1 Then                                     '#2534 custom invoice numbers
                             fs_Invoice = fp_GetNextInvNo(fs_ProjID(fi_Line))                               '#2534 custom invoice numbers
                         Else
-                            fs_Invoice = gf_AutoIncrement(gs_LastInvNum, "LastInvNum", False, "INV")        '#2534
+                            fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "INV")        '#2534
                         End If
                         fs_Invoice = fs_Invoice.Replace("{", "")
                         fs_Invoice = fs_Invoice.Replace("}", "")
@@ -140,7 +140,7 @@ Partial Public Class br
                         End If
                     End If
                 Else
-                    fs_Invoice = gf_AutoIncrement(gs_LastInvNum, "LastInvNum", False, "INV")   '#2534
+                    fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "INV")   '#2534
                     fs_Invoice = fs_Invoice.Replace("{", "")
                     fs_Invoice = fs_Invoice.Replace("}", "")
                     If fs_Invoice.Length > 95 Then

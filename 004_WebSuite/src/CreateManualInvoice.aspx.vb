@@ -695,7 +695,7 @@ Public Class CreateManualInvoice
     ''' "A-42/X" and tag "42".
     ''' </summary>
     Private Sub GetNewInvNumberMI(ByRef pNewInvNumber As String, ByRef pInvNumberTag As String)
-        Dim s_AutoIncrementInvNumber As String = gf_AutoIncrement(gs_LastInvNum, "LastInvNum", False, "INV_NEXT")
+        Dim s_AutoIncrementInvNumber As String = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "INV_NEXT")
 
         If s_AutoIncrementInvNumber <> "" Then
             If s_AutoIncrementInvNumber.Length > 95 Then

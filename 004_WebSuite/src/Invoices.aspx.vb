@@ -379,13 +379,13 @@ Partial Public Class br
 
             ' The stored pattern keeps its counter between braces. Text before and after the
             ' braces is carried over unchanged.
-            intPos1 = gs_LastInvNum.IndexOf("{")
+            intPos1 = CStr(Session("LastInvNum")).IndexOf("{")
             If intPos1 >= 0 Then
-                intPos2 = gs_LastInvNum.IndexOf("}", intPos1)
+                intPos2 = CStr(Session("LastInvNum")).IndexOf("}", intPos1)
                 If intPos2 > 0 And intPos2 > intPos1 Then
-                    strLeft = gs_LastInvNum.Substring(0, intPos1)
-                    strMiddle = gs_LastInvNum.Substring(intPos1 + 1, intPos2 - intPos1 - 1)
-                    strRight = gs_LastInvNum.Substring(intPos2 + 1)
+                    strLeft = CStr(Session("LastInvNum")).Substring(0, intPos1)
+                    strMiddle = CStr(Session("LastInvNum")).Substring(intPos1 + 1, intPos2 - intPos1 - 1)
+                    strRight = CStr(Session("LastInvNum")).Substring(intPos2 + 1)
                 End If
             End If
 

@@ -429,7 +429,7 @@ Partial Public Class br
 
             'Store the last invoice details
             'WC:5858-Strikethrough. SR-01127-This invoice is a temp strike through.
-            strTempInvNum = gs_LastInvNum
+            strTempInvNum = CStr(Session("LastInvNum"))
 
         Catch ex As Exception
             Alert.Show(ex.Message, "alert")
