@@ -318,7 +318,9 @@ Partial Public Class GlobalEmail
                         If ServerAddress <> "" Then
                             Nc.Password = DoDecrypt(ServerAddress)
                         End If
-                        SMTP.Credentials.GetCredential(FromEmailAddress, CInt(ServerPortNumber), "NTLM")
+                        If Nc.UserName <> "" Then
+                            SMTP.Credentials = Nc
+                        End If
                     Case Else
                         SMTP.UseDefaultCredentials = False
 

@@ -277,7 +277,8 @@ Partial Public Class GlobalSettings
                 l_strSettings = gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), "SMTPAUTHTYPE", "", False, "")
                 If l_strSettings <> "" Then
                     Dim vcc As Net.NetworkCredential = New Net.NetworkCredential()
-                    ' "1" sends without credentials. "3" uses the credentials of the account the
+                    ' "1" sends without credentials. "3" uses the stored user name and password,
+                    ' or without a stored user name the credentials of the account the
                     ' application runs under. Other values log in with the stored user name and
                     ' the decrypted stored password.
                     Select Case UCase(l_strSettings)
@@ -297,7 +298,9 @@ Partial Public Class GlobalSettings
                             If l_strSettings <> "" Then
                                 vcc.Password = DoDecrypt(l_strSettings)
                             End If
-                            mySmtpMail.Credentials.GetCredential(l_strSMTPServerAddress, l_strSMTPServerPort, "NTLM")
+                            If vcc.UserName <> "" Then
+                                mySmtpMail.Credentials = vcc
+                            End If
 
                         Case Else
                             mySmtpMail.UseDefaultCredentials = False

@@ -140,9 +140,9 @@ Partial Public Class SubmitForm
                                     MailCredentials.Password = mdlGProc.DoDecrypt(strMailPWDecrypt)
                                 End If
 
-                                ' If the port setting was empty, CInt("") throws here and the
-                                ' outer Catch ends the function with the error text.
-                                SmtpMailer.Credentials.GetCredential(strMailServer, CInt(strPort), "NTLM")
+                                If MailCredentials.UserName <> "" Then
+                                    SmtpMailer.Credentials = MailCredentials
+                                End If
                             Case Else
                                 Dim strMailPWDecrypt As String
 
@@ -162,8 +162,6 @@ Partial Public Class SubmitForm
                                     MailCredentials.Password = mdlGProc.DoDecrypt(strMailPWDecrypt)
                                 End If
 
-                                ' Only this branch assigns the user name and password to the
-                                ' client.
                                 SmtpMailer.Credentials = MailCredentials
                         End Select
                     End If
