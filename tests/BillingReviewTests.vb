@@ -87,6 +87,20 @@ Public Class BillingReviewTests
         End Try
     End Sub
 
+    ' Closing one's billing review releases only the entries that review held, not an entry another review holds.
+    <Fact>
+    Public Sub ClosingTheReviewKeepsAnEntryAnotherReviewHolds()
+        AddProject("BRG8", "'L', gen_random_uuid()", "2")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/BR.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "lnkClose")
+            Assert.Equal("L 1", host.Sql("SELECT TEBillStatus || ' ' || count(BRID) FROM TimeEntry WHERE ProjectID = 'BRG8' GROUP BY TEBillStatus"))
+        Finally
+            host.Sql("DELETE FROM TimeEntry WHERE ProjectID = 'BRG8';")
+        End Try
+    End Sub
+
     ''' <summary>A project as its screen saves it (numeric settings 0) with an approved billable entry at 100 an hour for
     ''' each of the hours listed, of the given bill status and hold (BRID).</summary>
     Private Sub AddProject(id As String, statusAndHold As String, hours As String)

@@ -95,6 +95,24 @@ Public Class ManualInvoiceTests
         Assert.Contains("Quay survey", b.Html)
     End Sub
 
+    ' An invoice number whose letters make it longer than a Double holds gets the RF reference's check digits exactly.
+    <Fact>
+    Public Sub LongInvoiceNumberGetsExactRFCheckDigits()
+        SeedProject("G8RF")
+        host.Sql("UPDATE Project SET InvPrefix = 'G8RFINVOICE' WHERE ProjectID = 'G8RF'")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/ManualInvoice.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "G8RF")
+            b.Post(Nothing, "__EVENTTARGET", "lnkAddItem", "grdManualInv$ctl02$txtNewDescription", "Pier survey",
+                   "grdManualInv$ctl02$txtNewUnits", "1", "grdManualInv$ctl02$txtNewRate", "50", "grdManualInv$ctl02$txtNewAmount", "50")
+            b.Post(Nothing, "__EVENTTARGET", "lnkPrint")
+            Assert.Equal("G8RFINVOICE1 RF93G8RFINVOICE1", host.Sql("SELECT TransactionInvNum || ' ' || RFNumber FROM TransactionTable WHERE ProjectID = 'G8RF'"))
+        Finally
+            RemoveInvoices("G8RF")
+        End Try
+    End Sub
+
     ' Two users at the manual invoice at once: the invoice one of them prints is stored with its own project's client.
     <Fact>
     Public Sub ManualInvoiceOfOneOfTwoUsersAtOnceKeepsItsClient()
