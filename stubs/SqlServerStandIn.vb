@@ -509,15 +509,27 @@ Namespace Global.SqlServerStandIn
 
         ' Read again, without rows, when asked for (DataTable.Load, FillSchema, a command builder).
         Public Overrides Function GetSchemaTable() As DataTable
-            Dim t As DataTable
+            Dim t As DataTable, cols As IList(Of Schema.NpgsqlDbColumn)
             Using r = Execute(CommandBehavior.SchemaOnly)
                 For i = 1 To _at : r.NextResult() : Next
                 t = r.GetSchemaTable()
+                cols = r.GetColumnSchema()
             End Using
             If t Is Nothing Then Return Nothing
             For i = 0 To t.Rows.Count - 1
                 Dim row = t.Rows(i)
                 row("ColumnName") = GetName(i)
+                ' Npgsql gives an aliased column ("Q3Field AS qField") its alias as base name; a command builder
+                ' (KeyInfo) writes to the table's own column, as SQL Server's does; it is read where the SQL has an "AS". Npgsql 4.1
+                ' counts that column's number from 0.
+                If (_behavior And CommandBehavior.KeyInfo) <> 0 AndAlso _c.CommandText.IndexOf(" as ", StringComparison.OrdinalIgnoreCase) >= 0 AndAlso
+                   cols(i).TableOID <> 0 AndAlso cols(i).ColumnAttributeNumber.HasValue Then
+                    Using q As New NpgsqlCommand("SELECT attname FROM pg_attribute WHERE attrelid = @t AND attnum = @n", _c.Connection)
+                        q.Parameters.AddWithValue("t", NpgsqlDbType.Oid, cols(i).TableOID)
+                        q.Parameters.AddWithValue("n", cols(i).ColumnAttributeNumber.Value + 1)
+                        row("BaseColumnName") = q.ExecuteScalar()
+                    End Using
+                End If
                 For Each col In {"BaseColumnName", "BaseTableName"}
                     If TypeOf row(col) Is String Then row(col) = _cn.MapName(CStr(row(col)), _names)
                 Next

@@ -306,6 +306,18 @@ Public Class SettingsAndHandlersTests
         Assert.Contains("value=""Epsilon Co""", b.Html)
     End Sub
 
+    ' A saved report filter that names the client moves to the new ID with it.
+    <Fact>
+    Public Sub ChangeIDMovesASavedFilterToTheNewID()
+        Dim b = ClientsAndEmployeesTests.NewClient(host.SignIn(), "TQ1", "Query Co")
+        host.Sql("INSERT INTO Query (QueryID, IsLegacy, Q3Field, Q3From, Q3To) VALUES ('5f57a1e0-0000-4000-8000-0000000000a1', 0, '{Client.ClientID}', 'TQ1', 'TQ1');
+                  DELETE FROM BQUsers WHERE EmployeeID <> 'SUPERVISOR'")
+        b.Get("ApplicationSettings/ChangeID.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtOldID", "TQ1", "txtNewID", "TQ2")
+        Assert.Contains("ID has been changed successfully", b.Html)
+        Assert.Equal("TQ2", host.Sql("SELECT Q3To FROM Query WHERE QueryID = '5f57a1e0-0000-4000-8000-0000000000a1'"))
+    End Sub
+
     <Fact>
     Public Sub ChangeIDMovesAVendorsTasksToTheNewID()
         host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, EmpFName, Status, IsSub) VALUES ('T57V', 'Vance', 'Val', 'Active', -1) ON CONFLICT DO NOTHING;
