@@ -82,6 +82,19 @@ Public Class ClientsAndEmployeesTests
     End Sub
 
     <Fact>
+    Public Sub AutoAddUnderATakenProjectIdJoinsTheNewProjectToItsGroups()
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('G7AX');
+                  INSERT INTO Project (ProjectID, ProjectCode, ClientID, ProjectName, ProjectStatus) VALUES ('G7AA:', 'G7AA', 'G7AX', 'Taken', 'Active');")
+        Dim b = host.SignIn()
+        b.Get("Client/Client.aspx")
+        b.Post("cmdNew")
+        b.Post(Nothing, "__EVENTTARGET", "chkAutoAdd", "chkAutoAdd", "on", "txtCliID", "G7AA")
+        b.Post("cmdSave", "txtCliCo", "Taken Co", "txtCliCity", "Austin", "txtProjCode", "G7AA")
+        Assert.Contains("to avoid duplicate IDs", b.Html)
+        Assert.Equal("ALL", host.Sql("SELECT PGID FROM ProjectGroupDetail WHERE ProjectID = 'G7AA:1'"))
+    End Sub
+
+    <Fact>
     Public Sub ClientOpensFromItsListRowAndSaves()
         ' The row's link hands the ID on with a blank after it ("ClientID=T13 &CurrentPageNo=0").
         Dim b = NewClient(host.SignIn(), "T13", "Epsilon Co")
@@ -261,6 +274,21 @@ Public Class ClientsAndEmployeesTests
             Assert.Equal(Value(b, "itxtnoOfLicense"), host.Sql("SELECT COUNT(*) FROM WebUsers"))
         Finally
             host.Sql("DELETE FROM WebUsers WHERE EmployeeID LIKE 'T30W%'")
+        End Try
+    End Sub
+
+    ' An employee who is a web user only of another product stays in the list, unticked, when it is refreshed.
+    <Fact>
+    Public Sub WebUsersListKeepsAnEmployeeOfAnotherProductOnly()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('AAG3U', 'Other', 'Active', 0) ON CONFLICT DO NOTHING;
+                  INSERT INTO WebUsers (EmployeeID, ProductID) VALUES ('AAG3U', 'G3OTHER') ON CONFLICT DO NOTHING")
+        Try
+            Dim b = host.SignIn()
+            b.Get("UserManagement.aspx")
+            b.Post("ibtnRefresh", "ddRows", "100")
+            Assert.Matches("name=""igridWebUsers\$ctl\d+\$ichkWebUsers""[^<]*</td><td>AAG3U<", b.Html)
+        Finally
+            host.Sql("DELETE FROM WebUsers WHERE EmployeeID = 'AAG3U'; DELETE FROM Employee WHERE EmployeeID = 'AAG3U'")
         End Try
     End Sub
 

@@ -117,6 +117,16 @@ Public Class PurchasingAndCodesTests
         Assert.Contains("<td>TV4</td>", b.Html)
     End Sub
 
+    ' Convert to Employee reads the name boxes: with the first name cleared it is refused and the vendor stays as it was.
+    <Fact>
+    Public Sub VendorWithAClearedNameIsNotConvertedToAnEmployee()
+        Dim b = NewVendor(host.SignIn(), "TVG3C")
+        b.Get("Vendor/VendorEdit.aspx?EmployeeID=TVG3C")
+        Click(b, "lnkCovertToEmp", "txtEmpFName", "")
+        Assert.Contains("First Name and Last Name are required", b.Html)
+        Assert.Equal("-1|Val", host.Sql("SELECT IsSub || '|' || EmpFName FROM Employee WHERE EmployeeID = 'TVG3C'"))
+    End Sub
+
     <Fact>
     Public Sub VendorEditorRefusesADuplicateVendorID()
         Dim b = NewVendor(NewVendor(host.SignIn(), "TV30"), "TV30")
@@ -168,6 +178,15 @@ Public Class PurchasingAndCodesTests
         Assert.Equal("PA:SRV|3.0000|0", host.Sql("SELECT string_agg(ActivityID || '|' || TEHours, ',') || '|' || (SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = 'TV46') FROM TimeEntry WHERE EmployeeID = 'TV46'"))
     End Sub
 
+    ' A vendor that is no longer an active subcontractor has no auto-approval of its own: its bill's time waits for the project's approval.
+    <Fact>
+    Public Sub VendorBillTimeOfAnInactiveVendorWaitsForApproval()
+        NewVendor(host.SignIn(), "TVG3A")
+        host.Sql("UPDATE Employee SET Status = 'Inactive' WHERE EmployeeID = 'TVG3A'")
+        EnterBill(host.SignIn(), "TVG3A", "TVBG3A", "PA:SRV")
+        Assert.Equal("0|0", host.Sql("SELECT ApprovalStatus || '|' || TEPosted FROM TimeEntry WHERE EmployeeID = 'TVG3A'"))
+    End Sub
+
     ' A new bill typed in the browser takes its first line once its vendor is chosen; after a line's Save no line box is
     ' shown until the grid's Add brings them back for another line: the bill keeps both lines, its total their sum.
     <Fact>
@@ -195,6 +214,32 @@ Public Class PurchasingAndCodesTests
             Assert.Empty(c.Errors())
         End Using
         Assert.Equal("Nails|Screws", host.Sql("SELECT string_agg(ELDescription, '|' ORDER BY ELDescription) FROM ExpenseLog WHERE VendorBillID = (SELECT VendorBillID FROM VendorBill WHERE BillNumber = 'TVB44')"))
+    End Sub
+
+    ' The grid loads ten lines a page; the bill's total counts every line.
+    <Fact>
+    Public Sub VendorBillTotalCountsLinesPastTheFirstPage()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, IsSub, Status) VALUES ('TVG4T', 'Val', 'Vend', -1, 'Active');" &
+                 "INSERT INTO VendorBill (VendorBillID, BillNumber, VendorID, BillDate, ApprovalStatus) VALUES ('4a000000-0000-0000-0000-0000000000a1', 'TVBG4T', 'TVG4T', current_date, 0);" &
+                 "INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELMarkUp, ELDescription, VendorBillID) " &
+                 "SELECT ('4b000000-0000-0000-0000-0000000000' || lpad(n::text, 2, '0'))::uuid, 'TVG4T', 'PP1', 'PX:MAT', current_date, 1, 10, 0, 'Line ' || n, '4a000000-0000-0000-0000-0000000000a1' FROM generate_series(1, 11) n")
+        Dim b = host.SignIn()
+        b.Get("VendorBills/frmVendorBills.aspx?VendorBillIDFrmOtherScreen=4a000000-0000-0000-0000-0000000000a1")
+        Assert.Contains("Total Amount: $110.00", b.Html)
+    End Sub
+
+    ' Saving an edited expense line stores the date the drop-downs hold.
+    <Fact>
+    Public Sub VendorBillLineEditStoresTheDate()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, IsSub, Status) VALUES ('TVG4D', 'Val', 'Vend', -1, 'Active');" &
+                 "INSERT INTO VendorBill (VendorBillID, BillNumber, VendorID, BillDate, ApprovalStatus) VALUES ('4a000000-0000-0000-0000-0000000000d1', 'TVBG4D', 'TVG4D', '2024-03-05', 0);" &
+                 "INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELMarkUp, ELDescription, VendorBillID) " &
+                 "VALUES ('4b000000-0000-0000-0000-0000000000d2', 'TVG4D', 'PP1', 'PX:MAT', '2024-03-05', 1, 10, 0, 'Bolt', '4a000000-0000-0000-0000-0000000000d1')")
+        Dim b = host.SignIn()
+        b.Get("VendorBills/frmVendorBills.aspx?VendorBillIDFrmOtherScreen=4a000000-0000-0000-0000-0000000000d1")
+        Click(b, RowControl(b, "gridVendorBills", "lnkSelect"))
+        b.Post("cmdSave", "ddMonth", "4", "ddday", "6", "ddYear", "2024")
+        Assert.Equal("2024-04-06", host.Sql("SELECT to_char(ELDate, 'YYYY-MM-DD') FROM ExpenseLog WHERE ELID = '4b000000-0000-0000-0000-0000000000d2'"))
     End Sub
 
     <Fact>

@@ -61,6 +61,33 @@ Public Class SettingsAndHandlersTests
         Assert.Equal("200x100", host.Sql("SELECT get_byte(CompanyLogo, 18) + 256 * get_byte(CompanyLogo, 19) || 'x' || get_byte(CompanyLogo, 22) FROM Company"))
     End Sub
 
+    ' With security on, an employee who may open but not update the company screen does not apply its invoice message to every client.
+    <Fact>
+    Public Sub CompanyMessageIsNotAppliedToAllClientsWithoutTheUpdateRight()
+        host.Sql("INSERT INTO Client (ClientID, MessageOnInvoice) VALUES ('G6MSG', 'Kept');")
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "G6CO")
+        b.Get("Employee/Security.aspx?EmpID=G6CO")
+        b.Post("btnSave")
+        ' Module 0: the company screen (slot 7 after the password) on; module 7: read, no update.
+        host.Sql("UPDATE SecurityTable SET Settings = regexp_replace(Settings, '^((?:[^|]*\|){8})[^|]*', '\11') WHERE ModuleID = 0 AND EmployeeID = 'G6CO';
+                  DELETE FROM SecurityTable WHERE ModuleID = 7 AND EmployeeID = 'G6CO';
+                  INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G6CO', 7, '1|0|');")
+        b.Get("UserManagement.aspx")
+        Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>G6CO<").Groups(1).Value
+        b.Post("ibtnSave", row & "$ichkWebUsers", "on")
+        b.Get("Employee/Security.aspx")
+        b.Post("btnSave", "chkSecurity", "on")
+        Try
+            Dim clerk = host.SignIn("G6CO", "G6CO")
+            clerk.Get("Company/frmComp.aspx")
+            Assert.Contains("btnYesToAll", clerk.Html)
+            clerk.Post("btnYesToAll", "txtMsgOnInvoice", "G6 for all")
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+        Assert.Equal("Kept", host.Sql("SELECT MessageOnInvoice FROM Client WHERE ClientID = 'G6MSG'"))
+    End Sub
+
     <Fact>
     Public Sub GroupIsCreatedFromTheClientScreen()
         Dim b = host.SignIn()
@@ -279,6 +306,18 @@ Public Class SettingsAndHandlersTests
         Assert.Contains("value=""Epsilon Co""", b.Html)
     End Sub
 
+    ' A saved report filter that names the client moves to the new ID with it.
+    <Fact>
+    Public Sub ChangeIDMovesASavedFilterToTheNewID()
+        Dim b = ClientsAndEmployeesTests.NewClient(host.SignIn(), "TQ1", "Query Co")
+        host.Sql("INSERT INTO Query (QueryID, IsLegacy, Q3Field, Q3From, Q3To) VALUES ('5f57a1e0-0000-4000-8000-0000000000a1', 0, '{Client.ClientID}', 'TQ1', 'TQ1');
+                  DELETE FROM BQUsers WHERE EmployeeID <> 'SUPERVISOR'")
+        b.Get("ApplicationSettings/ChangeID.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtOldID", "TQ1", "txtNewID", "TQ2")
+        Assert.Contains("ID has been changed successfully", b.Html)
+        Assert.Equal("TQ2", host.Sql("SELECT Q3To FROM Query WHERE QueryID = '5f57a1e0-0000-4000-8000-0000000000a1'"))
+    End Sub
+
     <Fact>
     Public Sub ChangeIDMovesAVendorsTasksToTheNewID()
         host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, EmpFName, Status, IsSub) VALUES ('T57V', 'Vance', 'Val', 'Active', -1) ON CONFLICT DO NOTHING;
@@ -353,6 +392,15 @@ Public Class SettingsAndHandlersTests
         b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtSubject", "Review timesheet", "txtAssignedTo", "T30E")
         b.Get("ToDo/Tasks.aspx?EmployeeID=T30E&pParticularLinkedRecordID=T30E&EntryType=0")
         Assert.Contains("Review timesheet", b.Html)
+    End Sub
+
+    ' A general task keeps the entry type picked on the form.
+    <Fact>
+    Public Sub GeneralTaskIsSavedWithTheChosenEntryType()
+        Dim b = host.SignIn()
+        b.Get("ToDo/TasksNew.aspx?EntryType=17")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "cmbEntryType", "3", "txtSubject", "G5 general task", "txtAssignedTo", "SUPERVISOR")
+        Assert.Equal("3", host.Sql("SELECT EntryType FROM ToDoTable WHERE Subject = 'G5 general task'"))
     End Sub
 
     <Fact>

@@ -74,6 +74,29 @@ Public Class TimeExpenseTests
         Assert.Equal(1, RowCount(b, "Sheet rework"))
     End Sub
 
+    ' A paste special to an employee group and into a project that requires a memo copies the entry that has a memo and
+    ' leaves out the one without (the rule of the project the copies go to, not of the one they come from).
+    <Fact>
+    Public Sub GroupPasteIntoAMemoProjectCopiesOnlyTheEntryWithAMemo()
+        host.Sql("CREATE TEMP TABLE g2 AS SELECT * FROM Project WHERE ProjectID = 'TEP1'; UPDATE g2 SET ProjectID = 'G2MEMO', TEMemoRequired = -1; INSERT INTO Project SELECT * FROM g2; DROP TABLE g2;" &
+                 "INSERT INTO EmployeeGroup (EGID, EGName) VALUES ('G2GROUP', 'Paste group'); INSERT INTO EmployeeGroupDetail (EGDetailID, EGID, EmployeeID) VALUES (gen_random_uuid(), 'G2GROUP', 'SUPERVISOR')")
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        For Each description In {"G2 with memo", "G2 without memo"}
+            b.Post("cmdNew")
+            b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "TEP1", "txtActivity", "TE:DES", "txtaHours", "2", "txtTEDescription", description)
+        Next
+        host.Sql("UPDATE TimeEntry SET TEMemo = 'Site visit' WHERE TEDescription = 'G2 with memo'")
+        b.Post("cmdRefresh")
+        Dim sheet = b.Html, sheetUrl = b.Url
+        b.Get("TimeExpense/Pastespecial.aspx")
+        ' (The boxes whose click script names "checked" are posted only as set here.)
+        b.Post("cmdOk", "chkPasteEG", "on", "txt_PasteEG", "G2GROUP", "chkPasteProjID", "on", "txt_PasteProjID", "G2MEMO", "chkPasteEmpID", Nothing, "chkDecr", Nothing, "chkIncrTE", Nothing)
+        b.Html = sheet : b.Url = sheetUrl
+        b.Post(Nothing, Row(b, "gridTE", "G2 with memo") & "$chkSelected", "on", Row(b, "gridTE", "G2 without memo") & "$chkSelected", "on")
+        Assert.Equal("G2 with memo", host.Sql("SELECT string_agg(TEDescription, ',') FROM TimeEntry WHERE ProjectID = 'G2MEMO'"))
+    End Sub
+
     ' A time entry for a project whose ID holds an apostrophe is saved like any other.
     <Fact>
     Public Sub TimeEntryForAProjectIdWithAnApostropheIsSaved()
@@ -276,6 +299,19 @@ Public Class TimeExpenseTests
         Assert.Equal("6.0000", Value(b, InputRow(b, "gridTESimple", "txtTEDescription", "Week rework") & "$H1"))
     End Sub
 
+    ' Clear Blank Rows on a week whose zero-hour row sorts above a row with hours keeps the row with hours.
+    <Fact>
+    Public Sub SimpleTimeCardClearBlankRowsKeepsARowWithHoursBelowAZeroRow()
+        host.Sql("INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDescription, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, ApprovalStatus, TEPosted) VALUES " &
+                 "(gen_random_uuid(), 'SUPERVISOR', 'TEP1', 'TE:DES', 'G2A zero', current_date, 0, 0, 0, 0, 1, 0, 0, 0, 0, 0, 0), (gen_random_uuid(), 'SUPERVISOR', 'TEP1', 'TE:DES', 'G2B hours', current_date, 4, 4, 0, 0, 1, 0, 0, 0, 0, 0, 0)")
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/SimpleTE.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR", "ddMonth", CStr(Today.Month), "ddDay", CStr(Today.Day), "ddYear", CStr(Today.Year))
+        Assert.NotEqual("", InputRow(b, "gridTESimple", "txtTEDescription", "G2B hours"))
+        b.Post(Nothing, "__EVENTTARGET", "lnkClearBlankRows")
+        Assert.NotEqual("", InputRow(b, "gridTESimple", "txtTEDescription", "G2B hours"))
+    End Sub
+
     <Fact>
     Public Sub SimpleExpenseLogSavesAWeekRow()
         Dim b = host.SignIn()
@@ -319,6 +355,30 @@ Public Class TimeExpenseTests
         b.Post("cmdSave", InputRow(b, "gridELSimple", "txtELDescription", "Billed hotel") & "$H3", "")
         Assert.Equal("0", host.Sql("SELECT count(*) FROM ExpenseLog WHERE ELDescription = 'Billed hotel'"))
         Assert.Equal(before, billed())
+    End Sub
+
+    ' A row's cost total is its entries' cost times units, as its day cells show (2 x 15 = 30).
+    <Fact>
+    Public Sub SimpleExpenseLogRowCostTotalIsCostTimesUnits()
+        host.Sql("INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDescription, ELDate, ELUnits, ELCost, ELChgAmt, ELBillable) " &
+                 "VALUES ('46a00000-0000-0000-0000-000000000061', 'SUPERVISOR', 'TEP2', 'TE:MIL', 'Row cost G1', current_date, 2, 15, 30, -1)")
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/SimpleEL.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR")
+        Dim total = Regex.Match(b.Html, "(?s)<tr[^>]*>(?:(?!</tr>).)*Row cost G1(?:(?!</tr>).)*RowTotalCost[^>]*>([^<]*)<").Groups(1).Value
+        Assert.Equal(30D, CDec(total))
+    End Sub
+
+    ' An entry for a project ID that is not in the project table is not saved, and the card says so.
+    <Fact>
+    Public Sub SimpleExpenseLogSaysWhenAnEntryIsNotSaved()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/SimpleEL.aspx")
+        b.Post("cmdRefresh", "txtEmpProj", "SUPERVISOR")
+        Dim r = InputRow(b, "gridELSimple", "txtProjectID", "")
+        b.Post("cmdSave", r & "$txtProjectID", "NOPROJG1", r & "$txtExpID", "TE:MIL", r & "$H3", "2", r & "$txtELDescription", "No project G1")
+        Assert.Contains("Some expense entries could not be saved.", b.Html)
+        Assert.Equal("0", host.Sql("SELECT count(*) FROM ExpenseLog WHERE ELDescription = 'No project G1'"))
     End Sub
 
     <Fact>

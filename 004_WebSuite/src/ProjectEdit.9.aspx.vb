@@ -1,4 +1,5 @@
 Imports System.Data.OleDb
+Imports System.Globalization
 
 Partial Class Project_ProjectEdit
     Inherits System.Web.UI.Page
@@ -45,10 +46,9 @@ Partial Class Project_ProjectEdit
 
         Dim lcn_Cnn As OleDbConnection
         lcn_Cnn = Session("cnGlobal")
-        ' A decimal setting of 0 falls back to 2 places for the Session value used by most
-        ' labels.
+        ' A decimal setting of 0 is kept for the Session value used by most labels.
         Dim li_DefaultDecimals As Short = gf_GetSettings(lcn_Cnn, "MODULE_MISC_DECIMAL_PLACES", "2", False, "")
-        If li_DefaultDecimals <> 0 Then
+        If li_DefaultDecimals >= 0 Then
             Session("Decimal_Places") = CType(li_DefaultDecimals, Short)
         Else
             Session("Decimal_Places") = 2
@@ -138,7 +138,7 @@ Partial Class Project_ProjectEdit
             ls_Sql1 = "UPDATE Project Set "
             ' ls_Sql1 collects the SET list for the final UPDATE. Only this first term has no
             ' leading comma, and every later term must start with ",".
-            ls_Sql1 = ls_Sql1 & "calc_TotLaborCostWOExtra=" & ls_LaborCostNoExtra
+            ls_Sql1 = ls_Sql1 & "calc_TotLaborCostWOExtra=" & CDec(ls_LaborCostNoExtra).ToString(CultureInfo.InvariantCulture)
 
             'Extra Labor Section
             ls_Sql = "SELECT Sum(TimeEntry.TECostRate*TimeEntry.aHours) AS qResult, "
@@ -167,12 +167,12 @@ Partial Class Project_ProjectEdit
 
             ldtr_PRows(0).Item("calc_TotLaborCostExtra") = CDec(ls_LaborCostExtra)
 
-            ls_Sql1 = ls_Sql1 & ",calc_TotLaborCostExtra=" & CDec(ls_LaborCostExtra)
+            ls_Sql1 = ls_Sql1 & ",calc_TotLaborCostExtra=" & CDec(ls_LaborCostExtra).ToString(CultureInfo.InvariantCulture)
             ldtr_PRows(0).Item("Calc_Total_BHours") = CDec(ls_CBHours)
-            ls_Sql1 = ls_Sql1 & ",Calc_Total_BHours=" & CDec(ls_CBHours)
+            ls_Sql1 = ls_Sql1 & ",Calc_Total_BHours=" & CDec(ls_CBHours).ToString(CultureInfo.InvariantCulture)
 
             ldtr_PRows(0).Item("Calc_Total_AHours") = CDec(ls_CAHours)
-            ls_Sql1 = ls_Sql1 & ",Calc_Total_AHours=" & CDec(ls_CAHours)
+            ls_Sql1 = ls_Sql1 & ",Calc_Total_AHours=" & CDec(ls_CAHours).ToString(CultureInfo.InvariantCulture)
 
             'Billed Labor Section, including tax
             ls_Sql = "SELECT Sum(([TEBillRate]*(1+((TETax1+TETax2+TETax3)/100)))*[TEHours]) AS qResult "
@@ -192,7 +192,7 @@ Partial Class Project_ProjectEdit
             lar_reader.Close()
 
             ldtr_PRows(0).Item("calc_TotalLaborBillAmtWOExtra") = CDec(ls_SumLaborBillAmt)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalLaborBillAmtWOExtra=" & CDec(ls_SumLaborBillAmt)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalLaborBillAmtWOExtra=" & CDec(ls_SumLaborBillAmt).ToString(CultureInfo.InvariantCulture)
 
             'Extra Billed Labor Section, including tax
             ls_Sql = "SELECT Sum(([TEBillRate]*(1+((TETax1+TETax2+TETax3)/100)))*[TEHours]) AS qResult "
@@ -206,7 +206,7 @@ Partial Class Project_ProjectEdit
             End If
 
             ldtr_PRows(0).Item("calc_TotalExtraLaborBillAmt") = CDec(ls_SumChargable)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalExtraLaborBillAmt=" & CDec(ls_SumChargable)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalExtraLaborBillAmt=" & CDec(ls_SumChargable).ToString(CultureInfo.InvariantCulture)
 
             ls_TotalNonReimbExpCost = 0
             ls_TotalReimbExpCost = 0
@@ -223,7 +223,7 @@ Partial Class Project_ProjectEdit
                 ls_TotalNonReimbExpCost = lcmd_command.ExecuteScalar
             End If
             ldtr_PRows(0).Item("calc_TotNonReimbExpCost") = CDec(ls_TotalNonReimbExpCost)
-            ls_Sql1 = ls_Sql1 & ",calc_TotNonReimbExpCost=" & CDec(ls_TotalNonReimbExpCost)
+            ls_Sql1 = ls_Sql1 & ",calc_TotNonReimbExpCost=" & CDec(ls_TotalNonReimbExpCost).ToString(CultureInfo.InvariantCulture)
 
             'reimb Expense Section
             ls_Sql = "SELECT Sum(ELCost*ELUnits) AS qResult "
@@ -237,7 +237,7 @@ Partial Class Project_ProjectEdit
             End If
 
             ldtr_PRows(0).Item("calc_TotReimbExpCost") = CDec(ls_TotalReimbExpCost)
-            ls_Sql1 = ls_Sql1 & ",calc_TotReimbExpCost=" & CDec(ls_TotalReimbExpCost)
+            ls_Sql1 = ls_Sql1 & ",calc_TotReimbExpCost=" & CDec(ls_TotalReimbExpCost).ToString(CultureInfo.InvariantCulture)
 
             'Billed Non-Reimb Exp Section
             ls_Sql = "SELECT Sum(ExpenseLog.ELChgAmt) AS qResult "
@@ -251,7 +251,7 @@ Partial Class Project_ProjectEdit
             End If
 
             ldtr_PRows(0).Item("calc_TotalExpBillAmt") = CDec(ls_SumExpBillAmt)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalExpBillAmt=" & CDec(ls_SumExpBillAmt)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalExpBillAmt=" & CDec(ls_SumExpBillAmt).ToString(CultureInfo.InvariantCulture)
 
             ls_QueryResult = ""
             ls_Chargable = 0
@@ -303,12 +303,12 @@ Partial Class Project_ProjectEdit
             lblExpenseAmtBilledToDt.Text = FormatCurrency(ls_ExpAmtBilledToDate, gs_DecimalPlacesForAmounts)
 
             ldtr_PRows(0).Item("calc_TotalAmtBilled") = CDec(ls_AmtBilled)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalAmtBilled=" & CDec(ls_AmtBilled)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalAmtBilled=" & CDec(ls_AmtBilled).ToString(CultureInfo.InvariantCulture)
 
             ' Project Amt Paid, Retainer Info
             ldtr_PRows(0).Item("calc_TotalAmtPaid") = CDec(ls_AmtPaid)
 
-            ls_Sql1 = ls_Sql1 & ",calc_TotalAmtPaid=" & CDec(ls_AmtPaid)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalAmtPaid=" & CDec(ls_AmtPaid).ToString(CultureInfo.InvariantCulture)
 
             ' To calculate Retainer Paid
             ls_Sql = "SELECT Sum(Payment.PayAmt) AS SumOfPayAmt "
@@ -322,7 +322,7 @@ Partial Class Project_ProjectEdit
             End If
             ' This is for calculating the Total Retainer Amt for the selected Project
             ldtr_PRows(0).Item("calc_RetainerPaid") = CDec(ls_RetainerPaid)
-            ls_Sql1 = ls_Sql1 & ",calc_RetainerPaid=" & CDec(ls_RetainerPaid)
+            ls_Sql1 = ls_Sql1 & ",calc_RetainerPaid=" & CDec(ls_RetainerPaid).ToString(CultureInfo.InvariantCulture)
 
             'To calculate Retainer used
             ls_Sql = "SELECT Sum(TransactionTable.PRA) AS RetAmtApplied "
@@ -422,26 +422,26 @@ Partial Class Project_ProjectEdit
             ' Total labour cost is the regular labour cost plus the extra labour cost.
             ls_TotalCostAmt = CDbl(ls_LaborCostNoExtra) + CDbl(ls_LaborCostExtra)
             ldtr_PRows(0).Item("calc_TotalLaborCostAmt") = CDec(ls_TotalCostAmt)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalLaborCostAmt=" & CDec(ls_TotalCostAmt)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalLaborCostAmt=" & CDec(ls_TotalCostAmt).ToString(CultureInfo.InvariantCulture)
 
             ls_TotalExpCostAmt = (ls_TotalNonReimbExpCost + ls_TotalReimbExpCost)
             ldtr_PRows(0).Item("calc_TotalExpCostAmt") = CDec(ls_TotalExpCostAmt)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalExpCostAmt=" & CDec(ls_TotalExpCostAmt)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalExpCostAmt=" & CDec(ls_TotalExpCostAmt).ToString(CultureInfo.InvariantCulture)
             ls_TotalCost = ls_TotalCostAmt + ls_TotalExpCostAmt
             ldtr_PRows(0).Item("ProjectCost") = CDec(ls_TotalCost)
-            ls_Sql1 = ls_Sql1 & ",ProjectCost=" & CDec(ls_TotalCost)
+            ls_Sql1 = ls_Sql1 & ",ProjectCost=" & CDec(ls_TotalCost).ToString(CultureInfo.InvariantCulture)
 
             ' Total labour billing is regular billed labour plus extra billed labour, both
             ' including tax.
             ls_TotalLaborBillAmt = ls_SumChargable + ls_SumLaborBillAmt
             ldtr_PRows(0).Item("calc_TotalLaborBillAmt") = CDec(ls_TotalLaborBillAmt)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalLaborBillAmt=" & CDec(ls_TotalLaborBillAmt)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalLaborBillAmt=" & CDec(ls_TotalLaborBillAmt).ToString(CultureInfo.InvariantCulture)
 
             ' Total billable is labour billing plus billable expense charges. The same figure
             ' is shown as earned value.
             ls_TotalAmtBillable = ls_TotalLaborBillAmt + ls_SumExpBillAmt
             ldtr_PRows(0).Item("calc_TotalAmtBillable") = CDec(ls_TotalAmtBillable)
-            ls_Sql1 = ls_Sql1 & ",calc_TotalAmtBillable=" & CDec(ls_TotalAmtBillable)
+            ls_Sql1 = ls_Sql1 & ",calc_TotalAmtBillable=" & CDec(ls_TotalAmtBillable).ToString(CultureInfo.InvariantCulture)
 
             lblEarnedValue.Text = FormatCurrency(CDec(ls_TotalAmtBillable), CType(Session("Decimal_Places"), Integer))
             lblTotalBillable.Text = FormatCurrency(CDec(ls_TotalAmtBillable), CType(Session("Decimal_Places"), Integer))
@@ -648,7 +648,7 @@ Partial Class Project_ProjectEdit
             ls_Sql = ls_Sql & "AND (TEBillStatus IS NULL OR TEBillStatus = 'N') "
             ' TEXtraWork <> -1 includes every non-extra value, not just 0.
             ls_Sql = ls_Sql & "AND ((TimeEntry.TEXtraWork)<>-1)) AND (TimeEntry.TEBill=-1);"
-            Dim ls_BilledAmtServices As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), True)
+            Dim ls_BilledAmtServices As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), "0")
             lblServicesUnBilled.Text = FormatCurrency(ls_BilledAmtServices, CType(Session("Decimal_Places"), Integer), TriState.True, TriState.True, TriState.True)
 
             ' Get the Un-billed billable Extra Service Amount from Time Entry, including tax
@@ -657,7 +657,7 @@ Partial Class Project_ProjectEdit
             ls_Sql = ls_Sql & "WHERE ((TimeEntry.ProjectID =" & ls_ProjectIDSql & ") "
             ls_Sql = ls_Sql & "AND (TEBillStatus IS NULL OR TEBillStatus = 'N') "
             ls_Sql = ls_Sql & "AND ((TimeEntry.TEXtraWork)=-1)) AND (TimeEntry.TEBill=-1);"
-            Dim ls_BilledAmtExtraServices As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), True)
+            Dim ls_BilledAmtExtraServices As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), "0")
             lblExtraServicesUnBilled.Text = FormatCurrency(ls_BilledAmtExtraServices, CType(Session("Decimal_Places"), Integer), TriState.True, TriState.True, TriState.True)
 
             ' Sum Total of un-billed service and Extra Service
@@ -672,7 +672,7 @@ Partial Class Project_ProjectEdit
             ls_Sql = ls_Sql & "AND (ELBilled IS NULL OR ELBilled = 'N' OR ELBilled = 'L') "
             ls_Sql = ls_Sql & "AND (ELBillable = -1) "
             ls_Sql = ls_Sql & "AND (ELXtra <> -1);"
-            Dim ls_BilledAmtExp As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), True)
+            Dim ls_BilledAmtExp As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), "0")
             lblExpUnBilled.Text = FormatCurrency(ls_BilledAmtExp, CType(Session("Decimal_Places"), Integer), TriState.True, TriState.True, TriState.True)
 
             ' Get the Un-billed billable Extra Expense Amount from Expense Log
@@ -682,7 +682,7 @@ Partial Class Project_ProjectEdit
             ls_Sql = ls_Sql & "AND (ELBilled IS NULL OR ELBilled = 'N' OR ELBilled = 'L') "
             ls_Sql = ls_Sql & "AND (ELBillable = -1) "
             ls_Sql = ls_Sql & "AND (ELXtra = -1);"
-            Dim ls_BilledAmtExtraExp As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), True)
+            Dim ls_BilledAmtExtraExp As Decimal = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), "0")
             lblExtraExpUnBilled.Text = FormatCurrency(ls_BilledAmtExtraExp, CType(Session("Decimal_Places"), Integer), TriState.True, TriState.True, TriState.True)
 
             ' Sum Total of un-billed billable expenses
@@ -699,7 +699,7 @@ Partial Class Project_ProjectEdit
             End If
             ' Only rows with TExtraWork = 0 count toward the amount spent.
             ls_Sql = ls_Sql & "FROM TimeExpense WHERE ProjectID= " & ls_ProjectIDSql & " AND TExtraWork=0;"
-            Dim ls_LabSpent As Double = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), True)
+            Dim ls_LabSpent As Double = gf_ExecuteQueryScalar(ls_Sql, Session("cnGlobal"), "0")
             txtTotalSpent.Text = FormatCurrency(ls_LabSpent, gs_DecimalPlacesForAmounts, TriState.True, TriState.True, TriState.True)
 
             ' Store Amounts in Project table
@@ -708,7 +708,7 @@ Partial Class Project_ProjectEdit
 
             fp_CopySessionVariables()
         Catch ex As Exception
-
+            Throw
         Finally
             ' Apart from closing a reader left open by an exception, these resets only clear
             ' locals.
@@ -762,8 +762,8 @@ Partial Class Project_ProjectEdit
             ls_Temp = Nothing
         End Try
 
-        ' This runs after success or a caught exception. It does not run after the early
-        ' exits, when there is no ID or no project row.
+        ' This runs after success. It does not run after an error or the early exits, when
+        ' there is no ID or no project row.
         fp_ImplementProjectSecurity()
 
     End Sub

@@ -159,17 +159,17 @@ Partial Public Class TimeExpense_SimpleTE
                     Dim l_strApprovalEmployeeID As String = ""
                     If p_strEmpManager = "CM" Then
                         l_strApprovalEmployeeID = gf_ExecuteQueryScalar("SELECT Client.EmployeeID FROM Project LEFT JOIN Client ON Project.ClientID = Client.ClientID" & _
-                                                    " WHERE Project.ProjectID ='" & Trim(l_drTE(0)("ProjectID")) & "'", Session("cnGlobal"))
+                                                    " WHERE Project.ProjectID ='" & Replace(Trim(l_drTE(0)("ProjectID")), "'", "''") & "'", Session("cnGlobal"))
 
                         'If client manager field is blank let's get the Project Emp Manager
                         If l_strApprovalEmployeeID.Trim() = "" Then
                             l_strApprovalEmployeeID = gf_ExecuteQueryScalar("SELECT Project.EmployeeID FROM Project" & _
-                                                        " WHERE Project.ProjectID ='" & Trim(l_drTE(0)("ProjectID")) & "'", Session("cnGlobal"))
+                                                        " WHERE Project.ProjectID ='" & Replace(Trim(l_drTE(0)("ProjectID")), "'", "''") & "'", Session("cnGlobal"))
                         End If
                     End If
                     If p_strEmpManager = "PM" Then
                         l_strApprovalEmployeeID = gf_ExecuteQueryScalar("SELECT Project.EmployeeID FROM Project" & _
-                                                    " WHERE Project.ProjectID ='" & Trim(l_drTE(0)("ProjectID")) & "'", Session("cnGlobal"))
+                                                    " WHERE Project.ProjectID ='" & Replace(Trim(l_drTE(0)("ProjectID")), "'", "''") & "'", Session("cnGlobal"))
                     End If
                     If p_strEmpManager = "EM" Then
                         If Session("gs_UserID").ToUpper <> "SUPERVISOR" Then
@@ -179,7 +179,7 @@ Partial Public Class TimeExpense_SimpleTE
 
                         If l_strApprovalEmployeeID.Trim() = "" Or Session("gs_UserID").ToUpper = "SUPERVISOR" Then
                             l_strApprovalEmployeeID = gf_ExecuteQueryScalar("SELECT Project.EmployeeID FROM Project" & _
-                                                        " WHERE Project.ProjectID ='" & Trim(l_drTE(0)("ProjectID")) & "'", Session("cnGlobal"))
+                                                        " WHERE Project.ProjectID ='" & Replace(Trim(l_drTE(0)("ProjectID")), "'", "''") & "'", Session("cnGlobal"))
                         End If
                     End If
 
@@ -284,7 +284,7 @@ Partial Public Class TimeExpense_SimpleTE
             Else
                 chkShowTotals.Checked = False
             End If
-            If UBound(l_strSplitValue) > 8 Then
+            If UBound(l_strSplitValue) > 9 Then
                 chkShowControlHours.Checked = l_strSplitValue(10)
             Else
                 chkShowControlHours.Checked = False

@@ -16,6 +16,7 @@ Partial Public Class TimeExpense_SimpleTE
     Private Sub gridTESimple_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles gridTESimple.RowDataBound
         Dim lps_RowTotal As Decimal
         Dim lb_AllowEdit As Boolean
+        Dim lb_ProjectLocked As Boolean = False
         lb_AllowEdit = False
 
         ' Rows without a txtProjectID box get no handlers, locks or totals.
@@ -142,9 +143,9 @@ Partial Public Class TimeExpense_SimpleTE
                 If Not e.Row.DataItem Is Nothing Then
                     lo_dvw = CType(e.Row.DataItem, DataRowView)
 
-                    If Session("giTEAllowDelete") = False OrElse Session("giTEAllowUpdate") = True Then
+                    If Session("giTEAllowDelete") = True AndAlso Session("giTEAllowUpdate") = True Then
                         GoTo ASDF
-                    ElseIf Session("giTEAllowDelete") = True OrElse Session("giTEAllowUpdate") = False Then
+                    ElseIf Session("giTEAllowDelete") = True AndAlso Session("giTEAllowUpdate") = True Then
                         GoTo ASDF
                     End If
 
@@ -185,13 +186,14 @@ ASDF:
                             CType(e.Row.FindControl("H" & CStr(j)), TextBox).Attributes.Add("onfocus", "javascript:SimpleTEOnFocus(this,'L');")
                             CType(e.Row.FindControl("txtProjectID"), TextBox).ReadOnly = True
                             CType(e.Row.FindControl("txtProjectName"), TextBox).ReadOnly = True
+                            lb_ProjectLocked = True
                         ElseIf Session("gi_TEAllowBilledEdit") = False And (lps_BT = "B" Or lps_BT = "P") Then
                             lb_AllowEdit = True
                             CType(e.Row.FindControl("H" & CStr(j)), TextBox).Attributes.Add("onfocus", "javascript:SimpleTEOnFocus(this,'P');")
                         ElseIf lo_dvw.Row("TEID" & CStr(j)) <> "" AndAlso Session("giTEAllowMemo") = False Then
                             CType(e.Row.FindControl("H" & CStr(j)), TextBox).Attributes.Add("onfocus", "javascript:SimpleTEOnFocus(this,'M');")
                         Else
-                            If ViewState("DCAA_Compliant") = False AndAlso Session("giTE_SelfEditingOnly") = False Then
+                            If ViewState("DCAA_Compliant") = False AndAlso Session("giTE_SelfEditingOnly") = False AndAlso Not lb_ProjectLocked Then
                                 CType(e.Row.FindControl("txtProjectID"), TextBox).ReadOnly = False
                                 CType(e.Row.FindControl("txtProjectName"), TextBox).ReadOnly = False
                             End If
@@ -218,7 +220,8 @@ ASDF:
                     End If
 
                     ' In DCAA or self-editing mode, the result here replaces this day's lock
-                    ' decision made above. The Else branch clears it.
+                    ' decision made above. The Else branch clears it, except for a locked-status or
+                    ' posted day.
                     If ViewState("DCAA_Compliant") = True OrElse Session("giTE_SelfEditingOnly") = True Then
                         If Session("gs_UserID").ToString.ToUpper <> txtEmpProj.Text.Trim.ToUpper And txtEmpProj.Text.Trim.ToUpper <> "" Then
                             lb_AllowEdit = True
@@ -227,7 +230,7 @@ ASDF:
                             cmdAttachFiles.Enabled = False
                             lnkAttachFiles.Enabled = False
                         Else
-                            lb_AllowEdit = False
+                            lb_AllowEdit = (lps_BT = "L") OrElse (Session("gi_TEAllowPostedEdit") = False AndAlso CStr(lo_dvw.Row("TEPosted" & CStr(j)) & "") = "-1")
                         End If
                     End If
 

@@ -380,6 +380,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
             sSec = gf_GetSecuritySettings(10, UID, CType(Session("cnGlobal"), OleDb.OleDbConnection), True, False)
 
             sSec = sSec.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
+            If Left(sSec, 1) = "|" Then sSec = Mid(sSec, 2, sSec.Length - 2)
 
             For iCnt = 0 To CShort(Len(Trim(sSec)) - 1) Step 2
                 Try
@@ -401,7 +402,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
                 If UserSec(2) = CByte(0) Then Session("giELAllowDeletePC") = False
                 If UserSec(3) = CByte(0) Then Session("giELAllowAddNewPC") = False
                 If UserSec(4) = CByte(0) Then Session("giELReadAllEmpData") = False
-                If UserSec(5) = CByte(0) Then Session("giELPostWhenEmpIsMgrPC") = False
+                If UserSec(5) = CByte(0) Then Session("giELPostWhenEmpIsMgrPC") = False Else Session("giELPostWhenEmpIsMgrPC") = True
                 If UserSec(6) = CByte(0) Then Session("giELAllowPostPC") = False
                 If UserSec(7) = CByte(0) Then Session("giELAccesBillColPC") = False
                 If UserSec(9) = CByte(0) Then Session("giELAllowRembPC") = False

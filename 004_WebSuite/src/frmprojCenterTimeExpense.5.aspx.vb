@@ -158,8 +158,9 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
 
         Catch ex As Exception
 
-            ' Callers get an empty string on any failure and must treat it as no query.
+            ' The failure goes on to the caller, whose Catch tells the user.
             ff_getELQuery = String.Empty
+            Throw
 
         End Try
     End Function
@@ -242,7 +243,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
             ' list.
             Select Case cmbViewBy.SelectedItem.Text
                 '---- Project 
-                Case Session("gs_Project_CusLabels_0") & "s"
+                Case Session("gs_Project_CusLabels_0") & "s", Session("gs_Project_CusLabels_0") & " Groups"
 
                     lb_HasRowFilter = True
                     'NOTES HERE EC is the employee control table
