@@ -340,8 +340,6 @@ Partial Class Project_ProjectJournalCategory
         End If
 
         If Session("giPJG_AllowUpdate") = False Then
-            cmdNew.Enabled = CType(Session("giPJG_AllowAdd"), Boolean)
-            lnkNew.Enabled = CType(Session("giPJG_AllowAdd"), Boolean)
             gridJournalCategory.Columns(5).Visible = False
         End If
         If Session("giPJG_AllowPrint") = False Then

@@ -614,8 +614,6 @@ Public Class ReportList
             End Try
 
             fp_fillReportListGrid(, True)
-            CType(cmd, IDisposable).Dispose()
-            cmd = Nothing
 
         Catch ex As Exception
             'display the error

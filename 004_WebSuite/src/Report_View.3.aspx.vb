@@ -337,13 +337,6 @@ Partial Public Class Report_View
                     If sFoundFilePath <> "" Then
                         ls_ReportFileWithPath = sFoundFilePath
                     Else
-
-                        Dim ls_ErrMsg As String
-
-                        ls_ErrMsg = Session("gs_MyProductName") + " could not locate the following file" & vbLf & vbLf
-                        ls_ErrMsg = ls_ErrMsg & ls_ReportFileWithPath & vbLf & vbLf
-                        ls_ErrMsg = ls_ErrMsg & " Please make sure the Project or Global settings are pointing" & vbLf
-                        ls_ErrMsg = ls_ErrMsg & " to the correct file." & vbLf & vbLf
                         Return ("")
 
                     End If

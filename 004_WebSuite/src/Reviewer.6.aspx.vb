@@ -421,7 +421,6 @@ Partial Public Class Reviewer
             ff_getTEQuery = SqlSelect
 
         Catch ex As Exception
-            ff_getTEQuery = String.Empty
             Throw
         End Try
     End Function

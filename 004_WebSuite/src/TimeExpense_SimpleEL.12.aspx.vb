@@ -107,13 +107,6 @@ Partial Public Class TimeExpense_SimpleEL
     Private Sub fp_ClearBlankRows()
         Dim dr As DataRow = Nothing
 
-        'Get the total row count
-        Dim intCount As Integer
-        Dim intCount1 As Integer
-
-        intCount = dtNew.Compute("COUNT(RowTotal)", "RowTotal<>''")
-        intCount1 = dtNew.Rows.Count - intCount
-
         'Loop through and remove all of the blank rows
         For i As Integer = dtNew.Rows.Count - 1 To 0 Step -1
             If dtNew.Rows(i)("RowTotal").ToString() = "" Then

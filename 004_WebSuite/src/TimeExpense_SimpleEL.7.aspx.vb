@@ -139,8 +139,6 @@ Partial Public Class TimeExpense_SimpleEL
 
                     If Session("giELAllowDelete") = True AndAlso Session("giELAllowUpdate") = True Then
 
-                    ElseIf Session("giELAllowDelete") = True AndAlso Session("giELAllowUpdate") = True Then
-
                     Else
                         If (Session("giELAllowDelete") = False Or Session("giELAllowUpdate") = False) Then
                             If (rowView.Row(("H" & i)) & "") <> "" Then

@@ -124,8 +124,6 @@ Partial Class TimeExpense_SimpleTE
     End Sub
 
     Private Sub fp_ClearBlankRows()
-        Dim llFullRow As Integer
-        Dim llRows As Integer
         Dim llLoop As Integer
         Dim newRow As DataRow
         Dim ls_RowCriteria As String
@@ -134,10 +132,6 @@ Partial Class TimeExpense_SimpleTE
         ' The literal uses the session decimal separator so it matches the grid's formatting, e.g.
         ' "'0,00'" where the separator is a comma.
         ls_RowCriteria = "'0" & gs_DecimalSeperator & "00'" 'TEDateDay 0 DateValue in the GridView
-
-        ' Rows with a null RowTotal are not counted as full.
-        llFullRow = f_dtNew.Compute("COUNT(RowTotal)", "RowTotal > " & ls_RowCriteria)
-        llRows = f_dtNew.Rows.Count - llFullRow
 
         ' Each pass removes one blank row, wherever it sits, and appends a fresh empty row, so the
         ' row count stays the same. For example, with 5 rows and 2 full, the three blank rows are

@@ -145,8 +145,6 @@ Partial Public Class TimeExpense_SimpleTE
 
                     If Session("giTEAllowDelete") = True AndAlso Session("giTEAllowUpdate") = True Then
                         GoTo ASDF
-                    ElseIf Session("giTEAllowDelete") = True AndAlso Session("giTEAllowUpdate") = True Then
-                        GoTo ASDF
                     End If
 
                     If Session("giTEAllowDelete") = False Or Session("giTEAllowUpdate") = False Then

@@ -90,7 +90,6 @@ Partial Public Class TC1_AJAX
             Dim li As Short
             Dim lb_fromLoop As Boolean
             Dim ProjContpe As String
-            Dim ls_TargetEmpID As String
             Dim ls_EmpIDtoCopy, ls_ProjTobeCopied As String
             ' fdt_PasteTC must hold the source rows before the loops, because each copy is cloned
             ' from the row found there by TEID.
@@ -157,12 +156,6 @@ Partial Public Class TC1_AJAX
                             ' already owns it.
                             If lb_fromLoop And gridTE.Items(li).Cells(4).Text = Trim(CStr(drCopy("EmployeeID"))) Then
                                 Continue For
-                            End If
-                            ls_TargetEmpID = gridTE.Items(li).Cells(4).Text
-                            If lb_CopyTEEmployee Then
-                                ls_TargetEmpID = ls_CopyEmployee
-                            Else
-                                ls_TargetEmpID = gridTE.Items(li).Cells(4).Text
                             End If
                             ' The empty Then means no restriction. Under DCAA compliance or
                             ' self-editing, only rows whose target employee is the current user

@@ -43,10 +43,6 @@ Partial Public Class Workflow_frmWorkflow
                     ReDim Preserve l_strWorkFlowTypeList(l_i)
                     l_strWorkFlowTypeList(l_i) = l_rsTmp.Rows(l_i).Item("WorkFlowType").ToString
                 Next l_i
-            Else
-
-                ReDim Preserve l_strWorkFlowTypeList(0)
-                l_strWorkFlowTypeList(0) = ViewState("WorkFlowType")
             End If
 
             If l_strWorkFlowTypeList Is Nothing Then

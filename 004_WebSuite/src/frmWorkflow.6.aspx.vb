@@ -46,11 +46,6 @@ Partial Public Class Workflow_frmWorkflow
                     ReDim Preserve lar_SelectedEmpId(i)
                     lar_SelectedEmpId(i) = ldt_Temp2.Rows(i)("WorkFlowType").ToString
                 Next
-            Else
-                ReDim Preserve lar_SelectedEmpId(0)
-                lar_SelectedEmpId(0) = ViewState("WorkFlowType")
-
-
             End If
             If lar_SelectedEmpId Is Nothing Then
                 ReDim lar_SelectedEmpId(0)

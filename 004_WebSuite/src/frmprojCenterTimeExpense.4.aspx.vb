@@ -357,7 +357,6 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
 
             ff_getTEQuery = ls_SQL
         Catch ex As Exception
-            ff_getTEQuery = String.Empty
             Throw
         End Try
     End Function

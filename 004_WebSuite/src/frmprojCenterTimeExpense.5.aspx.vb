@@ -159,7 +159,6 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
         Catch ex As Exception
 
             ' The failure goes on to the caller, whose Catch tells the user.
-            ff_getELQuery = String.Empty
             Throw
 
         End Try

@@ -434,8 +434,6 @@ Partial Class ProjectCenter_frmprojcenterprojectJournalCategory
         End If
 
         If Session("giPJG_AllowUpdate") = False Then
-            cmdNew.Enabled = CType(Session("giPJG_AllowAdd"), Boolean)
-            lnkNew.Enabled = CType(Session("giPJG_AllowAdd"), Boolean)
             gridJournalCategory.Columns(5).Visible = False
         End If
 

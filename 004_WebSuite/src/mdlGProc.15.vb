@@ -104,12 +104,7 @@ Partial Public Module mdlGProc
         Dim lcnTemp As OleDbConnection
         lcnTemp = HttpContext.Current.Session("cnGlobal")
 
-        Dim lsSMTPUSERNAME As String
-        Dim lsPortNo As String
-
         laSQL = ""
-        lsSMTPUSERNAME = ""
-        lsPortNo = ""
         lsSetVal = ""
 
         Dim lscreds As Net.NetworkCredential
@@ -143,7 +138,6 @@ Partial Public Module mdlGProc
                     If laSQL <> "" Then
                         ' The port setting is text and is converted to an integer on assignment.
                         SmtpMail.Port = laSQL
-                        lsPortNo = laSQL
                     Else
                         lsSetVal = "Please specify SMTP Server Port Number."
                     End If
