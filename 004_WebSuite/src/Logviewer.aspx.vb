@@ -455,7 +455,6 @@ Public Class Logviewer
         LogTable.Clear()
 
         'read files
-        Dim sr As TextReader
         ' The log folder comes from LogPath. A blank or missing folder falls back to the
         ' application root, and a trailing backslash is added so the file name can be appended.
         Dim path As String = TimeLockRegLic.ff_GetSettings("APPSETTINGS", "LogPath", CType(HttpContext.Current.Session("gs_SettingPath"), String))
@@ -468,8 +467,6 @@ Public Class Logviewer
         If path.EndsWith("\") = False Then
             path = path & "\"
         End If
-
-        Dim LogFilename As String
 
 
         Dim Filename As String
@@ -497,13 +494,7 @@ Public Class Logviewer
                     Exit Sub
                 End If
             ElseIf Me.cmbPeriod.Text.Trim = "Month" Or Me.cmbPeriod.Text.Trim = "Day" Then
-                LogFilename = path & Filename & "_Log_WS2012_" & Me.ddFromMonth.Text & Me.ddFromYear.Text & ".txt"
-                If IO.File.Exists(LogFilename) = False Then
-                    Exit Sub
-                End If
-                sr = New StreamReader(LogFilename, System.Text.Encoding.Default)
-                DataLines = sr.ReadToEnd()
-                sr.Close()
+                DataLines = fs_ReadMonthLog(path & Filename, Me.ddFromMonth.Text, Me.ddFromYear.Text)
             ElseIf Me.cmbPeriod.Text.Trim = "Custom" Then
                 Dim diff As Integer
                 diff = DateDiff(DateInterval.Month, CType(gf_ConvertDateToString(ddFromDay.Text, ddFromMonth.Text, ddFromYear.Text), Date), CType(gf_ConvertDateToString(ddToDay.Text, ddToMonth.Text, ddToYear.Text), Date))

@@ -563,11 +563,12 @@ Partial Public Class Vendor_VendorEdit
             gridVendor.DataSource = dt
             ' CountHiddenField is written only when something is selected. With no selection it
             ' keeps its earlier value.
-            If (lf_CountSelected(dt) = 0) Then
+            Dim liSelected As Integer = lf_CountSelected(dt)
+            If (liSelected = 0) Then
                 txtRemindersFor.Text = "Not Set"
             Else
-                txtRemindersFor.Text = lf_CountSelected(dt) & " " & Session("VNDRCustonLabel") & "/Groups(s) Selelcted"
-                CountHiddenField.Value = lf_CountSelected(dt)
+                txtRemindersFor.Text = liSelected & " " & Session("VNDRCustonLabel") & "/Groups(s) Selelcted"
+                CountHiddenField.Value = liSelected
             End If
             gridVendor.DataBind()
         Catch ex As Exception

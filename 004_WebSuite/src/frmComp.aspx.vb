@@ -164,9 +164,7 @@ Partial Class frmComp
                         b = CType(dt.Rows(0)("CompanyLogo"), [Byte]()) 'GET IMAGE 
                         stream = New MemoryStream(b)
                         img = System.Drawing.Image.FromStream(stream) 'MAKE AN IMAGE
-                        Dim imgLogo As System.Drawing.Image = ff_ShrinkLogoImage(img, 96, 96) 'SCALE IMAGE AS NEEDED
                         img.Dispose()
-                        imgLogo.Dispose()
 
                         LogoPic.ImageAlign = ImageAlign.Middle
                         LogoPic.ImageUrl = "~/Company/frmCompanyLogo.aspx"

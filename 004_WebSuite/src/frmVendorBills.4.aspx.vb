@@ -298,7 +298,6 @@ Partial Public Class frmVendorBills
         fp_VBDetails(ViewState("VendorBillGuidID"))
         li_Index = ls_VBID
         fp_fillGrid(li_Index, 0)
-        fp_GetVendorBillIDJetSql(li_Index)
         txtVendorID.Enabled = False
         HideControls("Hide Edit Panel")
 
@@ -405,22 +404,8 @@ Partial Public Class frmVendorBills
         fp_FillActExpItems()
     End Sub
 
-    ''' <summary>
-    ''' Like cmdNew_Click, this handler rebuilds the pick lists and expense items.
-    ''' </summary>
     Protected Sub lnkNew_Click(sender As Object, e As System.EventArgs) Handles lnkNew.Click
-        fp_ClearControls()
-        fp_ClickNew()
-        txtBillNo.Attributes.Remove("onkeyup")
-        txtBillNo.Attributes.Remove("autocomplete")
-        txtBillNo.Attributes.Remove("onblur")
-        txtVendorID.Enabled = True
-        imgListVendorID.Visible = True
-        fp_isAddNewMode("E")
-        cmdNew.Enabled = Session("giVB_AllowAddNew")
-        lnkNew.Enabled = Session("giVB_AllowAddNew")
-        fp_FillList()
-        fp_FillActExpItems()
+        cmdNew_Click(Nothing, Nothing)
     End Sub
 
 
