@@ -230,7 +230,8 @@ Partial Public Module mdlGProc
             End If
             strSqlInsert &= ")"
         Catch ex As Exception
-
+            pStrErrMsg = ex.Message & vbCrLf & "(" & ex.StackTrace & ")" & vbCrLf
+            Return 1
         End Try
         'Update SQL
 
@@ -245,7 +246,8 @@ Partial Public Module mdlGProc
             End If
             strSqlUpdate &= " WHERE EmployeeId="
         Catch ex As Exception
-
+            pStrErrMsg = ex.Message & vbCrLf & "(" & ex.StackTrace & ")" & vbCrLf
+            Return 1
         End Try
         strSqlUpdate &= "? AND ModuleID="
         strSqlUpdate &= pModuleID & ""
@@ -293,7 +295,7 @@ Partial Public Module mdlGProc
             cmdGlobal = Nothing
         Catch ex As Exception
             pStrErrMsg = ex.Message & vbCrLf & "(" & ex.StackTrace & ")" & vbCrLf
-            gf_setSecuritySettings = 1
+            lngRetCode = 1
         Finally
             If Not drGlobal Is Nothing Then drGlobal.Close()
             If Not cmdGlobal Is Nothing Then cmdGlobal.Dispose()
@@ -659,7 +661,7 @@ Partial Public Module mdlGProc
                 Else
                     ' Two places, no group separators, a minus sign for negatives and no leading
                     ' zero, so 0.5 gives ".50".
-                    pstrFormattedValue = FormatNumber(CDec(pstrFormattedValue), 2, TriState.False, TriState.False, TriState.False)
+                    pstrFormattedValue = CDec(pstrFormattedValue).ToString("#.00", CultureInfo.InvariantCulture)
                 End If
 
             Case "date"
@@ -746,7 +748,7 @@ Partial Public Module mdlGProc
                 If pstrFormattedValue = "" Then
                     pstrFormattedValue = "NULL"
                 Else
-                    pstrFormattedValue = FormatNumber(CDec(pstrFormattedValue), 2, TriState.False, TriState.False, TriState.False)
+                    pstrFormattedValue = CDec(pstrFormattedValue).ToString("#.00", CultureInfo.InvariantCulture)
                 End If
 
             Case "date", "date2"
