@@ -84,11 +84,11 @@ Partial Public Module mdlGProc
             End If
 
             If Not (grid.Style.Item("left") Is Nothing) Then
-                If Not (grid.Style.Item("left") Is Nothing) Then
+                If Not (grid.Style.Item("top") Is Nothing) Then
                     ' The top offset goes into LeftPosition and the left offset into
                     ' RightPosition, matching top= and left= in the script below. Values must be
-                    ' pixel strings such as "120px", which gives 120. A missing value, one without
-                    ' "px", or one above 32767 throws, and the Catch clears the column list.
+                    ' pixel strings such as "120px", which gives 120. A value without
+                    ' "px", or one above 32767, throws, and the Catch clears the column list.
                     LeftPosition = CShort(Mid(grid.Style.Item("top"), 1, grid.Style.Item("top").IndexOf("px")))
                     RightPosition = CShort(Mid(grid.Style.Item("left"), 1, grid.Style.Item("left").IndexOf("px")))
                 End If
