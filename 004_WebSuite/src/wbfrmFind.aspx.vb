@@ -601,11 +601,11 @@ Partial Public Class Wbfrm_Find
                 If Session("giClient_SkipEmployeeControl") = False And Session("gb_SecurityOn") = True _
                    And Session("gs_UserID").ToUpper <> "SUPERVISOR" Then
 
-                    lsSQL += "INNER JOIN (SELECT DISTINCT CLIENTID FROM Project INNER JOIN "
+                    lsSQL += "INNER JOIN (SELECT DISTINCT CLIENTID AS ECClientID FROM Project INNER JOIN "
                     lsSQL += "(SELECT ControlID FROM EmployeeControl WHERE ControlType =1 AND "
                     lsSQL += "EmployeeControl.EmployeeID = '" & Replace(CStr(Session("gs_UserID")), "'", "''") & "') EC2 "
                     lsSQL += "ON Project.ProjectID = EC2.ControlID) EC "
-                    lsSQL += "ON ClientContact.ClientID = EC.ClientID "
+                    lsSQL += "ON ClientContact.ClientID = EC.ECClientID "
                 End If
 
             Case "Employee"
@@ -871,7 +871,7 @@ Partial Public Class Wbfrm_Find
         lblStatus.Visible = False
         If lstr_1 = "" And chk_optall.Items(1).Selected = True Then
 
-            lstr_1 = " WHERE " + Trim(ddl_values.SelectedItem.Text) + " LIKE '%'"
+            lstr_1 = " WHERE " + Trim(ddl_values.SelectedItem.Text) + " LIKE '%'" + lsCriteriaEmp
 
             Session("sSQl") = lsSQL
             Session("ls_criteria") = lstr_1
@@ -882,7 +882,7 @@ Partial Public Class Wbfrm_Find
             lblStatus.InnerText = "Please make sure you have entered the keyword to search for in the above search criteria panel."
 
         Else
-            lstr_1 = lstr_1 + lsCriteriaEmp + lsSortBy
+            lstr_1 = " WHERE (" + lstr_1.Substring(7) + ")" + lsCriteriaEmp + lsSortBy
             If lstr_1.Contains("*") = True Or lstr_1.Contains("?") = True Then
                 lstr_1 = lstr_1.Replace("%", "")
                 lstr_1 = lstr_1.Replace("*", "%")
@@ -1322,6 +1322,8 @@ filterIntDate:
                     Case "Whole Field"
                         If ltype Is System.Type.GetType("System.Decimal") And IsNumeric(ValToFind) Then
                             lsFieldOnlyName = lsFieldOnlyName + " = " + ValToFind + ""
+                        ElseIf ltype Is System.Type.GetType("System.Decimal") Then
+                            lsFieldOnlyName = "CONVERT(char(20),[" & Trim(lsFieldOnlyName) & "]) = '" + ValToFind + "'"
                         Else
                             lsFieldOnlyName = lsFieldOnlyName + " = '" + ValToFind + "'"
                         End If
@@ -1336,6 +1338,21 @@ filterIntDate:
 
             End If
         Next liCount
+
+        If lsCriteria = "" Then
+            Select Case matchtype
+                Case "Any Part of Field"
+                    lsCriteria = Trim(FieldName) + " LIKE '%" + ValToFind + "%'"
+                Case "Whole Field"
+                    If IsNumeric(ValToFind) Then
+                        lsCriteria = Trim(FieldName) + " = '" + ValToFind + "'"
+                    Else
+                        lsCriteria = Trim(FieldName) + " LIKE '" + ValToFind + "'"
+                    End If
+                Case "Start of Field"
+                    lsCriteria = Trim(FieldName) + " LIKE '" + ValToFind + "%'"
+            End Select
+        End If
 
         ff_MakeSQLCompatible = lsCriteria
 
