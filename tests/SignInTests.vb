@@ -107,9 +107,8 @@ Public Class SignInTests
         Assert.InRange(Connections(), 0, before + 3)
     End Sub
 
-    ' Logout drops the session's connection without closing it (the program's own rule): it is freed when the server
-    ' collects it, which the server does as its memory fills. After 30 cycles two large posts fill it; the next 20
-    ' sign-ins then take up the freed connections.
+    ' Logout closes the session's connection, and the next sign-in takes it up again. After 30 cycles two large posts
+    ' fill the server's memory, so that it collects any connection left unclosed; the next 20 cycles then open no more.
     <Fact>
     Public Sub TwentySignInLogoutCyclesLeaveTheConnectionCountWhereItWas()
         Dim b = host.SignIn()

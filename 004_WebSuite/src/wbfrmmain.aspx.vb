@@ -405,9 +405,7 @@ Partial Public Class wbFrmMain
 
         If Not CNn Is Nothing Then
             If CNn.State = ConnectionState.Open Then
-                If Err.Number Then
-                    CNn.Close()
-                End If
+                CNn.Close()
             End If
         End If
 
