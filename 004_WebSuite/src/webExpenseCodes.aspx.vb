@@ -107,6 +107,7 @@ Partial Public Class ExpenseCodes : Inherits System.Web.UI.Page
             End If
 
         Catch ex As Exception
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ExpenseCodes), "Error Message", "<script language=Javascript> alert('Error! Ocurred while deleting data.' ); </script>")
         Finally
             iRecAffected = 0
         End Try
@@ -214,6 +215,7 @@ Partial Public Class ExpenseCodes : Inherits System.Web.UI.Page
             cmdExpenseSearch = Nothing
 
         Catch Exception As Exception
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ExpenseCodes), "Error Message", "<script language=Javascript> alert('Error! Ocurred while searching data.' ); </script>")
         End Try
     End Sub
 
@@ -284,6 +286,7 @@ Partial Public Class ExpenseCodes : Inherits System.Web.UI.Page
             SetGridEditMode(False)
             gridExp.SelectedIndex = -1
         Catch Exception As Exception
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ExpenseCodes), "Error Message", "<script language=Javascript> alert('Error! Ocurred while sorting data.' ); </script>")
         End Try
     End Sub
 
