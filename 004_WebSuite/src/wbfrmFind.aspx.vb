@@ -1313,6 +1313,7 @@ filterIntOrData:
 
                 If lsCriteria <> "" Then lsCriteria += " OR "
 filterIntDate:
+                ltype = dtCmbFields.Columns(liCount).DataType
                 lsFieldOnlyName = dtCmbFields.Columns(liCount).Caption
                 lsFieldOnlyName = Trim(lsFieldOnlyName) + " "
 
