@@ -1731,8 +1731,9 @@ Partial Public Class MoreReports
                 ImgListTo = ImgListTo4
 
             Case "CMBFIELD7"
-                cmbFrom = cmbFrom6
-                cmbTo = cmbTo6
+                ' Rows 7 and 8 have only text boxes on the page: these lists are never shown.
+                cmbFrom = New DropDownList
+                cmbTo = New DropDownList
                 OptRange = OptRange5
                 OptDiscrete = OptDiscrete5
                 txtDiscrete = txtDiscrete5
@@ -1747,8 +1748,8 @@ Partial Public Class MoreReports
                 ImgListTo = ImgListTo5
 
             Case "CMBFIELD8"
-                cmbFrom = cmbFrom6
-                cmbTo = cmbTo6
+                cmbFrom = New DropDownList
+                cmbTo = New DropDownList
                 OptRange = OptRange6
                 OptDiscrete = OptDiscrete6
                 txtDiscrete = txtDiscrete6
