@@ -169,7 +169,7 @@ Partial Public Class Project_ProjectEdit
                     If txtContractAmt.Text <> 0 And txtContractAmt.Text <> "Infinity" Then
                         If IsNumeric(CDec(txtContractAmt.Text)) Then
                             'WS-1370 Value is not updating for amounts in Projects tree 
-                            ls_SQL = ls_SQL & "ProjectConAmt = " & mdlGProc.gf_ConvertNumToUSDecimal(FormatNumber(CDec(txtContractAmt.Text), gs_DecimalPlacesForAmounts)) & ", "
+                            ls_SQL = ls_SQL & "ProjectConAmt = " & mdlGProc.gf_ConvertNumToUSDecimal(FormatNumber(CDec(txtContractAmt.Text), gs_DecimalPlacesForAmounts)) & " "
                         End If
                     Else
                         If txtContractAmt.Text = 0 Or txtContractAmt.Text = "" Then
