@@ -22,6 +22,15 @@ Public Class ProjectsTests
         Return b
     End Function
 
+    ''' <summary>Saves a project with a phase A and opens the project in the editor.</summary>
+    Private Function WithPhaseInTheEditor(code As String) As Browser
+        Dim b = WithProject(code, "Root")
+        b.Get("Project/frmProjectPhase.aspx")
+        b.Post("cmdSave", "txtProjPhase", "A", "cmbContractType", "Hourly")
+        b.Get("Project/ProjectEdit.aspx?ProjectID=" & code & ":&ProjectLevel=1")
+        Return b
+    End Function
+
     Private Shared Function Value(b As Browser, name As String) As String
         Dim input = Regex.Match(b.Html, "<input[^>]*name=""" & Regex.Escape(name) & """[^>]*>").Value
         Dim sel = Regex.Match(b.Html, "<select[^>]*name=""" & Regex.Escape(name) & """.*?<option selected=""selected"" value=""([^""]*)""", RegexOptions.Singleline)
@@ -406,14 +415,20 @@ Public Class ProjectsTests
     ' A new address saved and passed on to the phases, then Clone: the clone is made from the project.
     <Fact>
     Public Sub CloneAfterAnAddressPassedOnToThePhases()
-        Dim b = WithProject("CAD1", "Root")
-        b.Get("Project/frmProjectPhase.aspx")
-        b.Post("cmdSave", "txtProjPhase", "A", "cmbContractType", "Hourly")
-        b.Get("Project/ProjectEdit.aspx?ProjectID=CAD1:&ProjectLevel=1")
+        Dim b = WithPhaseInTheEditor("CAD1")
         b.Post("cmdSave", "txtCity", "Leeds", "hdnMainProjAddress", "True")
         b.Get("Project/ProjectClone.aspx")
         b.Post("cmdSave", "txtCloneCode", "CAD2")
         Assert.Equal("Leeds", host.Sql("SELECT ProjectCity FROM Project WHERE ProjectID = 'CAD2:'"))
+    End Sub
+
+    ' An address passed on to the phases of a project with a contract amount: the project and its phase get the address
+    ' and the amount.
+    <Fact>
+    Public Sub AddressAndContractAmountArePassedOnToThePhases()
+        Dim b = WithPhaseInTheEditor("CAA1")
+        b.Post("cmdSave", "txtCity", "Leeds", "hdnMainProjAddress", "True", "txtContractAmt", "1234.5")
+        Assert.Equal("Leeds 1234.5000 Leeds 1234.5000", host.Sql("SELECT p.ProjectCity || ' ' || p.ProjectConAmt || ' ' || a.ProjectCity || ' ' || a.ProjectConAmt FROM Project p, Project a WHERE p.ProjectID = 'CAA1:' AND a.ProjectID = 'CAA1:A'"))
     End Sub
 
     ' In the browser, Update of a project's % complete in the Project Center list shows the list with it, and does not post
