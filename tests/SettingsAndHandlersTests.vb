@@ -446,6 +446,32 @@ Public Class SettingsAndHandlersTests
         End Try
     End Sub
 
+    ' With security on, an employee who may read only their own time finds only their own entries, with the
+    ' show-all option (no keyword) and with two criteria joined by Or.
+    <Fact>
+    Public Sub FindListsOnlyTheEmployeesOwnTimeEntriesWhenSecurityIsOn()
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T65R")
+        b.Get("UserManagement.aspx")
+        Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>T65R<").Groups(1).Value
+        b.Post("ibtnSave", row & "$ichkWebUsers", "on")
+        host.Sql("INSERT INTO TimeEntry (TEID, EmployeeID, TEDate, TEHours, TEDescription) VALUES ('65a00000-0000-0000-0000-000000000001', 'T65R', current_date, 1, 'Own survey'), ('65a00000-0000-0000-0000-000000000002', 'SUPERVISOR', current_date, 1, 'Other survey')")
+        b.Get("Employee/Security.aspx")
+        b.Post("btnSave", "chkSecurity", "on")
+        Try
+            Dim clerk = host.SignIn("T65R", "T65R")
+            For Each criteria In {New String() {"chk_optall", "Selected field", "ddl_values", "TEDescription"}, New String() {"ckb_1", "on", "txt_keyword1", "survey", "ckb_2", "on", "txt_keyword2", "none", "chk1", "Or"}}
+                clerk.Get("Wbfrm_Find.aspx")
+                clerk.Post(Nothing, "__EVENTTARGET", "lb_DataTables", "lb_DataTables", "Time Entry")
+                clerk.Post("cmdFind", criteria)
+                Assert.Contains(">Own survey<", clerk.Html)
+                Assert.DoesNotContain(">Other survey<", clerk.Html)
+            Next
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+            host.Sql("DELETE FROM TimeEntry WHERE TEID IN ('65a00000-0000-0000-0000-000000000001', '65a00000-0000-0000-0000-000000000002')")
+        End Try
+    End Sub
+
     <Fact>
     Public Sub AutoCompleteEntryIsSaved()
         Dim b = host.SignIn()
