@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" Codebehind="Default.2.aspx.vb" Inherits="WebSuite.wbFrmLogin"%>
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="Default.Login.aspx.vb" Inherits="WebSuite.wbFrmLogin"%>
 <HTML>
 <HEAD>
     <script src="INC/clientScripts.js" type="text/javascript"></script>
