@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" Codebehind="Reports.7.aspx.vb" Inherits="WebSuite.Reports"%>
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="Reports.Declarations.aspx.vb" Inherits="WebSuite.Reports"%>
 <HTML>
 <HEAD>
     <script src="../INC/clientScripts.js" type="text/javascript"></script>
