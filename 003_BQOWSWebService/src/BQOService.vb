@@ -142,11 +142,11 @@ Public Class BQOService
 
 #Region "Lists"
     Public Function GetActivityList(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pLastUpdated As String, Optional ByVal pProjectID As String = "", Optional ByVal pWhereClause As String = "") As List(Of ActivityData) Implements IBQOService.GetActivityList
-        Return fp_Call(pTokenID, Function(lo)
+        Return fp_Call(pTokenID, Function(lo_Token)
                                      ' Employee control (activities assigned to the employee) unless the time
                                      ' security skips it; else the project's activity control.
                                      Dim ls_SQL As String = "SELECT * FROM (SELECT TOP " & GlobalProc.maxNumberOfRecords & " Activity.ActivityID, ActivityDescription, ActivityBillable, AC_MinHours FROM Activity "
-                                     If lo.IsSecurityOn AndAlso Not mdlGlobal.gf_SkipEmployeeControl(lo.TESecurity, "8") Then
+                                     If lo_Token.IsSecurityOn AndAlso Not mdlGlobal.gf_SkipEmployeeControl(lo_Token.TESecurity, "8") Then
                                          ls_SQL &= "INNER JOIN (SELECT ControlID FROM EmployeeControl WHERE ControlType = 2 AND EmployeeID = @p0) EC ON Activity.ActivityID = EC.ControlID "
                                      ElseIf pProjectID <> "" AndAlso mdlGlobal.gf_IsProjectControlOn(pProjectID, pEmployeeID, 2, mdlGlobal.cnGlobal) Then
                                          ls_SQL &= "INNER JOIN (SELECT ControlID FROM ProjectControl WHERE ControlType = 2 AND ProjectID = @p1) PC ON Activity.ActivityID = PC.ControlID "
@@ -160,36 +160,36 @@ Public Class BQOService
     End Function
 
     Public Function GetExpenseList(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pLastUpdated As String, Optional ByVal pProjectID As String = "", Optional ByVal pWhereClause As String = "") As List(Of ExpenseData) Implements IBQOService.GetExpenseList
-        Return fp_Call(pTokenID, Function(lo)
+        Return fp_Call(pTokenID, Function(lo_Token)
                                      SyncLock go_SecurityLock
-                                         Expense.isSecurityOn = lo.IsSecurityOn
-                                         Expense.ELSecurity = lo.ELSecurity
+                                         Expense.isSecurityOn = lo_Token.IsSecurityOn
+                                         Expense.ELSecurity = lo_Token.ELSecurity
                                          Return fp_ToList(Of ExpenseData)(Expense.GetExpense(mdlGlobal.cnGlobal, pEmployeeID, pLastUpdated, pProjectID, pWhereClause))
                                      End SyncLock
                                  End Function)
     End Function
 
     Public Function GetProjectList(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pLastUpdated As String, Optional ByVal pWhereClause As String = "") As List(Of ProjectData) Implements IBQOService.GetProjectList
-        Return fp_Call(pTokenID, Function(lo)
+        Return fp_Call(pTokenID, Function(lo_Token)
                                      SyncLock go_SecurityLock
-                                         Project.isSecurityOn = lo.IsSecurityOn
-                                         Project.TESecurity = lo.TESecurity
-                                         Project.ELSecurity = lo.ELSecurity
+                                         Project.isSecurityOn = lo_Token.IsSecurityOn
+                                         Project.TESecurity = lo_Token.TESecurity
+                                         Project.ELSecurity = lo_Token.ELSecurity
                                          Return fp_ToList(Of ProjectData)(Project.GetProject(mdlGlobal.cnGlobal, pEmployeeID, pLastUpdated, pWhereClause))
                                      End SyncLock
                                  End Function)
     End Function
 
     Public Function GetEmployeeList(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pLastUpdated As String, Optional ByVal pWhereClause As String = "") As List(Of EmployeeData) Implements IBQOService.GetEmployeeList
-        Return fp_Call(pTokenID, Function(lo) fp_ToList(Of EmployeeData)(Employee.GetEmployee(mdlGlobal.cnGlobal, pEmployeeID, pLastUpdated, pWhereClause)))
+        Return fp_Call(pTokenID, Function(lo_Token) fp_ToList(Of EmployeeData)(Employee.GetEmployee(mdlGlobal.cnGlobal, pEmployeeID, pLastUpdated, pWhereClause)))
     End Function
 
     Public Function GetTimeEntry(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pLastUpdated As String, Optional ByVal pWhereClause As String = "") As List(Of TimeEntryData) Implements IBQOService.GetTimeEntry
-        Return fp_Call(pTokenID, Function(lo) fp_ToList(Of TimeEntryData)(TimeEntry.GetTimeEntry(mdlGlobal.cnGlobal, pEmployeeID, pLastUpdated, pWhereClause)))
+        Return fp_Call(pTokenID, Function(lo_Token) fp_ToList(Of TimeEntryData)(TimeEntry.GetTimeEntry(mdlGlobal.cnGlobal, pEmployeeID, pLastUpdated, pWhereClause)))
     End Function
 
     Public Function GetExpenseLog(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pLastUpdated As String, Optional ByVal pWhereClause As String = "") As List(Of ExpenseLogData) Implements IBQOService.GetExpenseLog
-        Return fp_Call(pTokenID, Function(lo) fp_ToList(Of ExpenseLogData)(ExpenseLog.GetExpenseLog(mdlGlobal.cnGlobal, pEmployeeID, pLastUpdated, pWhereClause)))
+        Return fp_Call(pTokenID, Function(lo_Token) fp_ToList(Of ExpenseLogData)(ExpenseLog.GetExpenseLog(mdlGlobal.cnGlobal, pEmployeeID, pLastUpdated, pWhereClause)))
     End Function
 #End Region
 
@@ -214,7 +214,7 @@ Public Class BQOService
     End Function
 
     Public Function SaveTimeEntryData(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pTimeEntryList As List(Of SaveTimeEntry)) As List(Of ReturnStatus) Implements IBQOService.SaveTimeEntryData
-        Return fp_Call(pTokenID, Function(lo) fp_Each(pTimeEntryList, Function(lo_Item) lo_Item.TEID, Function(lo_Item)
+        Return fp_Call(pTokenID, Function(lo_Token) fp_Each(pTimeEntryList, Function(lo_Item) lo_Item.TEID, Function(lo_Item)
             Dim lo_TE As New BQTimeEntry.TimeEntry(mdlGlobal.cnGlobal, BQTimeEntry.DataBaseType.SQL) With {.TEID = lo_Item.TEID & ""}
             Dim lb_Exists As Boolean = lo_Item.TEID <> "" AndAlso lo_TE.GetTimeEntryDetails(lo_Item.TEID)
             If lo_Item.ToBeDeleted Then
@@ -227,7 +227,7 @@ Public Class BQOService
             lo_TE.EmployeeTable = fp_Table("Employee", "EmployeeID", pEmployeeID)
             If Not lb_Exists Then lo_TE.Billable = CInt(lo_TE.ActivityTable.Rows(0)("ActivityBillable"))
             lo_TE.MinimumTimeIncrement = Val(GlobalProc.GetSettings("FRMTIMECARD_TIMEINCR", "0.25", mdlGlobal.cnGlobal))
-            lo_TE.ApprovedBy = lo.EmployeeID
+            lo_TE.ApprovedBy = lo_Token.EmployeeID
             lo_TE.TEDate = fp_Date(lo_Item.TEDate)
             lo_TE.TEHours = lo_Item.TEHours
             lo_TE.aHours = If(lo_Item.aHours <> 0, lo_Item.aHours, lo_Item.TEHours)
@@ -239,7 +239,7 @@ Public Class BQOService
     End Function
 
     Public Function SaveExpenseEntryData(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pExpenseEntryList As List(Of SaveExpenseEntry)) As List(Of ReturnStatus) Implements IBQOService.SaveExpenseEntryData
-        Return fp_Call(pTokenID, Function(lo) fp_Each(pExpenseEntryList, Function(lo_Item) lo_Item.ELID, Function(lo_Item)
+        Return fp_Call(pTokenID, Function(lo_Token) fp_Each(pExpenseEntryList, Function(lo_Item) lo_Item.ELID, Function(lo_Item)
             Dim lo_EL As New BQExpenseLog.ExpenseEntry(mdlGlobal.cnGlobal, BQExpenseLog.DataBaseType.SQL) With {.ELID = lo_Item.ELID & ""}
             Dim lb_Exists As Boolean = lo_Item.ELID <> "" AndAlso lo_EL.GetExpenseEntryDetails(lo_Item.ELID)
             If lo_Item.ToBeDeleted Then
@@ -264,7 +264,7 @@ Public Class BQOService
     End Function
 
     Public Function SaveSubmitalInfo(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pWorkFlowList As List(Of WorkFlowData)) As List(Of ReturnStatus) Implements IBQOService.SaveSubmitalInfo
-        Return fp_Call(pTokenID, Function(lo) fp_Each(pWorkFlowList, Function(lo_Item) lo_Item.LinkedRecordID, Function(lo_Item)
+        Return fp_Call(pTokenID, Function(lo_Token) fp_Each(pWorkFlowList, Function(lo_Item) lo_Item.LinkedRecordID, Function(lo_Item)
             Dim lo_WF As New WorkFlow(mdlGlobal.cnGlobal) With {.LinkedRecordID = lo_Item.LinkedRecordID, .EntryType = lo_Item.EntryType,
                 .WorkFlowAction = CStr(lo_Item.WorkFlowAction), .SentTo = lo_Item.SentTo, .Notes = lo_Item.Notes,
                 .WorkFlowType = lo_Item.WorkFlowType, .EmployeeID = pEmployeeID}
@@ -274,15 +274,15 @@ Public Class BQOService
     End Function
 
     Public Function GetGlobalSettings(ByVal pTokenID As String, ByVal pParamID As String, ByVal pDefaultValue As String) As List(Of ReturnStatus) Implements IBQOService.GetGlobalSettings
-        Return fp_Call(pTokenID, Function(lo) New List(Of ReturnStatus) From {fp_Status(pParamID, True, GlobalProc.GetSettings(pParamID, pDefaultValue & "", mdlGlobal.cnGlobal))})
+        Return fp_Call(pTokenID, Function(lo_Token) New List(Of ReturnStatus) From {fp_Status(pParamID, True, GlobalProc.GetSettings(pParamID, pDefaultValue & "", mdlGlobal.cnGlobal))})
     End Function
 #End Region
 
 #Region "Linked files"
     ''' <summary>Stores the file in the attachment folder and links it to the entry (1 expense, 2 time, ...).</summary>
     Public Function UploadFile(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pfileName As String, ByVal plinkedRecordID As String, ByVal pEntryType As Integer, ByVal pBaseUrl As String, ByVal imageStream As Stream) As ReturnStatus Implements IBQOService.UploadFile
-        Return fp_Call(pTokenID, Function(lo)
-                                     Dim ls_Folder As String = lo.FileAttachmentPath.Replace("\", Path.DirectorySeparatorChar)
+        Return fp_Call(pTokenID, Function(lo_Token)
+                                     Dim ls_Folder As String = lo_Token.FileAttachmentPath.Replace("\", Path.DirectorySeparatorChar)
                                      Directory.CreateDirectory(ls_Folder)
                                      Dim ls_Name As String = Path.GetFileName(pfileName)
                                      Dim ls_Path As String = Path.Combine(ls_Folder, ls_Name)
@@ -296,7 +296,7 @@ Public Class BQOService
                                      End Using
                                      Dim ls_ID As String = Guid.NewGuid.ToString
                                      ' Stored as the web's upload stores it: the attachment path as set, "\", the file's name.
-                                     Dim ls_URL As String = lo.FileAttachmentPath & If(lo.FileAttachmentPath.EndsWith("\"), "", "\") & Path.GetFileName(ls_Path)
+                                     Dim ls_URL As String = lo_Token.FileAttachmentPath & If(lo_Token.FileAttachmentPath.EndsWith("\"), "", "\") & Path.GetFileName(ls_Path)
                                      Dim li_Rows As Integer = mdlGlobal.gf_ExecuteQuery("INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, LastUpdated, EmployeeID) " &
                                                                                         "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)", mdlGlobal.cnGlobal,
                                                                                         "{" & ls_ID & "}", fp_RecordID(plinkedRecordID), pEntryType, ls_URL, "File: " & Path.GetFileName(ls_Path), Date.UtcNow, pEmployeeID)
@@ -307,7 +307,7 @@ Public Class BQOService
     End Function
 
     Public Function DownloadFile(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pLinkedFileID As String, ByVal pBaseUrl As String) As Stream Implements IBQOService.DownloadFile
-        Return fp_Call(pTokenID, Function(lo)
+        Return fp_Call(pTokenID, Function(lo_Token)
                                      Dim ls_Path As String = GlobalProc.GetAttachementFilePath(pLinkedFileID, mdlGlobal.cnGlobal).Replace("\", Path.DirectorySeparatorChar)
                                      If ls_Path = "" OrElse Not File.Exists(ls_Path) Then Throw New FileNotFoundException("The linked file does not exist.", ls_Path)
                                      If WebOperationContext.Current IsNot Nothing Then
@@ -319,7 +319,7 @@ Public Class BQOService
     End Function
 
     Public Function GetLinkedFiles(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal plinkedRecordID As String) As List(Of LinkedFile) Implements IBQOService.GetLinkedFiles
-        Return fp_Call(pTokenID, Function(lo)
+        Return fp_Call(pTokenID, Function(lo_Token)
                                      Dim lo_Table As DataTable = mdlGlobal.gf_GetDataTable("SELECT LinkedFileID, LinkedRecordID, EntryType, FileURL, Description, LastUpdated, EmployeeID FROM LinkedFiles " &
                                                                                           "WHERE LinkedRecordID = @p0 ORDER BY LastUpdated", mdlGlobal.cnGlobal, fp_RecordID(plinkedRecordID))
                                      Dim lo_List As List(Of LinkedFile) = fp_ToList(Of LinkedFile)(lo_Table)
@@ -332,7 +332,7 @@ Public Class BQOService
 
     ''' <summary>Operation 2 removes the link (and its file); any other refreshes the entry's linked-files flag.</summary>
     Public Function SaveLinkedFiles(ByVal pTokenID As String, ByVal pEmployeeID As String, ByVal pLinkedFileID As String, ByVal pOperation As Integer) As List(Of ReturnStatus) Implements IBQOService.SaveLinkedFiles
-        Return fp_Call(pTokenID, Function(lo)
+        Return fp_Call(pTokenID, Function(lo_Token)
                                      Dim ls_ID As String = "{" & pLinkedFileID.Trim("{"c, "}"c) & "}"
                                      Dim lo_Table As DataTable = mdlGlobal.gf_GetDataTable("SELECT LinkedRecordID, EntryType, FileURL FROM LinkedFiles WHERE LinkedFileID = @p0", mdlGlobal.cnGlobal, ls_ID)
                                      If lo_Table Is Nothing OrElse lo_Table.Rows.Count = 0 Then Return New List(Of ReturnStatus) From {fp_Status(pLinkedFileID, False, "Linked file not found.")}
