@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-''' <summary>The Project Center's time and expense tab (J48): the reviewer's grid held to the open project.</summary>
+''' <summary>The Project Center's time and expense tab: the reviewer's grid held to the open project.</summary>
 <Collection("WebSuite")>
 Public Class ProjectCenterTimeExpenseTests
     Private ReadOnly host As WebSuiteHost

@@ -1,7 +1,7 @@
 Imports System.Text.RegularExpressions
 Imports Xunit
 
-''' <summary>Projects and Project Center (J13-J24): list, editor, clone, phases, batch change, journal, control.</summary>
+''' <summary>Projects and Project Center: list, editor, clone, phases, batch change, journal, control.</summary>
 <Collection("WebSuite")>
 Public Class ProjectsTests
     Private ReadOnly host As WebSuiteHost
