@@ -78,7 +78,7 @@ Public Class TimeExpenseTests
     ' leaves out the one without (the rule of the project the copies go to, not of the one they come from).
     <Fact>
     Public Sub GroupPasteIntoAMemoProjectCopiesOnlyTheEntryWithAMemo()
-        host.Sql("CREATE TEMP TABLE g2 AS SELECT * FROM Project WHERE ProjectID = 'TEP1'; UPDATE g2 SET ProjectID = 'G2MEMO', TEMemoRequired = -1; INSERT INTO Project SELECT * FROM g2; DROP TABLE g2;" &
+        host.Sql("CREATE TEMP TABLE memo_project AS SELECT * FROM Project WHERE ProjectID = 'TEP1'; UPDATE memo_project SET ProjectID = 'G2MEMO', TEMemoRequired = -1; INSERT INTO Project SELECT * FROM memo_project; DROP TABLE memo_project;" &
                  "INSERT INTO EmployeeGroup (EGID, EGName) VALUES ('G2GROUP', 'Paste group'); INSERT INTO EmployeeGroupDetail (EGDetailID, EGID, EmployeeID) VALUES (gen_random_uuid(), 'G2GROUP', 'SUPERVISOR')")
         Dim b = host.SignIn()
         b.Get("TimeExpense/TC1_AJAX.aspx")
@@ -100,7 +100,7 @@ Public Class TimeExpenseTests
     ' A time entry for a project whose ID holds an apostrophe is saved like any other.
     <Fact>
     Public Sub TimeEntryForAProjectIdWithAnApostropheIsSaved()
-        host.Sql("CREATE TEMP TABLE g8 AS SELECT * FROM Project WHERE ProjectID = 'TEP1'; UPDATE g8 SET ProjectID = 'O''NEILG8'; INSERT INTO Project SELECT * FROM g8; DROP TABLE g8;")
+        host.Sql("CREATE TEMP TABLE apostrophe_project AS SELECT * FROM Project WHERE ProjectID = 'TEP1'; UPDATE apostrophe_project SET ProjectID = 'O''NEILG8'; INSERT INTO Project SELECT * FROM apostrophe_project; DROP TABLE apostrophe_project;")
         Dim b = host.SignIn()
         b.Get("TimeExpense/TC1_AJAX.aspx")
         b.Post("cmdNew")
