@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" Codebehind="Reports.aspx.vb" Inherits="WebSuite.Billing_Statements"%>
+<%@ Page Language="vb" AutoEventWireup="false" Codebehind="Statements.aspx.vb" Inherits="WebSuite.Billing_Statements"%>
 <HTML>
 <HEAD>
     <script src="../INC/clientScripts.js" type="text/javascript"></script>
