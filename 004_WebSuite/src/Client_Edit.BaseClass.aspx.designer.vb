@@ -1,4 +1,0 @@
-Partial Public Class Client_Edit
-    Inherits System.Web.UI.Page
-
-End Class

@@ -1,8 +1,0 @@
-Option Strict On
-Option Explicit On
-
-
-Partial Public Class GlobalSettings
-    Inherits System.Web.UI.Page
-
-End Class

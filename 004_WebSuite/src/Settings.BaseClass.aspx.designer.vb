@@ -1,4 +1,0 @@
-Partial Public Class GlobalSettings
-    Inherits Global.System.Web.UI.Page
-
-End Class
