@@ -9,7 +9,7 @@ Partial Public Class EL1
     Implements System.Web.UI.ICallbackEventHandler
 
     Private Function ff_GetRatesFromExpenseTable(ByVal pExpenseID As String) As Double
-        'TET-314: If charge rates are not available(EE is not mapped to any rate code or is not assigned any rate code), then the default cost rate that is set at the expense code level should be used
+        'If charge rates are not available(EE is not mapped to any rate code or is not assigned any rate code), then the default cost rate that is set at the expense code level should be used
         Dim wsExpCostSQLStmt As String = "SELECT ExpCost FROM Expense WHERE ExpID = '" & pExpenseID.Trim.Replace("'", "''") & "';"
         Dim lsExpRate As String = gf_ExecuteQueryScalar(wsExpCostSQLStmt, Session("cnGlobal"))
         ' An empty scalar result is read as a cost of zero.
@@ -107,7 +107,7 @@ Partial Public Class EL1
             End If
             liELTotalTaxPercentage = 0
 
-            '---  task Number 1537 Purchase Tax Rate ---S
+            '---  Purchase Tax Rate ---S
             If txtELPurchaseTaxRate.Text.Trim = "" Then
                 txtELPurchaseTaxRate.Text = 0
                 liELPurchaseTaxrate = 0
@@ -139,7 +139,7 @@ Partial Public Class EL1
                 liChargeAmt = Decimal.Round(liChargeAmt, gs_DecimalPlaces, MidpointRounding.AwayFromZero)
                 txtchgAmt.Text = Decimal.Round(liChargeAmt, gs_DecimalPlaces, MidpointRounding.AwayFromZero)
             End If
-            '---  task Number 1537 Purchase Tax Rate ---E
+            '---  Purchase Tax Rate ---E
             txtchgAmt.Text = liChargeAmt
             fp_CalcELChgAmt = liChargeAmt
 
@@ -293,7 +293,7 @@ Partial Public Class EL1
         ' A multiplier of 1 matches the first currency selected just above.
         txtCurrencyMultiplier.Text = 1
 
-        'TC2011.R2 -Task#120611 EL-Paid check box not displaying the Check box
+        'EL-Paid check box not displaying the Check box
         ddDayPaid.SelectedValue = "DD"
         ddMonthPaid.SelectedValue = "MM"
         ddYearPaid.SelectedValue = "YYYY"
@@ -379,7 +379,7 @@ Partial Public Class EL1
         fp_HideEditPanel(True)
     End Sub
 
-    ' TET-306: allow delete only for  Entered or Posted
+    ' allow delete only for  Entered or Posted
     Private Sub fp_DeleteEL()
         'Deletes selected records of EL. 
         '<Input>
@@ -455,7 +455,7 @@ Partial Public Class EL1
             For Each rowVariant In lsarray
                 Dim drWd() As DataRow = ldaWd.Select("ELID='" & rowVariant.ToString & "'")
                 If drWd.Length > 0 Then
-                    '.. Bug No : 1628 Not allow to delete batch Billed/Approved = B entries. If record has already been changed by other user to P then allow
+                    '.. Not allow to delete batch Billed/Approved = B entries. If record has already been changed by other user to P then allow
                     If Not IsDBNull(drWd(0).Item("ELBilled")) Then
                         ' Entries billed or approved (P or B) are kept unless billed edits are
                         ' allowed.
@@ -467,7 +467,7 @@ Partial Public Class EL1
                             Continue For
                         End If
                     End If
-                    '--- Task Number 1537 1689 Purchase tax Rate 
+                    '--- Purchase tax Rate 
                     If CBool(drWd(0).Item("ELPosted")) Then
 
                         ' Posted entries are blocked only when ELBilled has a value other than P
@@ -480,14 +480,12 @@ Partial Public Class EL1
                         End If
                     End If
 
-                    '---Task#1642
                     If Not IsDBNull(drWd(0).Item("VendorBillID")) Then
                         If drWd(0).Item("VendorBillID") <> String.Empty Then
                             lbGotBill = True
                             Continue For
                         End If
                     End If
-                    '---Task#1642
                     If Not IsDBNull(drWd(0).Item("ELDate")) Then ldCreatedDate = drWd(0).Item("ELDate")
                     If (Not Session("gs_ClosingDate") Is Nothing) Then
                         If (Session("gs_ClosingDate").ToString.Trim <> "") Then
@@ -539,25 +537,22 @@ Partial Public Class EL1
                         lbGotBill = True
                         Continue For
                     End If
-                    '---task no 1628 - If delete not allowed then records should be untouched
+                    '---If delete not allowed then records should be untouched
                     If Session("giELAllowDelete") = False Then
                         lbGotBill = True
                         Continue For
                     End If
-                    '.. Bug No : 1628
-                    ' TET-633 Delete Check Marked items implemented at ELID level.
+                    ' Delete Check Marked items implemented at ELID level.
                     lErrorNo = gf_DeleteRecord(rowVariant, "GUID", "ELID", "ExpenseLog", Session("gs_DataProvider"), Session("cnGlobal"))
                     gf_DeleteFromWorkFlow(rowVariant, True, Nothing, "7")
                 End If
                 drWd = Nothing
             Next
-            '.changes - iss#527
             If cmbViewBy.SelectedIndex = 0 Or cmbViewBy.SelectedIndex = 2 Then
                 WriteToEventLogFile(Session("gs_UserID").ToString(), "Expense Log", "Delete", txtEmpProj.Text.Trim)
             Else
                 WriteToEventLogFile(Session("gs_UserID").ToString(), "Expense Log", "Delete", txtEmpProj2.Text.Trim)
             End If
-            '. Changes-iss#527
             lsCurrentEL = "Some of the expense entries were not deleted due to the following reason(s):\n\n"
             ' The "\n" sequences are JavaScript escapes inside the alert string, not VB line
             ' breaks.
@@ -585,7 +580,6 @@ Partial Public Class EL1
         ' Sub when nothing is checked skips it.
         If lErrorNo = 0 Then
             'Update ID History
-            '-- TET-633
             gp_ChangeIDHistoryAddRecord(1, "ExpenseLog", rowVariant, rowVariant, Session("gs_UserID").ToString())
             fp_Refresh(Me.gridEL.CurrentPageIndex)
             Me.gridEL.SelectedIndex = -1

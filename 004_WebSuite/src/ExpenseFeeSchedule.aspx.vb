@@ -141,7 +141,6 @@ Partial Public Class ExpenseFeeSchedule
                 End If
                 fp_floodScheduleIdsDropDown()
                 ddScheduleID.SelectedValue = Session("NewEFSID")
-                'Itemno : 675
                 'Once New schedule is added then Status field must be Active
                 fp_floodGrid()
                 fp_floodOtherfields()
@@ -417,7 +416,7 @@ Partial Public Class ExpenseFeeSchedule
         ImgListExpense.Attributes.Add("onmouseover", "javascript:btn_onmouseover(this,'../images/Buttons/ListGlow.gif')")
         ImgListExpense.Attributes.Add("onmouseout", "javascript:btn_onmouseout(this,'../images/Buttons/List.gif')")
 
-        'ticket #1467: glow the add new, delete, help, cancel and close buttons.
+        'glow the add new, delete, help, cancel and close buttons.
         fp_AllowImageGlowOnButtons()
 
         txtFind.Attributes.Add("onclick", "javascript:document.getElementById('txtFind').value='';")
@@ -549,7 +548,6 @@ Partial Public Class ExpenseFeeSchedule
             OLECmd = New OleDbCommandBuilder(OLEDA)
 
             'no fee schedule records
-            'Itemno : 675
             'for the same message has been improvised#3
             If DTTemp.Rows.Count = 0 Then
                 'show message, set focus on new expense fee schedule button and call this function
@@ -572,7 +570,7 @@ Partial Public Class ExpenseFeeSchedule
                 Session("dt_ExpSchedule") = DTTemp
                 Session("da_ExpSchedule") = OLEDA
 
-                'ticket #1467: Any change in schedule description must be reflected in the assignment screen.
+                'Any change in schedule description must be reflected in the assignment screen.
                 If Session("NewRecordAdded") = True Then
                     ddScheduleID.SelectedIndex = ddScheduleID.Items.Count - 1
                     Session("NewRecordAdded") = False
@@ -603,7 +601,6 @@ Partial Public Class ExpenseFeeSchedule
 
             ObjDataRow = CType(Session("dt_ExpSchedule"), DataTable).Select("FSExpID='" & ddScheduleID.SelectedValue.Trim.Replace("'", "''") & "'")
 
-            'Itemno : 675
             'this null check is must, to avoide error while deleting schedule if there are no schedule present in it.
             'and when we select new it flood the first schedule, first schedule desc has to flood there for here required
             If Not IsDBNull(ObjDataRow(0)("FSNAME")) Then
@@ -676,7 +673,6 @@ Partial Public Class ExpenseFeeSchedule
 
         Try
 
-            'Itemno : 675
             'to recover from subsequest problem based on blank grid , if it is put immidiatly after then
             fp_floodEmpExpAndGroupsDropDowns()
             fp_showDropdowns(True)
@@ -685,7 +681,7 @@ Partial Public Class ExpenseFeeSchedule
             If grdExpenseFeeSchedule.SelectedIndex = -1 Then
                 'do not try to populate screen for the purpose
                 'of avoiding error condition in messing grid after
-                'last record is deleted, Itemno : 675
+                'last record is deleted
                 'to recover from subsequest problem based on blank grid
                 fp_clearControls()
 
@@ -825,7 +821,7 @@ Partial Public Class ExpenseFeeSchedule
         '------------------------------------------------
         'Purpose: Perform a conditional replace of & nbsp characters with blank
         'prior to testing a column string. The associated code addresses the
-        'same issue noted in Bug ID 1410 in grids displayed in the module
+        'same issue noted in grids displayed in the module
         '-----------------------------------------------
 
         If ((e.Item.ItemType = ListItemType.Item) Or (e.Item.ItemType = ListItemType.EditItem) Or (e.Item.ItemType = ListItemType.AlternatingItem)) Then
@@ -835,7 +831,6 @@ Partial Public Class ExpenseFeeSchedule
             Else
                 CType(e.Item.FindControl("imgDeleteButton"), ImageButton).Enabled = False
             End If
-            'task#20090714005
             If Not Session("b_AllowDeleteEFS_Row") Then
                 CType(e.Item.FindControl("imgDeleteButton"), ImageButton).Enabled = False
                 CType(e.Item.FindControl("imgDeleteButton"), ImageButton).ToolTip = "Delete disabled due to security reason"
@@ -864,7 +859,6 @@ Partial Public Class ExpenseFeeSchedule
             HideControls("Hide Grid")
             pnlSchedule.Style.Add("display", "block")
             Panel1.Style.Add("top", "140px")
-            'modifcation done to Fix the issue #1195
             fp_PopulateCmboPriority()
         End If
 
@@ -1299,7 +1293,6 @@ Partial Public Class ExpenseFeeSchedule
             fp_initializeValues()
             'recalculate amount
             ObjDataRow(0)("Amount") = ff_calculateAmount()
-            'task#20091119001
             If chkReimb.Checked = True Then
                 ObjDataRow(0)("Reimbursable") = -1
             Else
@@ -1335,7 +1328,6 @@ Partial Public Class ExpenseFeeSchedule
 
             fp_PopulateCmbClassification()
         Catch ex As Exception
-            'Itemno : 675
             'errors are trapped at unit price at fp_floodGrid()
 
         End Try
@@ -1526,7 +1518,6 @@ Partial Public Class ExpenseFeeSchedule
         If Session("gs_Employee_CusLabels_0") <> "Employee" Then
             grdExpenseFeeSchedule.Columns(1).HeaderText = CType(Session("gs_Employee_CusLabels_0"), String)
 
-            'For task #20081215003
             Label10.Text = Session("gs_Employee_CusLabels_0") & ":"
             Label11.Text = Label11.Text.Replace("Employee", CStr(Session("gs_Employee_CusLabels_0")))
 
@@ -1534,7 +1525,6 @@ Partial Public Class ExpenseFeeSchedule
 
         If Session("EC_CustomLabel") <> "Expense" Then
             grdExpenseFeeSchedule.Columns(3).HeaderText = CType(Session("EC_CustomLabel"), String)
-            'For task #20081215003
             Label12.Text = Session("EC_CustomLabel") & ":"
             Label13.Text = Label13.Text.Replace("Expense", CStr(Session("EC_CustomLabel")))
 
@@ -1610,10 +1600,8 @@ Partial Public Class ExpenseFeeSchedule
             'flood schedule ids and select last index
             fp_floodScheduleIdsDropDown()
 
-            'Itemno : 675
             'Once schedule's deleted then new schedule name is highlited
             ddScheduleID.SelectedIndex = ddScheduleID.Items.Count - 1
-            'ticket#1110
             fp_floodGrid()
             fp_floodOtherfields()
 
@@ -1650,11 +1638,10 @@ Partial Public Class ExpenseFeeSchedule
 
 
         Try
-            'Itemno : 675, unable to edit part becomes blank
+            'unable to edit part becomes blank
             fp_cancelOperation()
 
             fp_floodEmpExpAndGroupsDropDowns()
-            'Itemno : 675
             fp_showDropdowns(False)
             fp_AddNewMode()
             grdExpenseFeeSchedule.SelectedIndex = -1
@@ -2109,7 +2096,6 @@ Partial Public Class ExpenseFeeSchedule
 
     End Sub
 
-    'Itemno : 675 PART II
     Private Sub fp_CheckNo_EFS()
 
         If CType(Session("dt_ExpSchedule"), DataTable).Rows.Count = 0 Then
@@ -2228,7 +2214,6 @@ Partial Public Class ExpenseFeeSchedule
     End Sub
 
     Private Sub fp_AddNewMode()
-        'Itemno : 675
         'to avoide defect "unable to edit part becomes blank" , if it is followed by a record addition
         'without using the addnew button
 
@@ -2385,7 +2370,7 @@ Partial Public Class ExpenseFeeSchedule
             lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/Expense_Fee_Schedule_List.htm','false')")
             cmdHelp.Attributes.Add("onclick", "javascript:DisplayHelp('/Expense_Fee_Schedule_List.htm','false')")
             lnkClose.Text = "Close"
-            cmdClose.ImageUrl = "~/imagescss/icons_Small/cancel.png" 'task#20131007004
+            cmdClose.ImageUrl = "~/imagescss/icons_Small/cancel.png"
             txtFind.Visible = True
             lnkAttachFiles.Visible = True
             cmdAttachFiles.Visible = True
@@ -2400,7 +2385,6 @@ Partial Public Class ExpenseFeeSchedule
             lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/Expense_Fee_Schedule_Details.htm','false')")
             cmdHelp.Attributes.Add("onclick", "javascript:DisplayHelp('/Expense_Fee_Schedule_Details.htm','false')")
             lnkClose.Text = "Return"
-            'task#20131007004
             cmdClose.ImageUrl = "~/imagescss/icons_Small/arrow_undo.png"
             txtFind.Visible = False
             lnkAttachFiles.Visible = False
@@ -2417,7 +2401,6 @@ Partial Public Class ExpenseFeeSchedule
 
     Protected Sub lnkExpensFilters_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkExpensFilters.Click
         Session("ReturnURL") = ""
-        'task#20091119001
         gp_OpenFilterWindow("EXPENSE", Me.Page, "txtExp")
     End Sub
 

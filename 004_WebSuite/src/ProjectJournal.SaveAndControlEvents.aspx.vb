@@ -189,19 +189,19 @@ Partial Public Class ProjectJournal
     End Sub
 
     Protected Sub chkActiveJournals_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkActiveJournals.CheckedChanged
-        fp_refresh(CType(sender, System.Web.UI.WebControls.CheckBox).ID.ToString) 'Added for Sp1 Issue #3061
+        fp_refresh(CType(sender, System.Web.UI.WebControls.CheckBox).ID.ToString)
     End Sub
 
 
     Protected Sub cmdNewJournalSave_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdNewJournalSave.Click
         Try
             If txtProjID.Text.Trim = "" Then
-                Alert.Show("Please enter " & Session("gs_Project_CusLabels_0") & " ID.", "alert")  'Added for Sp1 Issue #3061
+                Alert.Show("Please enter " & Session("gs_Project_CusLabels_0") & " ID.", "alert")
                 Exit Sub
             End If
 
             If txtNewJournalNote.Text.Trim = "" Then
-                Alert.Show("Journal Note is required field", "alert")  'Added for Sp1 Issue #3061
+                Alert.Show("Journal Note is required field", "alert")
                 Exit Sub
             End If
 
@@ -213,8 +213,8 @@ Partial Public Class ProjectJournal
                 fp_SaveRecord(False)
             End If
 
-            cmdNewLinkFile.Enabled = True 'Added for Sp1 Link Issue 3061
-            lnkNewLinkFile.Enabled = True 'Added for Sp1 Link Issue 3061
+            cmdNewLinkFile.Enabled = True
+            lnkNewLinkFile.Enabled = True
 
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript>window.status='Data saved Successfully';</script>")
         Catch exp As Exception
@@ -226,12 +226,12 @@ Partial Public Class ProjectJournal
     Protected Sub lnkNewJournalSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkNewJournalSave.Click
         Try
             If txtProjID.Text.Trim = "" Then
-                Alert.Show("Please enter " & Session("gs_Project_CusLabels_0") & " ID.", "alert")  'Added for Sp1 Issue #3061
+                Alert.Show("Please enter " & Session("gs_Project_CusLabels_0") & " ID.", "alert")
                 Exit Sub
             End If
 
             If txtNewJournalNote.Text.Trim = "" Then
-                Alert.Show("Journal Note is required field", "alert")  'Added for Sp1 Issue #3061
+                Alert.Show("Journal Note is required field", "alert")
                 Exit Sub
             End If
 
@@ -243,8 +243,8 @@ Partial Public Class ProjectJournal
                 fp_SaveRecord(False)
             End If
 
-            cmdNewLinkFile.Enabled = True 'Added for Sp1 Link Issue 3061
-            lnkNewLinkFile.Enabled = True 'Added for Sp1 Link Issue 3061
+            cmdNewLinkFile.Enabled = True
+            lnkNewLinkFile.Enabled = True
 
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript>window.status='Data saved Successfully';</script>")
         Catch exp As Exception
@@ -257,7 +257,7 @@ Partial Public Class ProjectJournal
 
     Protected Sub txtProjectID_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtProjectID.TextChanged
         fp_refresh("")
-        txtProjectID.Focus() 'Added for SP1 Issue 3061
+        txtProjectID.Focus()
     End Sub
 
 
@@ -266,15 +266,15 @@ Partial Public Class ProjectJournal
 
     Protected Sub ddPeriod_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddPeriod.SelectedIndexChanged
         fp_refresh("")
-        ddPeriod.Focus() 'Added for sp1 issue 3061
+        ddPeriod.Focus()
     End Sub
 
     Protected Sub cmdRefresh_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdRefresh.Click
-        fp_refresh(CType(sender, System.Web.UI.WebControls.ImageButton).ID.ToString) 'Added for SP1 Issue #3061
+        fp_refresh(CType(sender, System.Web.UI.WebControls.ImageButton).ID.ToString)
     End Sub
 
     Protected Sub lnkRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkRefresh.Click
-        fp_refresh(CType(sender, System.Web.UI.WebControls.LinkButton).ID.ToString) 'Added for SP1 Issue #3061
+        fp_refresh(CType(sender, System.Web.UI.WebControls.LinkButton).ID.ToString)
     End Sub
 
     Private Sub fp_GetProjectSecurity(ByVal UID As String)
@@ -311,14 +311,13 @@ Partial Public Class ProjectJournal
                 ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "MyWin", ls_FileAttach & ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")
             End If
         Else
-            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Please select an entry prior to linking file.'); </script>") 'Added for Sp1 Issue #3061
+            Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Please select an entry prior to linking file.'); </script>")
         End If
     End Sub
 
     Protected Sub ddViewBy_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ddViewBy.SelectedIndexChanged
         txtProjectID.Text = ""
 
-        'Modified for WS Project SP1 Issue 3061
         If ddViewBy.SelectedIndex = 8 Then
             PanList.Visible = True
             txtProjectID.Visible = False
@@ -336,21 +335,20 @@ Partial Public Class ProjectJournal
     End Sub
 
     Protected Sub chkShowChildProjectNotes_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkShowChildProjectNotes.CheckedChanged
-        fp_refresh("") 'Added for SP1 Issue 3061
+        fp_refresh("")
     End Sub
 
     Private Sub fp_AttachFileNew()
         If ViewState("fo_NewlyAddedUpdatedID") <> Nothing Then
             Dim ls_FileAttach As String = ""
 
-            'Modified for issue 3276
             ls_FileAttach = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & ViewState("fo_NewlyAddedUpdatedID").ToString
             ls_FileAttach = ls_FileAttach & "&Type=" & 17 & "'"
             If ViewState("fo_NewlyAddedUpdatedID").ToString <> "" Then
                 ClientScript.RegisterClientScriptBlock(GetType(ProjectJournal), "MyWin", ls_FileAttach & ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")
             End If
         Else
-            Alert.Show("Please save the note prior to linking files", "alert") 'Added for Sp1 Issue #3061
+            Alert.Show("Please save the note prior to linking files", "alert")
         End If
     End Sub
 

@@ -10,11 +10,9 @@ Partial Public Class Reviewer
 
 #Region "Set List Attributes"
 
-    'Back Ticket#601
     Private Sub fp_setListAttributes()
 
         'set list form attributes
-        'back ticket #227
 
 
         blnFilter = chkFilters.Checked
@@ -113,7 +111,7 @@ Partial Public Class Reviewer
 
         'get time card user permissions
         'and use  it to turnoff values in above array
-        ls_Security = gf_GetSecuritySettings(8, UID, Session("cnGlobal"), True, False) 'back ticket #571
+        ls_Security = gf_GetSecuritySettings(8, UID, Session("cnGlobal"), True, False)
 
 
         ' Each Replace pass is non-overlapping, so it fills only every other blank in a run. Three
@@ -189,7 +187,7 @@ Partial Public Class Reviewer
         Next
         'get project permissions
         'and use  it to turnoff values in above array
-        ls_Security = gf_GetSecuritySettings(31, UID, Session("cnGlobal"), True, False) 'back ticket #571
+        ls_Security = gf_GetSecuritySettings(31, UID, Session("cnGlobal"), True, False)
 
 
         ls_Security = ls_Security.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
@@ -275,7 +273,7 @@ Partial Public Class Reviewer
 
         'get user permissions
         'and use  it to turnoff values in above array
-        ls_Security = gf_GetSecuritySettings(10, UID, Session("cnGlobal"), True, False) 'back ticket #571
+        ls_Security = gf_GetSecuritySettings(10, UID, Session("cnGlobal"), True, False)
 
 
         ls_Security = ls_Security.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")

@@ -302,7 +302,6 @@ Partial Public Class ProjectCenter_frmprojectcenterTasks
 
         If obj.CheckExisting(hdnIsExistingTaskGUID.Value) = False Then
             'If condition to create a new  guid when the task is a new one 
-            'Modified as per the issue no 481
             hdnIsExistingTaskGUID.Value = System.Guid.NewGuid().ToString
             lbAns = obj.InsertNewEntry(hdnIsExistingTaskGUID.Value)
             If lbAns = False Then

@@ -312,7 +312,6 @@ Partial Public Class TimeExpense_SimpleTE
 
                             End Try
 
-                            'BT#991--09-02-07
                             Dim lb_AllowSaveMemo As Boolean
                             ' A changed memo is passed to the update as savable only when
                             ' giTEAllowMemo is set.

@@ -310,7 +310,6 @@ Partial Public Class TimeExpense_SimpleTE
             ' closing date are refused.
             If Not (Session("gs_ClosingDate") Is Nothing) AndAlso Session("gs_ClosingDate").ToString.Trim <> "" AndAlso ls_TEDate <= CType(Session("gs_ClosingDate"), Date) Then
                 ls_msg = pTEID & ",This entry can not be deleted due to company closing date."
-                'issue 11262
                 If fs_notdeletedGUIDArray = "" Then
                     fs_notdeletedGUIDArray = ls_msg
                 Else

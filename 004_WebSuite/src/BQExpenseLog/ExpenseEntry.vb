@@ -1510,7 +1510,7 @@ Public Class ExpenseEntry
 
             dr_EL("ELMemoFlag") = _ELMemoFlag
 
-            '*** Dev issue:704, Field "Show memo on Journal Entries" is supposed to automatically default to 
+            '*** Field "Show memo on Journal Entries" is supposed to automatically default to 
             'Yes when memo is not blank ***'
             If _ShowMemoOnInvoice <> 99 Then
                 dr_EL("ShowMemoOnInvoice") = _ShowMemoOnInvoice

@@ -532,7 +532,6 @@ Partial Public Class ProjectControl
     ''' ID in ProjIdSelecte.
     ''' </summary>
     Private Sub btnClone_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnClone.Click
-        'Mantis#551
         Session("ProjIdSelecte") = txtProject.Text.Trim
 
     End Sub
