@@ -32,7 +32,7 @@ Public Class ServerEngines_ActEngine
             Exit Sub
         End If
         m_InputDataString = m_InputDataString.Replace("'", "''")
-        ''-----------------------------Added for PBI-36138 to avoid special chars entry into db.---
+        ''-----------------------------Added to avoid special chars entry into db.---
         m_InputDataString = m_InputDataString.Replace("[", "")
         m_InputDataString = m_InputDataString.Replace("]", "")
         ''--------------------------------------------------------------

@@ -73,7 +73,7 @@ Partial Public Class br
 
         Me.gridBR.DataSource = Nothing
 
-        'SR00852 - Setting the Session value 
+        'Setting the Session value 
         Session.Item("ResetTEEL") = True
 
         ' Cleared so no earlier project ID carries into the rebuilt list.
@@ -106,7 +106,7 @@ Partial Public Class br
         'See if there are time entries, but not yet approved
         If fs_UnApprovedTE = "" Or fs_UnApprovedTE = "0" Then
         Else
-            'SR01570 - the message includes 'Time Record(s)'.
+            'the message includes 'Time Record(s)'.
             ls_str = Session("gs_MyProductName") & " found " & fs_UnApprovedTE & " Un-Approved Time Record(s) that are within the time" & vbNewLine
             ls_str = ls_str & "period that you are billing for. Time entries must be Approved before they can be" & vbNewLine
             ls_str = ls_str & "processed for billing." & vbNewLine
@@ -152,7 +152,7 @@ Partial Public Class br
         ' '%{}' removes every LinkID ending in "{}".
         If fb_DeleteJournalEntries = True Then
             Dim strQuery As String
-            'WC:5859-Strikethrough. Deleting row in ProjectJournal table on Begin only if user selected delete yes to the message prompted.
+            'Strikethrough. Deleting row in ProjectJournal table on Begin only if user selected delete yes to the message prompted.
             strQuery = "DELETE FROM ProjectJournal WHERE LinkID Like '%{}'"
             gf_ExecuteQuery(Session("cnGlobal"), strQuery)
 
@@ -203,7 +203,7 @@ Partial Public Class br
         f_dtBillingReview.Columns.Add("BSDCounter", GetType(System.String)) 'BillSched counter so we know how many scheduled records existed for a given project.
         f_dtBillingReview.Columns.Add("Memo", GetType(System.String))
         f_dtBillingReview.Columns.Add("Memo2", GetType(System.String))
-        ' WC:9075 - Tax Calculation is changed as per the proper order of calculation
+        ' Tax Calculation is changed as per the proper order of calculation
         f_dtBillingReview.Columns.Add("ServiceAmt", GetType(System.Double))
         f_dtBillingReview.Columns.Add("ExpAmt", GetType(System.Double))
         f_dtBillingReview.Columns.Add("ServiceTaxAmt", GetType(System.Double))
@@ -242,7 +242,7 @@ Partial Public Class br
 
 
         'Adding Custom Label headers for Billing Review 
-        ' CS SR 02127-Updates for 'Project number to 'ID'
+        ' Updates for 'Project number to 'ID'
         If Session("gs_Project_CusLabels_0") & "" <> "" Then
             ' Grid column 2 is addressed by position, so inserting a column before it moves this
             ' header. The & "" turns a missing session value into "", so the default header stays.
@@ -282,7 +282,6 @@ Partial Public Class br
 
 
                 Case Session("Client_CustomLabel") 'View By Client ID
-                    'SR00956
                     If txtIDFrom.Text.Trim = "" Then txtIDFrom.Text = txtIDTo.Text
                     If txtIDTo.Text.Trim = "" Then txtIDTo.Text = txtIDFrom.Text
 
@@ -298,7 +297,6 @@ Partial Public Class br
 
 
                 Case Session("gs_Project_CusLabels_0") 'View By Project ID        
-                    'SR00956
                     If txtIDFrom.Text.Trim = "" Then txtIDFrom.Text = txtIDTo.Text
                     If txtIDTo.Text.Trim = "" Then txtIDTo.Text = txtIDFrom.Text
 
@@ -315,7 +313,6 @@ Partial Public Class br
 
                 Case Session("gs_Project_CusLabels_0") & " Manager" 'View By Project Manager ID
 
-                    'SR00956
                     If txtIDFrom.Text.Trim = "" Then txtIDFrom.Text = txtIDTo.Text
                     If txtIDTo.Text.Trim = "" Then txtIDTo.Text = txtIDFrom.Text
 
@@ -329,7 +326,6 @@ Partial Public Class br
 
                 Case Session("Client_CustomLabel") & " Manager" 'View By Client Manager ID
 
-                    'SR00956
                     If txtIDFrom.Text.Trim = "" Then txtIDFrom.Text = txtIDTo.Text
                     If txtIDTo.Text.Trim = "" Then txtIDTo.Text = txtIDFrom.Text
 
@@ -341,7 +337,6 @@ Partial Public Class br
                     End If
 
                 Case "Contract Type"
-                    'SR00956
                     If txtIDFrom.Text.Trim = "" Then txtIDFrom.Text = txtIDTo.Text
                     If txtIDTo.Text.Trim = "" Then txtIDTo.Text = txtIDFrom.Text
 
@@ -362,7 +357,6 @@ Partial Public Class br
 
                 Case Session("Client_CustomLabel") & " Group"  'View By Client Group ID
 
-                    'SR00956
                     If txtIDFrom.Text.Trim = "" Then txtIDFrom.Text = txtIDTo.Text
                     If txtIDTo.Text.Trim = "" Then txtIDTo.Text = txtIDFrom.Text
 
@@ -376,7 +370,6 @@ Partial Public Class br
                 Case Session("gs_Project_CusLabels_0") & " Group" 'View By Project Group ID
 
 
-                    'SR00956
                     If txtIDFrom.Text.Trim = "" Then txtIDFrom.Text = txtIDTo.Text
                     If txtIDTo.Text.Trim = "" Then txtIDTo.Text = txtIDFrom.Text
 
@@ -389,7 +382,6 @@ Partial Public Class br
 
                 Case Session("gs_Project_CusLabels_0") & " Manager Group" 'View By Project Manager Group ID
 
-                    'SR00956
                     If txtIDFrom.Text.Trim = "" Then txtIDFrom.Text = txtIDTo.Text
                     If txtIDTo.Text.Trim = "" Then txtIDTo.Text = txtIDFrom.Text
 
@@ -428,7 +420,7 @@ Partial Public Class br
             fp_AddRecurringProjects(ls_Projects)
 
             'Store the last invoice details
-            'WC:5858-Strikethrough. SR-01127-This invoice is a temp strike through.
+            'Strikethrough. This invoice is a temp strike through.
             strTempInvNum = CStr(Session("LastInvNum"))
 
         Catch ex As Exception

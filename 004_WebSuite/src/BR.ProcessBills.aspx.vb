@@ -22,7 +22,7 @@ Partial Public Class br
         '////////////////////////////////////////////////////////////////////////////////
         Dim fold_dsdraft As DataSet
         '******************************************************************************************
-        'BUG# 2046- Prevent Duplicate Invoice Numbers
+        'Prevent Duplicate Invoice Numbers
         'gs_Culb--saving Old invoicenumbers to this array if update is unsuccessful
         Dim gs_Culb() As String
         'Declaration for Flag when Complete Project in BR is triggered
@@ -75,7 +75,7 @@ Partial Public Class br
         ReDim fl_PrintTransactionID(gridBR.Rows.Count)
 
         fb_validProcess = False                                                                    'fb_validProcess is used in #SUB_INC_BR_Refresh#
-        Dim fs_InvoicePrefix As String  '#2534 custom invoice numbers
+        Dim fs_InvoicePrefix As String  'custom invoice numbers
         Dim fs_InvoicePostfix As String
         Dim fs_Invoice As String
         Dim dr_project As DataRow
@@ -106,12 +106,12 @@ Partial Public Class br
                         If fi_GroupLine > fi_GroupCount Then
                             fi_GroupCount = fi_GroupCount + 1
                             fs_GroupID(fi_GroupCount) = fs_Grp(fi_Line)
-                            If fb_DraftInvoice = True Then                                                       '#2534 custom invoice numbers
-                                fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "DRAFT") '#2534
-                            ElseIf dr_project("UseCustomInvNum") = -1 Then                                     '#2534 custom invoice numbers
-                                fs_Invoice = fp_GetNextInvNo(fs_ProjID(fi_Line))                               '#2534 custom invoice numbers
-                            Else                                                                                 '#2534 custom invoice numbers 
-                                fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "INV")       '#2534 custom invoice numbers
+                            If fb_DraftInvoice = True Then                                                       'custom invoice numbers
+                                fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "DRAFT")
+                            ElseIf dr_project("UseCustomInvNum") = -1 Then                                     'custom invoice numbers
+                                fs_Invoice = fp_GetNextInvNo(fs_ProjID(fi_Line))                               'custom invoice numbers
+                            Else                                                                                 'custom invoice numbers 
+                                fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "INV")       'custom invoice numbers
                             End If
                             fs_Invoice = fs_Invoice.Replace("{", "")
                             fs_Invoice = fs_Invoice.Replace("}", "")
@@ -125,11 +125,11 @@ Partial Public Class br
                         End If
                     Else
                         If fb_DraftInvoice = True Then
-                            fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "DRAFT")      '#2534
-                        ElseIf dr_project("UseCustomInvNum") = -1 Then                                     '#2534 custom invoice numbers
-                            fs_Invoice = fp_GetNextInvNo(fs_ProjID(fi_Line))                               '#2534 custom invoice numbers
+                            fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "DRAFT")
+                        ElseIf dr_project("UseCustomInvNum") = -1 Then                                     'custom invoice numbers
+                            fs_Invoice = fp_GetNextInvNo(fs_ProjID(fi_Line))                               'custom invoice numbers
                         Else
-                            fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "INV")        '#2534
+                            fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "INV")
                         End If
                         fs_Invoice = fs_Invoice.Replace("{", "")
                         fs_Invoice = fs_Invoice.Replace("}", "")
@@ -140,7 +140,7 @@ Partial Public Class br
                         End If
                     End If
                 Else
-                    fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "INV")   '#2534
+                    fs_Invoice = gf_AutoIncrement(CStr(Session("LastInvNum")), "LastInvNum", False, "INV")
                     fs_Invoice = fs_Invoice.Replace("{", "")
                     fs_Invoice = fs_Invoice.Replace("}", "")
                     If fs_Invoice.Length > 95 Then
@@ -151,7 +151,7 @@ Partial Public Class br
                 End If
 
                 '//////////////////////////////////////////////////////////////////////////////////////////////
-                'Purpose: Bug # 2046- validating unique invoice numbers
+                'Purpose: validating unique invoice numbers
                 '//////////////////////////////////////////////////////////////////////////////////////////////
                 If fb_DraftInvoice = False And ff_IsDuplicateInvoice(fs_InvoiceNum) = True Then
                     InvNumflag = True
@@ -335,7 +335,7 @@ Partial Public Class br
                     On Error GoTo err_ProcessBills
 
                     '' **********************************************************
-                    'Bug #2566 - Date filters not populating BillSchedule tab correctly  
+                    'Date filters not populating BillSchedule tab correctly  
                     'added on Mar 29 2012
                     'This section will Populate billSchedule
                     'Starts here
@@ -531,7 +531,7 @@ No_BillSched_Update:
 
                     'If Custom Invoice number is used and UnMatch is checked 
                     'Custom invoice number will not be updated on the next invoice
-                    '#2534 custom invoice numbers
+                    'custom invoice numbers
                     If fb_DraftInvoice = False Then
                         If dr_project("UseCustomInvNum") = -1 And
                             (CStr(fs_SkipCustomInvoiceUpdate(fi_Line)) & "" <> "-1") Then
@@ -563,7 +563,7 @@ Not_Inserted:
         Next fi_Line
 
 
-        If Not gs_Culb Is Nothing Then '#2364 custom invoicenumber
+        If Not gs_Culb Is Nothing Then 'custom invoicenumber
             If gs_Culb.GetUpperBound(0) >= 0 Then
                 subUpdateLastInvNum(gs_Culb)
             End If

@@ -31,7 +31,7 @@ Partial Public Class ChangeID
                 sSQL = sSQL & "WHERE ClientID = '" & gf_CleanString(txtOldID.Text.Trim) & "';"
                 Call gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), OleDb.OleDbConnection), sSQL)
 
-                '#104042 - Merging client ids in ClientGroupDetail table as well
+                'Merging client ids in ClientGroupDetail table as well
                 sSQL = "UPDATE ClientGroupDetail "
                 sSQL = sSQL & "SET ClientID = '" & gf_CleanString(txtNewID.Text.Trim) & "' "
                 sSQL = sSQL & "WHERE ClientID = '" & gf_CleanString(txtOldID.Text.Trim) & "';"

@@ -101,7 +101,7 @@ Partial Class Client_Edit
                       & Session("gs_Project_CusLabels_0") & "(s) Linked To This " & Session("Client_CustomLabel") & "');")
                 lnkUpdate.Attributes.Add("onclick", "javascript:" + "if (document.getElementById('cmbClientStatus').selectedIndex==1)document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " _
                             & Session("gs_Project_CusLabels_0") & "(s) Linked To This " & Session("Client_CustomLabel") & "');")
-            Else 'Still prompt if no projects are on the client, but they have entered an auto add cost code on the client level TFS-56
+            Else 'Still prompt if no projects are on the client, but they have entered an auto add cost code on the client level
                 ' With no active linked projects, the prompt appears only when auto-add is checked
                 ' and txtProjCode is not empty.
                 cmdUpdate.Attributes.Add("onclick", "javascript:" + "if ((document.getElementById('cmbClientStatus').selectedIndex==1) && (document.getElementById('txtProjCode').value!=''))document.getElementById('Hidden1').value=confirm('Click OK To Inactivate The " _
@@ -115,7 +115,7 @@ Partial Class Client_Edit
             cmdUpdate.Attributes.Remove("onclick")
             lnkUpdate.Attributes.Remove("onclick")
         End If
-        'Added ability to auto-add new cost or hours code ALWAYS, Vs. auto add the code only if it has been entered before which is what the checkbox does TFS-56
+        'Added ability to auto-add new cost or hours code ALWAYS, Vs. auto add the code only if it has been entered before which is what the checkbox does
         If chkAutoAdd.Checked = True Then
             ' Save uses the same test as the update branch above but writes its answer to Hidden2,
             ' so the save and update answers are kept apart.
@@ -346,7 +346,7 @@ Partial Class Client_Edit
             wstrTemp = Replace(wstrTemp, ",", "")
             wstrTemp = Replace(wstrTemp, "-", "")
             wstrTemp = Replace(wstrTemp, "&", "")
-            wstrTemp = Replace(wstrTemp, "+", "") ' #TFS1477
+            wstrTemp = Replace(wstrTemp, "+", "")
 
             'Cleaned up the report tool so it is easier to add params and get defaults into the process 
             Dim strDestination As String 'PV / BatchPrint /  

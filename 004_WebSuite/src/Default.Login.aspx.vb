@@ -405,7 +405,6 @@ Public Class wbFrmLogin
             lblVersion.Text = Session("ls_Version")
             lnkStartUpOptions.Attributes.Add("href", "javascript:OpenCustomizedPage('" & HttpContext.Current.Session.Item("strAdminPage") & "','Options','status=1,top=20,left=70,toolbar=0,width=850,height=800,scrollbars=1,resizable=1')")
             lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/login.htm',true)")
-            '-BQL-1124
             txtDisclaimer.Style.Add("width", "352px")
             txtDisclaimer.Style.Add("height", "52px")
             chkDisclaimer.Visible = False
@@ -498,7 +497,7 @@ Public Class wbFrmLogin
             lblStatus.Text = "Status: Please enter a valid User ID."
             Exit Sub
         End If
-        ' -BQL-1124 Show the disclaimer     
+        ' Show the disclaimer     
         If chkDisclaimer.Visible = True Then
             If chkDisclaimer.Checked = False Then
                 lblStatus.Text = "You have not agreed to the below mentioned terms and conditions."

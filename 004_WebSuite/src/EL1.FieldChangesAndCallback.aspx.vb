@@ -134,7 +134,7 @@ Partial Public Class EL1
                 CType(Web.HttpContext.Current.Session("cnGlobal"), OleDbConnection))
         End If
 
-        ' Problem log #5956 - Classification is not captured when reloading an expense. The problem is, when expense reloaded to mask screen, textchanged triggers.
+        ' Classification is not captured when reloading an expense. The problem is, when expense reloaded to mask screen, textchanged triggers.
         ' So classification field is cleared, instead of getting previous value.
         If txtClassification.Text.Trim = "" Then
             vl_strClassification = ff_CheckEFSClassification()
@@ -159,7 +159,6 @@ Partial Public Class EL1
             GetEmployeeVendorCurrency(txtEmpProj2.Text.Trim)
         End If
         'check the security levels - make the approved checkbox disabled and unchecked if the user is not allowed to approve their security entries. if the user is allowed then don't 
-        ' 07/05/2013 JIRA 945
         If (Session("ViewMode") & "".ToString).ToUpper = "NEW" AndAlso Session("gb_SecurityOn") = True Then
             If cmbViewBy.SelectedIndex = 0 Or cmbViewBy.SelectedIndex = 2 Then 'Employee View or #Expense View
                 'If a new EL is being entered and the user's id equals the employee id of the EL and the user is not allowed to approve their entries then uncheck and disable the approve option

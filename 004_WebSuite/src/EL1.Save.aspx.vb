@@ -348,7 +348,7 @@ Partial Public Class EL1
         l_sTmpFieldVal = ""
 
         '*** CHECK BUDGET
-        '31-Mar-2004 (CR 11706) Don't allow a user to add/edit a expense entry if there is a budget and he/she is not listed in it
+        '31-Mar-2004 Don't allow a user to add/edit a expense entry if there is a budget and he/she is not listed in it
         If Not ff_CheckBudgetedEmpsOnly(l_sProjectID, l_sEmployeeID) Then
 
             Dim l_strProj As String
@@ -1260,7 +1260,7 @@ Partial Public Class EL1
             'Existing Record
             Dim hidFieldValue = Request.Form("Hidden1") & ""
 
-            ' wi533 make employee log memo case sensitive -- 16-Dec-2010
+            ' make employee log memo case sensitive -- 16-Dec-2010
 
             hidFieldValue = "True"
 

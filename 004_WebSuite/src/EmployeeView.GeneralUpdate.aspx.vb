@@ -143,7 +143,6 @@ Partial Public Class Employee_EmployeeView
 
             ls_SQL &= gf_AppendSQLUpdateString("EmpVisPerc", txtEmpVisionPerc.Text, "Number", "JET") & ","
             ls_SQL &= gf_AppendSQLUpdateString("EmpVisAmt", txtEmpVisionAmt.Text, "Number", "JET") & ","
-            'Issue 845&846
             ls_SQL &= gf_AppendSQLUpdateString("EmpDefPymtPerc", txtEmpDeferAmt.Text, "Number", "JET") & ","
             ls_SQL &= gf_AppendSQLUpdateString("EmpDefPymt", txtEmpDeferAmt.Text, "Number", "JET") & ","
             ls_SQL &= gf_AppendSQLUpdateString("EmpCafeteriaPerc", txtEmpCafPerc.Text, "Number", "JET") & ","
@@ -330,7 +329,7 @@ Partial Public Class Employee_EmployeeView
 
             fp_SecuritySave(False, Session("txtEmpID"))
 
-            'Direct Multiplier Option ws-34,ws-75
+            'Direct Multiplier Option
             If hdnPreviousCostRateValue.Value <> "" Then
                 If hdnPreviousCostRateValue.Value <> Me.txtEmpCR.Text.Trim Then ' code for changing cost rate from employee
                     If hdnFSDirectMulti.Value = "true" Then

@@ -524,9 +524,9 @@ Partial Public Class Employee_EmployeeView
 
     '********************************************************************************
     ' Begin : Event Procedure lnkPrevious_Click
-    ' Bug ID/CR ID      Date        Description
-    ' BT-210            10/28/2008  Coding to display previous record after deleting last
-    '                               record 
+    ' Date        Description
+    ' 10/28/2008  Coding to display previous record after deleting last
+    '             record 
     '********************************************************************************
     ' To Fetch previous records
     '********************************************************************************
@@ -568,9 +568,9 @@ Partial Public Class Employee_EmployeeView
     End Sub
     '********************************************************************************
     ' Begin : Event Procedure lnkNext_Click
-    ' Bug ID/CR ID      Date        Description
-    ' BT-210            10/28/2008  Coding to display next record after deleting last
-    '                               record 
+    ' Date        Description
+    ' 10/28/2008  Coding to display next record after deleting last
+    '             record 
     '********************************************************************************
     ' To Fetch next records
     '********************************************************************************

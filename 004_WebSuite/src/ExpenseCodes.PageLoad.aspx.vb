@@ -65,9 +65,9 @@ Partial Public Class ExpenseCodes
             'Fill No of rows dropdown
             gp_FillNumofGridRowsDropdown(ddRows)
 
-            'Fix for Bugzilla Bug 900 Expense Code Setting are not displaying user specific
+            'Fix for Expense Code Setting are not displaying user specific
             fp_GetExpenseSecurity(Session("gs_UserID").ToString())
-            'Aim Bug: 153 - Last user info
+            'Last user info
             gp_MessageAlert(5, Page, True)
             fp_GetExpenseCodeCustomLabel()
             'Fill Expense Groups dropdown
@@ -78,14 +78,14 @@ Partial Public Class ExpenseCodes
             'Assign Security Rights
             fp_ImplementExpenseSecurity()
             fp_DisplayCustomLabels()
-            'CAPA #32 Fixed. Date pattern not according to User Created
+            'Date pattern not according to User Created
             currentDateString.Value = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern.ToLower()
             currentDateString.Value = currentDateString.Value.Replace("yyyy", "yy")
             Session("fs_ExpLastSortOrder") = "ASC"
             fp_HideShowControls()
             Session("ExpenseStatus") = 0
             chk_Status.Checked = True
-            txtFind.Text = "Search Item.." 'CAPA #132
+            txtFind.Text = "Search Item.."
             ' Saved settings must load before the status check and the grid fill. They can uncheck
             ' chk_Status and they set the sort order, maximum record count and row count that the
             ' grid uses.
@@ -96,7 +96,7 @@ Partial Public Class ExpenseCodes
                 Session("ExpenseStatus") = -1
             End If
 
-            'Aim Bug: 153 - Last user info
+            'Last user info
             fp_GetLastUserInfo()
             fp_fillExpenseGrid(gridExp.CurrentPageIndex, False)
             fp_GetEXPTaxRatesFromGlobalSettings()
@@ -120,7 +120,6 @@ Partial Public Class ExpenseCodes
         End If
 
     End Sub
-    'Capa #157
     ' Show the Hide Image... with tool tip
     Private Sub fp_GetCount_Attachments()
         ' SelectedIndex is -1 when no row is selected. The tooltips are then left unchanged.

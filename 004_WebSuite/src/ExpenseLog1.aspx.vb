@@ -95,9 +95,9 @@ Partial Public Class EL1 : Inherits System.Web.UI.Page : Implements ICallbackEve
         If Me.Page.Request.UrlReferrer Is Nothing OrElse Me.Page.Request.UrlReferrer.ToString.Contains("InvoiceDetails.aspx") = False Then
             If txtEmpProj.Text = String.Empty Then
                 gridEL.Visible = False
-                gridEL.Style.Add("display", "none") '#3918
-                gridEL.Style.Add("top", "640px") '#3918
-                txtMsg.Style.Add("display", "block") '#3918
+                gridEL.Style.Add("display", "none")
+                gridEL.Style.Add("top", "640px")
+                txtMsg.Style.Add("display", "block")
                 pnlTotal.Style.Item("visibility") = "hidden" 'shold hide 
                 pnlTotal.Style.Item("display") = "none" 'shold hide
                 chkShowTotals.Checked = False
@@ -211,11 +211,11 @@ Partial Public Class EL1 : Inherits System.Web.UI.Page : Implements ICallbackEve
                              ddRows.SelectedValue, Session("MaximumRecords"), False)
         BindGrid(gridEL, dt)
         fp_Bind_VendorBillImage()
-        If Not dt Is Nothing AndAlso dt.Rows.Count <= 0 Then '#3918 
+        If Not dt Is Nothing AndAlso dt.Rows.Count <= 0 Then
             txtMsg.Style.Add("display", "block")
             gridEL.Visible = False
-            gridEL.Style.Add("display", "none") '#3918
-            gridEL.Style.Add("top", "640px") '#3918
+            gridEL.Style.Add("display", "none")
+            gridEL.Style.Add("top", "640px")
             pnlTotal.Style.Item("visibility") = "hidden" 'shold hide 
             pnlTotal.Style.Item("display") = "none" 'shold hide
             chkShowTotals.Checked = False
@@ -303,7 +303,7 @@ Partial Public Class EL1 : Inherits System.Web.UI.Page : Implements ICallbackEve
                 lblTotalBillablePerc.Text = 0
                 lblBillableUnits.Text = 0
             Else
-                lblTotalBillablePerc.Text = FormatNumber(100 * CDbl(sUnitsCount) / CDbl(sCount), CInt(Session("No_Decimals"))) & "%" 'Ticket # 20090219 - (20090219.4)
+                lblTotalBillablePerc.Text = FormatNumber(100 * CDbl(sUnitsCount) / CDbl(sCount), CInt(Session("No_Decimals"))) & "%"
                 lblBillableUnits.Text = sUnitsCount
             End If
 

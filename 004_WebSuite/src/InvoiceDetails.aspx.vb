@@ -461,7 +461,7 @@ Partial Class Billing_InvoiceDetails
 
     Protected Sub cmdViewTimeDetails_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs) Handles cmdViewTimeDetails.Click
         If gf_GetSingleSecuritySetting(8, 31, 33) = False Then
-            'Ticket #1319. Alter your access rights or speak to your System Administrator.
+            'Alter your access rights or speak to your System Administrator.
             Alert.Show("your security settings does not allow you to view time details.", "alert")
         Else
             Me.fp_ShowTimeEntryDetails()
@@ -470,7 +470,7 @@ Partial Class Billing_InvoiceDetails
 
     Protected Sub lnkViewTimeDetails_Click(sender As Object, e As System.EventArgs) Handles lnkViewTimeDetails.Click
         If gf_GetSingleSecuritySetting(8, 31, 33) = False Then
-            'Ticket #1319. Alter your access rights or speak to your System Administrator.
+            'Alter your access rights or speak to your System Administrator.
             Alert.Show("your security settings does not allow you to view time details.", "alert")
         Else
             Me.fp_ShowTimeEntryDetails()
@@ -479,7 +479,7 @@ Partial Class Billing_InvoiceDetails
     End Sub
     Protected Sub cmdViewExpenseDetails_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs) Handles cmdViewExpenseDetails.Click
         If gf_GetSingleSecuritySetting(10, 31, 32) = False Then
-            'Ticket #1319. Alter your access rights or speak to your System Administrator.
+            'Alter your access rights or speak to your System Administrator.
             Alert.Show("your security settings does not allow you to view expense details.", "alert")
         Else
             Me.fp_ShowExpenseEntryDetails()
@@ -488,7 +488,7 @@ Partial Class Billing_InvoiceDetails
 
     Protected Sub lnkViewExpenseDetails_Click(sender As Object, e As System.EventArgs) Handles lnkViewExpenseDetails.Click
         If gf_GetSingleSecuritySetting(10, 31, 32) = False Then
-            'Ticket #1319. Alter your access rights or speak to your System Administrator.
+            'Alter your access rights or speak to your System Administrator.
             Alert.Show("your security settings does not allow you to view expense details.", "alert")
         Else
             Me.fp_ShowExpenseEntryDetails()

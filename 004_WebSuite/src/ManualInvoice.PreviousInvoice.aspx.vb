@@ -51,7 +51,7 @@ Partial Public Class ManualInvoice
                 'chk if invoice posted and how
                 If rowsTrans.Length > 0 Then
                     If rowsTrans(0)("InvoiceDate").ToString <> "" Then
-                        'DA-35605: Add error message if the inv selected is in Closed Period
+                        'Add error message if the inv selected is in Closed Period
                         If Session("gs_ClosingDate").ToString().Trim() <> "" Then
                             'If the Invoice Date is less than or equal to the closing date 
                             If CDate(rowsTrans(0)("InvoiceDate").ToString) <= CDate(Session("gs_ClosingDate")) Then
@@ -232,7 +232,7 @@ Partial Public Class ManualInvoice
         If Trim(ddPrevInvoice.SelectedValue) = "" Then
             strProjectID = txtProjectID.Text.Trim
             fp_NewMInvoice()
-            'Ticket#2014121810000018 Manual invoice issues.
+            'Manual invoice issues.
             txtProjectID.Text = strProjectID
             mblnEnableDisableControls = False
         Else

@@ -261,7 +261,6 @@ Partial Public Class MoreReports
                 If cmbField7.SelectedValue.Contains("^") Then
                     tokens = cmbField7.SelectedValue.Split("^")
                     DisplayTextString = cmbField7.SelectedValue.ToString()
-                    'Bug ID : 943
                     'Logic for Enclosing the Table name after the field Name.Entering  only After getting a field Name  with ( [ ]) in it.
                     item = DisplayTextString.Replace(tokens(1), gf_GetReportFieldName(tokens(1), ""))
                     ldr_Row.Item("Q7Field") = item
@@ -276,7 +275,6 @@ Partial Public Class MoreReports
                 If cmbField8.SelectedValue.Contains("^") Then
                     tokens = cmbField8.SelectedValue.Split("^")
                     DisplayTextString = cmbField8.SelectedValue.ToString()
-                    'Bug ID : 943
                     'Logic for Enclosing the Table name after the field Name.Entering  only After getting a field Name  with ( [ ]) in it.
                     item = DisplayTextString.Replace(tokens(1), gf_GetReportFieldName(tokens(1), ""))
                     ldr_Row.Item("Q8Field") = item
@@ -456,7 +454,7 @@ Partial Public Class MoreReports
                 If chkNewGroup.Checked Then
                     ldr_Row.Item("MemorizedGroup") = txtMemorizeReportGroupName.Text
                 Else
-                    If ddReportGroupList.SelectedValue IsNot Nothing Then  'Bug 1500
+                    If ddReportGroupList.SelectedValue IsNot Nothing Then
                         ldr_Row.Item("MemorizedGroup") = ddReportGroupList.SelectedValue
                     End If
                 End If
@@ -510,7 +508,6 @@ Partial Public Class MoreReports
                 ' the user is told and the caller keeps the panel open.
                 If lsd_Data.HasChanges(DataRowState.Added) Then
                     lsd_Adapter.Update(lsd_Data.Tables("Qry"))
-                    'Bug 1278
                     fp_FillMemorizedReportTree()
                 End If
             Catch ex As Exception

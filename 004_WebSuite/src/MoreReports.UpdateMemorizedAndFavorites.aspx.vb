@@ -177,7 +177,7 @@ Partial Public Class MoreReports
             lrow_Query(0).Item("Q7To") = Trim(TxtTo5.Text) & ""
             lrow_Query(0).Item("Q8To") = Trim(TxtTo6.Text) & ""
 
-            '- SC-6495 - save the range, or the multi-select filters if no range is chosen -'
+            '- save the range, or the multi-select filters if no range is chosen -'
             If lrow_Query(0).Item("Q3From") <> "" _
                 Or txtDiscrete1.Text.ToUpper <> "SELECT ITEMS" Then
                 If OptRange1.Checked = True Then
@@ -330,7 +330,7 @@ Partial Public Class MoreReports
                 txtReportDescription.Text = fileName & ""
             End If
 
-            '* 08.01.30 - SC-4463 - Need a quick star for selected 
+            '* 08.01.30 - Need a quick star for selected 
             ' so that I can replace with a star to delete if selected '*
 
             lobj_ExecScalar = gf_ExecuteQueryScalar("SELECT count(*) FROM MyReports WHERE ReportID=" _

@@ -206,7 +206,6 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
 
             End If
 
-            ' Bug1237
             If Session("giTEAllowPrintPC") = True Then
                 If Chck_ShowTEntryOnly.Checked = True Then
                     ' A range whose bounds are both 'TE' matches only rows whose DataTbl is
@@ -219,7 +218,6 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
                     ls_SelectionString = ls_SelectionString & "AND ({TimeExpense.DataTbl} >= 'EL' AND {TimeExpense.DataTbl} <= 'EL') "
                 End If
             End If
-            ' End Bug1237
             If chkBilledOnly.Checked = True Then
                 ls_SelectionString = ls_SelectionString & " AND ({TimeExpense.TEBillStatus} = 'P') "
             End If

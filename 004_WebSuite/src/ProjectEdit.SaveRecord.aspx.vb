@@ -294,7 +294,7 @@ Partial Class Project_ProjectEdit
             dataRow("ProjectControlOff") = CInt(ChkPCOff.Checked)
             dataRow("TEMemoRequired") = CInt(chkTEMemoRequired.Checked)
             dataRow("ELMemoRequired") = CInt(chkELMemoRequired.Checked)
-            dataRow("ShowGST") = CInt(chkShowGSTOnInvoices.Checked) 'TFS 2355
+            dataRow("ShowGST") = CInt(chkShowGSTOnInvoices.Checked)
             dataRow("ShowACTSummary") = CInt(ChkShowAccountSummaryOnInvoices.Checked)
             dataRow("InvNum") = gf_ValidateConstraints(txtLastInvNo.Text, "String")
             dataRow("InvPrefix") = gf_ValidateConstraints(txtLastInvNoPrefix.Text, "String")
@@ -314,7 +314,7 @@ Partial Class Project_ProjectEdit
             If txtMinRetainer.Text = "" Then
                 dataRow("MinimumRetainer") = FormatNumber(0.0, gs_DecimalPlacesForAmounts)
             Else
-                dataRow("MinimumRetainer") = FormatNumber(CDbl(txtMinRetainer.Text), gs_DecimalPlacesForAmounts) 'TFS 2355
+                dataRow("MinimumRetainer") = FormatNumber(CDbl(txtMinRetainer.Text), gs_DecimalPlacesForAmounts)
             End If
             If txtFixedFee.Text = "" Then txtFixedFee.Text = 0
             dataRow("FixedFee") = CDbl(txtFixedFee.Text)
@@ -455,7 +455,7 @@ Partial Class Project_ProjectEdit
                 If IsNumeric(Val(txtProjectSettelementAmt.Text)) = True Then dataRow("ProjectConSettlementPercent") = Val(txtProjectSettelementAmt.Text)
             End If
             If txtLaborAmt.Text <> "" Then
-                If IsNumeric(Val(txtLaborAmt.Text)) = True Then dataRow("ContractLaborAmount") = FormatNumber(CDec(txtLaborAmt.Text), gs_DecimalPlacesForAmounts) 'TFS 2355
+                If IsNumeric(Val(txtLaborAmt.Text)) = True Then dataRow("ContractLaborAmount") = FormatNumber(CDec(txtLaborAmt.Text), gs_DecimalPlacesForAmounts)
             End If
 
             If txtExpAmt.Text <> "" Then
@@ -476,7 +476,7 @@ Partial Class Project_ProjectEdit
             dataRow("BudgetID") = gf_ValidateConstraints(cmbBudget.SelectedValue, "String")
             dataRow("CliConID") = gf_ValidateConstraints(cmbContact2.SelectedValue, "String")
 
-            'Added the blank validation for #0001687
+            'Added the blank validation
             If cmbFS2.SelectedValue = "" Then
                 cmbFS2.SelectedValue = gf_ExecuteQueryScalar("SELECT FSID FROM Client WHERE ClientID = '" & txtClientAjax.Text.Trim().Replace("'", "''") & "';", CType(Session("cnGlobal"), Data.OleDb.OleDbConnection))
                 dataRow("FSID") = gf_ValidateConstraints(cmbFS2.SelectedValue, "String")
@@ -514,7 +514,7 @@ Partial Class Project_ProjectEdit
             dataRow("StopatLimit") = CInt(chkStopatLimit.Checked)
             dataRow("UseProjectMemoOnInv") = CInt(chkProjectMemo.Checked)
             dataRow("AlwaysInBR") = CInt(chkAlwaysShowBR.Checked)
-            dataRow("NoTax") = CInt(chkTaxExempted.Checked)    'rev 1.3 bugfix ID 3762
+            dataRow("NoTax") = CInt(chkTaxExempted.Checked)
 
 
             ' A project cannot be its own parent. If the parent ID equals the new ID, the
@@ -551,7 +551,7 @@ Partial Class Project_ProjectEdit
                 If IsNumeric(Val(lblExtraLaborAmt.Text)) = True Then dataRow("calc_TotalExtraLaborBillAmt") = Val(lblExtraLaborAmt.Text)
             End If
             If lblTotLbrCostAmt.Text <> "" Then
-                If IsNumeric(Val(lblTotLbrCostAmt.Text)) = True Then dataRow("calc_TotalLaborBillAmt") = Val(lblTotLbrCostAmt.Text) 'TFS19534.
+                If IsNumeric(Val(lblTotLbrCostAmt.Text)) = True Then dataRow("calc_TotalLaborBillAmt") = Val(lblTotLbrCostAmt.Text)
             End If
 
             If lblNonReimbExpCost.Text <> "" Then
@@ -588,7 +588,6 @@ Partial Class Project_ProjectEdit
                 If IsNumeric(Val(lblTotalAmtOwed.Text)) = True Then dataRow("calc_TotalAmtOwed") = Val(lblTotalAmtOwed.Text)
             End If
 
-            'ref id-579
             If lblRetainerPaid.Text <> "" Then
                 If IsNumeric(Val(lblRetainerPaid.Text)) = True Then dataRow("calc_RetainerPaid") = Val(lblRetainerPaid.Text)
             End If
@@ -690,7 +689,7 @@ Partial Class Project_ProjectEdit
 
             End Try
 
-            'Done to avoid Recursion error - TFS Bug#1828
+            'Done to avoid Recursion error
             If Session("chk_Auto_Inc_Proj_Code") = True Then
                 Dim autoCode As String = String.Empty
                 If Not Session("IncrProjectCode") Is Nothing Then

@@ -17,7 +17,7 @@ Partial Public Class Project_ProjectEdit
 
     Private Sub fp_Update()
         Try
-            'WS-2525 Adding lblID to Session("ProjectID") to resolve errors when user clicks on back button immediately after updating a project/phase
+            'Adding lblID to Session("ProjectID") to resolve errors when user clicks on back button immediately after updating a project/phase
             Session("ProjectID") = lblID.Text
 
             Dim ls_SQL As String = ""
@@ -42,7 +42,7 @@ Partial Public Class Project_ProjectEdit
                 End If
 
                 If txtClientAjax.Text.Trim <> Session("pClientID").ToString() Then
-                    'WS-2592 - Moved the specific code to the below function
+                    'Moved the specific code to the below function
                     fp_UpdatedClientID()
                     fp_UseClientTaxExp()
                     fp_SetClientFeeSchedule()
@@ -165,10 +165,10 @@ Partial Public Class Project_ProjectEdit
                         lo_UpdateValues.Add(txtInterestMonthly.Text)
                     End If
 
-                    'WS-2295 Contract Amount disappears
+                    'Contract Amount disappears
                     If txtContractAmt.Text <> 0 And txtContractAmt.Text <> "Infinity" Then
                         If IsNumeric(CDec(txtContractAmt.Text)) Then
-                            'WS-1370 Value is not updating for amounts in Projects tree 
+                            'Value is not updating for amounts in Projects tree 
                             ls_SQL = ls_SQL & "ProjectConAmt = " & mdlGProc.gf_ConvertNumToUSDecimal(FormatNumber(CDec(txtContractAmt.Text), gs_DecimalPlacesForAmounts)) & " "
                         End If
                     Else
@@ -311,7 +311,6 @@ Partial Public Class Project_ProjectEdit
 
                 ls_SQL = ls_SQL & gf_AppendSQLUpdateString("MessageOnInvoice", txtMenoOnInvoice.Text, "String", "JET") & ","
 
-                'WS-1385
                 If ddlTriggerType.SelectedIndex > 0 Then
                     ls_SQL = ls_SQL & gf_AppendSQLUpdateString("DelayFSTriggerType", ddlTriggerType.SelectedIndex - 1, "String", "JET") & ","
                 Else
@@ -356,7 +355,7 @@ Partial Public Class Project_ProjectEdit
                     ls_SQL = ls_SQL & gf_AppendSQLUpdateString("ProjectMIType", "Standard", "String", "JET") & ","
                 End If
                 ls_SQL = ls_SQL & gf_AppendSQLUpdateString("ProjectMIFile", txtMIFile.Text, "String", "JET") & ","
-                'WS-1100 rcv$ in invoice control 
+                'rcv$ in invoice control 
 
                 If mskRecurring.Text = "" Then
                     mskRecurring.Text = "0"

@@ -66,7 +66,7 @@ Partial Public Class ProjectJournal
             'will be concatenated to the Select statements to limit a user's view
             fp_ImplementProjectJournalSecurity()
 
-            'Added the custom labels code-PR-1129
+            'Added the custom labels code
             fp_SetCustomLabels()
 
             ' MAX_RECORDS comes from the settings store, with Session("MaximumRecords") as the
@@ -118,7 +118,6 @@ Partial Public Class ProjectJournal
                     lstProjID.Visible = True
                 End If
                 '----------------------------------------------------------------------------------------------
-                'PR-1129
                 'Code Block added in order to handle Back button from Project popup in Tie up Project Part
                 '----------------------------------------------------------------------------------------------
                 Session("PJOpenedFrom") = "Project"

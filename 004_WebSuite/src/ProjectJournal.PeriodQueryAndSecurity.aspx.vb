@@ -335,12 +335,10 @@ Partial Class ProjectJournal
                 ' "|1|1|" after two; repeating it turns runs of empty fields into "1", meaning
                 ' allowed.
                 Secure = Secure.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
-                'Bug fix 5166 -start
                 If Left(Secure, 1) = "|" Then
                     ' Drops the first and last characters, e.g. "|1|0|1|" becomes "1|0|1".
                     Secure = Mid(Secure, 2, Secure.Length - 2)
                 End If
-                'Bug fix 5166 -end
 
                 For count = 0 To Len(Trim(Secure)) - 1 Step 2
                     ' Reads every second character as one flag, so "1|0|1" gives 1, 0, 1. A flag

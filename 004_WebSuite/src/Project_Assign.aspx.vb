@@ -178,8 +178,8 @@ Partial Public Class Project_Assign
     Public Sub fp_SetControlAttributes()
         cmdHelp.Attributes.Add("onclick", "javascript:DisplayHelp('/assign.htm',false)")
         lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/assign.htm',false)")
-        'Phase I.1.3 Item 31(15)  Client Group search
-        'Phase I.1.3 Item 31(24)  Project Group search
+        'Client Group search
+        'Project Group search
         txtPG.Attributes.Add("onkeyup", "if(this.value.indexOf('[')>=0)this.value='';GetItemsProjAssign(this,event)")
         txtPG.Attributes.Add("autocomplete", "off")
         txtPG.Attributes.Add("onblur", "javascript:hideListboxAssign('lstMatch','txtPG')")
@@ -562,8 +562,8 @@ Partial Public Class Project_Assign
 
                 End If
 
-                'Phase I.1.3 Item 31(15)  Client Group search
-                'Phase I.1.3 Item 31(24)  Project Group search
+                'Client Group search
+                'Project Group search
                 If chkProjectGrp.Checked = True AndAlso txtPG.Text.Trim <> "" Then
                     pstrSelect = pstrSelect & " INNER JOIN ProjectGroupDetail ON Project.ProjectID = ProjectGroupDetail.ProjectID  WHERE ProjectGroupDetail.PGID = '" & txtPG.Text.Trim.Replace("'", "''") & "'"
                 ElseIf chkClientGrp.Checked = True AndAlso txtCG.Text.Trim <> "" Then
@@ -582,7 +582,7 @@ Partial Public Class Project_Assign
             Try
                 Session.Item("fs_AssignFSSelect") = pstrSelect
 
-                'Phase I.1.3 Item 31(24) Project GRoup Search
+                'Project GRoup Search
                 If Session.Item("fs_AssignFSOrderBy") <> "" And chkProjectGrp.Checked = False And chkClientGrp.Checked = False Then
                     pstrOrderBy = CType(Session.Item("fs_AssignFSOrderBy"), String)
                 Else

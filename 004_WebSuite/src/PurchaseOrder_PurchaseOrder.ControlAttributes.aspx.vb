@@ -332,7 +332,7 @@ Partial Public Class PurchaseOrder_PurchaseOrder
         End Try
         ' This runs even when an error above was caught, so the panel is always refreshed.
         FP_SET_DETAILSPANEL()
-        ' BAL-918 reset the focus after PO Add/Edit
+        ' reset the focus after PO Add/Edit
         cmbPaymenterm.Focus()
     End Sub
 End Class

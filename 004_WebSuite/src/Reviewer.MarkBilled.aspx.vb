@@ -53,7 +53,7 @@ Partial Public Class Reviewer
         lsGridColumns = lsGridColumns + grdReviewer.Columns(8).HeaderText + "|"
         lsGridColumns = lsGridColumns + grdReviewer.Columns(17).HeaderText + "|"
 
-        '' #136 shows columns based on the security Badges
+        '' shows columns based on the security Badges
         '' Conditions:shows all fields when user has both security in place
         If Session("gi_TEShowBill_CostRates") = False Then
             lsGridColumns = lsGridColumns + grdReviewer.Columns(7).HeaderText + "|"
@@ -173,7 +173,6 @@ Partial Public Class Reviewer
         Dim lsTimeEntrySql As String
         Dim lsExpLogSql As String
 
-        ''Added for WS-289
         Dim lsApprovedExpLogSql As String
         Dim lsApprovedTimeEntrySql As String
 

@@ -130,7 +130,7 @@ Partial Class ExpenseCodes
                             Me.TxtOther2.Text = drDB("Other2") & ""
                             Me.TxtOther3.Text = drDB("Other3") & ""
 
-                            'AA-805 Rich text area
+                            'Rich text area
                             vMemo = drDB("Exp_Memo") & ""
                             ' An empty memo leaves Session("txtExpMemo") as it was, which is an
                             ' empty string only if a reset ran first.

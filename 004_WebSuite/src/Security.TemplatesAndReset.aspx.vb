@@ -297,7 +297,7 @@ Partial Public Class Security
         Next
 
 
-        'Bug No. : 12763. Customer not seeing his saved security settings.
+        'Customer not seeing his saved security settings.
         '---------------START ---------
         f_sSQl = "UPDATE Employee SET EmpNSS= 'Default' "
         If System.Web.HttpContext.Current.Session("gs_DataProvider").ToString.ToUpper = "SQL" Then
@@ -337,7 +337,7 @@ Partial Public Class Security
 
                 strSec = gf_GetSecuritySettings(28, UID, Session("cnGlobal"), True, False)
 
-                '29.11.2007  Purpose REMOVE PROBLEM OF BLANK MODULE SECURITY IN CASE OF SELF ONLY CHECK =bug no :15307
+                '29.11.2007  Purpose REMOVE PROBLEM OF BLANK MODULE SECURITY IN CASE OF SELF ONLY CHECK
                 strSec = strSec.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|") 'For adding new entries between two "|"
 
                 ' Mid drops the leading bar and the last character. "|1|0|" becomes "1|0".
@@ -443,7 +443,6 @@ Partial Public Class Security
             fs_Settings = gf_GetSecuritySettings(0, txtEmployee.Text.Trim, Session("cnGlobal"), False, False)
         End If
 
-        ' Bug no 17133
         ' Removing the space between two "||" s if there is any like this "| |" dated: 13.08.08
         fs_Settings = fs_Settings.Replace("||", "|1|").Replace("| |", "|1|").Replace("|  |", "|1|")
         If fs_Settings <> "" Then

@@ -142,12 +142,12 @@ Partial Public Class TC1_AJAX
                     Select Case othertype(i).ToUpper
                         Case "NUMERIC"
                             If Not IsNumeric(txtOther(i).Text.Trim) Then
-                                txtOther(i).Text = "" 'Bug 1263
+                                txtOther(i).Text = ""
                                 Session("gs_TC1FocusID") = txtOther(i).ClientID
                             End If
                         Case "DATE"
                             If Not IsDate(txtOther(i).Text.Trim) Then
-                                txtOther(i).Text = "" 'Bug 1263
+                                txtOther(i).Text = ""
                                 Session("gs_TC1FocusID") = txtOther(i).ClientID
                             End If
                         Case "CURRENCY" '1303
@@ -158,7 +158,7 @@ Partial Public Class TC1_AJAX
                                 txtOther(i).Text = Convert.ToString(Double.Parse(txtOther(i).Text.Trim, Globalization.NumberStyles.Currency))
                                 txtOther(i).Text = Format(txtOther(i).Text.Trim, "Currency")
                             Catch ex As Exception
-                                txtOther(i).Text = "" 'Bug 1263
+                                txtOther(i).Text = ""
                                 Session("gs_TC1FocusID") = txtOther(i).ClientID
                             End Try
                         Case Else

@@ -31,7 +31,6 @@ Partial Public Class Vendor_VendorEdit
         Session("gs_Vendor_CusLabels_11") = "Zip"
         Session("gs_Vendor_CusLabels_12") = "Pension"
 
-        'Issue # 233
         Session("VenOther1Type") = ""
         Session("VenOther2Type") = ""
         Session("VenOther3Type") = ""
@@ -54,31 +53,26 @@ Partial Public Class Vendor_VendorEdit
                         If Not IsDBNull(myReader.Item("cFieldCaption")) Then
                             Session("gs_Vendor_CusLabels_1") = myReader.Item("cFieldCaption")
                         End If
-                        'Issue # 233
                         Session("VenOther1Type") = myReader.Item("cFieldType") & ""
                     Case "OTHER2"
                         If Not IsDBNull(myReader.Item("cFieldCaption")) Then
                             Session("gs_Vendor_CusLabels_2") = myReader.Item("cFieldCaption")
                         End If
-                        'Issue # 233
                         Session("VenOther2Type") = myReader.Item("cFieldType") & ""
                     Case "OTHER3"
                         If Not IsDBNull(myReader.Item("cFieldCaption")) Then
                             Session("gs_Vendor_CusLabels_3") = myReader.Item("cFieldCaption")
                         End If
-                        'Issue # 233
                         Session("VenOther3Type") = myReader.Item("cFieldType") & ""
                     Case "OTHER4"
                         If Not IsDBNull(myReader.Item("cFieldCaption")) Then
                             Session("gs_Vendor_CusLabels_4") = myReader.Item("cFieldCaption")
                         End If
-                        'Issue # 233
                         Session("VenOther4Type") = myReader.Item("cFieldType") & ""
                     Case "OTHER5"
                         If Not IsDBNull(myReader.Item("cFieldCaption")) Then
                             Session("gs_Vendor_CusLabels_5") = myReader.Item("cFieldCaption")
                         End If
-                        'Issue # 233
                         Session("VenOther5Type") = myReader.Item("cFieldType") & ""
                     ' Captions 6 to 9 and 12 are only stored in session. This method puts them on
                     ' no label.
@@ -200,7 +194,7 @@ Partial Public Class Vendor_VendorEdit
         cmdGroup.Enabled = Session("AllowGroupToUse_Emp")
         lnkGroup.Enabled = Session("AllowGroupToUse_Emp")
 
-        '#376 (Making Web User Check Box Read only for Non Admins)
+        'Making Web User Check Box Read only for Non Admins
         If UCase(Session("gs_UserID")) = "SUPERVISOR" Then
             chkWebUser.Enabled = True
         End If

@@ -13,7 +13,6 @@ Partial Public Class Vendor_VendorEdit
 
         Dim liRowCount As Integer
         Dim liErr As Short
-        'Added for task id 1710
         Dim liEmpRoleIndex As Short
         Dim liSubmitToRoleIndex As Short
 
@@ -88,7 +87,6 @@ Partial Public Class Vendor_VendorEdit
             sSQLCmd += gf_AppendSQLUpdateString("EmpManager", txtMangr.Text, "String") + ","
             sSQLCmd += gf_AppendSQLUpdateString("EmpNSS", ddEmpSecurity.SelectedValue, "String") + ","
             Session("ddEmpSecurity") = ddEmpSecurity.Text
-            'START: TSK-00178
             sSQLCmd += "EmpRole =  " & ddEmpRole.SelectedIndex & ","
 
             'removed employee as Manager functionality

@@ -149,7 +149,7 @@ Partial Public Class WebiTimer
             ddMonth.Focus()
             ViewState.Add("UserID", Session("gs_UserID"))
         End If
-        'JIRA PRES-253: Added two Global settings
+        'Added two Global settings
         fb_EvaluateTEBillableOnly = CBool(gf_GetSettings(Session("cnGlobal"), "FRMTIMECARD_EVALTEBILLABLEHRSONLY", "0", False, ""))
         chkBhrs.Visible = Session("giTimerHideBHrs")
         txtBhrs.Visible = Session("giTimerHideBHrs")
@@ -309,7 +309,7 @@ Partial Public Class WebiTimer
             lo_TimeEntry = New WebSuite.BQWS_TimeEntry.TimeEntry(Session("cnGlobal"), WebSuite.BQENUMS.BQWS_DataBaseType.SQL)
         End If
         lo_TimeEntry.AllowOverTime = Session("gi_TEAllow_OT")
-        lo_TimeEntry.EvaluateTEBillableOnly = fb_EvaluateTEBillableOnly 'JIRA PRES-253: Added two user Global settings so that when checked time entry hours are recorded as per their current billable/ NonBillable status, instead of the selected time entry screen hours
+        lo_TimeEntry.EvaluateTEBillableOnly = fb_EvaluateTEBillableOnly 'Added two user Global settings so that when checked time entry hours are recorded as per their current billable/ NonBillable status, instead of the selected time entry screen hours
         lo_TimeEntry.ActivityTable = gf_GetDataTable(Session("cnGlobal"), "SELECT * FROM Activity WHERE ActivityID='" & txtActivity.Text.Replace("'", "''") & "'", 0, 10, 10, False)
         lo_TimeEntry.EmployeeTable = gf_GetDataTable(Session("cnGlobal"), "SELECT * FROM Employee WHERE EmployeeID='" & txtempproj2.Text.Replace("'", "''") & "'", 0, 10, 10, False)
         lo_TimeEntry.ProjectTable = gf_GetDataTable(Session("cnGlobal"), "SELECT * FROM Project WHERE ProjectID='" & txtempProj.Text.Replace("'", "''") & "'", 0, 10, 10, False)
@@ -373,7 +373,7 @@ Partial Public Class WebiTimer
         If Session("MinTimeIncrement") = "" Then Session("MinTimeIncrement") = "0.25"
         Session("MinTimeIncrement") = gf_ConvertUSNumToGlobalDecimal(Session("MinTimeIncrement"))
         lo_TimeEntry.MinimumTimeIncrement = Session("MinTimeIncrement")
-        Dim ls_Temp As String = "" 'JIRA PRES-253
+        Dim ls_Temp As String = ""
         ls_Temp = gf_GetSettings(Session("cnGlobal"), "FRMTIMECARD_B_HOURS_ONLY", 0, False, "")
         If Not IsNumeric(ls_Temp) Then ls_Temp = 0
         If CInt(ls_Temp) = 0 Then
@@ -1075,8 +1075,8 @@ Partial Public Class WebiTimer
         '       5 - ' COMPANY SETUP - Set Billable/ Not Billable
         '       6 - ' Use Download Feature
         '       7 - ' Overtime Pay TEs is user has role of Allow to pay TEs
-        '       8 - ' Business Development Manager (PRES-453) This user has the ability to enable/disable "Hide from BD Manager" field. (Same security as enabling/disabling field on Project tab)
-        '       9 - ' Business Development Billing Rates (PRES-453) Allows business development users to see billing rates for their business development projects when creating a new travel booking request.
+        '       8 - ' Business Development Manager This user has the ability to enable/disable "Hide from BD Manager" field. (Same security as enabling/disabling field on Project tab)
+        '       9 - ' Business Development Billing Rates Allows business development users to see billing rates for their business development projects when creating a new travel booking request.
 
         If la_SFSTimeCardSecurity(0) = 0 Then Session("gi_AllowProjectControl") = False
         If la_SFSTimeCardSecurity(1) = 0 Then Session("gi_AllowProjectControl") = False

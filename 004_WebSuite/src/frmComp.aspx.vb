@@ -61,14 +61,12 @@ Partial Class frmComp
             gp_SetDDmonthDDdayLocation(ddClosingMonth, ddClosingDay)
 
 
-            ' START: BUG#2295
 
             If LogoPic.ImageUrl = "../images/Buttons/LogoError.png" Then
                 cmdRemove.Enabled = False
                 lnkRemove.Enabled = False
             End If
 
-            ' End: BUG#2295
         End If
     End Sub
     Private Sub fp_FillHomeCurrencyDD()

@@ -170,7 +170,7 @@ Partial Class Employee_EmployeeView
             txtEmpOther5.Text = ""
             chkWebUser.Checked = False
 
-            '2018/05/11 - Ticket #2628 - Employee Auto Approve
+            '2018/05/11 - Employee Auto Approve
             chkAutoApproveTE.Checked = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), _
                                                             "FRMEMP_AUTO_APPROVE_TE_EMP", "0", False, ""))
 

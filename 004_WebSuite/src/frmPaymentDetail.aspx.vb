@@ -21,7 +21,7 @@ Partial Public Class Billing_frmPaymentDetail
             gp_FillDateDropdowns(cmbDDMonth, cmbDDDay, cmbDDYear, False)
 
             ' Default date should be today's date
-            ' Enhancement #106 make account ledger date default to system date
+            ' make account ledger date default to system date
 
             cmbDDDay.SelectedValue = Now.Day
             cmbDDMonth.SelectedValue = Now.Month
@@ -114,7 +114,7 @@ Partial Public Class Billing_frmPaymentDetail
         cmbDDMonth.Attributes.Add("onchange", "javascript:validateDates2('cmbDDDay', 'cmbDDMonth', 'cmbDDYear')")
         cmbDDYear.Attributes.Add("onchange", "javascript:validateDates2('cmbDDDay', 'cmbDDMonth', 'cmbDDYear')")
 
-        ' Enhancement #801 - make sure timestamp image has the txtCliNotes object as the one with focus when clicked on
+        ' make sure timestamp image has the txtCliNotes object as the one with focus when clicked on
         memoTimeStamp.Attributes.Add("onclick", "javascript:insertTimeStamp('txtCliNotes','" & Session("ShortDateTimePattern") & "')")
 
     End Sub

@@ -144,7 +144,6 @@ Partial Public Class frmVendorBills
                 ldblPayItemRate2 = 1 + (ldblPurchTaxRate / 100)
 
                 ' 11-15-2005
-                'Bug #905
                 If ff_IsProjectTaxExempted(txtProj.Text) = True Then
                     ldblTax1_Rate = 0
                     ldblTax2_Rate = 0
@@ -436,12 +435,10 @@ Partial Public Class frmVendorBills
             objDR!ExpID = txtActivity.Text.Trim
             objDR!ELDescription = TxtDescription.Text.Trim
             ' 03-06-2008
-            ' Fix to #1355
             objDR!ELCost = CDec(txtrate.Text)
             objDR!ELBillable = IIf(chkBillable.Checked, -1, 0)
             objDR!ELDate = CDate(ls_VBdate)
             ' 03-06-2008
-            ' Fix to #1355
             objDR!ELUnits = CDec(txtUnits.Text)
             objDR!isSub = -1
             objDR!VendorBillID = Me.ViewState.Item("VendorBillGuidID_AsString")
@@ -536,7 +533,6 @@ Partial Public Class frmVendorBills
             ldblPayItemRate2 = 1 + (ldblPurchTaxRate / 100)
 
             ' 11-15-2005
-            'bug #905
             If ff_IsProjectTaxExempted(txtProj.Text) = True Then
                 objDR!ELTax1 = 0
                 objDR!ELTax2 = 0

@@ -221,7 +221,7 @@ Partial Class ProjectCenter_frmprojCenterTimeExpense
             ReDim larrSelectedTimeItemList(grdReviewer.Items.Count - 1)
             ReDim larrSelectedExpenseItemList(grdReviewer.Items.Count - 1)
 
-            '#12 loops through the grid to get the TEid of the selected item. 
+            'loops through the grid to get the TEid of the selected item. 
 
             For Each eachDataGridItem In grdReviewer.Items
                 ' The checkbox must be the second control in the first cell. If that cell's markup

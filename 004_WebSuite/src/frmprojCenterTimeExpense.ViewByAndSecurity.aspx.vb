@@ -86,10 +86,8 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
                 ' JET's ISNULL takes one argument and only tests, so IIF supplies the empty text.
                 ' The other provider's ISNULL(x,'') does the replacement itself.
                 If pDataProvider = "JET" Then
-                    'Detail REF# 1
                     strSQL = "SELECT ProjectID + ' |. ' + IIF(ISNULL(ProjectName),'',ProjectName) + ' |. ' + IIF(ISNULL(ClientID),'',ClientID)  as ID, ProjectName,ClientID, EmployeeID FROM Project "
                 Else
-                    'Detail REF# 1
                     strSQL = "SELECT ProjectID + ' |. ' + ISNULL(ProjectName,'') + ' |. ' + ISNULL(ClientID,'')  as ID , ProjectName,ClientID,EmployeeID FROM Project "
                 End If
 
@@ -192,7 +190,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
         Session("giTEAllowDeletePC") = True
         Session("giTEAllowAddNewPC") = True
         Session("giTERUDNUrTEs") = True 'New for Manager, Submitter ...
-        Session("giAllowToApproveTEs") = True 'MD-91
+        Session("giAllowToApproveTEs") = True
         Session("giAllowBN_NBPC") = True
         Session("giTEAllowPrintPC") = True
         Session("giTEAdjustDateBeyondSystemSettingsPC") = True
@@ -272,9 +270,9 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
                 If UserSec(15) = CByte(0) Then Session("gi_TEShowBill_CostRatesPC") = False
 
                 If UserSec(16) = CByte(0) Then Session("gi_TEAllowPostedEditPC") = False
-                If UserSec(17) = CByte(0) Then Session("gi_TEAllowDescriptionEditPC") = False 'New 'MD-57
+                If UserSec(17) = CByte(0) Then Session("gi_TEAllowDescriptionEditPC") = False 'New
                 If UserSec(18) = CByte(0) Then Session("gi_TEAllow_RUD_EmpMNGR") = False
-                If UserSec(19) = CByte(0) Then Session("gi_TEAllow_OTPC") = False 'New 'MD-91
+                If UserSec(19) = CByte(0) Then Session("gi_TEAllow_OTPC") = False 'New
                 If UserSec(21) = CByte(0) Then Session("gi_TEAllowApproveOwnTime") = False
 
                 If UserSec(23) = CByte(0) Then Me.ViewState("gi_TEShowWUDPC") = False

@@ -1256,7 +1256,6 @@ Public Class ProjectCenter_frmprojcenterProjectControl
     End Sub
 
 
-    ''' <Summary>CR201</Summary>
     '*********************************************************************************************** 
     ' Procedure:	btncancel_Click
     ' Parameters:	imageClickEventArgs

@@ -67,13 +67,11 @@ Partial Public Module mdlGProc
 
     'produces corresponding Decimal value for entered time value
     Public Function gf_ConvertTimeInToDecimal(ByVal strHours As String, Optional ByVal pDecimalPlaces As Short = 2) As Decimal
-        'Bug 27657 Start
         If strHours.Contains(":") Then
             ' Two zeros are appended so that two characters always follow the colon: "8:3" becomes
             ' "8:300" and reads as 30 minutes.
             strHours = strHours & "00"
         End If
-        'Bug 27657 End
 
         Try
             ' Worked example: "7:45" gives 45 / 60 * 100 = 75 and returns 7.75 with two places.
@@ -127,13 +125,11 @@ Partial Public Module mdlGProc
 
         Dim strTime As String = Nothing
 
-        'Bug 27861 Start
         If strDecimal.Contains(gs_DecimalSeperator) Then
             ' Two zeros are appended so that two digits always follow the separator: "7.5" reads
             ' as 50 hundredths.
             strDecimal = strDecimal & "00"
         End If
-        'Bug 27861 End
 
         Try
             If strDecimal.Length - strDecimal.IndexOf(gs_DecimalSeperator) > 1 Then
@@ -149,17 +145,17 @@ Partial Public Module mdlGProc
                     strTime = "0" & strTime
 
                 End If
-                If CDbl(strTime) > 99 Then 'Bug 27657
+                If CDbl(strTime) > 99 Then
                     strcarry = strTime.Substring(0, 1)
                     strTime = strTime.Substring(1)
-                    strTime = Math.Round(CDbl(strTime), 0).ToString    'Bug 27657
+                    strTime = Math.Round(CDbl(strTime), 0).ToString
                     If strTime.Length <= 1 Then
                         strTime = "0" & strTime
                     End If
                     strTime = strDecimal.Substring(0, strDecimal.IndexOf(gs_DecimalSeperator)) & ":" & strTime
                     strTime = strTime + Int(strcarry)
                 Else
-                    strTime = Math.Round(CDbl(strTime), 0).ToString    'Bug 27657
+                    strTime = Math.Round(CDbl(strTime), 0).ToString
                     ' After rounding, "7.07" gives 4.2, then "4", then "04", so minutes always
                     ' have two digits.
                     If strTime.Length <= 1 Then
@@ -330,7 +326,6 @@ Partial Public Module mdlGProc
         Dim pStrInformat As String
 
 
-        'Bug ID 49039 start
 
         Dim pStrZip As String
         Dim pStrPhone As String
@@ -382,7 +377,6 @@ Partial Public Module mdlGProc
 
 
         End If
-        'Bug ID 49039 End
 
         If pStrPhoneNumber Is Nothing Or pStrPhoneNumber = "" Then
             Return pStrPhoneNumber

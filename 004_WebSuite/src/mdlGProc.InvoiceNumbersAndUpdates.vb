@@ -232,7 +232,6 @@ Partial Public Module mdlGProc
                     opCurrProjFS = ""
                 End If
 
-                'AL-73897
                 If Not IsDBNull(lcReader("StopatLimit")) AndAlso lcReader("StopatLimit") <> 0 Then
                     Session("ELStopAtLimit") = True
                 Else

@@ -908,7 +908,7 @@ Partial Public Class CreditMemo
 
                     daApplyInvoice.Update(dSet, "rsPayment")
 
-                    ''NBA-543 : Transaction & TransactionDisbursement Table Entry 
+                    ''Transaction & TransactionDisbursement Table Entry 
                     Call Obj_DL_Payment.SaveTEAndELDisbursements(fdt_PayDetails, lsTranPayID.ToString)
 
                     Dim PayID As String = txtClientID.Text & ":" & txtProjectID.Text & ":" & txtAmount.Text
@@ -1481,7 +1481,7 @@ Partial Public Class CreditMemo
             cmdTemp.ExecuteNonQuery()
 
 
-            ''NBA-543 : Transaction & TransactionDisbursement Table Delete
+            ''Transaction & TransactionDisbursement Table Delete
             PayID = ls_PayID
             Call Obj_DL_Payment.DeletePaymentDisbursement(ls_PayID)
 

@@ -24,7 +24,6 @@ Partial Public Class CollectionInvoices
 
 
 #Region "   PERIODS   "
-    'Issue 528
     'Function to work out the start and end dates depending on what the user selects as period
     Private Sub fp_FillDatedd()
         Dim ldtSDt As DateTime
@@ -110,7 +109,6 @@ Partial Public Class CollectionInvoices
 #End Region
 
 
-    'Issue 1040 - Mar 18,2011
 #Region " *** FUNCTIONS *** "
     ''' <summary>
     ''' This function is used to check if the object that is passed to it is DBNULL
@@ -132,13 +130,10 @@ Partial Public Class CollectionInvoices
 
 #Region "Implementation of CR Button"
 
-    'Issue 580
-    'Issue 1040
     Protected Sub gridIR_SelectedIndexChanged(ByVal ldgi_DataGridItem As System.Web.UI.WebControls.DataGridItem, ByVal e As System.EventArgs)
         fp_FloodSessionVariables()
     End Sub
 
-    'Issue 1040
     Private Sub fp_FloodSessionVariables()
         Try
             ViewState("fs_InvoiceNo") = CType(gridIR.Items(gridIR.SelectedIndex).FindControl("txtInvoiceNo"), TextBox).Text
@@ -153,7 +148,6 @@ Partial Public Class CollectionInvoices
             ' Empty DataGrid cells render as "&nbsp;", so stripping it leaves an empty type.
             Session("IR_ProjectInvoiceType") = gridIR.SelectedItem.Cells(41).Text.Trim().Replace("&nbsp;", "")
 
-            'Issue 1132
             If CType(gridIR.SelectedItem.FindControl("txtInvoiceTemplate"), TextBox) IsNot Nothing Then
                 Session("IR_ProjectInvoiceFile") = CType(gridIR.SelectedItem.FindControl("txtInvoiceTemplate"), TextBox).Text + ""
             End If
