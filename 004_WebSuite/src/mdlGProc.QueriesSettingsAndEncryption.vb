@@ -133,7 +133,7 @@ Partial Public Module mdlGProc
         Try
             Using oCmd As New OleDbCommand("SELECT ParamValue FROM BQSTable WHERE ParamName = ?", pcnGlobal)
                 oCmd.Parameters.AddWithValue("@ParamName", lf_SettingKey(KeyName, IsUserPref, UserID))
-                rtnVal = CStr(oCmd.ExecuteScalar & "")
+                rtnVal = oCmd.ExecuteScalar & ""
             End Using
         Catch ex As Exception
             rtnVal = ""
@@ -180,7 +180,7 @@ Partial Public Module mdlGProc
             Using cmd As New OleDbCommand(sql, Conn)
                 cmd.Parameters.AddWithValue("@ModuleID", moduleID)
                 cmd.Parameters.AddWithValue("@ID", empID)
-                ls_Security = CStr(cmd.ExecuteScalar & "")
+                ls_Security = cmd.ExecuteScalar & ""
             End Using
             If ls_Security <> "" Then
                 If moduleID = 0 AndAlso ls_Security.IndexOf("|") >= 0 Then
