@@ -525,7 +525,7 @@ function gf_SetCL(table, field, status) { var t = gf_El('lblTableName'), f = gf_
 function gf_CLControls(on, v) {
     var ids = ['txtcaption', 'txtMask', 'cmbDataType', 'txtSize', 'cmbUIType', 'cmbCustomList'], defs = ['', '', 'Text', '50', 'TextBox', ''];
     for (var i = 0; i < ids.length; i++) { var c = gf_El(ids[i]); if (!c) continue; c.disabled = !on; if (v[i] || defs[i] || c.tagName == 'INPUT') c.value = v[i] || defs[i]; }
-    var ids2 = ['cmbMask', 'cmdUpdate', 'cmdDelete']; for (var j = 0; j < ids2.length; j++) if (gf_El(ids2[j])) gf_El(ids2[j]).disabled = !on;
+    var enableOnlyIds = ['cmbMask', 'cmdUpdate', 'cmdDelete']; for (var j = 0; j < enableOnlyIds.length; j++) if (gf_El(enableOnlyIds[j])) gf_El(enableOnlyIds[j]).disabled = !on;
 }
 function clearControls(name, el) { gf_SetCL(name, '(Label)', ''); gf_CLControls(false, []); }
 function fillCustomLabels(status, node, tree) { var p = decodeURIComponent(node).split('||'); gf_SetCL(p[0], p[1] || '', '0'); gf_CLControls(true, decodeURIComponent(status).split('||')); }
