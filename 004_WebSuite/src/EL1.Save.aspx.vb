@@ -565,10 +565,8 @@ Partial Public Class EL1
         Try
             If l_TempCostString <> "-1" Or pIsExisting = True Then
                 'tax 1 
-                'WI575 START 12/12/2010
                 If Session("ShowTax1FieldforEE") = True Then
 
-                    'WI575 END 12/12/2010
 
                     ' there is a tax 1 field
 
@@ -648,9 +646,7 @@ Partial Public Class EL1
         'tax2
         Try
             If l_TempCostString <> "-1" Or pIsExisting = True Then
-                'WI575 START 12/12/2010
                 If Session("ShowTax2FieldforEE") = True Then
-                    'WI575 END 12/12/2010
                     ' there is a tax 2 field
 
                     If txtELTax2.Text.Trim <> "" Then
@@ -719,9 +715,7 @@ Partial Public Class EL1
         'tax3
         Try
             If l_TempCostString <> "-1" Or pIsExisting = True Then
-                'WI575 START 12/12/2010
                 If Session("ShowTax3FieldforEE") = True Then
-                    'WI575 END 12/12/2010
 
                     ' there is a tax 3 field
 
@@ -795,7 +789,6 @@ Partial Public Class EL1
             l_sTaxFlag = "-1"
         End If
 
-        'WI575 END 12/12/2010
 
         'get the mark up price
 

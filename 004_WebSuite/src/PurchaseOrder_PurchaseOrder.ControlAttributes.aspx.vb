@@ -20,7 +20,6 @@ Partial Public Class PurchaseOrder_PurchaseOrder
                     "PurchaseOrderDetail.POID) INNER JOIN PurchaseOrderReceived " & _
                     "ON PurchaseOrderDetail.PODetailID = PurchaseOrderReceived.PODetailID where " & _
                     "PurchaseOrder.PONumber=? ;"
-            'Task ID: SIW594
             Dim lCmdCount As OleDbCommand = New OleDbCommand(lsSql, Session("cnGlobal"))
             ' OleDb binds parameters by position, so the name "@PONumber" is not matched; the
             ' value fills the single ? placeholder. The link text decides which box holds the PO

@@ -142,7 +142,7 @@ Partial Public Class TimeExpense_SimpleTE
         End If
 
         '-- Double check for zero hours being entered
-        '--not disabling but validating during save Zero Hr. TE FB 5179
+        '--not disabling but validating during save Zero Hr. TE
         If lb_AllowZeroHoursEntry = False And CDbl(pHours) = 0 Then
             rtnMessage = " Zero hour Time Entry is not allowed."
             Return False

@@ -404,7 +404,6 @@ Partial Public Class WebiTimer
                 End If
             End If
         End If
-        'CHANGE 44
         ' The 2 new B.Q. Front-End switches will be honored at this point in the Time Entry process.
         If Not CBool(gf_GetSettings(Session("cnGlobal"), "FRMTIMECARDMEMO_MEMOONJOURNAL", "0", False, "")) Then
             lo_TimeEntry.ShowMemoOnJournal = False
@@ -416,7 +415,6 @@ Partial Public Class WebiTimer
         Else
             lo_TimeEntry.ShowMemoOnInvoice = True
         End If
-        ' end of CHANGE 44
         If chkFlag1.Checked = True Then
             lo_TimeEntry.Flag1 = True
         Else
@@ -432,7 +430,6 @@ Partial Public Class WebiTimer
         Else
             lo_TimeEntry.Flag3 = False
         End If
-        'CHANGE 51
         If Not lo_TimeEntry.ActivityTable Is Nothing Then
             If lo_TimeEntry.ActivityTable.Rows.Count > 0 Then
                 lo_TimeEntry.TEIncomeAccountID = lo_TimeEntry.ActivityTable.Rows(0).Item("IncomeAccountID") & ""
@@ -442,7 +439,6 @@ Partial Public Class WebiTimer
                 lo_TimeEntry.Other3 = lo_TimeEntry.ActivityTable.Rows(0).Item("Other3") & ""
             End If
         End If
-        'END OF CHANGE 51
         lo_TimeEntry.TEClassification = gf_CheckSFSClassification(txtempProj.Text.Trim, txtActivity.Text.Trim, txtempproj2.Text.Trim)
         lo_TimeEntry.TEClassification = gf_GetClassification(lo_TimeEntry.TEClassification, txtempProj.Text.Trim, txtempproj2.Text.Trim)
         pint_TEapproved = lo_TimeEntry.InsertTimeEntry()

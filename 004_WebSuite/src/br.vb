@@ -652,7 +652,7 @@ Partial Public Class br
                                 fs_Exp(intVCount) = "0"
                             End If
 
-                            'REV032: Total Expense = Marked up Expense (above) + Expense Tax Amount (below)---------
+                            'Total Expense = Marked up Expense (above) + Expense Tax Amount (below)---------
                             If Not IsDBNull(drBill2(0)!ExpAmt) Then
                                 fs_ExpAmt(intVCount) = CStr(drBill2(0)!ExpAmt)
                             Else
@@ -676,7 +676,6 @@ Partial Public Class br
 
                     '<-------------------Vendor Service Amount--------------->
                     If dsNew2.Tables!VTE.Rows.Count > 0 Then
-                        'REV024------------------
                         '---I did strange things with the join so that I could use a "where all columns are null or zero condition"
                         drBill2 = dsNew2.Tables!VTE.Select("ProjectID = '" & strProjId.Replace("'", "''") & "'")
                         If drBill2.Length > 0 Then
@@ -951,7 +950,6 @@ Partial Public Class br
                         fs_ExpTaxAmtBilledToDate(intVCount) = "0"
                     End If
 
-                    'REV31.
                     If Not IsDBNull(.Rows(j2)!RetainagePayAmtToDate) Then
                         fs_RetainagePayAmtToDate(intVCount) = CStr(CDec(.Rows(j2)!RetainagePayAmtToDate))
                     Else
@@ -1071,7 +1069,7 @@ Partial Public Class br
                     End If
                 End With
 
-                '---------GET INDICATION IF EXPENSES ARE NORMALLY PART OF CONTRACT - 11/11/2005 REV05
+                '---------GET INDICATION IF EXPENSES ARE NORMALLY PART OF CONTRACT - 11/11/2005
                 strCommand2 = "SELECT ExpPartofContract FROM Project " & " WHERE ProjectID = '" & fs_ProjID(intVCount) & "'"
                 If gf_ExecuteQueryScalar(strCommand2, CType(Session("cnGlobal"), OleDbConnection)) = -1 Then
                     fs_ExpensesPartOfContract(intVCount) = 1
@@ -1305,7 +1303,7 @@ Partial Public Class br
                     PrintAmtPercent(intVCount)
                 End If
 
-                Dim strDBRAtothisPoint As String      'REV10
+                Dim strDBRAtothisPoint As String
                 strDBRAtothisPoint = fs_AmtNextDue(intVCount)
                 'Check if the Amount Next Due is less than minimum bill amount (gsMinimumBillAmount), if so do not bill invoice Except If Schedule Indicates Bill All at once
 

@@ -19,9 +19,8 @@ Partial Class frmComp
         objCustomUICompany.CustomModuleID = "Company"
         objCustomUICompany.IsPagePostBack = Page.IsPostBack
     End Sub
-    'SO 29416
-    'SO 30169-The Actions column in the New Company form should not be shown for all other versions, hide Actions Module
-    'SO 31898 Custom labels can contain apostrophe
+    'The Actions column in the New Company form should not be shown for all other versions, hide Actions Module
+    'Custom labels can contain apostrophe
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FormCompany.Load
 
         If (Session("ID") <> Session.SessionID) Then
@@ -367,7 +366,7 @@ Partial Class frmComp
             lblState.Text = Session("gs_Company_CusLabels_9") & ":"
         End If
 
-        'SO 30232-Replacing user-specific labels for MET and MST Taxes
+        'Replacing user-specific labels for MET and MST Taxes
 
         If (Trim(Session("gs_Company_CusLabels_12") & "") <> "") Then
             Label2.Text = Session("gs_Company_CusLabels_12") & ":"

@@ -180,7 +180,6 @@ Partial Class Employee_EmployeeView
             chkAutoApproveEL.Checked = CBool(gf_GetSettings(CType(Session("cnGlobal"), OleDbConnection), _
                                                         "FRMEMP_AUTO_APPROVE_EL_EMP", "0", False, ""))
 
-            '2020.09.16 OTID3089
             txtEmployeeDefaultGroup.Text = "ALL"
 
         End If ' reset
@@ -687,7 +686,6 @@ Partial Class Employee_EmployeeView
                             ' A null login keeps the reset's blank text.
                             txtLogin.Text = mReader("LoginID") & ""
                         End If
-                        '2020.09.16 OTID3089
                         If Not IsDBNull(mReader("DefaultGroupID")) Then
                             ' A null group keeps the text already there, which is "ALL" after a
                             ' reset.

@@ -61,7 +61,7 @@ Partial Class ProjectCenter_frmProjectCenterListView
             For li_Param As Integer = 1 To li_UserIDParams
                 lscommand.Parameters.AddWithValue("@EmployeeID" & li_Param, Session("gs_UserID").ToString())
             Next
-            'PI4175 - Setting the default count as 1 when the result of count(*) is null or nothing, 
+            'Setting the default count as 1 when the result of count(*) is null or nothing, 
             'doesn't return zero for performance reason
             If Not IsDBNull(lscommand.ExecuteScalar) Then
                 li_Count = lscommand.ExecuteScalar

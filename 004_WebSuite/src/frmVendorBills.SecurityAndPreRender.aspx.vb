@@ -207,11 +207,9 @@ Partial Public Class frmVendorBills
         End If
         txtVendorID.Attributes.Add("onfocus", "if(document.getElementById('HiddenField1').value==1){document.getElementById('HiddenField1').value=0;__doPostBack('txtVendorID','');}")
 
-        'MITS 8770 : 7/23/10 : Start
         txtBillNo.Attributes.Add("onkeypress", "javascript:return AlphaNumericOnly(event)")
         imgBillNo.Attributes.Add("onmouseover", "javascript:btn_onmouseover(this,'../images/Buttons/ListGlow.gif')")
         imgBillNo.Attributes.Add("onmouseout", "javascript:btn_onmouseout(this,'../images/Buttons/List.gif')")
-        'MITS 8770 : 7/23/10 : End
 
 
 

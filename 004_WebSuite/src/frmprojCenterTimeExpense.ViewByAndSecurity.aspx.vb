@@ -197,7 +197,7 @@ Partial Public Class ProjectCenter_frmprojCenterTimeExpense
         Session("gi_TEAllowBilledEditPC") = True
         Session("giTEAllowMemoPC") = True
         Session("gi_TEShowBill_CostRatesPC") = True
-        Me.ViewState("gi_TEHideCostRates") = False 'New MD 96
+        Me.ViewState("gi_TEHideCostRates") = False 'New
         Session("gi_TEAllowPostedEditPC") = True
         Session("gi_TEAllowDescriptionEditPC") = True
         Session("gi_TEAllow_RUD_EmpMNGR") = True

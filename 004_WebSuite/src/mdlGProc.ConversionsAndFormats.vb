@@ -392,7 +392,6 @@ Partial Public Module mdlGProc
             'If yes then exit the loop
             If lngStringCnt = pStrInformat.Length Then
 
-                'Modified For Bug-ID 37907 On 25/Aug/2011
                 If pStrFormattedPhoneNo.IndexOf("(") > -1 And pStrFormattedPhoneNo.IndexOf(")") = -1 Then
                     pStrFormattedPhoneNo += ")"
                 End If
@@ -434,7 +433,6 @@ Partial Public Module mdlGProc
 
     Public Function gf_SetMaskAttributes(ByVal Cntrl As TextBox, ByVal MskFormate As String) As Boolean
         Dim MaskType As String = ""
-        'Bug-ID 55036 Start
         If MskFormate = "" Or IsNothing(MskFormate) = True Then
         Else
 
@@ -460,7 +458,6 @@ Partial Public Module mdlGProc
                     Cntrl.Attributes.Add("onkeypress", "javascript:return AlphaNumericPhoneOnly(event);")
             End Select
             Cntrl.Attributes.Add("onblur", "javascript:return dFilter (event, this, '" & MskFormate & "','" & MaskType & "');")
-            'Bug-ID 55036 End
             Cntrl.MaxLength = MskFormate.Trim.ToString.Length
             Return True
         End If
@@ -551,7 +548,7 @@ Partial Public Module mdlGProc
         sb.AppendFormat("var jsg_decPlacesRates = '{0}';" & vbCrLf, gs_DecimalPlacesForRates)
         sb.AppendFormat("var jsg_decPlacesUnits = '{0}';" & vbCrLf, gs_DecimalPlacesForUnits)
         sb.AppendFormat("var jsg_decPlacesAmount = '{0}';" & vbCrLf, gs_DecimalPlacesForAmounts)
-        sb.AppendFormat("var gi_fromYear = '{0}';" & vbCrLf, "1970") 'Calendar Micro-Suite Bug-ID 42396
+        sb.AppendFormat("var gi_fromYear = '{0}';" & vbCrLf, "1970") 'Calendar Micro-Suite
         sb.AppendFormat("var gs_CurrentCultureName = '{0}';" & vbCrLf, HttpContext.Current.Session("cultureSetting"))
         sb.Append("</script>" & vbCrLf)
         ' The block is keyed by the page type and this name, so a second call on the same page

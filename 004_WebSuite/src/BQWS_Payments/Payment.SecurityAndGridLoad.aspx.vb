@@ -133,7 +133,7 @@ Namespace BQWS_Payments
                 Response.End()
             End If
 
-            'BQ2012-1818 - disable save button to prevent edit when there is no item on grid selected 
+            'disable save button to prevent edit when there is no item on grid selected 
             If gridPreviousPayments.SelectedIndex >= 0 Then     ' there is something in the grid, enable save button 
                 ' Applies only when a previous payment is selected. The DeleteAndReenter settings
                 ' made here are overwritten by the index 2 block below.
@@ -160,7 +160,7 @@ Namespace BQWS_Payments
             End If
 
             ' Runs after the index 1 block, so index 2 has the final say over DeleteAndReenter.
-            If gridPreviousPayments.SelectedIndex >= 0 Then   'BQ2012-1818 
+            If gridPreviousPayments.SelectedIndex >= 0 Then
                 If lsSecurity.Substring(2, 1) = "1" Then
                     cmdDeleteAndReenter.Enabled = True
                     lnkDeleteAndReenter.Enabled = True
@@ -172,7 +172,7 @@ Namespace BQWS_Payments
 
             ' With no payment selected, index 3 controls entering a new amount. Without that
             ' permission, an edit in progress keeps its current control state.
-            If gridPreviousPayments.SelectedIndex = -1 Then 'BQ2012-1818 
+            If gridPreviousPayments.SelectedIndex = -1 Then
                 If lsSecurity.Substring(3, 1) = "1" Then
                     txtAmount.Enabled = True
                     btnSave.Enabled = True
@@ -266,23 +266,23 @@ Namespace BQWS_Payments
             ' back on.
             ddPayMethod.Attributes.Add("onchange", "javascript:UseRetainer();if(document.getElementById('ddPayMethod').value=='Debit' || document.getElementById('ddPayMethod').value=='NSF')document.getElementById('chkAutoApply').disabled=true; else document.getElementById('chkAutoApply').disabled=false;AllowPaymentDisbursement();")
 
-            lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/payment.htm','false')") 'BQ2011-512
+            lnkHelp.Attributes.Add("href", "javascript:DisplayHelp('/payment.htm','false')")
 
-            txtProjectID.Attributes.Add("onkeyup", "javascript:GetItemsPayment(this,'ddViewBy',event)") ' BQ2011-329 Added parameter
+            txtProjectID.Attributes.Add("onkeyup", "javascript:GetItemsPayment(this,'ddViewBy',event)") ' Added parameter
 
             ' Keeps the browser's own suggestions from appearing over the list that
             ' GetItemsPayment builds as the user types.
             txtProjectID.Attributes.Add("autocomplete", "off")
 
-            txtProjectID.Attributes.Add("onblur", "javascript:onclicklist2()") 'BQ2011-512
+            txtProjectID.Attributes.Add("onblur", "javascript:onclicklist2()")
 
 
-            txtInv_ClientID.Attributes.Add("onkeyup", "javascript:GetItemsPayment(this,'ddViewBy',event);") ' BQ2011-329 Added parameter
+            txtInv_ClientID.Attributes.Add("onkeyup", "javascript:GetItemsPayment(this,'ddViewBy',event);") ' Added parameter
 
 
-            txtInv_ClientID.Attributes.Add("autocomplete", "off") 'BQ2011-1
+            txtInv_ClientID.Attributes.Add("autocomplete", "off")
 
-            txtInv_ClientID.Attributes.Add("onblur", "javascript:onclicklist2()") 'BQ2011-512
+            txtInv_ClientID.Attributes.Add("onblur", "javascript:onclicklist2()")
 
         End Sub
 
@@ -313,10 +313,10 @@ Namespace BQWS_Payments
                     If txtProjectID.Text <> String.Empty Then
                         Obj_BL_Payment.ProjectID = txtProjectID.Text.Trim
                     End If
-                ElseIf ViewBy = BQENUMS.BQWS_ViewBY.ReferenceNum Then 'BQ2013-42
-                    Obj_BL_Payment.ReferenceMethod = Me.ViewState("lsReferenceField") 'BQ2013-42
+                ElseIf ViewBy = BQENUMS.BQWS_ViewBY.ReferenceNum Then
+                    Obj_BL_Payment.ReferenceMethod = Me.ViewState("lsReferenceField")
                     If txtInv_ClientID.Text <> String.Empty Then
-                        Obj_BL_Payment.ReferenceNum = txtInv_ClientID.Text.Trim() 'BQ2013-42
+                        Obj_BL_Payment.ReferenceNum = txtInv_ClientID.Text.Trim()
                     End If
                 End If
 
@@ -326,7 +326,7 @@ Namespace BQWS_Payments
                 ' size is set first and then copied to the business object.
                 grdApplyPayments.PageSize = CInt(ddRows.SelectedValue)
                 Obj_BL_Payment.PageSize = grdApplyPayments.PageSize
-                Obj_BL_Payment.MaximumRecords = Session("MaximumRecords") 'BQ400, added limit of records.
+                Obj_BL_Payment.MaximumRecords = Session("MaximumRecords") 'added limit of records.
 
                 'BQ920 Skip security according to number of paid users setting
                 Obj_BL_Payment.EmployeeID = Session("gs_UserID").ToUpper()
@@ -340,7 +340,7 @@ Namespace BQWS_Payments
                     If txtProjectID.Text <> String.Empty Then
                         Obj_BL_Payment.ProjectID = txtProjectID.Text.Trim
                     End If
-                ElseIf ViewBy = BQENUMS.BQWS_ViewBY.Invoice Or ViewBy = BQENUMS.BQWS_ViewBY.ReferenceNum Then 'BQ2013-42 added or referencenum
+                ElseIf ViewBy = BQENUMS.BQWS_ViewBY.Invoice Or ViewBy = BQENUMS.BQWS_ViewBY.ReferenceNum Then 'added or referencenum
                     If ViewBy = BQENUMS.BQWS_ViewBY.ReferenceNum Then Obj_BL_Payment.ReferenceMethod = Me.ViewState("lsReferenceField")
                     If txtInv_ClientID.Text <> String.Empty Then
                         If ViewBy = BQENUMS.BQWS_ViewBY.Invoice Then
@@ -415,7 +415,7 @@ Namespace BQWS_Payments
                     If txtProjectID.Text <> String.Empty Then
                         Obj_BL_Payment.ProjectID = txtProjectID.Text.Trim
                     End If
-                ElseIf ViewBy = BQENUMS.BQWS_ViewBY.ReferenceNum Then 'BQ2013-42
+                ElseIf ViewBy = BQENUMS.BQWS_ViewBY.ReferenceNum Then
                     Obj_BL_Payment.ViewBy = BQENUMS.BQWS_ViewBY.ReferenceNum
                     Obj_BL_Payment.ReferenceMethod = Me.ViewState("lsReferenceField")
                     If txtInv_ClientID.Text <> String.Empty Then
@@ -426,13 +426,12 @@ Namespace BQWS_Payments
                 Obj_BL_Payment.ShowVoidPayments = ChkShowVoidPayments.Checked
                 Obj_BL_Payment.CurrentPage = gridPreviousPayments.CurrentPageIndex
                 Obj_BL_Payment.PageSize = gridPreviousPayments.PageSize
-                Obj_BL_Payment.MaximumRecords = Session("MaximumRecords") 'BQ400, added limit of records.
+                Obj_BL_Payment.MaximumRecords = Session("MaximumRecords") 'added limit of records.
                 ldtPayments = Obj_BL_Payment.RetrievePreviousPayment()
                 gridPreviousPayments.DataSource = Nothing
                 gridPreviousPayments.DataSource = ldtPayments
                 gridPreviousPayments.DataBind()
 
-                'BQ2013-42
                 txtProjectRetainerAvailable.Text = FormatCurrency(Obj_BL_Payment.ProjectRetainerAvailable, Session("DecimalPlacesForAmounts"))
                 txtClientRetainerAvailable.Text = FormatCurrency(Obj_BL_Payment.ClientRetainerAvailable, Session("DecimalPlacesForAmounts"))
                 txtBalance.Text = FormatCurrency(Obj_BL_Payment.NetBalance, Session("DecimalPlacesForAmounts"))

@@ -123,7 +123,7 @@ Partial Public Class Payment
             ' exact text "RF Creditor Reference" maps to RFNumber. Any other setting value is
             ' passed on unchanged as the field name.
             If lsReferenceField.Trim = "" Or lsReferenceField.Trim.ToUpper = "137 METHOD" Then
-                'A1739-default is BRAZIL 137
+                'default is BRAZIL 137
                 lsReferenceField = "ReferenceNum"
             ElseIf lsReferenceField.Trim = "RF Creditor Reference" Then
                 lsReferenceField = "RFNumber"
