@@ -121,6 +121,15 @@ Public Class SettingsAndHandlersTests
         Assert.Contains("updateWin('" & root & "/files',", System.Net.WebUtility.HtmlDecode(b.Html))
     End Sub
 
+    ' The settings screen's server-folder picker lists no server folder to a browser that has not signed in.
+    <Fact>
+    Public Sub FolderBrowserListsNoServerFolderBeforeSignIn()
+        host.EnsureDataFile()
+        Dim b As New Browser()
+        b.Get("folderlist.aspx?frm=GlobalSettings&txtBox=txtLogPath&RootFolder=" & IO.Path.Combine(WebSuiteHost.Root, "run", WebSuiteHost.Port.ToString()) & "&FileType=mdb&SelMode=Folder&IsAbsolutePath=True")
+        Assert.DoesNotContain(">files<", b.Html)
+    End Sub
+
     ' The report template picker (root given relative to the site) lists what a folder two levels down holds.
     <Fact>
     Public Sub TemplatePickerListsANestedFoldersFiles()

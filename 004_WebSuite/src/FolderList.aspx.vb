@@ -11,7 +11,7 @@ Public Class FolderList
         Session("pSelFolder") = Request("SelFolder") & ""
         If Request("IsAbsolutePath") <> "" Then
             Try
-                Session("pIsAbsolutePath") = CBool(Request("IsAbsolutePath"))
+                Session("pIsAbsolutePath") = CBool(Request("IsAbsolutePath")) AndAlso Session("MainSecurity_SYS_SETTINGS") = True ' server folders only for those who may open the settings screen
             Catch ex As Exception
                 Session("pIsAbsolutePath") = False
             End Try
