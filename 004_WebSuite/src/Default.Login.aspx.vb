@@ -134,7 +134,12 @@ Public Class wbFrmLogin
                     HttpContext.Current.Session.Item("gs_InitialCatalog") = Request.QueryString("DBID").ToString
                     HttpContext.Current.Session.Item("gs_saUID") = "BillQuickSQL"
                     HttpContext.Current.Session.Item("gs_saPWD") = "<password>"
-                    HttpContext.Current.Session.Item("gs_ConnectString") = "Provider=SQLOLEDB;Data Source=" & HttpContext.Current.Session.Item("gs_ServerName") & ";Initial Catalog=" & HttpContext.Current.Session.Item("gs_InitialCatalog") & ";User ID=" & HttpContext.Current.Session.Item("gs_saUID") & ";Password=" & HttpContext.Current.Session.Item("gs_saPWD")
+                    Dim lcsb_Connect As New OleDbConnectionStringBuilder("Provider=SQLOLEDB")
+                    lcsb_Connect("Data Source") = HttpContext.Current.Session.Item("gs_ServerName")
+                    lcsb_Connect("Initial Catalog") = HttpContext.Current.Session.Item("gs_InitialCatalog")
+                    lcsb_Connect("User ID") = HttpContext.Current.Session.Item("gs_saUID")
+                    lcsb_Connect("Password") = HttpContext.Current.Session.Item("gs_saPWD")
+                    HttpContext.Current.Session.Item("gs_ConnectString") = lcsb_Connect.ConnectionString
                     'Create the connection and keep it in the session
 
                     If Not HttpContext.Current.Session.Item("cnGlobal") Is Nothing Then

@@ -106,11 +106,12 @@ Partial Public Module mdlGProc
                 HttpContext.Current.Session("gs_saUID") = "BillQuickSQL"
                 HttpContext.Current.Session("gs_saPWD") = "YOUR_DB_PASSWORD"
 
-                HttpContext.Current.Session("gs_ConnectString") = "Provider=SQLOLEDB;" & _
-                    "Data Source=" & HttpContext.Current.Session("gs_ServerName") & _
-                    ";Initial Catalog=" & HttpContext.Current.Session("gs_InitialCatalog") & _
-                    ";User ID=" & HttpContext.Current.Session("gs_saUID") & _
-                    ";Password=" & HttpContext.Current.Session("gs_saPWD")
+                Dim objConnectBuilder As New OleDb.OleDbConnectionStringBuilder("Provider=SQLOLEDB")
+                objConnectBuilder("Data Source") = HttpContext.Current.Session("gs_ServerName")
+                objConnectBuilder("Initial Catalog") = HttpContext.Current.Session("gs_InitialCatalog")
+                objConnectBuilder("User ID") = HttpContext.Current.Session("gs_saUID")
+                objConnectBuilder("Password") = HttpContext.Current.Session("gs_saPWD")
+                HttpContext.Current.Session("gs_ConnectString") = objConnectBuilder.ConnectionString
                 ' A cached connection is reused only when its connection string matches this one
                 ' exactly. If it differs, a new connection is opened and stored in its place.
                 If HttpContext.Current.Session("cnGlobal") IsNot Nothing Then
