@@ -10,8 +10,8 @@ Imports System.Data
 Partial Public Class ManualInvoice
 	Inherits System.Web.UI.Page
 
-    Private Shared fi_RowNum As Integer
-    Private Shared fi_LastRowNum As Integer
+    Private fi_RowNum As Integer
+    Private fi_LastRowNum As Integer
 
 	'------------------------------------------------------------------------------------------------------------------------------------
 	Private Sub fp_CreateInvFromEstimate(ByVal pstrEstimateID As String)
