@@ -34,12 +34,12 @@ Partial Public Class ManualInvoice
     'Variables declared for Criteria transferring from calendar and Timeandexpense pages
     Shared f_dtLastRefreshed As DateTime
     ''' <summary>
-    ''' A Guid field holds Guid.Empty until it is assigned. Being Shared, the last value assigned by
-    ''' any request is what the next request sees.
+    ''' A Guid field holds Guid.Empty until it is assigned, and is reset with every new page
+    ''' instance.
     ''' </summary>
-    Shared fg_TermID As Guid 'Invoice working Term
-    Shared fg_CurID As Guid 'Project working currency ID
-    Shared fg_CurrTransID As Guid 'Transaction currency ID
+    Dim fg_TermID As Guid 'Invoice working Term
+    Dim fg_CurID As Guid 'Project working currency ID
+    Dim fg_CurrTransID As Guid 'Transaction currency ID
 
 
     'Variables declared for Criteria transferring from timeandEl pages
@@ -55,8 +55,8 @@ Partial Public Class ManualInvoice
             Session("ManInv_CurrBSProcessed") = value
         End Set
     End Property
-    Shared fb_IsInvByEstimate As Boolean
-    Shared fb_IsInvByBudget As Boolean
+    Dim fb_IsInvByEstimate As Boolean
+    Dim fb_IsInvByBudget As Boolean
 
 
     Private Property fb_ELDetailsClicked() As Boolean
