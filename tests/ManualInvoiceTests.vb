@@ -136,6 +136,28 @@ Public Class ManualInvoiceTests
         End Try
     End Sub
 
+    ' Filled with more entries than a grid page holds, the line on page two shows its own income account.
+    <Fact>
+    Public Sub ManualInvoiceLineOnPageTwoShowsItsOwnIncomeAccount()
+        SeedProject("ZMIG23")
+        host.Sql("INSERT INTO AccountList (AccountID, AccountTypeID, AccountName, IsInActive) SELECT 'ZG23-INC', AccountTypeID, 'Pier income', 0 FROM AccountTypeList WHERE AccountTypeName = 'Income' ON CONFLICT DO NOTHING;
+            INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, ApprovalStatus, TEPosted, TEXtraWork, TEDescription, IncomeAccountID)
+              SELECT gen_random_uuid(), 'SUPERVISOR', 'ZMIG23', 'GEN:ADMIN', current_date - 1, 1, 1, 100, 50, 1, 0, 0, 0, -1, 1, -1, 0, 'Quay soundings ' || n, NULL FROM generate_series(1, 15) n
+              UNION ALL SELECT gen_random_uuid(), 'SUPERVISOR', 'ZMIG23', 'GEN:ADMIN', current_date, 1, 1, 100, 50, 1, 0, 0, 0, -1, 1, -1, 0, 'Last soundings', 'ZG23-INC';")
+        Try
+            Dim b = host.SignIn()
+            Dim from = Date.Today.AddDays(-1)
+            b.Get("Billing/ManualInvoice.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMIG23")
+            b.Post(Nothing, "__EVENTTARGET", "lnkRefreshTE", "ddTEDayFrom", from.Day.ToString, "ddTEMonthFrom", from.Month.ToString, "ddTEYearFrom", from.Year.ToString)
+            b.Post(Nothing, "__EVENTTARGET", "grdManualInv$ctl18$ctl01")
+            Assert.Contains("value=""Last soundings""", b.Html)
+            Assert.Contains("selected=""selected"" value=""ZG23-INC""", b.Html)
+        Finally
+            RemoveInvoices("ZMIG23")
+        End Try
+    End Sub
+
     ' Grouped by item, an activity billed at rate 0 (a holiday) is a line of 0: the other entries still fill the invoice.
     <Fact>
     Public Sub ManualInvoiceGroupedByItemFillsWithAnActivityAtRateZero()

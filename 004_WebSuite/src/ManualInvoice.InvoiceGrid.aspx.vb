@@ -49,10 +49,10 @@ Partial Public Class ManualInvoice
             ' The blank entry is inserted after DataBind, because DataBind replaces the list
             ' items. Index 0 then means no account.
             CType(e.Item.FindControl("DDIncAccntID"), DropDownList).Items.Insert(0, "")
-            ' The row is looked up by ItemIndex in the session table. A DBNull account selects the
-            ' blank entry.
-            If Not IsDBNull(CType(Session("MInvmyTable"), DataTable).Rows(e.Item.ItemIndex).Item("IncomeAccountID")) Then
-                CType(e.Item.FindControl("DDIncAccntID"), DropDownList).SelectedValue = CType(Session("MInvmyTable"), DataTable).Rows(e.Item.ItemIndex).Item("IncomeAccountID")
+            ' The row is the one bound to this grid item, whatever the page or sort. A DBNull account
+            ' selects the blank entry.
+            If Not IsDBNull(CType(e.Item.DataItem, DataRowView).Row.Item("IncomeAccountID")) Then
+                CType(e.Item.FindControl("DDIncAccntID"), DropDownList).SelectedValue = CType(e.Item.DataItem, DataRowView).Row.Item("IncomeAccountID")
             Else
                 CType(e.Item.FindControl("DDIncAccntID"), DropDownList).SelectedIndex = 0
             End If
@@ -64,8 +64,8 @@ Partial Public Class ManualInvoice
             CType(e.Item.FindControl("ddExpAccntID"), DropDownList).DataBind()
             CType(e.Item.FindControl("ddExpAccntID"), DropDownList).Items.Insert(0, "")
 
-            If Not IsDBNull(CType(Session("MInvmyTable"), DataTable).Rows(e.Item.ItemIndex).Item("ExpenseAccountID")) Then
-                CType(e.Item.FindControl("ddExpAccntID"), DropDownList).SelectedValue = CType(Session("MInvmyTable"), DataTable).Rows(e.Item.ItemIndex).Item("ExpenseAccountID")
+            If Not IsDBNull(CType(e.Item.DataItem, DataRowView).Row.Item("ExpenseAccountID")) Then
+                CType(e.Item.FindControl("ddExpAccntID"), DropDownList).SelectedValue = CType(e.Item.DataItem, DataRowView).Row.Item("ExpenseAccountID")
             Else
                 CType(e.Item.FindControl("ddExpAccntID"), DropDownList).SelectedIndex = 0
             End If
