@@ -136,6 +136,27 @@ Public Class ManualInvoiceTests
         End Try
     End Sub
 
+    ' Two users at the manual invoice: a line one of them has added is on the invoice that user prints after the other opens it.
+    <Fact>
+    Public Sub ManualInvoiceLineStaysWhenAnotherUserOpensTheManualInvoice()
+        SeedProject("ZMIG24A")
+        SeedProject("ZMIG24B")
+        Dim a = host.SignIn()
+        Dim b = host.SignIn()
+        a.Get("Billing/ManualInvoice.aspx")
+        a.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMIG24A")
+        a.Post(Nothing, "__EVENTTARGET", "lnkAddItem", "grdManualInv$ctl02$txtNewDescription", "Quay soundings",
+               "grdManualInv$ctl02$txtNewUnits", "3", "grdManualInv$ctl02$txtNewRate", "40", "grdManualInv$ctl02$txtNewAmount", "120")
+        b.Get("Billing/ManualInvoice.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMIG24B")
+        a.Post(Nothing, "__EVENTTARGET", "lnkPrint")
+        Try
+            Assert.Equal("Quay soundings", host.Sql("SELECT string_agg(d.ManInvDetailDesc, '|') FROM ManInvDetail d JOIN TransactionTable t ON t.TransactionID = d.TransactionID WHERE t.ProjectID = 'ZMIG24A'"))
+        Finally
+            RemoveInvoices("ZMIG24A")
+        End Try
+    End Sub
+
     ' Filled with more entries than a grid page holds, the line on page two shows its own income account.
     <Fact>
     Public Sub ManualInvoiceLineOnPageTwoShowsItsOwnIncomeAccount()

@@ -2,31 +2,121 @@ Partial Public Class ManualInvoice
     Inherits System.Web.UI.Page
 
     ''' <summary>
-    ''' Shared fields have one copy per application domain, so every request and every user reads
-    ''' and writes these same lists.
+    ''' Kept in the session, so each user's requests read and write their own lists and values.
     ''' </summary>
-    Shared fs_MIDescription As New ArrayList
-    Shared fs_MIAmt As New ArrayList
-    Shared fs_MITotalAmt As New ArrayList
-    Shared fd_MITax As New ArrayList
-    Shared fs_PercentComplete As New ArrayList
-    Shared fd_MITaxAmt As New ArrayList
-    Shared fd_MITot As New ArrayList
-    Shared fd_MIPercentCompleteToTal As New ArrayList
+    Private ReadOnly Property fs_MIDescription() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_MIDescription")
+        End Get
+    End Property
+    Private ReadOnly Property fs_MIAmt() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_MIAmt")
+        End Get
+    End Property
+    Private ReadOnly Property fs_MITotalAmt() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_MITotalAmt")
+        End Get
+    End Property
+    Private ReadOnly Property fd_MITax() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_MITax")
+        End Get
+    End Property
+    Private ReadOnly Property fs_PercentComplete() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_PercentComplete")
+        End Get
+    End Property
+    Private ReadOnly Property fd_MITaxAmt() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_MITaxAmt")
+        End Get
+    End Property
+    Private ReadOnly Property fd_MITot() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_MITot")
+        End Get
+    End Property
+    Private ReadOnly Property fd_MIPercentCompleteToTal() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_MIPercentCompleteToTal")
+        End Get
+    End Property
 
-    Shared fs_ItemID As New ArrayList
-    Shared fs_ItemType As New ArrayList
-    Shared fd_Units As New ArrayList
-    Shared fd_Rate As New ArrayList
-    Shared f_AL_IncomeAccountID As New ArrayList
-    Shared f_AL_ExpenseAccountID As New ArrayList
+    Private ReadOnly Property fs_ItemID() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_ItemID")
+        End Get
+    End Property
+    Private ReadOnly Property fs_ItemType() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_ItemType")
+        End Get
+    End Property
+    Private ReadOnly Property fd_Units() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_Units")
+        End Get
+    End Property
+    Private ReadOnly Property fd_Rate() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_Rate")
+        End Get
+    End Property
+    Private ReadOnly Property f_AL_IncomeAccountID() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_AL_IncomeAccountID")
+        End Get
+    End Property
+    Private ReadOnly Property f_AL_ExpenseAccountID() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_AL_ExpenseAccountID")
+        End Get
+    End Property
 
-    Shared fb_ExpFlag As New ArrayList
-    Shared fb_Memo As New ArrayList
+    Private ReadOnly Property fb_ExpFlag() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_ExpFlag")
+        End Get
+    End Property
+    Private ReadOnly Property fb_Memo() As ArrayList
+        Get
+            Return fp_SessionList("ManInv_Memo")
+        End Get
+    End Property
 
-    Shared fi_CurrentPRA As Double = 0
-    Shared fi_CurrentCRA As Double = 0
-    Shared fb_IsTEELEdited As Boolean = False
+    Private Property fi_CurrentPRA() As Double
+        Get
+            Return CDbl(Session("ManInv_CurrentPRA"))
+        End Get
+        Set(ByVal value As Double)
+            Session("ManInv_CurrentPRA") = value
+        End Set
+    End Property
+    Private Property fi_CurrentCRA() As Double
+        Get
+            Return CDbl(Session("ManInv_CurrentCRA"))
+        End Get
+        Set(ByVal value As Double)
+            Session("ManInv_CurrentCRA") = value
+        End Set
+    End Property
+    Private Property fb_IsTEELEdited() As Boolean
+        Get
+            Return CBool(Session("ManInv_IsTEELEdited"))
+        End Get
+        Set(ByVal value As Boolean)
+            Session("ManInv_IsTEELEdited") = value
+        End Set
+    End Property
+
+    ''' <summary>The session's own list under this key; an empty one is stored the first time.</summary>
+    Private Function fp_SessionList(ByVal as_Key As String) As ArrayList
+        If Session(as_Key) Is Nothing Then Session(as_Key) = New ArrayList
+        Return Session(as_Key)
+    End Function
 
 
 #Region "   Procedures   "

@@ -13,7 +13,7 @@ Partial Public Class ManualInvoice
 
     ''' <summary>
     ''' Builds the invoice grid from one budget: activity rows, then expense rows, then a "Less
-    ''' Amount Billed" row. Grid row ArrayNum is the index into the Shared lists, so the lists and
+    ''' Amount Billed" row. Grid row ArrayNum is the index into the session lists, so the lists and
     ''' the table must be filled in the same order.
     ''' </summary>
     Private Sub fp_CreateInvFromBudget(ByVal pstrBudgetID As String)

@@ -134,7 +134,7 @@ Partial Public Class ManualInvoice
             drMI2.Item("Taxpercent") = 0
             drMI2.Item("TaxAmt") = 0
             drMI2.Item("TotalAmt") = CDbl(mdblTotalAmount)
-            ' ArrayNum ties the grid row back to its index in the Shared lists.
+            ' ArrayNum ties the grid row back to its index in the session lists.
             drMI2.Item("ArrayNum") = mintCounter
             drMI2.Item("ExpFlag") = 0
             drMI2.Item("ItemUnits") = fd_Units.Item(mintCounter)

@@ -163,7 +163,7 @@ Partial Public Class ManualInvoice
                     drNewRow = f_dtManInv.NewRow()
                     drNewRow("ExpFlag") = False
 
-                    ' ArrayNum ties the row to its position in the Shared lists.
+                    ' ArrayNum ties the row to its position in the session lists.
                     drNewRow("ArrayNum") = NumRows
                     f_dtManInv.Rows.Add(drNewRow)
                     'add an entry to the arraylists also

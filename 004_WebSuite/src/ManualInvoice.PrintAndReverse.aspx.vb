@@ -397,7 +397,7 @@ L0:
             dr.Item("ItemRate") = ldec_AmtWithoutBCA
             dr.Item("ItemUnits") = 1
             dr.Item("TotalAmt") = ldec_AmtWithoutBCA + ldec_TaxAmt
-            ' ArrayNum ties the grid row to its index in the Shared arrays.
+            ' ArrayNum ties the grid row to its index in the session lists.
             dr.Item("ArrayNum") = li_Count
             dr.Item("ManInvItemID") = System.DBNull.Value
             dr.Item("ManInvItemType") = System.DBNull.Value
