@@ -323,4 +323,29 @@ Public Class ClientsAndEmployeesTests
             Assert.Contains("ClientClone.aspx", c.Url)
         End Using
     End Sub
+
+    ' With security on, a user under employee control is listed the contacts of their projects' clients, and not those of another client named in the address or typed in the client box.
+    <Fact>
+    Public Sub ContactsOfAClientOutsideTheUsersEmployeeControlAreNotListed()
+        host.Sql("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('H3CA', 'Own Co', 'Active'), ('H3CB', 'Other Co', 'Active');
+                  INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectStatus) VALUES ('H3PA', 'Own', 'H3CA', 'Active');
+                  INSERT INTO ClientContact (CliConID, ClientID, CliConFName, CliConLName, CliConMain) VALUES ('H3CAC', 'H3CA', 'Ann', 'Own', 0), ('H3CBC', 'H3CB', 'Ben', 'Other', 0);
+                  INSERT INTO EmployeeControl (EmployeeControlID, EmployeeID, ControlType, ControlID) VALUES ('69c00000-0000-0000-0000-000000000001', 'H3EC', 1, 'H3PA')")
+        Dim b = NewEmployee(host.SignIn(), "H3EC")
+        b.Get("UserManagement.aspx")
+        b.Post("ibtnSave", Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>H3EC<").Groups(1).Value & "$ichkWebUsers", "on")
+        b.Get("Employee/Security.aspx")
+        b.Post("btnSave", "chkSecurity", "on")
+        Try
+            Dim clerk = host.SignIn("H3EC", "H3EC")
+            clerk.Get("Client/ClientContact.aspx?cliID=H3CA")
+            Assert.Contains(">H3CAC<", clerk.Html)
+            clerk.Post(Nothing, "__EVENTTARGET", "txtcClientID", "txtcClientID", "H3CB")
+            Assert.DoesNotContain(">H3CBC<", clerk.Html)
+            clerk.Get("Client/ClientContact.aspx?cliID=H3CB")
+            Assert.DoesNotContain(">H3CBC<", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
 End Class

@@ -117,8 +117,28 @@ Partial Public Class Client_ClientContact
         Else
             Session("MainClientID") = ff_GetFirstClientID()
         End If
+        If Not ff_IsClientAllowed(Session("MainClientID") & "") Then
+            Session("MainClientID") = ""
+            txtcClientID.Text = ""
+        End If
         fp_SetGridRecs()
     End Sub
+#End Region
+
+#Region "Client Allowed"
+    'A user under employee control may open only the clients of the projects they control.
+    Private Function ff_IsClientAllowed(ByVal pClientID As String) As Boolean
+        If Not (Session("giClient_SkipEmployeeControl") = False And Session("gb_SecurityOn") = True And Session("gs_UserID").ToUpper() <> "SUPERVISOR") Then Return True
+        Try
+            Using cmdAllowed As New OleDb.OleDbCommand("SELECT COUNT(*) FROM Project INNER JOIN EmployeeControl ON Project.ProjectID = EmployeeControl.ControlID WHERE EmployeeControl.ControlType = 1 AND EmployeeControl.EmployeeID = ? AND Project.ClientID = ?", Session("cnGlobal"))
+                cmdAllowed.Parameters.AddWithValue("@EmployeeID", Session("gs_UserID") & "")
+                cmdAllowed.Parameters.AddWithValue("@ClientID", pClientID)
+                Return cmdAllowed.ExecuteScalar() > 0
+            End Using
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
 #End Region
 
 
@@ -1721,6 +1741,7 @@ Private Sub fp_ProcessSessionVariables(ByVal pDoReset As Boolean, Optional ByVal
 
     Protected Sub txtcClientID_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtcClientID.TextChanged
         If txtcClientID.Text.Trim() <> "" Then
+            If Not ff_IsClientAllowed(txtcClientID.Text) Then txtcClientID.Text = ""
             Session("MainClientID") = txtcClientID.Text
             fp_SetGridRecs()
         Else
