@@ -232,6 +232,32 @@ Public Class ApprovalAndPaymentsTests
         Assert.Equal("4", host.Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
     End Sub
 
+    ' A web user who may request time off only for their own (PTO rights 4 and 5 off), signed in while security is on.
+    Private Sub AsOwnPtoUser(id As String, act As Action(Of Browser))
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('H3PO', 'Other', 'Active', 0) ON CONFLICT DO NOTHING")
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), id)
+        b.Get("UserManagement.aspx")
+        b.Post("ibtnSave", Text.RegularExpressions.Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>" & id & "<").Groups(1).Value & "$ichkWebUsers", "on")
+        host.Sql("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (49, '" & id & "', '1|1|1|1|0|0|') ON CONFLICT (EmployeeID, ModuleID) DO UPDATE SET Settings = EXCLUDED.Settings")
+        b.Get("Employee/Security.aspx")
+        b.Post("btnSave", "chkSecurity", "on")
+        Try
+            act(host.SignIn(id, id))
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PtoRequestForAnotherEmployeeIsRefusedToAUserLimitedToTheirOwn()
+        AsOwnPtoUser("H3PU", Sub(clerk)
+                                 clerk.Get("PTO/PTORequest.aspx")
+                                 clerk.Post("cmdSend", "txtEmpFrom", "H3PO", "txtEmpTo", "SUPERVISOR", "txtTOPHours", "8")
+                                 clerk.Post("cmdSend", "txtEmpFrom", "H3PU", "txtEmpTo", "SUPERVISOR", "txtTOPHours", "8")
+                             End Sub)
+        Assert.Equal("0|1", host.Sql("SELECT COUNT(*) FILTER (WHERE EmployeeID = 'H3PO') || '|' || COUNT(*) FILTER (WHERE EmployeeID = 'H3PU') FROM PTORequests"))
+    End Sub
+
     ' Reject, once confirmed, asks whether to message the employees rejected: yes opens Message Compose with them chosen.
     <Fact>
     Public Sub PtoRejectOpensAMessageToTheRejectedEmployee()

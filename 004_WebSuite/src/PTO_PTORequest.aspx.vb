@@ -265,6 +265,12 @@ Partial Class PTO_PTORequest
                 Exit Sub
             End If
 
+            If Not ff_IsEmployeeAllowed(txtEmpFrom.Text) Then
+                Alert.Show("You do not have rights to request time off for this employee.", "alert")
+                txtEmpFrom.Focus()
+                Exit Sub
+            End If
+
             If txtEmpTo.Text.Trim = String.Empty Then
                 Alert.Show("Please select the concerned approval ID.", "alert")
                 txtEmpTo.Focus()
@@ -561,6 +567,20 @@ Partial Class PTO_PTORequest
             If li_Security(4) = 0 Then Me.ViewState("giPTO_AllowReadUpdateAllEmployeeData") = False
             If li_Security(5) = 0 Then Me.ViewState("giPTO_AllowReadUpdateEmployeeIManage") = False
         End If
+    End Function
+    '' A user without the all-employees right may pick only themselves, or with the employees-I-manage right the employees they manage
+    Private Function ff_IsEmployeeAllowed(ByVal pEmployeeID As String) As Boolean
+        If Me.ViewState("giPTO_AllowReadUpdateAllEmployeeData") = True Or String.Compare(pEmployeeID.Trim, Session("gs_UserID") & "", True) = 0 Then Return True
+        If Me.ViewState("giPTO_AllowReadUpdateEmployeeIManage") = False Then Return False
+        Try
+            Using cmdAllowed As New OleDbCommand("SELECT COUNT(*) FROM Employee WHERE EmployeeID = ? AND EmpManager = ?", Session("cnGlobal"))
+                cmdAllowed.Parameters.AddWithValue("@EmployeeID", pEmployeeID.Trim)
+                cmdAllowed.Parameters.AddWithValue("@EmpManager", Session("gs_UserID") & "")
+                Return cmdAllowed.ExecuteScalar() > 0
+            End Using
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
     Private Sub fp_ImplementSecurities()
         If Me.ViewState("giPTO_AllowRead") = False Then
