@@ -258,6 +258,17 @@ Public Class ApprovalAndPaymentsTests
         Assert.Equal("0|1", host.Sql("SELECT COUNT(*) FILTER (WHERE EmployeeID = 'H3PO') || '|' || COUNT(*) FILTER (WHERE EmployeeID = 'H3PU') FROM PTORequests"))
     End Sub
 
+    <Fact>
+    Public Sub PtoUsageOfAnotherEmployeeIsNotShownToAUserLimitedToTheirOwn()
+        host.Sql("INSERT INTO TimeEntry (TEID, EmployeeID, ActivityID, TEDate, TEHours, ApprovalStatus, TEDescription)
+                  VALUES ('69d00000-0000-0000-0000-000000000001', 'H3PO', COALESCE((SELECT ParamValue FROM BQSTable WHERE ParamName = 'ACTIVITY_VAC'), 'GEN:VAC'), current_date, 6, 2, 'H3 vacation') ON CONFLICT DO NOTHING")
+        AsOwnPtoUser("H3PV", Sub(clerk)
+                                 clerk.Get("PTO/PTORequest.aspx")
+                                 clerk.Post(Nothing, "__EVENTTARGET", "txtEmpFrom", "txtEmpFrom", "H3PO")
+                                 Assert.Contains("value=""0"" name=""txtPTOUVacation""", clerk.Html)
+                             End Sub)
+    End Sub
+
     ' Reject, once confirmed, asks whether to message the employees rejected: yes opens Message Compose with them chosen.
     <Fact>
     Public Sub PtoRejectOpensAMessageToTheRejectedEmployee()

@@ -442,7 +442,7 @@ Partial Class PTO_PTORequest
 
 
         Try
-            If txtEmpFrom.Text.Trim <> "" Then
+            If txtEmpFrom.Text.Trim <> "" AndAlso ff_IsEmployeeAllowed(txtEmpFrom.Text) Then
                 '''''''''''BQStable''ACTIVITY_SICK''  =   'GEN:SICK" 
                 ''''ACTIVITY_COMP    =  'GEN:COMP'
                 ''''ACTIVITY_VAC     =  'GEN:VAC'
