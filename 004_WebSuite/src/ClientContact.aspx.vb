@@ -465,6 +465,7 @@ Partial Public Class Client_ClientContact
             Next i
             If Session("gb_SecurityOn") = True And Session("gs_UserID").ToString().ToUpper() <> "SUPERVISOR" Then
                 lsSecuritySettings = gf_GetSecuritySettings(6, UID, Session("cnGlobal"), True)
+                If lsSecuritySettings = "" Then Throw New ApplicationException("The security settings could not be read.")
                 lsSecuritySettings = lsSecuritySettings.Replace("||", "|1|").Replace("||", "|1|").Replace("||", "|1|")
                 If Left(lsSecuritySettings, 1) = "|" Then
                     lsSecuritySettings = Mid(lsSecuritySettings, 2, lsSecuritySettings.Length - 2)
@@ -508,6 +509,11 @@ Partial Public Class Client_ClientContact
 
             End If
         Catch ex As Exception
+            Session("AllowToUse_ClientCon") = False
+            Session("AllowUpdate_ClientCon") = False
+            Session("AllowDelete_ClientCon") = False
+            Session("AllowAddNew_ClientCon") = False
+            Session("giClient_SkipEmployeeControl") = False
         End Try
     End Sub
 #End Region
