@@ -1,7 +1,7 @@
 Partial Public Module mdlGProc
     Public gs_LastInvNum As String
 
-    Public Const gc_PatchUpdateURL As String = "http://updates.example/UserService/WS2012Updates.txt"
+    Public Const gc_PatchUpdateURL As String = "https://updates.example/UserService/WS2012Updates.txt"
     Public gs_LatestViewFile As String
 
     Friend Function gp_AddCurlyBrackets(ByVal Session As System.Web.SessionState.HttpSessionState,
@@ -566,7 +566,7 @@ Partial Public Module mdlGProc
             End If
 
             If Not NeedExec Then
-                ls_ViewsFileText = gf_GetWebDoc("http://updates.example/UserService/" & ls_FileName, False, "", 0, "", "", "", False)
+                ls_ViewsFileText = gf_GetWebDoc("https://updates.example/UserService/" & ls_FileName, False, "", 0, "", "", "", False)
             End If
 
             If ls_ViewsFileText = "" Then
