@@ -429,6 +429,22 @@ Public Class SettingsAndHandlersTests
         Assert.DoesNotContain(">" & name & "<", b.Html)
     End Sub
 
+    ' A client's only file deleted on Linked Documents, with another client's file on the page, clears the client's attached-files flag.
+    <Fact>
+    Public Sub DeletingAClientsOnlyLinkedFileClearsItsFlag()
+        Dim b = ClientsAndEmployeesTests.NewClient(host.SignIn(), "T69A", "T69 A Inc")
+        ClientsAndEmployeesTests.NewClient(b, "T69B", "T69 B Inc")
+        Dim name = "t69a" & host.DataFile & ".txt"
+        b.Get("FileAttach/UploadFile.aspx?ID=T69A&Type=4")
+        b.PostFile("cmdAttach", "myFile", name, Encoding.ASCII.GetBytes("a"))
+        b.Get("FileAttach/UploadFile.aspx?ID=T69B&Type=4")
+        b.PostFile("cmdAttach", "myFile", "t69b" & host.DataFile & ".txt", Encoding.ASCII.GetBytes("b"))
+        Assert.Equal("-1", host.Sql("SELECT HasLinkedFiles FROM Client WHERE ClientID = 'T69A'"))
+        b.Get("FileAttach/LinkedDocuments.aspx")
+        b.Post(Nothing, "__EVENTTARGET", Find(b, ">" & name & "<[\s\S]*?__doPostBack\((?:'|&#39;)([^'&]+)(?:'|&#39;)[^>]*>Delete<"))
+        Assert.Equal("0", host.Sql("SELECT HasLinkedFiles FROM Client WHERE ClientID = 'T69A'"))
+    End Sub
+
     <Fact>
     Public Sub FindListsMatchingEmployees()
         Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T32E")

@@ -75,7 +75,10 @@ Partial Class FileAttach_LinkedDocuments
 
             llCount = gf_ExecuteQuery(Session("CnGlobal"), lsSQL)
 
-            If gridLinkedDocuments.Items.Count = 1 And llCount = "1" Then
+            Dim loCmd As New OleDbCommand("SELECT count(*) FROM LinkedFiles WHERE LinkedRecordID = ? AND EntryType = ?;", Session("CnGlobal"))
+            loCmd.Parameters.AddWithValue("?", ViewState("LinkedRecordID").ToString)
+            loCmd.Parameters.AddWithValue("?", CInt(e.Item.Cells(2).Text))
+            If CInt(loCmd.ExecuteScalar()) = 0 And llCount = "1" Then
                 Select Case e.Item.Cells(2).Text
                     Case 1
                         fp_UpdateHasLinkedFiles("ExpenseLog", "ELID", "GUID")

@@ -69,7 +69,10 @@ Partial Public Class ProjectCenter_frmprojcenterdocs_files
             End If
             lsReturn = CStr(gf_ExecuteQuery(CType(Session.Item("CnGlobal"), System.Data.OleDb.OleDbConnection), lsSql))
             ' if this the last linked file then set the hasLinked flag in the parent table to false
-            If gridLinkedDocuments.Items.Count = 1 And lsReturn = "1" Then
+            Dim loCmd As New System.Data.OleDb.OleDbCommand("SELECT count(*) FROM LinkedFiles WHERE LinkedRecordID = ? AND EntryType = ?;", CType(Session.Item("CnGlobal"), System.Data.OleDb.OleDbConnection))
+            loCmd.Parameters.AddWithValue("?", ViewState.Item("LinkedRecordID").ToString)
+            loCmd.Parameters.AddWithValue("?", CInt(e.Item.Cells(2).Text))
+            If CInt(loCmd.ExecuteScalar()) = 0 And lsReturn = "1" Then
                 Select Case e.Item.Cells(2).Text
                     Case 1
                         fp_UpdateHasLinkedFiles("ExpenseLog", "ELID", "GUID")
