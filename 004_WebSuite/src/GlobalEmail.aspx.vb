@@ -53,7 +53,7 @@ Partial Public Class GlobalEmail
             Session.Item("DynamicControls" & Me.ViewState("UniqueKeyInvoice")) = Nothing
 
         Else
-            If AttachmentTempName.Value <> "" Then
+            If AttachmentTempName.Value <> "" AndAlso fp_IsInsideFolder(Session("LinkedFilePath"), AttachmentTempName.Value.Replace("%2F", "\")) Then
                 fp_AddAttachments(AttachmentTempName.Value)
             End If
 
