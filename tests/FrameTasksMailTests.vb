@@ -116,6 +116,19 @@ Public Class FrameTasksMailTests
         Assert.Contains("alert('Unable to send email", other.Html)
     End Sub
 
+    ' An e-mail with only a copy address goes, as the page lets it.
+    <Fact>
+    Public Sub AnEmailWithOnlyACopyAddressIsSent()
+        UseMailSink()
+        Dim b = ClientsAndEmployeesTests.NewClient(host.SignIn(), "T69C", "T69 Copy Inc")
+        b.Get("Client/ClientContact.aspx?cliID=T69C")
+        b.Post("cmdPrint")
+        b.Get("ReportCenter/Report_View.aspx")
+        b.Get("GlobalEmail.aspx?EmailType=0&FileName=ClientContactList&EasyName=T69%20copy")
+        b.Post("btnSend", "txtCC", "t69c@acme.test", "txtMessage", "")
+        Assert.Contains("filename=ClientContactList.pdf", MailWithSubject("T69 copy"))
+    End Sub
+
     ' A file attached through the upload pop-up is listed, ticked, on the e-mail; unticked, it is left out of the e-mail, and the report goes.
     <Fact>
     Public Sub AFileAttachedToAnEmailIsListedAndLeftOutWhenUnticked()

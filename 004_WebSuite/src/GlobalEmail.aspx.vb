@@ -213,7 +213,7 @@ Partial Public Class GlobalEmail
         Try
             ' A report that failed to export leaves no file: the Catch below shows the message.
             Attachment = New Net.Mail.Attachment(mfilename)
-            Message.To.Add(lst(0))
+            If lst(0) <> "" Then Message.To.Add(lst(0))
             If lst(1) <> "" Then
                 Message.CC.Add(lst(1))
             End If
