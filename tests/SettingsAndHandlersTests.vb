@@ -99,6 +99,30 @@ Public Class SettingsAndHandlersTests
         Assert.Contains(">CG1 |. Key clients</option>", b.Html)
     End Sub
 
+    ' With security on, an employee whose vendor rights leave out Group Read is refused the vendor group screen.
+    <Fact>
+    Public Sub VendorGroupScreenIsRefusedWithoutTheVendorGroupReadRight()
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "G69V")
+        b.Get("Employee/Security.aspx?EmpID=G69V")
+        b.Post("btnSave")
+        ' Module 29 (vendors): slot 5, Allow Vendor Group Read, off.
+        host.Sql("DELETE FROM SecurityTable WHERE ModuleID = 29 AND EmployeeID = 'G69V';
+                  INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G69V', 29, '1|1|1|1|1|0|1|1|1|');")
+        b.Get("UserManagement.aspx")
+        Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>G69V<").Groups(1).Value
+        b.Post("ibtnSave", row & "$ichkWebUsers", "on")
+        b.Get("Employee/Security.aspx")
+        b.Post("btnSave", "chkSecurity", "on")
+        Try
+            Dim clerk = host.SignIn("G69V", "G69V")
+            clerk.Get("Groups/GroupingMain.aspx?VWBY=Vendor")
+            Assert.Contains("You do not have permission to use this screen", clerk.Html)
+            Assert.DoesNotContain("name=""txtGrpID""", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub EditorsGroupButtonOpensTheGroupScreen()
         Dim b = host.SignIn()
