@@ -47,6 +47,25 @@ Public Class ProjectsTests
         Return c
     End Function
 
+    ''' <summary>Saves project code1, managed by a new employee of that code whose project rights leave out other managers' data,
+    ''' and project 0code, managed by the supervisor; makes the employee a web user and turns security on.</summary>
+    Private Function WithSecurityOnForAManager(code As String) As Browser
+        WithProject("0" & code)
+        Dim b = ClientsAndEmployeesTests.NewEmployee(WithProject(code & "1"), code)
+        b.Get("Employee/Security.aspx?EmpID=" & code)
+        b.Post("btnSave")
+        ' Module 16 (projects): slot 4, Allow Access to other Manager's data, off.
+        host.Sql("UPDATE Project SET EmployeeID = '" & code & "' WHERE ProjectID = '" & code & "1:';
+                  DELETE FROM SecurityTable WHERE ModuleID = 16 AND EmployeeID = '" & code & "';
+                  INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('" & code & "', 16, '1|1|1|1|0|1|1|1|1|1|1|1|1|1|');")
+        b.Get("UserManagement.aspx")
+        Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>" & code & "<").Groups(1).Value
+        b.Post("ibtnSave", row & "$ichkWebUsers", "on")
+        b.Get("Employee/Security.aspx")
+        b.Post("btnSave", "chkSecurity", "on")
+        Return b
+    End Function
+
     ''' <summary>Opens the project in the editor and reads one of its fields.</summary>
     Private Shared Function Field(b As Browser, id As String, name As String, Optional level As Integer = 1) As String
         b.Get("Project/ProjectEdit.aspx?ProjectID=" & id & "&ProjectLevel=" & level)
@@ -62,6 +81,20 @@ Public Class ProjectsTests
         b.Post("gridProject$ctl02$imgDeleteButton")
         b.Get("Project/Project.aspx")
         Assert.DoesNotContain(">FIND1:</td>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ManagerWithoutOtherManagersDataSortsOnlyTheirOwnProjects()
+        Dim b = WithSecurityOnForAManager("G69S")
+        Try
+            Dim clerk = host.SignIn("G69S", "G69S")
+            clerk.Get("Project/Project.aspx")
+            clerk.Post(Nothing, "__EVENTTARGET", Regex.Match(clerk.Html, "__doPostBack\(&#39;(gridProject\$ctl01\$ctl\d+)&#39;").Groups(1).Value)
+            Assert.Contains(">G69S1:</td>", clerk.Html)
+            Assert.DoesNotContain(">0G69S:</td>", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
     End Sub
 
     <Fact>

@@ -615,10 +615,7 @@ Partial Public Class Project
 
         'make the select statement the new sort order
         Session("pfs_OrderBy") = " ORDER BY " & strSortOrder
-        Session("pfs_sSQL") = "SELECT Project.ProjectID,Project.ProjectName,Project.EmployeeID,Project.ClientID,Project.LastUpdated,Project.ProjectStatus,Project.ParentProjectID,Project.ProjectIsPhase,Project.ProjectConType " & _
-                                "FROM Project " & _
-                                " WHERE ProjectIsPhase <> -1" & _
-                                 Session("pfs_OrderBy") & ";"
+        Session("pfs_sSQL") = Session("pfs_Select") & Session("pfs_OrderBy") & ";"
 
         dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("pfs_sSQL"), CType(gridProject.CurrentPageIndex, Short), CType(ddRows.SelectedValue, Short), CType(Session("MaximumRecords"), Integer), False)
         BindGrid(gridProject, dt)
