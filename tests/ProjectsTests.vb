@@ -98,6 +98,35 @@ Public Class ProjectsTests
     End Sub
 
     <Fact>
+    Public Sub ManagerWithoutOtherManagersDataFindsOnlyTheirOwnProjectsWithAnEmptyBox()
+        Dim b = WithSecurityOnForAManager("G69F")
+        Try
+            Dim clerk = host.SignIn("G69F", "G69F")
+            clerk.Get("Project/Project.aspx")
+            clerk.Post("cmdFind", "txtFind", "")
+            Assert.Contains(">G69F1:</td>", clerk.Html)
+            Assert.DoesNotContain(">0G69F:</td>", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ManagerWithoutOtherManagersDataFindsOnlyTheirOwnProjectsWithAnEmptyBoxInTheProjectCenter()
+        Dim b = WithSecurityOnForAManager("G69C")
+        host.Sql("DELETE FROM SecurityTable WHERE ModuleID = 71 AND EmployeeID = 'G69C'; INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G69C', 71, '1|1|1|');")
+        Try
+            Dim clerk = host.SignIn("G69C", "G69C")
+            clerk.Get("ProjectCenter/frmProjectCenterListView.aspx")
+            clerk.Post("cmdFind", "txtFind", "")
+            Assert.Contains(">G69C1:</td>", clerk.Html)
+            Assert.DoesNotContain(">0G69C:</td>", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub BatchChangeSetsStatusOfCheckedProjectsOnly()
         WithProject("BATCH2")
         Dim b = WithProject("BATCH1")

@@ -885,7 +885,7 @@ Partial Public Class Project
                     ElseIf chkShowActive.Checked Then
                         Session("fs_ProjectWhere") = " AND (" & Session("ProjectSortField") & " Like '%" & txtFind.Text.Replace("'", "''") & "%') "
                     Else
-                        Session("pfs_Select") = "SELECT Project.ProjectID,Project.ProjectName,Project.EmployeeID,Project.ClientID,Project.LastUpdated,Project.ProjectStatus,Project.ParentProjectID,Project.ProjectIsPhase,Project.ProjectConType FROM Project "
+                        Call fp_PopulateProjectGrid(0)
                         Session("fs_ProjectWhere") = ""
                     End If
 

@@ -49,7 +49,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
                 ElseIf Session("fs_ProjectWhere") = "PercentComplete" Then
                     Session("fs_ProjectWhere") = " AND (" & Session("ProjectSortField") & " Like " & txtFind.Text & ") "
                 Else
-                    Session("pfs_Select") = "SELECT Project.ProjectID,Project.ProjectName,Project.EmployeeID,Project.ClientID,Project.LastUpdated,Project.ProjectStatus,Project.ParentProjectID,Project.ProjectIsPhase,Project.ProjectConType,percentcomplete,0.00 AS FLAG,UseBudgetComparison FROM Project "
+                    Call fp_PopulateProjectGrid(0)
                     Session("fs_ProjectWhere") = ""
                 End If
 
