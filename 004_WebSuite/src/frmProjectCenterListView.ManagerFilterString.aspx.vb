@@ -20,7 +20,7 @@ Partial Class ProjectCenter_frmProjectCenterListView
 
     ''' <summary>
     ''' Rewrites the caller's query in place. pstrSQL is assigned only as each branch's last step,
-    ''' so any error leaves it unchanged.
+    ''' so any error leaves it unchanged and is thrown to the caller.
     ''' </summary>
     Private Sub fp_ManagerFilterString(ByRef pstrSQL As String)
         Dim strSQL As String
@@ -58,6 +58,7 @@ Partial Class ProjectCenter_frmProjectCenterListView
 
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
