@@ -112,6 +112,21 @@ Public Class ProjectsTests
     End Sub
 
     <Fact>
+    Public Sub ManagerWithoutOtherManagersDataFindingAnInactiveProjectSeesOnlyTheirOwnProjects()
+        Dim b = WithSecurityOnForAManager("G69I")
+        host.Sql("UPDATE Project SET ProjectStatus = 'Inactive' WHERE ProjectID = '0G69I:'")
+        Try
+            Dim clerk = host.SignIn("G69I", "G69I")
+            clerk.Get("Project/Project.aspx")
+            clerk.Post("cmdFind", "txtFind", "0G69I")
+            Assert.Contains(">G69I1:</td>", clerk.Html)
+            Assert.DoesNotContain(">0G69I:</td>", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ManagerWithoutOtherManagersDataFindsOnlyTheirOwnProjectsWithAnEmptyBoxInTheProjectCenter()
         Dim b = WithSecurityOnForAManager("G69C")
         host.Sql("DELETE FROM SecurityTable WHERE ModuleID = 71 AND EmployeeID = 'G69C'; INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G69C', 71, '1|1|1|');")

@@ -897,7 +897,7 @@ Partial Public Class Project
                     Status = gf_ExecuteQueryScalar("SELECT ProjectStatus FROM Project where ProjectID='" & IIf(txtFind.Text.Trim.Contains(":"), txtFind.Text.Trim.Replace("'", "''") & "'", txtFind.Text.Trim.Replace("'", "''") & ":'"), CType(Session("cnGlobal"), OleDbConnection))
                     If Status.ToString = "Inactive" Or Status.ToString = "Archived" Then
                         Call Alert.Show("The record you are looking for is either archived, inactive or does not exist.If you have set any filters, you may need to turn them off and try again.", "alert")
-                        Session("pfs_sSQL") = "SELECT Project.ProjectID,Project.ProjectName,Project.EmployeeID,Project.ClientID,Project.LastUpdated,Project.ProjectStatus,Project.ParentProjectID,Project.ProjectIsPhase,Project.ProjectConType FROM Project "
+                        Session("pfs_sSQL") = Session("pfs_Select") & Session("pfs_OrderBy") & ";"
                         dt = gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), Session("pfs_sSQL"), 0, CType(ddRows.SelectedValue, Short), CType(Session("MaximumRecords"), Integer), False)
                     End If
 
