@@ -263,6 +263,17 @@ Public Class PurchasingAndCodesTests
         Assert.DoesNotContain("TA Drafting", b.Html)
     End Sub
 
+    ' An activity saved from the screen as it opens keeps the income account picked by its name in the list.
+    <Fact>
+    Public Sub ActivityCodeSavedAsTheScreenOpensKeepsItsIncomeAccount()
+        host.Sql("INSERT INTO AccountList (AccountID, AccountTypeID, AccountName, IsInActive) VALUES ('4G16', 3, 'Design fees G16', 0)")
+        Dim b = host.SignIn()
+        b.Get("Activity/ActivityCodes.aspx")
+        Dim account = Regex.Match(b.Html, "<option value=""([^""]*)"">4G16  -  Design fees G16").Groups(1).Value
+        b.Post("cmdSave", "txtactcode", "TG16", "txtactsub", "ONE", "txtactdesc", "Design G16", "DDIncAccntID", account)
+        Assert.Equal("4G16", host.Sql("SELECT IncomeAccountID FROM Activity WHERE ActivityID = 'TG16:ONE'"))
+    End Sub
+
     <Fact>
     Public Sub ActivityCodeOpenedFromFindDeletesTheRowWhoseDeleteIsClicked()
         host.Sql("INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, IsInActive) VALUES ('TD8:ONE', 'TD8', 'ONE', 'Kept TD8', 0), ('TD8:TWO', 'TD8', 'TWO', 'Dropped TD8', 0)")

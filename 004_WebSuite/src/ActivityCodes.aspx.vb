@@ -309,16 +309,16 @@ Public Class ActivityCodes
             'fill combo boxes with account list for this activity
             DDIncAccntID.Items.Clear()
             DDIncAccntID.DataSource = gf_GetDataTable(Session("cnGlobal"), sSql, 0, 10, Session("MaximumRecords"), True)
-            DDIncAccntID.DataBind()
             DDIncAccntID.DataValueField = "ID"
             DDIncAccntID.DataTextField = "ActName"
+            DDIncAccntID.DataBind()
             DDIncAccntID.Items.Add("")
             DDIncAccntID.SelectedValue = ""
 
             DDExpnseAccntID.DataSource = gf_GetDataTable(Session("cnGlobal"), sSql, 0, 10, Session("MaximumRecords"), True)
-            DDExpnseAccntID.DataBind()
             DDExpnseAccntID.DataValueField = "ID"
             DDExpnseAccntID.DataTextField = "ActName"
+            DDExpnseAccntID.DataBind()
             DDExpnseAccntID.Items.Add("")
             DDExpnseAccntID.SelectedValue = ""
 
