@@ -207,6 +207,14 @@ Public Class ClientsAndEmployeesTests
         Assert.Equal("Smith", Value(b, "txtEmpLName"))
     End Sub
 
+    ' The editor opened for a new employee (no employee asked for) shows its reminders' recipients as not set.
+    <Fact>
+    Public Sub NewEmployeeShowsRemindersForNotSet()
+        Dim b = host.SignIn()
+        b.Get("Employee/EmployeeView.aspx")
+        Assert.Equal("Not Set", Value(b, "txtRemindersFor"))
+    End Sub
+
     ' The editor's General tab shows the manager, address, phone, e-mail, memo and Web User boxes (they stood under Performance); a street typed there is saved.
     <Fact>
     Public Sub EmployeeAddressTypedOnTheGeneralTabIsSaved()

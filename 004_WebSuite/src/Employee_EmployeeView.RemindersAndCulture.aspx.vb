@@ -22,8 +22,7 @@ Partial Public Class Employee_EmployeeView
             Dim myCommand As OleDbCommand
             Dim CurReader As OleDbDataReader
 
-            ' If no Employee row is read, this lookup query is still the text passed to
-            ' gf_GetDataTable below.
+            ' The lookup query; the list query built from its row below takes its place.
             strRemindersFor = "SELECT ReminderFor FROM Employee WHERE EmployeeID=?;"
 
             ' ExecuteReader needs this session connection to be open already. Nothing in this
@@ -35,11 +34,12 @@ Partial Public Class Employee_EmployeeView
             Try
                 CurReader = myCommand.ExecuteReader()
                 ' Each row read rebuilds the whole query, so only the last row's ReminderFor takes
-                ' effect.
-                While CurReader.Read()
+                ' effect. With no row (a new employee, or no EmployeeID) it is built once, with nothing marked.
+                Dim lb_RowRead As Boolean = CurReader.Read()
+                Do
                     ' Quotes are doubled because this value is spliced into the SQL text as a
                     ' string literal, not passed as a parameter.
-                    Dim strReminderForValue As String = Replace(CurReader("ReminderFor").ToString(), "'", "''")
+                    Dim strReminderForValue As String = If(lb_RowRead, Replace(CurReader("ReminderFor").ToString(), "'", "''"), "")
                     If UCase(Session("gs_DataProvider")) = "JET" Then
                         ' Selection is a substring test on ReminderFor, with each ID wrapped in
                         ' 'þ' on both sides so that one ID cannot match inside a longer one. For
@@ -62,7 +62,7 @@ Partial Public Class Employee_EmployeeView
                         strRemindersFor += "(SELECT EGID,EGNAME,'','',NULL, CASE WHEN CHARINDEX('þû' + EGID + 'þ','" & strReminderForValue & "') > 0 THEN -1 ELSE 0 END AS cSEL,1 AS IsGroup FROM EmployeeGroup WHERE (IsVendorGroup=0 AND IsInActive=0)) "
                         strRemindersFor += "ORDER BY IsGroup;"
                     End If
-                End While
+                Loop While lb_RowRead AndAlso CurReader.Read()
 
             Catch ex As Exception
             End Try
