@@ -125,12 +125,12 @@ Partial Public Class ProjectJournal
                         ls_SQLString = String.Concat(ls_SQLString, Replace(txtProjID.Text.Trim, "'", "''"), "',")
 
                         If UCase(Session("gs_DataProvider")) = "SQL" Then
-                            ls_SQLString = String.Concat(ls_SQLString, "'", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "','")
+                            ls_SQLString = String.Concat(ls_SQLString, "'", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "',")
                         Else
-                            ls_SQLString = String.Concat(ls_SQLString, "#", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "#,'")
+                            ls_SQLString = String.Concat(ls_SQLString, "#", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "#,")
                         End If
 
-                        ls_SQLString = String.Concat(ls_SQLString, txtEmployee.Text.Trim, "','")
+                        ls_SQLString = String.Concat(ls_SQLString, "?,'")
                         ls_SQLString = String.Concat(ls_SQLString, mdlGProc.gf_CleanString(txtNewJournalNote.Text), "',")
                         ls_SQLString = String.Concat(ls_SQLString, CInt(chkNewJournalActive.Checked), ",")
                         ls_SQLString = String.Concat(ls_SQLString, ddJournalType.SelectedValue, ",'")
@@ -141,7 +141,10 @@ Partial Public Class ProjectJournal
                         Else
                             ls_SQLString = String.Concat(ls_SQLString, "#", mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True), "#)")
                         End If
-                        mdlGProc.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_SQLString)
+                        Using lcmd_Insert As New OleDbCommand(ls_SQLString, CType(Session("cnGlobal"), OleDbConnection))
+                            lcmd_Insert.Parameters.AddWithValue("@EmployeeID", txtEmployee.Text.Trim)
+                            lcmd_Insert.ExecuteNonQuery()
+                        End Using
                     End While
 
                     Session("ls_JournalID") = "" 'empty jounalID as Fp_rfresh function is called after journal entry is made
@@ -159,12 +162,12 @@ Partial Public Class ProjectJournal
                     ls_SQLString = String.Concat(ls_SQLString, Replace(txtProjID.Text.Trim, "'", "''"), "',")
 
                     If UCase(Session("gs_DataProvider")) = "SQL" Then
-                        ls_SQLString = String.Concat(ls_SQLString, "'", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "','")
+                        ls_SQLString = String.Concat(ls_SQLString, "'", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "',")
                     Else
-                        ls_SQLString = String.Concat(ls_SQLString, "#", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "#,'")
+                        ls_SQLString = String.Concat(ls_SQLString, "#", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "#,")
                     End If
 
-                    ls_SQLString = String.Concat(ls_SQLString, txtEmployee.Text.Trim, "','")
+                    ls_SQLString = String.Concat(ls_SQLString, "?,'")
                     ls_SQLString = String.Concat(ls_SQLString, mdlGProc.gf_CleanString(txtNewJournalNote.Text), "',")
                     ls_SQLString = String.Concat(ls_SQLString, CInt(chkNewJournalActive.Checked), ",")
                     ls_SQLString = String.Concat(ls_SQLString, ddJournalType.SelectedValue, ",'")
@@ -175,7 +178,10 @@ Partial Public Class ProjectJournal
                     Else
                         ls_SQLString = String.Concat(ls_SQLString, "#", mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True), "#)")
                     End If
-                    mdlGProc.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_SQLString)
+                    Using lcmd_Insert As New OleDbCommand(ls_SQLString, CType(Session("cnGlobal"), OleDbConnection))
+                        lcmd_Insert.Parameters.AddWithValue("@EmployeeID", txtEmployee.Text.Trim)
+                        lcmd_Insert.ExecuteNonQuery()
+                    End Using
 
                     mdlGProc.WriteToEventLogFile(Session("gs_UserID").ToString, "Project Journal", "New", txtProjectID.Text)
                     ViewState("fo_NewlyAddedUpdatedID") = ls_NewlyInsertedID
