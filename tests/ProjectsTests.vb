@@ -269,6 +269,20 @@ Public Class ProjectsTests
         Assert.DoesNotContain(">Called the client</td>", b.Html)
     End Sub
 
+    ' Two users add a note each at the same time: both notes are kept (one user's save made the other's new note an update).
+    <Fact>
+    Public Sub JournalNotesAddedByTwoUsersAtOnceAreBothKept()
+        WithProject("JRS1")
+        Dim first = host.SignIn(), second = host.SignIn()
+        first.Get("Project/ProjectJournal.aspx")
+        first.Post("cmdNew")
+        second.Get("Project/ProjectJournal.aspx")
+        second.Post("cmdNew")
+        second.Post("cmdNewJournalSave", "txtProjID", "JRS1:", "txtNewJournalNote", "Second note", "ddJournalType", "4")
+        first.Post("cmdNewJournalSave", "txtProjID", "JRS1:", "txtNewJournalNote", "First note", "ddJournalType", "4")
+        Assert.Equal("First note|Second note", host.Sql("SELECT string_agg(Notes, '|' ORDER BY Notes) FROM ProjectJournal WHERE ProjectID = 'JRS1:'"))
+    End Sub
+
     ' In the browser, two notes saved from New are listed when the journal is viewed by their project for all periods
     ' (the user has no saved journal settings, which would fill the boxes).
     <Fact>

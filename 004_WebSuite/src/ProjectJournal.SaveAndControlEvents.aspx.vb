@@ -8,7 +8,16 @@ Imports CrystalDecisions.CrystalReports.Engine
 Partial Public Class ProjectJournal
     Inherits System.Web.UI.Page
 
-    Private Shared fb_isNewUpdate As Boolean
+    ' True once a new note is saved, so that its next save updates it. Kept in the page's view state, as each
+    ' user's page has its own.
+    Private Property fb_isNewUpdate As Boolean
+        Get
+            Return ViewState("fb_isNewUpdate") IsNot Nothing AndAlso CBool(ViewState("fb_isNewUpdate"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_isNewUpdate") = value
+        End Set
+    End Property
 
     Private Sub fp_SaveRecord(Optional ByVal lb_update As Boolean = False)
         Dim ls_SQLString As String
