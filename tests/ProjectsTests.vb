@@ -283,6 +283,24 @@ Public Class ProjectsTests
         Assert.Equal("First note|Second note", host.Sql("SELECT string_agg(Notes, '|' ORDER BY Notes) FROM ProjectJournal WHERE ProjectID = 'JRS1:'"))
     End Sub
 
+    ' One user edits a listed note while another opens New: the edit is saved to the note (the other's New made it a new, empty note).
+    <Fact>
+    Public Sub JournalNoteEditedWhileAnotherUserOpensNewIsSaved()
+        Dim first = WithProject("JRE1")
+        first.Get("Project/ProjectJournal.aspx")
+        first.Post("cmdNew")
+        first.Post("cmdNewJournalSave", "txtProjID", "JRE1:", "txtNewJournalNote", "Called the client", "ddJournalType", "4")
+        first.Get("Project/ProjectJournal.aspx")
+        first.Post(Nothing, "__EVENTTARGET", "ddViewBy", "ddViewBy", "Project")
+        first.Post("cmdRefresh", "txtProjectID", "JRE1:", "ddPeriod", "All")
+        first.Post(Nothing, "__EVENTTARGET", "grdProjectJournal$ctl02$ctl00")
+        Dim second = host.SignIn()
+        second.Get("Project/ProjectJournal.aspx")
+        second.Post("cmdNew")
+        first.Post("cmdSave", "txtJournalNotes", "Called the client twice")
+        Assert.Equal("Called the client twice", host.Sql("SELECT string_agg(Notes, '|') FROM ProjectJournal WHERE ProjectID = 'JRE1:'"))
+    End Sub
+
     ' In the browser, two notes saved from New are listed when the journal is viewed by their project for all periods
     ' (the user has no saved journal settings, which would fill the boxes).
     <Fact>

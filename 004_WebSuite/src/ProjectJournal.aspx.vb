@@ -450,10 +450,17 @@ Partial Public Class ProjectJournal
     ''' </summary>
     Shared bToggle As Boolean
     ''' <summary>
-    ''' This is Shared, so setting it in one user's request changes what every other user's request
-    ''' reads. It defaults to False when the application starts.
+    ''' True while the page is on a new note (New), False while on a listed one. Kept in the page's
+    ''' view state, as each user's page has its own; False until New is pressed.
     ''' </summary>
-    Shared fb_isNew As Boolean
+    Private Property fb_isNew As Boolean
+        Get
+            Return ViewState("fb_isNew") IsNot Nothing AndAlso CBool(ViewState("fb_isNew"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_isNew") = value
+        End Set
+    End Property
     ''' <summary>
     ''' Instance strings default to Nothing, not an empty string. Code that reads this before
     ''' assigning it in the same request gets Nothing, and string methods called on it will throw.
