@@ -301,6 +301,17 @@ Public Class ProjectsTests
         Assert.Equal("Called the client twice", host.Sql("SELECT string_agg(Notes, '|') FROM ProjectJournal WHERE ProjectID = 'JRE1:'"))
     End Sub
 
+    ' A new note saved, then changed and saved again: the note is changed (the second save failed and kept the first text).
+    <Fact>
+    Public Sub JournalNewNoteChangedAndSavedAgainIsChanged()
+        Dim b = WithProject("JRC1")
+        b.Get("Project/ProjectJournal.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdNewJournalSave", "txtProjID", "JRC1:", "txtNewJournalNote", "Called the client", "ddJournalType", "4")
+        b.Post("cmdNewJournalSave", "txtNewJournalNote", "Called the client twice")
+        Assert.Equal("Called the client twice", host.Sql("SELECT string_agg(Notes, '|') FROM ProjectJournal WHERE ProjectID = 'JRC1:'"))
+    End Sub
+
     ' In the browser, two notes saved from New are listed when the journal is viewed by their project for all periods
     ' (the user has no saved journal settings, which would fill the boxes).
     <Fact>

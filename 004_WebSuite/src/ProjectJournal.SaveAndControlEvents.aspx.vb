@@ -28,7 +28,7 @@ Partial Public Class ProjectJournal
             ls_SQLString = ""
             ls_SelectedID = String.Empty
 
-            ls_OriginalID = Replace(String.Concat(Request.QueryString("jLinkID"), ""), "'", "''")
+            ls_OriginalID = Replace(String.Concat(Request.QueryString("jLinkID"), ""), "'", "''") & ""
 
             If cmbMonth.SelectedValue.Trim = "MM" Or cmbDay.SelectedValue.Trim = "DD" Or cmbYear.SelectedValue.Trim = "YYYY" Then
                 cmbMonth.SelectedValue = Today.Month
