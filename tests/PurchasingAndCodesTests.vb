@@ -285,6 +285,18 @@ Public Class PurchasingAndCodesTests
         Assert.Equal("TD8:ONE", host.Sql("SELECT string_agg(ActivityID, '|') FROM Activity WHERE ActivityCode = 'TD8'"))
     End Sub
 
+    ' An activity code opened from Find, then another row picked and updated: the picked row takes the change, not the one opened.
+    <Fact>
+    Public Sub ActivityCodeOpenedFromFindUpdatesTheRowPicked()
+        host.Sql("INSERT INTO Activity (ActivityID, ActivityCode, ActivitySub, ActivityDescription, IsInActive, AC_BillRate, AC_CostRate, OTBR, AC_MinHours, Tax1_Rate, Tax2_Rate, Tax3_Rate) VALUES ('TU8:ONE', 'TU8', 'ONE', 'Kept TU8', 0, 90, 40, 0, 0, 0, 0, 0), ('TU8:TWO', 'TU8', 'TWO', 'Old TU8', 0, 90, 40, 0, 0, 0, 0, 0)")
+        Dim b = host.SignIn()
+        b.Get("Activity/ActivityCodes.aspx?ActivityID=TU8:ONE")
+        b.Post("cmdFind", "txtFind", "TU8:")
+        Click(b, Regex.Matches(b.Html, "(gridActivity\$ctl\d+\$lnkSelect)")(1).Groups(1).Value)
+        b.Post("cmdUpdate", "txtactdesc", "New TU8")
+        Assert.Equal("TU8:ONE Kept TU8|TU8:TWO New TU8", host.Sql("SELECT string_agg(ActivityID || ' ' || ActivityDescription, '|' ORDER BY ActivityID) FROM Activity WHERE ActivityCode = 'TU8'"))
+    End Sub
+
     <Fact>
     Public Sub ExpenseCodesAreAddedBatchChangedAndDeleted()
         Dim b = host.SignIn()

@@ -906,7 +906,7 @@ Public Class ActivityCodes
                 End If
             End If
 
-            If Request.QueryString("ActivityID") Is Nothing Then
+            If Request.QueryString("ActivityID") Is Nothing OrElse gridActivity.SelectedIndex >= 0 Then
                 ls_ID = gridActivity.SelectedItem.Cells(1).Text.Trim
             Else
                 ls_ID = Request.QueryString("ActivityID")
@@ -1358,7 +1358,7 @@ Public Class ActivityCodes
 
             Dim sb As System.Text.StringBuilder = New System.Text.StringBuilder
             Dim s_ID As String
-            If Request.QueryString("ActivityID") Is Nothing Then
+            If Request.QueryString("ActivityID") Is Nothing OrElse gridActivity.SelectedIndex >= 0 Then
                 s_ID = gridActivity.SelectedItem.Cells(1).Text.Trim.ToUpper
             Else
                 s_ID = Request.QueryString("ActivityID").ToUpper
@@ -2084,9 +2084,9 @@ Public Class ActivityCodes
         If gridActivity.SelectedIndex = -1 Then
             Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ActivityCodes), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Please select an entry prior to linking file.'); </script>")
         Else
-            strFile = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & IIf(Request.QueryString("ActivityID") Is Nothing, gridActivity.SelectedItem.Cells(1).Text.Trim, Request.QueryString("ActivityID"))
+            strFile = "<script language=Javascript> var Wnd=window.open('../FileAttach/FileAttach.aspx?ID=" & IIf(Request.QueryString("ActivityID") Is Nothing OrElse gridActivity.SelectedIndex >= 0, gridActivity.SelectedItem.Cells(1).Text.Trim, Request.QueryString("ActivityID"))
             strFile += "&Type=" & CStr(19) & "'"
-            If CStr(IIf(Request.QueryString("ActivityID") Is Nothing, gridActivity.SelectedItem.Cells(1).Text.Trim, Request.QueryString("ActivityID"))) <> "" Then ' this is just to make sure the proper PK value is passed before launching screen.
+            If CStr(IIf(Request.QueryString("ActivityID") Is Nothing OrElse gridActivity.SelectedIndex >= 0, gridActivity.SelectedItem.Cells(1).Text.Trim, Request.QueryString("ActivityID"))) <> "" Then ' this is just to make sure the proper PK value is passed before launching screen.
                 Me.ClientScript.RegisterClientScriptBlock(GetType(ActivityCodes), "MyWin", strFile & ",'FileAttach','status=0,top=200,left=300,toolbar=0,height=430,scrollbars=1,resizable=1, width=630');Wnd.focus()</script>")
             End If
         End If
