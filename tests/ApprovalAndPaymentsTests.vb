@@ -237,6 +237,7 @@ Public Class ApprovalAndPaymentsTests
         host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('H3PO', 'Other', 'Active', 0) ON CONFLICT DO NOTHING")
         Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), id)
         b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
         b.Post("ibtnSave", Text.RegularExpressions.Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>" & id & "<").Groups(1).Value & "$ichkWebUsers", "on")
         host.Sql("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (49, '" & id & "', '1|1|1|1|0|0|') ON CONFLICT (EmployeeID, ModuleID) DO UPDATE SET Settings = EXCLUDED.Settings")
         b.Get("Employee/Security.aspx")

@@ -260,6 +260,7 @@ Public Class ClientsAndEmployeesTests
     Public Sub WebUserGetsAPasswordAndSignsIn()
         Dim b = NewEmployee(host.SignIn(), "T28")
         b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
         Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>T28<").Groups(1).Value
         b.Post("ibtnSave", row & "$ichkWebUsers", "on")
         Assert.Matches("name=""" & Regex.Escape(row) & "\$ichkWebUsers""[^>]*checked", b.Html)
@@ -341,6 +342,7 @@ Public Class ClientsAndEmployeesTests
                   INSERT INTO EmployeeControl (EmployeeControlID, EmployeeID, ControlType, ControlID) VALUES ('69c00000-0000-0000-0000-000000000001', 'H3EC', 1, 'H3PA')")
         Dim b = NewEmployee(host.SignIn(), "H3EC")
         b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
         b.Post("ibtnSave", Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>H3EC<").Groups(1).Value & "$ichkWebUsers", "on")
         b.Get("Employee/Security.aspx")
         b.Post("btnSave", "chkSecurity", "on")

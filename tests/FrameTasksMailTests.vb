@@ -53,6 +53,7 @@ Public Class FrameTasksMailTests
         b.Get("Employee/Security.aspx?EmpID=T28S")
         b.Post("btnSave", "GrdModule$ctl06$CheckBox1", Nothing)
         b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
         Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>T28S<").Groups(1).Value
         b.Post("ibtnSave", row & "$ichkWebUsers", "on")
         b.Get("Employee/Security.aspx")

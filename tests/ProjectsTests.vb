@@ -59,6 +59,7 @@ Public Class ProjectsTests
                   DELETE FROM SecurityTable WHERE ModuleID = 16 AND EmployeeID = '" & code & "';
                   INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('" & code & "', 16, '1|1|1|1|0|1|1|1|1|1|1|1|1|1|');")
         b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
         Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>" & code & "<").Groups(1).Value
         b.Post("ibtnSave", row & "$ichkWebUsers", "on")
         b.Get("Employee/Security.aspx")

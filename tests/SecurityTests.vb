@@ -25,6 +25,7 @@ Public Class SecurityTests
         b.Get("Employee/Security.aspx?EmpID=T27B")
         Assert.DoesNotMatch("GrdModule\$ctl06\$CheckBox1""[^>]*checked", b.Html)
         b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
         Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>T27B<").Groups(1).Value
         b.Post("ibtnSave", row & "$ichkWebUsers", "on")
         b.Get("Employee/Security.aspx")

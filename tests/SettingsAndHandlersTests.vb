@@ -73,6 +73,7 @@ Public Class SettingsAndHandlersTests
                   DELETE FROM SecurityTable WHERE ModuleID = 7 AND EmployeeID = 'G6CO';
                   INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G6CO', 7, '1|0|');")
         b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
         Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>G6CO<").Groups(1).Value
         b.Post("ibtnSave", row & "$ichkWebUsers", "on")
         b.Get("Employee/Security.aspx")
@@ -109,6 +110,7 @@ Public Class SettingsAndHandlersTests
         host.Sql("DELETE FROM SecurityTable WHERE ModuleID = 29 AND EmployeeID = 'G69V';
                   INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G69V', 29, '1|1|1|1|1|0|1|1|1|');")
         b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
         Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>G69V<").Groups(1).Value
         b.Post("ibtnSave", row & "$ichkWebUsers", "on")
         b.Get("Employee/Security.aspx")
@@ -501,6 +503,7 @@ Public Class SettingsAndHandlersTests
     Public Sub FindListsOnlyTheEmployeesOwnTimeEntriesWhenSecurityIsOn()
         Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T65R")
         b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
         Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>T65R<").Groups(1).Value
         b.Post("ibtnSave", row & "$ichkWebUsers", "on")
         host.Sql("INSERT INTO TimeEntry (TEID, EmployeeID, TEDate, TEHours, TEDescription) VALUES ('65a00000-0000-0000-0000-000000000001', 'T65R', current_date, 1, 'Own survey'), ('65a00000-0000-0000-0000-000000000002', 'SUPERVISOR', current_date, 1, 'Other survey')")

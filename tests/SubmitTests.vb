@@ -21,6 +21,7 @@ Public Class SubmitTests
         ' The project manager: a web user who may not read other employees' time (time card right 4).
         Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "SBMGR")
         b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
         b.Post("ibtnSave", Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>SBMGR<").Groups(1).Value & "$ichkWebUsers", "on")
         host.Sql("INSERT INTO SecurityTable (ModuleID, EmployeeID, Settings) VALUES (8, 'SBMGR', '1|1|1|1|0|1|1|1|1|1|1|1|1|0|1|1|1|1|1|1|1|0|') " &
                  "ON CONFLICT (EmployeeID, ModuleID) DO UPDATE SET Settings = EXCLUDED.Settings")
