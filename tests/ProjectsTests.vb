@@ -128,6 +128,22 @@ Public Class ProjectsTests
     End Sub
 
     <Fact>
+    Public Sub ManagerWithoutOtherManagersDataFindingAnInactiveProjectInTheProjectCenterSeesOnlyTheirOwnProjects()
+        Dim b = WithSecurityOnForAManager("G69J")
+        host.Sql("UPDATE Project SET ProjectStatus = 'Inactive' WHERE ProjectID = '0G69J:';
+                  DELETE FROM SecurityTable WHERE ModuleID = 71 AND EmployeeID = 'G69J'; INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G69J', 71, '1|1|1|');")
+        Try
+            Dim clerk = host.SignIn("G69J", "G69J")
+            clerk.Get("ProjectCenter/frmProjectCenterListView.aspx")
+            clerk.Post("cmdFind", "txtFind", "0G69J")
+            Assert.Contains(">G69J1:</td>", clerk.Html)
+            Assert.DoesNotContain(">0G69J:</td>", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ManagerWithoutOtherManagersDataFindsOnlyTheirOwnProjectsWithAnEmptyBoxInTheProjectCenter()
         Dim b = WithSecurityOnForAManager("G69C")
         host.Sql("DELETE FROM SecurityTable WHERE ModuleID = 71 AND EmployeeID = 'G69C'; INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G69C', 71, '1|1|1|');")

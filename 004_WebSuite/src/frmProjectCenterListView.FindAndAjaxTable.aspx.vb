@@ -62,7 +62,7 @@ Partial Public Class ProjectCenter_frmProjectCenterListView
                 MatchedState = gf_ExecuteQueryScalar("SELECT ProjectStatus FROM Project where ProjectID='" & IIf(txtFind.Text.Trim().Contains(":"), txtFind.Text.Trim().Replace("'", "''") & "'", txtFind.Text.Trim().Replace("'", "''") + ":'"), Session("cnGlobal"))
                 If MatchedState.ToString = "Inactive" Or MatchedState.ToString = "Archived" Then
                     Alert.Show("The record you are looking for is either archived, inactive or does not exist.If you have set any filters, you may need to turn them off and try again.", "alert")
-                    Session("pfs_sSQL") = "SELECT Project.ProjectID,Project.ProjectName,Project.EmployeeID,Project.ClientID,Project.LastUpdated,Project.ProjectStatus,Project.ParentProjectID,Project.ProjectIsPhase,Project.ProjectConType,percentcomplete,0.00 AS FLAG,UseBudgetComparison  FROM Project "
+                    Session("pfs_sSQL") = Session("pfs_Select") & Session("projcenter_OrderBy") & ";"
                     dt = gf_GetDataTable(Session("cnGlobal"), Session("pfs_sSQL"), 0, ddRows.SelectedValue, Session("MaximumRecords"), False)
                 End If
                 Call mdlGProc.BindGrid(gridProject, dt)
