@@ -53,6 +53,7 @@ Public Class FrameTasksMailTests
         b.Get("Employee/Security.aspx?EmpID=T28S")
         b.Post("btnSave", "GrdModule$ctl06$CheckBox1", Nothing)
         b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
         Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>T28S<").Groups(1).Value
         b.Post("ibtnSave", row & "$ichkWebUsers", "on")
         b.Get("Employee/Security.aspx")
@@ -114,6 +115,19 @@ Public Class FrameTasksMailTests
         other.Get("GlobalEmail.aspx?EmailType=0&FileName=Nothing&EasyName=T28%20none")
         other.Post("btnSend", "txtTo", "t28r@acme.test")
         Assert.Contains("alert('Unable to send email", other.Html)
+    End Sub
+
+    ' An e-mail with only a copy address goes, as the page lets it.
+    <Fact>
+    Public Sub AnEmailWithOnlyACopyAddressIsSent()
+        UseMailSink()
+        Dim b = ClientsAndEmployeesTests.NewClient(host.SignIn(), "T69C", "T69 Copy Inc")
+        b.Get("Client/ClientContact.aspx?cliID=T69C")
+        b.Post("cmdPrint")
+        b.Get("ReportCenter/Report_View.aspx")
+        b.Get("GlobalEmail.aspx?EmailType=0&FileName=ClientContactList&EasyName=T69%20copy")
+        b.Post("btnSend", "txtCC", "t69c@acme.test", "txtMessage", "")
+        Assert.Contains("filename=ClientContactList.pdf", MailWithSubject("T69 copy"))
     End Sub
 
     ' A file attached through the upload pop-up is listed, ticked, on the e-mail; unticked, it is left out of the e-mail, and the report goes.

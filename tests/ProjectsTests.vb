@@ -47,6 +47,26 @@ Public Class ProjectsTests
         Return c
     End Function
 
+    ''' <summary>Saves project code1, managed by a new employee of that code whose project rights leave out other managers' data,
+    ''' and project 0code, managed by the supervisor; makes the employee a web user and turns security on.</summary>
+    Private Function WithSecurityOnForAManager(code As String) As Browser
+        WithProject("0" & code)
+        Dim b = ClientsAndEmployeesTests.NewEmployee(WithProject(code & "1"), code)
+        b.Get("Employee/Security.aspx?EmpID=" & code)
+        b.Post("btnSave")
+        ' Module 16 (projects): slot 4, Allow Access to other Manager's data, off.
+        host.Sql("UPDATE Project SET EmployeeID = '" & code & "' WHERE ProjectID = '" & code & "1:';
+                  DELETE FROM SecurityTable WHERE ModuleID = 16 AND EmployeeID = '" & code & "';
+                  INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('" & code & "', 16, '1|1|1|1|0|1|1|1|1|1|1|1|1|1|');")
+        b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
+        Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>" & code & "<").Groups(1).Value
+        b.Post("ibtnSave", row & "$ichkWebUsers", "on")
+        b.Get("Employee/Security.aspx")
+        b.Post("btnSave", "chkSecurity", "on")
+        Return b
+    End Function
+
     ''' <summary>Opens the project in the editor and reads one of its fields.</summary>
     Private Shared Function Field(b As Browser, id As String, name As String, Optional level As Integer = 1) As String
         b.Get("Project/ProjectEdit.aspx?ProjectID=" & id & "&ProjectLevel=" & level)
@@ -62,6 +82,80 @@ Public Class ProjectsTests
         b.Post("gridProject$ctl02$imgDeleteButton")
         b.Get("Project/Project.aspx")
         Assert.DoesNotContain(">FIND1:</td>", b.Html)
+    End Sub
+
+    <Fact>
+    Public Sub ManagerWithoutOtherManagersDataSortsOnlyTheirOwnProjects()
+        Dim b = WithSecurityOnForAManager("G69S")
+        Try
+            Dim clerk = host.SignIn("G69S", "G69S")
+            clerk.Get("Project/Project.aspx")
+            clerk.Post(Nothing, "__EVENTTARGET", Regex.Match(clerk.Html, "__doPostBack\(&#39;(gridProject\$ctl01\$ctl\d+)&#39;").Groups(1).Value)
+            Assert.Contains(">G69S1:</td>", clerk.Html)
+            Assert.DoesNotContain(">0G69S:</td>", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ManagerWithoutOtherManagersDataFindsOnlyTheirOwnProjectsWithAnEmptyBox()
+        Dim b = WithSecurityOnForAManager("G69F")
+        Try
+            Dim clerk = host.SignIn("G69F", "G69F")
+            clerk.Get("Project/Project.aspx")
+            clerk.Post("cmdFind", "txtFind", "")
+            Assert.Contains(">G69F1:</td>", clerk.Html)
+            Assert.DoesNotContain(">0G69F:</td>", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ManagerWithoutOtherManagersDataFindingAnInactiveProjectSeesOnlyTheirOwnProjects()
+        Dim b = WithSecurityOnForAManager("G69I")
+        host.Sql("UPDATE Project SET ProjectStatus = 'Inactive' WHERE ProjectID = '0G69I:'")
+        Try
+            Dim clerk = host.SignIn("G69I", "G69I")
+            clerk.Get("Project/Project.aspx")
+            clerk.Post("cmdFind", "txtFind", "0G69I")
+            Assert.Contains(">G69I1:</td>", clerk.Html)
+            Assert.DoesNotContain(">0G69I:</td>", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ManagerWithoutOtherManagersDataFindingAnInactiveProjectInTheProjectCenterSeesOnlyTheirOwnProjects()
+        Dim b = WithSecurityOnForAManager("G69J")
+        host.Sql("UPDATE Project SET ProjectStatus = 'Inactive' WHERE ProjectID = '0G69J:';
+                  DELETE FROM SecurityTable WHERE ModuleID = 71 AND EmployeeID = 'G69J'; INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G69J', 71, '1|1|1|');")
+        Try
+            Dim clerk = host.SignIn("G69J", "G69J")
+            clerk.Get("ProjectCenter/frmProjectCenterListView.aspx")
+            clerk.Post("cmdFind", "txtFind", "0G69J")
+            Assert.Contains(">G69J1:</td>", clerk.Html)
+            Assert.DoesNotContain(">0G69J:</td>", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ManagerWithoutOtherManagersDataFindsOnlyTheirOwnProjectsWithAnEmptyBoxInTheProjectCenter()
+        Dim b = WithSecurityOnForAManager("G69C")
+        host.Sql("DELETE FROM SecurityTable WHERE ModuleID = 71 AND EmployeeID = 'G69C'; INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G69C', 71, '1|1|1|');")
+        Try
+            Dim clerk = host.SignIn("G69C", "G69C")
+            clerk.Get("ProjectCenter/frmProjectCenterListView.aspx")
+            clerk.Post("cmdFind", "txtFind", "")
+            Assert.Contains(">G69C1:</td>", clerk.Html)
+            Assert.DoesNotContain(">0G69C:</td>", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
     End Sub
 
     <Fact>
@@ -190,6 +284,49 @@ Public Class ProjectsTests
         b.Post("cmdDelete")
         b.Post("cmdRefresh", "txtProjectID", "JRN1:", "ddPeriod", "All")
         Assert.DoesNotContain(">Called the client</td>", b.Html)
+    End Sub
+
+    ' Two users add a note each at the same time: both notes are kept (one user's save made the other's new note an update).
+    <Fact>
+    Public Sub JournalNotesAddedByTwoUsersAtOnceAreBothKept()
+        WithProject("JRS1")
+        Dim first = host.SignIn(), second = host.SignIn()
+        first.Get("Project/ProjectJournal.aspx")
+        first.Post("cmdNew")
+        second.Get("Project/ProjectJournal.aspx")
+        second.Post("cmdNew")
+        second.Post("cmdNewJournalSave", "txtProjID", "JRS1:", "txtNewJournalNote", "Second note", "ddJournalType", "4")
+        first.Post("cmdNewJournalSave", "txtProjID", "JRS1:", "txtNewJournalNote", "First note", "ddJournalType", "4")
+        Assert.Equal("First note|Second note", host.Sql("SELECT string_agg(Notes, '|' ORDER BY Notes) FROM ProjectJournal WHERE ProjectID = 'JRS1:'"))
+    End Sub
+
+    ' One user edits a listed note while another opens New: the edit is saved to the note (the other's New made it a new, empty note).
+    <Fact>
+    Public Sub JournalNoteEditedWhileAnotherUserOpensNewIsSaved()
+        Dim first = WithProject("JRE1")
+        first.Get("Project/ProjectJournal.aspx")
+        first.Post("cmdNew")
+        first.Post("cmdNewJournalSave", "txtProjID", "JRE1:", "txtNewJournalNote", "Called the client", "ddJournalType", "4")
+        first.Get("Project/ProjectJournal.aspx")
+        first.Post(Nothing, "__EVENTTARGET", "ddViewBy", "ddViewBy", "Project")
+        first.Post("cmdRefresh", "txtProjectID", "JRE1:", "ddPeriod", "All")
+        first.Post(Nothing, "__EVENTTARGET", "grdProjectJournal$ctl02$ctl00")
+        Dim second = host.SignIn()
+        second.Get("Project/ProjectJournal.aspx")
+        second.Post("cmdNew")
+        first.Post("cmdSave", "txtJournalNotes", "Called the client twice")
+        Assert.Equal("Called the client twice", host.Sql("SELECT string_agg(Notes, '|') FROM ProjectJournal WHERE ProjectID = 'JRE1:'"))
+    End Sub
+
+    ' A new note saved, then changed and saved again: the note is changed (the second save failed and kept the first text).
+    <Fact>
+    Public Sub JournalNewNoteChangedAndSavedAgainIsChanged()
+        Dim b = WithProject("JRC1")
+        b.Get("Project/ProjectJournal.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdNewJournalSave", "txtProjID", "JRC1:", "txtNewJournalNote", "Called the client", "ddJournalType", "4")
+        b.Post("cmdNewJournalSave", "txtNewJournalNote", "Called the client twice")
+        Assert.Equal("Called the client twice", host.Sql("SELECT string_agg(Notes, '|') FROM ProjectJournal WHERE ProjectID = 'JRC1:'"))
     End Sub
 
     ' In the browser, two notes saved from New are listed when the journal is viewed by their project for all periods

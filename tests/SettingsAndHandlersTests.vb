@@ -73,6 +73,7 @@ Public Class SettingsAndHandlersTests
                   DELETE FROM SecurityTable WHERE ModuleID = 7 AND EmployeeID = 'G6CO';
                   INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G6CO', 7, '1|0|');")
         b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
         Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>G6CO<").Groups(1).Value
         b.Post("ibtnSave", row & "$ichkWebUsers", "on")
         b.Get("Employee/Security.aspx")
@@ -99,6 +100,31 @@ Public Class SettingsAndHandlersTests
         Assert.Contains(">CG1 |. Key clients</option>", b.Html)
     End Sub
 
+    ' With security on, an employee whose vendor rights leave out Group Read is refused the vendor group screen.
+    <Fact>
+    Public Sub VendorGroupScreenIsRefusedWithoutTheVendorGroupReadRight()
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "G69V")
+        b.Get("Employee/Security.aspx?EmpID=G69V")
+        b.Post("btnSave")
+        ' Module 29 (vendors): slot 5, Allow Vendor Group Read, off.
+        host.Sql("DELETE FROM SecurityTable WHERE ModuleID = 29 AND EmployeeID = 'G69V';
+                  INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G69V', 29, '1|1|1|1|1|0|1|1|1|');")
+        b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
+        Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>G69V<").Groups(1).Value
+        b.Post("ibtnSave", row & "$ichkWebUsers", "on")
+        b.Get("Employee/Security.aspx")
+        b.Post("btnSave", "chkSecurity", "on")
+        Try
+            Dim clerk = host.SignIn("G69V", "G69V")
+            clerk.Get("Groups/GroupingMain.aspx?VWBY=Vendor")
+            Assert.Contains("You do not have permission to use this screen", clerk.Html)
+            Assert.DoesNotContain("name=""txtGrpID""", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub EditorsGroupButtonOpensTheGroupScreen()
         Dim b = host.SignIn()
@@ -119,6 +145,15 @@ Public Class SettingsAndHandlersTests
         Dim pick = Regex.Match(System.Net.WebUtility.HtmlDecode(b.Html), "__doPostBack\('tv','([^']+)'\)""[^>]*>files<").Groups(1).Value
         b.Post(Nothing, "__EVENTTARGET", "tv", "__EVENTARGUMENT", pick)
         Assert.Contains("updateWin('" & root & "/files',", System.Net.WebUtility.HtmlDecode(b.Html))
+    End Sub
+
+    ' The settings screen's server-folder picker lists no server folder to a browser that has not signed in.
+    <Fact>
+    Public Sub FolderBrowserListsNoServerFolderBeforeSignIn()
+        host.EnsureDataFile()
+        Dim b As New Browser()
+        b.Get("folderlist.aspx?frm=GlobalSettings&txtBox=txtLogPath&RootFolder=" & IO.Path.Combine(WebSuiteHost.Root, "run", WebSuiteHost.Port.ToString()) & "&FileType=mdb&SelMode=Folder&IsAbsolutePath=True")
+        Assert.DoesNotContain(">files<", b.Html)
     End Sub
 
     ' The report template picker (root given relative to the site) lists what a folder two levels down holds.
@@ -420,6 +455,22 @@ Public Class SettingsAndHandlersTests
         Assert.DoesNotContain(">" & name & "<", b.Html)
     End Sub
 
+    ' A client's only file deleted on Linked Documents, with another client's file on the page, clears the client's attached-files flag.
+    <Fact>
+    Public Sub DeletingAClientsOnlyLinkedFileClearsItsFlag()
+        Dim b = ClientsAndEmployeesTests.NewClient(host.SignIn(), "T69A", "T69 A Inc")
+        ClientsAndEmployeesTests.NewClient(b, "T69B", "T69 B Inc")
+        Dim name = "t69a" & host.DataFile & ".txt"
+        b.Get("FileAttach/UploadFile.aspx?ID=T69A&Type=4")
+        b.PostFile("cmdAttach", "myFile", name, Encoding.ASCII.GetBytes("a"))
+        b.Get("FileAttach/UploadFile.aspx?ID=T69B&Type=4")
+        b.PostFile("cmdAttach", "myFile", "t69b" & host.DataFile & ".txt", Encoding.ASCII.GetBytes("b"))
+        Assert.Equal("-1", host.Sql("SELECT HasLinkedFiles FROM Client WHERE ClientID = 'T69A'"))
+        b.Get("FileAttach/LinkedDocuments.aspx")
+        b.Post(Nothing, "__EVENTTARGET", Find(b, ">" & name & "<[\s\S]*?__doPostBack\((?:'|&#39;)([^'&]+)(?:'|&#39;)[^>]*>Delete<"))
+        Assert.Equal("0", host.Sql("SELECT HasLinkedFiles FROM Client WHERE ClientID = 'T69A'"))
+    End Sub
+
     <Fact>
     Public Sub FindListsMatchingEmployees()
         Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T32E")
@@ -452,6 +503,7 @@ Public Class SettingsAndHandlersTests
     Public Sub FindListsOnlyTheEmployeesOwnTimeEntriesWhenSecurityIsOn()
         Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T65R")
         b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
         Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>T65R<").Groups(1).Value
         b.Post("ibtnSave", row & "$ichkWebUsers", "on")
         host.Sql("INSERT INTO TimeEntry (TEID, EmployeeID, TEDate, TEHours, TEDescription) VALUES ('65a00000-0000-0000-0000-000000000001', 'T65R', current_date, 1, 'Own survey'), ('65a00000-0000-0000-0000-000000000002', 'SUPERVISOR', current_date, 1, 'Other survey')")

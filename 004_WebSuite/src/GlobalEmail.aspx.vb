@@ -53,7 +53,7 @@ Partial Public Class GlobalEmail
             Session.Item("DynamicControls" & Me.ViewState("UniqueKeyInvoice")) = Nothing
 
         Else
-            If AttachmentTempName.Value <> "" Then
+            If AttachmentTempName.Value <> "" AndAlso fp_IsInsideFolder(Session("LinkedFilePath"), AttachmentTempName.Value.Replace("%2F", "\")) Then
                 fp_AddAttachments(AttachmentTempName.Value)
             End If
 
@@ -213,7 +213,7 @@ Partial Public Class GlobalEmail
         Try
             ' A report that failed to export leaves no file: the Catch below shows the message.
             Attachment = New Net.Mail.Attachment(mfilename)
-            Message.To.Add(lst(0))
+            If lst(0) <> "" Then Message.To.Add(lst(0))
             If lst(1) <> "" Then
                 Message.CC.Add(lst(1))
             End If

@@ -8,7 +8,16 @@ Imports CrystalDecisions.CrystalReports.Engine
 Partial Public Class ProjectJournal
     Inherits System.Web.UI.Page
 
-    Private Shared fb_isNewUpdate As Boolean
+    ' True once a new note is saved, so that its next save updates it. Kept in the page's view state, as each
+    ' user's page has its own.
+    Private Property fb_isNewUpdate As Boolean
+        Get
+            Return ViewState("fb_isNewUpdate") IsNot Nothing AndAlso CBool(ViewState("fb_isNewUpdate"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_isNewUpdate") = value
+        End Set
+    End Property
 
     Private Sub fp_SaveRecord(Optional ByVal lb_update As Boolean = False)
         Dim ls_SQLString As String
@@ -19,7 +28,7 @@ Partial Public Class ProjectJournal
             ls_SQLString = ""
             ls_SelectedID = String.Empty
 
-            ls_OriginalID = Replace(String.Concat(Request.QueryString("jLinkID"), ""), "'", "''")
+            ls_OriginalID = Replace(String.Concat(Request.QueryString("jLinkID"), ""), "'", "''") & ""
 
             If cmbMonth.SelectedValue.Trim = "MM" Or cmbDay.SelectedValue.Trim = "DD" Or cmbYear.SelectedValue.Trim = "YYYY" Then
                 cmbMonth.SelectedValue = Today.Month
@@ -125,12 +134,12 @@ Partial Public Class ProjectJournal
                         ls_SQLString = String.Concat(ls_SQLString, Replace(txtProjID.Text.Trim, "'", "''"), "',")
 
                         If UCase(Session("gs_DataProvider")) = "SQL" Then
-                            ls_SQLString = String.Concat(ls_SQLString, "'", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "','")
+                            ls_SQLString = String.Concat(ls_SQLString, "'", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "',")
                         Else
-                            ls_SQLString = String.Concat(ls_SQLString, "#", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "#,'")
+                            ls_SQLString = String.Concat(ls_SQLString, "#", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "#,")
                         End If
 
-                        ls_SQLString = String.Concat(ls_SQLString, txtEmployee.Text.Trim, "','")
+                        ls_SQLString = String.Concat(ls_SQLString, "?,'")
                         ls_SQLString = String.Concat(ls_SQLString, mdlGProc.gf_CleanString(txtNewJournalNote.Text), "',")
                         ls_SQLString = String.Concat(ls_SQLString, CInt(chkNewJournalActive.Checked), ",")
                         ls_SQLString = String.Concat(ls_SQLString, ddJournalType.SelectedValue, ",'")
@@ -141,7 +150,10 @@ Partial Public Class ProjectJournal
                         Else
                             ls_SQLString = String.Concat(ls_SQLString, "#", mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True), "#)")
                         End If
-                        mdlGProc.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_SQLString)
+                        Using lcmd_Insert As New OleDbCommand(ls_SQLString, CType(Session("cnGlobal"), OleDbConnection))
+                            lcmd_Insert.Parameters.AddWithValue("@EmployeeID", txtEmployee.Text.Trim)
+                            lcmd_Insert.ExecuteNonQuery()
+                        End Using
                     End While
 
                     Session("ls_JournalID") = "" 'empty jounalID as Fp_rfresh function is called after journal entry is made
@@ -159,12 +171,12 @@ Partial Public Class ProjectJournal
                     ls_SQLString = String.Concat(ls_SQLString, Replace(txtProjID.Text.Trim, "'", "''"), "',")
 
                     If UCase(Session("gs_DataProvider")) = "SQL" Then
-                        ls_SQLString = String.Concat(ls_SQLString, "'", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "','")
+                        ls_SQLString = String.Concat(ls_SQLString, "'", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "',")
                     Else
-                        ls_SQLString = String.Concat(ls_SQLString, "#", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "#,'")
+                        ls_SQLString = String.Concat(ls_SQLString, "#", mdlGProc.MakeUSDATE(CDate(ls_Date), False), "#,")
                     End If
 
-                    ls_SQLString = String.Concat(ls_SQLString, txtEmployee.Text.Trim, "','")
+                    ls_SQLString = String.Concat(ls_SQLString, "?,'")
                     ls_SQLString = String.Concat(ls_SQLString, mdlGProc.gf_CleanString(txtNewJournalNote.Text), "',")
                     ls_SQLString = String.Concat(ls_SQLString, CInt(chkNewJournalActive.Checked), ",")
                     ls_SQLString = String.Concat(ls_SQLString, ddJournalType.SelectedValue, ",'")
@@ -175,7 +187,10 @@ Partial Public Class ProjectJournal
                     Else
                         ls_SQLString = String.Concat(ls_SQLString, "#", mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True), "#)")
                     End If
-                    mdlGProc.gf_ExecuteQuery(CType(Session("cnGlobal"), OleDbConnection), ls_SQLString)
+                    Using lcmd_Insert As New OleDbCommand(ls_SQLString, CType(Session("cnGlobal"), OleDbConnection))
+                        lcmd_Insert.Parameters.AddWithValue("@EmployeeID", txtEmployee.Text.Trim)
+                        lcmd_Insert.ExecuteNonQuery()
+                    End Using
 
                     mdlGProc.WriteToEventLogFile(Session("gs_UserID").ToString, "Project Journal", "New", txtProjectID.Text)
                     ViewState("fo_NewlyAddedUpdatedID") = ls_NewlyInsertedID
