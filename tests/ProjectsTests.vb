@@ -48,8 +48,9 @@ Public Class ProjectsTests
     End Function
 
     ''' <summary>Saves project code1, managed by a new employee of that code whose project rights leave out other managers' data,
-    ''' and project 0code, managed by the supervisor; makes the employee a web user and turns security on.</summary>
-    Private Function WithSecurityOnForAManager(code As String) As Browser
+    ''' and project 0code, managed by the supervisor; makes the employee a web user, runs sql and turns security on. Signed in
+    ''' as the employee, the list page, after act, shows code1 and not 0code. Security is turned off again.</summary>
+    Private Sub ManagerListsOnlyTheirOwnProjects(code As String, sql As String, page As String, act As Action(Of Browser))
         WithProject("0" & code)
         Dim b = ClientsAndEmployeesTests.NewEmployee(WithProject(code & "1"), code)
         b.Get("Employee/Security.aspx?EmpID=" & code)
@@ -62,10 +63,19 @@ Public Class ProjectsTests
         b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
         Dim row = Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>" & code & "<").Groups(1).Value
         b.Post("ibtnSave", row & "$ichkWebUsers", "on")
+        If sql <> "" Then host.Sql(sql)
         b.Get("Employee/Security.aspx")
         b.Post("btnSave", "chkSecurity", "on")
-        Return b
-    End Function
+        Try
+            Dim clerk = host.SignIn(code, code)
+            clerk.Get(page)
+            act(clerk)
+            Assert.Contains(">" & code & "1:</td>", clerk.Html)
+            Assert.DoesNotContain(">0" & code & ":</td>", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
 
     ''' <summary>Opens the project in the editor and reads one of its fields.</summary>
     Private Shared Function Field(b As Browser, id As String, name As String, Optional level As Integer = 1) As String
@@ -86,76 +96,32 @@ Public Class ProjectsTests
 
     <Fact>
     Public Sub ManagerWithoutOtherManagersDataSortsOnlyTheirOwnProjects()
-        Dim b = WithSecurityOnForAManager("G69S")
-        Try
-            Dim clerk = host.SignIn("G69S", "G69S")
-            clerk.Get("Project/Project.aspx")
-            clerk.Post(Nothing, "__EVENTTARGET", Regex.Match(clerk.Html, "__doPostBack\(&#39;(gridProject\$ctl01\$ctl\d+)&#39;").Groups(1).Value)
-            Assert.Contains(">G69S1:</td>", clerk.Html)
-            Assert.DoesNotContain(">0G69S:</td>", clerk.Html)
-        Finally
-            b.Post("btnSave", "chkSecurity", Nothing)
-        End Try
+        ManagerListsOnlyTheirOwnProjects("G69S", "", "Project/Project.aspx",
+            Sub(clerk) clerk.Post(Nothing, "__EVENTTARGET", Regex.Match(clerk.Html, "__doPostBack\(&#39;(gridProject\$ctl01\$ctl\d+)&#39;").Groups(1).Value))
     End Sub
 
     <Fact>
     Public Sub ManagerWithoutOtherManagersDataFindsOnlyTheirOwnProjectsWithAnEmptyBox()
-        Dim b = WithSecurityOnForAManager("G69F")
-        Try
-            Dim clerk = host.SignIn("G69F", "G69F")
-            clerk.Get("Project/Project.aspx")
-            clerk.Post("cmdFind", "txtFind", "")
-            Assert.Contains(">G69F1:</td>", clerk.Html)
-            Assert.DoesNotContain(">0G69F:</td>", clerk.Html)
-        Finally
-            b.Post("btnSave", "chkSecurity", Nothing)
-        End Try
+        ManagerListsOnlyTheirOwnProjects("G69F", "", "Project/Project.aspx", Sub(clerk) clerk.Post("cmdFind", "txtFind", ""))
     End Sub
 
     <Fact>
     Public Sub ManagerWithoutOtherManagersDataFindingAnInactiveProjectSeesOnlyTheirOwnProjects()
-        Dim b = WithSecurityOnForAManager("G69I")
-        host.Sql("UPDATE Project SET ProjectStatus = 'Inactive' WHERE ProjectID = '0G69I:'")
-        Try
-            Dim clerk = host.SignIn("G69I", "G69I")
-            clerk.Get("Project/Project.aspx")
-            clerk.Post("cmdFind", "txtFind", "0G69I")
-            Assert.Contains(">G69I1:</td>", clerk.Html)
-            Assert.DoesNotContain(">0G69I:</td>", clerk.Html)
-        Finally
-            b.Post("btnSave", "chkSecurity", Nothing)
-        End Try
+        ManagerListsOnlyTheirOwnProjects("G69I", "UPDATE Project SET ProjectStatus = 'Inactive' WHERE ProjectID = '0G69I:'", "Project/Project.aspx",
+            Sub(clerk) clerk.Post("cmdFind", "txtFind", "0G69I"))
     End Sub
 
     <Fact>
     Public Sub ManagerWithoutOtherManagersDataFindingAnInactiveProjectInTheProjectCenterSeesOnlyTheirOwnProjects()
-        Dim b = WithSecurityOnForAManager("G69J")
-        host.Sql("UPDATE Project SET ProjectStatus = 'Inactive' WHERE ProjectID = '0G69J:';
-                  DELETE FROM SecurityTable WHERE ModuleID = 71 AND EmployeeID = 'G69J'; INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G69J', 71, '1|1|1|');")
-        Try
-            Dim clerk = host.SignIn("G69J", "G69J")
-            clerk.Get("ProjectCenter/frmProjectCenterListView.aspx")
-            clerk.Post("cmdFind", "txtFind", "0G69J")
-            Assert.Contains(">G69J1:</td>", clerk.Html)
-            Assert.DoesNotContain(">0G69J:</td>", clerk.Html)
-        Finally
-            b.Post("btnSave", "chkSecurity", Nothing)
-        End Try
+        ManagerListsOnlyTheirOwnProjects("G69J", "UPDATE Project SET ProjectStatus = 'Inactive' WHERE ProjectID = '0G69J:';
+                  INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G69J', 71, '1|1|1|') ON CONFLICT (EmployeeID, ModuleID) DO UPDATE SET Settings = EXCLUDED.Settings",
+            "ProjectCenter/frmProjectCenterListView.aspx", Sub(clerk) clerk.Post("cmdFind", "txtFind", "0G69J"))
     End Sub
 
     <Fact>
     Public Sub ManagerWithoutOtherManagersDataFindsOnlyTheirOwnProjectsWithAnEmptyBoxInTheProjectCenter()
-        Dim b = WithSecurityOnForAManager("G69C")
-        host.Sql("DELETE FROM SecurityTable WHERE ModuleID = 71 AND EmployeeID = 'G69C'; INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G69C', 71, '1|1|1|');")
-        Try
-            Dim clerk = host.SignIn("G69C", "G69C")
-            clerk.Get("ProjectCenter/frmProjectCenterListView.aspx")
-            clerk.Post("cmdFind", "txtFind", "")
-            Assert.Contains(">G69C1:</td>", clerk.Html)
-            Assert.DoesNotContain(">0G69C:</td>", clerk.Html)
-        Finally
-            b.Post("btnSave", "chkSecurity", Nothing)
-        End Try
+        ManagerListsOnlyTheirOwnProjects("G69C", "INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('G69C', 71, '1|1|1|') ON CONFLICT (EmployeeID, ModuleID) DO UPDATE SET Settings = EXCLUDED.Settings",
+            "ProjectCenter/frmProjectCenterListView.aspx", Sub(clerk) clerk.Post("cmdFind", "txtFind", ""))
     End Sub
 
     <Fact>
