@@ -110,24 +110,15 @@ Public Class FrameTasksMailTests
         Dim report = Text.Encoding.UTF8.GetString(Convert.FromBase64String(Regex.Match(mail, "filename=ClientContactList.pdf\r?\n\r?\n([A-Za-z0-9+/=\r\n]+)").Groups(1).Value))
         Assert.Contains("<h2>Client Contact List.rpt</h2>", report)
         Assert.Contains("T28R", report)
+        ' With only a copy address, as the page lets it, it goes too.
+        b.Get("GlobalEmail.aspx?EmailType=0&FileName=ClientContactList&EasyName=T28%20copy")
+        b.Post("btnSend", "txtCC", "t28c@acme.test", "txtMessage", "")
+        Assert.Contains("filename=ClientContactList.pdf", MailWithSubject("T28 copy"))
         ' With no report to export there is no file to attach: the page says so.
         Dim other = host.SignIn()
         other.Get("GlobalEmail.aspx?EmailType=0&FileName=Nothing&EasyName=T28%20none")
         other.Post("btnSend", "txtTo", "t28r@acme.test")
         Assert.Contains("alert('Unable to send email", other.Html)
-    End Sub
-
-    ' An e-mail with only a copy address goes, as the page lets it.
-    <Fact>
-    Public Sub AnEmailWithOnlyACopyAddressIsSent()
-        UseMailSink()
-        Dim b = ClientsAndEmployeesTests.NewClient(host.SignIn(), "T69C", "T69 Copy Inc")
-        b.Get("Client/ClientContact.aspx?cliID=T69C")
-        b.Post("cmdPrint")
-        b.Get("ReportCenter/Report_View.aspx")
-        b.Get("GlobalEmail.aspx?EmailType=0&FileName=ClientContactList&EasyName=T69%20copy")
-        b.Post("btnSend", "txtCC", "t69c@acme.test", "txtMessage", "")
-        Assert.Contains("filename=ClientContactList.pdf", MailWithSubject("T69 copy"))
     End Sub
 
     ' A file attached through the upload pop-up is listed, ticked, on the e-mail; unticked, it is left out of the e-mail, and the report goes.
