@@ -232,6 +232,17 @@ Public Class ApprovalAndPaymentsTests
         Assert.Equal("4", host.Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
     End Sub
 
+    ' The review's type-ahead list follows the view picked last: employees only, then vendors only, lists the vendors.
+    <Fact>
+    Public Sub PtoReviewLookupListFollowsTheLastViewPicked()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('V26PR', 'Vend', 'Active', -1) ON CONFLICT DO NOTHING")
+        Dim b = host.SignIn()
+        b.Get("PTO/PTOReview.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddViewBy", "ddViewBy", "Employee Only")
+        b.Post(Nothing, "__EVENTTARGET", "ddViewBy", "ddViewBy", "Vendor Only")
+        Assert.Contains("V26PR", b.Get("ServerEngines/ActEngine.aspx?ids=V26&SnName=PTOReviewTableAjax&flts=True"))
+    End Sub
+
     ' A web user who may request time off only for their own (PTO rights 4 and 5 off), signed in while security is on.
     Private Sub AsOwnPtoUser(id As String, act As Action(Of Browser))
         host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('H3PO', 'Other', 'Active', 0) ON CONFLICT DO NOTHING")
