@@ -232,6 +232,20 @@ Public Class ApprovalAndPaymentsTests
         Assert.Equal("4", host.Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
     End Sub
 
+    ' Submitted only lists the submitted request and not the approved one.
+    <Fact>
+    Public Sub PtoReviewSubmittedOnlyLeavesOutAnApprovedRequest()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('P45SUB', 'Doe', 'Active', 0), ('P45APP', 'Doe', 'Active', 0) ON CONFLICT DO NOTHING;
+                  INSERT INTO PTORequests (PTOID, EmployeeID, ApprovalStatus, ApprovedBy, DateRequested, StartDate, EndDate, TotalHours) VALUES
+                    ('45000000-0000-0000-0000-000000000001', 'P45SUB', 1, 'SUPERVISOR', now(), current_date, current_date, 8),
+                    ('45000000-0000-0000-0000-000000000002', 'P45APP', 2, 'SUPERVISOR', now(), current_date, current_date, 8) ON CONFLICT DO NOTHING")
+        Dim b = host.SignIn()
+        b.Get("PTO/PTOReview.aspx")
+        b.Post("cmdRefresh", "chkSubmittedOnly", "on")
+        Assert.Contains("P45SUB", b.Html)
+        Assert.DoesNotContain("P45APP", b.Html)
+    End Sub
+
     ' The review's type-ahead list follows the view picked last: employees only, then vendors only, lists the vendors.
     <Fact>
     Public Sub PtoReviewLookupListFollowsTheLastViewPicked()

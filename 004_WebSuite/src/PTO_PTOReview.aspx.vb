@@ -273,7 +273,7 @@ Partial Public Class PTO_PTOReview
 
             If chkApprovedOnly.Checked = True Then ls_sql = "ApprovalStatus=2"
             If chkUnApprovedOnly.Checked = True Then ls_sql += If(ls_sql.Trim() = "", "ApprovalStatus <> 2", " OR ApprovalStatus <> 2")
-            If chkSubmittedOnly.Checked = True Then ls_sql += If(ls_sql.Trim() = "", "((ApprovalStatus IS NOT NULL) OR (ApprovalStatus > 0))", " OR ((ApprovalStatus IS NOT NULL) OR (ApprovalStatus > 0))")
+            If chkSubmittedOnly.Checked = True Then ls_sql += If(ls_sql.Trim() = "", "ApprovalStatus = 1", " OR ApprovalStatus = 1")
             If chkRejectedOnly.Checked = True Then ls_sql += If(ls_sql.Trim() = "", "ApprovalStatus = 4", " OR ApprovalStatus = 4")
             If ls_sql.Trim() = "" Then ls_sql = "(ApprovalStatus IS NOT NULL) OR (ApprovalStatus > 0)"
 
