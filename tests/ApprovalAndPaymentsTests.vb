@@ -232,6 +232,21 @@ Public Class ApprovalAndPaymentsTests
         Assert.Equal("4", host.Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
     End Sub
 
+    ' A request that can't be saved (the date requested is not a date, or the hours are not a number) says so and isn't sent.
+    <Fact>
+    Public Sub PtoRequestThatIsNotSavedSaysSo()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('P35', 'Doe', 'Active', 0) ON CONFLICT DO NOTHING")
+        Dim b = host.SignIn()
+        ' Picking the employee fills in the hours from their standard day, so hours are typed after it.
+        b.Get("PTO/PTORequest.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "txtEmpFrom", "txtEmpFrom", "P35")
+        b.Post("cmdSend", "txtEmpTo", "SUPERVISOR", "txtDate", "tomorrow")
+        Assert.Contains("alert( '", b.Html)
+        b.Post("cmdSend", "txtTOPHours", "8 hours", "txtDate", Today.ToString("M/d/yyyy"))
+        Assert.Contains("alert( 'The time off request was not saved.')", b.Html)
+        Assert.DoesNotContain("Would you like application to send email notification?", b.Html)
+    End Sub
+
     ' Submitted only lists the submitted request and not the approved one.
     <Fact>
     Public Sub PtoReviewSubmittedOnlyLeavesOutAnApprovedRequest()

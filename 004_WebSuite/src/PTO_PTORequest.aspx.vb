@@ -336,7 +336,7 @@ Partial Class PTO_PTORequest
                 ls_sql &= "#" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#)"
             End If
 
-            gf_ExecuteQuery(Session("cnGlobal"), ls_sql)
+            If gf_ExecuteQuery(Session("cnGlobal"), ls_sql) = -1 Then Throw New Exception("The time off request was not saved.")
 
             gf_WriteToWorkFlow(ls_PTOID, 16, 1, Session("gs_UserID"), txtEmpTo.Text.Trim, gf_CleanString(txtAreaPTORequest.Value), "Billing and Payroll", Nothing, Nothing, "", -1)
 
@@ -429,7 +429,7 @@ Partial Class PTO_PTORequest
             WriteToEventLogFile(Session("gs_UserID").ToString(), "PTO", "New", txtEmpFrom.Text.Trim)
 
         Catch ex As Exception
-
+            Alert.Show(ex.Message, "alert")
         End Try
 
     End Sub
