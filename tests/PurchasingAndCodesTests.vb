@@ -80,6 +80,16 @@ Public Class PurchasingAndCodesTests
         Assert.Contains("TPO2", b.Html)
     End Sub
 
+    ' The summary's Refresh with a start date that is not a date says so; opening the vendor shows no error.
+    <Fact>
+    Public Sub VendorTotalsRefreshedWithAStartDateThatIsNotADateSaySo()
+        Dim b = NewVendor(host.SignIn(), "T38V")
+        b.Get("Vendor/VendorEdit.aspx?EmployeeID=T38V")
+        Assert.DoesNotContain("alert( '", b.Html)
+        Click(b, "lnkRefresh", "txtStartDate", "next week")
+        Assert.Contains("alert( '", b.Html)
+    End Sub
+
     ' The editor's Clone opens Vendor/VendorClone.aspx on the vendor it shows; the copy is a vendor with its fields.
     <Fact>
     Public Sub VendorClonedFromTheEditorIsANewVendorWithItsFields()

@@ -314,6 +314,9 @@ Partial Public Class Vendor_VendorEdit
             Me.lblTotalPO.Text = ldblPO
 
         Catch er As Exception
+            ' Page_Load's first call comes before the dates and the vendor are filled in (fp_SetDefaultCulture then
+            ' zeroes the totals), so only a Refresh shows why the totals were not worked out.
+            If Page.IsPostBack Then Alert.Show(er.Message, "alert")
         Finally
             If lrdr_Temp IsNot Nothing AndAlso Not lrdr_Temp.IsClosed Then
                 lrdr_Temp.Close()
