@@ -295,6 +295,26 @@ Public Class ProjectsTests
         Assert.Equal("Called the client twice", host.Sql("SELECT string_agg(Notes, '|') FROM ProjectJournal WHERE ProjectID = 'JRC1:'"))
     End Sub
 
+    ' A new note saved, the user signed out and in again, then the note changed and saved again from the same page: the
+    ' note is changed and other notes are kept (the new session had no journal ID, so the update had no WHERE).
+    <Fact>
+    Public Sub JournalNewNoteSavedAgainAfterSigningInAgainChangesOnlyThatNote()
+        Dim b = WithProject("JRA1")
+        host.Sql("INSERT INTO ProjectJournal (JournalID, EmployeeID, JDate, JType, LastUpdated, LinkID, Notes, ProjectID, Status) VALUES
+                   (gen_random_uuid(), 'SUPERVISOR', current_date, 4, now(), '', 'Other note', 'JRA2', -1)")
+        b.Get("Project/ProjectJournal.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdNewJournalSave", "txtProjID", "JRA1:", "txtNewJournalNote", "Called the client", "ddJournalType", "4")
+        Dim page = b.Html, url = b.Url
+        b.Get("wbFrmMain.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "lnkLogOut")
+        b.Post("cmdOK", "txtID", "supervisor", "txtPW", "supervisor")
+        b.Html = page : b.Url = url
+        b.Post("cmdNewJournalSave", "txtNewJournalNote", "Called the client twice")
+        Assert.Equal("Called the client twice", host.Sql("SELECT string_agg(Notes, '|') FROM ProjectJournal WHERE ProjectID = 'JRA1:'"))
+        Assert.Equal("Other note", host.Sql("SELECT string_agg(Notes, '|') FROM ProjectJournal WHERE ProjectID = 'JRA2'"))
+    End Sub
+
     ' In the browser, two notes saved from New are listed when the journal is viewed by their project for all periods
     ' (the user has no saved journal settings, which would fill the boxes).
     <Fact>

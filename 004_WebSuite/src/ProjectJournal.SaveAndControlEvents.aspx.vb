@@ -78,6 +78,8 @@ Partial Public Class ProjectJournal
                         ls_SQLString = String.Concat(ls_SQLString, ", LastUpdated =#", mdlGProc.MakeUSDATE(TimeZone.CurrentTimeZone.ToUniversalTime(Now), True), "#")
                     End If
 
+                    ' A new session (signed in again) has no journal ID: the note is the one this page saved or opened.
+                    If Session("ls_JournalID") Is Nothing Then Session("ls_JournalID") = ViewState("fo_NewlyAddedUpdatedID") & ""
                     If ls_OriginalID.Trim = "" Then
                         If Not (Session("ls_JournalID") Is Nothing) Then
                             If UCase(Session("gs_DataProvider")) = "JET" Then

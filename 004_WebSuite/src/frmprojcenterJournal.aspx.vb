@@ -1270,6 +1270,8 @@ Partial Class ProjectCenter_frmprojcenterJournal
                         ls_SQL &= ",JDate=#" & MakeUSDATE(ld_JDate, False) & "#"
                         ls_SQL &= ", LastUpdated =#" & MakeUSDATE(System.TimeZone.CurrentTimeZone.ToUniversalTime(Now), True) & "#"
                     End If
+                    ' A new session (signed in again) has no journal ID: the note is the one this page saved or opened.
+                    If Session("ls_JournalID") Is Nothing Then Session("ls_JournalID") = Me.ViewState("fo_NewlyAddedUpdatedID") & ""
                     If ls_LinkID.Trim = "" Then
                         If Session("ls_JournalID") IsNot Nothing Then
                             If UCase(Session("gs_DataProvider")) = "JET" Then
