@@ -266,6 +266,37 @@ Public Class ProjectsTests
         Assert.Equal("First note|Second note", host.Sql("SELECT string_agg(Notes, '|' ORDER BY Notes) FROM ProjectJournal WHERE ProjectID = 'JRS1:'"))
     End Sub
 
+    ' Two users sort the journal by date: for each, the first sort lists the older note first (one user's sort turned the
+    ' other's to newest first).
+    <Fact>
+    Public Sub JournalSortedByDateByTwoUsersListsOlderNoteFirstForBoth()
+        host.Sql("INSERT INTO Client (ClientID) VALUES ('JRT'); INSERT INTO Project (ProjectID, ClientID, ProjectName, ProjectStatus) VALUES ('JRT1', 'JRT', 'Journal', 'Active');
+                  INSERT INTO ProjectJournal (JournalID, EmployeeID, JDate, JType, LastUpdated, LinkID, Notes, ProjectID, Status) VALUES
+                   (gen_random_uuid(), 'SUPERVISOR', current_date - 1, 4, now() - interval '1 day', '', 'Older note', 'JRT1', -1),
+                   (gen_random_uuid(), 'SUPERVISOR', current_date, 4, now(), '', 'Newer note', 'JRT1', -1)")
+        For Each b In {host.SignIn(), host.SignIn()}
+            b.Get("Project/ProjectJournal.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "ddViewBy", "ddViewBy", "Project")
+            b.Post("cmdRefresh", "txtProjectID", "JRT1", "ddPeriod", "All")
+            b.Post(Nothing, "__EVENTTARGET", "grdProjectJournal$ctl01$ctl00")
+            Assert.InRange(b.Html.IndexOf(">Older note</td>"), 0, b.Html.IndexOf(">Newer note</td>"))
+        Next
+    End Sub
+
+    ' The same in the Project Center's journal: both notes are kept (one user's save made the other's new note an update).
+    <Fact>
+    Public Sub ProjectCenterJournalNotesAddedByTwoUsersAtOnceAreBothKept()
+        WithProject("JRS2")
+        Dim first = host.SignIn(), second = host.SignIn()
+        first.Get("ProjectCenter/frmprojcenterJournal.aspx")
+        first.Post("cmdNew")
+        second.Get("ProjectCenter/frmprojcenterJournal.aspx")
+        second.Post("cmdNew")
+        second.Post("cmdNewJournalSave", "txtProjID", "JRS2:", "txtNewJournalNote", "Second note", "ddJournalType", "4")
+        first.Post("cmdNewJournalSave", "txtProjID", "JRS2:", "txtNewJournalNote", "First note", "ddJournalType", "4")
+        Assert.Equal("First note|Second note", host.Sql("SELECT string_agg(Notes, '|' ORDER BY Notes) FROM ProjectJournal WHERE ProjectID = 'JRS2:'"))
+    End Sub
+
     ' One user edits a listed note while another opens New: the edit is saved to the note (the other's New made it a new, empty note).
     <Fact>
     Public Sub JournalNoteEditedWhileAnotherUserOpensNewIsSaved()

@@ -444,11 +444,17 @@ Partial Public Class ProjectJournal
     Private sortField As String = String.Empty 'what field we are sorting by
     
     ''' <summary>
-    ''' Shared fields belong to the class, not the page instance. There is one value for the whole
-    ''' application domain, read and written by every request and every user at the same time. It
-    ''' outlives postbacks, and it is reset only when the application restarts.
+    ''' True when the next sort of the grid is descending; each sort turns it over. Kept in the page's
+    ''' view state, as each user's page has its own; False (ascending) until the first sort.
     ''' </summary>
-    Shared bToggle As Boolean
+    Private Property bToggle As Boolean
+        Get
+            Return ViewState("bToggle") IsNot Nothing AndAlso CBool(ViewState("bToggle"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("bToggle") = value
+        End Set
+    End Property
     ''' <summary>
     ''' True while the page is on a new note (New), False while on a listed one. Kept in the page's
     ''' view state, as each user's page has its own; False until New is pressed.

@@ -23,8 +23,24 @@ Partial Class ProjectCenter_frmprojcenterJournal
     Dim dt As DataTable = New DataTable
     Private fs_MaxRecords As Integer
     Dim sortField As String = String.Empty
-    Shared fb_isNew As Boolean
-    Shared fb_isNewUpdate As Boolean
+    ' True while the page is on a new note (New); fb_isNewUpdate once that note is saved, so that its next save updates it.
+    ' Kept in the page's view state, as each user's page has its own.
+    Private Property fb_isNew As Boolean
+        Get
+            Return ViewState("fb_isNew") IsNot Nothing AndAlso CBool(ViewState("fb_isNew"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_isNew") = value
+        End Set
+    End Property
+    Private Property fb_isNewUpdate As Boolean
+        Get
+            Return ViewState("fb_isNewUpdate") IsNot Nothing AndAlso CBool(ViewState("fb_isNewUpdate"))
+        End Get
+        Set(ByVal value As Boolean)
+            ViewState("fb_isNewUpdate") = value
+        End Set
+    End Property
     Dim ls_tempdatefrom, ls_tempdateto As String
 
 #End Region
