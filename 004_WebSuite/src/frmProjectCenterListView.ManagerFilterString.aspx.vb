@@ -41,7 +41,7 @@ Partial Class ProjectCenter_frmProjectCenterListView
                 strSQL = strSQL & ")"
 
                 If pstrSQL.ToUpper.Contains(" WHERE ") Then
-                    pstrSQL = pstrSQL.Replace(" WHERE ", " WHERE " & strSQL & " AND ")
+                    pstrSQL = Replace(pstrSQL, " WHERE ", " WHERE " & strSQL & " AND ", Compare:=CompareMethod.Text)
                 Else
                     pstrSQL = pstrSQL & strSQL
                 End If
@@ -51,7 +51,7 @@ Partial Class ProjectCenter_frmProjectCenterListView
                 strSQL = " Project.EmployeeID='" & CStr(Session("gs_UserID")).Replace("'", "''") & "'"
 
                 If pstrSQL.ToUpper.Contains(" WHERE ") Then
-                    pstrSQL = pstrSQL.Replace(" WHERE ", " WHERE " & strSQL & " AND ")
+                    pstrSQL = Replace(pstrSQL, " WHERE ", " WHERE " & strSQL & " AND ", Compare:=CompareMethod.Text)
                 Else
                     pstrSQL = pstrSQL & strSQL
                 End If
