@@ -123,6 +123,34 @@ Public Class TimeExpenseTests
         Assert.Equal("0", host.Sql("SELECT calc_TotLaborCostExtra::float FROM Project WHERE ProjectID = 'TEP2'"))
     End Sub
 
+    ' With security on, a user who may not edit approved entries cannot delete, from the sheet, an approved entry that has no bill status.
+    <Fact>
+    Public Sub SheetViewKeepsAnApprovedEntryWithoutBillStatusFromAUserWhoMayNotEditApprovedEntries()
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "H71D")
+        b.Get("Employee/Security.aspx?EmpID=H71D")
+        b.Post("btnSave")
+        ' Module 8 (time entry), all 38 slots: slot 16, edit approved entries, off (and 26 and 34-37, which restrict when on, off).
+        host.Sql("UPDATE SecurityTable SET Settings = '1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|0|1|1|1|1|1|1|1|1|1|0|1|1|1|1|1|1|1|0|0|0|0|' WHERE ModuleID = 8 AND EmployeeID = 'H71D';
+                  INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDescription, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, ApprovalStatus, TEPosted)
+                    VALUES (gen_random_uuid(), 'H71D', 'TEP1', 'TE:DES', 'H71 approved', current_date, 2, 2, 0, 0, 1, 0, 0, 0, 0, 1, -1)")
+        b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
+        b.Post("ibtnSave", Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>H71D<").Groups(1).Value & "$ichkWebUsers", "on")
+        b.Get("Employee/Security.aspx")
+        b.Post("btnSave", "chkSecurity", "on")
+        Try
+            Dim clerk = host.SignIn("H71D", "H71D")
+            clerk.Get("TimeExpense/TC1_AJAX.aspx")
+            clerk.Post("cmdRefresh", "txtEmpProj", "H71D")
+            Dim r = Row(clerk, "gridTE", "H71 approved")
+            Assert.NotEqual("", r)
+            clerk.Post(r & "$imgDeleteButton", r & "$chkSelected", "on")
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+        Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM TimeEntry WHERE TEDescription = 'H71 approved'"))
+    End Sub
+
     ' In the browser the answer for the activity typed ticks the billable box that the save reads: a billable activity is stored billable.
     <Fact>
     Public Sub ActivityTypedOnTheTimeSheetIsStoredBillable()

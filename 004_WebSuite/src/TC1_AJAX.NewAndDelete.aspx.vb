@@ -430,10 +430,9 @@ Partial Public Class TC1_AJAX
                 'Determine if entry is Approved and Restricted
                 'In Jet ISAPPROVED is -1 if it is approved and, in SQL -1,1
                 'So use just if bolIsapproved =true
-                ElseIf lo_TE.IsApproved = True AndAlso lo_TE.BillStatus <> "" AndAlso ((Not lo_TE.BillStatus = "P") And Not lo_TE.BillStatus = "B") AndAlso Session("gi_TEAllowPostedEdit") = False Then
-                    ' This branch applies only to approved entries that have a bill status other
-                    ' than "P" or "B". An approved entry with an empty bill status is not blocked
-                    ' here.
+                ElseIf lo_TE.IsApproved = True AndAlso ((Not lo_TE.BillStatus = "P") And Not lo_TE.BillStatus = "B") AndAlso Session("gi_TEAllowPostedEdit") = False Then
+                    ' This branch applies to approved entries whose bill status is not "P" or "B",
+                    ' an empty bill status included.
                     lb_SPError = True
 
                 Else
