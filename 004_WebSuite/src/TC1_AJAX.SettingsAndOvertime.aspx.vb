@@ -142,7 +142,7 @@ Partial Public Class TC1_AJAX
     Private Sub fp_CompOTCheck(ByVal ls_TEDate As Date, ByVal pEmployeeID As String, ByVal pHours As Decimal, ByVal pActivityID As String)
         Dim lsSQL As String = String.Empty
         Dim lcmdTemp As New OleDbCommand
-        Dim lblnAutoOTCheck As String = String.Empty
+        Dim lblnAutoOTCheck As String = "False"
         Dim liStandardHours As Single
         Dim lsStandardHours As String = String.Empty
         Dim liStandardDayHours As Single
@@ -160,7 +160,7 @@ Partial Public Class TC1_AJAX
         lcmdTemp.Parameters.AddWithValue("@EmployeeID", If(pEmployeeID, String.Empty))
         lsSQL = "SELECT AutoOTCheck FROM Employee WHERE EmployeeID = ?;"
         lcmdTemp.CommandText = lsSQL
-        If Not IsDBNull(lcmdTemp.ExecuteScalar) Then
+        If lcmdTemp.ExecuteScalar & "" <> "" Then
             lblnAutoOTCheck = lcmdTemp.ExecuteScalar
         End If
 
