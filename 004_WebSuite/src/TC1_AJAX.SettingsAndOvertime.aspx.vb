@@ -169,9 +169,7 @@ Partial Public Class TC1_AJAX
         If lsStandardHours = "" Then
             lsStandardHours = "0"
         End If
-        ' CInt rounds to an integer using banker's rounding. For example, "7.5" becomes 8 and
-        ' "8.5" becomes 8.
-        liStandardHours = CInt(lsStandardHours)
+        liStandardHours = CSng(lsStandardHours)
 
         ' The string is converted to Boolean here. It must hold True, False or a number.
         If lblnAutoOTCheck Then
@@ -181,7 +179,7 @@ Partial Public Class TC1_AJAX
             If lsStandardDayHours = "" Then
                 lsStandardDayHours = "0"
             End If
-            liStandardDayHours = CInt(lsStandardDayHours)
+            liStandardDayHours = CSng(lsStandardDayHours)
 
             If liStandardDayHours > 0 Then
 
