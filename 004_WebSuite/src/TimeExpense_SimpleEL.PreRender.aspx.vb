@@ -69,9 +69,10 @@ Partial Public Class TimeExpense_SimpleEL
             lstProject.Attributes.Add("onclick", "javascript:GetFullList('frm=st&txtBx=2&ReqObj=2&EmpMNGR=" & Session("gi_ELAllow_RUD_EmpMNGR") & "&TERUDNUrTEs=" & Session("giELReadAllEmpData") & "&cEID=" & lsEmployee & "&CRul=True" & "&cPID=" & lsProject & "&PC=" & Session("UseProjectCtrl") & "&reqtextbxName=' + currentProjectCell + '&flts=" & chkFilters.Checked & "&SkipEmployeeControl=" & Session("giEL_SkipEmployeeControl") & "','divFullList',currentProjectCell);document.getElementById('HiddenF1').value=1;return false;")
         End If
 
-        ' ReqObj follows the current view index, and the project comes from currentProjectValue
-        ' when clicked, so one handler serves both views.
-        lstExpense.Attributes.Add("onclick", "javascript:GetFullList('frm=st&txtBx=4&ReqObj=" & cmbViewBy.SelectedIndex & "&EmpMNGR=" & Session("gi_ELAllow_RUD_EmpMNGR") & "&TERUDNUrTEs=" & Session("giELReadAllEmpData") & "&cEID=" & lsEmployee & "&CRul=True" & "&cPID=' + currentProjectValue + '&PC=" & Session("UseProjectCtrl") & "&reqtextbxName=' + currentExpenseCell + '&flts=" & chkFilters.Checked & "&SkipEmployeeControl=" & Session("giEL_SkipEmployeeControl") & "&PConEcSecurity=" & Session("giEL_ApplyPConEC") & "','divFullList',currentExpenseCell);return false;")
+        ' ReqObj is the list's view code, 0 for the employee view and 2 for the vendor view (index
+        ' 1), as the pickers above send it. The project comes from currentProjectValue when
+        ' clicked, so one handler serves both views.
+        lstExpense.Attributes.Add("onclick", "javascript:GetFullList('frm=st&txtBx=4&ReqObj=" & IIf(cmbViewBy.SelectedIndex = 1, 2, 0) & "&EmpMNGR=" & Session("gi_ELAllow_RUD_EmpMNGR") & "&TERUDNUrTEs=" & Session("giELReadAllEmpData") & "&cEID=" & lsEmployee & "&CRul=True" & "&cPID=' + currentProjectValue + '&PC=" & Session("UseProjectCtrl") & "&reqtextbxName=' + currentExpenseCell + '&flts=" & chkFilters.Checked & "&SkipEmployeeControl=" & Session("giEL_SkipEmployeeControl") & "&PConEcSecurity=" & Session("giEL_ApplyPConEC") & "','divFullList',currentExpenseCell);return false;")
         lsGridHeigth = ""
         lsBrowser = Request.Browser.Browser.ToString.ToUpper
         Select Case lsBrowser
