@@ -299,6 +299,7 @@ Partial Public Class ManualInvoice
                 fi_LastRowNum = fi_RowNum
 
             Catch ex As Exception   'Trap Errors
+                Alert.Show("The time entries could not be loaded for the selected date range.", "alert")
             Finally
                 If loDr IsNot Nothing Then
                     loDr.Close()
