@@ -113,6 +113,24 @@ Public Class ManualInvoiceTests
         End Try
     End Sub
 
+    ' A project that holds no retainage percent takes none: typed in after one of 10 %, the invoice's retainage and
+    ' balance due are its own.
+    <Fact>
+    Public Sub ProjectWithoutRetainagePercentTypedInAfterOneWithItTakesNoRetainage()
+        SeedProject("ZMIR1")
+        SeedProject("ZMIR2")
+        host.Sql("UPDATE Project SET RetainagePercent = 10, MaxRetainageAmt = 0 WHERE ProjectID = 'ZMIR1'")
+        Dim b = host.SignIn()
+        b.Get("Billing/ManualInvoice.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMIR1")
+        b.Post(Nothing, "__EVENTTARGET", "lnkAddItem", "grdManualInv$ctl02$txtNewDescription", "Quay soundings",
+               "grdManualInv$ctl02$txtNewUnits", "1", "grdManualInv$ctl02$txtNewRate", "100", "grdManualInv$ctl02$txtNewAmount", "100")
+        Assert.Contains("value=""$10.00"" name=""txtRetainage""", b.Html)
+        b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMIR2")
+        Assert.Contains("value=""$0.00"" name=""txtRetainage""", b.Html)
+        Assert.Contains("value=""$100.00"" name=""lblBalDue""", b.Html)
+    End Sub
+
     ' Two users at the manual invoice at once: the invoice one of them prints is stored with its own project's client.
     <Fact>
     Public Sub ManualInvoiceOfOneOfTwoUsersAtOnceKeepsItsClient()

@@ -22,8 +22,8 @@ Partial Public Class ManualInvoice
         Dim lColTotPct As Double
         Dim LColTotTax As Double
 
-        ' Any exception ends the recalculation silently, and fields already set keep their new
-        ' values.
+        ' Any exception ends the recalculation with a message, and fields already set keep their
+        ' new values.
         Try
             LMISubTot = "0"
             LMIPCT = "0"
@@ -299,8 +299,8 @@ Partial Public Class ManualInvoice
                     Dim lRetainagePercentStr As String
                     Dim lRetainageAmount As Decimal
                     lRetainedToDate = gf_ExecuteQueryScalar("SELECT Sum(TransactionTable.RetainageAmount) FROM TransactionTable WHERE ProjectID='" & txtProjectID.Text.Trim.Replace("'", "''") & "'", Session("cnGlobal"))
-                    lRetainagePercentStr = lRowToDelete(0).Item("RetainagePercent")
-                    lMaxRetainageStr = lRowToDelete(0).Item("MaxRetainageAmt")
+                    lRetainagePercentStr = lRowToDelete(0).Item("RetainagePercent") & ""
+                    lMaxRetainageStr = lRowToDelete(0).Item("MaxRetainageAmt") & ""
                     If lMaxRetainageStr.Trim = "" Then
                         lMaxRetainageStr = "0"
                     End If
@@ -335,7 +335,7 @@ Partial Public Class ManualInvoice
             lblBalDue.Text = FormatCurrency(CDbl(lblTotal.Text) - CDbl(mskPaidToday.Text) - CDbl(txtRetainage.Text), Session("DecimalPlacesForAmounts"))
 
         Catch ex As Exception
-
+            Alert.Show("The invoice totals could not be calculated.", "alert")
         End Try
     End Sub
 #End Region
