@@ -166,6 +166,29 @@ Public Class PurchasingAndCodesTests
         Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM VendorBill WHERE BillNumber = 'TVB31'"))
     End Sub
 
+    ' With security on, a user without the vendor bill Add New right is refused a new bill, and its line is not written either.
+    <Fact>
+    Public Sub VendorBillRefusedForWantOfTheAddRightWritesNoLine()
+        Dim b = ClientsAndEmployeesTests.NewEmployee(NewVendor(host.SignIn(), "TVJ28"), "J28E")
+        b.Get("Employee/Security.aspx?EmpID=J28E")
+        b.Post("btnSave")
+        ' Module 46 (vendor bills): slot 2, Allow Add New, off.
+        host.Sql("DELETE FROM SecurityTable WHERE ModuleID = 46 AND EmployeeID = 'J28E';
+                  INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('J28E', 46, '1|1|0|1|1|1|1|1|1|1|1|1|');")
+        b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
+        b.Post("ibtnSave", Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>J28E<").Groups(1).Value & "$ichkWebUsers", "on")
+        b.Get("Employee/Security.aspx")
+        b.Post("btnSave", "chkSecurity", "on")
+        Try
+            Dim clerk = EnterBill(host.SignIn("J28E", "J28E"), "TVJ28", "TVBJ28")
+            Assert.Contains("permission to Add New record", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+        Assert.Equal("0|0", host.Sql("SELECT (SELECT COUNT(*) FROM VendorBill WHERE VendorID = 'TVJ28') || '|' || (SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = 'TVJ28')"))
+    End Sub
+
     ' An activity as a purchase order's item makes a service line at the activity's cost rate (its box can't be ticked in a browser).
     <Fact>
     Public Sub PurchaseOrderLineWithAnActivityIsAService()

@@ -9,8 +9,8 @@ Partial Public Class frmVendorBills
     ''' <summary>
     ''' Validates the header, saves it through fp_AddinVendorBillTable, then replaces the selected
     ''' line item. pExitSave is set to True only for a missing vendor or bill number, or when
-    ''' bCantInsert is set. A closing-date or permission stop returns without setting it, so the
-    ''' caller still clears and reloads.
+    ''' bCantInsert is set (a duplicate bill number or a refused new bill). A closing-date stop or a
+    ''' refused update returns without setting it, so the caller still clears and reloads.
     ''' </summary>
     Private Sub fp_SaveChanges(Optional ByRef pExitSave As Boolean = False)
 
@@ -391,6 +391,7 @@ Partial Public Class frmVendorBills
 
                     If Session("giVB_AllowAddNew") = False Then
                         Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('You do not have  permission to Add New record, Please contact your System Administrator.'); </script>")
+                        pExitStatus = True
                         Return
                     End If
 
