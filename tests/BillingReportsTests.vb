@@ -190,6 +190,23 @@ Public Class BillingReportsTests
         Assert.Matches("Unbilled Hours\|+[^|]+\|+6\|", rows)
         Assert.Matches("Billed Hours\|+[^|]+\|+2\|", rows)
     End Sub
+
+    ' Expense rows of the employee in the month leave each day's hours as they are.
+    <Fact>
+    Public Sub EmployeeChartHoursAreNotMultipliedByTheMonthsExpenses()
+        host.Sql("INSERT INTO Employee (EmployeeID) VALUES ('CHARTJ40') ON CONFLICT DO NOTHING;
+             INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, TEDate, TEHours, aHours, TEBill, TEBillStatus) VALUES
+               ('61111111-2222-3333-4444-000000000040', 'CHARTJ40', 'P100', date_trunc('month', now()) + interval '2 days', 6, 6, -1, 'N'),
+               ('71111111-2222-3333-4444-000000000040', 'CHARTJ40', 'P100', date_trunc('month', now()) + interval '3 days', 2, 2, -1, 'P') ON CONFLICT DO NOTHING;
+             INSERT INTO ExpenseLog (ELID, EmployeeID, ELDate, ELUnits, ELCost, ELBilled, ELDescription) VALUES
+               ('81111111-2222-3333-4444-000000000040', 'CHARTJ40', date_trunc('month', now()) + interval '2 days', 1, 10, 'N', 'Taxi'),
+               ('91111111-2222-3333-4444-000000000040', 'CHARTJ40', date_trunc('month', now()) + interval '2 days', 1, 15, 'N', 'Lunch') ON CONFLICT DO NOTHING;")
+        Dim b = host.SignIn()
+        b.Get("Chart.aspx?ID=CHARTJ40")
+        Dim rows = Text.RegularExpressions.Regex.Replace(b.Html, "<[^>]+>", "|")
+        Assert.Matches("Unbilled Hours\|+[^|]+\|+6\|", rows)
+        Assert.Matches("Billed Hours\|+[^|]+\|+2\|", rows)
+    End Sub
     ' Two invoices ticked in the browser, Change, a memo and OK: the pop-up's OK posts the review page, which writes the memo on both.
     <Fact>
     Public Sub InvoiceChangeWritesTheMemoOfTheTickedInvoices()

@@ -56,11 +56,11 @@ Public Class Chart
 
         If iCount = 0 And Session("gs_UserID").ToString.ToUpper <> "SUPERVISOR" Then
             If Session("gs_DataProvider").ToUpper = "JET" Then
-                strSQL = "SELECT SUM(IIF(TimeEntry.TEBill=-1,aHours,0)) AS PTETOTAL, SUM(IIF(TimeEntry.TEBill=0,aHours,0)) AS NTETOTAL, MAX(TEDate) AS TEDate, SUM(IIF(ExpenseLog.ELBillable=-1,(ELUnits * ELCost),0)) as PELCost, SUM(IIF(ExpenseLog.ELBillable=0,(ELUnits * ELCost),0)) as NELCost, MAX(ELDate) AS ELDate   FROM TimeEntry "
+                strSQL = "SELECT MAX(PTETOTAL) AS PTETOTAL, MAX(NTETOTAL) AS NTETOTAL, MAX(TEDate) AS TEDate, SUM(IIF(ExpenseLog.ELBillable=-1,(ELUnits * ELCost),0)) as PELCost, SUM(IIF(ExpenseLog.ELBillable=0,(ELUnits * ELCost),0)) as NELCost, MAX(ELDate) AS ELDate   FROM (SELECT EmployeeID, TEDate, SUM(IIF(TEBill=-1,aHours,0)) AS PTETOTAL, SUM(IIF(TEBill=0,aHours,0)) AS NTETOTAL FROM TimeEntry GROUP BY EmployeeID, TEDate) AS TimeEntry "
             Else
-                strSQL = "SELECT SUM(CASE WHEN TimeEntry.TEBill=-1 THEN aHours ELSE 0 END) AS PTETOTAL, SUM(CASE WHEN TimeEntry.TEBill=0 THEN aHours ELSE 0 END) AS NTETOTAL, MAX(TEDate) AS TEDate, SUM(CASE WHEN ExpenseLog.ELBillable=-1 THEN (ELUnits * ELCost) ELSE 0 END) as PELCost, SUM(CASE WHEN ExpenseLog.ELBillable=0 THEN (ELUnits * ELCost) ELSE 0 END) as NELCost, MAX(ELDate) AS ELDate   FROM TimeEntry "
+                strSQL = "SELECT MAX(PTETOTAL) AS PTETOTAL, MAX(NTETOTAL) AS NTETOTAL, MAX(TEDate) AS TEDate, SUM(CASE WHEN ExpenseLog.ELBillable=-1 THEN (ELUnits * ELCost) ELSE 0 END) as PELCost, SUM(CASE WHEN ExpenseLog.ELBillable=0 THEN (ELUnits * ELCost) ELSE 0 END) as NELCost, MAX(ELDate) AS ELDate   FROM (SELECT EmployeeID, TEDate, SUM(CASE WHEN TEBill=-1 THEN aHours ELSE 0 END) AS PTETOTAL, SUM(CASE WHEN TEBill=0 THEN aHours ELSE 0 END) AS NTETOTAL FROM TimeEntry GROUP BY EmployeeID, TEDate) AS TimeEntry "
             End If
-            strSQL = strSQL & " LEFT JOIN ExpenseLog ON  ExpenseLog.EmployeeID = TimeEntry.EmployeeID where TimeEntry.EmployeeID='" & iMangID & "' "
+            strSQL = strSQL & " LEFT JOIN ExpenseLog ON (ExpenseLog.EmployeeID = TimeEntry.EmployeeID AND ExpenseLog.ELDate = TimeEntry.TEDate) where TimeEntry.EmployeeID='" & iMangID & "' "
             If Session("gs_DataProvider").ToString.ToUpper = "JET" Then
 
                 strSQL = strSQL & "AND (TEDate BETWEEN #" & MakeUSDATE(strStartDate, False) & "# AND #" & MakeUSDATE(dEndDate, False) & "#  OR "
@@ -88,11 +88,11 @@ Public Class Chart
 
         Else
             If Session("gs_DataProvider").ToUpper = "JET" Then
-                strSQL = "SELECT SUM(IIF(TimeEntry.TEBillStatus='P',aHours,0)) AS PTETOTAL, SUM(IIF(TimeEntry.TEBillStatus='N',aHours,0)) AS NTETOTAL, MAX(TEDate) AS TEDate, SUM(IIF(ExpenseLog.ELBilled='P',(ELUnits * ELCost),0)) as PELCost, SUM(IIF(ExpenseLog.ELBilled='N',(ELUnits * ELCost),0)) as NELCost, MAX(ELDate) AS ELDate   FROM TimeEntry "
+                strSQL = "SELECT MAX(PTETOTAL) AS PTETOTAL, MAX(NTETOTAL) AS NTETOTAL, MAX(TEDate) AS TEDate, SUM(IIF(ExpenseLog.ELBilled='P',(ELUnits * ELCost),0)) as PELCost, SUM(IIF(ExpenseLog.ELBilled='N',(ELUnits * ELCost),0)) as NELCost, MAX(ELDate) AS ELDate   FROM (SELECT EmployeeID, TEDate, SUM(IIF(TEBillStatus='P',aHours,0)) AS PTETOTAL, SUM(IIF(TEBillStatus='N',aHours,0)) AS NTETOTAL FROM TimeEntry GROUP BY EmployeeID, TEDate) AS TimeEntry "
             Else
-                strSQL = "SELECT SUM(CASE WHEN TimeEntry.TEBillStatus='P' THEN aHours ELSE 0 END) AS PTETOTAL, SUM(CASE WHEN TimeEntry.TEBillStatus='N' THEN aHours ELSE 0 END) AS NTETOTAL, MAX(TEDate) AS TEDate, SUM(CASE WHEN ExpenseLog.ELBilled='P' THEN (ELUnits * ELCost) ELSE 0 END) as PELCost, SUM(CASE WHEN ExpenseLog.ELBilled='N' THEN (ELUnits * ELCost) ELSE 0 END) as NELCost, MAX(ELDate) AS ELDate   FROM TimeEntry "
+                strSQL = "SELECT MAX(PTETOTAL) AS PTETOTAL, MAX(NTETOTAL) AS NTETOTAL, MAX(TEDate) AS TEDate, SUM(CASE WHEN ExpenseLog.ELBilled='P' THEN (ELUnits * ELCost) ELSE 0 END) as PELCost, SUM(CASE WHEN ExpenseLog.ELBilled='N' THEN (ELUnits * ELCost) ELSE 0 END) as NELCost, MAX(ELDate) AS ELDate   FROM (SELECT EmployeeID, TEDate, SUM(CASE WHEN TEBillStatus='P' THEN aHours ELSE 0 END) AS PTETOTAL, SUM(CASE WHEN TEBillStatus='N' THEN aHours ELSE 0 END) AS NTETOTAL FROM TimeEntry GROUP BY EmployeeID, TEDate) AS TimeEntry "
             End If
-            strSQL = strSQL & " LEFT JOIN ExpenseLog ON  ExpenseLog.EmployeeID = TimeEntry.EmployeeID where TimeEntry.EmployeeID='" & iMangID & "' "
+            strSQL = strSQL & " LEFT JOIN ExpenseLog ON (ExpenseLog.EmployeeID = TimeEntry.EmployeeID AND ExpenseLog.ELDate = TimeEntry.TEDate) where TimeEntry.EmployeeID='" & iMangID & "' "
             If Session("gs_DataProvider").ToString.ToUpper = "JET" Then
 
                 strSQL = strSQL & "AND (TEDate BETWEEN #" & MakeUSDATE(strStartDate, False) & "# AND #" & MakeUSDATE(dEndDate, False) & "#  OR "
