@@ -60,6 +60,16 @@ Public Class SecurityTests
         Assert.Matches("grdAccessName\$ctl05\$CheckBox2""[^>]*checked", b.Html)
     End Sub
 
+    ' A new employee's modules from the Dashboard on hold no flag yet ("|"): picking one shows its own rights, on.
+    <Fact>
+    Public Sub NewEmployeesDashboardShowsItsOwnRights()
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "J37E")
+        b.Get("Employee/Security.aspx?EmpID=J37E")
+        b.Post(Nothing, "__EVENTTARGET", "GrdModule$ctl47$ctl00")
+        Assert.Contains("01. Monthly Cash Flow", b.Html)
+        Assert.Matches("grdAccessName\$ctl02\$CheckBox2""[^>]*checked", b.Html)
+    End Sub
+
     <Fact>
     Public Sub DeletingAProfileKeepsItsEmployeesOwnPassword()
         Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "G6P")

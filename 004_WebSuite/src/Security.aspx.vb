@@ -12,7 +12,8 @@ Partial Public Class Security
     ''' grid. pSettingValue is a "|"-separated list of one-character 0/1 flags. Entry i gives the
     ''' state of caption i, or entry i+1 when pModID is 0. Rows are appended to whatever the table
     ''' already holds, so calling this once per module builds one combined list. Any exception ends
-    ''' the call in the Catch: rows added so far stay in the table and the rebind is skipped.
+    ''' the call in the Catch, which shows the screen's error alert: rows added so far stay in the
+    ''' table and the rebind is skipped.
     ''' </summary>
     Private Sub fp_CreateAccessSettings(ByVal pModID As String, ByVal pModName As String, Optional ByVal pSettingValue As String = "1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|")
         Dim lRowN As DataRow
@@ -1112,7 +1113,7 @@ Partial Public Class Security
             ' here, which ends the call before any row is added. With lLocate = 1 the flags are
             ' read from the second entry, so the string needs one entry more than there are
             ' captions. A string padded to exactly the caption count ends in "|", which leaves an
-            ' empty last item where the final caption looks for its flag.
+            ' empty last item where the final caption looks for its flag; it reads as on.
             If pModID = 0 Then
                 lLocate = 1
             Else
@@ -1127,11 +1128,11 @@ Partial Public Class Security
                 lRowN(0) = pModID
                 lRowN(1) = pModName
                 lRowN(2) = lCaption.Split(";")(lCount)
-                ' Each flag must be text CBool accepts: "1" gives True and "0" gives False. An
-                ' empty item raises a cast error, and an index past the end raises
-                ' IndexOutOfRangeException. Either one stops the loop, keeps the rows already
-                ' added and skips the rebind.
-                lRowN(3) = CBool(pSettingValue.Split("|")(lCount + lLocate))
+                ' "0" gives False and any other flag True, so an empty item (a module saved as
+                ' "|" holds one) is on, as a missing one is. An index past the end raises
+                ' IndexOutOfRangeException, which stops the loop, keeps the rows already added
+                ' and skips the rebind.
+                lRowN(3) = pSettingValue.Split("|")(lCount + lLocate).Trim <> "0"
                 f_DtAccessName.Rows.Add(lRowN)
             Next
 
@@ -1139,7 +1140,7 @@ Partial Public Class Security
             BindGrid(f_DtAccessName)
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterStartupScript(Page.GetType(), "Alert1Message", "<script language=Javascript>alert('ERROR.'); </script>")
         End Try
 
     End Sub
