@@ -366,6 +366,20 @@ Public Class SettingsAndHandlersTests
         Assert.Equal("T57W", host.Sql("SELECT LinkedRecordID FROM ToDoTable WHERE Subject = 'Call the vendor'"))
     End Sub
 
+    ' A rename that one table refuses (a shortcut that a deleted employee left under the new ID) changes nothing at all.
+    <Fact>
+    Public Sub ChangeIDThatOneTableRefusesLeavesTheEmployeeAsItWas()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, EmpFName, Status, IsSub) VALUES ('J39E', 'Lane', 'Lou', 'Active', 0) ON CONFLICT DO NOTHING;
+                  INSERT INTO AutoComplete (EmployeeID, ACompID, ACompText) VALUES ('J39E', 'mtg', 'Meeting J39'), ('J39N', 'mtg', 'Left over') ON CONFLICT DO NOTHING;
+                  DELETE FROM BQUsers WHERE EmployeeID <> 'SUPERVISOR'")
+        Dim b = host.SignIn()
+        b.Get("ApplicationSettings/ChangeID.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "SelectIDtoChange$2", "SelectIDtoChange", "Employee")
+        b.Post(Nothing, "__EVENTTARGET", "lnkSave", "txtOldID", "J39E", "txtNewID", "J39N")
+        Assert.DoesNotContain("ID has been changed successfully", b.Html)
+        Assert.Equal("J39E|J39E", host.Sql("SELECT (SELECT EmployeeID FROM Employee WHERE EmpLName = 'Lane') || '|' || (SELECT EmployeeID FROM AutoComplete WHERE ACompText = 'Meeting J39')"))
+    End Sub
+
     <Fact>
     Public Sub MessageIsSentListedReadAndRepliedTo()
         Dim b = host.SignIn()
