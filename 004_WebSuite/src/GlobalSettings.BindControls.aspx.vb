@@ -46,9 +46,8 @@ Partial Public Class GlobalSettings
 		If Session("LastInvNum") IsNot Nothing Then
 			itxtLastPrintInvoice.Text = Session("LastInvNum").ToString()
 		Else
-			' The seed uses the same braced form as the VB_LASTVBNUM and PO_LASTPONUM defaults
-			' below.
-			Session("LastInvNum") = "{1000}"
+			' Reads the stored last invoice number into the session, as sign-in does.
+			gp_GetLastInvNum(Session, -1)
 			itxtLastPrintInvoice.Text = Session("LastInvNum").ToString()
 		End If
 		' Entry date limits are counts of days, and absent settings default to 365 in both
