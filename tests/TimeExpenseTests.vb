@@ -151,6 +151,30 @@ Public Class TimeExpenseTests
         Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM TimeEntry WHERE TEDescription = 'H71 approved'"))
     End Sub
 
+    ' A plain employee, with the rights the Security screen gives a new one (editing limited to their own time among them),
+    ' signed in while security is on, saves an entry on the sheet view and sees it listed after Refresh.
+    <Fact>
+    Public Sub SheetViewListsTheOwnEntryOfAnEmployeeSignedInWithSecurityOn()
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "S71E")
+        b.Get("Employee/Security.aspx?EmpID=S71E")
+        b.Post("btnSave")
+        b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
+        b.Post("ibtnSave", Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>S71E<").Groups(1).Value & "$ichkWebUsers", "on")
+        b.Get("Employee/Security.aspx")
+        b.Post("btnSave", "chkSecurity", "on")
+        Try
+            Dim clerk = host.SignIn("S71E", "S71E")
+            clerk.Get("TimeExpense/TC1_AJAX.aspx")
+            clerk.Post("cmdNew")
+            clerk.Post("cmdSave", "txtEmpProj", "S71E", "txtEmpProj2", "TEP1", "txtActivity", "TE:DES", "txtaHours", "3", "txtTEDescription", "S71 own survey")
+            clerk.Post("cmdRefresh")
+            Assert.NotEqual("", Row(clerk, "gridTE", "S71 own survey"))
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+    End Sub
+
     ' In the browser the answer for the activity typed ticks the billable box that the save reads: a billable activity is stored billable.
     <Fact>
     Public Sub ActivityTypedOnTheTimeSheetIsStoredBillable()

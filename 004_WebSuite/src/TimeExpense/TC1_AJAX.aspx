@@ -81,9 +81,10 @@
 <asp:BoundColumn DataField="TEPosted" HeaderText="Posted" />
 <asp:BoundColumn DataField="TEBillStatus" HeaderText="Status" />
 <asp:BoundColumn DataField="TEMemoExists" HeaderText="Memo" />
-<asp:TemplateColumn><ItemTemplate><asp:Image ID="imgVendorBill" runat="server" /></ItemTemplate></asp:TemplateColumn>
+<asp:BoundColumn DataField="VendorBillID" HeaderText="Vendor Bill" Visible="False" />
 <asp:BoundColumn DataField="CreatedOn" HeaderText="Created" />
 <asp:BoundColumn DataField="TransactionInvNum" HeaderText="Invoice" Visible="False" />
+<asp:TemplateColumn><ItemTemplate><asp:Image ID="imgVendorBill" runat="server" /></ItemTemplate></asp:TemplateColumn>
 <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="imgDeleteButton" runat="server" CommandName="Delete" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
 </Columns>
 </asp:DataGrid>
