@@ -110,7 +110,10 @@ Public Class BrowserTests
             c.Click("#lstcmbEmp1")
             Dim main = c.SwitchWindow()
             Const row = "Array.prototype.filter.call(document.querySelectorAll('#tblList tr'), function (r) { return r.cells[0].textContent.indexOf('T27P |. ') == 0; })[0]"
-            c.WaitFor("return " & row & " != null")
+            ' The list pages in no set order: each page is looked through, and the next is asked for, until the row shows.
+            c.WaitFor("if (" & row & " != null) return true; var t = document.getElementById('tblList');" &
+                      "if (t.rows.length && !t.rows[0].seen) { t.rows[0].seen = 1; window.pg = (window.pg || 1) + 1; var a = document.querySelectorAll('#divPager a')[window.pg - 1]; if (a) a.click(); }" &
+                      "return false;")
             c.Run(row & ".click()")
             c.SwitchWindow(main)
             c.WaitFor("return document.getElementById('txtEmpProj').value == 'T27P'")
