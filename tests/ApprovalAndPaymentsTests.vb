@@ -232,6 +232,46 @@ Public Class ApprovalAndPaymentsTests
         Assert.Equal("4", host.Sql("SELECT ApprovalStatus FROM PTORequests WHERE EmployeeID = 'JDOE'"))
     End Sub
 
+    ' A request that can't be saved (the date requested is not a date, or the hours are not a number) says so and isn't sent.
+    <Fact>
+    Public Sub PtoRequestThatIsNotSavedSaysSo()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('P35', 'Doe', 'Active', 0) ON CONFLICT DO NOTHING")
+        Dim b = host.SignIn()
+        ' Picking the employee fills in the hours from their standard day, so hours are typed after it.
+        b.Get("PTO/PTORequest.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "txtEmpFrom", "txtEmpFrom", "P35")
+        b.Post("cmdSend", "txtEmpTo", "SUPERVISOR", "txtDate", "tomorrow")
+        Assert.Contains("alert( '", b.Html)
+        b.Post("cmdSend", "txtTOPHours", "8 hours", "txtDate", Today.ToString("M/d/yyyy"))
+        Assert.Contains("alert( 'The time off request was not saved.')", b.Html)
+        Assert.DoesNotContain("Would you like application to send email notification?", b.Html)
+    End Sub
+
+    ' Submitted only lists the submitted request and not the approved one.
+    <Fact>
+    Public Sub PtoReviewSubmittedOnlyLeavesOutAnApprovedRequest()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('P45SUB', 'Doe', 'Active', 0), ('P45APP', 'Doe', 'Active', 0) ON CONFLICT DO NOTHING;
+                  INSERT INTO PTORequests (PTOID, EmployeeID, ApprovalStatus, ApprovedBy, DateRequested, StartDate, EndDate, TotalHours) VALUES
+                    ('45000000-0000-0000-0000-000000000001', 'P45SUB', 1, 'SUPERVISOR', now(), current_date, current_date, 8),
+                    ('45000000-0000-0000-0000-000000000002', 'P45APP', 2, 'SUPERVISOR', now(), current_date, current_date, 8) ON CONFLICT DO NOTHING")
+        Dim b = host.SignIn()
+        b.Get("PTO/PTOReview.aspx")
+        b.Post("cmdRefresh", "chkSubmittedOnly", "on")
+        Assert.Contains("P45SUB", b.Html)
+        Assert.DoesNotContain("P45APP", b.Html)
+    End Sub
+
+    ' The review's type-ahead list follows the view picked last: employees only, then vendors only, lists the vendors.
+    <Fact>
+    Public Sub PtoReviewLookupListFollowsTheLastViewPicked()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('V26PR', 'Vend', 'Active', -1) ON CONFLICT DO NOTHING")
+        Dim b = host.SignIn()
+        b.Get("PTO/PTOReview.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddViewBy", "ddViewBy", "Employee Only")
+        b.Post(Nothing, "__EVENTTARGET", "ddViewBy", "ddViewBy", "Vendor Only")
+        Assert.Contains("V26PR", b.Get("ServerEngines/ActEngine.aspx?ids=V26&SnName=PTOReviewTableAjax&flts=True"))
+    End Sub
+
     ' A web user who may request time off only for their own (PTO rights 4 and 5 off), signed in while security is on.
     Private Sub AsOwnPtoUser(id As String, act As Action(Of Browser))
         host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) VALUES ('H3PO', 'Other', 'Active', 0) ON CONFLICT DO NOTHING")

@@ -80,6 +80,16 @@ Public Class PurchasingAndCodesTests
         Assert.Contains("TPO2", b.Html)
     End Sub
 
+    ' The summary's Refresh with a start date that is not a date says so; opening the vendor shows no error.
+    <Fact>
+    Public Sub VendorTotalsRefreshedWithAStartDateThatIsNotADateSaySo()
+        Dim b = NewVendor(host.SignIn(), "T38V")
+        b.Get("Vendor/VendorEdit.aspx?EmployeeID=T38V")
+        Assert.DoesNotContain("alert( '", b.Html)
+        Click(b, "lnkRefresh", "txtStartDate", "next week")
+        Assert.Contains("alert( '", b.Html)
+    End Sub
+
     ' The editor's Clone opens Vendor/VendorClone.aspx on the vendor it shows; the copy is a vendor with its fields.
     <Fact>
     Public Sub VendorClonedFromTheEditorIsANewVendorWithItsFields()
@@ -154,6 +164,29 @@ Public Class PurchasingAndCodesTests
         Dim b = EnterBill(EnterBill(NewVendor(host.SignIn(), "TV31"), "TV31", "TVB31"), "TV31", "TVB31")
         Assert.Contains("duplicate Bill ID", b.Html)
         Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM VendorBill WHERE BillNumber = 'TVB31'"))
+    End Sub
+
+    ' With security on, a user without the vendor bill Add New right is refused a new bill, and its line is not written either.
+    <Fact>
+    Public Sub VendorBillRefusedForWantOfTheAddRightWritesNoLine()
+        Dim b = ClientsAndEmployeesTests.NewEmployee(NewVendor(host.SignIn(), "TVJ28"), "J28E")
+        b.Get("Employee/Security.aspx?EmpID=J28E")
+        b.Post("btnSave")
+        ' Module 46 (vendor bills): slot 2, Allow Add New, off.
+        host.Sql("DELETE FROM SecurityTable WHERE ModuleID = 46 AND EmployeeID = 'J28E';
+                  INSERT INTO SecurityTable (EmployeeID, ModuleID, Settings) VALUES ('J28E', 46, '1|1|0|1|1|1|1|1|1|1|1|1|');")
+        b.Get("UserManagement.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
+        b.Post("ibtnSave", Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>J28E<").Groups(1).Value & "$ichkWebUsers", "on")
+        b.Get("Employee/Security.aspx")
+        b.Post("btnSave", "chkSecurity", "on")
+        Try
+            Dim clerk = EnterBill(host.SignIn("J28E", "J28E"), "TVJ28", "TVBJ28")
+            Assert.Contains("permission to Add New record", clerk.Html)
+        Finally
+            b.Post("btnSave", "chkSecurity", Nothing)
+        End Try
+        Assert.Equal("0|0", host.Sql("SELECT (SELECT COUNT(*) FROM VendorBill WHERE VendorID = 'TVJ28') || '|' || (SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = 'TVJ28')"))
     End Sub
 
     ' An activity as a purchase order's item makes a service line at the activity's cost rate (its box can't be ticked in a browser).

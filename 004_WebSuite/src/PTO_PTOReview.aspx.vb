@@ -174,12 +174,12 @@ Partial Public Class PTO_PTOReview
 
         If Me.ViewState("giPTO_AllowReadUpdateAllEmployeeData") = False Then
             If Me.ViewState("giPTO_AllowReadUpdateEmployeeIManage") = True Then
-                Me.ViewState("gs_EmpFilter") += "AND ((EmployeeID = '" & Session("gs_UserID") & "') OR EmployeeID in ( SELECT EmployeeID FROM Employee WHERE EmpManager='" & Session("gs_UserID") & "')) "
+                Me.ViewState("gs_EmpFilter") = "AND ((EmployeeID = '" & Session("gs_UserID") & "') OR EmployeeID in ( SELECT EmployeeID FROM Employee WHERE EmpManager='" & Session("gs_UserID") & "')) "
             Else
-                Me.ViewState("gs_EmpFilter") += "AND (EmployeeID = '" & Session("gs_UserID") & "') "
+                Me.ViewState("gs_EmpFilter") = "AND (EmployeeID = '" & Session("gs_UserID") & "') "
             End If
         Else
-            Me.ViewState("gs_EmpFilter") += "AND (EmployeeID IN (" & ff_GetEmpQuery() & ") OR EmployeeID='SUPERVISOR') "
+            Me.ViewState("gs_EmpFilter") = "AND (EmployeeID IN (" & ff_GetEmpQuery() & ") OR EmployeeID='SUPERVISOR') "
         End If
         Try
             Select Case ddViewBy.SelectedIndex
@@ -273,7 +273,7 @@ Partial Public Class PTO_PTOReview
 
             If chkApprovedOnly.Checked = True Then ls_sql = "ApprovalStatus=2"
             If chkUnApprovedOnly.Checked = True Then ls_sql += If(ls_sql.Trim() = "", "ApprovalStatus <> 2", " OR ApprovalStatus <> 2")
-            If chkSubmittedOnly.Checked = True Then ls_sql += If(ls_sql.Trim() = "", "((ApprovalStatus IS NOT NULL) OR (ApprovalStatus > 0))", " OR ((ApprovalStatus IS NOT NULL) OR (ApprovalStatus > 0))")
+            If chkSubmittedOnly.Checked = True Then ls_sql += If(ls_sql.Trim() = "", "ApprovalStatus = 1", " OR ApprovalStatus = 1")
             If chkRejectedOnly.Checked = True Then ls_sql += If(ls_sql.Trim() = "", "ApprovalStatus = 4", " OR ApprovalStatus = 4")
             If ls_sql.Trim() = "" Then ls_sql = "(ApprovalStatus IS NOT NULL) OR (ApprovalStatus > 0)"
 
