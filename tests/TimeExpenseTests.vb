@@ -126,28 +126,17 @@ Public Class TimeExpenseTests
     ' With security on, a user who may not edit approved entries cannot delete, from the sheet, an approved entry that has no bill status.
     <Fact>
     Public Sub SheetViewKeepsAnApprovedEntryWithoutBillStatusFromAUserWhoMayNotEditApprovedEntries()
-        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "H71D")
-        b.Get("Employee/Security.aspx?EmpID=H71D")
-        b.Post("btnSave")
         ' Module 8 (time entry), all 38 slots: slot 16, edit approved entries, off (and 26 and 34-37, which restrict when on, off).
-        host.Sql("UPDATE SecurityTable SET Settings = '1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|0|1|1|1|1|1|1|1|1|1|0|1|1|1|1|1|1|1|0|0|0|0|' WHERE ModuleID = 8 AND EmployeeID = 'H71D';
+        AsSheetUser("H71D", "UPDATE SecurityTable SET Settings = '1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|1|0|1|1|1|1|1|1|1|1|1|0|1|1|1|1|1|1|1|0|0|0|0|' WHERE ModuleID = 8 AND EmployeeID = 'H71D';
                   INSERT INTO TimeEntry (TEID, EmployeeID, ProjectID, ActivityID, TEDescription, TEDate, TEHours, aHours, TEBillRate, TECostRate, WUD, TETax1, TETax2, TETax3, TEBill, ApprovalStatus, TEPosted)
-                    VALUES (gen_random_uuid(), 'H71D', 'TEP1', 'TE:DES', 'H71 approved', current_date, 2, 2, 0, 0, 1, 0, 0, 0, 0, 1, -1)")
-        b.Get("UserManagement.aspx")
-        b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
-        b.Post("ibtnSave", Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>H71D<").Groups(1).Value & "$ichkWebUsers", "on")
-        b.Get("Employee/Security.aspx")
-        b.Post("btnSave", "chkSecurity", "on")
-        Try
-            Dim clerk = host.SignIn("H71D", "H71D")
-            clerk.Get("TimeExpense/TC1_AJAX.aspx")
-            clerk.Post("cmdRefresh", "txtEmpProj", "H71D")
-            Dim r = Row(clerk, "gridTE", "H71 approved")
-            Assert.NotEqual("", r)
-            clerk.Post(r & "$imgDeleteButton", r & "$chkSelected", "on")
-        Finally
-            b.Post("btnSave", "chkSecurity", Nothing)
-        End Try
+                    VALUES (gen_random_uuid(), 'H71D', 'TEP1', 'TE:DES', 'H71 approved', current_date, 2, 2, 0, 0, 1, 0, 0, 0, 0, 1, -1)",
+                    Sub(clerk)
+                        clerk.Get("TimeExpense/TC1_AJAX.aspx")
+                        clerk.Post("cmdRefresh", "txtEmpProj", "H71D")
+                        Dim r = Row(clerk, "gridTE", "H71 approved")
+                        Assert.NotEqual("", r)
+                        clerk.Post(r & "$imgDeleteButton", r & "$chkSelected", "on")
+                    End Sub)
         Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM TimeEntry WHERE TEDescription = 'H71 approved'"))
     End Sub
 
@@ -155,21 +144,30 @@ Public Class TimeExpenseTests
     ' signed in while security is on, saves an entry on the sheet view and sees it listed after Refresh.
     <Fact>
     Public Sub SheetViewListsTheOwnEntryOfAnEmployeeSignedInWithSecurityOn()
-        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "S71E")
-        b.Get("Employee/Security.aspx?EmpID=S71E")
+        AsSheetUser("S71E", Nothing,
+                    Sub(clerk)
+                        clerk.Get("TimeExpense/TC1_AJAX.aspx")
+                        clerk.Post("cmdNew")
+                        clerk.Post("cmdSave", "txtEmpProj", "S71E", "txtEmpProj2", "TEP1", "txtActivity", "TE:DES", "txtaHours", "3", "txtTEDescription", "S71 own survey")
+                        clerk.Post("cmdRefresh")
+                        Assert.NotEqual("", Row(clerk, "gridTE", "S71 own survey"))
+                    End Sub)
+    End Sub
+
+    ''' <summary>A new employee with the rights the Security screen saves for one (then changed by the given SQL, if any),
+    ''' made a web user and signed in while security is on.</summary>
+    Private Sub AsSheetUser(id As String, setupSql As String, act As Action(Of Browser))
+        Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), id)
+        b.Get("Employee/Security.aspx?EmpID=" & id)
         b.Post("btnSave")
+        If setupSql IsNot Nothing Then host.Sql(setupSql)
         b.Get("UserManagement.aspx")
         b.Post(Nothing, "__EVENTTARGET", "ddRows", "ddRows", "100")
-        b.Post("ibtnSave", Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>S71E<").Groups(1).Value & "$ichkWebUsers", "on")
+        b.Post("ibtnSave", Regex.Match(b.Html, "name=""(igridWebUsers\$ctl\d+)\$ichkWebUsers""[^<]*</td><td>" & id & "<").Groups(1).Value & "$ichkWebUsers", "on")
         b.Get("Employee/Security.aspx")
         b.Post("btnSave", "chkSecurity", "on")
         Try
-            Dim clerk = host.SignIn("S71E", "S71E")
-            clerk.Get("TimeExpense/TC1_AJAX.aspx")
-            clerk.Post("cmdNew")
-            clerk.Post("cmdSave", "txtEmpProj", "S71E", "txtEmpProj2", "TEP1", "txtActivity", "TE:DES", "txtaHours", "3", "txtTEDescription", "S71 own survey")
-            clerk.Post("cmdRefresh")
-            Assert.NotEqual("", Row(clerk, "gridTE", "S71 own survey"))
+            act(host.SignIn(id, id))
         Finally
             b.Post("btnSave", "chkSecurity", Nothing)
         End Try
