@@ -637,4 +637,23 @@ Public Class ProjectsTests
         b.Post("cmdSave", "cmbContractType", "Fixed", "txtContractAmt", "5000", "hdnContractAmountChanged", "True")
         Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM ProjectJournal WHERE ProjectID = 'G3JRN:' AND JType = 4"))
     End Sub
+
+    ' A new Recurring + Expense project takes the recurring invoice template of the settings, as a Recurring one does.
+    <Fact>
+    Public Sub NewRecurringPlusExpenseProjectTakesTheRecurringInvoiceTemplate()
+        Const key = "'BQWS2009_REPORTS_RECURRINGINV'"
+        host.Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES (" & key & ", 'Recurring\R61.rpc') ON CONFLICT DO NOTHING")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Project/Project.aspx")
+            b.Get("Project/ProjectAddNewClient.aspx")
+            b.Post("cmdOk", "txtCliID", "CREX61", "txtCliCom", "Retainer client", "txtMangr", "SUPERVISOR")
+            b.Get("Project/ProjectEdit.aspx")
+            b.Post("cmdSave", "txtCode", "REX61", "txtPhase", "", "txtName", "Retainer", "txtClientAjax", "CREX61", "txtMangr", "SUPERVISOR",
+                   "cmbContractType", "Recurring + Expense", "mskRecurring", "100", "cmbFreq", "Monthly", "cmbStatus", "Active")
+            Assert.Equal(host.Sql("SELECT ParamValue FROM BQSTable WHERE ParamName = " & key), host.Sql("SELECT ProjectInvoiceFile FROM Project WHERE ProjectID = 'REX61:'"))
+        Finally
+            host.Sql("DELETE FROM BQSTable WHERE ParamName = " & key & " AND ParamValue = 'Recurring\R61.rpc'")
+        End Try
+    End Sub
 End Class

@@ -324,7 +324,7 @@ Partial Public Module mdlGProc
             Case 3 : Work = "MARKETING"
             Case 4 : Work = "OVERHEAD"
             Case 5 : Work = "PERCENTAGE"
-            Case 6 : Work = "RECURRING"
+            Case 6, 8 : Work = "RECURRING"
             Case 7 : Work = "RNTE"
             Case 9, 10 : Work = "COSTPLUS"
             Case 11 : Work = "MANUAL"
