@@ -108,6 +108,20 @@ Public Class TimeExpenseTests
         Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM TimeEntry WHERE ProjectID = 'O''NEILG8'"))
     End Sub
 
+    ' An update on the sheet that changes the activity to a code no activity has is refused with a message; the entry is kept as it was.
+    <Fact>
+    Public Sub SheetViewRefusesAnUpdateToAnActivityCodeThatDoesNotExist()
+        Dim b = host.SignIn()
+        b.Get("TimeExpense/TC1_AJAX.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpProj", "SUPERVISOR", "txtEmpProj2", "TEP1", "txtActivity", "TE:DES", "txtaHours", "3", "txtTEDescription", "H69 survey")
+        b.Post("cmdRefresh")
+        b.Post(Nothing, "__EVENTTARGET", Row(b, "gridTE", "H69 survey") & "$ctl00")
+        b.Post("cmdUpdate", "txtActivity", "TE:NONE", "txtaHours", "4")
+        Assert.Contains("alert( 'Invalid Activity ID.')", b.Html)
+        Assert.Equal("TE:DES|3", host.Sql("SELECT ActivityID || '|' || aHours::float FROM TimeEntry WHERE TEDescription = 'H69 survey'"))
+    End Sub
+
     ' An extra-work entry (2 h at cost 40) is booked into the project's extra labor cost, and its delete takes it out again.
     <Fact>
     Public Sub ExtraWorkEntryIsBookedAndBackedOutOfTheProjectTotals()

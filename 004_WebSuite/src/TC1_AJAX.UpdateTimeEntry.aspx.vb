@@ -153,6 +153,12 @@ Partial Public Class TC1_AJAX
 
             l_TimeEntry.ActivityTable = mdlGProc.gf_GetDataTable(CType(Session("cnGlobal"), OleDbConnection), "SELECT * FROM Activity WHERE ActivityID='" & Replace(Me.txtActivity.Text, "'", "''") & "'", 0, 10, 10, False)
 
+            ' A code with no activity row leaves ActivityTable unset: the entry is not updated.
+            If l_TimeEntry.ActivityTable Is Nothing Then
+                Alert.Show("Invalid " & Session("Activity_CustomLabel") & " ID.", "alert")
+                Return False
+            End If
+
             ' RETRIEVE TAX RATES OF THE SELECTED ACTIVITY IF DEFAULT TIME ACTIVITY AND THE SELECTED ACTIVITY ARE NOT THE SAME
 
             If Not (IsDBNull(l_TimeEntry.ActivityTable.Rows(0)("Tax1_Rate"))) Then
