@@ -234,7 +234,8 @@ Partial Public Class SubmitForm
 
     ''' <summary>
     ''' Follows the same flow as cmdSubmit_ClickEL, for time entries listed in SubmitTEIDs. It adds
-    ''' an optional Other1 value and catches errors around the loop, the save and the notification.
+    ''' an optional Other1 value. An error in the loop, the save or the notification is passed on,
+    ''' as in cmdSubmit_ClickEL, so the caller does not go back to its screen as though it had saved.
     ''' </summary>
     Friend Sub cmdSubmit_ClickTC(ByVal conn As OleDbConnection)
         Dim ls_EmailList() As String
@@ -276,7 +277,6 @@ Partial Public Class SubmitForm
         Dim lo_Rows() As DataRow
         Dim ls_Message, ls_ID, ls_SubmitTo, ls_SpecifiedID As String
         Dim lo_Modified() As DataRow
-        Dim ls_ErrMsg As String
 
         Try
             ls_Message = "Selected entries were successfully Submitted for Approval"
@@ -450,7 +450,7 @@ Partial Public Class SubmitForm
                 fp_SendNotification(ls_EmailList, CStr(Session("gs_UserID")), ls_Action, conn, "Submit")
             End If
         Catch ex As Exception
-            ls_ErrMsg = ex.Message
+            Throw
         End Try
     End Sub
 End Class
