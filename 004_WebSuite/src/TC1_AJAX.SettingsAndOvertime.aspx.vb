@@ -154,9 +154,9 @@ Partial Public Class TC1_AJAX
         Dim liWeekDay As Int16
 
         lcmdTemp.Connection = Session("cnGlobal")
-        ' This one positional parameter is reused by every query on lcmdTemp. Each CommandText
-        ' assigned here must therefore contain exactly one "?" placeholder, and it must be for
-        ' EmployeeID.
+        ' This positional parameter is reused by every query on lcmdTemp, so the first "?" of
+        ' each CommandText assigned here must be for EmployeeID. The date queries add their dates
+        ' after it, and remove them before the next query.
         lcmdTemp.Parameters.AddWithValue("@EmployeeID", If(pEmployeeID, String.Empty))
         lsSQL = "SELECT AutoOTCheck FROM Employee WHERE EmployeeID = ?;"
         lcmdTemp.CommandText = lsSQL
@@ -186,12 +186,12 @@ Partial Public Class TC1_AJAX
                 'The OT Point should be the Date and as the Date range is only for a day we do not need day of the week here
                 ldTempStartDate = ls_TEDate
 
-                ' SQL Server takes quoted date literals. The other provider takes dates between #
-                ' signs.
+                ' SQL Server takes the date as a parameter. The other provider takes dates between
+                ' # signs.
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
                     lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
                                             " WHERE EmployeeID = ?" & _
-                                            " AND TimeEntry.TEDate = '" & ldTempStartDate & "';"
+                                            " AND TimeEntry.TEDate = ?;"
 
                 Else
                     lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
@@ -200,11 +200,13 @@ Partial Public Class TC1_AJAX
 
                 End If
                 lcmdTemp.CommandText = lsSQL
+                lcmdTemp.Parameters.AddWithValue("@TEDate", ldTempStartDate)
                 ' SUM over no rows is NULL. In that case the hours keep their earlier value, which
                 ' is 0 on the first query.
                 If Not IsDBNull(lcmdTemp.ExecuteScalar) Then
                     liEmployeeNonOTHours = lcmdTemp.ExecuteScalar()
                 End If
+                lcmdTemp.Parameters.RemoveAt("@TEDate")
                 liTotalHours = liEmployeeNonOTHours
 
                 liTotalHours = liTotalHours + CSng(pHours)
@@ -241,13 +243,13 @@ Partial Public Class TC1_AJAX
                 ldTempEndDate = DateAdd("d", 6, ldTempStartDate)
 
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
-                    ' The formatted string is converted back into a Date. The literal below is
-                    ' then produced by the current culture's Date-to-string conversion.
+                    ' The formatted string is converted back into a Date, which is passed as a
+                    ' parameter.
                     ldTempStartDate = FormatDateTime(ldTempStartDate, DateFormat.GeneralDate)
                     ldTempEndDate = FormatDateTime(ldTempEndDate, DateFormat.GeneralDate)
                     lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
                                             " WHERE EmployeeID = ?" & _
-                                            " AND TimeEntry.TEDate BETWEEN '" & ldTempStartDate & "' AND '" & ldTempEndDate & "';"
+                                            " AND TimeEntry.TEDate BETWEEN ? AND ?;"
 
                 Else
                     ldTempStartDate = FormatDateTime(ldTempStartDate, DateFormat.ShortDate)
@@ -258,9 +260,13 @@ Partial Public Class TC1_AJAX
 
                 End If
                 lcmdTemp.CommandText = lsSQL
+                lcmdTemp.Parameters.AddWithValue("@StartDate", ldTempStartDate)
+                lcmdTemp.Parameters.AddWithValue("@EndDate", ldTempEndDate)
                 If Not IsDBNull(lcmdTemp.ExecuteScalar) Then
                     liEmployeeNonOTHours = lcmdTemp.ExecuteScalar()
                 End If
+                lcmdTemp.Parameters.RemoveAt("@EndDate")
+                lcmdTemp.Parameters.RemoveAt("@StartDate")
                 liTotalHours = liEmployeeNonOTHours
 
                 liTotalHours = liTotalHours + CSng(pHours)
@@ -303,7 +309,7 @@ Partial Public Class TC1_AJAX
                 ldTempEndDate = FormatDateTime(ldTempEndDate, DateFormat.GeneralDate)
                 lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
                                         " WHERE EmployeeID = ?" & _
-                                        " AND TimeEntry.TEDate BETWEEN '" & ldTempStartDate & "' AND '" & ldTempEndDate & "';"
+                                        " AND TimeEntry.TEDate BETWEEN ? AND ?;"
 
             Else
                 ldTempStartDate = FormatDateTime(ldTempStartDate, DateFormat.ShortDate)
@@ -314,6 +320,8 @@ Partial Public Class TC1_AJAX
 
             End If
             lcmdTemp.CommandText = lsSQL
+            lcmdTemp.Parameters.AddWithValue("@StartDate", ldTempStartDate)
+            lcmdTemp.Parameters.AddWithValue("@EndDate", ldTempEndDate)
             If Not IsDBNull(lcmdTemp.ExecuteScalar) Then
                 liEmployeeNonOTHours = lcmdTemp.ExecuteScalar()
             End If
