@@ -186,8 +186,7 @@ Partial Public Class TC1_AJAX
                 'The OT Point should be the Date and as the Date range is only for a day we do not need day of the week here
                 ldTempStartDate = ls_TEDate
 
-                ' SQL Server takes the date as a parameter. The other provider takes dates between
-                ' # signs.
+                ' Both providers take the date as a parameter.
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
                     lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
                                             " WHERE EmployeeID = ?" & _
@@ -196,7 +195,7 @@ Partial Public Class TC1_AJAX
                 Else
                     lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
                                             " WHERE EmployeeID = ?" & _
-                                            " AND TimeEntry.TEDate = #" & ldTempStartDate & "#;"
+                                            " AND TimeEntry.TEDate = ?;"
 
                 End If
                 lcmdTemp.CommandText = lsSQL
@@ -256,7 +255,7 @@ Partial Public Class TC1_AJAX
                     ldTempEndDate = FormatDateTime(ldTempEndDate, DateFormat.ShortDate)
                     lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
                                             " WHERE EmployeeID = ?" & _
-                                            " AND TimeEntry.TEDate BETWEEN #" & ldTempStartDate & "# AND #" & ldTempEndDate & "#;"
+                                            " AND TimeEntry.TEDate BETWEEN ? AND ?;"
 
                 End If
                 lcmdTemp.CommandText = lsSQL
@@ -316,7 +315,7 @@ Partial Public Class TC1_AJAX
                 ldTempEndDate = FormatDateTime(ldTempEndDate, DateFormat.ShortDate)
                 lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
                                         " WHERE EmployeeID = ?" & _
-                                        " AND TimeEntry.TEDate BETWEEN #" & ldTempStartDate & "# AND #" & ldTempEndDate & "#;"
+                                        " AND TimeEntry.TEDate BETWEEN ? AND ?;"
 
             End If
             lcmdTemp.CommandText = lsSQL
