@@ -246,6 +246,16 @@ Public Class ClientsAndEmployeesTests
         Assert.Equal(before, host.Sql(security))
     End Sub
 
+    ' A new employee's state W2 ID and state withholding: each is stored in its own column.
+    <Fact>
+    Public Sub NewEmployeesStateW2IdAndWithholdingAreKeptApart()
+        Dim b = host.SignIn()
+        b.Get("Employee/Employee.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpID", "H5W", "txtEmpFName", "Ann", "txtEmpLName", "Smith", "txtEmpBR", "85", "txtEmpCR", "40", "txtEmpStateW2", "W2-77", "txtStateWith", "WH-88")
+        Assert.Equal("W2-77|WH-88", host.Sql("SELECT EPStateW2ID || '|' || EPStatesWH FROM Employee WHERE EmployeeID = 'H5W'"))
+    End Sub
+
     <Fact>
     Public Sub EmployeeRoleBillingIsSavedAsItsIndex()
         Dim b = host.SignIn()

@@ -333,7 +333,7 @@ Partial Public Class Employee_EmployeeView : Inherits System.Web.UI.Page
             ldrwPermissions.Item("EPStateDI") = mdlGProc.gf_ValidateConstraints(txtEmpStateDI.Text.Trim, "String")
             ldrwPermissions.Item("EPStatesUI") = mdlGProc.gf_ValidateConstraints(txtStateUnemp.Text.Trim, "String")
             ldrwPermissions.Item("EPStateW2ID") = mdlGProc.gf_ValidateConstraints(txtEmpStateW2.Text.Trim, "String")
-            ldrwPermissions.Item("EPStateW2ID") = mdlGProc.gf_ValidateConstraints(txtStateWith.Text.Trim, "String")
+            ldrwPermissions.Item("EPStatesWH") = mdlGProc.gf_ValidateConstraints(txtStateWith.Text.Trim, "String")
             ldrwPermissions.Item("EPLocalStatus") = ddEmpLocalStatus.SelectedItem.Value
             ldrwPermissions.Item("EPLocalW2ID") = mdlGProc.gf_ValidateConstraints(txtEmpLocalW2.Text.Trim, "String")
 
