@@ -256,6 +256,14 @@ Public Class ClientsAndEmployeesTests
         Assert.Equal("W2-77|WH-88", host.Sql("SELECT EPStateW2ID || '|' || EPStatesWH FROM Employee WHERE EmployeeID = 'H5W'"))
     End Sub
 
+    ' An employee saved again with a deferred payment percent and amount: each is stored in its own column.
+    <Fact>
+    Public Sub EmployeeDeductionsSavedAgainKeepTheirOwnValues()
+        Dim b = NewEmployee(host.SignIn(), "H5D")
+        b.Post("cmdSave", "txtEmpDeferPerc", "5", "txtEmpDeferAmt", "120")
+        Assert.Equal("5|120", host.Sql("SELECT EmpDefPymtPerc::float || '|' || EmpDefPymt::float FROM Employee WHERE EmployeeID = 'H5D'"))
+    End Sub
+
     <Fact>
     Public Sub EmployeeRoleBillingIsSavedAsItsIndex()
         Dim b = host.SignIn()

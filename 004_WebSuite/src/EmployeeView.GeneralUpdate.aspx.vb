@@ -143,7 +143,7 @@ Partial Public Class Employee_EmployeeView
 
             ls_SQL &= gf_AppendSQLUpdateString("EmpVisPerc", txtEmpVisionPerc.Text, "Number", "JET") & ","
             ls_SQL &= gf_AppendSQLUpdateString("EmpVisAmt", txtEmpVisionAmt.Text, "Number", "JET") & ","
-            ls_SQL &= gf_AppendSQLUpdateString("EmpDefPymtPerc", txtEmpDeferAmt.Text, "Number", "JET") & ","
+            ls_SQL &= gf_AppendSQLUpdateString("EmpDefPymtPerc", txtEmpDeferPerc.Text, "Number", "JET") & ","
             ls_SQL &= gf_AppendSQLUpdateString("EmpDefPymt", txtEmpDeferAmt.Text, "Number", "JET") & ","
             ls_SQL &= gf_AppendSQLUpdateString("EmpCafeteriaPerc", txtEmpCafPerc.Text, "Number", "JET") & ","
             ls_SQL &= gf_AppendSQLUpdateString("EmpCafeteriaAmt", txtEmpCafAmt.Text, "Number", "JET") & ","
