@@ -149,6 +149,17 @@ Public Class ClientsAndEmployeesTests
         Assert.Equal("T29", host.Sql("SELECT ClientID FROM ClientContact WHERE CliConID = 'T29C2'"))
     End Sub
 
+    ' A new contact saved with the client box left blank is refused, and what was typed stays on screen.
+    <Fact>
+    Public Sub ContactRefusedForABlankClientKeepsWhatWasTyped()
+        Dim b = NewClient(host.SignIn(), "H5C", "Hotel Co")
+        b.Get("Client/ClientContact.aspx?cliID=H5C")
+        b.Post("cmdAddNew")
+        b.Post("cmdSave", "txtcClientID", "", "txtCliConID", "H5C1", "txtFName", "Bob", "txtLastName", "Stone")
+        Assert.Contains("Client ID is a required field", b.Html)
+        Assert.Equal("H5C1|Bob|Stone", Value(b, "txtCliConID") & "|" & Value(b, "txtFName") & "|" & Value(b, "txtLastName"))
+    End Sub
+
     <Fact>
     Public Sub EmployeeListFindsBatchChangesAndDeletesAnEmployee()
         Dim b = NewEmployee(host.SignIn(), "T25A")

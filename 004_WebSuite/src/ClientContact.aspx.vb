@@ -1263,7 +1263,7 @@ Private Sub fp_ProcessSessionVariables(ByVal pDoReset As Boolean, Optional ByVal
 #End Region
 #Region "Save ,New Record On Save"
 
-    Private Sub fp_SaveRecord()
+    Private Function fp_SaveRecord() As Boolean
         Dim cmd As OleDb.OleDbCommandBuilder
         Dim da As OleDb.OleDbDataAdapter
         Dim dt As DataTable
@@ -1277,13 +1277,13 @@ Private Sub fp_ProcessSessionVariables(ByVal pDoReset As Boolean, Optional ByVal
         Try
 
             'Check for Required Fields
-            If ff_RequiredFieldsExists() = False Then Exit Sub
+            If ff_RequiredFieldsExists() = False Then Exit Function
 
             'Checking for the Duplicate Records
-            If ff_IsDuplicateClientID(txtCliConID.Text) Then Exit Sub
+            If ff_IsDuplicateClientID(txtCliConID.Text) Then Exit Function
 
 
-            If Not objCustomUIClientContact.ValidateOtherFieldsForTypes(Page) Then Exit Sub
+            If Not objCustomUIClientContact.ValidateOtherFieldsForTypes(Page) Then Exit Function
             'Creating SELECT SQL
             lsSelect = "SELECT ClientContact.* FROM ClientContact WHERE 1 = 2 ;"
             da = New OleDb.OleDbDataAdapter(lsSelect, CType(Session("cnGlobal"), OleDb.OleDbConnection))
@@ -1336,7 +1336,7 @@ Private Sub fp_ProcessSessionVariables(ByVal pDoReset As Boolean, Optional ByVal
             Catch ex As Exception
             End Try
             Page.ClientScript.RegisterClientScriptBlock(GetType(Client_ClientContact), "Alert Message1", "<script language=Javascript>window.status='Data Saved Successfully.'; </script>")
-
+            Return True
         Catch ex As Exception
             Page.ClientScript.RegisterClientScriptBlock(GetType(Client_ClientContact), "Alert Message", "<script language=Javascript> alert('Error! Ocurred while saving data.' ); </script>")
 
@@ -1349,7 +1349,7 @@ Private Sub fp_ProcessSessionVariables(ByVal pDoReset As Boolean, Optional ByVal
             cn = Nothing
         End Try
 
-    End Sub
+    End Function
 
     Private Function ff_IsDuplicateClientID(ByVal NewClientConID As String) As Boolean
 
@@ -1646,9 +1646,9 @@ Private Sub fp_ProcessSessionVariables(ByVal pDoReset As Boolean, Optional ByVal
 
 #Region "Save Button"
     Protected Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdSave.Click
-        fp_SaveRecord()
+        Dim lbSaved As Boolean = fp_SaveRecord()
         fp_PopulateClientGrid()
-        If txtCliConID.Text.Trim() <> "" Then
+        If lbSaved AndAlso txtCliConID.Text.Trim() <> "" Then
             Call fp_UpdateMode(txtCliConID.Text.Trim())
         End If
     End Sub
