@@ -267,12 +267,16 @@ Public Class ClientsAndEmployeesTests
         Assert.Equal("W2-77|WH-88", host.Sql("SELECT EPStateW2ID || '|' || EPStatesWH FROM Employee WHERE EmployeeID = 'H5W'"))
     End Sub
 
-    ' An employee saved again with a deferred payment percent and amount: each is stored in its own column.
+    ' An employee saved again with a deferred payment percent and amount: each is stored in its own column;
+    ' opened and saved once more, its other deduction 2 amount (shown in its own box, not the dental percent) is kept.
     <Fact>
     Public Sub EmployeeDeductionsSavedAgainKeepTheirOwnValues()
         Dim b = NewEmployee(host.SignIn(), "H5D")
-        b.Post("cmdSave", "txtEmpDeferPerc", "5", "txtEmpDeferAmt", "120")
+        b.Post("cmdSave", "txtEmpDeferPerc", "5", "txtEmpDeferAmt", "120", "txtEmpDedAmt2Amt", "30", "txtEmpDentalPerc", "4")
         Assert.Equal("5|120", host.Sql("SELECT EmpDefPymtPerc::float || '|' || EmpDefPymt::float FROM Employee WHERE EmployeeID = 'H5D'"))
+        b.Get("Employee/EmployeeView.aspx?EmployeeID=H5D")
+        b.Post("cmdSave")
+        Assert.Equal("30|4", host.Sql("SELECT EmpOtherDeduct2Amt::float || '|' || EmpDentPerc::float FROM Employee WHERE EmployeeID = 'H5D'"))
     End Sub
 
     <Fact>

@@ -442,8 +442,8 @@ Partial Class Employee_EmployeeView
                         Else
                             txtEmpDedAmt2Perc.Text = "0"
                         End If
-                        If Not IsDBNull(mReader("EmpDentPerc")) Then
-                            txtEmpDedAmt2Amt.Text = CType(mReader("EmpDentPerc"), String)
+                        If Not IsDBNull(mReader("EmpOtherDeduct2Amt")) Then
+                            txtEmpDedAmt2Amt.Text = CType(mReader("EmpOtherDeduct2Amt"), String)
                         Else
                             txtEmpDedAmt2Amt.Text = "0"
                         End If
