@@ -161,14 +161,15 @@ Partial Public Class Security
 
             End If
 
-            ' The session value is only set when something changed and is never cleared here.
+            ' The session value is only set when something changed, and is cleared here only on an error.
             ' Callers test it for Nothing to decide whether to offer the employee update.
             If lb_hasTemplateChanged AndAlso ls_UpdatesSettingsAllTbl <> "" Then
                 Session("Security_UpdateValues") = ls_UpdatesSettingsAllTbl
             End If
 
         Catch ex As Exception
-
+            Session("Security_UpdateValues") = Nothing
+            Page.ClientScript.RegisterStartupScript(Page.GetType(), "Alert1Message", "<script language=Javascript>alert('ERROR.'); </script>")
         Finally
 
         End Try
