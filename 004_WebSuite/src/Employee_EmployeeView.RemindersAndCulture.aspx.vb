@@ -65,6 +65,8 @@ Partial Public Class Employee_EmployeeView
                 Loop While lb_RowRead AndAlso CurReader.Read()
 
             Catch ex As Exception
+            Finally
+                If CurReader IsNot Nothing Then CurReader.Close()
             End Try
 
             ldt_RF = gf_GetDataTable(DirectCast(Session("cnGlobal"), OleDbConnection), strRemindersFor, 1, 10, Session("MaximumRecords"), True)
