@@ -585,6 +585,15 @@ Public Class ProjectsTests
         Assert.Equal("Leeds 1234.5000 Leeds 1234.5000", host.Sql("SELECT p.ProjectCity || ' ' || p.ProjectConAmt || ' ' || a.ProjectCity || ' ' || a.ProjectConAmt FROM Project p, Project a WHERE p.ProjectID = 'CAA1:' AND a.ProjectID = 'CAA1:A'"))
     End Sub
 
+    ' An address passed on to the phases with the interest rate emptied: the update fails, and says so (the error was dropped
+    ' and the screen went on as if the project and its phases had been updated).
+    <Fact>
+    Public Sub AddressPassedOnToThePhasesThatFailsSaysSo()
+        Dim b = WithPhaseInTheEditor("G73A")
+        b.Post("cmdSave", "txtCity", "Leeds", "hdnMainProjAddress", "True", "txtInterestMonthly", "")
+        Assert.Contains("Error! Ocurred while saving data.", b.Html)
+    End Sub
+
     ' In the browser, Update of a project's % complete in the Project Center list shows the list with it, and does not post
     ' the page again (a reload of the posted page, which posted the update again and again).
     <Fact>

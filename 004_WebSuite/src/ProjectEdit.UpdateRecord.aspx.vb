@@ -193,6 +193,7 @@ Partial Public Class Project_ProjectEdit
                         lo_Command.ExecuteNonQuery()
 
                     Catch ex As Exception
+                        Throw
                     End Try
 
                     'Write to the file
