@@ -10,15 +10,15 @@ Public Class ProjectsTests
         Me.host = host
     End Sub
 
-    ''' <summary>Signs in, adds a client from the project screen's pop-up and saves a new project for it.</summary>
-    Private Function WithProject(code As String, Optional name As String = "Project") As Browser
+    ''' <summary>Signs in, adds a client from the project screen's pop-up and saves a new project for it (with more's fields).</summary>
+    Private Function WithProject(code As String, Optional name As String = "Project", Optional more As String() = Nothing) As Browser
         Dim b = host.SignIn()
         b.Get("Project/Project.aspx")
         b.Get("Project/ProjectAddNewClient.aspx")
         b.Post("cmdOk", "txtCliID", "C" & code, "txtCliCom", "Client of " & code, "txtMangr", "SUPERVISOR")
         b.Get("Project/ProjectEdit.aspx")
-        b.Post("cmdSave", "txtCode", code, "txtPhase", "", "txtName", name, "txtClientAjax", "C" & code, "txtMangr", "SUPERVISOR",
-               "cmbContractType", "Hourly", "cmbStatus", "Active")
+        b.Post("cmdSave", New String() {"txtCode", code, "txtPhase", "", "txtName", name, "txtClientAjax", "C" & code, "txtMangr", "SUPERVISOR",
+               "cmbContractType", "Hourly", "cmbStatus", "Active"}.Concat(If(more, {})).ToArray())
         Return b
     End Function
 
@@ -664,5 +664,19 @@ Public Class ProjectsTests
         Finally
             host.Sql("DELETE FROM BQSTable WHERE ParamName = " & key & " AND ParamValue = 'Recurring\R61.rpc'")
         End Try
+    End Sub
+
+    ' A new project with custom invoice numbering and no last number takes the stored one's number between its braces
+    ' (the length counted from the start cut digits off, and with a prefix it threw and the project was not saved).
+    <Fact>
+    Public Sub NewProjectWithCustomInvoiceNumberingTakesTheStoredLastNumber()
+        Dim last = host.Sql("SELECT LastInvNum FROM Miscellaneous")
+        host.Sql("UPDATE Miscellaneous SET LastInvNum = 'INV{2000}'")
+        Try
+            WithProject("G73N", "Numbered", {"chkCustInvoiceNo", "on", "txtLastInvNo", ""})
+        Finally
+            host.Sql("UPDATE Miscellaneous SET LastInvNum = '" & last.Replace("'", "''") & "'")
+        End Try
+        Assert.Equal("2000", host.Sql("SELECT InvNum FROM Project WHERE ProjectID = 'G73N:'"))
     End Sub
 End Class

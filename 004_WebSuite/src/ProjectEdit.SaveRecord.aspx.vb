@@ -116,7 +116,7 @@ Partial Class Project_ProjectEdit
                 LasInvNo = String.Empty
                 LasInvNo = Session("LastInvNum").ToString.Trim
                 If Session("LastInvNum").ToString.Trim <> "" Then
-                    txtLastInvNo.Text = LasInvNo.Substring(LasInvNo.LastIndexOf("{") + 1, (LasInvNo.LastIndexOf("}")) - 2)
+                    txtLastInvNo.Text = LasInvNo.Substring(LasInvNo.LastIndexOf("{") + 1, LasInvNo.LastIndexOf("}") - LasInvNo.LastIndexOf("{") - 1)
                 End If
             End If
 
