@@ -666,6 +666,13 @@ Public Class ProjectsTests
         End Try
     End Sub
 
+    ' A new hourly project saved with the recurring amount left blank is saved (the blank amount threw: not saved, a generic error).
+    <Fact>
+    Public Sub NewProjectWithTheRecurringAmountLeftBlankIsSaved()
+        WithProject("G73R", "Blank recurring", {"mskRecurring", ""})
+        Assert.Equal("Blank recurring", host.Sql("SELECT ProjectName FROM Project WHERE ProjectID = 'G73R:'"))
+    End Sub
+
     ' A new project with custom invoice numbering and no last number takes the stored one's number between its braces
     ' (the length counted from the start cut digits off, and with a prefix it threw and the project was not saved).
     <Fact>

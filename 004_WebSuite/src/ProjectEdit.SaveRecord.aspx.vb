@@ -494,6 +494,7 @@ Partial Class Project_ProjectEdit
 
             dataRow("EstimateID") = gf_ValidateConstraints(ddlEstimate.SelectedValue, "String")
             dataRow("ProjectBillSchedFreq") = gf_ValidateConstraints(cmbFreq.SelectedValue, "String")
+            If mskRecurring.Text = "" Then mskRecurring.Text = 0
             dataRow("ProjectBillSchedRecurrAmt") = gf_ValidateConstraints(FormatNumber(CDec(mskRecurring.Text), gs_DecimalPlacesForAmounts), "String")
             dataRow("MainExpenseTax") = CDbl(gf_ConvertUSNumToGlobalDecimal(CStr(gf_ValidateConstraints(MainExpenseTax.Text, "String"))))
             dataRow("MainServiceTax") = CDbl(gf_ConvertUSNumToGlobalDecimal(CStr(gf_ValidateConstraints(MainServiceTax.Text, "String"))))
