@@ -390,6 +390,21 @@ Public Class ProjectsTests
         Assert.DoesNotContain(">Closed phase note</td>", b.Html)
     End Sub
 
+    ' As of Last Month lists a note of last month's last day, in the journal and in the Project Center's (it ended on the first).
+    <Fact>
+    Public Sub JournalAsOfLastMonthListsANoteOfLastMonthsLastDay()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('G73J', 'Journal', 'Active');
+                  INSERT INTO ProjectJournal (JournalID, EmployeeID, JDate, JType, LastUpdated, LinkID, Notes, ProjectID, Status) VALUES
+                   (gen_random_uuid(), 'SUPERVISOR', date_trunc('month', current_date) - interval '1 day', 4, now(), '', 'Month end note', 'G73J', -1)")
+        Dim b = host.SignIn()
+        For Each page In {"Project/ProjectJournal.aspx", "ProjectCenter/frmprojcenterJournal.aspx"}
+            b.Get(page)
+            b.Post(Nothing, "__EVENTTARGET", "ddViewBy", "ddViewBy", "Project")
+            b.Post("cmdRefresh", "txtProjectID", "G73J", "ddPeriod", "As of Last Month")
+            Assert.Contains(">Month end note</td>", b.Html)
+        Next
+    End Sub
+
     <Fact>
     Public Sub JournalCategoryIsAdded()
         Dim b = host.SignIn()

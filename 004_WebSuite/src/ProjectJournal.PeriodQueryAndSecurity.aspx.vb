@@ -86,9 +86,11 @@ Partial Class ProjectJournal
                     ls_tempdatefrom = "1/1/1900"
                 End If
                 ls_tempdateto = DateAdd(DateInterval.Month, -1, Now).ToString
-                ' The end bound is the first day of last month, not its last day.
+                ' The end bound is the last day of last month, as in the other screens' As of Last Month.
                 day_in_week = Val(DatePart(DateInterval.Day, CDate(ls_tempdateto), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - 1
                 ls_tempdateto = DateAdd(DateInterval.Day, -1 * day_in_week, CDate(ls_tempdateto))
+                ls_tempdateto = DateAdd(DateInterval.Month, 1, CDate(ls_tempdateto))
+                ls_tempdateto = DateAdd(DateInterval.Day, -1, CDate(ls_tempdateto))
             Case "All"
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
                     ls_tempdatefrom = "Jan 01 1900"

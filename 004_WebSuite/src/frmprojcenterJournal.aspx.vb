@@ -411,6 +411,8 @@ Partial Class ProjectCenter_frmprojcenterJournal
                 ls_tempdateto = DateAdd(DateInterval.Month, -1, Now).ToString
                 i = Val(DatePart(DateInterval.Day, CDate(ls_tempdateto))) - 1
                 ls_tempdateto = DateAdd(DateInterval.Day, -1 * i, CDate(ls_tempdateto))
+                ls_tempdateto = DateAdd(DateInterval.Month, 1, CDate(ls_tempdateto))
+                ls_tempdateto = DateAdd(DateInterval.Day, -1, CDate(ls_tempdateto))
             Case "All"
                 If UCase(Session("gs_DataProvider")) = "SQL" Then
                     ls_tempdatefrom = "Jan 01 1900"
