@@ -609,6 +609,25 @@ Public Class ProjectsTests
         Assert.Contains("Error! Ocurred while saving data.", b.Html)
     End Sub
 
+    ' A project whose ID has an apostrophe: a change is saved, and an address passed on to its phase reaches the phase (the ID
+    ' went into the UPDATE unescaped, so nothing was saved, under "Data Updated successfully!").
+    <Fact>
+    Public Sub ProjectWhoseIdHasAnApostropheIsUpdated()
+        Dim b = WithProject("G73O'Neil", "Before")
+        Try
+            b.Post("cmdSave", "txtName", "After")
+            b.Get("Project/frmProjectPhase.aspx")
+            b.Post("cmdSave", "txtProjPhase", "A", "cmbContractType", "Hourly")
+            b.Get("Project/ProjectEdit.aspx?ProjectID=G73O'Neil:&ProjectLevel=1")
+            b.Post("cmdSave", "txtCity", "Leeds", "hdnMainProjAddress", "True")
+            Assert.Equal("After", host.Sql("SELECT ProjectName FROM Project WHERE ProjectID = 'G73O''Neil:'"))
+            Assert.Equal("Leeds|Leeds", host.Sql("SELECT string_agg(ProjectCity, '|') FROM Project WHERE ProjectID LIKE 'G73O''Neil:%'"))
+        Finally
+            ' The project list counts each project's phases by a query that such an ID breaks.
+            host.Sql("DELETE FROM Project WHERE ProjectID LIKE 'G73O''Neil:%'; DELETE FROM ProjectGroupDetail WHERE ProjectID LIKE 'G73O''Neil:%'; DELETE FROM Client WHERE ClientID = 'CG73O''Neil';")
+        End Try
+    End Sub
+
     ' In the browser, Update of a project's % complete in the Project Center list shows the list with it, and does not post
     ' the page again (a reload of the posted page, which posted the update again and again).
     <Fact>

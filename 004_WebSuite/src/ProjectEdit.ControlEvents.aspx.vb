@@ -267,9 +267,9 @@ Partial Public Class Project_ProjectEdit
         Dim iterator As Integer = 1
         array1 = New ArrayList()
         array1.Add(sUpperNodeID)
-        ' Each ID is quoted and comma separated for use in an IN list. For example, root P1 with
+        ' Each ID is quoted, its quotes doubled, and comma separated for use in an IN list. For example, root P1 with
         ' children P2 and P3 gives 'P1','P2','P3' after the trailing comma is removed.
-        strList.Append("'" & sUpperNodeID & "',")
+        strList.Append("'" & sUpperNodeID.Replace("'", "''") & "',")
         Try
             ' Breadth-first walk of the project tree. array1 is the queue and iterator is the
             ' 1-based position of the next ID to query, so the loop ends once every found ID has
@@ -284,7 +284,7 @@ Partial Public Class Project_ProjectEdit
 
                 While dr.Read()
                     array1.Add(dr("ProjectID"))
-                    strList.Append("'" & dr("ProjectID") & "',")
+                    strList.Append("'" & CStr(dr("ProjectID")).Replace("'", "''") & "',")
                 End While
                 iterator = iterator + 1
                 dr.Close()

@@ -139,7 +139,7 @@ Partial Public Class Project_ProjectEdit
 
 
                 If hiddenProjPhase.Value = "True" Or hdnMainProjAddress.Value = "True" Then
-                    Session("ProjectID") = "'" & lblID.Text & "'," & ls_HierarcyData
+                    Session("ProjectID") = "'" & lblID.Text.Replace("'", "''") & "'," & ls_HierarcyData
 
                     Dim lo_UpdateValues As New List(Of Object)
                     ls_SQL = "UPDATE Project " & "SET "
@@ -211,9 +211,9 @@ Partial Public Class Project_ProjectEdit
                     Session("ProjectID") = lblID.Text
                     Exit Sub
                 ElseIf hiddenProjPhase.Value = "False" Or hdnMainProjAddress.Value = "False" Then
-                    Session("ProjectID") = "'" & lblID.Text & "'"
+                    Session("ProjectID") = "'" & lblID.Text.Replace("'", "''") & "'"
                 Else
-                    Session("ProjectID") = "'" & lblID.Text & "'"
+                    Session("ProjectID") = "'" & lblID.Text.Replace("'", "''") & "'"
                 End If
 
                 ls_SQL = "UPDATE Project " & "SET "
