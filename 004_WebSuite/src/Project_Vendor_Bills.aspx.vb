@@ -9,8 +9,9 @@ Partial Public Class frmVendorBills
     ''' <summary>
     ''' Validates the header, saves it through fp_AddinVendorBillTable, then replaces the selected
     ''' line item. pExitSave is set to True only for a missing vendor or bill number, or when
-    ''' bCantInsert is set (a duplicate bill number or a refused new bill). A closing-date stop or a
-    ''' refused update returns without setting it, so the caller still clears and reloads.
+    ''' bCantInsert is set (a duplicate bill number, a refused new bill or a bill not saved). A
+    ''' closing-date stop or a refused update returns without setting it, so the caller still clears
+    ''' and reloads.
     ''' </summary>
     Private Sub fp_SaveChanges(Optional ByRef pExitSave As Boolean = False)
 
@@ -367,7 +368,11 @@ Partial Public Class frmVendorBills
 
                     ' The bill number is trimmed and single quotes are removed before it is
                     ' stored.
-                    fp_ExecuteVendorBillQuery(ls_SQL, txtVendorID.Text, txtMemo.Text, txtReference.Text, txtBillNo.Text.Trim.Replace("'", ""))
+                    If fp_ExecuteVendorBillQuery(ls_SQL, txtVendorID.Text, txtMemo.Text, txtReference.Text, txtBillNo.Text.Trim.Replace("'", "")) <> "" Then
+                        Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('The record could not be saved.'); </script>")
+                        pExitStatus = True
+                        Return
+                    End If
                     WriteToEventLogFile(Session("gs_UserID").ToString(), "Vendor Bills", "Modify", txtBillNo.Text)
                     ' Keeps the saved bill date for the closing-date check on the next save of a
                     ' bill that has lines.
@@ -400,7 +405,11 @@ Partial Public Class frmVendorBills
                         Return
                     End If
 
-                    fp_ExecuteVendorBillQuery(ls_SQL, txtBillNo.Text.Trim.Replace("'", ""), txtVendorID.Text.Trim(), txtMemo.Text.Trim(), txtReference.Text.Trim())
+                    If fp_ExecuteVendorBillQuery(ls_SQL, txtBillNo.Text.Trim.Replace("'", ""), txtVendorID.Text.Trim(), txtMemo.Text.Trim(), txtReference.Text.Trim()) <> "" Then
+                        Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('The record could not be saved.'); </script>")
+                        pExitStatus = True
+                        Return
+                    End If
                     fp_GetVendorBillIDJetSql(VendorGuid.ToString)
                     'Check if the bill no is the same as Last billing number.
                     If txtBillNo.Text = ViewState("VBInvNumFull").ToString.Replace("{", "").Replace("}", "") Then
