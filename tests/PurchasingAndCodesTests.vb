@@ -189,6 +189,23 @@ Public Class PurchasingAndCodesTests
         Assert.Equal("0|0", host.Sql("SELECT (SELECT COUNT(*) FROM VendorBill WHERE VendorID = 'TVJ28') || '|' || (SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = 'TVJ28')"))
     End Sub
 
+    ' Received items imported into a new bill whose number is already used are refused with the bill: no line is written and the receipt stays unbilled.
+    <Fact>
+    Public Sub POReceiptImportedIntoABillWithAUsedNumberIsRefused()
+        Dim b = NewPO(EnterBill(NewVendor(host.SignIn(), "TVJ53"), "TVJ53", "TVBJ53"), "TPOJ53", "TVJ53")
+        b.Get("PurchaseOrder/RecieveItemsCreateVendorBill.aspx?ParamPONumber=TPOJ53&ParamchkShowAll=True")
+        Click(b, "CheckBox1", "CheckBox1", "on")
+        Dim row = RowControl(b, "GridPODetail", "ChckApply").Replace("$ChckApply", "")
+        b.Post("cmdSave", "CheckBox1", "on", row & "$ChckApply", "on", row & "$TxtBxunitsRcvd", "4")
+        b.Get("VendorBills/frmVendorBills.aspx")
+        Click(b, "txtVendorID", "txtVendorID", "TVJ53", "txtBillNo", "TVBJ53")
+        b.Post("cmdPnlOk")
+        Click(b, "lnkOk", RowControl(b, "gridPORecv", "chkSel"), "on", "HiddenFieldUnReceivedPOs", "True")
+        Assert.Contains("duplicate Bill ID", b.Html)
+        Assert.Equal("1|1|0", host.Sql("SELECT (SELECT COUNT(*) FROM VendorBill WHERE VendorID = 'TVJ53') || '|' || (SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = 'TVJ53') || '|' ||
+                                          (SELECT COUNT(r.VendorBillID) FROM PurchaseOrderReceived r JOIN PurchaseOrderDetail d ON d.PODetailID = r.PODetailID JOIN PurchaseOrder p ON p.POID = d.POID WHERE p.PONumber = 'TPOJ53')"))
+    End Sub
+
     ' An activity as a purchase order's item makes a service line at the activity's cost rate (its box can't be ticked in a browser).
     <Fact>
     Public Sub PurchaseOrderLineWithAnActivityIsAService()

@@ -426,7 +426,8 @@ Partial Public Class frmVendorBills
             End If
 
         Catch ex As Exception
-            'no custom error message
+            Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('The record could not be saved.'); </script>")
+            pExitStatus = True
         End Try
 
     End Sub

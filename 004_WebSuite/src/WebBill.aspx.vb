@@ -170,8 +170,9 @@ Partial Public Class frmVendorBills
             dc = New DataColumn("Amount", Type.GetType("System.Double"), sCog)
             tmpDataTable2.Columns.Add(dc)
 
-            fp_AddinVendorBillTable(False)
-            If blnIsClosed Then Exit Sub
+            Dim bCantInsert As Boolean = False
+            fp_AddinVendorBillTable(bCantInsert)
+            If blnIsClosed Or bCantInsert Then Exit Sub
             VendorBillGuidID_AsString = Me.ViewState("VendorBillGuidID_AsString")
 
             For iLoop = 0 To tmpDataTable2.Rows.Count - 1

@@ -193,9 +193,11 @@ Partial Public Class frmVendorBills
             ' The bill is prepared before any line is added, because the loop reads
             ' ViewState("VendorBillGuidID_AsString") to link the receipts.
             fp_GetVendorBillIDJetSql("")
-            fp_AddinVendorBillTable(False)
-            ' With blnIsClosed set, nothing is imported and no receipt is linked.
-            If blnIsClosed = True Then
+            Dim bCantInsert As Boolean = False
+            fp_AddinVendorBillTable(bCantInsert)
+            ' With blnIsClosed set, or the bill not saved (bCantInsert), nothing is imported and no
+            ' receipt is linked.
+            If blnIsClosed = True Or bCantInsert Then
                 Exit Sub
             End If
             Dim inti As Integer
