@@ -292,6 +292,20 @@ Public Class PurchasingAndCodesTests
         Assert.Equal("2024-04-06", host.Sql("SELECT to_char(ELDate, 'YYYY-MM-DD') FROM ExpenseLog WHERE ELID = '4b000000-0000-0000-0000-0000000000d2'"))
     End Sub
 
+    ' An edited expense line the data file can't hold (an amount past its 14 digits) is said not to be saved, as a new line with it is.
+    <Fact>
+    Public Sub VendorBillLineEditThatCannotBeStoredSaysSo()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, IsSub, Status) VALUES ('TVJ65', 'Val', 'Vend', -1, 'Active');" &
+                 "INSERT INTO VendorBill (VendorBillID, BillNumber, VendorID, BillDate, ApprovalStatus) VALUES ('4a000000-0000-0000-0000-000000000651', 'TVBJ65', 'TVJ65', '2024-03-05', 0);" &
+                 "INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELMarkUp, ELDescription, VendorBillID) " &
+                 "VALUES ('4b000000-0000-0000-0000-000000000652', 'TVJ65', 'PP1', 'PX:MAT', '2024-03-05', 1, 10, 0, 'Bolt', '4a000000-0000-0000-0000-000000000651')")
+        Dim b = host.SignIn()
+        b.Get("VendorBills/frmVendorBills.aspx?VendorBillIDFrmOtherScreen=4a000000-0000-0000-0000-000000000651")
+        Click(b, RowControl(b, "gridVendorBills", "lnkSelect"))
+        b.Post("cmdSave", "txtrate", "10000000000", "txtUnits", "10000")
+        Assert.Contains("The record could not be saved.", b.Html)
+    End Sub
+
     <Fact>
     Public Sub ActivityCodesAreAddedEditedBatchChangedAndDeleted()
         Dim b = host.SignIn()

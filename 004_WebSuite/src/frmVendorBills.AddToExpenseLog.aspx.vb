@@ -398,11 +398,11 @@ Partial Public Class frmVendorBills
                         Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('You do not have  permission to Update Record, Please contact your System Administrator.'); </script>")
                         Exit Sub
                     Else
-                        mdlGProc.gf_ExecuteQuery(Session("cnGlobal"), strSQL)
+                        If mdlGProc.gf_ExecuteQuery(Session("cnGlobal"), strSQL) = -1 Then Throw New Exception("The entry was not updated.")
                         Exit Sub
                     End If
                 Catch ex As Exception
-
+                    Throw
                 End Try
             Else
                 '---------------------
