@@ -297,7 +297,7 @@ Partial Public Class frmVendorBills
 
             ' The due date follows the same rule: NULL unless day, month and year are all chosen.
             If ddDuemonth.SelectedValue = "MM" Or ddDueDay.SelectedValue = "DD" Or ddDueYear.SelectedValue = "YYYY" Then
-                ls_VBduedate = "NULL"
+                ls_VBduedate = "NULL,"
             Else
                 ls_VBduedate = mdlGProc.gf_ConvertDateToString(ddDueDay.SelectedValue, ddDuemonth.SelectedValue, ddDueYear.SelectedValue)
                 If UCase(Session("gs_DataProvider")) = "JET" Then
@@ -322,11 +322,11 @@ Partial Public Class frmVendorBills
                     ' The fragments are rebuilt through MakeUSDATE, replacing the versions built
                     ' in VBill_Date.
                     ls_VBdate = "#" & mdlGProc.MakeUSDATE(CDate(ls_VBdate.Replace("'", "").Replace(",", "")), False) & "#,"
-                    ls_VBduedate = "#" & mdlGProc.MakeUSDATE(CDate(ls_VBduedate.Replace("'", "").Replace(",", "")), False) & "#,"
+                    If ls_VBduedate <> "NULL," Then ls_VBduedate = "#" & mdlGProc.MakeUSDATE(CDate(ls_VBduedate.Replace("'", "").Replace(",", "")), False) & "#,"
 
                 Else
                     ls_VBdate = "'" & mdlGProc.MakeUSDATE(CDate(ls_VBdate.Replace("'", "").Replace(",", "")), False) & "',"
-                    ls_VBduedate = "'" & mdlGProc.MakeUSDATE(CDate(ls_VBduedate.Replace("'", "").Replace(",", "")), False) & "',"
+                    If ls_VBduedate <> "NULL," Then ls_VBduedate = "'" & mdlGProc.MakeUSDATE(CDate(ls_VBduedate.Replace("'", "").Replace(",", "")), False) & "',"
                 End If
 
                 ' Each branch builds its SQL first and checks its permission only before
