@@ -13,8 +13,8 @@ Public Class ManualInvoiceTests
     ' listed after the other tests' invoices) as the project screen saves them.
     Private Sub SeedProject(projectID As String)
         host.Sql("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('ZMICLI', 'Harbour Ltd', 'Active') ON CONFLICT DO NOTHING;
-            INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectStatus, Email_Invoice, NoTax, MSTNoItemTax, ExpPartofContract, UseCustomInvNum, InvPrefix, InvNum, InvPostFix)
-              VALUES ('" & projectID & "', 'Quay survey', 'ZMICLI', 'Hourly', 'Active', 0, 0, 0, 0, -1, '" & projectID & "-', 0, '') ON CONFLICT DO NOTHING;")
+            INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectStatus, Email_Invoice, NoTax, MSTNoItemTax, METNoItemTax, ExpPartofContract, UseCustomInvNum, InvPrefix, InvNum, InvPostFix)
+              VALUES ('" & projectID & "', 'Quay survey', 'ZMICLI', 'Hourly', 'Active', 0, 0, 0, 0, 0, -1, '" & projectID & "-', 0, '') ON CONFLICT DO NOTHING;")
     End Sub
 
     ' Takes the project's invoices out again (invoice review tests elsewhere work on the first listed invoice), with the
@@ -215,6 +215,25 @@ Public Class ManualInvoiceTests
         End Try
     End Sub
 
+    ' A project whose service line taxes are left out of its main service tax but whose expense line taxes are not: the main
+    ' expense tax (10 %) is taken on the expenses with their line tax (15 + 1.50).
+    <Fact>
+    Public Sub MainExpenseTaxFollowsTheProjectsExpenseLineTaxSetting()
+        SeedProject("ZMI57")
+        SeedEntries("ZMI57")
+        host.Sql("UPDATE Project SET MSTNoItemTax = -1, MainExpenseTax = 10 WHERE ProjectID = 'ZMI57';
+            UPDATE ExpenseLog SET ELTax1 = 10 WHERE ProjectID = 'ZMI57';")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/ManualInvoice.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMI57")
+            b.Post(Nothing, "__EVENTTARGET", "lnkRefreshTE")
+            Assert.Contains("value=""$1.65"" name=""txtMET""", b.Html)
+        Finally
+            RemoveInvoices("ZMI57")
+        End Try
+    End Sub
+
     ' The expense log writes no write-up/down: the invoice takes the new data file's default of 1.
     <Fact>
     Public Sub ManualInvoiceLoadsAnApprovedExpenseWithItsAmount()
@@ -284,8 +303,8 @@ Public Class ManualInvoiceTests
     ' the activities given, sorted after the other tests' budgets and taken out again.
     Private Function InvoiceFromBudget(projectID As String, budgetID As String, isEstimate As String, activities As String) As Browser
         host.Sql("INSERT INTO Client (ClientID, ClientCompany, Status) VALUES ('ZMIG8CLI', 'Smith & Sons', 'Active') ON CONFLICT DO NOTHING;
-            INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectStatus, Email_Invoice, NoTax, MSTNoItemTax, ExpPartofContract, UseCustomInvNum, InvPrefix, InvNum, InvPostFix)
-              VALUES ('" & projectID & "', 'Pier survey', 'ZMIG8CLI', 'Hourly', 'Active', 0, 0, 0, 0, -1, '" & projectID & "-', 0, '') ON CONFLICT DO NOTHING;
+            INSERT INTO Project (ProjectID, ProjectName, ClientID, ProjectConType, ProjectStatus, Email_Invoice, NoTax, MSTNoItemTax, METNoItemTax, ExpPartofContract, UseCustomInvNum, InvPrefix, InvNum, InvPostFix)
+              VALUES ('" & projectID & "', 'Pier survey', 'ZMIG8CLI', 'Hourly', 'Active', 0, 0, 0, 0, 0, -1, '" & projectID & "-', 0, '') ON CONFLICT DO NOTHING;
             INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate) VALUES ('" & budgetID & "', 'Pier', 'Active', " & isEstimate & ");
             INSERT INTO BudgetActivity (BAID, BudgetID, ActivityID, EGID, EmployeeID, BAHours, BARate, BACostRate, BADescription, BATax1_Rate, BATax2_Rate, BATax3_Rate) VALUES " & activities)
         Try

@@ -302,7 +302,7 @@ Partial Public Class ManualInvoice
             fb_ExcludeServiceLineTaxes = False
         End If
 
-        If f_dsProject.Tables("projectvalues").Rows(0).Item("mstnoitemtax") = -1 Then
+        If f_dsProject.Tables("projectvalues").Rows(0).Item("metnoitemtax") = -1 Then
             fb_ExcludeExpenseLineTaxes = True
         Else
             fb_ExcludeExpenseLineTaxes = False               
