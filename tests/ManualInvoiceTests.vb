@@ -328,6 +328,27 @@ Public Class ManualInvoiceTests
         Assert.Contains("value=""$310.00"" name=""lblTotal""", b.Html)
     End Sub
 
+    ' A budget invoice of a project not yet billed takes nothing off: its Less Amount Billed line is 0, not the project's
+    ' expense tax on the budget's expense line (10 % of 100).
+    <Fact>
+    Public Sub BudgetInvoiceOfAProjectNotYetBilledTakesNothingOff()
+        SeedProject("ZMI62")
+        host.Sql("UPDATE Project SET MainExpenseTax = 10 WHERE ProjectID = 'ZMI62';
+            INSERT INTO Budget (BudgetID, BudgetGroupDesc, Status, IsEstimate) VALUES ('ZZ62-BUD', 'Quay', 'Active', 0);
+            INSERT INTO BudgetExpense (BEID, BudgetID, ExpID, EGID, EmployeeID, BEUnits, BEAmt, BEMarkUp, BEDescription, BETax1_Rate, BETax2_Rate, BETax3_Rate)
+              VALUES (gen_random_uuid(), 'ZZ62-BUD', 'ZMI:TRIP', 'ALL', '', 4, 25, 0, 'Quay trips', 0, 0, 0);")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/ManualInvoice.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMI62")
+            b.Post(Nothing, "__EVENTTARGET", "ddBudget", "ddBudget", "ZZ62-BUD")
+            Assert.Contains("value=""Less Amount Billed"" name=""grdManualInv$ctl03$txtNewDescription""", b.Html)
+            Assert.Contains("value=""0"" name=""grdManualInv$ctl03$txtNewAmount""", b.Html)
+        Finally
+            host.Sql("DELETE FROM BudgetExpense WHERE BudgetID = 'ZZ62-BUD'; DELETE FROM Budget WHERE BudgetID = 'ZZ62-BUD';")
+        End Try
+    End Sub
+
     ' An estimate fills the invoice with its lines, and the bill-to box shows the client's name as stored.
     <Fact>
     Public Sub EstimateInvoiceShowsTheEstimateTotalAndTheClientAsStored()

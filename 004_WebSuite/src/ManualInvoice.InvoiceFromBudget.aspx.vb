@@ -17,9 +17,9 @@ Partial Public Class ManualInvoice
     ''' the table must be filled in the same order.
     ''' </summary>
     Private Sub fp_CreateInvFromBudget(ByVal pstrBudgetID As String)
-        ' Any failing statement is skipped and the next one runs, so a failed assignment leaves
-        ' the variable holding its earlier value, possibly from the previous row.
-        On Error Resume Next
+        ' Any error jumps to L0, which says the invoice could not be built; the lines added
+        ' before it stay in the grid.
+        On Error GoTo L0
 
         Dim dtrBudActivity, Budexp As OleDbDataReader
         Dim i As Integer
@@ -41,7 +41,7 @@ Partial Public Class ManualInvoice
         lstrProjectID = Replace(txtProjectID.Text.Trim, "'", "''")
         'NoItemTax  if exists on project
         strSQL = "SELECT MainExpenseTax FROM Project WHERE ProjectID='" & lstrProjectID & "';"
-        ldbBudgetTax = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
+        ldbBudgetTax = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"), "0")
         ' MAX of the flag returns "-1" when any row has it set. The project flag is checked first;
         ' the client flag is read only when the project's is not "-1".
         If gf_ExecuteQueryScalar("SELECT MAX(METNoItemTax) FROM Project WHERE ProjectID = '" & lstrProjectID & "'", Session("cnGlobal")) = "-1" Then
@@ -326,12 +326,12 @@ Partial Public Class ManualInvoice
             ' number '0'.
             lstrQuery = "SELECT SUM(TransactionInvBillAmt) FROM TransactionTable WHERE ProjectID = '" & lstrProjectID & "'" _
                 & " AND PayID IS NULL AND TransactionInvNum <> '0' AND (IsLateFeeInvoice IS NULL Or IsLateFeeInvoice=0);"
-            ln_InvAmt = gf_ExecuteQueryScalar(lstrQuery, Session("cnGlobal"))
+            ln_InvAmt = gf_ExecuteQueryScalar(lstrQuery, Session("cnGlobal"), "0")
 
             ' The retainer sum has no late-fee filter.
             lstrQuery = "SELECT SUM(InvRetainerAmtApplied) FROM TransactionTable WHERE ProjectID = '" & lstrProjectID & "'" _
                 & " AND PayID IS NULL AND TransactionInvNum <> '0' ;"
-            ln_InvRetainerAmt = gf_ExecuteQueryScalar(lstrQuery, Session("cnGlobal"))
+            ln_InvRetainerAmt = gf_ExecuteQueryScalar(lstrQuery, Session("cnGlobal"), "0")
             ' Negated so the row subtracts from the invoice, e.g. billed 500 + retainer 100 gives
             ' -600.
             ln_InvDue = (ln_InvAmt + ln_InvRetainerAmt) * -1
@@ -348,17 +348,17 @@ Partial Public Class ManualInvoice
                 fs_MIAmt.Item(i) = FormatCurrency(CStr(ln_InvDue))
                 fd_MIPercentCompleteToTal(i) = fs_MIAmt(i)
             Else
-                lrowLateFeeline.Item("Amount") = FormatCurrency("0", gs_DecimalPlacesForAmounts)   'Amount
+                lrowLateFeeline.Item("Amount") = 0   'Amount
                 fs_MIAmt.Item(i) = "0"
                 fd_MIPercentCompleteToTal(i) = fs_MIAmt(i)
             End If
-            lrowLateFeeline.Item("Taxpercent") = ""   'Taxpercent
-            lrowLateFeeline.Item("TaxAmt") = ""
+            lrowLateFeeline.Item("Taxpercent") = DBNull.Value   'Taxpercent
+            lrowLateFeeline.Item("TaxAmt") = DBNull.Value
             If ln_InvDue <> 0 Then
                 lrowLateFeeline.Item("TotalAmt") = CStr(ln_InvDue)    'TotalAmount
                 fd_MITot.Item(i) = FormatCurrency(CStr(ln_InvDue))    'TotalAmount
             Else
-                lrowLateFeeline.Item("TotalAmt") = FormatCurrency("0", gs_DecimalPlacesForAmounts)   'TotalAmount
+                lrowLateFeeline.Item("TotalAmt") = 0   'TotalAmount
                 fd_MITot(i) = 0   'TotalAmount
             End If
             lrowLateFeeline.Item("ArrayNum") = i
@@ -375,13 +375,18 @@ Partial Public Class ManualInvoice
         ' Stored back so later postbacks see the rebuilt table.
         Session("MInvmyTable") = f_dtManInv
 
-        mskMisc.Text = FormatCurrency(gf_ExecuteQueryScalar("SELECT SUM(BudgetMiscAmt) FROM Budget WHERE BudgetID = '" & Replace(pstrBudgetID, "'", "''") & "';", Session("cnGlobal")), gs_DecimalPlacesForAmounts)
+        mskMisc.Text = FormatCurrency(gf_ExecuteQueryScalar("SELECT SUM(BudgetMiscAmt) FROM Budget WHERE BudgetID = '" & Replace(pstrBudgetID, "'", "''") & "';", Session("cnGlobal"), "0"), gs_DecimalPlacesForAmounts)
 
         ' Runs after the lists are complete because the totals are read from them.
         fp_CalcArrayTotsLoop()
 
         fs_getSelProjectDetail()
-
+        Exit Sub
+L0:
+        ' A reader left open would block the session connection. Each is Nothing once closed.
+        If dtrBudActivity IsNot Nothing Then dtrBudActivity.Close()
+        If Budexp IsNot Nothing Then Budexp.Close()
+        Alert.Show("The invoice could not be built from the budget.", "alert")
     End Sub
 
 End Class
