@@ -497,6 +497,25 @@ Public Class ProjectsTests
         Assert.DoesNotContain(">EXPA:PH1</td>", b.Html)
     End Sub
 
+    ' A project found alone whose phases have phases of their own expands to list its phases.
+    <Fact>
+    Public Sub ProjectFoundAloneExpandsWhenItsPhasesHavePhases()
+        Dim b = WithProject("EXPB", "Expanded project")
+        For Each phase In {"PH1", "PH2"}
+            b.Get("Project/ProjectEdit.aspx?ProjectID=EXPB:&ProjectLevel=1")
+            b.Get("Project/frmProjectPhase.aspx")
+            b.Post("cmdSave", "txtProjPhase", phase, "cmbContractType", "Hourly")
+            b.Get("Project/ProjectEdit.aspx?ProjectID=EXPB:" & phase & "&ProjectLevel=2")
+            b.Get("Project/frmProjectPhase.aspx")
+            b.Post("cmdSave", "txtProjPhase", "A", "cmbContractType", "Hourly")
+        Next
+        b.Get("Project/Project.aspx")
+        b.Post("cmdFind", "txtFind", "EXPB")
+        b.Post("gridProject$ctl02$ImageP")
+        Assert.Contains(">EXPB:PH1</td>", b.Html)
+        Assert.Contains(">EXPB:PH2</td>", b.Html)
+    End Sub
+
     <Fact>
     Public Sub CopyToFromTheEditorsControlScreenCopiesThatProject()
         WithProject("CPYB")

@@ -1361,7 +1361,7 @@ Partial Public Class Project
                     FSChildCount = gf_ExecuteQueryScalar("SELECT Count(ProjectID) FROM Project WHERE ParentProjectID = '" + Trim(grdObj.Items(projCount).Cells(2).Text).Replace("'", "''") + "' AND ProjectIsPhase = -1;", CType(Session("cnGlobal"), OleDbConnection))
                     If CInt(FSChildCount) > 0 Then
                         CType(grdObj.Items(projCount).FindControl("ImageP"), ImageButton).ImageUrl = "~/images/treeLineImages/tplus.gif"
-                        If CType(gridProject.Items(projCount).FindControl("projGridChild1"), DataGrid).Items.Count > 0 AndAlso CType(gridProject.Items(projCount).FindControl("projGridChild1"), DataGrid).Items.Count < projCount Then
+                        If projCount < gridProject.Items.Count AndAlso projCount < CType(gridProject.Items(projCount).FindControl("projGridChild1"), DataGrid).Items.Count Then
                             CType(CType(gridProject.Items(projCount).FindControl("projGridChild1"), DataGrid).Items(projCount).FindControl("projGridChild2"), DataGrid).Visible = False
                         End If
 
@@ -1370,7 +1370,7 @@ Partial Public Class Project
                         End If
 
                         If CType(grdObj.Items(projCount).FindControl("ImageP"), ImageButton).ImageUrl = "~/images/treeLineImages/tplus.gif" Then
-                            If CType(gridProject.Items(projCount).FindControl("projGridChild1"), DataGrid).Items.Count > 0 AndAlso CType(gridProject.Items(projCount).FindControl("projGridChild1"), DataGrid).Items.Count < projCount Then
+                            If projCount < gridProject.Items.Count AndAlso projCount < CType(gridProject.Items(projCount).FindControl("projGridChild1"), DataGrid).Items.Count Then
                                 CType(CType(gridProject.Items(projCount).FindControl("projGridChild1"), DataGrid).Items(projCount).FindControl("projGridChild2"), DataGrid).Visible = False
                             End If
                         End If
