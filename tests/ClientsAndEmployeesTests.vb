@@ -149,6 +149,17 @@ Public Class ClientsAndEmployeesTests
         Assert.Equal("T29", host.Sql("SELECT ClientID FROM ClientContact WHERE CliConID = 'T29C2'"))
     End Sub
 
+    ' A new contact saved with the client box left blank is refused, and what was typed stays on screen.
+    <Fact>
+    Public Sub ContactRefusedForABlankClientKeepsWhatWasTyped()
+        Dim b = NewClient(host.SignIn(), "H5C", "Hotel Co")
+        b.Get("Client/ClientContact.aspx?cliID=H5C")
+        b.Post("cmdAddNew")
+        b.Post("cmdSave", "txtcClientID", "", "txtCliConID", "H5C1", "txtFName", "Bob", "txtLastName", "Stone")
+        Assert.Contains("Client ID is a required field", b.Html)
+        Assert.Equal("H5C1|Bob|Stone", Value(b, "txtCliConID") & "|" & Value(b, "txtFName") & "|" & Value(b, "txtLastName"))
+    End Sub
+
     <Fact>
     Public Sub EmployeeListFindsBatchChangesAndDeletesAnEmployee()
         Dim b = NewEmployee(host.SignIn(), "T25A")
@@ -244,6 +255,28 @@ Public Class ClientsAndEmployeesTests
         b.Post("cmdSave", "txtEmpTitle", "Clerk")
         Assert.Equal("Clerk", host.Sql("SELECT EmpTitle FROM Employee WHERE EmployeeID = 'T39E'"))
         Assert.Equal(before, host.Sql(security))
+    End Sub
+
+    ' A new employee's state W2 ID and state withholding: each is stored in its own column.
+    <Fact>
+    Public Sub NewEmployeesStateW2IdAndWithholdingAreKeptApart()
+        Dim b = host.SignIn()
+        b.Get("Employee/Employee.aspx")
+        b.Post("cmdNew")
+        b.Post("cmdSave", "txtEmpID", "H5W", "txtEmpFName", "Ann", "txtEmpLName", "Smith", "txtEmpBR", "85", "txtEmpCR", "40", "txtEmpStateW2", "W2-77", "txtStateWith", "WH-88")
+        Assert.Equal("W2-77|WH-88", host.Sql("SELECT EPStateW2ID || '|' || EPStatesWH FROM Employee WHERE EmployeeID = 'H5W'"))
+    End Sub
+
+    ' An employee saved again with a deferred payment percent and amount: each is stored in its own column;
+    ' opened and saved once more, its other deduction 2 amount (shown in its own box, not the dental percent) is kept.
+    <Fact>
+    Public Sub EmployeeDeductionsSavedAgainKeepTheirOwnValues()
+        Dim b = NewEmployee(host.SignIn(), "H5D")
+        b.Post("cmdSave", "txtEmpDeferPerc", "5", "txtEmpDeferAmt", "120", "txtEmpDedAmt2Amt", "30", "txtEmpDentalPerc", "4")
+        Assert.Equal("5|120", host.Sql("SELECT EmpDefPymtPerc::float || '|' || EmpDefPymt::float FROM Employee WHERE EmployeeID = 'H5D'"))
+        b.Get("Employee/EmployeeView.aspx?EmployeeID=H5D")
+        b.Post("cmdSave")
+        Assert.Equal("30|4", host.Sql("SELECT EmpOtherDeduct2Amt::float || '|' || EmpDentPerc::float FROM Employee WHERE EmployeeID = 'H5D'"))
     End Sub
 
     <Fact>

@@ -10,15 +10,15 @@ Public Class ProjectsTests
         Me.host = host
     End Sub
 
-    ''' <summary>Signs in, adds a client from the project screen's pop-up and saves a new project for it.</summary>
-    Private Function WithProject(code As String, Optional name As String = "Project") As Browser
+    ''' <summary>Signs in, adds a client from the project screen's pop-up and saves a new project for it (with more's fields).</summary>
+    Private Function WithProject(code As String, Optional name As String = "Project", Optional more As String() = Nothing) As Browser
         Dim b = host.SignIn()
         b.Get("Project/Project.aspx")
         b.Get("Project/ProjectAddNewClient.aspx")
         b.Post("cmdOk", "txtCliID", "C" & code, "txtCliCom", "Client of " & code, "txtMangr", "SUPERVISOR")
         b.Get("Project/ProjectEdit.aspx")
-        b.Post("cmdSave", "txtCode", code, "txtPhase", "", "txtName", name, "txtClientAjax", "C" & code, "txtMangr", "SUPERVISOR",
-               "cmbContractType", "Hourly", "cmbStatus", "Active")
+        b.Post("cmdSave", New String() {"txtCode", code, "txtPhase", "", "txtName", name, "txtClientAjax", "C" & code, "txtMangr", "SUPERVISOR",
+               "cmbContractType", "Hourly", "cmbStatus", "Active"}.Concat(If(more, {})).ToArray())
         Return b
     End Function
 
@@ -390,6 +390,21 @@ Public Class ProjectsTests
         Assert.DoesNotContain(">Closed phase note</td>", b.Html)
     End Sub
 
+    ' As of Last Month lists a note of last month's last day, in the journal and in the Project Center's (it ended on the first).
+    <Fact>
+    Public Sub JournalAsOfLastMonthListsANoteOfLastMonthsLastDay()
+        host.Sql("INSERT INTO Project (ProjectID, ProjectName, ProjectStatus) VALUES ('G73J', 'Journal', 'Active');
+                  INSERT INTO ProjectJournal (JournalID, EmployeeID, JDate, JType, LastUpdated, LinkID, Notes, ProjectID, Status) VALUES
+                   (gen_random_uuid(), 'SUPERVISOR', date_trunc('month', current_date) - interval '1 day', 4, now(), '', 'Month end note', 'G73J', -1)")
+        Dim b = host.SignIn()
+        For Each page In {"Project/ProjectJournal.aspx", "ProjectCenter/frmprojcenterJournal.aspx"}
+            b.Get(page)
+            b.Post(Nothing, "__EVENTTARGET", "ddViewBy", "ddViewBy", "Project")
+            b.Post("cmdRefresh", "txtProjectID", "G73J", "ddPeriod", "As of Last Month")
+            Assert.Contains(">Month end note</td>", b.Html)
+        Next
+    End Sub
+
     <Fact>
     Public Sub JournalCategoryIsAdded()
         Dim b = host.SignIn()
@@ -480,6 +495,25 @@ Public Class ProjectsTests
         b.Post("cmdFind", "txtFind", "EXPA")
         Assert.Contains(">EXPA:</td>", b.Html)
         Assert.DoesNotContain(">EXPA:PH1</td>", b.Html)
+    End Sub
+
+    ' A project found alone whose phases have phases of their own expands to list its phases.
+    <Fact>
+    Public Sub ProjectFoundAloneExpandsWhenItsPhasesHavePhases()
+        Dim b = WithProject("EXPB", "Expanded project")
+        For Each phase In {"PH1", "PH2"}
+            b.Get("Project/ProjectEdit.aspx?ProjectID=EXPB:&ProjectLevel=1")
+            b.Get("Project/frmProjectPhase.aspx")
+            b.Post("cmdSave", "txtProjPhase", phase, "cmbContractType", "Hourly")
+            b.Get("Project/ProjectEdit.aspx?ProjectID=EXPB:" & phase & "&ProjectLevel=2")
+            b.Get("Project/frmProjectPhase.aspx")
+            b.Post("cmdSave", "txtProjPhase", "A", "cmbContractType", "Hourly")
+        Next
+        b.Get("Project/Project.aspx")
+        b.Post("cmdFind", "txtFind", "EXPB")
+        b.Post("gridProject$ctl02$ImageP")
+        Assert.Contains(">EXPB:PH1</td>", b.Html)
+        Assert.Contains(">EXPB:PH2</td>", b.Html)
     End Sub
 
     <Fact>
@@ -585,6 +619,34 @@ Public Class ProjectsTests
         Assert.Equal("Leeds 1234.5000 Leeds 1234.5000", host.Sql("SELECT p.ProjectCity || ' ' || p.ProjectConAmt || ' ' || a.ProjectCity || ' ' || a.ProjectConAmt FROM Project p, Project a WHERE p.ProjectID = 'CAA1:' AND a.ProjectID = 'CAA1:A'"))
     End Sub
 
+    ' An address passed on to the phases with the interest rate emptied: the update fails, and says so (the error was dropped
+    ' and the screen went on as if the project and its phases had been updated).
+    <Fact>
+    Public Sub AddressPassedOnToThePhasesThatFailsSaysSo()
+        Dim b = WithPhaseInTheEditor("G73A")
+        b.Post("cmdSave", "txtCity", "Leeds", "hdnMainProjAddress", "True", "txtInterestMonthly", "")
+        Assert.Contains("Error! Ocurred while saving data.", b.Html)
+    End Sub
+
+    ' A project whose ID has an apostrophe: a change is saved, and an address passed on to its phase reaches the phase (the ID
+    ' went into the UPDATE unescaped, so nothing was saved, under "Data Updated successfully!").
+    <Fact>
+    Public Sub ProjectWhoseIdHasAnApostropheIsUpdated()
+        Dim b = WithProject("G73O'Neil", "Before")
+        Try
+            b.Post("cmdSave", "txtName", "After")
+            b.Get("Project/frmProjectPhase.aspx")
+            b.Post("cmdSave", "txtProjPhase", "A", "cmbContractType", "Hourly")
+            b.Get("Project/ProjectEdit.aspx?ProjectID=G73O'Neil:&ProjectLevel=1")
+            b.Post("cmdSave", "txtCity", "Leeds", "hdnMainProjAddress", "True")
+            Assert.Equal("After", host.Sql("SELECT ProjectName FROM Project WHERE ProjectID = 'G73O''Neil:'"))
+            Assert.Equal("Leeds|Leeds", host.Sql("SELECT string_agg(ProjectCity, '|') FROM Project WHERE ProjectID LIKE 'G73O''Neil:%'"))
+        Finally
+            ' The project list counts each project's phases by a query that such an ID breaks.
+            host.Sql("DELETE FROM Project WHERE ProjectID LIKE 'G73O''Neil:%'; DELETE FROM ProjectGroupDetail WHERE ProjectID LIKE 'G73O''Neil:%'; DELETE FROM Client WHERE ClientID = 'CG73O''Neil';")
+        End Try
+    End Sub
+
     ' In the browser, Update of a project's % complete in the Project Center list shows the list with it, and does not post
     ' the page again (a reload of the posted page, which posted the update again and again).
     <Fact>
@@ -636,5 +698,45 @@ Public Class ProjectsTests
         Dim b = WithProject("G3JRN", "Journal")
         b.Post("cmdSave", "cmbContractType", "Fixed", "txtContractAmt", "5000", "hdnContractAmountChanged", "True")
         Assert.Equal("1", host.Sql("SELECT COUNT(*) FROM ProjectJournal WHERE ProjectID = 'G3JRN:' AND JType = 4"))
+    End Sub
+
+    ' A new Recurring + Expense project takes the recurring invoice template of the settings, as a Recurring one does.
+    <Fact>
+    Public Sub NewRecurringPlusExpenseProjectTakesTheRecurringInvoiceTemplate()
+        Const key = "'BQWS2009_REPORTS_RECURRINGINV'"
+        host.Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES (" & key & ", 'Recurring\R61.rpc') ON CONFLICT DO NOTHING")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Project/Project.aspx")
+            b.Get("Project/ProjectAddNewClient.aspx")
+            b.Post("cmdOk", "txtCliID", "CREX61", "txtCliCom", "Retainer client", "txtMangr", "SUPERVISOR")
+            b.Get("Project/ProjectEdit.aspx")
+            b.Post("cmdSave", "txtCode", "REX61", "txtPhase", "", "txtName", "Retainer", "txtClientAjax", "CREX61", "txtMangr", "SUPERVISOR",
+                   "cmbContractType", "Recurring + Expense", "mskRecurring", "100", "cmbFreq", "Monthly", "cmbStatus", "Active")
+            Assert.Equal(host.Sql("SELECT ParamValue FROM BQSTable WHERE ParamName = " & key), host.Sql("SELECT ProjectInvoiceFile FROM Project WHERE ProjectID = 'REX61:'"))
+        Finally
+            host.Sql("DELETE FROM BQSTable WHERE ParamName = " & key & " AND ParamValue = 'Recurring\R61.rpc'")
+        End Try
+    End Sub
+
+    ' A new hourly project saved with the recurring amount left blank is saved (the blank amount threw: not saved, a generic error).
+    <Fact>
+    Public Sub NewProjectWithTheRecurringAmountLeftBlankIsSaved()
+        WithProject("G73R", "Blank recurring", {"mskRecurring", ""})
+        Assert.Equal("Blank recurring", host.Sql("SELECT ProjectName FROM Project WHERE ProjectID = 'G73R:'"))
+    End Sub
+
+    ' A new project with custom invoice numbering and no last number takes the stored one's number between its braces
+    ' (the length counted from the start cut digits off, and with a prefix it threw and the project was not saved).
+    <Fact>
+    Public Sub NewProjectWithCustomInvoiceNumberingTakesTheStoredLastNumber()
+        Dim last = host.Sql("SELECT LastInvNum FROM Miscellaneous")
+        host.Sql("UPDATE Miscellaneous SET LastInvNum = 'INV{2000}'")
+        Try
+            WithProject("G73N", "Numbered", {"chkCustInvoiceNo", "on", "txtLastInvNo", ""})
+        Finally
+            host.Sql("UPDATE Miscellaneous SET LastInvNum = '" & last.Replace("'", "''") & "'")
+        End Try
+        Assert.Equal("2000", host.Sql("SELECT InvNum FROM Project WHERE ProjectID = 'G73N:'"))
     End Sub
 End Class

@@ -189,6 +189,23 @@ Public Class PurchasingAndCodesTests
         Assert.Equal("0|0", host.Sql("SELECT (SELECT COUNT(*) FROM VendorBill WHERE VendorID = 'TVJ28') || '|' || (SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = 'TVJ28')"))
     End Sub
 
+    ' Received items imported into a new bill whose number is already used are refused with the bill: no line is written and the receipt stays unbilled.
+    <Fact>
+    Public Sub POReceiptImportedIntoABillWithAUsedNumberIsRefused()
+        Dim b = NewPO(EnterBill(NewVendor(host.SignIn(), "TVJ53"), "TVJ53", "TVBJ53"), "TPOJ53", "TVJ53")
+        b.Get("PurchaseOrder/RecieveItemsCreateVendorBill.aspx?ParamPONumber=TPOJ53&ParamchkShowAll=True")
+        Click(b, "CheckBox1", "CheckBox1", "on")
+        Dim row = RowControl(b, "GridPODetail", "ChckApply").Replace("$ChckApply", "")
+        b.Post("cmdSave", "CheckBox1", "on", row & "$ChckApply", "on", row & "$TxtBxunitsRcvd", "4")
+        b.Get("VendorBills/frmVendorBills.aspx")
+        Click(b, "txtVendorID", "txtVendorID", "TVJ53", "txtBillNo", "TVBJ53")
+        b.Post("cmdPnlOk")
+        Click(b, "lnkOk", RowControl(b, "gridPORecv", "chkSel"), "on", "HiddenFieldUnReceivedPOs", "True")
+        Assert.Contains("duplicate Bill ID", b.Html)
+        Assert.Equal("1|1|0", host.Sql("SELECT (SELECT COUNT(*) FROM VendorBill WHERE VendorID = 'TVJ53') || '|' || (SELECT COUNT(*) FROM ExpenseLog WHERE EmployeeID = 'TVJ53') || '|' ||
+                                          (SELECT COUNT(r.VendorBillID) FROM PurchaseOrderReceived r JOIN PurchaseOrderDetail d ON d.PODetailID = r.PODetailID JOIN PurchaseOrder p ON p.POID = d.POID WHERE p.PONumber = 'TPOJ53')"))
+    End Sub
+
     ' An activity as a purchase order's item makes a service line at the activity's cost rate (its box can't be ticked in a browser).
     <Fact>
     Public Sub PurchaseOrderLineWithAnActivityIsAService()
@@ -273,6 +290,20 @@ Public Class PurchasingAndCodesTests
         Click(b, RowControl(b, "gridVendorBills", "lnkSelect"))
         b.Post("cmdSave", "ddMonth", "4", "ddday", "6", "ddYear", "2024")
         Assert.Equal("2024-04-06", host.Sql("SELECT to_char(ELDate, 'YYYY-MM-DD') FROM ExpenseLog WHERE ELID = '4b000000-0000-0000-0000-0000000000d2'"))
+    End Sub
+
+    ' An edited expense line the data file can't hold (an amount past its 14 digits) is said not to be saved, as a new line with it is.
+    <Fact>
+    Public Sub VendorBillLineEditThatCannotBeStoredSaysSo()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpFName, EmpLName, IsSub, Status) VALUES ('TVJ65', 'Val', 'Vend', -1, 'Active');" &
+                 "INSERT INTO VendorBill (VendorBillID, BillNumber, VendorID, BillDate, ApprovalStatus) VALUES ('4a000000-0000-0000-0000-000000000651', 'TVBJ65', 'TVJ65', '2024-03-05', 0);" &
+                 "INSERT INTO ExpenseLog (ELID, EmployeeID, ProjectID, ExpID, ELDate, ELUnits, ELCost, ELMarkUp, ELDescription, VendorBillID) " &
+                 "VALUES ('4b000000-0000-0000-0000-000000000652', 'TVJ65', 'PP1', 'PX:MAT', '2024-03-05', 1, 10, 0, 'Bolt', '4a000000-0000-0000-0000-000000000651')")
+        Dim b = host.SignIn()
+        b.Get("VendorBills/frmVendorBills.aspx?VendorBillIDFrmOtherScreen=4a000000-0000-0000-0000-000000000651")
+        Click(b, RowControl(b, "gridVendorBills", "lnkSelect"))
+        b.Post("cmdSave", "txtrate", "10000000000", "txtUnits", "10000")
+        Assert.Contains("The record could not be saved.", b.Html)
     End Sub
 
     <Fact>
