@@ -187,17 +187,9 @@ Partial Public Class TC1_AJAX
                 ldTempStartDate = ls_TEDate
 
                 ' Both providers take the date as a parameter.
-                If UCase(Session("gs_DataProvider")) = "SQL" Then
-                    lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
-                                            " WHERE EmployeeID = ?" & _
-                                            " AND TimeEntry.TEDate = ?;"
-
-                Else
-                    lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
-                                            " WHERE EmployeeID = ?" & _
-                                            " AND TimeEntry.TEDate = ?;"
-
-                End If
+                lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
+                                        " WHERE EmployeeID = ?" & _
+                                        " AND TimeEntry.TEDate = ?;"
                 lcmdTemp.CommandText = lsSQL
                 lcmdTemp.Parameters.AddWithValue("@TEDate", ldTempStartDate)
                 ' SUM over no rows is NULL. In that case the hours keep their earlier value, which
@@ -246,18 +238,13 @@ Partial Public Class TC1_AJAX
                     ' parameter.
                     ldTempStartDate = FormatDateTime(ldTempStartDate, DateFormat.GeneralDate)
                     ldTempEndDate = FormatDateTime(ldTempEndDate, DateFormat.GeneralDate)
-                    lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
-                                            " WHERE EmployeeID = ?" & _
-                                            " AND TimeEntry.TEDate BETWEEN ? AND ?;"
-
                 Else
                     ldTempStartDate = FormatDateTime(ldTempStartDate, DateFormat.ShortDate)
                     ldTempEndDate = FormatDateTime(ldTempEndDate, DateFormat.ShortDate)
-                    lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
-                                            " WHERE EmployeeID = ?" & _
-                                            " AND TimeEntry.TEDate BETWEEN ? AND ?;"
-
                 End If
+                lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
+                                        " WHERE EmployeeID = ?" & _
+                                        " AND TimeEntry.TEDate BETWEEN ? AND ?;"
                 lcmdTemp.CommandText = lsSQL
                 lcmdTemp.Parameters.AddWithValue("@StartDate", ldTempStartDate)
                 lcmdTemp.Parameters.AddWithValue("@EndDate", ldTempEndDate)
@@ -306,18 +293,13 @@ Partial Public Class TC1_AJAX
             If UCase(Session("gs_DataProvider")) = "SQL" Then
                 ldTempStartDate = FormatDateTime(ldTempStartDate, DateFormat.GeneralDate)
                 ldTempEndDate = FormatDateTime(ldTempEndDate, DateFormat.GeneralDate)
-                lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
-                                        " WHERE EmployeeID = ?" & _
-                                        " AND TimeEntry.TEDate BETWEEN ? AND ?;"
-
             Else
                 ldTempStartDate = FormatDateTime(ldTempStartDate, DateFormat.ShortDate)
                 ldTempEndDate = FormatDateTime(ldTempEndDate, DateFormat.ShortDate)
-                lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
-                                        " WHERE EmployeeID = ?" & _
-                                        " AND TimeEntry.TEDate BETWEEN ? AND ?;"
-
             End If
+            lsSQL = "SELECT SUM(TimeEntry.aHours) FROM TimeEntry" & _
+                                    " WHERE EmployeeID = ?" & _
+                                    " AND TimeEntry.TEDate BETWEEN ? AND ?;"
             lcmdTemp.CommandText = lsSQL
             lcmdTemp.Parameters.AddWithValue("@StartDate", ldTempStartDate)
             lcmdTemp.Parameters.AddWithValue("@EndDate", ldTempEndDate)
