@@ -368,11 +368,7 @@ Partial Public Class frmVendorBills
 
                     ' The bill number is trimmed and single quotes are removed before it is
                     ' stored.
-                    If fp_ExecuteVendorBillQuery(ls_SQL, txtVendorID.Text, txtMemo.Text, txtReference.Text, txtBillNo.Text.Trim.Replace("'", "")) <> "" Then
-                        Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('The record could not be saved.'); </script>")
-                        pExitStatus = True
-                        Return
-                    End If
+                    If fp_ExecuteVendorBillQuery(ls_SQL, txtVendorID.Text, txtMemo.Text, txtReference.Text, txtBillNo.Text.Trim.Replace("'", "")) <> "" Then Throw New Exception("The bill was not saved.")
                     WriteToEventLogFile(Session("gs_UserID").ToString(), "Vendor Bills", "Modify", txtBillNo.Text)
                     ' Keeps the saved bill date for the closing-date check on the next save of a
                     ' bill that has lines.
@@ -405,11 +401,7 @@ Partial Public Class frmVendorBills
                         Return
                     End If
 
-                    If fp_ExecuteVendorBillQuery(ls_SQL, txtBillNo.Text.Trim.Replace("'", ""), txtVendorID.Text.Trim(), txtMemo.Text.Trim(), txtReference.Text.Trim()) <> "" Then
-                        Page.ClientScript.RegisterClientScriptBlock(GetType(frmVendorBills), "Alert Message", "<script language=Javascript> alert('The record could not be saved.'); </script>")
-                        pExitStatus = True
-                        Return
-                    End If
+                    If fp_ExecuteVendorBillQuery(ls_SQL, txtBillNo.Text.Trim.Replace("'", ""), txtVendorID.Text.Trim(), txtMemo.Text.Trim(), txtReference.Text.Trim()) <> "" Then Throw New Exception("The bill was not saved.")
                     fp_GetVendorBillIDJetSql(VendorGuid.ToString)
                     'Check if the bill no is the same as Last billing number.
                     If txtBillNo.Text = ViewState("VBInvNumFull").ToString.Replace("{", "").Replace("}", "") Then
