@@ -706,13 +706,7 @@ Public Class ProjectsTests
         Const key = "'BQWS2009_REPORTS_RECURRINGINV'"
         host.Sql("INSERT INTO BQSTable (ParamName, ParamValue) VALUES (" & key & ", 'Recurring\R61.rpc') ON CONFLICT DO NOTHING")
         Try
-            Dim b = host.SignIn()
-            b.Get("Project/Project.aspx")
-            b.Get("Project/ProjectAddNewClient.aspx")
-            b.Post("cmdOk", "txtCliID", "CREX61", "txtCliCom", "Retainer client", "txtMangr", "SUPERVISOR")
-            b.Get("Project/ProjectEdit.aspx")
-            b.Post("cmdSave", "txtCode", "REX61", "txtPhase", "", "txtName", "Retainer", "txtClientAjax", "CREX61", "txtMangr", "SUPERVISOR",
-                   "cmbContractType", "Recurring + Expense", "mskRecurring", "100", "cmbFreq", "Monthly", "cmbStatus", "Active")
+            WithProject("REX61", "Retainer", {"cmbContractType", "Recurring + Expense", "mskRecurring", "100", "cmbFreq", "Monthly"})
             Assert.Equal(host.Sql("SELECT ParamValue FROM BQSTable WHERE ParamName = " & key), host.Sql("SELECT ProjectInvoiceFile FROM Project WHERE ProjectID = 'REX61:'"))
         Finally
             host.Sql("DELETE FROM BQSTable WHERE ParamName = " & key & " AND ParamValue = 'Recurring\R61.rpc'")
