@@ -419,7 +419,7 @@ Partial Public Class Employee_EmployeeView
         End Try
         ' final value to return
         If (ls_finalval Is Nothing Or ls_finalval = "") Then
-            ConverToFormat = ls_finalval
+            ConverToFormat = strText
             Exit Function
         Else
             ' A "9" in the stored mask is a digit placeholder, and it becomes "#" for .NET custom
