@@ -120,6 +120,7 @@ Partial Public Class ProjectJournal
                     LnkCmd = New OleDbCommand
                     LnkCmd = New OleDbCommand(ls_SQLString, CType(Session("CnGlobal"), OleDbConnection))
                     LnkRs = LnkCmd.ExecuteReader
+                    Try
                     While LnkRs.Read
                         ls_SelectedID = System.Guid.NewGuid().ToString()
                         txtProjID.Text = LnkRs("ProjectID") & ""
@@ -157,6 +158,10 @@ Partial Public Class ProjectJournal
                             lcmd_Insert.ExecuteNonQuery()
                         End Using
                     End While
+                    Finally
+                        LnkRs.Close()
+                        LnkCmd.Dispose()
+                    End Try
 
                     Session("ls_JournalID") = "" 'empty jounalID as Fp_rfresh function is called after journal entry is made
                 Else

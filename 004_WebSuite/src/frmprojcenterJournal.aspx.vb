@@ -605,6 +605,7 @@ Partial Class ProjectCenter_frmprojcenterJournal
             fb_isNewUpdate = True
             dr.Close()
         Else
+            dr.Close()
             fb_isNewUpdate = False
             Me.cmbDay.SelectedValue = Today.Day
             Me.cmbMonth.SelectedValue = Today.Month
@@ -1324,6 +1325,7 @@ Partial Class ProjectCenter_frmprojcenterJournal
                     cm_Temp = New OleDbCommand(ls_SQL, Session("CnGlobal"))
                     Dim dr_Temp As OleDbDataReader
                     dr_Temp = cm_Temp.ExecuteReader()
+                    Try
                     While dr_Temp.Read()
                         'For new rec only : added 10/20/2006
                         Dim ls_temp As String
@@ -1359,6 +1361,10 @@ Partial Class ProjectCenter_frmprojcenterJournal
 
                         gf_ExecuteQuery(Session("cnGlobal"), ls_SQL)
                     End While
+                    Finally
+                        dr_Temp.Close()
+                        cm_Temp.Dispose()
+                    End Try
                     Session("ls_JournalID") = ""
                 Else
                     Dim ls_JournalIDNew As String
