@@ -1252,7 +1252,7 @@ Public Class EmployeeProjectData
 
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
