@@ -299,6 +299,27 @@ Public Class ManualInvoiceTests
         End Try
     End Sub
 
+    ' A payment taken with the invoice whose date is left blank in the Paid Today pop-up: the invoice is saved, and the
+    ' amounts to date that it can't work out are said to be left out.
+    <Fact>
+    Public Sub InvoiceWithAnUndatedPaymentSaysItsAmountsToDateWereNotUpdated()
+        SeedProject("ZMI78")
+        Try
+            Dim b = host.SignIn()
+            b.Get("Billing/frmPaymentDetail.aspx?pPaidToday=40&pTotal=100")
+            b.Post(Nothing, "__EVENTTARGET", "lnkSave", "cmbDDMonth", "MM", "cmbDDDay", "DD", "cmbDDYear", "YYYY")
+            b.Get("Billing/ManualInvoice.aspx")
+            b.Post(Nothing, "__EVENTTARGET", "txtProjectID", "txtProjectID", "ZMI78")
+            b.Post(Nothing, "__EVENTTARGET", "lnkAddItem", "grdManualInv$ctl02$txtNewDescription", "Quay soundings",
+                   "grdManualInv$ctl02$txtNewUnits", "1", "grdManualInv$ctl02$txtNewRate", "100", "grdManualInv$ctl02$txtNewAmount", "100")
+            b.Post(Nothing, "__EVENTTARGET", "lnkPrint", "mskPaidToday", "$40.00")
+            Assert.Equal("100.0000", host.Sql("SELECT TransactionInvBillAmt FROM TransactionTable WHERE ProjectID = 'ZMI78' AND PayID IS NULL"))
+            Assert.Contains("alert( 'The invoice was saved, but its amounts to date could not be updated.')", b.Html)
+        Finally
+            RemoveInvoices("ZMI78")
+        End Try
+    End Sub
+
     ' The manual invoice of a project of client "Smith & Sons", filled from a budget or (isEstimate -1) an estimate with
     ' the activities given, sorted after the other tests' budgets and taken out again.
     Private Function InvoiceFromBudget(projectID As String, budgetID As String, isEstimate As String, activities As String) As Browser

@@ -424,6 +424,7 @@ Partial Public Class ManualInvoice
             End If
 
         Catch exErr As Exception
+            Alert.Show("The invoice was saved, but its amounts to date could not be updated.", "alert")
         Finally
             lvDataRow = Nothing
             dr = Nothing
