@@ -261,6 +261,22 @@ Public Class ApprovalAndPaymentsTests
         Assert.DoesNotContain("P45APP", b.Html)
     End Sub
 
+    ' Sorted by employee, the next page goes on in employee order (the requests' dates run the other way).
+    <Fact>
+    Public Sub PtoReviewNextPageKeepsTheSortChosen()
+        host.Sql("INSERT INTO Employee (EmployeeID, EmpLName, Status, IsSub) SELECT 'P79E' || lpad(i::text, 2, '0'), 'Doe', 'Active', 0 FROM generate_series(1, 20) i ON CONFLICT DO NOTHING;
+                  INSERT INTO PTORequests (PTOID, EmployeeID, ApprovalStatus, ApprovedBy, DateRequested, StartDate, EndDate, TotalHours)
+                    SELECT ('79000000-0000-0000-0000-0000000000' || lpad(i::text, 2, '0'))::uuid, 'P79E' || lpad(i::text, 2, '0'), 1, 'SUPERVISOR', current_date - 20 + i, current_date, current_date, 8
+                    FROM generate_series(1, 20) i ON CONFLICT DO NOTHING")
+        Dim b = host.SignIn()
+        b.Get("PTO/PTOReview.aspx")
+        b.Post(Nothing, "__EVENTTARGET", "gridPTOReview$ctl01$ctl01")
+        b.Post(Nothing, "__EVENTTARGET", Text.RegularExpressions.Regex.Match(b.Html, "(gridPTOReview\$ctl\d+\$ctl\d+)[^>]*>&gt;<").Groups(1).Value)
+        Dim ids = Text.RegularExpressions.Regex.Matches(b.Html, "<td>(P79E\d\d)</td>").Cast(Of Text.RegularExpressions.Match)().Select(Function(m) m.Groups(1).Value).ToArray()
+        Assert.True(ids.Length > 1)
+        Assert.Equal(ids.OrderBy(Function(i) i).ToArray(), ids)
+    End Sub
+
     ' The review's type-ahead list follows the view picked last: employees only, then vendors only, lists the vendors.
     <Fact>
     Public Sub PtoReviewLookupListFollowsTheLastViewPicked()

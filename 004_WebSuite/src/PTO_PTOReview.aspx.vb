@@ -257,7 +257,7 @@ Partial Public Class PTO_PTOReview
 #End Region
 
 #Region "Bind Grid"
-    Private Sub fp_BindGrid(Optional ByVal pCurrentPage As Short = 0, Optional ByVal pPageSize As Short = 15, Optional ByVal pSortField As String = " ORDER BY DateRequested DESC;")
+    Private Sub fp_BindGrid(Optional ByVal pCurrentPage As Short = 0, Optional ByVal pPageSize As Short = 15, Optional ByVal pSortField As String = "")
         Dim ls_sql As String = ""
         Dim lt_PTOReviewGrid As New DataTable
         Dim ls_StartDate As String = gf_ConvertDateToString(ddDayFrom.SelectedValue, ddMonthFrom.SelectedValue, ddYearFrom.SelectedValue)
@@ -299,6 +299,7 @@ Partial Public Class PTO_PTOReview
             End If
             gridPTOReview.CurrentPageIndex = pCurrentPage
 
+            If pSortField = "" Then pSortField = If(Me.ViewState("fs_LastSortField_PTO") Is Nothing, " ORDER BY DateRequested DESC;", " ORDER BY " & Me.ViewState("fs_LastSortField_PTO") & " " & Me.ViewState("fs_LastSortOrder_PTO") & ";")
             ls_sql = "SELECT * FROM PTORequests WHERE (DateRequested BETWEEN " & ls_DateCheck & pSortField
             lt_PTOReviewGrid = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), ls_sql, pCurrentPage, pPageSize, Session("MaximumRecords"), False)
             gridPTOReview.DataSource = lt_PTOReviewGrid
