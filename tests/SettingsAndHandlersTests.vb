@@ -485,6 +485,25 @@ Public Class SettingsAndHandlersTests
         Assert.Equal("0", host.Sql("SELECT HasLinkedFiles FROM Client WHERE ClientID = 'T69A'"))
     End Sub
 
+    ' Sorted by Item ID, the next page of Linked Documents goes on in Item ID order (the files were added the other way round).
+    <Fact>
+    Public Sub LinkedDocumentsNextPageKeepsTheSortChosen()
+        host.Sql("INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, EmployeeID, LastUpdated)
+                  SELECT ('75000000-0000-0000-0000-0000000000' || lpad(i::text, 2, '0'))::uuid, 'A75R' || lpad((21 - i)::text, 2, '0'), 4, 'f' || i || '.txt', 'SUPERVISOR', now()
+                  FROM generate_series(1, 20) i ON CONFLICT DO NOTHING")
+        Try
+            Dim b = host.SignIn()
+            b.Get("FileAttach/LinkedDocuments.aspx")
+            b.Post(Nothing, "__EVENTTARGET", Find(b, "(gridLinkedDocuments\$ctl\d+\$ctl\d+)[^>]*>Item ID<"))
+            b.Post(Nothing, "__EVENTTARGET", Find(b, "(gridLinkedDocuments\$ctl\d+\$ctl\d+)[^>]*>&gt;<"))
+            Dim ids = Regex.Matches(b.Html, "<td>(A75R\d\d)</td>").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToArray()
+            Assert.Contains("A75R20", ids)
+            Assert.Equal(ids.OrderBy(Function(i) i).ToArray(), ids)
+        Finally
+            host.Sql("DELETE FROM LinkedFiles WHERE LinkedRecordID LIKE 'A75R%'") ' the other cases look for their files on the first page
+        End Try
+    End Sub
+
     <Fact>
     Public Sub FindListsMatchingEmployees()
         Dim b = ClientsAndEmployeesTests.NewEmployee(host.SignIn(), "T32E")

@@ -414,6 +414,7 @@ Partial Class FileAttach_LinkedDocuments
             gridLinkedDocuments.CurrentPageIndex = pCurrentPage
 
             'Get Data Table
+            If pSortField = "" AndAlso Not ViewState("fs_LastSortField_LD") Is Nothing Then pSortField = " ORDER BY " & ViewState("fs_LastSortField_LD") & " " & ViewState("fs_LastSortOrder_LD")
             lsSQL = "SELECT * FROM LinkedFiles " & lsFilterSQL & pSortField & ";"
             dtLinkedDocuments = gf_GetDataTable(CType(Session("CnGlobal"), OleDbConnection), lsSQL, pCurrentPage, pPageSize, CInt(Session("MaximumRecords")), False)
 
