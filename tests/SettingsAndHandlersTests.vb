@@ -485,7 +485,8 @@ Public Class SettingsAndHandlersTests
         Assert.Equal("0", host.Sql("SELECT HasLinkedFiles FROM Client WHERE ClientID = 'T69A'"))
     End Sub
 
-    ' Sorted by Item ID, the next page of Linked Documents goes on in Item ID order (the files were added the other way round).
+    ' Sorted by Item ID, the next page of Linked Documents goes on in Item ID order (the files were added the other way round),
+    ' after the first page's 15.
     <Fact>
     Public Sub LinkedDocumentsNextPageKeepsTheSortChosen()
         host.Sql("INSERT INTO LinkedFiles (LinkedFileID, LinkedRecordID, EntryType, FileURL, EmployeeID, LastUpdated)
@@ -495,6 +496,7 @@ Public Class SettingsAndHandlersTests
             Dim b = host.SignIn()
             b.Get("FileAttach/LinkedDocuments.aspx")
             b.Post(Nothing, "__EVENTTARGET", Find(b, "(gridLinkedDocuments\$ctl\d+\$ctl\d+)[^>]*>Item ID<"))
+            Assert.Contains("<td>A75R15</td>", b.Html) ' a page shows the 15 rows it fetches
             b.Post(Nothing, "__EVENTTARGET", Find(b, "(gridLinkedDocuments\$ctl\d+\$ctl\d+)[^>]*>&gt;<"))
             Dim ids = Regex.Matches(b.Html, "<td>(A75R\d\d)</td>").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToArray()
             Assert.Contains("A75R20", ids)

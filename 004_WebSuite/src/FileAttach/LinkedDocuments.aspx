@@ -39,7 +39,7 @@
         <asp:TextBox id="txtTo" runat="server" />
         <asp:Image id="lstToID" runat="server" />
         <asp:Label id="lblToday0" runat="server" />
-        <asp:DataGrid id="gridLinkedDocuments" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True">
+        <asp:DataGrid id="gridLinkedDocuments" runat="server" AutoGenerateColumns="False" AllowPaging="True" AllowCustomPaging="True" AllowSorting="True" PageSize="15">
             <Columns>
                 <asp:BoundColumn DataField="LinkedFileID" Visible="False" />
                 <asp:BoundColumn DataField="LinkedRecordID" Visible="False" />
